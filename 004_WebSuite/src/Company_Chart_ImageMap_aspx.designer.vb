@@ -1,0 +1,14 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class Company_Chart_ImageMap
+
+    '''<summary>
+    '''web control declaration
+    '''</summary>
+    '''<remarks>
+    '''Must agree with .aspx file
+    '''</remarks>
+    Protected WithEvents cht_Company As Global.System.Web.UI.DataVisualization.Charting.Chart
+End Class

@@ -1,0 +1,3 @@
+Public Class HttpErrorPage
+
+End Class
