@@ -995,7 +995,7 @@ Public Module mdlGDataAccess
         Dim locnGlobalSQLNative As System.Data.SqlClient.SqlConnection
 
         Dim lo_Exception As Exception
-        Dim lo_sqlException As System.Data.OleDb.OleDbException
+        Dim lo_sqlException As OleDbException
 
         Dim ls_Message As String
         Dim ls_AlternativeMsg As String

@@ -61,7 +61,7 @@ Public Class ActivityCodesBatchChange
         Dim l_drow_NewBlankRow As DataRow = Nothing
 
         Try
-            l_dtt_DropDownData = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), l_str_SQL, 1, 10, Session("MaximumRecords"), True)
+            l_dtt_DropDownData = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), l_str_SQL, 1, 10, Session("MaximumRecords"), True)
 
             cmbChangeACTIncAccID.DataSource = l_dtt_DropDownData
             cmbChangeACTIncAccID.DataTextField = "ActName"
@@ -117,7 +117,7 @@ Public Class ActivityCodesBatchChange
                 l_str_SQL = l_sb_sql.ToString().Substring(0, l_sb_sql.ToString().Length - 1) & ")"
             End If
 
-            l_odat_Activity = New OleDbDataAdapter(l_str_SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            l_odat_Activity = New OleDbDataAdapter(l_str_SQL, CType(Session("cnGlobal"), OleDbConnection))
             l_ocmd_add_QueryCommandBuilder = New OleDbCommandBuilder(l_odat_Activity)
 
             ' OverwriteChanges makes the generated UPDATE match rows by key only, so the last save

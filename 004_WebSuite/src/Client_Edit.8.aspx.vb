@@ -17,9 +17,9 @@ Partial Public Class Client_Edit
 
 #Region " Local Functions/Sub Routines "
     Private Sub fp_SaveRecord()
-        Dim l_DA As System.Data.OleDb.OleDbDataAdapter
+        Dim l_DA As OleDbDataAdapter
         Dim l_DT As DataTable
-        Dim l_CMD As System.Data.OleDb.OleDbCommandBuilder
+        Dim l_CMD As OleDbCommandBuilder
         Dim l_strRowNo As String = String.Empty
         Dim l_dat_strClientSinceDate As Object
         Dim l_strSQLStatement As String = String.Empty
@@ -76,11 +76,11 @@ Partial Public Class Client_Edit
             ' The 1 = 2 filter returns no rows but still gives the table the Client columns, so a
             ' new row can be built and inserted without reading existing clients.
             l_strSQLStatement = "SELECT Client.* FROM Client WHERE 1 = 2 ;"
-            l_DA = New System.Data.OleDb.OleDbDataAdapter(l_strSQLStatement, Session("cnGlobal"))
+            l_DA = New OleDbDataAdapter(l_strSQLStatement, Session("cnGlobal"))
             l_DT = New DataTable
             ' The command builder derives the INSERT from the SELECT above. It has to exist before
             ' Update, or the adapter has no insert command for the added row.
-            l_CMD = New System.Data.OleDb.OleDbCommandBuilder(l_DA)
+            l_CMD = New OleDbCommandBuilder(l_DA)
             l_DA.Fill(l_DT)
             Dim l_objRow As DataRow = l_DT.NewRow
             ' This is set before the insert and stays in Session even if the insert then fails.
@@ -218,7 +218,7 @@ Partial Public Class Client_Edit
 
             ' This uses the ID stored in Session before the insert, trimmed the same way as the
             ' saved ClientID.
-            gp_UpdateGroupTables(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), Session("cClientID").ToString, "Client", Session("gs_DataProvider"), "")
+            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Session("cClientID").ToString, "Client", Session("gs_DataProvider"), "")
             Me.lnkUpdate.Enabled = Session("AllowUpdate_Client")
             ' After a save the page is in edit mode with Save disabled. Update is enabled only if
             ' the session allows client updates.

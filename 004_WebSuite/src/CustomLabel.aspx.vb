@@ -233,7 +233,7 @@ Public Class CustomLabel
     End Function
 
     Private Function fp_saveCustomLabel() As Boolean
-        Dim objCmd As Data.OleDb.OleDbCommandBuilder
+        Dim objCmd As OleDbCommandBuilder
         Dim dtable As DataTable
         Dim dao As OleDb.OleDbDataAdapter
         Dim sOprStatus As String
@@ -287,7 +287,7 @@ Public Class CustomLabel
         sSqlStmt = "SELECT * FROM CustomLabel;"
         dao = New OleDb.OleDbDataAdapter(sSqlStmt, CType(Session("CnGlobal"), OleDb.OleDbConnection))
         dtable = New DataTable
-        objCmd = New Data.OleDb.OleDbCommandBuilder(dao)
+        objCmd = New OleDbCommandBuilder(dao)
         dao.Fill(dtable)
         Try
             If sOprStatus = "1" Then

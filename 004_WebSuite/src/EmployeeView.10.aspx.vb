@@ -160,7 +160,7 @@ Partial Public Class Employee_EmployeeView
                         End If
                         ls_SELECT = "SELECT ModuleID, Settings FROM EmpSecurityTemplate WHERE SettingName='" & Replace(ddEmpSecurity.Text, "'", "''") & "';"
 
-                        adp_GData = New Global.System.Data.OleDb.OleDbDataAdapter(ls_SELECT, Session("cnGlobal"))
+                        adp_GData = New OleDbDataAdapter(ls_SELECT, Session("cnGlobal"))
                         adp_GData.Fill(dt)
                         For ll_rows = 0 To dt.Rows.Count - 1
                             If CShort(dt.Rows(ll_rows).Item(0)) = 0 Then

@@ -28,7 +28,7 @@ Partial Public Class ManualInvoice
         Dim lsSql As String
         Dim ldtInvDate As DateTime
         Dim ldValidInvDate As Date
-        Dim lSelCmd As New System.Data.OleDb.OleDbCommand()
+        Dim lSelCmd As New OleDbCommand()
         Dim ldPayAmt As Decimal
 
         Dim lguPayID1 As Guid
@@ -71,7 +71,7 @@ Partial Public Class ManualInvoice
 
             lcbTrans = New OleDbCommandBuilder(ldaTrans)
             lcbPay = New OleDbCommandBuilder(ldaPay)
-            lcbTransTable = New System.Data.OleDb.OleDbCommandBuilder(l_daTransaction)
+            lcbTransTable = New OleDbCommandBuilder(l_daTransaction)
 
             lshMainBillDone = -1
             lshExpOnlyBillDone = -1
@@ -225,7 +225,7 @@ Partial Public Class ManualInvoice
             lrow.Item("TransactionInvBillAmt") = CDec(lblTotal.Text)
 
             lsSql = "SELECT MessageOnInvoice FROM Project Where ProjectID='" & Trim(txtProjectID.Text).Replace("'", "''") & "'"
-            lrow.Item("MessageOnInvoice") = gf_ExecuteQueryScalar(lsSql, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lrow.Item("MessageOnInvoice") = gf_ExecuteQueryScalar(lsSql, CType(Session("cnGlobal"), OleDbConnection))
             If lrow.Item("MessageOnInvoice").ToString.Trim = "" Then
                 lrow.Item("MessageOnInvoice") = DBNull.Value
             End If
@@ -301,7 +301,7 @@ Partial Public Class ManualInvoice
             End If
 
             Dim sPO_MI As String
-            sPO_MI = gf_ExecuteQueryScalar("Select ProjectPONum from Project where ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            sPO_MI = gf_ExecuteQueryScalar("Select ProjectPONum from Project where ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))
             If txtProjectID.Text.Trim <> "" Then
                 lrow.Item("ProjectPO") = sPO_MI
             End If
@@ -343,7 +343,7 @@ Partial Public Class ManualInvoice
             lrow.Item("CurrencyDataFormat") = lsCurrDataFormat
 
             lblnUseTransMemo2 = False
-            lblnUseTransMemo2 = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "FRMBILLREV_USEMEMO2", "0", False, "")
+            lblnUseTransMemo2 = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMBILLREV_USEMEMO2", "0", False, "")
 
             ' The setting decides which memo column gets the text. The other column keeps DBNull,
             ' which the two checks below leave as null.
@@ -363,7 +363,7 @@ Partial Public Class ManualInvoice
             End If
             lrow.Item("RetainageAmount") = FormatNumber(CDec(txtRetainage.Text), gs_DecimalPlacesForAmounts)
             Dim lsCalcRetainageAmtToDate As String
-            lsCalcRetainageAmtToDate = gf_ExecuteQueryScalar("SELECT SUM(RetainageAmount) FROM TransactionTable WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lsCalcRetainageAmtToDate = gf_ExecuteQueryScalar("SELECT SUM(RetainageAmount) FROM TransactionTable WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))
             lrow.Item("CalcRetainageAmtToDate") = IIf(lsCalcRetainageAmtToDate.Trim = "", 0, lsCalcRetainageAmtToDate)
 
             lrow.Item("TransactionJointInv") = 0
@@ -477,7 +477,7 @@ Partial Public Class ManualInvoice
                 ' cUnDepositedFundAccount.
                 If lrow.Item("PaymentMethod") = 6 Or lrow.Item("PaymentMethod") = 4 Or lrow.Item("PaymentMethod") = 3 Then
                     Dim lsIncAccn As String
-                    lsIncAccn = gf_ExecuteQueryScalar("SELECT IncomeAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                    lsIncAccn = gf_ExecuteQueryScalar("SELECT IncomeAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                     If lsIncAccn <> "" Then
                         lrow.Item("IncomeAccountID") = lsIncAccn
                     Else
@@ -485,7 +485,7 @@ Partial Public Class ManualInvoice
                     End If
                 ElseIf lrow.Item("PaymentMethod") = "A" Then 'Advance Money
                     Dim lsUncollectedAccn As String
-                    lsUncollectedAccn = gf_ExecuteQueryScalar("SELECT LiabilityAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                    lsUncollectedAccn = gf_ExecuteQueryScalar("SELECT LiabilityAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                     If lsUncollectedAccn <> "" Then
                         lrow.Item("IncomeAccountID") = lsUncollectedAccn
                     Else
@@ -496,7 +496,7 @@ Partial Public Class ManualInvoice
                 End If
 
                 Dim lsARAccn As String
-                lsARAccn = gf_ExecuteQueryScalar("SELECT ARAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                lsARAccn = gf_ExecuteQueryScalar("SELECT ARAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 If lsARAccn <> "" Then
                     lrow.Item("ARAccountID") = lsARAccn
                 Else

@@ -65,12 +65,12 @@ Partial Public Class ManualInvoice
     Private Sub fp_CalcInvTotals(ByRef transaction As System.Guid, ByRef project As String, ByRef rsTrans2 As DataTable, pPaidToday As Decimal)
         Dim rsTotals As New DataSet
         Dim daTotals As OleDb.OleDbDataAdapter = Nothing
-        Dim cmd As System.Data.OleDb.OleDbCommand
+        Dim cmd As OleDbCommand
         Dim strSQL As String
         Dim int_Cntr As Integer
         Dim arrPayRows() As DataRow
         Dim rowsT() As DataRow
-        cmd = New System.Data.OleDb.OleDbCommand()
+        cmd = New OleDbCommand()
         Try
             Dim dblAmtBilledtoDate As Double
             Dim dblAmtPaidtoDate As Double

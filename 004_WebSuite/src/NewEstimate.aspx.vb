@@ -169,7 +169,7 @@ Public Class NewEstimate
         ' Parameters: SQL String
         ' ***************************************************************
 
-        Dim cmdNew As New System.Data.OleDb.OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
+        Dim cmdNew As New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
         Dim dtaRcTable As DataTable
         Dim drowNew As DataRow
         Dim objCommandBuilder As OleDbCommandBuilder

@@ -129,7 +129,7 @@ Public Class Pastespecial
         End If
         ' Only active groups that are not vendor groups are listed.
         sSql = sSql & " FROM EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup=0;"
-        dtData = gf_GetDataTable(CType(Session("CnGlobal"), System.Data.OleDb.OleDbConnection), sSql, 1, 10, Session("MaximumRecords"), True)
+        dtData = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), sSql, 1, 10, Session("MaximumRecords"), True)
         Session("pastespecial_employeegroupajax") = dtData
 
     End Sub

@@ -29,7 +29,7 @@ Partial Public Class PaymentDisbursement
 
             gp_FillNumofGridRowsDropdown(ddRows)
             fp_GetAmountAvailability()
-            ddRows.SelectedIndex = CInt(gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "NUMBER_OF_ROWS_PAYMENT_DISBURSEMENT", ddRows.SelectedIndex, True, Session("gs_UserID").ToUpper)) 'read setting from DB
+            ddRows.SelectedIndex = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "NUMBER_OF_ROWS_PAYMENT_DISBURSEMENT", ddRows.SelectedIndex, True, Session("gs_UserID").ToUpper)) 'read setting from DB
             fp_AddAttributes()
             fp_ResetViewstates()
             fp_EnableDisableControls()
@@ -264,7 +264,7 @@ Partial Public Class PaymentDisbursement
 
     Private Sub ddRows_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddRows.SelectedIndexChanged
         fp_ResetViewstates()
-        gf_WriteSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "NUMBER_OF_ROWS_PAYMENT_DISBURSEMENT", ddRows.SelectedIndex, True, UCase(Session("gs_UserID"))) 'save setting to DB
+        gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "NUMBER_OF_ROWS_PAYMENT_DISBURSEMENT", ddRows.SelectedIndex, True, UCase(Session("gs_UserID"))) 'save setting to DB
         fp_BindGrid(isPreviousPage:=False)
     End Sub
 

@@ -109,7 +109,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
       ' The result is paged with the project grid's page index and row count. Any failure is
       ' swallowed, leaving fdt_ProjectFlags as it was.
-      fdt_ProjectFlags = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_SQLProjects, gridProject.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
+      fdt_ProjectFlags = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQLProjects, gridProject.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
 
     Catch ex As Exception
     End Try
@@ -314,7 +314,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
       End If
 
 
-      lo_Result = gf_ExecuteQueryScalar(lo_Result, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+      lo_Result = gf_ExecuteQueryScalar(lo_Result, CType(Session("cnGlobal"), OleDbConnection))
       ' An empty scalar result counts as zero items.
       If lo_Result <> "" Then
         gridToDoLists.VirtualItemCount = lo_Result
@@ -324,7 +324,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
       gridToDoLists.CurrentPageIndex = pPageNumber
       ' Pages are fetched 20 rows at a time, and VirtualItemCount and the page index assume the
       ' grid pages at that same size.
-      fdt_TodoListDt = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_Select, pPageNumber, 20, fs_MaxRecords, False)
+      fdt_TodoListDt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_Select, pPageNumber, 20, fs_MaxRecords, False)
 
       Me.ViewState("f_TodoListDt") = fdt_TodoListDt
       gridToDoLists.DataSource = fdt_TodoListDt

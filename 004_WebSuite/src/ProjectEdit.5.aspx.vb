@@ -44,8 +44,8 @@ Partial Public Class Project_ProjectEdit
         ' lookup never ran.
         drSelect = Nothing
         Try
-            Dim cbProject As System.Data.OleDb.OleDbCommandBuilder
-            Dim daProject As System.Data.OleDb.OleDbDataAdapter
+            Dim cbProject As OleDbCommandBuilder
+            Dim daProject As OleDbDataAdapter
             Dim drProject As DataRow
             Dim dtProject As DataTable
             Dim dtStartDate, dtDueDate As DateTime
@@ -242,10 +242,10 @@ Partial Public Class Project_ProjectEdit
             End If
             '' Create a SELECT command.
             strSQL = "SELECT Project.* FROM Project WHERE 1 = 2 ;"
-            daProject = New System.Data.OleDb.OleDbDataAdapter(strSQL, Session("CnGlobal"))
+            daProject = New OleDbDataAdapter(strSQL, Session("CnGlobal"))
             dtProject = New DataTable()
             ' Create the CommandBuilder - to INSERT a new record into the table
-            cbProject = New System.Data.OleDb.OleDbCommandBuilder(daProject)
+            cbProject = New OleDbCommandBuilder(daProject)
             daProject.Fill(dtProject)
 
             drProject = dtProject.NewRow()

@@ -11,7 +11,7 @@ Partial Public Class Project_ProjectEdit
         ' fill on a table that has rows adds the fetched rows to it and only merges duplicates if
         ' the table has a primary key.
         If f_dtProject.Rows.Count < 1 Or FillTable = True Then
-            dAdapterDest = New System.Data.OleDb.OleDbDataAdapter("SELECT Project.* " & _
+            dAdapterDest = New OleDbDataAdapter("SELECT Project.* " & _
                    "FROM Project " & _
                    "WHERE ProjectID=?", CStr(Session.Item("gs_ConnectString")))
             ' OleDb binds parameters by position, so the "?" name is ignored. Appending "" sends a

@@ -61,7 +61,7 @@ Partial Public Class Project_ProjectEdit
     ''' The adapter lasts only for the current request, like the other fields. A later postback gets
     ''' a new, unassigned field, so it cannot carry pending changes between requests.
     ''' </summary>
-    Dim dAdapterDest As System.Data.OleDb.OleDbDataAdapter
+    Dim dAdapterDest As OleDbDataAdapter
 
     ''' <summary>
     ''' An unassigned String field is Nothing, not an empty string. String.IsNullOrEmpty treats both

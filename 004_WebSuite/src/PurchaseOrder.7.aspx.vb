@@ -90,7 +90,7 @@ Partial Class PurchaseOrder_PurchaseOrder
                 'for Sql Server
                 strQry = strQry & " WHERE POID='{" & Session("POID").ToString() & "}';"
             End If
-            If (gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), strQry) > 0) Then
+            If (gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), strQry) > 0) Then
                 Alert.Show("Data updated successfully", "", True, "MID", Page.Title)
             End If
 
@@ -112,7 +112,7 @@ Partial Class PurchaseOrder_PurchaseOrder
                 strQry = strQry & "ItemID = '" & gf_CleanString(txtItemIDajxForPoDet.Text) & "', "
                 strQry = strQry & "ItemType = '" & If(chkdServiceOrExp.Checked = True, 1, 0) & "', "
                 strQry = strQry & "Description = '" & gf_CleanString(TxtDescription.Text) & "', "
-                strQry = strQry & "ClientID = '" & gf_ExecuteQueryScalar("SELECT ClientID FROM Project WHERE ProjectID='" & gf_CleanString(txtProjectIDajxForPoDet.Text) & "'", CType(Session("cnGlobal"), Data.OleDb.OleDbConnection)) & "', "
+                strQry = strQry & "ClientID = '" & gf_ExecuteQueryScalar("SELECT ClientID FROM Project WHERE ProjectID='" & gf_CleanString(txtProjectIDajxForPoDet.Text) & "'", CType(Session("cnGlobal"), OleDbConnection)) & "', "
                 strQry = strQry & "Units = " & gf_ConvertNumToUSDecimal(gf_CleanString(txtUnits.Text)) & ", "
                 strQry = strQry & "Rate = " & gf_ConvertNumToUSDecimal(gf_CleanString(txtrate.Text)) & ", "
                 strQry = strQry & "PODMemo = '" & gf_CleanString(TxtLineItemMemo.Text) & "' "
@@ -140,7 +140,7 @@ Partial Class PurchaseOrder_PurchaseOrder
                     lcPODetailID = gf_GetBackendCompatibleGuidString(CStr(ViewState("PODetailID") & ""))
                     strQry = strQry & " WHERE PODetailID=" & lcPODetailID & ";"
                 End If
-                If (gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), strQry) > 0) Then
+                If (gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), strQry) > 0) Then
                     Alert.Show("Data updated successfully.", "", False, "", Page.Title)
                 End If
                 fp_GetShipToAdressTOField()
@@ -239,7 +239,7 @@ Partial Class PurchaseOrder_PurchaseOrder
 
         ' Added to get POID
         '---------------------------------
-        lcPOID = gf_ExecuteQueryScalar("SELECT POID FROM PurchaseOrder WHERE PONumber='" & gf_CleanString(If(LnkBtnViewPO.Text = "Create New PO", TxtBxAjxListPON.Text, TxtPONOAjx.Text)) & "'", CType(Session("cnGlobal"), Data.OleDb.OleDbConnection))
+        lcPOID = gf_ExecuteQueryScalar("SELECT POID FROM PurchaseOrder WHERE PONumber='" & gf_CleanString(If(LnkBtnViewPO.Text = "Create New PO", TxtBxAjxListPON.Text, TxtPONOAjx.Text)) & "'", CType(Session("cnGlobal"), OleDbConnection))
 
         If GridPODetail.Items.Count = 1 Or ViewState("DeleteWholePO") = True Then
             If Session("ls_PODate") <= Session("gs_ClosingDate") Then
@@ -264,7 +264,7 @@ Partial Class PurchaseOrder_PurchaseOrder
                     lc_Querry = lc_Querry & "WHERE POID='{" & lcPOID & "}';"
                     fp_DeletePODetail(lcPOID, CBool(ViewState("DeleteWholePO")))
                 End If
-                gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lc_Querry)
+                gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), lc_Querry)
                 ViewState("PONumberDeletd") = lcPOID
                 gf_GetLinkFilesCount(8, lcPOID, lintLinkedItems) '8=Purchase order is hard coded for link table.
                 If lintLinkedItems > 0 Then

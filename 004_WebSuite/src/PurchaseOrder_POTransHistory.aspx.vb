@@ -690,7 +690,7 @@ Public Class PurchaseOrder_POTransHistory
     Private Sub fp_fillPayments(ByVal dt As DataTable)
 
         Dim ds As New System.Data.DataSet()
-        Dim adapter As New Data.OleDb.OleDbDataAdapter
+        Dim adapter As New OleDbDataAdapter
         Dim drIB As DataRow
         Dim drIR As DataRow
         Dim drPayment As DataRow
@@ -719,7 +719,7 @@ Public Class PurchaseOrder_POTransHistory
         ' GROUP BY returns each transaction ID once.
         strSQL = strSQL & " GROUP BY TransactionID"
 
-        adapter = New Data.OleDb.OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         adapter.Fill(ds, "TimeEntry")
 
         '2.Get all Expense log transactions for PO
@@ -739,7 +739,7 @@ Public Class PurchaseOrder_POTransHistory
 
         strSQL = strSQL & " GROUP BY TransactionID"
 
-        adapter = New Data.OleDb.OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         adapter.Fill(ds, "ExpenseLog")
 
         '3.Get all the Payment Detail transactions
@@ -748,7 +748,7 @@ Public Class PurchaseOrder_POTransHistory
         strSQL = strSQL & "TransactionTable.TransactionPayAmtApplied AS AmtPaid, Payment.PayMemo,Payment.PayID AS PID, Payment.LastUpdated AS CreatedOn FROM TransactionTable LEFT JOIN "
         strSQL = strSQL & "Payment ON TransactionTable.PayID = Payment.PayID ORDER BY TransactionTable.TransactionInvBillAmt DESC"
 
-        adapter = New Data.OleDb.OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         adapter.Fill(ds, "TransactionTable")
 
         lqInvoiceTotal = 0

@@ -545,7 +545,7 @@ HasRecord:
 
             ls_RetainerCombined &= ";"
 
-            lo_DataAdap = New Data.OleDb.OleDbDataAdapter(ls_RetainerCombined, Session("cnGlobal"))
+            lo_DataAdap = New OleDbDataAdapter(ls_RetainerCombined, Session("cnGlobal"))
             If Not lo_ds.Tables("RetRec") Is Nothing Then lo_ds.Tables("RetRec").Clear()
             lo_DataAdap.Fill(lo_ds, "RetRec")
 
@@ -788,7 +788,7 @@ HasRecord:
 
         Dim ls_sql As String
         Dim lds_Project As DataSet
-        Dim ldt_Group As System.Data.OleDb.OleDbDataAdapter
+        Dim ldt_Group As OleDbDataAdapter
         Dim ls_PGIDList, ls_ClientList As String
         Dim ii_pos As Integer
         Try
@@ -813,7 +813,7 @@ HasRecord:
                     " AND  ProjectStatus <> 'Inactive';"
 
 
-            ldt_Group = New System.Data.OleDb.OleDbDataAdapter(ls_sql, Session("cnGlobal"))
+            ldt_Group = New OleDbDataAdapter(ls_sql, Session("cnGlobal"))
 
             If Not lds_Project.Tables("Groups") Is Nothing Then
                 lds_Project.Tables("Groups").Rows.Clear()

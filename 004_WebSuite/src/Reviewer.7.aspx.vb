@@ -144,7 +144,7 @@ Partial Public Class Reviewer
             ' one page.
             If lb_AllRows = True Or Page.IsPostBack = False Then           'Populate data to datatable 
                 f_DT = Nothing
-                f_DT = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_sql, True) 'get datatable for total calculation
+                f_DT = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_sql, True) 'get datatable for total calculation
                 fp_calculateTotals(f_DT)
                 li_RecordCount = f_DT.Rows.Count
                 If IsNothing(li_RecordCount) = False Or li_RecordCount < 1 Then
@@ -153,10 +153,10 @@ Partial Public Class Reviewer
                     Session("VirtualItemCount") = 1
                 End If
 
-                f_DT = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_sql, PageNumber, ddRows.SelectedValue, fs_MaxRecords, False) 'Get the datatable
+                f_DT = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_sql, PageNumber, ddRows.SelectedValue, fs_MaxRecords, False) 'Get the datatable
             Else
                 f_DT = Nothing
-                f_DT = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_sql, PageNumber, ddRows.SelectedValue, fs_MaxRecords, False) 'Get the datatable
+                f_DT = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_sql, PageNumber, ddRows.SelectedValue, fs_MaxRecords, False) 'Get the datatable
             End If
             grdReviewer.VirtualItemCount = IIf(Session("VirtualItemCount") Is Nothing, 1, Session("VirtualItemCount"))
             ' Page size is the smaller of the rows-per-page choice and the row count. When

@@ -47,7 +47,7 @@ Partial Public Class Security
     End Sub
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
-        Me.f_daSecurity = New System.Data.OleDb.OleDbDataAdapter
+        Me.f_daSecurity = New OleDbDataAdapter
     End Sub
 
     ''' <summary>

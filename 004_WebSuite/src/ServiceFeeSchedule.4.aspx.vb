@@ -646,7 +646,7 @@ Partial Public Class ServiceFeeSchedule
                 ' positions. SFSGrid.SelectedIndex and ddPriorityNum.SelectedIndex are both used
                 ' as positions in dt, so the dropdown entries must line up one-to-one with the
                 ' rows in priority order.
-                dtad = New System.Data.OleDb.OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetail WHERE FSID='" & Replace(FSID.SelectedValue, "'", "''") & "' ORDER BY PriorityNumber ASC", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                dtad = New OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetail WHERE FSID='" & Replace(FSID.SelectedValue, "'", "''") & "' ORDER BY PriorityNumber ASC", CType(Session("cnGlobal"), OleDb.OleDbConnection))
 
                 dtad.Fill(dt)
                 ' The command builder supplies the UPDATE used by dtad.Update. It needs FSCounter

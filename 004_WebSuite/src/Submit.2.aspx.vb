@@ -13,7 +13,7 @@ Partial Public Class SubmitForm
 
 #Region "   gp_AddBudgetToWorkflow"
 
-    Private Sub fp_AddBudgetToWorkflow(ByVal conn As System.Data.OleDb.OleDbConnection, Optional ByVal IsEstimate As Boolean = False)
+    Private Sub fp_AddBudgetToWorkflow(ByVal conn As OleDbConnection, Optional ByVal IsEstimate As Boolean = False)
         Try
             Dim Emp As Boolean = False
             Dim Approve As Boolean = False
@@ -240,7 +240,7 @@ Partial Public Class SubmitForm
 
 #Region "   gp_SubmitIR"
 
-    Private Sub fp_SubmitIR(ByVal conn As System.Data.OleDb.OleDbConnection)
+    Private Sub fp_SubmitIR(ByVal conn As OleDbConnection)
 
         Try
             Dim changesMade As Boolean = True
@@ -280,7 +280,7 @@ Partial Public Class SubmitForm
             ManEmpLoginID = "SELECT TransactionTable.TransactionInvNum,TransactionTable.ApprovalStatus,TransactionTable.SubmittedBy,TransactionTable.ApprovedBy,TransactionTable.ProjectID FROM TransactionTable WHERE TransactionInvNum IN (" & Session("IRInvoiceNos") & ") AND (PayID IS NULL);"
 
             'Query to get the Only one approver for particular Invoice
-            Dim dsApproveBy As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), Global.System.Data.OleDb.OleDbConnection), "SELECT ActionBy,LinkedRecordID FROM WorkFlow WHERE WorkFlowAction=1 AND EntryType=9 AND LinkedRecordID IN (" & Session("IRInvoiceNos").ToString() & ")", True)
+            Dim dsApproveBy As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection), "SELECT ActionBy,LinkedRecordID FROM WorkFlow WHERE WorkFlowAction=1 AND EntryType=9 AND LinkedRecordID IN (" & Session("IRInvoiceNos").ToString() & ")", True)
 
             Dim MasterAdapter As New OleDbDataAdapter(ManEmpLoginID, conn)
             Dim MasterCommandBuilder As New OleDbCommandBuilder(MasterAdapter)

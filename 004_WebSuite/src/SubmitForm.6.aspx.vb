@@ -7,7 +7,7 @@ Partial Public Class SubmitForm
 
 #Region "'--- Send Email ---'"
 #Region " 'Send Email' "
-    Friend Function fp_SendEmail(ByVal pToAddress As String, ByVal pCCAddress As String, ByVal pBCCAddress As String, ByVal pFromAddress As String, ByVal pSubject As String, ByVal pMessage As String, ByVal conn As System.Data.OleDb.OleDbConnection) As String
+    Friend Function fp_SendEmail(ByVal pToAddress As String, ByVal pCCAddress As String, ByVal pBCCAddress As String, ByVal pFromAddress As String, ByVal pSubject As String, ByVal pMessage As String, ByVal conn As OleDbConnection) As String
         Dim lo_SmtpMail As New Net.Mail.SmtpClient()
         Dim lo_MailMessage As New Net.Mail.MailMessage
         Dim ls_SettingValue As String = ""

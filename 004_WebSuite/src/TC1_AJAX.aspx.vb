@@ -166,7 +166,7 @@ Partial Public Class TC1_AJAX
     ''' a connection. Whatever creates it here must dispose of it within the same request, because
     ''' the page instance is discarded afterwards.
     ''' </summary>
-    Dim fda_CopyPaste As System.Data.OleDb.OleDbDataAdapter = Nothing
+    Dim fda_CopyPaste As OleDbDataAdapter = Nothing
 
     ''' <summary>
     ''' The field initializers above run inside this constructor, after the base constructor and

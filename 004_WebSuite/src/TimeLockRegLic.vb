@@ -63,7 +63,7 @@ Public Module TimeLockRegLic
 
 
     '*****************************************************************************************************
-    Function gf_CheckLicensing(ByVal pls_Connection As Data.OleDb.OleDbConnection, _
+    Function gf_CheckLicensing(ByVal pls_Connection As OleDbConnection, _
                               ByVal pls_CoName As String, _
                               ByVal pls_PrimaryProdCode As String, _
                               ByVal pls_PrimaryProdName As String, _
@@ -301,7 +301,7 @@ Public Module TimeLockRegLic
     'PURPOSE: Validate a license key for the product code and set the globals
     'RETURNS: -1 if the key matched, 0 otherwise
     '******************************************************************
-    Function gf_ValidateLicenseKey(ByVal pls_Connection As Data.OleDb.OleDbConnection, _
+    Function gf_ValidateLicenseKey(ByVal pls_Connection As OleDbConnection, _
                                    ByVal pls_CoName As String, _
                                    ByVal pls_ProdCode As String, _
                                    ByVal pls_ProdName As String, _
@@ -477,7 +477,7 @@ Public Module TimeLockRegLic
     End Function
 
     '*****************************************************************************************************
-    Function gf_CheckBQAPLicensing(ByVal pls_Connection As Data.OleDb.OleDbConnection, _
+    Function gf_CheckBQAPLicensing(ByVal pls_Connection As OleDbConnection, _
                               ByVal pls_CoName As String, _
                               ByVal pls_PrimaryProdCode As String, _
                               ByVal pls_PrimaryProdName As String, _

@@ -547,7 +547,7 @@ Partial Public Class WebiTimer
 
     End Function
 
-    Sub gf_WriteSettings(ByRef pcnGlobal As System.Data.OleDb.OleDbConnection, _
+    Sub gf_WriteSettings(ByRef pcnGlobal As OleDbConnection, _
                          ByVal UserID As String, _
                          ByVal ParamName As String, _
                          ByVal pValue As String)

@@ -14,7 +14,7 @@ Partial Public Class Wbfrm_Find
     Dim fs_Table As String = String.Empty
     Dim dtCmbFields As DataTable
     Dim getTable As String = String.Empty
-    Dim dAdapter As System.Data.OleDb.OleDbDataAdapter
+    Dim dAdapter As OleDbDataAdapter
     Dim lArrayCombo() As String
 
 
@@ -961,7 +961,7 @@ Partial Public Class Wbfrm_Find
         End Select
 
 
-        DA = New System.Data.OleDb.OleDbDataAdapter(n_criteria2, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+        DA = New OleDbDataAdapter(n_criteria2, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
         dtCmbFields = Nothing
         dtCmbFields = New DataTable("Fields")
         DA.Fill(dtCmbFields)
@@ -1169,7 +1169,7 @@ SkipNumbersInTransactions:
 
         End Select
 
-        DA = New System.Data.OleDb.OleDbDataAdapter(sSQL, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+        DA = New OleDbDataAdapter(sSQL, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
         dtCmbFields = Nothing
         dtCmbFields = New DataTable("Fields")
         DA.Fill(dtCmbFields)

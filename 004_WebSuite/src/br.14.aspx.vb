@@ -105,7 +105,7 @@ Partial Class br
             pSQl = ff_BuildTEDetailsSQL(ProjectID)
 
             'get time details
-            pTimeDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), pSQl, 0, CShort(ddRows.SelectedValue), 1000, True)
+            pTimeDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), pSQl, 0, CShort(ddRows.SelectedValue), 1000, True)
 
         Else
 
@@ -116,7 +116,7 @@ Partial Class br
             pSQl = ff_BuildTEDetailsSQL(ProjectID)
 
             'get time details
-            pTimeDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), pSQl, CShort(gridTEDetails.PageIndex), CShort(ddRows.SelectedValue), 1000, True)
+            pTimeDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), pSQl, CShort(gridTEDetails.PageIndex), CShort(ddRows.SelectedValue), 1000, True)
 
         End If
 
@@ -208,7 +208,7 @@ Partial Class br
             pSQl = ff_BuildELDetailsSQL(ProjectID)
 
             'get expense details
-            pExpenseDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), pSQl, 0, CShort(ddRows.SelectedValue), 1000, True)
+            pExpenseDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), pSQl, 0, CShort(ddRows.SelectedValue), 1000, True)
 
         Else
 
@@ -219,7 +219,7 @@ Partial Class br
             pSQl = ff_BuildELDetailsSQL(ProjectID)
 
             'get expense details
-            pExpenseDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), pSQl, CShort(gridTEDetails.PageIndex), CShort(ddRows.SelectedValue), 1000, True)
+            pExpenseDetails = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), pSQl, CShort(gridTEDetails.PageIndex), CShort(ddRows.SelectedValue), 1000, True)
 
         End If
 

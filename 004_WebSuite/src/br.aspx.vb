@@ -106,12 +106,12 @@ Partial Public Class br
     ''' WithEvents allows methods to attach to these objects' events through Handles clauses.
     ''' Replacing the object rebinds those handlers to the new instance.
     ''' </summary>
-    Protected WithEvents f_daTransaction As System.Data.OleDb.OleDbDataAdapter
-    Protected WithEvents f_cmdTranSel As System.Data.OleDb.OleDbCommand
-    Protected WithEvents f_cmdTranIns As System.Data.OleDb.OleDbCommand
-    Protected WithEvents f_cmdTranUpd As System.Data.OleDb.OleDbCommand
-    Protected WithEvents f_cmdTranDel As System.Data.OleDb.OleDbCommand
-    Protected WithEvents f_BillSchedUpdCmd As System.Data.OleDb.OleDbCommand
+    Protected WithEvents f_daTransaction As OleDbDataAdapter
+    Protected WithEvents f_cmdTranSel As OleDbCommand
+    Protected WithEvents f_cmdTranIns As OleDbCommand
+    Protected WithEvents f_cmdTranUpd As OleDbCommand
+    Protected WithEvents f_cmdTranDel As OleDbCommand
+    Protected WithEvents f_BillSchedUpdCmd As OleDbCommand
    
     Dim f_dsTransaction As New DataSet
     ''' <summary>

@@ -122,7 +122,7 @@ Partial Public Class Client_Edit
             cmdViewTasks.ToolTip = sViewTasks
             lnkViewTasks.ToolTip = sViewTasks
 
-            chkFilters.Checked = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "FILTER_SWITCH_CLIENT", "0", True, Session("gs_UserID").ToString)
+            chkFilters.Checked = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FILTER_SWITCH_CLIENT", "0", True, Session("gs_UserID").ToString)
 
         End If
 
@@ -156,21 +156,21 @@ Partial Public Class Client_Edit
     Private Sub fp_GetClientSettings()
 
         With Me
-            .fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
+            .fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
 
             ' The stored setting is appended directly after ORDER BY, so it must be a valid column
             ' list. The default is Client.ClientID.
-            Session("fs_ClieOrderBy") = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "CLIENT_GRID_SORTFLD", "Client.ClientID", True, Session("gs_UserID").ToUpper)
-            chk_Status.Checked = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "SHOW_ACTIVE_CLIENT", "0", True, Session("gs_UserID").ToUpper)
+            Session("fs_ClieOrderBy") = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "CLIENT_GRID_SORTFLD", "Client.ClientID", True, Session("gs_UserID").ToUpper)
+            chk_Status.Checked = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SHOW_ACTIVE_CLIENT", "0", True, Session("gs_UserID").ToUpper)
 
             If Session("TURN_OFF_AUTOCOMPLETE") Is Nothing Then
-                Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "TURN_OFF_AUTOCOMPLETE", "0", True, Session("gs_UserID").ToUpper))
+                Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "TURN_OFF_AUTOCOMPLETE", "0", True, Session("gs_UserID").ToUpper))
             End If
 
             ' The filter is read from settings only when the session does not hold it yet. A value
             ' set earlier in the session takes precedence.
             If Session("LAST_FILTER_CLIENT_ACCOUNT") Is Nothing AndAlso String.IsNullOrEmpty(Session("LAST_FILTER_CLIENT_ACCOUNT")) Then
-                Session("LAST_FILTER_CLIENT_ACCOUNT") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "LAST_FILTER_CLIENT_ACCOUNT", "This Year", True, Session("gs_UserID").ToUpper)
+                Session("LAST_FILTER_CLIENT_ACCOUNT") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "LAST_FILTER_CLIENT_ACCOUNT", "This Year", True, Session("gs_UserID").ToUpper)
             End If
             ' A custom filter is stored as "name|from|to". It needs all three parts, or arrDate(1)
             ' and arrDate(2) throw.
@@ -226,7 +226,7 @@ Partial Public Class Client_Edit
 
             lsSql = lsSql & " FROM FeeSchedule WHERE (status IS NULL OR status = 'Active') ORDER BY FSID;"
 
-            Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSql, 0, 10, Session("MaximumRecords"), True)
+            Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSql, 0, 10, Session("MaximumRecords"), True)
             ' Only the key column of the blank first row is set. This lets the combo show no fee
             ' schedule selected.
             Dim drFS As DataRow = dt.NewRow
@@ -251,7 +251,7 @@ Partial Public Class Client_Edit
             lsSql = lsSql & " FROM FeeScheduleExp WHERE (status IS NULL OR status = 'Active') ORDER BY FSExpID;"
 
             Dim dt As DataTable = Nothing
-            dt = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSql, 0, 10, Session("MaximumRecords"), True)
+            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSql, 0, 10, Session("MaximumRecords"), True)
             Dim drFS As DataRow = dt.NewRow
             drFS(0) = ""
             dt.Rows.InsertAt(drFS, 0)

@@ -67,7 +67,7 @@ Partial Class frmComp
             sSQL = "SELECT CurrencyID,Country & "" [ ""  & CurrencySymbol & "" ] ""  AS Name from CurrencyMultiplier ORDER BY Country;"
         End If
 
-        Dim dt As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sSQL, True)
+        Dim dt As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), sSQL, True)
 
         ddHomeCurrency.DataTextField = "Name"
         ddHomeCurrency.DataValueField = "CurrencyID"
@@ -82,7 +82,7 @@ Partial Class frmComp
         Dim StartDate As Date
         Dim sSQL As String = "SELECT * FROM Company;"
         Try
-            Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sSQL, 0, 0, 100, True)
+            Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 0, 100, True)
             If Not dt Is Nothing Then
                 If dt.Rows.Count > 0 Then
 
@@ -206,7 +206,7 @@ Partial Class frmComp
         Try
             sSql = "SELECT cFieldName,cFieldCaption,cFieldMask,cFieldType FROM CustomLabel WHERE cTableName = 'Company';"
 
-            objDs = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sSql, 0, 10, Session("MaximumRecords"), True)
+            objDs = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSql, 0, 10, Session("MaximumRecords"), True)
             If Not objDs Is Nothing Then
                 If objDs.Rows.Count > 0 Then
                     For Each row As DataRow In objDs.Rows
@@ -391,7 +391,7 @@ Partial Class frmComp
     End Sub
 
     Private Sub fpGetCompanySettings()
-        Session("GENERAL_CLOSINGDATEPWD") = CBool(gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "GENERAL_CLOSINGDATEPWD", "0", False, ""))
+        Session("GENERAL_CLOSINGDATEPWD") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_CLOSINGDATEPWD", "0", False, ""))
     End Sub
 
     Private Sub lnkLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkLicense.Click
@@ -855,9 +855,9 @@ Partial Class frmComp
         End If
         If sFilePath = "" Then Exit Sub
 
-        Dim da As System.Data.OleDb.OleDbDataAdapter = Nothing
+        Dim da As OleDbDataAdapter = Nothing
         Dim dt As DataTable = Nothing
-        Dim daCmdBldr As System.Data.OleDb.OleDbCommandBuilder = Nothing
+        Dim daCmdBldr As OleDbCommandBuilder = Nothing
         Dim logoRow As DataRow = Nothing
         Dim sExt As String = ""
         Try
@@ -896,9 +896,9 @@ Partial Class frmComp
             MStream.Close()
 
             Try
-                da = New System.Data.OleDb.OleDbDataAdapter("SELECT * FROM Company;", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                da = New OleDbDataAdapter("SELECT * FROM Company;", CType(Session("cnGlobal"), OleDbConnection))
                 dt = New DataTable
-                daCmdBldr = New System.Data.OleDb.OleDbCommandBuilder(da)
+                daCmdBldr = New OleDbCommandBuilder(da)
                 da.Fill(dt)
                 logoRow = dt.Rows(0)
                 With logoRow
@@ -937,9 +937,9 @@ Partial Class frmComp
         fp_RemoveLogo()
     End Sub
     Private Sub fp_RemoveLogo()
-        Dim da As New System.Data.OleDb.OleDbDataAdapter("SELECT CompanyLogo,CoName FROM Company;", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+        Dim da As New OleDbDataAdapter("SELECT CompanyLogo,CoName FROM Company;", CType(Session("cnGlobal"), OleDbConnection))
         Dim dt As New DataTable
-        Dim daCmdBldr As New System.Data.OleDb.OleDbCommandBuilder(da)
+        Dim daCmdBldr As New OleDbCommandBuilder(da)
         da.Fill(dt)
         Dim logoRow As DataRow = Nothing
         If dt.Rows.Count < 1 Then
@@ -1020,7 +1020,7 @@ Partial Class frmComp
     End Sub
 
     Private Function ff_GetStoredClosingDate() As String
-        Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "SELECT ClosingDate FROM Company;", 0, 0, 100, True)
+        Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT ClosingDate FROM Company;", 0, 0, 100, True)
         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 AndAlso Not IsDBNull(dt.Rows(0)("ClosingDate")) Then
             Dim dStoredClosingDate As Date = dt.Rows(0)("ClosingDate")
             Return CStr(dStoredClosingDate)
@@ -1029,7 +1029,7 @@ Partial Class frmComp
     End Function
 
     Private Function fp_ValidateClosingDatePassWord() As Boolean
-        Dim strPassWord As String = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "GENERAL_CLOSINGPASSWORD", "", False, "")
+        Dim strPassWord As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_CLOSINGPASSWORD", "", False, "")
         strPassWord = DoDecrypt(strPassWord)
         If txtClosingDatePassword.Text.ToUpper = strPassWord.ToUpper Then
             Return True

@@ -786,7 +786,7 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
     '-------------------------------------------------------------------------------------------
     Private Sub fp_SetCustomLabels()
         '-------------------------------------------------------------------------------------------
-        Dim CnTrans As System.Data.OleDb.OleDbConnection
+        Dim CnTrans As OleDbConnection
         Dim ls_columnname As String
         If Session("TURN_OFF_AUTOCOMPLETE") Is Nothing Then _
                     Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection),

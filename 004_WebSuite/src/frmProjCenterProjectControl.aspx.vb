@@ -75,9 +75,9 @@ Partial Class ProjectCenter_frmProjCenterProjectControl
 
             '*******************************NEW OBJECT CREATIONS************************************
             If Session("gs_DataProvider").ToUpper = "JET" Then
-                obj = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), BQWS_DataBaseType.MSAccess)
+                obj = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQWS_DataBaseType.MSAccess)
             Else
-                obj = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), BQWS_DataBaseType.SQL)
+                obj = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQWS_DataBaseType.SQL)
             End If
 
             obj.FiltersONOFF = True
@@ -419,9 +419,9 @@ Partial Class ProjectCenter_frmProjCenterProjectControl
             Dim objDataTables As AJAXEngine.GetDataTables
 
             If Session("gs_DataProvider").ToUpper = "JET" Then
-                objDataTables = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), BQWS_DataBaseType.MSAccess)
+                objDataTables = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQWS_DataBaseType.MSAccess)
             Else
-                objDataTables = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), BQWS_DataBaseType.SQL)
+                objDataTables = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQWS_DataBaseType.SQL)
 
             End If
 

@@ -150,7 +150,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         Dim drAcc As IDataReader = Nothing
         Dim strSQL As String = String.Empty
 
-        Dim oCommand As New System.Data.OleDb.OleDbCommand
+        Dim oCommand As New OleDbCommand
         Dim strAccID As String
 
         Dim sbGroup As New Text.StringBuilder

@@ -61,7 +61,7 @@ Partial Class Project_frmSkipEmployeeControlFor
                         ' string.
                         If Session("ProjIdSelecte") <> "" Or Session("ProjIdSelecte") IsNot Nothing Then
 
-                            If obj.fp_GetSpecificSecurity(CType(Session.Item("cnGlobal"), System.Data.OleDb.OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), 1, Session("ProjIdSelecte").ToString) Then
+                            If obj.fp_GetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), 1, Session("ProjIdSelecte").ToString) Then
                                 DirectCast(subitem, WebControls.CheckBox).Checked = True
                             Else
                                 DirectCast(subitem, WebControls.CheckBox).Checked = False
@@ -144,7 +144,7 @@ Partial Class Project_frmSkipEmployeeControlFor
             ' When security is off, or for SUPERVISOR, the session flags stay True.
             If Session("gb_SecurityOn") = True And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then      'check global setting for security
 
-                SecurResult = gf_GetSecuritySettings(SecurityCode, UID, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), True, False)
+                SecurResult = gf_GetSecuritySettings(SecurityCode, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
                 ' One Replace pass skips every other empty field in a run, so it is repeated. Each
                 ' empty field becomes 1 (allowed). For example, "|0|||" becomes "|0|1|1|".
                 SecurResult = SecurResult.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
@@ -262,7 +262,7 @@ Partial Class Project_frmSkipEmployeeControlFor
 
                             ' A checked box is saved as 0 and an unchecked box as 1, so the stored
                             ' value is the inverse of what the box shows.
-                            If Not obj.fp_SetSpecificSecurity(CType(Session.Item("cnGlobal"), System.Data.OleDb.OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), CShort(If(DirectCast(subitem, WebControls.CheckBox).Checked, 0, 1)), Session("ProjIdSelecte").ToString) Then
+                            If Not obj.fp_SetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), CShort(If(DirectCast(subitem, WebControls.CheckBox).Checked, 0, 1)), Session("ProjIdSelecte").ToString) Then
                                 saveError = True
                             End If
 

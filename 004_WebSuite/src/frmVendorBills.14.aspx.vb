@@ -365,7 +365,7 @@ Partial Class frmVendorBills
         Dim ls_InvNumFull As String
         Dim ls_InvNum As String
         Dim ls_Criteria As String
-        ls_LastVBNum = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "VB_LASTVBNUM", "{1000}", False, "")
+        ls_LastVBNum = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "VB_LASTVBNUM", "{1000}", False, "")
         ' When the stored value has no closing brace past its first character, braces are inserted
         ' around its numeric part before parsing.
         If ls_LastVBNum.IndexOf("}") <= 0 Then ' So Crystal doesn't output the curly brackets?

@@ -194,7 +194,7 @@ Partial Public Class Workflow_frmWorkflow
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 ' The recipient here is the ActionBy of the workflow row with
                                 ' EntryType 9 and WorkFlowAction 1, not EmpID.
-                                Dim sUserName As String = gf_ExecuteQueryScalar("SELECT ActionBy FROM WorkFlow WHERE EntryType=9 AND WorkFlowAction=1 AND LinkedRecordID='" & fp_SqlText(ViewState("LinkedRecordID").ToString.Trim) & "'", CType(Session.Item("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                                Dim sUserName As String = gf_ExecuteQueryScalar("SELECT ActionBy FROM WorkFlow WHERE EntryType=9 AND WorkFlowAction=1 AND LinkedRecordID='" & fp_SqlText(ViewState("LinkedRecordID").ToString.Trim) & "'", CType(Session.Item("cnGlobal"), OleDbConnection))
                                 If sUserName <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, sUserName.Trim) = True Then
                                     sEmailNotificationType = "REJECT INVOICE"
                                 Else

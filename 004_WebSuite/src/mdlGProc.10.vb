@@ -161,7 +161,7 @@ Partial Public Module mdlGProc
                             End Try
                         End If
                     Else
-                        Dim cnGlobal As New System.Data.OleDb.OleDbConnection(System.Web.HttpContext.Current.Session("gs_ConnectString"))
+                        Dim cnGlobal As New OleDbConnection(System.Web.HttpContext.Current.Session("gs_ConnectString"))
                         Try
 
                             If System.Web.HttpContext.Current.Session("gs_DataProvider").ToString().ToUpper = "JET" Then
@@ -180,7 +180,7 @@ Partial Public Module mdlGProc
                         End Try
                     End If
                 Else
-                    Dim cnGlobal As New System.Data.OleDb.OleDbConnection(System.Web.HttpContext.Current.Session("gs_ConnectString"))
+                    Dim cnGlobal As New OleDbConnection(System.Web.HttpContext.Current.Session("gs_ConnectString"))
                     Try
                         If System.Web.HttpContext.Current.Session("gs_DataProvider").ToString().ToUpper = "JET" Then
                             cnGlobal.Open()

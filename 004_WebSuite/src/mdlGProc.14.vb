@@ -94,7 +94,7 @@ NextRecord:
         ls_SQL = "SELECT EmployeeID FROM Employee "
         ls_SQL += " WHERE OnlineActID='" & CStr(HttpContext.Current.Session("adID") & "").Replace("'", "''") & "';"
 
-        Dim cn As System.Data.OleDb.OleDbConnection
+        Dim cn As OleDbConnection
         cn = HttpContext.Current.Session("cnGlobal")
 
         ls_UserIDLocal = gf_ExecuteQueryScalar(ls_SQL, cn)
@@ -268,7 +268,7 @@ NextRecord:
         End If
 
         If HttpContext.Current.Session("TURN_OFF_AUTOCOMPLETE") Is Nothing Then
-            HttpContext.Current.Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "TURN_OFF_AUTOCOMPLETE", "0", True, HttpContext.Current.Session("gs_UserID").ToUpper))
+            HttpContext.Current.Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "TURN_OFF_AUTOCOMPLETE", "0", True, HttpContext.Current.Session("gs_UserID").ToUpper))
         End If
     End Sub
 

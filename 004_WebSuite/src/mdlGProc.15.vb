@@ -433,7 +433,7 @@ LoopBackIp:
 
                 vSQL = "SELECT LF.* FROM "
                 vSQL &= " LinkedFiles LF INNER JOIN ExpenseLog EL ON EL.ELID= LF.LinkedRecordID WHERE EL.TransactionID={guid {" & gf_IsGuidMalformed(pTransactionID) & "}};"
-                vDT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), vSQL, True)
+                vDT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), vSQL, True)
                 ' Jet copies one row per statement with an id made here. An exception part way
                 ' through leaves the copies already inserted. Calling again for the same
                 ' transaction adds a second set, because every copy gets a new id.
@@ -455,7 +455,7 @@ LoopBackIp:
             Else
                 vTimeSQL = "SELECT LF.* FROM "
                 vTimeSQL &= " LinkedFiles LF INNER JOIN TimeEntry TE ON TE.TEID= LF.LinkedRecordID WHERE TE.TransactionID={guid {" & gf_IsGuidMalformed(pTransactionID) & "}};"
-                vDS_TimeEntry = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), vTimeSQL, True)
+                vDS_TimeEntry = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), vTimeSQL, True)
                 For vTimeRow = 0 To vDS_TimeEntry.Rows.Count - 1
                     vTimeSQL = "INSERT INTO LinkedFiles Values('" & Guid.NewGuid.ToString & "','" & Replace(pInvoiceNum, "'", "''") & "'," & 9 & ",'" & Replace(vDS_TimeEntry.Rows(vTimeRow)("FileURL") & "", "'", "''") & "','" & Replace(vDS_TimeEntry.Rows(vTimeRow)("Description") & "", "'", "''") & "'," _
                         & "'" & HttpContext.Current.Session("gs_UserID") & "',#" & MakeUSDATE(System.DateTime.UtcNow, False) & "# );"
@@ -493,7 +493,7 @@ LoopBackIp:
                     vStrQuery &= " UNION "
                 End If
             Next
-            vDs = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), vStrQuery, True)
+            vDs = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), vStrQuery, True)
 
             vStrOutput = " ("
             For i As Integer = 0 To vDs.Rows.Count - 1 Step 1

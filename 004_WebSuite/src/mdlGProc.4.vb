@@ -16,7 +16,7 @@ Partial Public Module mdlGProc
     ''' one detail row per group. A blank ID or a blank table name does nothing. pDataProvider
     ''' chooses the date literal syntax.
     ''' </summary>
-    Public Sub gp_UpdateGroupTables(ByRef pcnGlobal As System.Data.OleDb.OleDbConnection, _
+    Public Sub gp_UpdateGroupTables(ByRef pcnGlobal As OleDbConnection, _
                                     ByVal pID As String, _
                                     ByVal pGroupTable As String, _
                                     ByVal pDataProvider As String, _

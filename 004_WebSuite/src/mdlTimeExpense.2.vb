@@ -85,7 +85,7 @@ Partial Public Module mdlTimeExpense
             strSQLQuery = strSQLQuery & "HAVING (Sum(Units) > 0);"
             ' A Nothing result is treated the same as no cap at this tier, and the next tier is
             ' tried.
-            oRs = gf_GetDataTable(CType(session("cnGlobal"), System.Data.OleDb.OleDbConnection), strSQLQuery, 0, 0, 0, True)
+            oRs = gf_GetDataTable(CType(session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 0, 0, True)
             If Not oRs Is Nothing Then
                 If oRs.Rows.Count > 0 Then
                     If Not IsDBNull(oRs.Rows(0)("Hours")) Then
@@ -257,7 +257,7 @@ Partial Public Module mdlTimeExpense
                 strSQLQuery = strSQLQuery & "HAVING (Sum(Units) > 0);"
             End If
             oRs = Nothing
-            oRs = gf_GetDataTable(CType(session("cnGlobal"), System.Data.OleDb.OleDbConnection), strSQLQuery, 0, 0, 0, True)
+            oRs = gf_GetDataTable(CType(session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 0, 0, True)
             If Not oRs Is Nothing Then
                 If oRs.Rows.Count > 0 Then
                     If Not IsDBNull(oRs.Rows(0)("Hours")) Then
@@ -402,7 +402,7 @@ Partial Public Module mdlTimeExpense
                 strSQLQuery = strSQLQuery & "HAVING (Sum(Units) > 0);"
             End If
             oRs = Nothing
-            oRs = gf_GetDataTable(CType(session("cnGlobal"), System.Data.OleDb.OleDbConnection), strSQLQuery, 0, 0, 0, True)
+            oRs = gf_GetDataTable(CType(session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 0, 0, True)
             If Not oRs Is Nothing Then
                 If oRs.Rows.Count > 0 Then
                     If Not IsDBNull(oRs.Rows(0)("Hours")) Then
@@ -549,7 +549,7 @@ Partial Public Module mdlTimeExpense
                 strSQLQuery = strSQLQuery & "HAVING (Sum(Units) > 0);"
             End If
             oRs = Nothing
-            oRs = gf_GetDataTable(CType(session("cnGlobal"), System.Data.OleDb.OleDbConnection), strSQLQuery, 0, 0, 0, True)
+            oRs = gf_GetDataTable(CType(session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 0, 0, True)
             If Not oRs Is Nothing Then
                 If oRs.Rows.Count > 0 Then
                     If Not IsDBNull(oRs.Rows(0)("Hours")) Then

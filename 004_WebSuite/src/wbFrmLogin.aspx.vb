@@ -136,11 +136,11 @@ Public Partial Class wbFrmLogin
 
                     ' optimizing connection string arround 15%
                     If Not HttpContext.Current.Session("cnGlobal") Is Nothing Then
-                        If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectStringWithoutPassword") Then
-                            If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).State = ConnectionState.Closed Then
+                        If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectStringWithoutPassword") Then
+                            If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then
                                 Try
                                     If (HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET") Then
-                                        CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).Open()
+                                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Open()
                                     End If
                                 Catch ex As Exception
                                     Dim strMsg As String
@@ -157,13 +157,13 @@ Public Partial Class wbFrmLogin
                                 End Try
                             End If
                         Else
-                            Dim cnnTest As New System.Data.OleDb.OleDbConnection(HttpContext.Current.Session("gs_ConnectString"))
+                            Dim cnnTest As New OleDbConnection(HttpContext.Current.Session("gs_ConnectString"))
                             Try
                                 If (HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET") Then
                                     cnnTest.Open()
                                 End If
                                 HttpContext.Current.Session("cnGlobal") = cnnTest
-                            Catch ex As Data.OleDb.OleDbException
+                            Catch ex As OleDbException
                                 Dim strMsg As String
                                 strMsg = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                                 strMsg += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
@@ -178,13 +178,13 @@ Public Partial Class wbFrmLogin
                             End Try
                         End If
                     Else
-                        Dim cnnTest As New System.Data.OleDb.OleDbConnection(HttpContext.Current.Session("gs_ConnectString"))
+                        Dim cnnTest As New OleDbConnection(HttpContext.Current.Session("gs_ConnectString"))
                         Try
                             If (HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET") Then
                                 cnnTest.Open()
                             End If
                             HttpContext.Current.Session("cnGlobal") = cnnTest
-                        Catch ex As Data.OleDb.OleDbException
+                        Catch ex As OleDbException
                             Dim strMsg As String
                             If HttpContext.Current.Session("gs_DataProvider") = "JET" Then
                                 If ex.Message.ToLower.Contains("not a valid password") Then
@@ -261,7 +261,7 @@ Public Partial Class wbFrmLogin
 
                     Try
                         ' End record closing date
-                        lscoName = gf_ExecuteQueryScalar("SELECT MAX(ClosingDate) FROM Company", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                        lscoName = gf_ExecuteQueryScalar("SELECT MAX(ClosingDate) FROM Company", CType(Session("cnGlobal"), OleDbConnection))
 
                         If Not lscoName.Trim = "" Then
                             HttpContext.Current.Session("gs_ClosingDate") = CDate(lscoName)
@@ -273,7 +273,7 @@ Public Partial Class wbFrmLogin
 
                     Try
                         ' get the  lastest fiscal year startig month and day
-                        lscoName = gf_ExecuteQueryScalar("SELECT MAX(CoFYBeginDate) FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                        lscoName = gf_ExecuteQueryScalar("SELECT MAX(CoFYBeginDate) FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
                         If Not lscoName.Trim = "" Then
                             HttpContext.Current.Session("gs_CoFYBeginDate") = gf_GetCurrentFiscalYearStartDate(lscoName)
@@ -286,9 +286,9 @@ Public Partial Class wbFrmLogin
 
                     Try
                         If HttpContext.Current.Session("gs_DataProvider").ToUpper = "JET" Then
-                            lscoName = gf_ExecuteQueryScalar("SELECT MAX(CurrencyID) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                            lscoName = gf_ExecuteQueryScalar("SELECT MAX(CurrencyID) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         Else
-                            lscoName = gf_ExecuteQueryScalar("SELECT MAX(CONVERT(VARCHAR(40),CurrencyID)) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                            lscoName = gf_ExecuteQueryScalar("SELECT MAX(CONVERT(VARCHAR(40),CurrencyID)) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         End If
 
 
@@ -298,9 +298,9 @@ Public Partial Class wbFrmLogin
                             ''even though it does not have to exist, according to the database design.
                             ''In those cases, AS U Go must have default to system currency symbol
                             If HttpContext.Current.Session("gs_DataProvider").ToUpper = "JET" Then
-                                lscoName = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID={guid {" & lscoName & "}}", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                                lscoName = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID={guid {" & lscoName & "}}", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             Else
-                                lscoName = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID='{" & lscoName & "}'", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                                lscoName = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID='{" & lscoName & "}'", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             End If
                             If Not lscoName.Trim = "" Then
                                 HttpContext.Current.Session("gs_CoCurrencySymbol") = lscoName
@@ -330,7 +330,7 @@ Public Partial Class wbFrmLogin
                     LeadString = LeadString & "SELECT Min(TransactionTable.InvoiceDate )AS MinDate  FROM TransactionTable "
                     LeadString = LeadString & "UNION ALL "
                     LeadString = LeadString & "SELECT Min(Payment.PayDate) AS MinDate  FROM Payment) TempTable;"
-                    dtFirstDate = gf_ExecuteQueryScalar(LeadString, CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                    dtFirstDate = gf_ExecuteQueryScalar(LeadString, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
                     If Not dtFirstDate = "" Then
                         dtConDate = CType(dtFirstDate, Date)
@@ -348,7 +348,7 @@ Public Partial Class wbFrmLogin
                     'use to the currency symbol for home currency
                     HttpContext.Current.Session("HomeCurrencySymbol") = "$"
                     Try
-                        lscoName = gf_ExecuteQueryScalar("SELECT CurrencyMultiplier.CurrencySymbol FROM Company INNER JOIN CurrencyMultiplier ON Company.CurrencyID = CurrencyMultiplier.CurrencyID;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                        lscoName = gf_ExecuteQueryScalar("SELECT CurrencyMultiplier.CurrencySymbol FROM Company INNER JOIN CurrencyMultiplier ON Company.CurrencyID = CurrencyMultiplier.CurrencyID;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         If Not lscoName.Trim = "" Then
                             HttpContext.Current.Session("HomeCurrencySymbol") = lscoName
                         End If
@@ -647,10 +647,10 @@ Public Partial Class wbFrmLogin
         bValid = gf_LoginValidateCode(txtID.Text, txtPW.Text, ls_subscriptionValidationMsg, ExpireMsg)
 
         If bValid = True Then
-            If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection) Is Nothing = False Then
-                If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).State = ConnectionState.Closed Then
+            If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection) Is Nothing = False Then
+                If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then
                     If (CType(HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper, String) = "JET") Then
-                        CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).Open()
+                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Open()
                     End If
                 End If
 
@@ -786,7 +786,7 @@ Public Partial Class wbFrmLogin
         Dim ls_Security As String
         Dim li_Security As Short
 
-        ls_Security = gf_GetSecuritySettings(0, "SUPERVISOR", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), True, False)
+        ls_Security = gf_GetSecuritySettings(0, "SUPERVISOR", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), True, False)
         If Not ls_Security = "" Then
             Try
                 li_Security = CType(Left(ls_Security, 1), Short)
@@ -819,14 +819,14 @@ Public Partial Class wbFrmLogin
 
         'to check and get the max qty supported by browser
         'this is recomended to set below 11000 for IE4
-        HttpContext.Current.Session("MaximumRecords") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "MAX_RECORDS", "10000", False, "")
+        HttpContext.Current.Session("MaximumRecords") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", "10000", False, "")
 
         ''Time2000 code starts
         ''The Time2000 code after Active X conversion, has taken out to support the new code from 1.3.4, called LoadTimeLock
-        HttpContext.Current.Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
-        HttpContext.Current.Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
-        HttpContext.Current.Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
-        HttpContext.Current.Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
+        HttpContext.Current.Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
+        HttpContext.Current.Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
+        HttpContext.Current.Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
+        HttpContext.Current.Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
     End Sub
 
     Sub fp_GetCustomActivities()
@@ -835,7 +835,7 @@ Public Partial Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENCOMP") = "GEN:COMP" 'in case table is not exists 
         Try
             ls_SQL = "SELECT ParamValue FROM BQSTable WHERE ParamName = 'ACTIVITY_COMP' ;"
-            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             If Not lsMultiCurrency.Trim = "" Then
                 HttpContext.Current.Session("gs_DefaultGENCOMP") = lsMultiCurrency
             End If
@@ -845,7 +845,7 @@ Public Partial Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENHOL") = "GEN:HOL" 'in case table is not exists 
         Try
             ls_SQL = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_HOL';"
-            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             If Not lsMultiCurrency.Trim = "" Then
                 HttpContext.Current.Session("gs_DefaultGENHOL") = lsMultiCurrency
             End If
@@ -856,7 +856,7 @@ Public Partial Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENSICK") = "GEN:SICK" 'in case table is not exists 
         Try
             ls_SQL = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_SICK';"
-            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             If Not lsMultiCurrency.Trim = "" Then
                 HttpContext.Current.Session("gs_DefaultGENSICK") = lsMultiCurrency
             End If
@@ -867,7 +867,7 @@ Public Partial Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENVAC") = "GEN:VAC" 'in case table is not exists 
         Try
             ls_SQL = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_VAC';"
-            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             If Not lsMultiCurrency.Trim = "" Then
                 HttpContext.Current.Session("gs_DefaultGENVAC") = lsMultiCurrency
             End If
@@ -878,7 +878,7 @@ Public Partial Class wbFrmLogin
         HttpContext.Current.Session("No_Decimals") = CInt(2) 'in case table is not exists 
         Try
             ls_SQL = "SELECT ParamValue FROM BQSTable WHERE ParamName ='MISC_DECIMAL_PLACES';"
-            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            lsMultiCurrency = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             If Not lsMultiCurrency.Trim = "" Then
                 HttpContext.Current.Session("No_Decimals") = CInt(lsMultiCurrency)
             End If

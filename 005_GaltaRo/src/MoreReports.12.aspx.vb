@@ -13,7 +13,7 @@ Partial Public Class MoreReports
         lsDateFirst = "01" & gs_DateSeparator & "01" & gs_DateSeparator & "1970"
         lsDateLast = "01" & gs_DateSeparator & "01" & gs_DateSeparator & "2020"
         Dim ldt As New DataTable
-        ldt = gf_GetDataTable2(CType(Session("CnGlobal"), System.Data.OleDb.OleDbConnection), "SELECT * FROM QUERY WHERE QueryID=" & gf_AppendSQLInsertString(pID, "GUID", Session("gs_DataProvider")), True)
+        ldt = gf_GetDataTable2(CType(Session("CnGlobal"), OleDbConnection), "SELECT * FROM QUERY WHERE QueryID=" & gf_AppendSQLInsertString(pID, "GUID", Session("gs_DataProvider")), True)
         If Not ldt Is Nothing AndAlso ldt.Rows.Count > 0 Then
             txtQuery.Text = ldt.Rows(0).Item("QueryString") & ""
             ' QueryAppend and the QnOn/QnAnd columns are assigned without a null check, so they

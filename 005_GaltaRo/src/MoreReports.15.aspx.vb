@@ -587,7 +587,7 @@ Partial Public Class MoreReports
 
             ' Exactly one of the two reference columns is added in either branch. This keeps the
             ' two parallel lists the same length whichever setting is read.
-            If gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "GENERAL_ELECTRONIC_INVOICE_CALC_METHOD", "137 Method", False, "") = "137 Method" Then
+            If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_ELECTRONIC_INVOICE_CALC_METHOD", "137 Method", False, "") = "137 Method" Then
                 xCriteriaFields1.Add("Reference Number")
                 xCriteriaTblColumns1.Add("{TransactionTable.ReferenceNum}")
             Else

@@ -16,8 +16,8 @@ Partial Public Class MoreReports
     Sub fp_UpdateMemorizedReport(Optional pQueryID As String = "")
 
         Dim dtrSC As System.Data.DataRow()
-        Dim dadSC As System.Data.OleDb.OleDbDataAdapter
-        Dim commandBuilder As System.Data.OleDb.OleDbCommandBuilder
+        Dim dadSC As OleDbDataAdapter
+        Dim commandBuilder As OleDbCommandBuilder
         Dim dstSC As New System.Data.DataSet
         Dim sSQL As String = ""
         Dim sQueryID As String = ""
@@ -39,10 +39,10 @@ Partial Public Class MoreReports
             sQueryID = pQueryID
         End If
 
-        dadSC = New System.Data.OleDb.OleDbDataAdapter(sSQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+        dadSC = New OleDbDataAdapter(sSQL, CType(Session("cnGlobal"), OleDbConnection))
         ' The command builder produces the UPDATE used by dadSC.Update, so the SELECT must return
         ' the table's key column.
-        commandBuilder = New System.Data.OleDb.OleDbCommandBuilder(dadSC)
+        commandBuilder = New OleDbCommandBuilder(dadSC)
 
         dadSC.Fill(dstSC, "Qry")
         dtrSC = dstSC.Tables("Qry").Select("QueryID='" & sQueryID & "'")
@@ -319,11 +319,11 @@ Partial Public Class MoreReports
                 End If
                 dr = Nothing
             Else
-                txtReportDescription.Text = gf_ExecuteQueryScalar("SELECT Description FROM ReportList WHERE ReportID=" & gf_AppendSQLInsertString(pReportID, "GUID", Session("gs_DataProvider")) & ";", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection)) & ""
+                txtReportDescription.Text = gf_ExecuteQueryScalar("SELECT Description FROM ReportList WHERE ReportID=" & gf_AppendSQLInsertString(pReportID, "GUID", Session("gs_DataProvider")) & ";", CType(Session("cnGlobal"), OleDbConnection)) & ""
             End If
             ' Stored even when no row matched, in which case it is empty.
             ViewState("pReportID") = pReportID
-            Dim specReportIDForExec As Object = gf_ExecuteQueryScalar("SELECT count(*) FROM MyReports WHERE ReportID=" & gf_AppendSQLInsertString(pReportID, "GUID", Session("gs_DataProvider")) & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "';", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            Dim specReportIDForExec As Object = gf_ExecuteQueryScalar("SELECT count(*) FROM MyReports WHERE ReportID=" & gf_AppendSQLInsertString(pReportID, "GUID", Session("gs_DataProvider")) & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection))
             ' The favorite flag and the bold link follow the MyReports count for the current user.
             If specReportIDForExec <> "" AndAlso specReportIDForExec > 0 Then
                 ViewState("IsSelectedFavorite") = True

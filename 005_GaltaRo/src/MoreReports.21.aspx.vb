@@ -317,7 +317,7 @@ Partial Public Class MoreReports
             ElseIf txtpnl.Value = 2 Then
                 AncestorNodeValue = "Reports/"
 
-                Dim dt As New DataTable, con As System.Data.OleDb.OleDbConnection
+                Dim dt As New DataTable, con As OleDbConnection
 
                 con = Session("cnGlobal")
                 ' The query name is read from the search box, because pReportFileName was already

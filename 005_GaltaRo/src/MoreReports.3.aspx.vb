@@ -292,7 +292,7 @@ Partial Public Class MoreReports
 
         tvMemorized.Nodes.Clear()
 
-        ldtMemorizedReports = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSQL, True)
+        ldtMemorizedReports = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), lsSQL, True)
 
         If ldtMemorizedReports IsNot Nothing Then
             ' A query that returns no rows leaves the tree empty with no root node. A Nothing
@@ -348,7 +348,7 @@ Partial Public Class MoreReports
                 ' GUID-named rows get no node.
                 If ff_IsMemorizedReport(ldtMemorizedReports.Rows(i).Item("QueryID").ToString) = True Then
 
-                    ldtMemorizedReportsDetails = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSQL, True)
+                    ldtMemorizedReportsDetails = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), lsSQL, True)
 
                     ' Only the first matching row is used, and the node's value has the form
                     ' QueryID\ReportFileName.
@@ -415,7 +415,7 @@ Partial Public Class MoreReports
             lsSQL += " WHERE MyReports.EmployeeID='" & ff_SQLText(Session("gs_UserID")) & "';"
         End If
         tvFavorites.Nodes.Clear()
-        ldtFeference = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSQL, True)
+        ldtFeference = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), lsSQL, True)
 
         If ldtFeference IsNot Nothing Then
             ' If the user has no favorites, the tree is left empty with no root node.
@@ -479,7 +479,7 @@ Partial Public Class MoreReports
             End If
         End If
 
-        ldtFeference = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSQL, True)
+        ldtFeference = mdlGDataAccess.gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), lsSQL, True)
 
         tv.Nodes.Clear()
 

@@ -106,7 +106,7 @@ Partial Public Class MoreReports
         ' already end with one for names such as "Billing\Account Transaction.rpt" to resolve.
         ls_File_Name = gs_ReportDir & ls_File_Choice
 
-        Dim rs_GetCustomLabel As Data.OleDb.OleDbDataReader
+        Dim rs_GetCustomLabel As OleDbDataReader
 
         ' *** Load Filter Label variables ***
 

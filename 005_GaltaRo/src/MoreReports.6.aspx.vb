@@ -56,7 +56,7 @@ Partial Public Class MoreReports
         Dim txtDisc As TextBox
         Dim lbl As Label
         Dim chk As CheckBox
-        Dim Adapter As System.Data.OleDb.OleDbDataAdapter
+        Dim Adapter As OleDbDataAdapter
         Dim row As DataRow
         Dim DBTable As New DataTable
         Dim tblReport As DataTable
@@ -973,7 +973,7 @@ Partial Public Class MoreReports
             tblReport = DBTable
         Else
             ' fill the adapter
-            Adapter = New System.Data.OleDb.OleDbDataAdapter(strFieldValuesFilterStmt, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            Adapter = New OleDbDataAdapter(strFieldValuesFilterStmt, CType(Session("cnGlobal"), OleDbConnection))
             ' fill the data table
             Adapter.Fill(tblReport)
             ' empty the adapter

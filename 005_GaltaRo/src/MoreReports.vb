@@ -10,11 +10,11 @@ Partial Public Class MoreReports
     ''' any failure the exception is swallowed and the function returns Nothing, so callers must be
     ''' ready for Nothing.
     ''' </summary>
-    Function gf_GetDataTable_NoDataSet(ByVal pSQL As String, ByRef pConn As System.Data.OleDb.OleDbConnection) As System.Data.DataTable
-        Dim da As System.Data.OleDb.OleDbDataAdapter
+    Function gf_GetDataTable_NoDataSet(ByVal pSQL As String, ByRef pConn As OleDbConnection) As System.Data.DataTable
+        Dim da As OleDbDataAdapter
         Try
             Dim dtResult As New System.Data.DataTable
-            da = New System.Data.OleDb.OleDbDataAdapter(pSQL, pConn)
+            da = New OleDbDataAdapter(pSQL, pConn)
             With dtResult
                 ' BeginLoadData turns off notifications, index upkeep and constraint checks during
                 ' the fill. EndLoadData switches them back on and checks the loaded rows.
@@ -229,7 +229,7 @@ Partial Public Class MoreReports
             ' The range drop-downs are disabled while a discrete list is being chosen.
             cmbFr.Enabled = False : cmbT.Enabled = False
             Target = mdlReports.gf_GetReportFieldName(cmbField3.Text.Trim, "NA")
-            dtRef = gf_GetDataTable_NoDataSet(SQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+            dtRef = gf_GetDataTable_NoDataSet(SQL, CType(Session("cnGlobal"), OleDbConnection))
             ' The table name is the key that every later lookup in ds_Filters uses. This point is
             ' reached only when ds_Filters has no table of that name, so Tables.Add does not hit a
             ' duplicate name.

@@ -59,7 +59,7 @@ Module TimeLockRegLic
 	''' filling the gs_ globals. Returns 0 on a match and 1 when none matches. A caught exception
 	''' ends without Return and so also yields 0.
 	''' </summary>
-	Public Function gf_CheckLicensing(ByVal pls_Connection As System.Data.OleDb.OleDbConnection, ByVal pls_CoName As String, ByVal pls_PrimaryProdCode As String, ByVal pls_PrimaryProdName As String, ByVal pls_ProdAppendChar As String, Optional ByVal pLicKey As String = "") As Integer
+	Public Function gf_CheckLicensing(ByVal pls_Connection As OleDbConnection, ByVal pls_CoName As String, ByVal pls_PrimaryProdCode As String, ByVal pls_PrimaryProdName As String, ByVal pls_ProdAppendChar As String, Optional ByVal pLicKey As String = "") As Integer
 		Dim vs_SQLQuery As String
 		
 		Dim li_ReturnValue As Short
@@ -251,7 +251,7 @@ Module TimeLockRegLic
 	''' Returns -1 when the key matches some user count, and 0 when none does or an exception is
 	''' caught. This is the reverse of the 0-means-ok convention used elsewhere here.
 	''' </summary>
-	Public Function gf_ValidateLicenseKey(ByVal pls_Connection As System.Data.OleDb.OleDbConnection, ByVal pls_CoName As String, ByVal pls_ProdCode As String, ByVal pls_ProdName As String, ByVal pls_ProdAppendChar As String, ByVal pls_LicenseKey As String) As Integer
+	Public Function gf_ValidateLicenseKey(ByVal pls_Connection As OleDbConnection, ByVal pls_CoName As String, ByVal pls_ProdCode As String, ByVal pls_ProdName As String, ByVal pls_ProdAppendChar As String, ByVal pls_LicenseKey As String) As Integer
 
         Dim vs_SQLQuery As String
         Dim li_ReturnValue As Integer
@@ -413,7 +413,7 @@ Module TimeLockRegLic
     ''' gs_ProdCode and the other edition globals keep their earlier values. Returns 0 on every
     ''' path, so callers must read gb_HasAPLicense for the outcome.
     ''' </summary>
-    Public Function gf_CheckBQAPLicensing(ByVal pls_Connection As System.Data.OleDb.OleDbConnection, ByVal pls_CoName As String, ByVal pls_PrimaryProdCode As String, ByVal pls_PrimaryProdName As String, ByVal pls_ProdAppendChar As String) As Integer
+    Public Function gf_CheckBQAPLicensing(ByVal pls_Connection As OleDbConnection, ByVal pls_CoName As String, ByVal pls_PrimaryProdCode As String, ByVal pls_PrimaryProdName As String, ByVal pls_ProdAppendChar As String) As Integer
 		Dim vs_SQLQuery As String
 		
 		Dim li_ReturnValue As Short

@@ -274,10 +274,10 @@ Partial Public Module mdlGProc
 
             ' This must come before the queries below. A closed connection is reopened only for
             ' Jet. If there is no connection, gp_cnGlobal(True) is called instead.
-            If Not CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection) Is Nothing Then
-                If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).State = ConnectionState.Closed Then
+            If Not CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection) Is Nothing Then
+                If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then
                     If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
-                        CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).Open()
+                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Open()
                     End If
                 End If
             Else

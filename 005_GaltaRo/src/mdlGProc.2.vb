@@ -104,7 +104,7 @@ Partial Public Module mdlGProc
     ''' preferences map "Theme" with user "jd" to "BQWS2015_JD_THEME". Keys starting with GENERAL
     ''' are shared, not per user.
     ''' </summary>
-    Public Function gf_GetSettings(ByRef pcnGlobal As System.Data.OleDb.OleDbConnection, ByRef KeyName As String, ByVal defValue As String, Optional ByVal IsUserPref As Boolean = False, Optional ByVal UserID As String = "") As String
+    Public Function gf_GetSettings(ByRef pcnGlobal As OleDbConnection, ByRef KeyName As String, ByVal defValue As String, Optional ByVal IsUserPref As Boolean = False, Optional ByVal UserID As String = "") As String
         On Error Resume Next
         Dim sRet As String = defValue
         Dim vSQL As String

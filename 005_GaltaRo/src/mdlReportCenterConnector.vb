@@ -1,6 +1,6 @@
 Friend Module mdlReportCenterConnector
     Public Sub gp_ConnectToReportCenter()
-        Dim objConn As System.Data.OleDb.OleDbConnection
+        Dim objConn As OleDbConnection
 
         ' set session Variables
         System.Web.HttpContext.Current.Session("ID") = System.Web.HttpContext.Current.Session.SessionID
@@ -173,7 +173,7 @@ Friend Module mdlReportCenterConnector
                 System.Web.HttpContext.Current.Session("gs_ConnectString") = "Provider=SQLOLEDB;Data Source=" & System.Web.HttpContext.Current.Session("gs_ServerName") & ";Initial Catalog=" & System.Web.HttpContext.Current.Session("gs_InitialCatalog") _
                    & ";User ID=" & System.Web.HttpContext.Current.Session("gs_saUID") & ";Password=" & System.Web.HttpContext.Current.Session("gs_saPWD")
             Else
-                Dim li_OleDBConn As New System.Data.OleDb.OleDbConnectionStringBuilder(System.Web.HttpContext.Current.Session("gs_ConnectString"))
+                Dim li_OleDBConn As New OleDbConnectionStringBuilder(System.Web.HttpContext.Current.Session("gs_ConnectString"))
                 System.Web.HttpContext.Current.Session("gs_ServerName") = ""
                 System.Web.HttpContext.Current.Session("gs_InitialCatalog") = li_OleDBConn.DataSource
                 System.Web.HttpContext.Current.Session("gs_saUID") = ""
@@ -206,7 +206,7 @@ Friend Module mdlReportCenterConnector
 
 
         ' Create new connection object
-        objConn = New System.Data.OleDb.OleDbConnection
+        objConn = New OleDbConnection
         ' Set connection string to global connection string
         objConn.ConnectionString = System.Web.HttpContext.Current.Session("gs_ConnectString")
         ' set global connection object

@@ -223,7 +223,7 @@ Partial Public Module mdlReports
 
 
     Public Function gf_GetDataTable_NoDataSet(ByVal pSQL As String, _
-                           ByRef pConn As System.Data.OleDb.OleDbConnection) As DataTable
+                           ByRef pConn As OleDbConnection) As DataTable
         'DESCRIPTION:   Get a data table without adding it to a dataset.
         'PARAMETERS:  pSQL which determines which table to get, pConn the connection to query
         'RETURNS:      Datatable

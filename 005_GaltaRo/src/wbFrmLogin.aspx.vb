@@ -103,7 +103,7 @@ Partial Public Class wbFrmLogin
                     ''for Host mode it is always SQL native
                     HttpContext.Current.Session("gs_DataProvider") = "SQL"
 
-                    Dim lcn As System.Data.OleDb.OleDbConnection
+                    Dim lcn As OleDbConnection
 
                     HttpContext.Current.Session("gs_ServerName") = If(lnCollection.GetValues("SID") IsNot Nothing, lnCollection.GetValues("SID")(0), "")
                     HttpContext.Current.Session("gs_InitialCatalog") = If(lnCollection.GetValues("DBID") IsNot Nothing, lnCollection.GetValues("DBID")(0), "")
@@ -130,12 +130,12 @@ Partial Public Class wbFrmLogin
 
 
                     If Not HttpContext.Current.Session("cnGlobal") Is Nothing Then
-                        If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectStringWithoutPassword") Then
+                        If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectStringWithoutPassword") Then
                             ''ensure connection is open
-                            If CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).State = ConnectionState.Closed Then
+                            If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then
                                 Try
                                     If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
-                                        CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection).Open()
+                                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Open()
                                     End If
 
                                 Catch ex As Exception
@@ -153,7 +153,7 @@ Partial Public Class wbFrmLogin
                             End If
                         Else
 
-                            lcn = New System.Data.OleDb.OleDbConnection(CStr(HttpContext.Current.Session("gs_ConnectString")))
+                            lcn = New OleDbConnection(CStr(HttpContext.Current.Session("gs_ConnectString")))
                             Try
                                 If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
                                     lcn.Open()
@@ -172,7 +172,7 @@ Partial Public Class wbFrmLogin
                             End Try
                         End If
                     Else
-                        lcn = New System.Data.OleDb.OleDbConnection(CStr(HttpContext.Current.Session("gs_ConnectString")))
+                        lcn = New OleDbConnection(CStr(HttpContext.Current.Session("gs_ConnectString")))
                         Try
                             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
                                 lcn.Open()
@@ -249,7 +249,7 @@ Partial Public Class wbFrmLogin
 
                     ls_IniSQL = "SELECT CoName FROM Company;"
 
-                    ls_WhatVal = gf_ExecuteQueryScalar(ls_IniSQL, CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                    ls_WhatVal = gf_ExecuteQueryScalar(ls_IniSQL, CType(Session("cnGlobal"), OleDbConnection))
                     If ls_WhatVal = "" Then
                         Session("gs_Coname") = ""
                     Else
@@ -260,7 +260,7 @@ Partial Public Class wbFrmLogin
                     gp_SetCompanyInfoSession()
 
                     Try
-                        ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(ClosingDate) FROM Company", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                        ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(ClosingDate) FROM Company", CType(Session("cnGlobal"), OleDbConnection))
                         If ls_WhatVal.Trim() <> "" Then
                             HttpContext.Current.Session("gs_ClosingDate") = CDate(ls_WhatVal)
                         Else
@@ -271,7 +271,7 @@ Partial Public Class wbFrmLogin
                     End Try
 
                     Try
-                        ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(CoFYBeginDate) FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                        ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(CoFYBeginDate) FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         If ls_WhatVal.Trim() <> "" Then
                             HttpContext.Current.Session("gs_CoFYBeginDate") = gf_GetCurrentFiscalYearStartDate(ls_WhatVal)
                         Else
@@ -284,17 +284,17 @@ Partial Public Class wbFrmLogin
 
                     Try
                         If HttpContext.Current.Session("gs_DataProvider").ToUpper() = "JET" Then
-                            ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(CurrencyID) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                            ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(CurrencyID) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         Else
-                            ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(CONVERT(VARCHAR(40),CurrencyID)) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                            ls_WhatVal = gf_ExecuteQueryScalar("SELECT MAX(CONVERT(VARCHAR(40),CurrencyID)) AS MaxOfCurrencyID FROM Company;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         End If
 
 
                         If ls_WhatVal <> "" Then
                             If HttpContext.Current.Session("gs_DataProvider").ToUpper() = "JET" Then
-                                ls_WhatVal = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID={guid {" & ls_WhatVal & "}}", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                                ls_WhatVal = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID={guid {" & ls_WhatVal & "}}", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             Else
-                                ls_WhatVal = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID='{" & ls_WhatVal & "}'", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                                ls_WhatVal = gf_ExecuteQueryScalar("SELECT CurrencySymbol FROM CurrencyMultiplier WHERE CurrencyID='{" & ls_WhatVal & "}'", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             End If
 
                             If ls_WhatVal.Trim() <> "" Then
@@ -325,7 +325,7 @@ Partial Public Class wbFrmLogin
                     ls_Date += "UNION ALL "
                     ls_Date += "SELECT Min(Payment.PayDate) AS MinDate  FROM Payment) TempTable;"
 
-                    ls_Date = gf_ExecuteQueryScalar(ls_Date, CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                    ls_Date = gf_ExecuteQueryScalar(ls_Date, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
                     'Check whether the record returns a valid date value or not if date exists then intialize gd_fromDate
                     If ls_Date <> "" Then
@@ -341,7 +341,7 @@ Partial Public Class wbFrmLogin
 
                     HttpContext.Current.Session("HomeCurrencySymbol") = "$"
                     Try
-                        ls_WhatVal = gf_ExecuteQueryScalar("SELECT CurrencyMultiplier.CurrencySymbol FROM Company INNER JOIN CurrencyMultiplier ON Company.CurrencyID = CurrencyMultiplier.CurrencyID;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+                        ls_WhatVal = gf_ExecuteQueryScalar("SELECT CurrencyMultiplier.CurrencySymbol FROM Company INNER JOIN CurrencyMultiplier ON Company.CurrencyID = CurrencyMultiplier.CurrencyID;", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                         If ls_WhatVal.Trim() <> "" Then
                             HttpContext.Current.Session("HomeCurrencySymbol") = ls_WhatVal
                         End If
@@ -616,12 +616,12 @@ Partial Public Class wbFrmLogin
 
         ls_user = UCase(Session("gs_UserID"))
 
-        Session("MaximumRecords") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "MAX_RECORDS", "10000", False, "")
+        Session("MaximumRecords") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", "10000", False, "")
 
-        Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
-        Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
-        Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
-        Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
+        Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
+        Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
+        Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
+        Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
 
     End Sub
 

@@ -237,10 +237,10 @@ Partial Public Class Project_AllocateHrsUnits
     Private Sub chk_Conflict_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chk_Conflict.CheckedChanged
         If (chk_Conflict.Checked) Then
 
-            gf_WriteSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "CHECK_CONFLICT_ALLOCATE", "1", True, UCase(Session("gs_UserID")))
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "CHECK_CONFLICT_ALLOCATE", "1", True, UCase(Session("gs_UserID")))
 
         Else
-            gf_WriteSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "CHECK_CONFLICT_ALLOCATE", "0", True, UCase(Session("gs_UserID")))
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "CHECK_CONFLICT_ALLOCATE", "0", True, UCase(Session("gs_UserID")))
         End If
 
     End Sub
@@ -251,9 +251,9 @@ Partial Public Class Project_AllocateHrsUnits
     ''' same order. The start date is stored as the trimmed text typed by the user.
     ''' </summary>
     Private Sub fp_SaveCalViewUserSettings()
-        gf_WriteSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "CALVIEW_VIEWBY_ALLOCATE", CStr(ddViewByCalView.SelectedIndex), True, UCase(Session("gs_UserID")))
-        gf_WriteSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "CALVIEW_STARTDATE_ALLOCATE", CStr(txtPeriodIncluding.Text.Trim), True, UCase(Session("gs_UserID")))
-        gf_WriteSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "CALVIEW_INTERVAL_ALLOCATE", CStr(ddInterval.SelectedIndex), True, UCase(Session("gs_UserID")))
+        gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "CALVIEW_VIEWBY_ALLOCATE", CStr(ddViewByCalView.SelectedIndex), True, UCase(Session("gs_UserID")))
+        gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "CALVIEW_STARTDATE_ALLOCATE", CStr(txtPeriodIncluding.Text.Trim), True, UCase(Session("gs_UserID")))
+        gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "CALVIEW_INTERVAL_ALLOCATE", CStr(ddInterval.SelectedIndex), True, UCase(Session("gs_UserID")))
     End Sub
 
 End Class

@@ -200,7 +200,7 @@ Public Class BL_Payments
 
 #Region "Constructor"
     '**
-    Public Sub New(ByVal Connection As System.Data.OleDb.OleDbConnection, Optional ByVal pGetSchema As Boolean = False)
+    Public Sub New(ByVal Connection As OleDbConnection, Optional ByVal pGetSchema As Boolean = False)
         ''----------------------------------------------------------------------------------------------
         ''
         ''

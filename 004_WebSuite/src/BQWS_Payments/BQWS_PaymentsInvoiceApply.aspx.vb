@@ -45,7 +45,7 @@ Partial Public Class Payment
     ''' every field below starts empty or at its initializer on each postback and must be reloaded
     ''' before use.
     ''' </summary>
-    Protected da_applypayments As System.Data.OleDb.OleDbDataAdapter
+    Protected da_applypayments As OleDbDataAdapter
     Protected da_Transaction As OleDb.OleDbDataAdapter
     ''' <summary>
     ''' A command builder generates insert, update and delete commands only for the adapter it is

@@ -8,15 +8,15 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
     Private m_TransactionPayAmtApplied As Double = 0.0
     Private m_Query As String = String.Empty
     Private m_ViewBy As BQENUMS.BQWS_ViewBY = BQENUMS.BQWS_ViewBY.Client
-    Private m_OledbConnection As New System.Data.OleDb.OleDbConnection
-    Private m_OledbCommand As System.Data.OleDb.OleDbCommand
+    Private m_OledbConnection As New OleDbConnection
+    Private m_OledbCommand As OleDbCommand
     Private m_DeletePayment As Boolean = False
     Private m_CurrencyDataFormat As String = String.Empty
     Private m_CurrentMultiplier As Short = 0
 
     Dim m_dt_Transaction As New DataTable
-    Dim da_Transaction As System.Data.OleDb.OleDbDataAdapter
-    Dim cb_Transaction As System.Data.OleDb.OleDbCommandBuilder
+    Dim da_Transaction As OleDbDataAdapter
+    Dim cb_Transaction As OleDbCommandBuilder
     Private m_ConnStr As String = String.Empty
     Private _rtnMessage As String = String.Empty
     Private obj_BL_Payment As BQENUMS.BL_Payments
@@ -43,12 +43,12 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
     Sub New(ByVal Connection As OleDb.OleDbConnection, Optional ByVal pGetSchema As Boolean = False)
 
         If Connection Is Nothing Then
-            Connection = New System.Data.OleDb.OleDbConnection
+            Connection = New OleDbConnection
             Connection.ConnectionString = HttpContext.Current.Session("gs_ConnectString")
         End If
         Me.m_OledbConnection = Connection
         If Me.m_OledbCommand Is Nothing Then
-            Me.m_OledbCommand = New System.Data.OleDb.OleDbCommand
+            Me.m_OledbCommand = New OleDbCommand
         End If
 
         Me.m_OledbCommand.CommandType = CommandType.Text

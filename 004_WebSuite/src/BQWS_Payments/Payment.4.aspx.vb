@@ -306,14 +306,14 @@ Partial Public Class Payment
             End If
             Dim lo_SqlString As String = ""
             Dim lo_DataSet As New DataSet
-            Dim lo_DataAdapter As System.Data.OleDb.OleDbDataAdapter = Nothing
-            Dim lo_CmBuilder As System.Data.OleDb.OleDbCommandBuilder
+            Dim lo_DataAdapter As OleDbDataAdapter = Nothing
+            Dim lo_CmBuilder As OleDbCommandBuilder
 
             ' 1=2 returns no rows but gives the table's schema, which the command builder needs to
             ' generate the INSERT.
             lo_SqlString = "SELECT * FROM TransactionTable WHERE 1=2"
             lo_DataAdapter = New OleDb.OleDbDataAdapter(lo_SqlString, CType(Session("cnGlobal"), OleDbConnection))
-            lo_CmBuilder = New System.Data.OleDb.OleDbCommandBuilder(lo_DataAdapter)
+            lo_CmBuilder = New OleDbCommandBuilder(lo_DataAdapter)
             lo_DataAdapter.Fill(lo_DataSet, "TransactionTable")
             Dim intRow As Integer = 0
             For intRow = 0 To CType(Me.ViewState("dt_TransactionTable"), DataTable).Rows.Count - 1
@@ -331,7 +331,7 @@ Partial Public Class Payment
             lo_DataSet.Clear()
             lo_SqlString = "SELECT * FROM Payment WHERE 1=2"
             lo_DataAdapter = New OleDb.OleDbDataAdapter(lo_SqlString, CType(Session("cnGlobal"), OleDbConnection))
-            lo_CmBuilder = New System.Data.OleDb.OleDbCommandBuilder(lo_DataAdapter)
+            lo_CmBuilder = New OleDbCommandBuilder(lo_DataAdapter)
             lo_DataAdapter.Fill(lo_DataSet, "Payment")
             For intRow = 0 To Me.ViewState("dt_PaymentTable").Rows.Count - 1
                 Dim rowValues() As Object = Me.ViewState("dt_PaymentTable").Rows(intRow).ItemArray

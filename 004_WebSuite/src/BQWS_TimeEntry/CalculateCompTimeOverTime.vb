@@ -174,7 +174,7 @@ Public Class CalculateCompTimeOverTime
     ''' <summary>
     ''' Initializes a new instance of the <see cref="CalculateCompTimeOverTime" /> class.
     ''' </summary>
-    Public Sub New(ByVal Connection As System.Data.OleDb.OleDbConnection, ByVal DataBaseType As BQenums.BQWS_DataBaseType)
+    Public Sub New(ByVal Connection As OleDbConnection, ByVal DataBaseType As BQenums.BQWS_DataBaseType)
         _connection = Connection
         _DBtype = DataBaseType
         GetCustomizableActivityCodes()

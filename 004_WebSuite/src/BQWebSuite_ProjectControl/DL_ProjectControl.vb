@@ -161,15 +161,15 @@ Public Class DL_ProjectControl
             vstr_SQL.Append("');")
 
             ' The count comes back as text. If it is empty or not a number, Integer.Parse throws.
-            If Integer.Parse(mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL.ToString, CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))) > 0 Then
+            If Integer.Parse(mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL.ToString, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))) > 0 Then
                 ' The HTML placeholder &nbsp; counts as no ID, the same as an empty string.
                 If pExistingControlID <> "" AndAlso pExistingControlID <> "&nbsp;" Then
                     If _DatabaseType = BQENUMS.BQWS_DataBaseType.MSAccess Then
                         ' Access takes an unquoted braced GUID and #date# literals. GuidText
                         ' throws here on a malformed ID.
-                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "UPDATE ProjectControl SET Billable=" & _Billable & ",LastUpdated=#" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#  WHERE ProjectControlID= {" & GuidText(pExistingControlID) & "}")
+                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), "UPDATE ProjectControl SET Billable=" & _Billable & ",LastUpdated=#" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#  WHERE ProjectControlID= {" & GuidText(pExistingControlID) & "}")
                     Else
-                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "UPDATE ProjectControl SET Billable=" & _Billable & ", LastUpdated='" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "' WHERE  ProjectControlID='" & SqlText(pExistingControlID) & "'")
+                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), "UPDATE ProjectControl SET Billable=" & _Billable & ", LastUpdated='" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "' WHERE  ProjectControlID='" & SqlText(pExistingControlID) & "'")
                     End If
                 End If
                 ' If anything in this Try throws, the handler returns control here and the insert
@@ -187,7 +187,7 @@ Public Class DL_ProjectControl
 
         ' Runs only when no matching row was found or the check failed.
         Try
-            mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_Query.ToString)
+            mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_Query.ToString)
 
         Catch ex As Exception
             mdlGProc.gp_ExceptionHandler(ex, False, "")
@@ -243,12 +243,12 @@ Public Class DL_ProjectControl
             vstr_SQL.Append(SqlText(_ControlID))
             vstr_SQL.Append("');")
 
-            If Integer.Parse(mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL.ToString, CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))) > 0 Then
+            If Integer.Parse(mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL.ToString, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))) > 0 Then
                 If pExistingControlID <> "" AndAlso pExistingControlID <> "&nbsp;" Then
                     If _DatabaseType = BQENUMS.BQWS_DataBaseType.MSAccess Then
-                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "UPDATE EmployeeControl SET Billable=" & _Billable & ",LastUpdated=#" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#  WHERE EmployeeControlID= {" & GuidText(pExistingControlID) & "}")
+                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), "UPDATE EmployeeControl SET Billable=" & _Billable & ",LastUpdated=#" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#  WHERE EmployeeControlID= {" & GuidText(pExistingControlID) & "}")
                     Else
-                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "UPDATE EmployeeControl SET Billable=" & _Billable & ", LastUpdated='" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "' WHERE  EmployeeControlID='" & SqlText(pExistingControlID) & "'")
+                        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), "UPDATE EmployeeControl SET Billable=" & _Billable & ", LastUpdated='" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "' WHERE  EmployeeControlID='" & SqlText(pExistingControlID) & "'")
                     End If
                 End If
                 Exit Sub
@@ -262,7 +262,7 @@ Public Class DL_ProjectControl
         End Try
 
         Try
-            mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_Query.ToString)
+            mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_Query.ToString)
 
         Catch ex As Exception
             mdlGProc.gp_ExceptionHandler(ex, False, "")
@@ -294,7 +294,7 @@ Public Class DL_ProjectControl
                 str_Query.Append("}'")
             End If
 
-            mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_Query.ToString)
+            mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_Query.ToString)
 
         Catch ex As Exception
             mdlGProc.gp_ExceptionHandler(ex, False, "")
@@ -315,7 +315,7 @@ Public Class DL_ProjectControl
         Dim vstr_SQL As String = "SELECT ProjectControlID FROM ProjectControl WHERE ProjectID ='" & SqlText(_ProjectID) & "' " & " AND ControlType =" & _ControlType & " " & " AND ControlID ='" & SqlText(ControlID) & "';"
 
         'New Code for Log History Portion to add old key as an audit property
-        vstr_ProjectControlID = mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL, CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+        vstr_ProjectControlID = mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         'End of New Code section
 
         str_QueryDel = New Text.StringBuilder
@@ -333,7 +333,7 @@ Public Class DL_ProjectControl
         Try
             ' Here the result is the affected-row count as text. An empty result skips logging,
             ' and other non-numeric text makes CInt throw into the handler.
-            vi_Count = mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_QueryDel.ToString)
+            vi_Count = mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_QueryDel.ToString)
 
             'New Code for Logging Portion
             If vi_Count <> "" AndAlso CInt(vi_Count) > 0 Then
@@ -361,7 +361,7 @@ Public Class DL_ProjectControl
         Dim vstr_SQL As String = "SELECT EmployeeControlID FROM EmployeeControl WHERE EmployeeID ='" & SqlText(_EmployeeID) & "' " & " AND ControlType =" & _EControlType & " " & " AND ControlID ='" & SqlText(ControlID) & "';"
 
         'New Code for Log History Portion to add old key as an audit property
-        vstr_EmployeeControlID = mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL, CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
+        vstr_EmployeeControlID = mdlGDataAccess.gf_ExecuteQueryScalar(vstr_SQL, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         'End of New Code section
 
         str_QueryDel = New Text.StringBuilder
@@ -377,7 +377,7 @@ Public Class DL_ProjectControl
         Dim vi_Count As String
 
         Try
-            vi_Count = mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_QueryDel.ToString)
+            vi_Count = mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_QueryDel.ToString)
 
             'New Code for Logging Portion
             If vi_Count <> "" AndAlso CInt(vi_Count) > 0 Then
@@ -401,7 +401,7 @@ Public Class DL_ProjectControl
     Public Sub DeletePCGroupItem(ByVal str_QueryDel As String)
 
         str_QueryDel = "DELETE FROM ProjectControl WHERE ProjectID IN('" & SqlTextList(str_QueryDel) & "');"
-        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_QueryDel.ToString)
+        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_QueryDel.ToString)
 
         str_QueryDel = Nothing
 
@@ -409,7 +409,7 @@ Public Class DL_ProjectControl
     Public Sub DeleteECGroupItem(ByVal str_QueryDel As String)
 
         str_QueryDel = "DELETE FROM EmployeeControl WHERE EmployeeID IN ('" & SqlTextList(str_QueryDel) & "');"
-        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), str_QueryDel)
+        mdlGDataAccess.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), str_QueryDel)
 
         str_QueryDel = Nothing
 
@@ -420,7 +420,7 @@ Public Class DL_ProjectControl
     ''' item is "0". With "1|0|1|", item 1 gives True and item 3 (the empty tail) gives False. It is
     ''' also False when the module row is missing, the index is out of range, or any error occurs.
     ''' </summary>
-    Public Function fp_GetSpecificSecurity(ByRef pcnGlobal As System.Data.OleDb.OleDbConnection, ByVal pModuleID As Int16, ByVal pSecurityItem As Int16, ByVal pValue As Int16, ByVal EmpID As String) As Boolean
+    Public Function fp_GetSpecificSecurity(ByRef pcnGlobal As OleDbConnection, ByVal pModuleID As Int16, ByVal pSecurityItem As Int16, ByVal pValue As Int16, ByVal EmpID As String) As Boolean
         Dim ArrValues() As String
         Dim iRowCount As Integer
         Dim pFound() As DataRow
@@ -460,7 +460,7 @@ Public Class DL_ProjectControl
     ''' Rewrites one item in the employee's Settings string for a module and saves it. It returns
     ''' False when no row exists for that module, because no row is added.
     ''' </summary>
-    Public Function fp_SetSpecificSecurity(ByRef pcnGlobal As System.Data.OleDb.OleDbConnection, ByVal pModuleID As Int16, ByVal pSecurityItem As Int16, ByVal pValue As Int16, ByVal EmpID As String) As Boolean
+    Public Function fp_SetSpecificSecurity(ByRef pcnGlobal As OleDbConnection, ByVal pModuleID As Int16, ByVal pSecurityItem As Int16, ByVal pValue As Int16, ByVal EmpID As String) As Boolean
         Dim ArrValues() As String
         Dim iCount, iRowCount As Integer
         Dim pFound() As DataRow
