@@ -69,11 +69,6 @@ Partial Public Class BQAccounting
         End Try
     End Sub
 
-    Private Shared Function SqlText(ByVal pValue As String) As String
-        ' Doubling quotes keeps the value inside a SQL string literal, so a'b becomes a''b.
-        Return Replace(pValue, "'", "''")
-    End Function
-
     Private Shared Function GuidText(ByVal pValue As String) As String
         Dim lgID As Guid
         If Guid.TryParse(pValue, lgID) Then

@@ -433,6 +433,7 @@ Partial Public Class BQAccounting
         Dim lDT As DataTable = Nothing
         Dim lDR As DataRow
         Try
+            SetDefaultAccounts()
             ' The AP account fill and UpdateAccountClassForOrphanVB run only in the unfiltered
             ' case. The project case calls InsertVBIntoAPTables alone.
             If pProjectID = "" Then

@@ -57,6 +57,35 @@ Namespace BQAccounting
         PurchaseTax = 35
     End Enum
 
+    ''' <summary>
+    ''' The entry types InsertInvoicesIntoAR writes to ARTransactionDetails, as the TransactionType
+    ''' numbers the payment rows beside them use. No code here writes a retention release; its
+    ''' value is one that TransactionType leaves free, so the filters that leave it out keep every
+    ''' row written here.
+    ''' </summary>
+    Friend Enum Types As Short
+        AR_ACTIVITY_TIME = TransactionType.Invoice
+        AR_ACTIVITY_DISCOUNT = TransactionType.Discount
+        AR_ACTIVITY_SERVICE_TAX = TransactionType.ServiceTaxBilled
+        AR_ACTIVITY_EXPENSE_TAX = TransactionType.ExpTaxBilled
+        AR_ACTIVITY_GST_SERVICE_TAX = TransactionType.MST
+        AR_ACTIVITY_GST_EXPENSE_TAX = TransactionType.MET
+        AR_ACTIVITY_FIXED_FEE = TransactionType.FixedFee
+        AR_ACTIVITY_ITEM_FROM_ITEMS = TransactionType.Service
+        AR_ACTIVITY_EXPENSE_FROM_ITEMS = TransactionType.Expense
+        AR_ACTIVITY_RETENTION_RELEASE = 28
+    End Enum
+
+    ''' <summary>
+    ''' AP detail types: the bill's own rows (6), and the two others that every AP query here
+    ''' leaves out of a bill's payments, 20 (parent rows, the ones reconciled) and 35.
+    ''' </summary>
+    Friend Enum TRANS_TYPE As Short
+        APT_Bill = TransactionType.Bill
+        APT_Recld_RC_CC_Paid = TransactionType.JRNL_PARENT_ENTRY
+        APT_UnAppliedCredit = TransactionType.PurchaseTax
+    End Enum
+
     Public Enum PayeeType As Short
 
         VENDOR = 0

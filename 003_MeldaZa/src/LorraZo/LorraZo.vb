@@ -2,15 +2,9 @@ Imports System.Data.OleDb
 
 Imports System.Text.RegularExpressions
 
-Namespace LorraZo
-Partial Public Class LorraZo
+Namespace BQAccounting
+Partial Public Class BQAccounting
     Implements IDisposable
-
-    Private cARAccount As String
-    Private cDefaultIncomeAccount As String
-    Private cDefaultRetainerLiabilityAccount As String
-    Private gs_DataProvider As String
-    Private cnGlobalLorraZo As OleDbConnection
 
     ''' <summary>
     ''' Doubles single quotes so the value fits inside a quoted SQL literal. Nothing becomes an
@@ -53,6 +47,112 @@ Partial Public Class LorraZo
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Posts one vendor bill to the AP tables in place of its earlier posting: a Bill header in
+    ''' APTransactionTable for pPayeeType, a parent row (type 20) crediting the bill's AP account
+    ''' with the total, and a Bill row (type 6) per time or expense entry on the bill debiting the
+    ''' entry's expense account with its cost, TECostRate × aHours or ELCost × ELUnits. The entries
+    ''' then carry the new APTransactionID. A bill with no entries is left unposted.
+    ''' </summary>
+    Public Sub InsertVBIntoAPTables(ByVal pVBID As String, ByVal pPayeeType As PayeeType)
+        Dim lVBID As Guid
+        If Not Guid.TryParse(pVBID, lVBID) Then Return
+        Try
+            SetDefaultAccounts()
+            DeleteVBFromAPTables(lVBID.ToString)
+            Dim lBill As New DataTable, lLines As New DataTable
+            Call New OleDbDataAdapter(APCommand("SELECT BillNumber,BillDate,BillDueDate,BillMemo,VendorID,APAccountID FROM VendorBill WHERE VendorBillID=?", lVBID)).Fill(lBill)
+            Call New OleDbDataAdapter(APCommand("SELECT TECostRate*aHours AS Amount,ExpenseAccountID,ClassID FROM TimeEntry WHERE VendorBillID=?" &
+                " UNION ALL SELECT ELCost*ELUnits,ExpenseAccountID,ClassID FROM ExpenseLog WHERE VendorBillID=?", lVBID, lVBID)).Fill(lLines)
+            If lBill.Rows.Count = 0 OrElse lLines.Rows.Count = 0 Then Return
+            Dim lVB As DataRow = lBill.Rows(0)
+            Dim lAPAccount As String = If(lVB("APAccountID") & "" = "", cAPAccount, lVB("APAccountID").ToString)
+            Dim lTotal As Decimal = 0
+            For Each lLine As DataRow In lLines.Rows
+                If Not IsDBNull(lLine("Amount")) Then lTotal += CDec(lLine("Amount"))
+            Next
+            Dim lAPID As Guid = Guid.NewGuid
+            Dim lNow As Date = Date.UtcNow
+
+            Dim lHead As New DataTable
+            Dim lHeadDA As New OleDbDataAdapter("SELECT * FROM APTransactionTable WHERE 1=2;", cnGlobalBQAccounting)
+            Dim lHeadCB As New OleDbCommandBuilder(lHeadDA)
+            lHeadDA.Fill(lHead)
+            Dim lRow As DataRow = lHead.NewRow
+            lRow("APTransactionID") = lAPID
+            lRow("TransactionType") = TRANS_TYPE.APT_Bill
+            lRow("Ref") = lVB("BillNumber")
+            lRow("PayeeID") = lVB("VendorID")
+            lRow("PayeeType") = CShort(pPayeeType)
+            lRow("TransactionDate") = lVB("BillDate")
+            lRow("TransactionMemo") = lVB("BillMemo")
+            lRow("TransactionAmount") = lTotal
+            lRow("ParentAccountID") = lAPAccount
+            lRow("CreatedOn") = lNow
+            lRow("LastUpdated") = lNow
+            lRow("LastUpdatedBy") = gs_UserID
+            lHead.Rows.Add(lRow)
+            lHeadDA.Update(lHead)
+
+            Dim lDetails As New DataTable
+            Dim lDetailDA As New OleDbDataAdapter("SELECT * FROM APTransactionDetails WHERE 1=2;", cnGlobalBQAccounting)
+            Dim lDetailCB As New OleDbCommandBuilder(lDetailDA)
+            lDetailDA.Fill(lDetails)
+            ' The parent row first (i = -1), then one debit row per entry.
+            For i As Integer = -1 To lLines.Rows.Count - 1
+                lRow = lDetails.NewRow
+                lRow("APTransDetailID") = Guid.NewGuid
+                lRow("APTransactionID") = lAPID
+                lRow("VendorBillID") = lVBID
+                lRow("TransactionDate") = lVB("BillDate")
+                lRow("DueDate") = lVB("BillDueDate")
+                lRow("Ref") = lVB("BillNumber")
+                lRow("PayeeID") = lVB("VendorID")
+                lRow("PayeeType") = CShort(pPayeeType)
+                lRow("CreatedOn") = lNow
+                lRow("LastUpdated") = lNow
+                lRow("LastUpdatedBy") = gs_UserID
+                If i < 0 Then
+                    lRow("TransactionType") = TRANS_TYPE.APT_Recld_RC_CC_Paid
+                    lRow("isCleared") = -1
+                    lRow("TransactionMemo") = lVB("BillMemo")
+                    lRow("CreditAccountID") = lAPAccount
+                    lRow("CreditAmount") = lTotal
+                    lRow("ThisAccountID") = lAPAccount
+                Else
+                    Dim lLine As DataRow = lLines.Rows(i)
+                    Dim lAccount As String = If(lLine("ExpenseAccountID") & "" = "", cDefaultExpenseAccount, lLine("ExpenseAccountID").ToString)
+                    lRow("TransactionType") = TRANS_TYPE.APT_Bill
+                    lRow("isCleared") = 0
+                    lRow("ClassID") = lLine("ClassID")
+                    lRow("DebitAccountID") = lAccount
+                    lRow("DebitAmount") = If(IsDBNull(lLine("Amount")), 0D, CDec(lLine("Amount")))
+                    lRow("ThisAccountID") = lAccount
+                End If
+                lDetails.Rows.Add(lRow)
+            Next
+            lDetailDA.Update(lDetails)
+
+            APCommand("UPDATE TimeEntry SET APTransactionID=? WHERE VendorBillID=?", lAPID, lVBID).ExecuteNonQuery()
+            APCommand("UPDATE ExpenseLog SET APTransactionID=? WHERE VendorBillID=?", lAPID, lVBID).ExecuteNonQuery()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A command on the class's connection whose ? markers take pValues in order.
+    ''' </summary>
+    Private Function APCommand(ByVal pSQL As String, ByVal ParamArray pValues() As Object) As OleDbCommand
+        Dim lCmd As New OleDbCommand(pSQL, cnGlobalBQAccounting)
+        lCmd.CommandTimeout = 90
+        For Each lValue As Object In pValues
+            lCmd.Parameters.AddWithValue("?", lValue)
+        Next
+        Return lCmd
+    End Function
+
     Public Sub UPDatePaymentAPID(ByVal pAPID As String)
         Dim lstrSql As String = "UPDATE Payment SET APTransactionID=NULL WHERE APTransactionID = "
         ' Unlike the other routines, this one tests for "JET". Every other provider, not only
@@ -63,7 +163,7 @@ Partial Public Class LorraZo
             lstrSql &= " '" & SqlText(pAPID) & "'"
         End If
         lstrSql &= ";"
-        gf_ExecuteQuery(lstrSql, cnGlobalLorraZo, 90)
+        gf_ExecuteQuery(lstrSql, cnGlobalBQAccounting, 90)
     End Sub
     ''' <summary>
     ''' With a project ID, this only selects that project's transactions and fills no accounts.
@@ -73,6 +173,7 @@ Partial Public Class LorraZo
     Public Sub CreateAccountInforForOrphanInvoicesPayments(Optional ByVal pProjectID As String = "", Optional ByVal pSetDefaults As Boolean = False)
         Dim table As DataTable = Nothing
         Try
+            SetDefaultAccounts()
             Dim lstrSql As String
             If pProjectID <> "" Then
                 lstrSql = "SELECT  TransactionID,PayID  FROM TransactionTable WHERE ProjectID='" & SqlText(pProjectID) & "';"
@@ -99,7 +200,7 @@ Partial Public Class LorraZo
                 End If
                 lstrSql = "SELECT  TransactionID,PayID  FROM TransactionTable TT LEFT JOIN ARTransactionDetails AR ON TT.TransactionID=AR.LinkedRecordID WHERE AR.TransactionDetailID IS NULL;"
             End If
-            table = gf_GetDataTable(lstrSql, cnGlobalLorraZo)
+            table = gf_GetDataTable(lstrSql, cnGlobalBQAccounting)
             Dim lTransactionListIDNoPayments As New ArrayList
             Dim lTransactionListIDPayments As New ArrayList
             ' Rows are split on PayID so that invoices and payments are rebuilt through different
@@ -181,6 +282,7 @@ Partial Public Class LorraZo
     Public Sub SetDefaultsForInvoiceAndPayment(ByVal pTransactionListIDs As ArrayList)
         Dim lWhereCondition As New System.Text.StringBuilder
         If pTransactionListIDs IsNot Nothing Then
+            SetDefaultAccounts()
 
             ' This builds one AND clause of ORed ids. For example, ids a and b give " AND
             ' (TransactionID='a' OR TransactionID='b')".
