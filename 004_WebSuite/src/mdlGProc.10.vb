@@ -611,7 +611,7 @@ Partial Public Module mdlGProc
                 ' LCID to carry the company symbol. This changes only the current thread. Only
                 ' this branch applies the company symbol to the culture; host mode just stores it.
                 If System.Web.HttpContext.Current.Session("gs_CoCurrencySymbol") <> "" Then
-                    Dim lci As New Globalization.CultureInfo(Threading.Thread.CurrentThread.CurrentCulture.LCID)
+                    Dim lci As New System.Globalization.CultureInfo(Threading.Thread.CurrentThread.CurrentCulture.LCID)
                     lci.NumberFormat.CurrencySymbol = System.Web.HttpContext.Current.Session("gs_CoCurrencySymbol")
                     Threading.Thread.CurrentThread.CurrentCulture = lci
                 End If

@@ -356,6 +356,80 @@ Partial Public Module mdlGProc
 #End Region
 
 
+    ''' <summary>
+    ''' Plain text of a memo kept as Rich Text: control words, font/colour tables and other
+    ''' destinations are dropped, \par and \line become line breaks, \tab a tab, and \'hh and \uN
+    ''' give their characters. Text that is not RTF comes back as it is.
+    ''' </summary>
+    Public Function CRTF2Text(ByVal pText As String) As String
+        If pText Is Nothing OrElse Not pText.TrimStart().StartsWith("{\rtf") Then Return pText
+        Dim sb As New System.Text.StringBuilder
+        Dim skipStack As New Stack(Of Boolean)
+        Dim skip As Boolean = False
+        Dim ucSkip As Integer = 1, pendingSkip As Integer = 0
+        Dim i As Integer = 0
+        Dim s As String = pText
+        While i < s.Length
+            Dim c As Char = s(i)
+            If c = "{"c Then
+                skipStack.Push(skip) : i += 1
+                If i + 1 < s.Length AndAlso s(i) = "\"c AndAlso s(i + 1) = "*"c Then skip = True
+            ElseIf c = "}"c Then
+                If skipStack.Count > 0 Then skip = skipStack.Pop()
+                i += 1
+            ElseIf c = "\"c AndAlso i + 1 < s.Length Then
+                Dim n As Char = s(i + 1)
+                If Char.IsLetter(n) Then
+                    Dim j As Integer = i + 1
+                    While j < s.Length AndAlso Char.IsLetter(s(j)) : j += 1 : End While
+                    Dim word As String = s.Substring(i + 1, j - i - 1)
+                    Dim k As Integer = j
+                    If k < s.Length AndAlso (s(k) = "-"c OrElse Char.IsDigit(s(k))) Then
+                        k += 1
+                        While k < s.Length AndAlso Char.IsDigit(s(k)) : k += 1 : End While
+                    End If
+                    Dim param As String = s.Substring(j, k - j)
+                    If k < s.Length AndAlso s(k) = " "c Then k += 1
+                    i = k
+                    Select Case word
+                        Case "fonttbl", "colortbl", "stylesheet", "info", "pict", "header", "footer", "listtable", "listoverridetable", "generator"
+                            skip = True
+                        Case "par", "line"
+                            If Not skip Then sb.Append(vbCrLf)
+                        Case "tab"
+                            If Not skip Then sb.Append(vbTab)
+                        Case "uc"
+                            ucSkip = CInt(Val(param))
+                        Case "u"
+                            If Not skip Then sb.Append(ChrW(CInt(Val(param)) And &HFFFF))
+                            pendingSkip = ucSkip
+                    End Select
+                ElseIf n = "'"c AndAlso i + 3 < s.Length Then
+                    If pendingSkip > 0 Then
+                        pendingSkip -= 1
+                    ElseIf Not skip Then
+                        sb.Append(System.Text.Encoding.GetEncoding(1252).GetString(New Byte() {System.Convert.ToByte(s.Substring(i + 2, 2), 16)}))
+                    End If
+                    i += 4
+                Else
+                    If Not skip AndAlso (n = "\"c OrElse n = "{"c OrElse n = "}"c) Then sb.Append(n)
+                    If n = "~"c AndAlso Not skip Then sb.Append(" "c)
+                    i += 2
+                End If
+            ElseIf c = vbCr OrElse c = vbLf Then
+                i += 1
+            Else
+                If pendingSkip > 0 Then
+                    pendingSkip -= 1
+                ElseIf Not skip Then
+                    sb.Append(c)
+                End If
+                i += 1
+            End If
+        End While
+        Return sb.ToString().TrimEnd(ControlChars.Cr, ControlChars.Lf)
+    End Function
+
 #End Region
 
 End Module

@@ -86,7 +86,7 @@ Get_host_address:
                 IPv4Adress = hostAddresses.GetValue(0).ToString
                 ipAddress = IPv4Adress
                 hostEntry = Dns.GetHostEntry(host_name)
-                hostIPAddress = IPAddress.Parse(IPv4Adress)
+                hostIPAddress = System.Net.IPAddress.Parse(IPv4Adress)
                 'if the address is an IPv6 address then 
                 'take the first address of the host entry
                 If hostIPAddress.AddressFamily.ToString() = ProtocolFamily.InterNetworkV6.ToString() Then
@@ -127,7 +127,7 @@ LoopBackIp:
         ' A Nothing search string also returns here, because VB compares Nothing equal to "".
         If pSearchString = "" Then Return ""
         Dim vDC As DataColumn
-        Dim vSB As New Text.StringBuilder
+        Dim vSB As New System.Text.StringBuilder
         Dim vFields As Array
         Dim vField As String
         Try
@@ -175,7 +175,7 @@ LoopBackIp:
         If pDT Is Nothing Then Return ""
         If pSearchString = "" Then Return ""
         Dim vDC As DataColumn
-        Dim vSB As New Text.StringBuilder
+        Dim vSB As New System.Text.StringBuilder
         Dim vFields As Array
         Dim vField As String
         Try

@@ -24,19 +24,19 @@ Partial Module mdlGProc
         ls_TEMP = gf_GetSettings(CType(Current.Session("cnGlobal"), OleDbConnection), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, "") & ""
         If ls_TEMP.Trim.Length = 0 Then ls_TEMP = "SUNDAY"
         Select Case ls_TEMP.Trim.ToLower()
-            Case WeekdayName(1, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(1, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "1"
-            Case WeekdayName(2, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(2, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "2"
-            Case WeekdayName(3, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(3, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "3"
-            Case WeekdayName(4, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(4, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "4"
-            Case WeekdayName(5, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(5, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "5"
-            Case WeekdayName(6, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(6, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "6"
-            Case WeekdayName(7, False, FirstDayOfWeek.Sunday).ToLower()
+            Case WeekdayName(7, False, Microsoft.VisualBasic.FirstDayOfWeek.Sunday).ToLower()
                 ls_WeekDayBegin = "7"
             Case Else
                 ls_WeekDayBegin = "1"

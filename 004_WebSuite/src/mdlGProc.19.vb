@@ -238,6 +238,17 @@ Partial Public Module mdlGProc
     End Function
 
     ''' <summary>
+    ''' SecurityTable module IDs, as the pages pass them to gf_GetSecuritySettings (time entry 8,
+    ''' expense log 10, invoice review 4, global settings 20).
+    ''' </summary>
+    Enum ModuleEnum
+        icInvoice = 4
+        icTimecard = 8
+        icExpense = 10
+        icSystemSetting = 20
+    End Enum
+
+    ''' <summary>
     ''' Several members share a description (TimeEntry and ExpenseLog are both 43), so a description
     ''' does not identify a single member.
     ''' </summary>

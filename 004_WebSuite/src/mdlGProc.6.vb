@@ -259,7 +259,7 @@ Partial Public Module mdlGProc
         'Check if copy is licenced
         sTmp = ""
         sErrMsg = ""
-        If gf_IsLicencedCopy(sTmp, sErrMsg) = True Then
+        If gf_IsRegistered(sTmp, sErrMsg) = True Then
 
             'Check if the User Name and password are known in the database
             If gf_IsWebUser(pUserID, sErrMsg) = True Then

@@ -175,7 +175,7 @@ Partial Public Module mdlGProc
                             End If
                         Case "CURRENCY"
                             Try
-                                ctlTextBoxes(z).Text = Convert.ToString(Double.Parse(ctlTextBoxes(z).Text.Trim, Globalization.NumberStyles.Currency))
+                                ctlTextBoxes(z).Text = Convert.ToString(Double.Parse(ctlTextBoxes(z).Text.Trim, System.Globalization.NumberStyles.Currency))
                                 ctlTextBoxes(z).Text = Format(ctlTextBoxes(z).Text.Trim, "Currency")
                             Catch ex As Exception
                                 If pCheckOnEdit Then

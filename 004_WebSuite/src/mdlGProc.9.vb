@@ -201,29 +201,29 @@ Partial Module mdlGProc
     Public Function gf_PaymentMethod(ByVal pddPayMethod As String) As Integer
         Select Case pddPayMethod.Trim.ToUpper
             Case "CASH"
-                Return RcvPayMethod.Cash
+                Return BQENUMS.BQWS_PayMethod.Cash
             Case "CHECK"
-                Return RcvPayMethod.Check
+                Return BQENUMS.BQWS_PayMethod.Check
             Case "CREDIT"
-                Return RcvPayMethod.Credit
+                Return BQENUMS.BQWS_PayMethod.Credit
             Case "CREDIT CARD"
-                Return RcvPayMethod.BQCreditCard
+                Return BQENUMS.BQWS_PayMethod.Credit_Card
             Case "DEBIT"
-                Return RcvPayMethod.Debit
+                Return BQENUMS.BQWS_PayMethod.Debit
             Case "EFT"
-                Return RcvPayMethod.EFT
+                Return BQENUMS.BQWS_PayMethod.EFT
             Case "MONEY ORDER"
-                Return RcvPayMethod.MoneyOrder
+                Return BQENUMS.BQWS_PayMethod.Money_Order
             Case "WRITEOFF"
-                Return RcvPayMethod.WriteOff
+                Return BQENUMS.BQWS_PayMethod.Writeoff
             Case "OTHER"
-                Return RcvPayMethod.Other
+                Return BQENUMS.BQWS_PayMethod.Other
             Case "USE RETAINER"
-                Return RcvPayMethod.UseRetainer
+                Return BQENUMS.BQWS_PayMethod.UseRetainer
             Case "NSF"
-                Return RcvPayMethod.NSF
+                Return BQENUMS.BQWS_PayMethod.NSF
             Case Else
-                Return RcvPayMethod.Check
+                Return BQENUMS.BQWS_PayMethod.Check
         End Select
 
     End Function
@@ -461,7 +461,7 @@ Partial Module mdlGProc
         HttpContext.Current.Session("gb_SecurityOn") = False
         'check for valid license and valid WELLEZA Code
         'Check if Web User
-        If gf_IsLicencedCopy(RtnEvalMsg, RtnStatusMsg) = True AndAlso _
+        If gf_IsRegistered(RtnEvalMsg, RtnStatusMsg) = True AndAlso _
         gf_IsWebUser(pUserID.Trim, RtnStatusMsg) = True AndAlso _
         gf_IsValidBQPassword(pUserID.Trim, pPassword.Trim, RtnStatusMsg) = True Then
             gp_SetSecuritySessionVariables()

@@ -305,10 +305,10 @@ Public Partial Class wbFrmLogin
                             If Not lscoName.Trim = "" Then
                                 HttpContext.Current.Session("gs_CoCurrencySymbol") = lscoName
                             Else
-                                HttpContext.Current.Session("gs_CoCurrencySymbol") = Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
+                                HttpContext.Current.Session("gs_CoCurrencySymbol") = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
                             End If
                         Else
-                            HttpContext.Current.Session("gs_CoCurrencySymbol") = Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
+                            HttpContext.Current.Session("gs_CoCurrencySymbol") = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
                         End If
                     Catch ex As Exception
                         gp_ExceptionHandler(ex, False, "")

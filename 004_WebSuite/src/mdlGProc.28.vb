@@ -28,7 +28,6 @@ Partial Public Module mdlGProc
 
   Public gs_dateFormat As String
 
-  Public gs_DecimalSeperator As String
   Public gs_DateSeparator, gs_TimeSeparator As String
   Public gbAttachInvtoSingleEmail As Boolean = False
   Public gs_EmailstrOption As String = ""
@@ -46,29 +45,21 @@ Partial Public Module mdlGProc
   Public FriAsWorkingDay As Boolean = True
   Public SatAsWorkingDay As Boolean = False
 
-  Public Const gc_PatchUpdateURL As String = "http://updates.example/UserService/WS2015Updates.txt"
 
   ' Security
   Public Const gc_SECURITYMODULESCOUNT As Byte = 73
   Public Const cWorkFlowTypeBilling As String = "Billing"
   Public Const cWorkFlowTypePayroll As String = "Payroll"
-  Public Const cWorkFlowTypeBillingAndPayroll As String = "Billing and Payroll"
   Public Const gc_BLANK_TAX As Integer = 1234567890
   Public gs_SecurityPermissionMessageRoot As String = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:420px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""imagescss/AlertIcons/info.png"");'><center>You do not have permission to access this page<br>Please contact your System Administrator.<br></center></div>"
-  Public gs_SecurityPermissionMessage As String = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:420px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'><center>You do not have permission to access this page<br>Please contact your System Administrator.<br></center></div>"
   Public gs_ProdFlavorPermissionMessage As String = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:420px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'><center>This feature is not available in Web Suite " & TimeLockRegLic.gs_ProdFlavorFullName & "<br></center></div>"
   Public gs_NotASupervisorFeatureMessage As String = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:420px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'><center>This feature is not available in Web Suite to SUPERVISOR " & TimeLockRegLic.gs_ProdFlavorFullName & "<br></center></div>"
   Public gs_NoRecordMessage As String = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:420px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'><center>There are no records for this module.<br></center></div>"
-  Public gs_SessionExpireMessage As String = ""
-  Public gs_SessionExpireMessageRoot As String = ""
   Public gColor_DefaultGridRowTextColor As Drawing.Color = System.Drawing.ColorTranslator.FromHtml("#000000")
   Public gColor_BilledGridRowTextColor As Drawing.Color = System.Drawing.ColorTranslator.FromHtml("#1A69D2")
-  Public gColor_NonBillableGridRowTextColor As Drawing.Color = System.Drawing.ColorTranslator.FromHtml("#E64D41")
   Public gColor_LockedGridRowTextColor As Drawing.Color = System.Drawing.ColorTranslator.FromHtml("#666666")
   Public gi_CustomCount As Integer = 6
-  Public gs_LatestViewFile As String = ""
 
-  Public gs_LastInvNum As String
 
   ''' <summary>
   ''' Initializes the separators and formats from the current culture

@@ -279,7 +279,7 @@ Partial Public Module mdlGProc
     ''' Shows an exception only when the session's DisplayExceptions setting is nonzero or the
     ''' caller forces it. Otherwise the exception ends here without any message.
     ''' </summary>
-    Public  Sub gp_ExceptionHandler(ex As Exception, Optional pForceMessageDisplay As Boolean = False)
+    Public  Sub gp_ExceptionHandler(ex As Exception, Optional pForceMessageDisplay As Boolean = False, Optional pMessage As String = "")
         Dim strCustomMsg As String
         Dim msg As String
 
@@ -333,140 +333,6 @@ Partial Public Module mdlGProc
         Return String.Empty
     End Function
 
-    ''' <summary>
-    ''' Grants every client permission first. Then, only when security is on and the user is not the
-    ''' supervisor, it clears each permission stored as 0. If use of the client screen is denied,
-    ''' the request is ended.
-    ''' </summary>
-    Public  Sub gf_GetClientSecurity(UID As String, objPage As Page)
-
-        Dim I As Short
-        Dim intSecloop As Short
-        Dim arrSysSecNums(17) As Byte
-        Dim strPermString As String
-        'Security for Client: Added M Files
-        Try
-            HttpContext.Current.Session("AllowToUse_Client") = True
-            HttpContext.Current.Session("AllowUpdate_Client") = True
-            HttpContext.Current.Session("AllowDelete_Client") = True
-            HttpContext.Current.Session("AllowAddNew_Client") = True
-            'Ver9.0 Start Added Group Level Options
-            HttpContext.Current.Session("AllowGroupToUse_Client") = True
-            HttpContext.Current.Session("AllowGroupUpdate_Client") = True
-            HttpContext.Current.Session("AllowGroupDelete_Client") = True
-            'Ver9.0 End
-
-            'Ver9.3 Start
-            HttpContext.Current.Session("AllowAccessToAccTab_Client") = True
-            HttpContext.Current.Session("AllowAutoAddProject") = True
-            HttpContext.Current.Session("AllowClientHistory") = True
-            HttpContext.Current.Session("giClient_SkipEmployeeControl") = True
-
-            'Ver9.3 End
-            HttpContext.Current.Session("showCostOnAccountTabclient") = True
-            'Ver9.0 Start Added Client Contact/General Info Tab Security
-            HttpContext.Current.Session("AllowToUse_ClientCon") = True
-            HttpContext.Current.Session("AllowUpdate_ClientCon") = True
-            HttpContext.Current.Session("AllowDelete_ClientCon") = True
-            HttpContext.Current.Session("AllowAddNew_ClientCon") = True
-
-            ' There are 18 slots, 0 to 17, and any slot not read from the string stays 1.
-            For I = 0 To 17
-                arrSysSecNums(I) = "1"
-            Next
-            ' The supervisor is matched case-insensitively and keeps full access.
-            If ((HttpContext.Current.Session("gb_SecurityOn") = True) And Not (HttpContext.Current.Session("gs_UserID").ToString.ToUpper = "SUPERVISOR")) Then
-                strPermString = gf_GetSecuritySettings(ModuleEnum.icClient, UID, HttpContext.Current.Session("cnGlobal"), True, False)
-                strPermString = strPermString.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
-                If Microsoft.VisualBasic.Left(strPermString, 1) = "|" Then strPermString = Mid(strPermString, 2, strPermString.Length - 2)
-                For I = 0 To Microsoft.VisualBasic.Len(Trim(strPermString)) - 1 Step 2
-                    'Start ver10.23~zFix Security Permission ByPass Fix 
-                    Try
-                        arrSysSecNums(intSecloop) = "1"
-                    Catch exLoop As Exception
-                    End Try
-                    Try
-                        arrSysSecNums(intSecloop) = strPermString.Substring(I, 1)
-                    Catch exValue As Exception
-                    End Try
-                    'End ver10.23 ~zFix
-                    intSecloop = intSecloop + 1
-                Next
-                If (arrSysSecNums(0) = "0") Then
-                    HttpContext.Current.Session("AllowToUse_Client") = False
-                End If
-                ' This check runs before the other slots because Response.End stops the request,
-                ' so no later flag is set for a denied user.
-                If (HttpContext.Current.Session("AllowToUse_Client") = False) Then
-                    objPage.MaintainScrollPositionOnPostBack = False
-                    HttpContext.Current.Response.Write(gs_SecurityPermissionMessage)
-                    HttpContext.Current.Response.End()
-                End If
-                If (arrSysSecNums(1) = "0") Then
-                    HttpContext.Current.Session("AllowUpdate_Client") = False
-                End If
-
-                If (arrSysSecNums(2) = "0") Then
-                    HttpContext.Current.Session("AllowDelete_Client") = False
-                End If
-                If (arrSysSecNums(3) = "0") Then
-                    HttpContext.Current.Session("AllowAddNew_Client") = False
-                End If
-                'Ver9.0 Start Added Group Level Options
-                If (arrSysSecNums(4) = "0") Then
-                    HttpContext.Current.Session("AllowGroupToUse_Client") = False
-                End If
-                If (arrSysSecNums(5) = "0") Then
-                    HttpContext.Current.Session("AllowGroupUpdate_Client") = False
-                End If
-                If (arrSysSecNums(6) = "0") Then
-                    HttpContext.Current.Session("AllowGroupDelete_Client") = False
-                End If
-                'Ver9.0 End
-
-                'Ver9.3 Start
-                If (arrSysSecNums(12) = "0") Then
-                    HttpContext.Current.Session("AllowAccessToAccTab_Client") = False
-                End If
-                If (arrSysSecNums(13) = "0") Then
-                    HttpContext.Current.Session("AllowAutoAddProject") = False
-                End If
-                If (arrSysSecNums(14) = "0") Then
-                    HttpContext.Current.Session("AllowClientHistory") = False
-                End If
-                If (arrSysSecNums(16) = "0") Then
-                    HttpContext.Current.Session("showCostOnAccountTabclient") = False
-                End If
-                ' BAS and LITE products always skip employee control, whatever slot 15 holds.
-                If (TimeLockRegLic.gs_ProdFlavor = "BAS" OrElse TimeLockRegLic.gs_ProdFlavor = "LITE") Then
-                    HttpContext.Current.Session("giClient_SkipEmployeeControl") = True
-                Else
-                    If (arrSysSecNums(15) = "0") Then
-                        HttpContext.Current.Session("giClient_SkipEmployeeControl") = False
-                    Else
-                        HttpContext.Current.Session("giClient_SkipEmployeeControl") = True
-                    End If
-                End If
-                'Ver9.3 End
-
-                'Ver9.0 Start Security for Client General Info Tab
-                If (arrSysSecNums(8) = "0") Then
-                    HttpContext.Current.Session("AllowToUse_ClientCon") = False
-                End If
-                If (arrSysSecNums(9) = "0") Then
-                    HttpContext.Current.Session("AllowUpdate_ClientCon") = False
-                End If
-                If (arrSysSecNums(10) = "0") Then
-                    HttpContext.Current.Session("AllowDelete_ClientCon") = False
-                End If
-                If (arrSysSecNums(11) = "0") Then
-                    HttpContext.Current.Session("AllowAddNew_ClientCon") = False
-                End If
-            End If
-        Catch ex As Exception
-            gp_ExceptionHandler(ex)
-        End Try
-    End Sub
 
 #End Region
 

@@ -104,7 +104,7 @@ Partial Public Module mdlGProc
     ''' preferences map "Theme" with user "jd" to "BQWS2015_JD_THEME". Keys starting with GENERAL
     ''' are shared, not per user.
     ''' </summary>
-    Public Function gf_GetSettings(ByRef pcnGlobal As OleDbConnection, ByRef KeyName As String, ByVal defValue As String, Optional ByVal IsUserPref As Boolean = False, Optional ByVal UserID As String = "") As String
+    Public Function gf_GetSettings(ByRef pcnGlobal As OleDbConnection, ByRef KeyName As String, Optional ByVal defValue As String = "", Optional ByVal IsUserPref As Boolean = False, Optional ByVal UserID As String = "") As String
         On Error Resume Next
         Dim sRet As String = defValue
         Dim vSQL As String
@@ -221,74 +221,7 @@ Partial Public Module mdlGProc
     End Function
 
 
-    Public Sub gf_SendMessage(ByVal ls_Message As String, ByVal pSubmitToList As String, ByVal pFromID As String)
-        Dim strMessageCommand As String
-        Dim ls_guid As String
 
-        '   Insert Message
-        strMessageCommand = ""
-
-        '//*** Create the command string
-        ls_guid = Guid.NewGuid().ToString()
-        strMessageCommand = "INSERT INTO MessageTable (MessageID,MessageDate,LastUpdated,MessageFrom,MessageTo,MessageAction,MessageReaded,Message)"
-        strMessageCommand = strMessageCommand & " VALUES("
-        ' Access needs {guid {...}} and #date# literals, while SQL Server takes quoted text. Both
-        ' timestamps are UTC.
-        If UCase(HttpContext.Current.Session("gs_DataProvider")) = "JET" Then
-            strMessageCommand = strMessageCommand & " {guid {" & ls_guid & "}}, "
-            strMessageCommand = strMessageCommand & "#" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#, "
-            strMessageCommand = strMessageCommand & "#" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#, "
-        Else
-            strMessageCommand = strMessageCommand & " '{" & ls_guid & "}', "
-            strMessageCommand = strMessageCommand & "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "', "
-            strMessageCommand = strMessageCommand & "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "', "
-        End If
-        ' Single quotes are doubled because the values are concatenated into the SQL text.
-        strMessageCommand = strMessageCommand & "'" & Replace(pFromID, "'", "''") & "', "
-        strMessageCommand = strMessageCommand & "'" & Replace(pSubmitToList, "'", "''") & "', "
-        strMessageCommand = strMessageCommand & "6, "
-        strMessageCommand = strMessageCommand & "0, "
-        strMessageCommand = strMessageCommand & "'" & Replace(ls_Message, "'", "''") & "')"
-
-        gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strMessageCommand)
-    End Sub
-
-    ''' <summary>
-    ''' Every filter uses the key "MyWin" under this module's type. A second block with the same
-    ''' type and key on one page is ignored, so only the first request per postback opens. An
-    ''' unknown FilterName registers nothing.
-    ''' </summary>
-    Public Sub gp_OpenFilterWindow(ByVal FilterName As String, ByVal Page1 As Page, Optional ByVal Control_ID As String = "")
-        Try
-            Select Case FilterName.ToUpper
-
-                Case "ACTIVITY"
-                    Page1.ClientScript.RegisterClientScriptBlock(GetType(mdlGProc), "MyWin", "<script language=Javascript> var Wnd=window.open('../Filters/FilterPageActivity.aspx?Control_ID=" & Control_ID & "','FilterActivity','status=0,top=100,left=100,toolbar=0,height=600,scrollbars=1,resizable=1, width=820');Wnd.focus()</script>")
-
-
-                Case "EXPENSE"
-                    Page1.ClientScript.RegisterClientScriptBlock(GetType(mdlGProc), "MyWin", "<script language=Javascript> var Wnd=window.open('../Filters/FilterPageExpense.aspx?Control_ID=" & Control_ID & "','FilterExpense','status=0,top=100,left=100,toolbar=0,height=600,scrollbars=1,resizable=1, width=820');Wnd.focus()</script>")
-
-
-                Case "CLIENT"
-                    Page1.ClientScript.RegisterClientScriptBlock(GetType(mdlGProc), "MyWin", "<script language=Javascript> var Wnd=window.open('../Filters/FilterPageClient.aspx?Control_ID=" & Control_ID & "','FilterClient','status=0,top=100,left=100,toolbar=0,height=600,scrollbars=1,resizable=1, width=820');Wnd.focus()</script>")
-
-
-                Case "EMPLOYEE"
-                    Page1.ClientScript.RegisterClientScriptBlock(GetType(mdlGProc), "MyWin", "<script language=Javascript> var Wnd=window.open('../Filters/FilterPageEmployee.aspx?Control_ID=" & Control_ID & "','FilterEmployee','status=0,top=100,left=100,toolbar=0,height=600,scrollbars=1,resizable=1, width=820');Wnd.focus()</script>")
-
-
-                Case "PROJECT"
-                    Page1.ClientScript.RegisterClientScriptBlock(GetType(mdlGProc), "MyWin", "<script language=Javascript> var Wnd=window.open('../Filters/FilterPageProjectBI.aspx?Control_ID=" & Control_ID & "','FilterProject','status=0,top=100,left=100,toolbar=0,height=600,scrollbars=1,resizable=1, width=820');Wnd.focus()</script>")
-
-
-            End Select
-
-
-        Catch ex As Exception
-
-        End Try
-    End Sub
 
     Public Sub gp_OpenReport(ByVal ReportName As String, ByVal Session As HttpSessionState, ByVal Page1 As Page, Optional ByVal ChangePath As Boolean = False, Optional ByVal FiltersEnabled As Boolean = False)
 
@@ -331,140 +264,6 @@ Partial Public Module mdlGProc
 
     End Sub
 
-    ''' <summary>
-    ''' Turns the last invoice number into a pattern whose numeric run is wrapped in braces. It
-    ''' stores the result in Miscellaneous.LastInvNum on every successful call, and returns Nothing
-    ''' if anything throws. Examples: "" gives "{1000}", "12345" gives "{12345}", "123ABC" gives
-    ''' "{123}ABC", "INV0042" gives "INV{42}", "ABC" gives "ABC{0}".
-    ''' </summary>
-    Friend Function gp_AddCurlyBrackets(ByVal Session As HttpSessionState, ByVal pLastInvNum As String) As String
 
-        '---------------------------------------------------------------------
-        Dim iPos As Short
-        Dim strTemp As String, strTemp1 As String
-        Dim strFirst As Short, strBefore As Short
-        Dim iCntr As Short
-        Dim strPrefix As String
-
-        Dim dtrTemp As DataRow
-
-        Try
-
-            If Trim(pLastInvNum) = "" Then
-                gp_AddCurlyBrackets = "{1000}"
-            Else
-
-                strTemp = Trim(pLastInvNum)
-                ' strBefore ends as the 1-based position of the first digit, or stays 9999 when
-                ' there is no digit.
-                strBefore = 9999
-                For iCntr = 0 To 9
-                    iPos = InStr(1, strTemp, iCntr)
-                    If (iPos < strBefore) And (iPos <> 0) Then strBefore = iPos
-                Next
-
-                ' strFirst is the first punctuation or letter character. Digits (48-57) and the
-                ' ranges 58-64 and 91-96 are not scanned, so an all-digit value keeps 9999.
-                strFirst = 9999
-
-                For iCntr = 33 To 47
-                    iPos = InStr(1, strTemp, Chr(iCntr))
-                    If (iPos < strFirst) And (iPos <> 0) Then strFirst = iPos
-                Next
-
-                For iCntr = 65 To 90
-                    iPos = InStr(1, strTemp, Chr(iCntr))
-                    If (iPos < strFirst) And (iPos <> 0) Then strFirst = iPos
-                Next
-
-                For iCntr = 97 To 126
-                    iPos = InStr(1, strTemp, Chr(iCntr))
-                    If (iPos < strFirst) And (iPos <> 0) Then strFirst = iPos
-                Next
-
-
-                If strFirst = 9999 Then
-                    '---------------------------------------------------------------------
-                    'Consider pLastInvNum only as a prefix integer and return "{pLastInvnum}"
-                    '---------------------------------------------------------------------
-                    pLastInvNum = "{" & Val(pLastInvNum) & "}"
-                ElseIf strBefore = 1 Then
-                    ' Digits lead, e.g. "123ABC": strFirst=4, so the suffix is the last 6-4+1=3
-                    ' characters and the prefix is "123".
-                    strTemp1 = Right(strTemp, Len(Trim(pLastInvNum)) - strFirst + 1)
-                    strPrefix = Left(strTemp, strFirst - 1)
-                    strPrefix = Val(strPrefix)
-                    pLastInvNum = "{" & strPrefix & "}" & strTemp1
-                Else
-                    '---------------------------------------------------------------------
-                    'Means we have a mixture of Numbers and Letters
-                    'Check if last letter is not 9999 but a number
-                    'before we put the final null "0"
-                    '---------------------------------------------------------------------
-                    If strBefore = 9999 Then
-                        ' With no digit, a "0" is appended so the number slot exists. pLastInvNum
-                        ' is reassigned so the Len below measures the lengthened text.
-                        strTemp = strTemp & "0"
-                        pLastInvNum = strTemp
-                        strBefore = Len(strTemp)
-                    End If
-                    strTemp1 = Left(strTemp, strBefore - 1)
-                    strPrefix = Right(strTemp, Len(Trim(pLastInvNum)) - strBefore + 1)
-                    ' Val reads only the leading digits, so leading zeros and anything after the
-                    ' first digit run are dropped: "A1B2" gives "A{1}".
-                    strPrefix = Val(strPrefix)
-                    pLastInvNum = strTemp1 & "{" & strPrefix & "}"
-                End If
-
-                'Trim the _LastInvNum
-                pLastInvNum = Trim(pLastInvNum)
-
-                gp_AddCurlyBrackets = pLastInvNum
-            End If
-            '---------------------------------------------------------------------
-
-            '---------------------------------------------------------------------
-            'Update LastInvNum
-            '---------------------------------------------------------------------
-            Dim l_LastInvNumUpDateCommand As String = String.Empty
-            gf_ExecuteQuery(Session("cnGlobal"), "UPDATE Miscellaneous SET LastInvNum = '" & Replace(gp_AddCurlyBrackets, "'", "''") & "';")
-
-        Catch ex As Exception
-            Return Nothing
-        Finally
-            dtrTemp = Nothing
-        End Try
-
-    End Function
-
-    ''' <summary>
-    ''' Returns True only for an HTTP 200 within 500 ms. Error statuses and timeouts throw
-    ''' WebException and give False. Any other non-error status falls through to the default False.
-    ''' </summary>
-    Public Function fp_IsInternetConnectionAvailable() As Boolean
-
-        Dim objWebRequest As Net.HttpWebRequest
-        Dim objWebResponse As Net.HttpWebResponse
-
-        Try
-            objWebRequest = Net.HttpWebRequest.Create("http://www.google.com")
-            objWebRequest.Timeout = 500
-            objWebResponse = objWebRequest.GetResponse
-
-            objWebRequest.Abort()
-
-            If objWebResponse.StatusCode = Net.HttpStatusCode.OK Then
-                Return True
-            End If
-
-        Catch ex As Net.WebException
-            Return False
-        Catch ex As Exception
-            Return False
-        Finally
-            objWebRequest = Nothing
-            objWebResponse = Nothing
-        End Try
-    End Function
 
 End Module

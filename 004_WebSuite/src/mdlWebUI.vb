@@ -1073,9 +1073,9 @@ Public Module mdlWebUI
                     'Toget actual name of report
                     lsscreenname = IO.Path.GetFileNameWithoutExtension(lsRptPath)
                     ls_cleanScreenName = ""
-                    ls_cleanScreenName = mdlGProcOnline.gf_CleanReportFilePathName(lsscreenname)
+                    ls_cleanScreenName = mdlGProc.gf_CleanReportFilePathName(lsscreenname)
 
-                    errMsg = mdlReports.gp_PrintReportNET("PV", lsRptPath, pls_SelFormula, li_in, ls_strParams, ls_paramName, "", True, "", False, Nothing, "", False, False, "", Nothing, "", "", False)
+                    mdlReports.gp_PrintReportNET("PV", lsRptPath, pls_SelFormula, li_in, ls_strParams, ls_paramName, "", True, "", False, Nothing, "", False, False, "", Nothing, "", "")
                     If errMsg <> "" Then
                         'If exception comes then shown to user 
                         If errMsg = "False" Then
