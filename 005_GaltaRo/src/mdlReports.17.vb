@@ -550,50 +550,6 @@ Partial Public Module mdlReports
             End Try
         End Try
     End Function
-    ''' <summary>
-    ''' This creates the ReportExports folder under the application root with permissions, or, if it
-    ''' already exists, deletes old exports there.
-    ''' </summary>
-    Private Sub gp_EnsureReportExportFolder()
-        Dim lstrRptExportFolderName As String = "ReportExports"
-
-        ' PhysicalApplicationPath ends with a backslash, so the folder name is appended directly.
-        lstrRptExportFolderName = HttpContext.Current.Request.PhysicalApplicationPath & "ReportExports"
-
-
-        If System.IO.Directory.Exists(lstrRptExportFolderName) = False Then
-            Try
-                Dim lcDirectoryInfo As DirectoryInfo
-                lcDirectoryInfo = Directory.CreateDirectory(lstrRptExportFolderName)
-
-                ' A failure creating the folder or setting permissions is ignored, so the folder
-                ' may exist without them.
-                gp_ApplyFolderPermission(lcDirectoryInfo)
-
-            Catch ex As Exception
-
-            End Try
-        Else
-            '-- Check for files which are 3 days older
-            Try
-                Dim l_DirInfo As New System.IO.DirectoryInfo(lstrRptExportFolderName)
-                ' One file that cannot be deleted throws out of the loop and leaves the remaining
-                ' files for a later call.
-                For Each myfile As System.IO.FileInfo In l_DirInfo.GetFiles("*.*")
-                    ' Days counts whole days, so a file aged 2 days 23 hours is kept and one aged
-                    ' 3 days 1 hour is deleted.
-                    If (Now - myfile.CreationTime).Days > 2 Then
-                        myfile.Delete()
-                    End If
-                Next
-
-            Catch ex As Exception
-
-            End Try
-        End If
-
-
-    End Sub
 
 
 End Module
