@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.IO
-Imports BQTimeLock2015Netx64.TimeLockRegLic
+Imports WebSuite.TimeLockRegLic
 Imports System.Net.Mail
 Imports Microsoft.Exchange.WebServices.Data
 

@@ -6,8 +6,8 @@ Imports System.Web.HttpUtility
 Imports System.Web.UI
 Imports BQTimeLock2015Netx64
 Imports BQTimeLock2015Netx64.mdlGVariables
-Imports BQTimeLock2015Netx64.mdlGProc
-Imports BQTimeLock2015Netx64.mdlGDataAccess
+Imports WebSuite.mdlGProc
+Imports WebSuite.mdlGDataAccess
 Imports BQTimeLock2015Netx64.mdlGExchange
 Imports System.Text
 Partial Public Class InvReview

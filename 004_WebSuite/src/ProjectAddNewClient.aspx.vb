@@ -1,6 +1,6 @@
 Imports System.Web
 Imports System.Data.OleDb
-Imports BQTimeLock2015Netx64.TimeLockRegLic
+Imports WebSuite.TimeLockRegLic
 Imports MeldaZa.BQDataAccess.clsDataAccess
 
 

@@ -1,4 +1,4 @@
-Imports WS2015.TimeLockRegLic
+Imports WebSuite.TimeLockRegLic
 Imports System.Data.OleDb
 Imports WS2015.TimeLockRegLic.LicenseClient
 Imports System.Web

@@ -5,7 +5,7 @@ Imports System.Web.HttpContext
 Imports System.Data.OleDb
 Imports System.Configuration
 
-Imports BQTimeLock2015Netx64.TimeLockRegLic
+Imports WebSuite.TimeLockRegLic
 
 Module mdlOptimize
     Public Sub gp_OptimizeOtherTables()

@@ -9,7 +9,7 @@ Imports System.Web.UI.WebControls
 
 Imports Microsoft.VisualBasic
 
-Imports BQTimeLock2015Netx64.TimeLockRegLic
+Imports WebSuite.TimeLockRegLic
 Imports Webcontrol = System.Web.UI.WebControls
 
 #End Region
