@@ -11,7 +11,7 @@ Namespace BQWebSuite_ProjectControl
         Protected _Billable As Short = 0
         Protected _ShowOnlyAssigned As Boolean = False
         Protected _ShowOnlyUnAssigned As Boolean = False
-        Protected _DatabaseType As GaltaRo.BQENUMS.BQWS_DataBaseType = GaltaRo.BQENUMS.BQWS_DataBaseType.MSAccess
+        Protected _DatabaseType As WebSuite.BQENUMS.BQWS_DataBaseType = WebSuite.BQENUMS.BQWS_DataBaseType.MSAccess
         Protected _CurrentPage As Short = 0
         Protected _PageSize As Short = 10
         Protected _MaxRecords As Integer = 1000
@@ -129,11 +129,11 @@ Namespace BQWebSuite_ProjectControl
                 Me._ShowOnlyAssigned = Value
             End Set
         End Property
-        Public Property DatabaseType() As GaltaRo.BQENUMS.BQWS_DataBaseType
+        Public Property DatabaseType() As WebSuite.BQENUMS.BQWS_DataBaseType
             Get
                 Return Me._DatabaseType
             End Get
-            Set(ByVal Value As GaltaRo.BQENUMS.BQWS_DataBaseType)
+            Set(ByVal Value As WebSuite.BQENUMS.BQWS_DataBaseType)
                 Me._DatabaseType = Value
             End Set
         End Property
