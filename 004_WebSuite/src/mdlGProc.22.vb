@@ -223,46 +223,6 @@ Partial Public Module mdlGProc
 
 
 
-    Public Sub gp_OpenReport(ByVal ReportName As String, ByVal Session As HttpSessionState, ByVal Page1 As Page, Optional ByVal ChangePath As Boolean = False, Optional ByVal FiltersEnabled As Boolean = False)
-
-        ' Only the IR and BR reports keep CalledFrom and TempCalledFrom.
-        If ReportName.ToUpper <> "IR" AndAlso ReportName.ToUpper <> "BR" Then
-            Session("CalledFrom") = Nothing
-            Session("TempCalledFrom") = Nothing
-        End If
-        HttpContext.Current.Session("currentReport") = Nothing
-        Session("Report_Name") = ReportName
-        ' A GUID suffix gives each call a distinct window name, so a new pop-up opens instead of
-        ' reusing an earlier one.
-        ReportName &= System.Guid.NewGuid.ToString()
-
-        If FiltersEnabled Then Session("ReportFromNavigator") = False Else Session("ReportFromNavigator") = True
-        ' The loop ends once no space, parenthesis, hyphen or comma remains.
-        While InStr(ReportName, " ") Or InStr(ReportName, "(") Or InStr(ReportName, ")") Or InStr(ReportName, "-") Or InStr(ReportName, ",")
-            ReportName = Replace(ReportName, " ", "")
-            ReportName = Replace(ReportName, "(", "")
-            ReportName = Replace(ReportName, ")", "")
-            ReportName = Replace(ReportName, "-", "")
-            ReportName = Replace(ReportName, ",", "")
-            ReportName = Replace(ReportName, "-", "")
-            ReportName = Replace(ReportName, "&", "")
-            ReportName = Replace(ReportName, "+", "")
-        End While
-        Dim names As String = ""
-        Dim values As String = ""
-        Dim flagBreak As Boolean = True
-        Dim ParamName(0) As String
-        Dim ParamValue(0) As String
-        Dim what As String
-        ' ChangePath is for calling pages one folder deeper than the site root.
-        If ChangePath Then
-            what = "../ReportCenter/Report_View.aspx"
-        Else
-            what = "ReportCenter/Report_View.aspx"
-        End If
-        Page1.ClientScript.RegisterClientScriptBlock(GetType(Page), "MyWin", ("<script language=Javascript> var RptWnd=window.open('" + what + "','" + ReportName + "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');if(RptWnd!=null){RptWnd.focus()}</script>"))
-
-    End Sub
 
 
 

@@ -537,21 +537,6 @@ Public Module mdlGProc
 
 
 
-    Public Sub gp_SetDDmonthDDdayLocation(ByRef ddMonth As System.Web.UI.WebControls.DropDownList, ByRef ddDay As System.Web.UI.WebControls.DropDownList)
-        ' since the Windows Server 2008 R2 , the date format is changed to dd/MM/yyyy ; shouldSwapMonthDay() function does not work in W2008R2
-
-        If System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "d/MM/yyyy" Or System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "dd/MM/yyyy" Then ' if DDMMYYY then exchange values to display Day dropdown box at lease to compare Project Manager who checks the time entry them is correct
-            Dim tmpdayL = ddDay.Style.Item("left")
-            Dim tmpdayT = ddDay.Style.Item("top")
-            Dim tmpmonthL = ddMonth.Style.Item("left")
-            Dim tmpmonthT = ddMonth.Style.Item("top")
-            ddDay.Style.Item("left") = tmpmonthL
-            ddDay.Style.Item("top") = tmpmonthT
-            ddMonth.Style.Item("left") = tmpdayL
-            ddMonth.Style.Item("top") = tmpdayT
-        End If
-
-    End Sub
 
 
 

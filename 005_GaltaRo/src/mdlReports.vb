@@ -19,10 +19,19 @@ Imports Jayrock.Json.Conversion
 Partial Public Module mdlReports
     Public Const ACCESS_ARCHIVE_FILE_EXTENSION As String = ".ar16"
 
+    Dim gs_ReportDir As String = "" ' Top directory for all reports for this user.
+    Dim gs_Company_CusLabels(21) As String ' Custom Labels on the Company Screen
+    Dim gs_Company_CusLabelsType(5) As String ' Custom Labels  Type on the Company Screen
     ' These are the client specific parameters expected by the reports
     ' within this folder, which are accessed by calling the API
+    Dim gs_FormulaName(100) As String ' maximum of 100 formulas
+    Dim gs_FormulaValue(100) As String
+    Dim gi_PrintFormulasLoaded As Boolean = False ' Have the formulas been populated?
   
+    Private _commandSQL As Dictionary(Of String, String)
+    Private _FirstDayWeek As String
 
+    Public g_ReportObject As New ArrayList
     ''' <summary>
     ''' Fills the start and end dates for a named reporting period, returned through the ByRef
     ''' arguments. It reads cnGlobal, gs_CoFYBeginDate and gd_FromDate from the session, and
@@ -67,7 +76,7 @@ Partial Public Module mdlReports
                 ' Weekday gives the position of today in the company week, from 1 to 7. Stepping
                 ' back li_Week - 1 days lands on the first weekday. With Monday first, a Wednesday
                 ' gives 3, so the start is 2 days back and the end is 6 days after the start.
-                li_Week = Weekday(Now, CType(CInt(ls_FirsDayOfWeek), Microsoft.VisualBasic.FirstDayOfWeek))
+                li_Week = Weekday(Now, CType(CInt(ls_FirsDayOfWeek), FirstDayOfWeek))
                 ld_StaticEndDate = FormatDateTime(Now, DateFormat.ShortDate)
                 ld_StaticStartDate = FormatDateTime(DateAdd(DateInterval.Day, -li_Week + 1, ld_StaticEndDate), DateFormat.ShortDate)
                 ld_StaticEndDate = FormatDateTime(DateAdd(DateInterval.Day, 6, ld_StaticStartDate), DateFormat.ShortDate)
@@ -95,7 +104,7 @@ Partial Public Module mdlReports
                 ld_StaticEndDate = DateAdd(DateInterval.Day, -1, ld_StaticEndDate)
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
             Case "THIS WEEK TO DATE"
-                li_Week = Weekday(Now, CType(CInt(ls_FirsDayOfWeek), Microsoft.VisualBasic.FirstDayOfWeek))
+                li_Week = Weekday(Now, CType(CInt(ls_FirsDayOfWeek), FirstDayOfWeek))
                 ld_StaticEndDate = FormatDateTime(Now, DateFormat.ShortDate)
                 ld_StaticStartDate = FormatDateTime(DateAdd(DateInterval.Day, -li_Week + 1, ld_StaticEndDate), DateFormat.ShortDate)
             Case "THIS MONTH TO DATE"
@@ -142,7 +151,7 @@ Partial Public Module mdlReports
                 ld_StaticEndDate = DateAdd(DateInterval.Month, 12, ld_StaticStartDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Day, -1, ld_StaticEndDate)
             Case "LAST WEEK"
-                li_Week = Weekday(Now, CType(CInt(ls_FirsDayOfWeek), Microsoft.VisualBasic.FirstDayOfWeek))
+                li_Week = Weekday(Now, CType(CInt(ls_FirsDayOfWeek), FirstDayOfWeek))
                 ' The end is the day before this week's first day, and the start is 6 days before
                 ' that. With Sunday first, a Wednesday gives Weekday 4, so the end is the previous
                 ' Saturday.

@@ -223,7 +223,7 @@ Partial Public Module mdlReports
 
 
     Public Function gf_GetDataTable_NoDataSet(ByVal pSQL As String, _
-                           ByRef pConn As OleDbConnection) As DataTable
+                           ByRef pConn As System.Data.OleDb.OleDbConnection) As DataTable
         'DESCRIPTION:   Get a data table without adding it to a dataset.
         'PARAMETERS:  pSQL which determines which table to get, pConn the connection to query
         'RETURNS:      Datatable
@@ -247,5 +247,24 @@ Partial Public Module mdlReports
     End Function
 
 
+    Public Sub gp_PrintReport(ByVal PRorPV As String, _
+                              ByVal ls_ReportFile As String, _
+                              ByVal ls_SelectionFormula As String, _
+                              ByVal li_FormulaCount As Short, _
+                              ByVal ls_formulaName() As String, _
+                              ByVal ls_formulaValue() As String, _
+                              ByVal emailString As String, _
+                              ByVal lb_AppendFormula As Boolean, _
+                              Optional ByVal fs_ArchiveConnectString As String = "", _
+                              Optional ByVal pShowGroupTree As Boolean = False, _
+                              Optional ByVal ds As DataSet = Nothing, _
+                              Optional ByVal pEmailNoPreview As Boolean = False, _
+                              Optional ByVal pPassParameter As Boolean = False, _
+                              Optional ByVal pQueryID As String = "", _
+                              Optional ByVal InvNum As String = "", _
+                              Optional ByRef pSyncSoftware As String = "")
+
+        gp_PrintReportNET(PRorPV, ls_ReportFile, ls_SelectionFormula, li_FormulaCount, ls_formulaName, ls_formulaValue, emailString, lb_AppendFormula, fs_ArchiveConnectString, pShowGroupTree, ds, "", pEmailNoPreview, pPassParameter, pQueryID, Nothing, InvNum, pSyncSoftware, False)
+    End Sub
 
 End Module
