@@ -1480,8 +1480,8 @@ Public Class ActivityCodes
         ' decimal separator whatever the server culture. Decimal.Parse throws on empty or
         ' non-numeric text, which sends fp_UpdateRecord to its Catch before anything is written.
         ' NumberStyles.Float also accepts exponents: "1.5E2" yields 150.
-        Dim pNumber As String = Convert.ToString(gf_ConvertNumToUSDecimal(pValue), Globalization.CultureInfo.InvariantCulture)
-        Return Decimal.Parse(pNumber.Trim, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
+        Dim pNumber As String = Convert.ToString(gf_ConvertNumToUSDecimal(pValue), System.Globalization.CultureInfo.InvariantCulture)
+        Return Decimal.Parse(pNumber.Trim, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
@@ -1879,7 +1879,7 @@ Public Class ActivityCodes
 
                         Case "CURRENCY"
                             Try
-                                txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, Globalization.NumberStyles.Currency))
+                                txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, System.Globalization.NumberStyles.Currency))
                                 ' convert user's currency to current UI Culture's currency
                                 txtOther(i).Text = Format(txtOther(i).Text.Trim, "Currency")
                             Catch ex As Exception

@@ -1130,14 +1130,14 @@ Partial Public Class br
 
                                         Try
                                             If ViewState("skipWUDXtraTE") = True Then
-                                                If (Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), Globalization.NumberStyles.Currency)) > 0 Then
-                                                    fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), Globalization.NumberStyles.Currency))).ToString()
+                                                If (Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), System.Globalization.NumberStyles.Currency)) > 0 Then
+                                                    fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), System.Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), System.Globalization.NumberStyles.Currency))).ToString()
                                                 Else
                                                     fs_WUD(li_CurRow) = "1"
                                                 End If
                                             Else
-                                                If Decimal.Parse(fs_ActualServiceAmt(li_CurRow), Globalization.NumberStyles.Currency) > 0 Then
-                                                    fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow), Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow), Globalization.NumberStyles.Currency))).ToString()
+                                                If Decimal.Parse(fs_ActualServiceAmt(li_CurRow), System.Globalization.NumberStyles.Currency) > 0 Then
+                                                    fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow), System.Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow), System.Globalization.NumberStyles.Currency))).ToString()
                                                 Else
                                                     fs_WUD(li_CurRow) = "1"
                                                 End If
@@ -1301,14 +1301,14 @@ Partial Public Class br
                                     End If
                                     fs_ServiceAmt(li_CurRow) = CStr((ds_wud) - CDbl(fs_ServiceTaxAmt(li_CurRow)))
                                     If Me.ViewState("skipWUDXtraTE") = True Then
-                                        If Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), Globalization.NumberStyles.Currency) > 0 Then
-                                            fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), Globalization.NumberStyles.Currency))).ToString()
+                                        If Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), System.Globalization.NumberStyles.Currency) > 0 Then
+                                            fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), System.Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow) - fs_ExtraAmount(li_CurRow), System.Globalization.NumberStyles.Currency))).ToString()
                                         Else
                                             fs_WUD(li_CurRow) = "1"
                                         End If
                                     Else
-                                        If Decimal.Parse(fs_ActualServiceAmt(li_CurRow), Globalization.NumberStyles.Currency) > 0 Then
-                                            fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow), Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow), Globalization.NumberStyles.Currency))).ToString()
+                                        If Decimal.Parse(fs_ActualServiceAmt(li_CurRow), System.Globalization.NumberStyles.Currency) > 0 Then
+                                            fs_WUD(li_CurRow) = Convert.ToDouble(Decimal.Divide(Decimal.Parse(fs_ServiceAmt(li_CurRow), System.Globalization.NumberStyles.Currency), Decimal.Parse(fs_ActualServiceAmt(li_CurRow), System.Globalization.NumberStyles.Currency))).ToString()
                                         Else
                                             fs_WUD(li_CurRow) = "1"
                                         End If
@@ -1330,8 +1330,8 @@ Partial Public Class br
                                     Else
                                         fs_MainExpenseTaxAmt(li_CurRow) = CDec((CDbl(fs_MainExpenseTax(li_CurRow)) / 100) * (CDec(fs_ExpAmt(li_CurRow)) + CDec(fs_ExpTaxAmt(li_CurRow))))
                                     End If
-                                    fs_MainServiceTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(fs_MainServiceTaxAmt(li_CurRow), gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency))
-                                    fs_MainExpenseTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(fs_MainExpenseTaxAmt(li_CurRow), gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency))
+                                    fs_MainServiceTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(fs_MainServiceTaxAmt(li_CurRow), gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency))
+                                    fs_MainExpenseTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(fs_MainExpenseTaxAmt(li_CurRow), gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency))
 
                                     fs_AmtNextDue(li_CurRow) = CDbl(fs_AmtNextDue(li_CurRow)) + CDbl(fs_MainServiceTaxAmt(li_CurRow)) + CDbl(fs_MainExpenseTaxAmt(li_CurRow))
                                     blnBilledByBS = True
@@ -1404,12 +1404,12 @@ Partial Public Class br
                             If Abs(CDbl(mainServCalcAmt)) < 0.01 Then mainServCalcAmt = "0"
                             If Abs(CDbl(mainExpCalcAmt)) < 0.01 Then mainExpCalcAmt = "0"
 
-                            mainServCalcAmt = CStr(Double.Parse(FormatCurrency(mainServCalcAmt, gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency))
-                            mainExpCalcAmt = CStr(Double.Parse(FormatCurrency(mainExpCalcAmt, gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency))
+                            mainServCalcAmt = CStr(Double.Parse(FormatCurrency(mainServCalcAmt, gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency))
+                            mainExpCalcAmt = CStr(Double.Parse(FormatCurrency(mainExpCalcAmt, gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency))
 
                             fs_AmtNextDue(li_CurRow) = CDec(fs_AmtNextDue(li_CurRow)) + CDec(mainServCalcAmt) + CDec(mainExpCalcAmt)
-                            fs_MainServiceTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(mainServCalcAmt, gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency))
-                            fs_MainExpenseTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(mainExpCalcAmt, gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency))
+                            fs_MainServiceTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(mainServCalcAmt, gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency))
+                            fs_MainExpenseTaxAmt(li_CurRow) = CStr(Double.Parse(FormatCurrency(mainExpCalcAmt, gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency))
                         Else
                             fp_CalculateFinalMST(li_CurRow)
                         End If
@@ -1438,7 +1438,7 @@ Partial Public Class br
                         End If
 
                         Dim tmpAmtNextDue As String = fs_AmtNextDue(li_CurRow)
-                        If (Convert.ToDecimal(fs_AmtNextDue(li_CurRow)) < Decimal.Parse(ViewState("GSMinimumBillAmount"), Globalization.NumberStyles.Currency) And fs_HasRules(li_CurRow).Trim() <> "-1") And collapserows <> -1 Then
+                        If (Convert.ToDecimal(fs_AmtNextDue(li_CurRow)) < Decimal.Parse(ViewState("GSMinimumBillAmount"), System.Globalization.NumberStyles.Currency) And fs_HasRules(li_CurRow).Trim() <> "-1") And collapserows <> -1 Then
                             fs_Grp(li_CurRow) = ""
                             fs_ProjID(li_CurRow) = ""
                             fs_Description(li_CurRow) = ""

@@ -114,7 +114,7 @@ Partial Public Class Budget
 
             ' The pattern is lowered and its four-digit year shortened, so "M/d/yyyy" becomes
             ' "m/d/yy". Lowering also turns the month's "M" into "m".
-            Me.currentDateString.Value = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
+            Me.currentDateString.Value = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
             Me.currentDateString.Value = Me.currentDateString.Value.Replace("yyyy", "yy")
 
             fp_JavascriptValadation()

@@ -43,7 +43,7 @@ Partial Public Class Client_Edit
                                 ' NumberStyles.Currency accepts a currency symbol and group
                                 ' separators. For example, "$1,234.50" parses to 1234.5 under an
                                 ' en-US culture. The text is then rewritten in currency format.
-                                txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, Globalization.NumberStyles.Currency))
+                                txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, System.Globalization.NumberStyles.Currency))
                                 txtOther(i).Text = Format(txtOther(i).Text.Trim, "Currency")
                             Catch ex As Exception
                                 Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','Please enter a valid Currency Value. '); </script>")

@@ -690,7 +690,7 @@ Partial Public Class GlobalSettings
                                False, "")
 
         'BQWS2009-48 Culture Settings changed to the globalization section of the web.config file instead of appSettings
-        If ddCulture.SelectedValue <> Globalization.CultureInfo.CurrentCulture.Name Then
+        If ddCulture.SelectedValue <> System.Globalization.CultureInfo.CurrentCulture.Name Then
             ' Compared with the culture of the running thread, not a stored value. So web.config
             ' is written only when the selection differs from the culture this request runs under.
             ' Any failure, such as no write access to the file, is swallowed by the empty Catch,

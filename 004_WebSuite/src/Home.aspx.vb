@@ -416,7 +416,7 @@ Public Class Home
                 'GET THE START OF THE WEEK FROM SYSTEM SETTINGS..STARTING
                 ' With the date stored for a particular year as 01-jan-2010, the value returned by DatePart("ww", b) was '1' i.e. 'week number of the year is 1'
                 'Taking a cue from the 'week begin day' setting specified in the current session, we need to return the date of the appropriate week
-                b = DateAdd("d", (CDbl(-1 * Weekday(b, FirstDayOfWeek.Sunday)) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))), b)
+                b = DateAdd("d", (CDbl(-1 * Weekday(b, Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))), b)
                 c = b.AddDays(6)
                 'GET THE START OF THE WEEK FROM SYSTEM SETTINGS..ENDING
 
@@ -434,7 +434,7 @@ Public Class Home
                 b = a.ToShortDateString
 
                 'Get current month first date.
-                b = DateAdd("D", -1 * DatePart("D", b, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, b)
+                b = DateAdd("D", -1 * DatePart("D", b, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, b)
                 c = b.AddMonths(1)
                 c = c.AddDays(-1)
 
@@ -490,7 +490,7 @@ Public Class Home
                 'GET THE START OF THE WEEK FROM SYSTEM SETTINGS..STARTING
                 ' With the date stored for a particular year as 01-jan-2010, the value returned by DatePart("ww", b) was '1' i.e. 'week number of the year is 1'
                 'Taking a cue from the 'week begin day' setting specified in the current session, we need to return the date of the appropriate week
-                b = DateAdd("d", (CDbl(-1 * Weekday(b, FirstDayOfWeek.Sunday)) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))), b)
+                b = DateAdd("d", (CDbl(-1 * Weekday(b, Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))), b)
                 c = b.AddDays(6)
                 lsTmp = lsTmp + "<tr><td >Weekly</td><td class='Billed' align='center'>" + ff_GetQuickSummaryData(b, c, ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") + "</td>"
                 lsTmp = lsTmp + "<td class='UnBilled' align='center'>" + ff_GetQuickSummaryData(b, c, ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") + "</td>"
@@ -506,7 +506,7 @@ Public Class Home
                 a = Now
                 b = a.ToShortDateString
 
-                b = DateAdd("D", -1 * DatePart("D", b, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, b)
+                b = DateAdd("D", -1 * DatePart("D", b, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, b)
                 c = b.AddMonths(1)
                 c = c.AddDays(-1)
 

@@ -768,9 +768,9 @@ Public Class Logviewer
         toDateWk = CDate(gf_ConvertDateToString(CDate(txtLogTo.Text).Day, CDate(txtLogTo.Text).Month, CDate(txtLogTo.Text).Year))
 
         dataValue = MyDataArray(I)
-        fromcountry = "d" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "MM" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "yyyy"
-        tocountry = "dd" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "MM" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "yyyy"
-        longCountry = "d" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "M" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "yyyy"
+        fromcountry = "d" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "MM" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "yyyy"
+        tocountry = "dd" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "MM" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "yyyy"
+        longCountry = "d" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "M" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "yyyy"
 
         ' A date the current culture cannot read has its first two parts swapped, for lines
         ' written with day and month in the other order. Under M/d/yyyy, "13/07/2006 10:15"
@@ -779,12 +779,12 @@ Public Class Logviewer
         If Not IsDate(dataValue) Then
             arDate = Nothing
             temp = dataValue
-            arDate = temp.Split(Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator)
+            arDate = temp.Split(System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator)
             temp = arDate(0)
             arDate(0) = arDate(1)
             arDate(1) = temp
 
-            dataValue = Join(arDate, Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator)
+            dataValue = Join(arDate, System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator)
 
             MyDataArray(I) = dataValue
         End If
@@ -816,13 +816,13 @@ Public Class Logviewer
             ' patterns listed and month first otherwise, so the literal strings parse under the
             ' current culture.
             Case "Year"
-                If Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = fromcountry Or Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = tocountry Or Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = longCountry Then
-                    If MyDataArray(I) >= CDate("01" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "01" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) And MyDataArray(I) <= CDate("31" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "12" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) Then
+                If System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = fromcountry Or System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = tocountry Or System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = longCountry Then
+                    If MyDataArray(I) >= CDate("01" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "01" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) And MyDataArray(I) <= CDate("31" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "12" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) Then
                         lp_addToDataTable(MyDataArray, I)
                     End If
                 Else
 
-                    If MyDataArray(I) >= CDate("01" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "01" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) And MyDataArray(I) <= CDate("12" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "31" & Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) Then
+                    If MyDataArray(I) >= CDate("01" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "01" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) And MyDataArray(I) <= CDate("12" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & "31" & System.Globalization.DateTimeFormatInfo.CurrentInfo.DateSeparator & CDate(txtLogFrom.Text).Year) Then
                         lp_addToDataTable(MyDataArray, I)
                     End If
                 End If

@@ -525,8 +525,8 @@ Partial Public Class ManualInvoice
                 lsSqlinv = gf_ExecuteQueryScalar("SELECT SUM(TransactionTable.ServiceAmt) FROM TransactionTable where ProjectID ='" & lsprojectid.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))
                 lsSqlproj = gf_ExecuteQueryScalar("SELECT ProjectConAmt FROM Project where ProjectID ='" & lsprojectid.Replace("'", "''") & "' AND  ProjectStatus <>'Completed'", CType(Session("cnGlobal"), OleDbConnection))
                 If (lsSqlinv <> "") And (lsSqlproj <> "") Then
-                    If (Decimal.Parse(lsSqlproj, Globalization.NumberStyles.Currency) > 0) Then
-                        If (Decimal.Parse(lsSqlinv, Globalization.NumberStyles.Currency) >= Decimal.Parse(lsSqlproj, Globalization.NumberStyles.Currency)) Then
+                    If (Decimal.Parse(lsSqlproj, System.Globalization.NumberStyles.Currency) > 0) Then
+                        If (Decimal.Parse(lsSqlinv, System.Globalization.NumberStyles.Currency) >= Decimal.Parse(lsSqlproj, System.Globalization.NumberStyles.Currency)) Then
                             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE Project SET ProjectStatus ='Completed' WHERE ProjectID ='" & lsprojectid.Replace("'", "''") & "'")
                             Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.ManualInvoice), _
                                                 "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','One or more of your " & _

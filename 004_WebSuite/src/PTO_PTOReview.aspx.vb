@@ -113,7 +113,7 @@ Public Class PTO_PTOReview
             Case "THIS MONTH"
                 ld_From = CDate(Now.ToString)
                 ld_To = CDate(Now.ToString)
-                li_Period = Val(DatePart(DateInterval.Day, ld_From, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                li_Period = Val(DatePart(DateInterval.Day, ld_From, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
 
                 ld_From = DateAdd(DateInterval.Day, -1 * li_Period, ld_From)
                 ld_To = DateAdd(DateInterval.Month, 1, ld_From)
@@ -122,7 +122,7 @@ Public Class PTO_PTOReview
 
                 ld_From = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
                 ld_To = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                li_Period = Val(DatePart(DateInterval.Day, ld_From, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                li_Period = Val(DatePart(DateInterval.Day, ld_From, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
 
                 ld_From = DateAdd(DateInterval.Day, -1 * li_Period, ld_From)
                 ld_To = DateAdd(DateInterval.Month, 1, ld_From)
@@ -131,7 +131,7 @@ Public Class PTO_PTOReview
 
                 ld_From = CDate(gf_ConvertDateToString("1", "1", "1970"))
                 ld_To = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                li_Period = Val(DatePart(DateInterval.Day, ld_To, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                li_Period = Val(DatePart(DateInterval.Day, ld_To, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
 
                 ld_To = DateAdd(DateInterval.Day, -1 * li_Period, ld_To)
                 ld_To = DateAdd(DateInterval.Month, 1, ld_To)
@@ -154,7 +154,7 @@ Public Class PTO_PTOReview
             Case "LAST 2 MONTHS"
                 ld_From = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
                 ld_To = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                li_Period = Val(DatePart(DateInterval.Day, ld_From, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                li_Period = Val(DatePart(DateInterval.Day, ld_From, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
 
                 ld_From = DateAdd(DateInterval.Day, -1 * li_Period, ld_From)
                 ld_To = DateAdd(DateInterval.Month, 1, ld_From)
@@ -163,7 +163,7 @@ Public Class PTO_PTOReview
             Case "LAST 3 MONTHS"
                 ld_From = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
                 ld_To = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                li_Period = Val(DatePart(DateInterval.Day, ld_From, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                li_Period = Val(DatePart(DateInterval.Day, ld_From, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
 
                 ld_From = DateAdd(DateInterval.Day, -1 * li_Period, ld_From)
                 ld_To = DateAdd(DateInterval.Month, 1, ld_From)

@@ -1274,7 +1274,7 @@ NavigatePage:
                             End If
                         Case "CURRENCY"
                             Try
-                                txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, Globalization.NumberStyles.Currency))
+                                txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, System.Globalization.NumberStyles.Currency))
                                 txtOther(i).Text = Format(txtOther(i).Text.Trim, "Currency")
 
                             Catch ex As Exception

@@ -382,7 +382,7 @@ Partial Public Class Project_ProjectEdit
                                 ' and group separators. The value is then reformatted, e.g. 1234.5
                                 ' shows as $1,234.50 under en-US. Unlike the numeric and date
                                 ' cases, an invalid value is cleared.
-                                txtOther(iIndex).Text = Convert.ToString(Double.Parse(txtOther(iIndex).Text.Trim, Globalization.NumberStyles.Currency))
+                                txtOther(iIndex).Text = Convert.ToString(Double.Parse(txtOther(iIndex).Text.Trim, System.Globalization.NumberStyles.Currency))
                                 txtOther(iIndex).Text = Format(txtOther(iIndex).Text.Trim, "Currency")
                             Catch eTC As Exception
                                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("gs_Project_CusLabels_0") & "','Please enter a valid Currency Value. '); </script>")

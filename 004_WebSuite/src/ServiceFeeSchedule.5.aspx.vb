@@ -687,7 +687,7 @@ Partial Public Class ServiceFeeSchedule
                 ' Currency style accepts the current culture's currency symbol and group
                 ' separators. The multipliers and hours below use Convert.ToDecimal, which takes
                 ' no currency symbol.
-                Dim lcurBillRate As Decimal = Decimal.Parse(txtNewBillRate.Text.Trim, Globalization.NumberStyles.Currency)
+                Dim lcurBillRate As Decimal = Decimal.Parse(txtNewBillRate.Text.Trim, System.Globalization.NumberStyles.Currency)
                 Dim Bill As Decimal = Convert.ToDecimal(lcurBillRate)
 
             End If
@@ -704,7 +704,7 @@ Partial Public Class ServiceFeeSchedule
 
             If txtNewCostRate.Text.Trim <> "" Then
                 ls_temp = "Cost Rate"
-                Dim lcurCostRate As Decimal = Decimal.Parse(txtNewCostRate.Text.Trim, Globalization.NumberStyles.Currency)
+                Dim lcurCostRate As Decimal = Decimal.Parse(txtNewCostRate.Text.Trim, System.Globalization.NumberStyles.Currency)
                 Dim Bill As Decimal = Convert.ToDecimal(lcurCostRate)
             End If
 

@@ -75,8 +75,8 @@ Partial Public Class TC1_AJAX
 
             If ldd_StandardHours > 0.0 Then             ' If Standard Weekly Hours
                 ldd_BeginDate = pTEDate
-                If Weekday(ldd_BeginDate, FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then   ' if not first day of week
-                    li_Amount = -1 * (Weekday(ldd_BeginDate, FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+                If Weekday(ldd_BeginDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then   ' if not first day of week
+                    li_Amount = -1 * (Weekday(ldd_BeginDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                     ldd_BeginDate = DateAdd(DateInterval.Day, li_Amount, ldd_BeginDate)
                     If li_Amount > 0 Then
                         ldd_BeginDate = DateAdd(DateInterval.Day, -7, ldd_BeginDate)
@@ -120,8 +120,8 @@ Partial Public Class TC1_AJAX
 
         ldd_BeginDate = pTEDate
         If ldd_StandardHours > 0.0 Then
-            If Weekday(ldd_BeginDate, FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
-                li_Amount = -1 * (Weekday(ldd_BeginDate, FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+            If Weekday(ldd_BeginDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+                li_Amount = -1 * (Weekday(ldd_BeginDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                 ldd_BeginDate = DateAdd(DateInterval.Day, li_Amount, ldd_BeginDate)
                 If li_Amount > 0 Then
                     ldd_BeginDate = DateAdd(DateInterval.Day, -7, ldd_BeginDate)

@@ -38,12 +38,12 @@ Partial Class TC1_AJAX
                 ldFromDate = pDate
 
                 'Moves date to previous Monday
-                If Weekday(ldFromDate, FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+                If Weekday(ldFromDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
                     ' Weekday with Sunday first gives 1 to 7. A positive shift moves forward, so
                     ' the extra -7 below lands on the earlier week start. With Monday (2) as the
                     ' start, Sunday (1) gives +1 and then -7, which is the previous Monday.
                     ' Wednesday (4) gives -2.
-                    DiffByDay = -1 * (Weekday(ldFromDate, FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+                    DiffByDay = -1 * (Weekday(ldFromDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                     ldFromDate = DateAdd(DateInterval.Day, DiffByDay, CDate(ldFromDate))
                     If DiffByDay > 0 Then
                         ldFromDate = DateAdd(DateInterval.Day, -7, CDate(ldFromDate))
@@ -57,8 +57,8 @@ Partial Class TC1_AJAX
                 ldFromDate = pDate
 
                 'Moves date to previous Monday
-                If Weekday(ldFromDate, FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
-                    DiffByDay = -1 * (Weekday(ldFromDate, FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+                If Weekday(ldFromDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+                    DiffByDay = -1 * (Weekday(ldFromDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                     ldFromDate = DateAdd(DateInterval.Day, DiffByDay, CDate(ldFromDate))
                     If DiffByDay > 0 Then
                         ldFromDate = DateAdd(DateInterval.Day, -7, CDate(ldFromDate))
@@ -83,8 +83,8 @@ Partial Class TC1_AJAX
                 ldFromDate = pDate
 
                 'Moves date to previous Monday
-                If Weekday(ldFromDate, FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
-                    DiffByDay = -1 * (Weekday(ldFromDate, FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+                If Weekday(ldFromDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+                    DiffByDay = -1 * (Weekday(ldFromDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                     ldFromDate = DateAdd(DateInterval.Day, DiffByDay, CDate(ldFromDate))
                     If DiffByDay > 0 Then
                         ldFromDate = DateAdd(DateInterval.Day, -7, CDate(ldFromDate))

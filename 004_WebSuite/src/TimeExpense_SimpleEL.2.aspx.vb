@@ -496,17 +496,17 @@ Partial Public Class TimeExpense_SimpleEL
             ls_Value = gf_ExecuteQueryScalar(l_sSQL, Session("cnGlobal"))
             ' SUM returns NULL when no entries match, and that comes back here as an empty string.
             If ls_Value = "0" Or ls_Value = "" Then
-                lblTotalBillableAmt.Text = FormatCurrency("0", Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                lblTotalBillableAmt.Text = FormatCurrency("0", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             Else
-                lblTotalBillableAmt.Text = FormatCurrency(ls_Value, Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                lblTotalBillableAmt.Text = FormatCurrency(ls_Value, System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             End If
             l_sSQL = "SELECT SUM(ELChgAmt) as Amount FROM ExpenseLog INNER JOIN Project ON ExpenseLog.ProjectID= Project.ProjectID " & Session("ELST_Where") & Session("gs_EmpFilter") & Session("ELST_ProjMngr") & " "
             l_sSQL = l_sSQL & "AND (ELBillable = 0);"
             ls_Value = gf_ExecuteQueryScalar(l_sSQL, Session("cnGlobal"))
             If ls_Value = "0" Or ls_Value = "" Then
-                lblTotalNonBillableAmt.Text = FormatCurrency("0", Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                lblTotalNonBillableAmt.Text = FormatCurrency("0", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             Else
-                lblTotalNonBillableAmt.Text = FormatCurrency(ls_Value, Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                lblTotalNonBillableAmt.Text = FormatCurrency(ls_Value, System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
 
             End If
 
@@ -515,9 +515,9 @@ Partial Public Class TimeExpense_SimpleEL
 
             ls_Value = gf_ExecuteQueryScalar(l_sSQL, Session("cnGlobal"))
             If ls_Value = "0" Or ls_Value = "" Then
-                lblTotalCostAmt.Text = FormatCurrency("0", Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                lblTotalCostAmt.Text = FormatCurrency("0", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             Else
-                lblTotalCostAmt.Text = FormatCurrency(ls_Value, Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                lblTotalCostAmt.Text = FormatCurrency(ls_Value, System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             End If
 
             ' ls_Value keeps the total units until the percentage further down is computed. Do not

@@ -116,10 +116,10 @@ Partial Public Class TimeExpense_SimpleTE
 
             ' Weekday with FirstDayOfWeek.Sunday runs 1 (Sunday) to 7 (Saturday), so
             ' Session("FirstDayOfWeek") must use that same scale.
-            If Weekday(CDate(pDateFrom), FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+            If Weekday(CDate(pDateFrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
                 ' The offset moves to the configured first day. With Monday (2) as the first day
                 ' and a Wednesday (4) date, the offset is -(4 - 2) = -2, which lands on Monday.
-                pDayOffset = -1 * (Weekday(CDate(pDateFrom), FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+                pDayOffset = -1 * (Weekday(CDate(pDateFrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                 pDateFrom = DateAdd(DateInterval.Day, pDayOffset, CDate(pDateFrom))
 
                 ' A positive offset means the first day comes later in the week. A Sunday (1) date
@@ -135,8 +135,8 @@ Partial Public Class TimeExpense_SimpleTE
         ElseIf pPeriod = "BI-WEEKLY" Then
             pDateFrom = pDate
 
-            If Weekday(CDate(pDateFrom), FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
-                pDayOffset = -1 * (Weekday(CDate(pDateFrom), FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+            If Weekday(CDate(pDateFrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+                pDayOffset = -1 * (Weekday(CDate(pDateFrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                 pDateFrom = DateAdd(DateInterval.Day, pDayOffset, CDate(pDateFrom))
 
                 If pDayOffset > 0 Then pDateFrom = DateAdd(DateInterval.Day, -7, CDate(pDateFrom))
@@ -150,8 +150,8 @@ Partial Public Class TimeExpense_SimpleTE
 
             pDateFrom = pDate
 
-            If Weekday(CDate(pDateFrom), FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
-                pDayOffset = -1 * (Weekday(CDate(pDateFrom), FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
+            If Weekday(CDate(pDateFrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(Session("FirstDayOfWeek")) Then
+                pDayOffset = -1 * (Weekday(CDate(pDateFrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(Session("FirstDayOfWeek")))
                 pDateFrom = DateAdd(DateInterval.Day, pDayOffset, CDate(pDateFrom))
 
                 If pDayOffset > 0 Then pDateFrom = DateAdd(DateInterval.Day, -7, CDate(pDateFrom))

@@ -71,8 +71,8 @@ Partial Public Class TimeExpense_SimpleTE
         ' Moves the date back to the configured first day of the week. With FirstDayOfWeek 2 and a
         ' Wednesday (weekday 4), the adjustment is -2, giving Monday. With a Sunday (weekday 1),
         ' the adjustment is +1, and the -7 below turns that into the Monday before.
-        If Weekday(c_EnteredDate, FirstDayOfWeek.Sunday) <> CType(Session("FirstDayOfWeek"), Integer) Then
-            Dim i_Adjustment As Int16 = CType(-1 * (Weekday(c_EnteredDate, FirstDayOfWeek.Sunday) - CType(Session("FirstDayOfWeek"), Integer)), Int16)
+        If Weekday(c_EnteredDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CType(Session("FirstDayOfWeek"), Integer) Then
+            Dim i_Adjustment As Int16 = CType(-1 * (Weekday(c_EnteredDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CType(Session("FirstDayOfWeek"), Integer)), Int16)
             Dim dt_AdjustedDate As Date = DateAdd(DateInterval.Day, i_Adjustment, c_EnteredDate)
 
             'If the date passed in has been incremented 
@@ -438,7 +438,7 @@ Skip_Save:
         Dim s_message As String = ""
         ' Days from the entry date to today, with the time of day dropped. Past dates give
         ' positive values.
-        i_DaysDiff = CType(DateDiff(DateInterval.Day, CDate(pTEEntrydate), CDate(Now.ToShortDateString), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1), Integer)
+        i_DaysDiff = CType(DateDiff(DateInterval.Day, CDate(pTEEntrydate), CDate(Now.ToShortDateString), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1), Integer)
 
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then
             Dim DATE_ENT_OLDER = CInt(Session("DATE_ENT_OLDER"))

@@ -207,7 +207,7 @@ Partial Public Class br
 
         Dim ldt_Billing As DataTable = ViewState("TimeDetails")
         Dim li_Index As Integer
-        Dim lstr_Selectclause As New Text.StringBuilder
+        Dim lstr_Selectclause As New System.Text.StringBuilder
         Dim la_TimeEntry As OleDbDataAdapter = Nothing
         Dim la_TimeEntryCommand As OleDbCommandBuilder = Nothing
         Dim ls_TEID As String
@@ -285,7 +285,7 @@ Partial Public Class br
     Private Sub fp_UpdateExpenseEntries()
         Dim ldt_Billing As DataTable = ViewState("ExpenseDetails")
         Dim li_Index As Integer
-        Dim lstr_Selectclause As New Text.StringBuilder
+        Dim lstr_Selectclause As New System.Text.StringBuilder
         Dim la_ExpenseLog As OleDbDataAdapter = Nothing
         Dim la_ExpenseLogCommand As OleDbCommandBuilder = Nothing
         Dim ls_ELID As String

@@ -111,7 +111,7 @@ Partial Public Class br
         lr_Row("FixedFeeAmt") = fs_fixedFee(ai_Index)
         ' Formatting as currency and parsing back rounds the amount to
         ' gs_DecimalPlacesForAmounts before it is stored.
-        lr_Row("AmtNextDue") = Double.Parse(FormatCurrency(fs_AmtNextDue(ai_Index), gs_DecimalPlacesForAmounts, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault), Globalization.NumberStyles.Currency) & ""
+        lr_Row("AmtNextDue") = Double.Parse(FormatCurrency(fs_AmtNextDue(ai_Index), gs_DecimalPlacesForAmounts, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault), System.Globalization.NumberStyles.Currency) & ""
         ' Bill, Joint, BillSched and ProjJointFlag are set only when fs_Bill is not empty;
         ' otherwise they keep the column default.
         If fs_Bill(ai_Index) <> "" Then
@@ -311,7 +311,7 @@ L_ERROR:
 
             ' Rounds half away from zero to gs_DecimalPlacesForAmounts, so 12.345 becomes
             ' 12.35 at two places.
-            fs_fixedFee(i) = Decimal.Round(Decimal.Parse(fs_fixedFee(i), Globalization.NumberStyles.Currency), gs_DecimalPlacesForAmounts, MidpointRounding.AwayFromZero)
+            fs_fixedFee(i) = Decimal.Round(Decimal.Parse(fs_fixedFee(i), System.Globalization.NumberStyles.Currency), gs_DecimalPlacesForAmounts, MidpointRounding.AwayFromZero)
 
             fs_AmtNextDue(i) = CDbl(fs_AmtNextDue(i)) + CDbl(fs_fixedFee(i)) - ldb_fixedFeePreBilled
             fs_ServiceAmt(i) = CDbl(fs_ServiceAmt(i)) + CDbl(fs_fixedFee(i)) - ldb_fixedFeePreBilled

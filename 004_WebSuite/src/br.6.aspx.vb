@@ -26,7 +26,7 @@ Partial Public Class br
             If decurAmount > 0 Then
                 Dim ldecServiceAmount As Decimal
                 Dim ldecServiceTotal As Decimal
-                ldecServiceAmount = Decimal.Parse(fs_ServiceAmt(i), Globalization.NumberStyles.Currency)
+                ldecServiceAmount = Decimal.Parse(fs_ServiceAmt(i), System.Globalization.NumberStyles.Currency)
                 If blnConAmtIncTax Then
 
                     fs_AmtNextDue(i) = decurAmount.ToString
@@ -125,16 +125,16 @@ Partial Public Class br
                     If ViewState("skipWUDXtraTE") = True Then
                         ' Extra amounts are removed from both the billed and the actual service
                         ' before the ratio is taken.
-                        If (Decimal.Parse(CDbl(fs_ActualServiceAmt(i)) - CDbl(fs_ExtraAmount(i)), Globalization.NumberStyles.Currency) > 0) Then
-                            fs_WUD(i) = Convert.ToDouble(Decimal.Parse(CDbl(fs_ServiceAmt(i)) - CDbl(fs_ExtraAmount(i)), Globalization.NumberStyles.Currency) / Decimal.Parse(CDbl(fs_ActualServiceAmt(i)) - CDbl(fs_ExtraAmount(i)), Globalization.NumberStyles.Currency)).ToString
+                        If (Decimal.Parse(CDbl(fs_ActualServiceAmt(i)) - CDbl(fs_ExtraAmount(i)), System.Globalization.NumberStyles.Currency) > 0) Then
+                            fs_WUD(i) = Convert.ToDouble(Decimal.Parse(CDbl(fs_ServiceAmt(i)) - CDbl(fs_ExtraAmount(i)), System.Globalization.NumberStyles.Currency) / Decimal.Parse(CDbl(fs_ActualServiceAmt(i)) - CDbl(fs_ExtraAmount(i)), System.Globalization.NumberStyles.Currency)).ToString
                         Else
                             ' WUD defaults to 1 when there is no actual service left to compare
                             ' against.
                             fs_WUD(i) = "1"
                         End If
                     Else
-                        If Decimal.Parse(fs_ActualServiceAmt(i), Globalization.NumberStyles.Currency) > 0 Then
-                            fs_WUD(i) = Convert.ToDouble(Decimal.Parse(fs_ServiceAmt(i), Globalization.NumberStyles.Currency) / Decimal.Parse(fs_ActualServiceAmt(i), Globalization.NumberStyles.Currency)).ToString
+                        If Decimal.Parse(fs_ActualServiceAmt(i), System.Globalization.NumberStyles.Currency) > 0 Then
+                            fs_WUD(i) = Convert.ToDouble(Decimal.Parse(fs_ServiceAmt(i), System.Globalization.NumberStyles.Currency) / Decimal.Parse(fs_ActualServiceAmt(i), System.Globalization.NumberStyles.Currency)).ToString
                         Else
                             fs_WUD(i) = "1"
                         End If

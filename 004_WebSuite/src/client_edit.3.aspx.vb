@@ -77,7 +77,7 @@ Partial Public Class Client_Edit
             Session("fs_ClieLastSortOrder") = "ASC"
             ' The pattern is lowercased and the four-digit year is shortened. For example,
             ' "M/d/yyyy" becomes "m/d/yy".
-            currentDateString.Value = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
+            currentDateString.Value = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
             currentDateString.Value = currentDateString.Value.Replace("yyyy", "yy")
             gp_FillDateRangeOptions(ddDateRange)
 

@@ -183,7 +183,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         ' invariant-culture number. If it does not, the method returns False and the database is
         ' not touched. It is converted to US decimal format first because the parse expects "." as
         ' the decimal separator.
-        If Not Double.TryParse(percentcomplete, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, ld_Percent) Then Return False ':S
+        If Not Double.TryParse(percentcomplete, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, ld_Percent) Then Return False ':S
         lsSQL = "UPDATE Project SET PercentComplete=" + percentcomplete + " WHERE projectID='" + Replace(Trim(Session("ProjectCenter_projID")), "'", "''") + "';" ':S
 
         ' True is returned only when at least one row changed. The grid is then rebuilt from fresh

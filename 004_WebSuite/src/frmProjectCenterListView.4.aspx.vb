@@ -153,7 +153,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         Dim oCommand As New OleDbCommand
         Dim strAccID As String
 
-        Dim sbGroup As New Text.StringBuilder
+        Dim sbGroup As New System.Text.StringBuilder
         Dim icounter As Integer
         Dim arlGroupId As ArrayList
         strAccID = pSelectedAccID.Trim()

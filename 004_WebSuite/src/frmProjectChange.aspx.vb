@@ -411,7 +411,7 @@ Partial Public Class frmProjectChange
         Validate_txtContAmt = False
         Try
             Dim flng_ContrAmt As Decimal
-            flng_ContrAmt = Decimal.Parse(txtContractAmt.Text.Trim, Globalization.NumberStyles.Currency)
+            flng_ContrAmt = Decimal.Parse(txtContractAmt.Text.Trim, System.Globalization.NumberStyles.Currency)
             If flng_ContrAmt < 0 Then
                 Alert.Show("You need to specify a contract amount greater than zero.", "", False, "", Page.Title)
                 Exit Try
@@ -480,7 +480,7 @@ Partial Public Class frmProjectChange
 
         Dim strSQL As String = ""
 
-        Dim strCondition As New Text.StringBuilder()
+        Dim strCondition As New System.Text.StringBuilder()
         Dim j As Integer
         Dim Table As New DataTable
         Dim blnFilterOff As Boolean
@@ -539,8 +539,8 @@ Partial Public Class frmProjectChange
                 If chkContAmt.Checked = True And txtContractAmt.Text <> "" Then
                     'Update Contract Labor Amt for compatibility 
 
-                    Table.Rows(j)("ProjectConAmt") = Decimal.Parse(txtContractAmt.Text.Trim, Globalization.NumberStyles.Currency)
-                    Table.Rows(j)("ContractLaborAmount") = Decimal.Parse(txtContractAmt.Text.Trim, Globalization.NumberStyles.Currency)
+                    Table.Rows(j)("ProjectConAmt") = Decimal.Parse(txtContractAmt.Text.Trim, System.Globalization.NumberStyles.Currency)
+                    Table.Rows(j)("ContractLaborAmount") = Decimal.Parse(txtContractAmt.Text.Trim, System.Globalization.NumberStyles.Currency)
                 End If
                 If chkConType.Checked = True And cmbContType.Text <> "" Then
                     Table.Rows(j)("ProjectConType") = cmbContType.Text.Trim

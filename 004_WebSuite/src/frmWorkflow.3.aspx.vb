@@ -470,8 +470,8 @@ Partial Public Class Workflow_frmWorkflow
                 If ls_CheckDate = "" Then ls_CheckDate = TimeZone.CurrentTimeZone.ToUniversalTime(Today).ToShortDateString()
 
                 ' Change the day away from first day
-                If Weekday(CDate(ls_CheckDate), FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
-                    l_Offset = -1 * (Weekday(CDate(ls_CheckDate), FirstDayOfWeek.Sunday) - CInt(fs_FirstDay))
+                If Weekday(CDate(ls_CheckDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
+                    l_Offset = -1 * (Weekday(CDate(ls_CheckDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CInt(fs_FirstDay))
 
                     ls_CheckDate = DateAdd(DateInterval.Day, l_Offset, CDate(ls_CheckDate))
                     If l_Offset > 0 Then ls_CheckDate = DateAdd(DateInterval.Day, -7, CDate(ls_CheckDate))

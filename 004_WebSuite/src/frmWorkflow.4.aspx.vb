@@ -33,8 +33,8 @@ Partial Public Class Workflow_frmWorkflow
                 ld_FromDate = dateFrom.Text
                 ' fs_FirstDay is read on the same Sunday=1 scale as Weekday, so the date is moved
                 ' back to the configured first day of the week.
-                If Weekday(CDate(ld_FromDate), FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
-                    sngtemp = -1 * ((Weekday(CDate(ld_FromDate), FirstDayOfWeek.Sunday)) - CInt(fs_FirstDay))
+                If Weekday(CDate(ld_FromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
+                    sngtemp = -1 * ((Weekday(CDate(ld_FromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) - CInt(fs_FirstDay))
                     ld_FromDate = DateAdd(DateInterval.Day, sngtemp, CDate(ld_FromDate))
                     ' A positive shift means the first day falls later in the week than the chosen
                     ' date, so a further 7 days back keeps the start on or before it. Example:
@@ -55,7 +55,7 @@ Partial Public Class Workflow_frmWorkflow
 
                 ' Subtracting day-of-month minus 1 lands on the 1st. Example: 3/17 goes back 16
                 ' days to 3/1, then 3/1 plus one month minus one day gives 3/31.
-                sngTemp2 = Val(DatePart(DateInterval.Day, CDate(ld_FromDate), FirstDayOfWeek.Sunday)) - 1
+                sngTemp2 = Val(DatePart(DateInterval.Day, CDate(ld_FromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) - 1
                 ld_FromDate = DateAdd(DateInterval.Day, (-1 * sngTemp2), CDate(ld_FromDate))
                 ld_ToDate = DateAdd(DateInterval.Month, 1, CDate(ld_FromDate))
                 ld_ToDate = DateAdd(DateInterval.Day, (-1), CDate(ld_ToDate))
@@ -91,8 +91,8 @@ Partial Public Class Workflow_frmWorkflow
 
                 ' This uses the same week alignment as WEEK, but the range covers 14 days. Unlike
                 ' WEEK, it writes the aligned dates back to the text boxes.
-                If Weekday(CDate(ld_FromDate), FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
-                    lngTemp4 = -1 * ((Weekday(CDate(ld_FromDate), FirstDayOfWeek.Sunday)) - CInt(fs_FirstDay))
+                If Weekday(CDate(ld_FromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
+                    lngTemp4 = -1 * ((Weekday(CDate(ld_FromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) - CInt(fs_FirstDay))
                     ld_FromDate = DateAdd(DateInterval.Day, lngTemp4, CDate(ld_FromDate))
                     If lngTemp4 > 0 Then
                         ld_FromDate = DateAdd(DateInterval.Day, (-7), CDate(ld_FromDate))

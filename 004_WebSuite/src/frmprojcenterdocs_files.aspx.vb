@@ -354,7 +354,7 @@ Public Class ProjectCenter_frmprojcenterdocs_files
         ElseIf viewBy = "THIS MONTH" Then    ' From the first until today
             vFirstDate = CType(Now.Date.ToString, Date)
             vSecondDate = CType(Now.Date.ToString, Date)
-            iDay = CType(Val(DatePart(DateInterval.Day, vFirstDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1, Integer)
+            iDay = CType(Val(DatePart(DateInterval.Day, vFirstDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1, Integer)
             vFirstDate = DateAdd(DateInterval.Day, (-1 * iDay), vFirstDate)
             vSecondDate = DateAdd(DateInterval.Month, 1, vFirstDate)
             vSecondDate = DateAdd(DateInterval.Day, -1, vSecondDate)
@@ -362,7 +362,7 @@ Public Class ProjectCenter_frmprojcenterdocs_files
         ElseIf viewBy = "LAST MONTH" Then   ' From the first Until the last of Last Month
             vFirstDate = CType(DateAdd(DateInterval.Month, -1, Now.Date).ToString, Date)
             vSecondDate = CType(DateAdd(DateInterval.Month, -1, Now.Date).ToString, Date)
-            iDay = CType(Val(DatePart(DateInterval.Day, vFirstDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1, Integer)
+            iDay = CType(Val(DatePart(DateInterval.Day, vFirstDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1, Integer)
             vFirstDate = DateAdd(DateInterval.Day, (-1 * iDay), vFirstDate)
             vSecondDate = DateAdd(DateInterval.Month, 1, vFirstDate)
             vSecondDate = DateAdd(DateInterval.Day, -1, vSecondDate)
@@ -370,7 +370,7 @@ Public Class ProjectCenter_frmprojcenterdocs_files
         ElseIf viewBy = "AS OF LAST MONTH" Then
             vFirstDate = CType(gf_ConvertDateToString("1", "1", "1970"), Date)
             vSecondDate = CType(DateAdd(DateInterval.Month, -1, Now.Date).ToString, Date)
-            iDay = CType(Val(DatePart(DateInterval.Day, vSecondDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1, Integer)
+            iDay = CType(Val(DatePart(DateInterval.Day, vSecondDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1, Integer)
             vSecondDate = DateAdd(DateInterval.Day, (-1 * iDay), vSecondDate)
             vSecondDate = DateAdd(DateInterval.Month, 1, vSecondDate)
             vSecondDate = DateAdd(DateInterval.Day, -1, vSecondDate)

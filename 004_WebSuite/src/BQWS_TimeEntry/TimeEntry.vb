@@ -1019,9 +1019,9 @@ Namespace BQWS_TimeEntry
                 If _EvaluateApplyToBHoursOnly Then
                     rowTE("aHours") = _aHours
                 Else
-                    rowTE("aHours") = GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
+                    rowTE("aHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
                 End If
-                rowTE("TEHours") = GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
+                rowTE("TEHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
                 ' Tested on the stored aHours after RedoHours, so hours that come out as 0 are
                 ' refused too.
                 If rowTE("aHours") = 0 AndAlso pIsSplittedTime = False Then
@@ -1336,9 +1336,9 @@ Namespace BQWS_TimeEntry
             If _EvaluateApplyToBHoursOnly Then
                 rowTE("aHours") = _aHours
             Else
-                rowTE("aHours") = GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
+                rowTE("aHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
             End If
-            rowTE("TEHours") = GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
+            rowTE("TEHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
             If _TEDescription <> "" Then
                 rowTE("TEDescription") = _TEDescription
             End If
@@ -1427,7 +1427,7 @@ Namespace BQWS_TimeEntry
                     ' "h:mm:ss tt" with AM or PM. A failure is logged and the stored slot is left
                     ' unchanged.
                     tmpTimeVal = _sstartTime.Value.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                    _StartTime = GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
+                    _StartTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
                     rowTE("StartTime") = _StartTime
                 End If
 
@@ -1438,7 +1438,7 @@ Namespace BQWS_TimeEntry
             Try
                 If _sstopTime.HasValue Then
                     tmpTimeVal = _sstopTime.Value.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                    _StopTime = GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
+                    _StopTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
                     rowTE("StopTime") = _StopTime
                 End If
             Catch ex As Exception
@@ -1603,12 +1603,12 @@ Namespace BQWS_TimeEntry
             ' computed unless they were set to Nothing.
             If _sstartTime.HasValue Then
                 tmpTimeVal = _sstartTime.Value.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                _StartTime = GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
+                _StartTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
             End If
 
             If _sstopTime.HasValue Then
                 tmpTimeVal = _sstopTime.Value.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                _StopTime = GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
+                _StopTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(tmpTimeVal, _minTimeIncr.ToString(), _SSTimeIncr)
             End If
 
             ' A tax of 0 means take the activity's rate when that rate is set and not "0". A tax
@@ -1901,7 +1901,7 @@ Namespace BQWS_TimeEntry
                     End If
                     Try
                         If _sstartTime.HasValue Then
-                            _StopTime = GeneralTimeEntry.GetTimeSlotValue(_sstartTime.Value.AddHours(_aHours).ToLongTimeString, _minTimeIncr.ToString(), _SSTimeIncr)
+                            _StopTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(_sstartTime.Value.AddHours(_aHours).ToLongTimeString, _minTimeIncr.ToString(), _SSTimeIncr)
                         End If
                     Catch ex As Exception
                         gp_ExceptionHandler(ex, False)
@@ -2451,7 +2451,7 @@ Namespace BQWS_TimeEntry
                                 ' and 5 h billable.
                                 cost = lv_Time - billDelta
                                 'account for the incrementation Change
-                                cost = GeneralTimeEntry.RedoHours(cost, _minTimeIncr)
+                                cost = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(cost, _minTimeIncr)
                                 billDelta = lv_Time - cost
                                 lv_Time = billDelta
                             End If
