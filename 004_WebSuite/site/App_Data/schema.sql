@@ -15,11 +15,11 @@ CREATE TABLE AccountList (
   AccountTypeID INTEGER,
   DisplayOrder INTEGER,
   ExcludeFromBalanceSheet BOOLEAN DEFAULT 0,
-  IsInActive BOOLEAN DEFAULT 0,
+  IsInactive BOOLEAN DEFAULT 0,
   IsSystemType BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   OpenBalance REAL,
-  OpenBalanceDate REAL,
+  OpenBalanceDate DATETIME,
   ParentAccountID TEXT
 );
 CREATE TABLE AccountMapping (
@@ -63,7 +63,7 @@ CREATE TABLE Activity (
   DefaultGroupID TEXT,
   ExpenseAccountID TEXT,
   IncomeAccountID TEXT,
-  IsInactive BOOLEAN DEFAULT 0,
+  IsInActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   OTBR TEXT,
   Other1 TEXT,
@@ -88,7 +88,8 @@ CREATE TABLE ActivityGroup (
   AGID TEXT PRIMARY KEY,
   AGDesc TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
-  IsInActive BOOLEAN DEFAULT 0
+  IsInActive BOOLEAN DEFAULT 0,
+  LastUpdated DATETIME
 );
 CREATE TABLE ActivityGroupDetail (
   AGDetailID TEXT PRIMARY KEY,
@@ -102,6 +103,7 @@ CREATE TABLE APCreditUsed (
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
   APTransactionID TEXT,
+  ClassID TEXT,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
   CreditAmount REAL,
@@ -110,7 +112,7 @@ CREATE TABLE APTransactionDetails (
   DueDate DATETIME,
   isCleared BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
-  LastUpdatedBy DATETIME,
+  LastUpdatedBy TEXT,
   PayeeID TEXT,
   PayeeType INTEGER,
   Ref TEXT,
@@ -125,7 +127,7 @@ CREATE TABLE APTransactionTable (
   CheckID TEXT,
   CreatedOn DATETIME,
   LastUpdated DATETIME,
-  LastUpdatedBy DATETIME,
+  LastUpdatedBy TEXT,
   ParentAccountID TEXT,
   PayeeID TEXT,
   PayeeType INTEGER,
@@ -141,7 +143,7 @@ CREATE TABLE ARTransactionDetails (
   ClassID TEXT,
   CreditAccountID TEXT,
   CreditAmount REAL,
-  Debitaccountid TEXT,
+  DebitAccountID TEXT,
   DebitAmount REAL,
   IsAdjustment BOOLEAN DEFAULT 0,
   isParent BOOLEAN DEFAULT 0,
@@ -265,10 +267,7 @@ CREATE TABLE BudgetExpense (
   BETax3_Rate REAL,
   BEUnits REAL,
   BudgetID TEXT,
-  ChargeAmount REAL,
-  CostAmount REAL,
   EGID TEXT,
-  ELUnits REAL,
   EmployeeID TEXT,
   ExpID TEXT,
   LastUpdated DATETIME,
@@ -290,11 +289,11 @@ CREATE TABLE CashIncomePayments (
 );
 CREATE TABLE ChangeIDHistory (
   BQTableName TEXT,
-  LastUpdated DATETIME,
-  LastUpdatedBy DATETIME,
+  OriginalID TEXT,
   NewID TEXT,
-  OperationID TEXT,
-  OriginalID TEXT
+  LastUpdatedBy TEXT,
+  LastUpdated DATETIME,
+  OperationID INTEGER
 );
 CREATE TABLE ChartOfAccounts (
   AccountTypeID TEXT,
@@ -303,7 +302,8 @@ CREATE TABLE ChartOfAccounts (
   ExcludeFromBalanceSheet BOOLEAN DEFAULT 0
 );
 CREATE TABLE CheckDetails (
-  CheckNumber TEXT
+  CheckNumber TEXT,
+  PrintStatus BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClassList (
   ClassID TEXT PRIMARY KEY,
@@ -351,7 +351,7 @@ CREATE TABLE Client (
   MainServiceTax REAL,
   MessageOnInvoice TEXT,
   METNoItemTax REAL,
-  MobileNumber INTEGER,
+  MobileNumber TEXT,
   MSTNoItemTax REAL,
   NoTax REAL,
   QBLinkID TEXT,
@@ -362,23 +362,38 @@ CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
   CliConCity TEXT,
   CliConCompany TEXT,
+  CliConCountry TEXT,
+  CliConDept TEXT,
   CliConEmail TEXT,
+  CliConExt TEXT,
   CliConFName TEXT,
+  CliConHFax TEXT,
+  CliConHPhone TEXT,
   CliConLName TEXT,
   CliConMain INTEGER,
   CliConMI TEXT,
+  CliConMobile TEXT,
+  CliConPager TEXT,
   CliConSalt TEXT,
   CliConState TEXT,
   CliConStreet TEXT,
   CliConStreet2 TEXT,
+  CliConTitle TEXT,
+  CliConWFax TEXT,
+  CliConWPhone TEXT,
   CliConZip TEXT,
-  ClientID TEXT
+  ClientID TEXT,
+  LastUpdated DATETIME,
+  Other1 TEXT,
+  Other2 TEXT,
+  Other3 TEXT
 );
 CREATE TABLE ClientGroup (
   CGID TEXT PRIMARY KEY,
   CGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
-  IsInActive BOOLEAN DEFAULT 0
+  IsInActive BOOLEAN DEFAULT 0,
+  LastUpdated DATETIME
 );
 CREATE TABLE ClientGroupDetail (
   CGDetailID TEXT PRIMARY KEY,
@@ -389,7 +404,7 @@ CREATE TABLE ClientGroupDetail (
 CREATE TABLE Company (
   ClosingDate DATETIME,
   CoAddress TEXT,
-  COAddress2 TEXT,
+  CoAddress2 TEXT,
   CoCity TEXT,
   CoCountry TEXT,
   CoEmail TEXT,
@@ -400,15 +415,20 @@ CREATE TABLE Company (
   CompanyLogo TEXT,
   CoName TEXT,
   CoPhone TEXT,
-  COState REAL,
+  CoState TEXT,
   CoTaxID TEXT,
   CoURL TEXT,
-  COZip TEXT,
+  CoZip TEXT,
   CurrencyID TEXT,
   LastUpdated DATETIME,
   MainExpenseTax REAL,
   MainServiceTax REAL,
-  MessageOnInvoice TEXT
+  MessageOnInvoice TEXT,
+  Other1 TEXT,
+  Other2 TEXT,
+  Other3 TEXT,
+  Other4 TEXT,
+  Other5 TEXT
 );
 CREATE TABLE CountryTable (
   countryId TEXT PRIMARY KEY,
@@ -431,8 +451,12 @@ CREATE TABLE CurrencyMultiplier (
   CurrentMultiplier REAL,
   DecimalChar TEXT,
   LastUpdated DATETIME,
+  MainExpenseTax REAL,
+  MainServiceTax REAL,
+  MessageOnInvoice TEXT,
   Number INTEGER,
-  SeparatorChar TEXT
+  SeparatorChar TEXT,
+  TermID TEXT
 );
 CREATE TABLE CustomddList (
   ListID TEXT PRIMARY KEY,
@@ -463,13 +487,20 @@ CREATE TABLE CustomLabel (
   UIType TEXT
 );
 CREATE TABLE Deposit (
+  APTransactionID TEXT,
+  CreatedOn DATETIME,
   DepositToAccountID TEXT,
-  LastUpdated DATETIME
+  DepositTotal REAL,
+  DepositTransactionID TEXT,
+  LastUpdated DATETIME,
+  LastUpdatedBy TEXT,
+  TransactionDate DATETIME
 );
 CREATE TABLE DepositDetails (
   DepositDetailTransactionID TEXT,
   DepositFromAccountID TEXT,
   DepositorID TEXT,
+  DepositorType INTEGER,
   DepositTransactionID TEXT,
   LastUpdated DATETIME
 );
@@ -481,6 +512,7 @@ CREATE TABLE Employee (
   AutoOTCheck BOOLEAN DEFAULT 0,
   BQUser INTEGER,
   CompTimeFreq TEXT,
+  CompTimeHours REAL,
   CurrencyID TEXT,
   DefaultGroupID TEXT,
   EmpAutoDeposit INTEGER,
@@ -574,13 +606,13 @@ CREATE TABLE Employee (
   EPStatesUI TEXT,
   EPStatesWH TEXT,
   EPStateW2ID TEXT,
-  ID TEXT,
-  IsEmployeeGroup BOOLEAN DEFAULT 0,
-  IsItemGroup BOOLEAN DEFAULT 0,
+  ExpType INTEGER,
   IsSub BOOLEAN DEFAULT 0,
-  LastModifiedOn DATETIME,
+  LastModifiedOn TEXT,
   LastUpdated DATETIME,
   LoginID TEXT,
+  MobileNumber TEXT,
+  Number INTEGER,
   OnlineActID TEXT,
   OverheadFactor REAL,
   QBLinkID TEXT,
@@ -594,15 +626,11 @@ CREATE TABLE Employee (
 );
 CREATE TABLE EmployeeControl (
   EmployeeControlID TEXT PRIMARY KEY,
-  ActivityID TEXT,
   Billable BOOLEAN DEFAULT 0,
   ControlID TEXT,
   ControlType INTEGER,
   EmployeeID TEXT,
-  ExpID TEXT,
-  IsInActive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  ProjectID TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE EmployeeGroup (
   EGID TEXT PRIMARY KEY,
@@ -640,6 +668,7 @@ CREATE TABLE EmployeeProjectData (
   Units REAL
 );
 CREATE TABLE EmpSecurityTemplate (
+  LastUpdated DATETIME,
   ModuleID INTEGER,
   SettingName TEXT,
   Settings TEXT,
@@ -648,6 +677,7 @@ CREATE TABLE EmpSecurityTemplate (
 CREATE TABLE Expense (
   ExpID TEXT PRIMARY KEY,
   ClassID TEXT,
+  CurrencyID TEXT,
   DefaultGroupID TEXT,
   Exp_Memo TEXT,
   ExpBillable BOOLEAN DEFAULT 0,
@@ -667,8 +697,9 @@ CREATE TABLE Expense (
   Other4 TEXT,
   Other5 TEXT,
   Other6 TEXT,
+  PurchaseTaxRate REAL,
   QBLinkID TEXT,
-  Reimbursable INTEGER,
+  Reimbursable BOOLEAN DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL
@@ -677,7 +708,8 @@ CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
   IncludesAll BOOLEAN DEFAULT 0,
   IsInActive BOOLEAN DEFAULT 0,
-  XGNAME TEXT
+  LastUpdated DATETIME,
+  XGName TEXT
 );
 CREATE TABLE ExpenseGroupDetail (
   XGDetailID TEXT PRIMARY KEY,
@@ -691,12 +723,15 @@ CREATE TABLE ExpenseLog (
   ApprovedBy TEXT,
   APTransactionID TEXT,
   BRID TEXT,
+  calc_TotalExpBillAmt REAL,
+  calc_TotNonReimbExpCost REAL,
+  calc_TotReimbExpCost REAL,
   ClassID TEXT,
   Classification TEXT,
   CreatedOn DATETIME,
   CurrencyID TEXT,
   CurrencyMultiplier REAL,
-  DatePaid TEXT,
+  DatePaid DATETIME,
   ELBillable BOOLEAN DEFAULT 0,
   ELBilled TEXT,
   ELChgAmt REAL,
@@ -704,9 +739,9 @@ CREATE TABLE ExpenseLog (
   ELCostForeign REAL,
   ELDate DATETIME,
   ELDescription TEXT,
-  ELFlag1 TEXT,
-  ELFlag2 TEXT,
-  ELFlag3 TEXT,
+  ELFlag1 INTEGER,
+  ELFlag2 INTEGER,
+  ELFlag3 INTEGER,
   ELMarkup REAL,
   ELMemo TEXT,
   ELMemoFlag BOOLEAN DEFAULT 0,
@@ -716,15 +751,16 @@ CREATE TABLE ExpenseLog (
   ELTax2 REAL,
   ELTax3 REAL,
   ELTaxFlag BOOLEAN DEFAULT 0,
-  ELUnits REAL,
-  ELXtra BOOLEAN DEFAULT 0,
+  ELUnits TEXT,
+  ELxtra BOOLEAN DEFAULT 0,
   EmployeeID TEXT,
   ExpenseAccountID TEXT,
   ExpID TEXT,
+  ExpType INTEGER,
   HasLinkedFiles BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
   IsProduct BOOLEAN DEFAULT 0,
-  isSub BOOLEAN DEFAULT 0,
+  isSub TEXT,
   LastUpdated DATETIME,
   LineNumber INTEGER,
   Other1 TEXT,
@@ -735,10 +771,13 @@ CREATE TABLE ExpenseLog (
   Other6 TEXT,
   ProjectID TEXT,
   PurchaseTaxRate REAL,
-  Reimbursable INTEGER,
+  Reimbursable BOOLEAN DEFAULT 0,
+  ShowMemoOnInvoice TEXT,
+  ShowMemoOnJournal TEXT,
   TransactionID TEXT,
   TransNumOld TEXT,
-  VendorBillID TEXT
+  VendorBillID TEXT,
+  WUD REAL
 );
 CREATE TABLE FeeSchedule (
   FSID TEXT PRIMARY KEY,
@@ -779,7 +818,7 @@ CREATE TABLE FeeScheduleDetailExp (
   FSExpMarkup REAL,
   LastUpdated DATETIME,
   PriorityNumber INTEGER,
-  Reimbursable TEXT,
+  Reimbursable BOOLEAN DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL,
@@ -788,7 +827,7 @@ CREATE TABLE FeeScheduleDetailExp (
 CREATE TABLE FeeScheduleExp (
   FSExpID TEXT PRIMARY KEY,
   FSName TEXT,
-  LastUpDated DATETIME,
+  LastUpdated DATETIME,
   Status TEXT
 );
 CREATE TABLE FeeScheduleRates (
@@ -800,12 +839,12 @@ CREATE TABLE FeeScheduleRates (
 );
 CREATE TABLE LinkedFiles (
   LinkedFileID TEXT PRIMARY KEY,
-  Description TEXT,
-  EmployeeID TEXT,
+  LinkedRecordID TEXT,
   EntryType INTEGER,
   FileURL TEXT,
-  LastUpdated DATETIME,
-  LinkedRecordID TEXT
+  Description TEXT,
+  EmployeeID TEXT,
+  LastUpdated DATETIME
 );
 CREATE TABLE ManInvDetail (
   ManInvDetailID TEXT PRIMARY KEY,
@@ -813,6 +852,7 @@ CREATE TABLE ManInvDetail (
   ExpenseAccountID TEXT,
   ExpFlag BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
+  IsVoid TEXT,
   ItemRate REAL,
   ItemUnits REAL,
   LastUpdated DATETIME,
@@ -915,7 +955,7 @@ CREATE TABLE Project (
   calc_RetainerPaid TEXT,
   calc_Total_aHours REAL,
   calc_Total_bHours REAL,
-  calc_TotalAmtBillable BOOLEAN DEFAULT 0,
+  calc_TotalAmtBillable REAL,
   calc_TotalAmtBilled REAL,
   calc_TotalAmtOwed REAL,
   calc_TotalAmtPaid TEXT,
@@ -935,18 +975,19 @@ CREATE TABLE Project (
   ContractExpAmount REAL,
   ContractLaborAmount REAL,
   CurrencyID TEXT,
+  Custom TEXT,
   DefaultGroupID TEXT,
   DelayFSTriggerType INTEGER,
   DelayFSTriggerValue REAL,
   DueDate DATETIME,
   ELMemoRequired INTEGER,
-  Email_Invoice BOOLEAN DEFAULT 0,
+  Email_Invoice TEXT,
   EmployeeID TEXT,
   EstimateID TEXT,
   ExpenseAccountID TEXT,
   ExpPartofContract TEXT,
   FixedFee REAL,
-  FixedFeePercentage REAL,
+  FixedFeePercentage TEXT,
   FSExpID TEXT,
   FSID TEXT,
   FSID2 TEXT,
@@ -955,6 +996,7 @@ CREATE TABLE Project (
   InvPostFix TEXT,
   InvPrefix TEXT,
   IsPeachtreeProject BOOLEAN DEFAULT 0,
+  Joint_Invoice TEXT,
   LastUpdated DATETIME,
   LiabilityAccountID TEXT,
   LinkELToInvoices TEXT,
@@ -963,10 +1005,11 @@ CREATE TABLE Project (
   MainServiceTax REAL,
   MaxRetainageAmt REAL,
   MessageOnInvoice TEXT,
-  METNoItemTax REAL,
+  METNoItemTax TEXT,
   MinimumRetainer REAL,
-  MSTNoItemTax REAL,
+  MSTNoItemTax TEXT,
   NoTax REAL,
+  Number INTEGER,
   ParentProjectID TEXT,
   PercentComplete REAL,
   PhaseDescription TEXT,
@@ -1005,12 +1048,12 @@ CREATE TABLE Project (
   ProjectOther6 TEXT,
   ProjectOther7 TEXT,
   ProjectPhase TEXT,
-  ProjectPONum INTEGER,
+  ProjectPONum TEXT,
   ProjectServAmt REAL,
   ProjectStartDate DATETIME,
   ProjectState TEXT,
   ProjectStatementFile TEXT,
-  ProjectStatementType INTEGER,
+  ProjectStatementType TEXT,
   ProjectStatus TEXT,
   ProjectStreet TEXT,
   ProjectStreet2 TEXT,
@@ -1018,12 +1061,13 @@ CREATE TABLE Project (
   QBLinkID TEXT,
   RetainagePercent REAL,
   SelectionFlag BOOLEAN DEFAULT 0,
-  SendInvToContact BOOLEAN DEFAULT 0,
+  SendInvToContact TEXT,
   SeparatePhaseInvoice REAL,
   ShowACTSummary BOOLEAN DEFAULT 0,
   ShowGST BOOLEAN DEFAULT 0,
   SkipELEval BOOLEAN DEFAULT 0,
-  skipTEEval BOOLEAN DEFAULT 0,
+  SkipTEEval BOOLEAN DEFAULT 0,
+  Standard TEXT,
   StopatCtrlExp INTEGER,
   StopatCtrlHrs REAL,
   StopatLimit REAL,
@@ -1038,13 +1082,10 @@ CREATE TABLE Project (
 );
 CREATE TABLE ProjectControl (
   ProjectControlID TEXT PRIMARY KEY,
-  ActivityID TEXT,
   Billable BOOLEAN DEFAULT 0,
   Classification TEXT,
   ControlID TEXT,
   ControlType INTEGER,
-  EmployeeID TEXT,
-  ExpID TEXT,
   LastUpdated DATETIME,
   ProjectID TEXT
 );
@@ -1052,6 +1093,7 @@ CREATE TABLE ProjectGroup (
   PGID TEXT PRIMARY KEY,
   IncludesAll BOOLEAN DEFAULT 0,
   isInactive BOOLEAN DEFAULT 0,
+  LastUpdated DATETIME,
   PGName TEXT
 );
 CREATE TABLE ProjectGroupDetail (
@@ -1064,8 +1106,8 @@ CREATE TABLE ProjectJournal (
   JournalID TEXT PRIMARY KEY,
   EmployeeID TEXT,
   HasLinkedFiles BOOLEAN DEFAULT 0,
-  JDate DATETIME,
-  jType TEXT,
+  jDate DATETIME,
+  jTYPE INTEGER,
   LastUpdated DATETIME,
   LinkID TEXT,
   Notes TEXT,
@@ -1110,6 +1152,7 @@ CREATE TABLE PurchaseOrder (
   ApprovedBy TEXT,
   BILLEDAMT REAL,
   BILLEDCOST REAL,
+  CliConID TEXT,
   ClientID TEXT,
   CreatedBy TEXT,
   DueDate DATETIME,
@@ -1120,8 +1163,9 @@ CREATE TABLE PurchaseOrder (
   PONumber TEXT,
   ProjectID TEXT,
   ShipToAddress TEXT,
-  ShipToType INTEGER,
+  ShipToType TEXT,
   SubmittedBy TEXT,
+  TermID TEXT,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
   VendorID TEXT
@@ -1129,10 +1173,12 @@ CREATE TABLE PurchaseOrder (
 CREATE TABLE PurchaseOrderDetail (
   PODetailID TEXT PRIMARY KEY,
   ClientID TEXT,
+  CreatedOn DATETIME,
   Description TEXT,
   ItemID TEXT,
   ItemType INTEGER,
-  podmemo TEXT,
+  LastUpdated DATETIME,
+  PODMemo TEXT,
   POID TEXT,
   ProjectID TEXT,
   Rate REAL,
@@ -1153,6 +1199,7 @@ CREATE TABLE QBPayroll (
   LastUpdated DATETIME
 );
 CREATE TABLE QBProjectAccounts (
+  LastUpdated DATETIME,
   ProjectID TEXT
 );
 CREATE TABLE [Query] (
@@ -1165,14 +1212,14 @@ CREATE TABLE [Query] (
   LastUpdated DATETIME,
   MemorizedGroup TEXT,
   Q1And TEXT,
-  Q1DateRange DATETIME,
+  Q1DateRange TEXT,
   Q1Field TEXT,
   Q1From TEXT,
   Q1Not TEXT,
   Q1On TEXT,
   Q1To TEXT,
   Q2And TEXT,
-  Q2DateRange DATETIME,
+  Q2DateRange TEXT,
   Q2Field TEXT,
   Q2From TEXT,
   Q2Not TEXT,
@@ -1230,23 +1277,31 @@ CREATE TABLE Reconciliation (
 );
 CREATE TABLE RecurringSchedules (
   RecurringID TEXT PRIMARY KEY,
+  AlertType INTEGER,
   CreatedBy TEXT,
+  Description TEXT,
   EmployeeID TEXT,
+  Frequency TEXT,
   isInActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   NextInvNo TEXT,
+  ProcessAsDraft TEXT,
   ProcessCounter INTEGER,
-  ProjectId TEXT,
+  ProjectID TEXT,
+  RecMemo TEXT,
   RecurOption INTEGER,
   RecurringName TEXT,
   RecurValue REAL,
-  Startdate DATETIME,
-  TransactionID TEXT
+  StartDate DATETIME,
+  TransactionID TEXT,
+  TransactionOption TEXT,
+  UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
 CREATE TABLE ReportControl (
   EmployeeID TEXT,
   LastUpdated DATETIME,
   ReportID TEXT,
+  SettingName TEXT,
   PRIMARY KEY (EmployeeID, ReportID)
 );
 CREATE TABLE ReportList (
@@ -1288,11 +1343,16 @@ CREATE TABLE TermsTable (
 CREATE TABLE TimeEntry (
   TEID TEXT PRIMARY KEY,
   ActivityID TEXT,
-  aHours REAL,
-  ApprovalStatus TEXT,
-  Approvedby TEXT,
+  aHours TEXT,
+  ApprovalStatus INTEGER,
+  ApprovedBy TEXT,
   APTransactionID TEXT,
   BRID TEXT,
+  Calc_Total_AHours REAL,
+  Calc_Total_BHours REAL,
+  calc_TotalExtraLaborBillAmt REAL,
+  calc_TotalLaborBillAmtWOExtra REAL,
+  calc_TotLaborCostExtra REAL,
   ClassID TEXT,
   Classification TEXT,
   CreatedOn DATETIME,
@@ -1300,7 +1360,7 @@ CREATE TABLE TimeEntry (
   ExpenseAccountID TEXT,
   HasLinkedFiles BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
-  isSub BOOLEAN DEFAULT 0,
+  isSub TEXT,
   LastUpdated DATETIME,
   LineNumber INTEGER,
   MYOBLinkID TEXT,
@@ -1320,6 +1380,9 @@ CREATE TABLE TimeEntry (
   ShowMemoOnJournal BOOLEAN DEFAULT 0,
   StartTime TEXT,
   StopTime TEXT,
+  Tax1_Rate REAL,
+  Tax2_Rate REAL,
+  Tax3_Rate REAL,
   TEBill BOOLEAN DEFAULT 0,
   TEBillRate REAL,
   TEBillStatus TEXT,
@@ -1340,34 +1403,11 @@ CREATE TABLE TimeEntry (
   TETax2 REAL,
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
-  TEXtraWork INTEGER,
+  TEXtraWork BOOLEAN DEFAULT 0,
   TransactionID TEXT,
   TransNumOld TEXT,
   VendorBillID TEXT,
   WUD REAL
-);
-CREATE TABLE TimeExpense (
-  Amount REAL,
-  ApprovalStatus INTEGER,
-  CreatedOn DATETIME,
-  DataTbl TEXT,
-  EmployeeID TEXT,
-  IsSub BOOLEAN DEFAULT 0,
-  ProjectID TEXT,
-  TEBill BOOLEAN DEFAULT 0,
-  TEBillRate REAL,
-  TEBillStatus TEXT,
-  TECostRate REAL,
-  TEDate DATETIME,
-  TEFlag1 INTEGER,
-  TEFlag2 INTEGER,
-  TEFlag3 INTEGER,
-  TEHours REAL,
-  TEOT INTEGER,
-  TEPosted BOOLEAN DEFAULT 0,
-  TEXtraWork INTEGER,
-  TransactionID TEXT,
-  VendorBillID TEXT
 );
 CREATE TABLE ToDoTable (
   ToDoID TEXT PRIMARY KEY,
@@ -1385,22 +1425,15 @@ CREATE TABLE ToDoTable (
 );
 CREATE TABLE TransactionArchive (
   TransactionID TEXT PRIMARY KEY,
-  ClientID TEXT,
-  EmployeeID TEXT,
-  LastUpdated DATETIME,
-  PayID TEXT,
-  PaymentDate DATETIME,
-  PaymentMethod TEXT,
-  ProjectID TEXT,
-  ReferenceNum TEXT,
-  TransactionInvNum TEXT,
-  TransactionPayAmtApplied REAL
-);
-CREATE TABLE TransactionTable (
-  TransactionID TEXT PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
+  calc_TotalAmtBillable REAL,
+  calc_TotalAmtBilled REAL,
+  calc_TotalAmtPaid TEXT,
+  calc_TotalExpCostAmt REAL,
+  calc_TotalLaborBillAmt REAL,
+  calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
   calcAmtPaidtoDate REAL,
   calcExpAmtBilledtoDate REAL,
@@ -1409,8 +1442,8 @@ CREATE TABLE TransactionTable (
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
-  calcMETBilledToDate DATETIME,
-  calcMSTBilledToDate DATETIME,
+  calcMETBilledToDate REAL,
+  calcMSTBilledToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
   ClassID TEXT,
@@ -1427,7 +1460,7 @@ CREATE TABLE TransactionTable (
   ExtraExpAmount REAL,
   ExtraExpTaxAmount REAL,
   ExtraTaxAmount REAL,
-  FixedFee REAL,
+  fixedfee REAL,
   HasLinkedFiles BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
   InvoiceDate DATETIME,
@@ -1437,7 +1470,7 @@ CREATE TABLE TransactionTable (
   IsDraft BOOLEAN DEFAULT 0,
   IsLateFeeInvoice BOOLEAN DEFAULT 0,
   LastEmailedOn TEXT,
-  LastPrintedOn TEXT,
+  LastPrintedOn DATETIME,
   LastUpdated DATETIME,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
@@ -1452,6 +1485,7 @@ CREATE TABLE TransactionTable (
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
   ptlinkid TEXT,
@@ -1471,6 +1505,100 @@ CREATE TABLE TransactionTable (
   TransactionInvDiscount REAL,
   TransactionInvNum TEXT,
   TransactionInvSendBillFlag TEXT,
+  TransactionInvStatus INTEGER,
+  TransactionJointInv INTEGER,
+  TransactionManInv INTEGER,
+  TransactionManInvMiscAmt REAL,
+  TransactionManInvPaidToday TEXT,
+  TransactionMemo TEXT,
+  TransactionMemo2 TEXT,
+  TransactionPayAmtApplied REAL,
+  TransactionPayLateFeeRecd TEXT,
+  UsedWUD BOOLEAN DEFAULT 0
+);
+CREATE TABLE TransactionTable (
+  TransactionID TEXT PRIMARY KEY,
+  ApprovalStatus INTEGER,
+  ApprovedBy TEXT,
+  ARAccountID TEXT,
+  calc_TotalAmtBillable REAL,
+  calc_TotalAmtBilled REAL,
+  calc_TotalAmtPaid TEXT,
+  calc_TotalExpCostAmt REAL,
+  calc_TotalLaborBillAmt REAL,
+  calc_TotalLaborCostAmt REAL,
+  calcAmtBilledtoDate REAL,
+  calcAmtPaidtoDate REAL,
+  calcExpAmtBilledtoDate REAL,
+  calcExpTaxAmtBilledtoDate REAL,
+  calcExtraAmountBilledToDate REAL,
+  calcExtraExpAmountBilledToDate REAL,
+  calcExtraExpTaxAmtBilledToDate REAL,
+  calcExtraTaxAmtBilledToDate REAL,
+  calcMETBilledToDate REAL,
+  calcMSTBilledToDate REAL,
+  calcServiceAmtBilledtoDate REAL,
+  calcServiceTaxAmtBilledtoDate REAL,
+  ClassID TEXT,
+  CliConID TEXT,
+  ClientID TEXT,
+  CRA INTEGER,
+  CurrencyDataFormat TEXT,
+  CurrentMultiplier REAL,
+  CustomInvoiceNumber INTEGER,
+  EmployeeID TEXT,
+  ExpAmt REAL,
+  ExpTaxAmt REAL,
+  ExtraAmount REAL,
+  ExtraExpAmount REAL,
+  ExtraExpTaxAmount REAL,
+  ExtraTaxAmount REAL,
+  fixedfee REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0,
+  IncomeAccountID TEXT,
+  InvoiceDate DATETIME,
+  InvRetainerAmtApplied REAL,
+  InvSendStatementFlag BOOLEAN DEFAULT 0,
+  IsBBF BOOLEAN DEFAULT 0,
+  IsDraft BOOLEAN DEFAULT 0,
+  IsLateFeeInvoice BOOLEAN DEFAULT 0,
+  LastEmailedOn TEXT,
+  LastPrintedOn DATETIME,
+  LastUpdated DATETIME,
+  linkedTransactionID TEXT,
+  MainExpenseTaxAmt REAL,
+  MainServiceTaxAmt REAL,
+  MYOBLinkID TEXT,
+  Other1 TEXT,
+  Other2 TEXT,
+  Other3 TEXT,
+  Other4 TEXT,
+  Other5 TEXT,
+  PayID TEXT,
+  PaymentDate DATETIME,
+  PaymentMethod TEXT,
+  PRA TEXT,
+  ProjectCost REAL,
+  ProjectID TEXT,
+  ProjectPO TEXT,
+  ptlinkid TEXT,
+  QBLinkID TEXT,
+  ReferenceNum TEXT,
+  RetainageAmount REAL,
+  RetainagePayAmt REAL,
+  RFNumber TEXT,
+  SBAlinkID TEXT,
+  ServiceAmt REAL,
+  ServiceTaxAmt REAL,
+  SubmittedBy TEXT,
+  TransactionDate DATETIME,
+  TransactionInvBillAmt REAL,
+  TransactionInvDateFrom DATETIME,
+  TransactionInvDateTo DATETIME,
+  TransactionInvDiscount REAL,
+  TransactionInvNum TEXT,
+  TransactionInvSendBillFlag TEXT,
+  TransactionInvStatus INTEGER,
   TransactionJointInv INTEGER,
   TransactionManInv INTEGER,
   TransactionManInvMiscAmt REAL,
@@ -1526,17 +1654,25 @@ CREATE TABLE WebUsers (
 CREATE TABLE WorkFlow (
   WorkFlowId TEXT PRIMARY KEY,
   ActionBy TEXT,
-  EmpID TEXT,
   EntryType INTEGER,
   EventDate DATETIME,
   LastUpdated DATETIME,
   LinkedRecordID TEXT,
-  maxoflastupdated DATETIME,
   Notes TEXT,
   SentTo TEXT,
   WorkFlowAction INTEGER,
   WorkFlowType TEXT
 );
+CREATE VIEW TimeExpense AS
+SELECT 'TE' AS DataTbl, TEID AS ID, ProjectID, EmployeeID, TransactionID, VendorBillID, ApprovalStatus, CreatedOn, isSub AS IsSub,
+  TEDate, TEHours, aHours, TEBillRate, TECostRate, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
+  WUD, NULL AS ELMarkUp, TEHours * TEBillRate AS Amount, ActivityID, TEMemo AS TEELMemo, TEMemoExists, BRID
+FROM TimeEntry
+UNION ALL
+SELECT 'EL', ELID, ProjectID, EmployeeID, TransactionID, VendorBillID, ApprovalStatus, CreatedOn, isSub,
+  ELDate, ELUnits, ELUnits, NULL, ELCost, ELBillable, ELBilled, ELPosted, ELXtra, 0, ELFlag1, ELFlag2, ELFlag3,
+  1, ELMarkup, ELChgAmt, ExpID, ELMemo, ELMemoFlag, BRID
+FROM ExpenseLog;
 INSERT INTO Miscellaneous (VersionNum) VALUES ('16.00');
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('CHANGE_TRANSACTIONTABLE', 'TRUE');
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('GENERAL_MPCS', '0');
