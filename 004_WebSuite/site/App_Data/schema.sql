@@ -405,6 +405,7 @@ CREATE TABLE ClientGroupDetail (
   LastUpdated DATETIME
 );
 CREATE TABLE Company (
+  CoName TEXT PRIMARY KEY,
   ClosingDate DATETIME,
   CoAddress TEXT,
   CoAddress2 TEXT,
@@ -416,7 +417,6 @@ CREATE TABLE Company (
   CoFYBeginDate DATETIME,
   CoFYEndDate DATETIME,
   CompanyLogo TEXT,
-  CoName TEXT,
   CoPhone TEXT,
   CoState TEXT,
   CoTaxID TEXT,
@@ -654,7 +654,7 @@ CREATE TABLE EmployeeGroupDetail (
   LastUpdated DATETIME
 );
 CREATE TABLE EmployeeProjectData (
-  ID TEXT PRIMARY KEY,
+  LineID TEXT PRIMARY KEY,
   CreatedOn DATETIME,
   Delay TEXT,
   Description TEXT,
@@ -662,11 +662,11 @@ CREATE TABLE EmployeeProjectData (
   EndDate DATETIME,
   GID TEXT,
   HasNotification BOOLEAN DEFAULT 0,
+  ID TEXT,
   IsEmployeeGroup BOOLEAN DEFAULT 0,
   IsExpense BOOLEAN DEFAULT 0,
   IsItemGroup BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
-  LineID TEXT,
   PercentComplete REAL,
   PredecessorTask TEXT,
   Priority INTEGER,
@@ -942,9 +942,11 @@ CREATE TABLE PaymentArchive (
   PayRetainer REAL
 );
 CREATE TABLE PaymentDisbursement (
-  ID TEXT PRIMARY KEY,
+  PaymentDisbursementID TEXT PRIMARY KEY,
   Amount REAL,
   EntryType INTEGER,
+  ID TEXT,
+  LastUpdated DATETIME,
   PayID TEXT,
   TEELID TEXT
 );
@@ -1328,6 +1330,7 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
+  TransactionID TEXT PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
@@ -1335,7 +1338,6 @@ CREATE TABLE RetainerHistory (
   PayID TEXT,
   ProjectID TEXT,
   TransactionDate DATETIME,
-  TransactionID TEXT,
   TransactionInvBillAmt REAL,
   TransactionInvNum TEXT,
   TransactionMemo TEXT
