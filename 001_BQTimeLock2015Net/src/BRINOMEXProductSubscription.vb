@@ -150,7 +150,7 @@ Public Class BRINOMEXProductSubscription
         'Overloaded instantiation with parameters.
         gs_CompanyName = CompanyName
         gs_ProductCode = ProductCode
-        gs_ConnectionString = ConnectionString
+        SetConnectionString = ConnectionString
     End Sub
 
     Public Function ValidateProductSubscription() As Boolean
@@ -482,17 +482,17 @@ Public Class BRINOMEXProductSubscription
             Dim reader As JsonTextReader = Nothing
             Try
                 reader = New JsonTextReader(New StringReader(ls_FinalProductSubsciptionResult))
-                While reader.Read() And reader.Token <> JsonToken.EndObject
-                    Select Case reader.Text.ToUpper()
+                While reader.Read() And reader.TokenType <> JsonToken.EndObject
+                    Select Case (reader.Value & "").ToUpper()
                         Case "EXP_DATE"
                             reader.Read()
-                            gs_ExpirationDateFromAPI = reader.Text
+                            gs_ExpirationDateFromAPI = reader.Value
                         Case "NUM_OF_USERS"
                             reader.Read()
-                            gs_NumberOfUsersFromAPI = reader.Text
+                            gs_NumberOfUsersFromAPI = reader.Value
                         Case "COMPANY"
                             reader.Read()
-                            gs_CompanyNameFromAPI = reader.Text
+                            gs_CompanyNameFromAPI = reader.Value
                     End Select
                 End While
             Catch exError As Exception
