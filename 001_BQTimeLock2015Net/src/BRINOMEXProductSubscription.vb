@@ -479,10 +479,10 @@ Public Class BRINOMEXProductSubscription
 
         'Loop through the string value >> ls_FinalProductSubsciptionResult
         If ls_FinalProductSubsciptionResult <> "" Then
-            Dim reader As JsonTextReader = Nothing
+            Dim reader As Newtonsoft.Json.JsonTextReader = Nothing
             Try
-                reader = New JsonTextReader(New StringReader(ls_FinalProductSubsciptionResult))
-                While reader.Read() And reader.TokenType <> JsonToken.EndObject
+                reader = New Newtonsoft.Json.JsonTextReader(New StringReader(ls_FinalProductSubsciptionResult))
+                While reader.Read() And reader.TokenType <> Newtonsoft.Json.JsonToken.EndObject
                     Select Case (reader.Value & "").ToUpper()
                         Case "EXP_DATE"
                             reader.Read()
