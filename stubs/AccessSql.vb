@@ -1,0 +1,292 @@
+' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
+' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
+' [names], "text" and 'text', #date# literals, {guid {...}} literals, & joins, TOP n, DISTINCTROW,
+' True/False (Access stores Yes as -1), Mod, DELETE * FROM, @@IDENTITY, @name and ? parameters, and
+' calls of Access functions, which run as the SQLite function acc('NAME', args...) below.
+' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
+' '{UPPER-CASE}'.
+Imports System.Globalization
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports Mono.Data.Sqlite
+
+Friend Module AccessSql
+
+    Friend ReadOnly US As CultureInfo = CultureInfo.GetCultureInfo("en-US")
+    Friend Const DateForm As String = "yyyy-MM-dd HH:mm:ss"
+    Private ReadOnly GuidText As New Regex("^\{?([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12})\}?$")
+    Private ReadOnly GuidLiteral As New Regex("^\{guid\s*\{([0-9a-fA-F-]{36})\}\s*\}", RegexOptions.IgnoreCase)
+    Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
+        "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
+        "MID", "LEN", "UCASE", "LCASE", "INSTR", "STRCOMP", "CHR", "ASC", "SPACE", "VAL", "STR", "CSTR",
+        "CINT", "CLNG", "CDBL", "CCUR", "CSNG", "CDATE", "CBOOL", "INT", "FIX", "SGN", "SWITCH"}
+
+    ''' <summary>One text form for a value bound to SQLite (parameters and function results).</summary>
+    Friend Function ToStored(ByVal v As Object) As Object
+        If v Is Nothing OrElse IsDBNull(v) Then Return DBNull.Value
+        If TypeOf v Is Guid Then Return "{" & CType(v, Guid).ToString("D").ToUpperInvariant() & "}"
+        If TypeOf v Is Date Then Return CDate(v).ToString(DateForm, CultureInfo.InvariantCulture)
+        If TypeOf v Is Boolean Then Return If(CBool(v), -1L, 0L)
+        If TypeOf v Is Decimal Then Return CDbl(v)
+        If TypeOf v Is String Then
+            Dim m = GuidText.Match(CStr(v))
+            If m.Success Then Return "{" & m.Groups(1).Value.ToUpperInvariant() & "}"
+        End If
+        Return v
+    End Function
+
+    Friend Function Translate(ByVal sql As String) As String
+        Dim sb As New StringBuilder(sql.Length + 16)
+        Dim limits As New Dictionary(Of Integer, String)
+        Dim depth As Integer = 0, i As Integer = 0, n As Integer = sql.Length
+        Dim lastWord As String = ""
+        While i < n
+            Dim c As Char = sql(i)
+            If c = "'"c OrElse c = """"c Then
+                Dim j = i + 1, text As New StringBuilder
+                While j < n
+                    If sql(j) = c Then
+                        If j + 1 < n AndAlso sql(j + 1) = c Then text.Append(c) : j += 2 : Continue While
+                        Exit While
+                    End If
+                    text.Append(sql(j)) : j += 1
+                End While
+                sb.Append("'").Append(CStr(ToStored(text.ToString())).Replace("'", "''")).Append("'")
+                i = j + 1 : lastWord = "" : Continue While
+            End If
+            If c = "["c Then
+                Dim j = sql.IndexOf("]"c, i)
+                If j < 0 Then j = n
+                sb.Append("""").Append(sql.Substring(i + 1, j - i - 1).Replace("""", """""")).Append("""")
+                i = j + 1 : lastWord = "" : Continue While
+            End If
+            If c = "#"c Then
+                Dim j = sql.IndexOf("#"c, i + 1)
+                Dim d As Date
+                If j > i AndAlso Date.TryParse(sql.Substring(i + 1, j - i - 1), US, DateTimeStyles.None, d) Then
+                    sb.Append("'").Append(d.ToString(DateForm, CultureInfo.InvariantCulture)).Append("'")
+                    i = j + 1 : lastWord = "" : Continue While
+                End If
+            End If
+            If c = "{"c Then
+                Dim m = GuidLiteral.Match(sql.Substring(i))
+                If m.Success Then
+                    sb.Append("'{").Append(m.Groups(1).Value.ToUpperInvariant()).Append("}'")
+                    i += m.Length : lastWord = "" : Continue While
+                End If
+            End If
+            If c = "@"c Then
+                If String.Compare(sql, i, "@@IDENTITY", 0, 10, StringComparison.OrdinalIgnoreCase) = 0 Then
+                    sb.Append("last_insert_rowid()") : i += 10 : Continue While
+                End If
+                Dim j = i + 1
+                While j < n AndAlso (Char.IsLetterOrDigit(sql(j)) OrElse sql(j) = "_"c) : j += 1 : End While
+                sb.Append("?") : i = j : lastWord = "" : Continue While
+            End If
+            If Char.IsLetter(c) OrElse c = "_"c Then
+                Dim j = i
+                While j < n AndAlso (Char.IsLetterOrDigit(sql(j)) OrElse sql(j) = "_"c) : j += 1 : End While
+                Dim word = sql.Substring(i, j - i), up = word.ToUpperInvariant()
+                Dim k = j
+                While k < n AndAlso Char.IsWhiteSpace(sql(k)) : k += 1 : End While
+                Dim afterDot = sb.Length > 0 AndAlso sb(sb.Length - 1) = "."c
+                If up = "TOP" AndAlso (lastWord = "SELECT" OrElse lastWord = "DISTINCT" OrElse lastWord = "ALL") Then
+                    Dim e = k
+                    While e < n AndAlso Char.IsDigit(sql(e)) : e += 1 : End While
+                    If e > k Then
+                        limits(depth) = " LIMIT " & sql.Substring(k, e - k)
+                        i = e : Continue While
+                    End If
+                End If
+                If up = "DELETE" AndAlso k < n AndAlso sql(k) = "*"c Then
+                    sb.Append(word) : i = k + 1 : lastWord = up : Continue While
+                End If
+                If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso Functions.Contains(up) Then
+                    ' Name(args) becomes acc('NAME', args); Name() becomes acc('NAME').
+                    Dim e = k + 1
+                    While e < n AndAlso Char.IsWhiteSpace(sql(e)) : e += 1 : End While
+                    sb.Append("acc('").Append(up).Append("'")
+                    If e < n AndAlso sql(e) <> ")"c Then sb.Append(", ")
+                    depth += 1 : i = k + 1 : lastWord = "" : Continue While
+                End If
+                Select Case If(afterDot, "", up)
+                    Case "TRUE" : sb.Append("-1")
+                    Case "FALSE" : sb.Append("0")
+                    Case "MOD" : sb.Append("%")
+                    Case "DISTINCTROW" : sb.Append("DISTINCT") : up = "DISTINCT"
+                    Case Else : sb.Append(word)
+                End Select
+                lastWord = up : i = j : Continue While
+            End If
+            If Char.IsDigit(c) Then
+                Dim j = i
+                While j < n AndAlso (Char.IsLetterOrDigit(sql(j)) OrElse sql(j) = "."c) : j += 1 : End While
+                sb.Append(sql, i, j - i) : i = j : lastWord = "" : Continue While
+            End If
+            Select Case c
+                Case "&"c : sb.Append(" || ")
+                Case "("c : depth += 1 : sb.Append(c)
+                Case ")"c
+                    If limits.ContainsKey(depth) Then sb.Append(limits(depth)) : limits.Remove(depth)
+                    depth -= 1 : sb.Append(c)
+                Case ";"c
+                    If limits.ContainsKey(0) Then sb.Append(limits(0)) : limits.Remove(0)
+                    sb.Append(c)
+                Case Else : sb.Append(c)
+            End Select
+            If Not Char.IsWhiteSpace(c) Then lastWord = ""
+            i += 1
+        End While
+        If limits.ContainsKey(0) Then sb.Append(limits(0))
+        Return sb.ToString()
+    End Function
+
+    Private Function IsNullValue(ByVal v As Object) As Boolean
+        Return v Is Nothing OrElse IsDBNull(v)
+    End Function
+
+    Private Function AsDate(ByVal v As Object) As Date
+        If TypeOf v Is Date Then Return CDate(v)
+        If TypeOf v Is Double OrElse TypeOf v Is Long Then Return Date.FromOADate(CDbl(v))
+        Dim d As Date
+        If Date.TryParse(CStr(v), CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then Return d
+        Return Date.Parse(CStr(v), US)
+    End Function
+
+    Private Function Truth(ByVal v As Object) As Boolean
+        If IsNullValue(v) Then Return False
+        If TypeOf v Is String Then
+            Dim d As Double
+            If Double.TryParse(CStr(v), NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return d <> 0
+            Return CStr(v).Equals("True", StringComparison.OrdinalIgnoreCase)
+        End If
+        Return CDbl(v) <> 0
+    End Function
+
+    Private Function Num(ByVal v As Object) As Double
+        If TypeOf v Is String Then Return Conversion.Val(CStr(v))
+        Return Convert.ToDouble(v, CultureInfo.InvariantCulture)
+    End Function
+
+    Private Function Str(ByVal v As Object) As String
+        If TypeOf v Is Double Then Return CDbl(v).ToString("R", CultureInfo.InvariantCulture)
+        Return Convert.ToString(v, CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>Access's Format: named formats, then Access date patterns, then number patterns.</summary>
+    Private Function AccessFormat(ByVal v As Object, ByVal fmt As String) As String
+        Dim named As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"Currency", "C2"}, {"Fixed", "F2"}, {"Standard", "N2"}, {"Percent", "P2"}, {"General Number", "G"}}
+        Dim dates As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"Short Date", "M/d/yyyy"}, {"Medium Date", "dd-MMM-yy"}, {"Long Date", "dddd, MMMM d, yyyy"},
+            {"General Date", "M/d/yyyy h:mm:ss tt"}, {"Short Time", "HH:mm"}, {"Medium Time", "hh:mm tt"},
+            {"Long Time", "h:mm:ss tt"}}
+        Dim d As Double
+        Dim isNumber = Not TypeOf v Is String OrElse Double.TryParse(CStr(v), NumberStyles.Float, CultureInfo.InvariantCulture, d)
+        If isNumber AndAlso named.ContainsKey(fmt) Then Return Num(v).ToString(named(fmt), US)
+        If dates.ContainsKey(fmt) Then Return AsDate(v).ToString(dates(fmt), US)
+        If Not isNumber Then
+            Dim dt As Date
+            If Not Date.TryParse(CStr(v), CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then Return CStr(v)
+            ' Access: m is the month unless it follows an hour, n is the minute, AM/PM is tt.
+            Dim twelve = fmt.ToUpperInvariant().Contains("AM/PM")
+            Dim net As New StringBuilder, afterHour = False
+            For Each ch In fmt.Replace("AM/PM", "t").Replace("am/pm", "t")
+                Select Case ch
+                    Case "m"c, "M"c : net.Append(If(afterHour, "m", "M"))
+                    Case "n"c, "N"c : net.Append("m")
+                    Case "h"c, "H"c : net.Append(If(twelve, "h", "H")) : afterHour = True
+                    Case "t"c : net.Append("tt")
+                    Case "y"c, "d"c, "s"c : net.Append(ch)
+                    Case Else
+                        net.Append(If(Char.IsLetter(ch), "\" & ch, ch.ToString()))
+                        If ch <> ":"c Then afterHour = False
+                End Select
+            Next
+            Return dt.ToString(net.ToString(), US)
+        End If
+        Return Num(v).ToString(fmt, US)
+    End Function
+
+    ''' <summary>Access's meaning of each function that Translate sends as acc('NAME', ...).</summary>
+    Friend Function Invoke(ByVal name As String, ByVal a As Object()) As Object
+        Select Case name
+            Case "IIF" : Return If(Truth(a(0)), a(1), a(2))
+            Case "SWITCH"
+                For k = 0 To a.Length - 2 Step 2
+                    If Truth(a(k)) Then Return a(k + 1)
+                Next
+                Return DBNull.Value
+            Case "ISNULL"
+                If a.Length > 1 Then Return If(IsNullValue(a(0)), a(1), a(0))
+                Return If(IsNullValue(a(0)), -1L, 0L)
+            Case "NZ" : Return If(IsNullValue(a(0)), If(a.Length > 1, a(1), ""), a(0))
+            Case "NOW" : Return ToStored(Date.Now)
+            Case "DATE" : Return ToStored(Date.Today)
+        End Select
+        If a.Length = 0 OrElse IsNullValue(a(0)) Then Return DBNull.Value
+        Select Case name
+            Case "FORMAT" : Return If(a.Length > 1 AndAlso Not IsNullValue(a(1)), AccessFormat(a(0), Str(a(1))), Str(a(0)))
+            Case "DATEADD" : Return ToStored(DateAndTime.DateAdd(Str(a(0)), Num(a(1)), AsDate(a(2))))
+            Case "DATEDIFF"
+                If IsNullValue(a(1)) OrElse IsNullValue(a(2)) Then Return DBNull.Value
+                Dim first = If(a.Length > 3, CType(CInt(Num(a(3))), FirstDayOfWeek), FirstDayOfWeek.Sunday)
+                Return DateAndTime.DateDiff(Str(a(0)), AsDate(a(1)), AsDate(a(2)), first)
+            Case "DATEPART"
+                If IsNullValue(a(1)) Then Return DBNull.Value
+                Dim first = If(a.Length > 2, CType(CInt(Num(a(2))), FirstDayOfWeek), FirstDayOfWeek.Sunday)
+                Return CLng(DateAndTime.DatePart(Str(a(0)), AsDate(a(1)), first))
+            Case "DATEVALUE" : Return ToStored(AsDate(a(0)).Date)
+            Case "CDATE" : Return ToStored(AsDate(a(0)))
+            Case "DATESERIAL" : Return ToStored(DateAndTime.DateSerial(CInt(Num(a(0))), CInt(Num(a(1))), CInt(Num(a(2)))))
+            Case "YEAR" : Return CLng(AsDate(a(0)).Year)
+            Case "MONTH" : Return CLng(AsDate(a(0)).Month)
+            Case "DAY" : Return CLng(AsDate(a(0)).Day)
+            Case "HOUR" : Return CLng(AsDate(a(0)).Hour)
+            Case "MINUTE" : Return CLng(AsDate(a(0)).Minute)
+            Case "SECOND" : Return CLng(AsDate(a(0)).Second)
+            Case "WEEKDAY" : Return CLng(DateAndTime.Weekday(AsDate(a(0)), If(a.Length > 1, CType(CInt(Num(a(1))), FirstDayOfWeek), FirstDayOfWeek.Sunday)))
+            Case "LEFT" : Return Strings.Left(Str(a(0)), CInt(Num(a(1))))
+            Case "RIGHT" : Return Strings.Right(Str(a(0)), CInt(Num(a(1))))
+            Case "MID" : Return If(a.Length > 2, Strings.Mid(Str(a(0)), CInt(Num(a(1))), CInt(Num(a(2)))), Strings.Mid(Str(a(0)), CInt(Num(a(1)))))
+            Case "LEN" : Return CLng(Str(a(0)).Length)
+            Case "UCASE" : Return Str(a(0)).ToUpper()
+            Case "LCASE" : Return Str(a(0)).ToLower()
+            Case "INSTR"
+                If a.Length > 2 Then
+                    If IsNullValue(a(1)) OrElse IsNullValue(a(2)) Then Return DBNull.Value
+                    Return CLng(Strings.InStr(CInt(Num(a(0))), Str(a(1)), Str(a(2)), CompareMethod.Text))
+                End If
+                If IsNullValue(a(1)) Then Return DBNull.Value
+                Return CLng(Strings.InStr(Str(a(0)), Str(a(1)), CompareMethod.Text))
+            Case "STRCOMP"
+                If IsNullValue(a(1)) Then Return DBNull.Value
+                Return CLng(Strings.StrComp(Str(a(0)), Str(a(1)), If(a.Length > 2 AndAlso Num(a(2)) = 0, CompareMethod.Binary, CompareMethod.Text)))
+            Case "CHR" : Return Strings.ChrW(CInt(Num(a(0)))).ToString()
+            Case "ASC" : Return CLng(Strings.AscW(Str(a(0))))
+            Case "SPACE" : Return Strings.Space(CInt(Num(a(0))))
+            Case "VAL" : Return Conversion.Val(Str(a(0)))
+            Case "STR" : Return If(Num(a(0)) >= 0, " ", "") & Str(a(0))
+            Case "CSTR" : Return Str(a(0))
+            Case "CINT", "CLNG" : Return CLng(Math.Round(Num(a(0)), MidpointRounding.ToEven))
+            Case "CDBL", "CCUR", "CSNG" : Return Num(a(0))
+            Case "CBOOL" : Return If(Truth(a(0)), -1L, 0L)
+            Case "INT" : Return Math.Floor(Num(a(0)))
+            Case "FIX" : Return Math.Truncate(Num(a(0)))
+            Case "SGN" : Return CLng(Math.Sign(Num(a(0))))
+        End Select
+        Throw New ArgumentException("Undefined function '" & name & "' in expression.")
+    End Function
+End Module
+
+''' <summary>The one SQLite function behind every Access function: acc('NAME', args...).</summary>
+<SqliteFunction(Name:="acc", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+Friend Class AccessFunction
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(ByVal args As Object()) As Object
+        Dim rest(args.Length - 2) As Object
+        Array.Copy(args, 1, rest, 0, rest.Length)
+        Return AccessSql.Invoke(CStr(args(0)), rest)
+    End Function
+End Class

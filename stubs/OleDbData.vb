@@ -1,0 +1,373 @@
+' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
+' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
+' (kept as '{...}' text) come back as Guid, as they do from Access.
+Imports System.Data.Common
+
+Public Class OleDbDataReader
+    Inherits DbDataReader
+
+    Private ReadOnly _inner As DbDataReader
+    Private ReadOnly _guid As Boolean()
+
+    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
+        _inner = inner
+        ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
+        If jet Then
+            For i = 0 To inner.FieldCount - 1
+                Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
+                _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
+            Next
+        End If
+    End Sub
+
+    Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
+        Dim v As Object = _inner.GetValue(ordinal)
+        If _guid(ordinal) Then
+            If TypeOf v Is String Then Return New Guid(CStr(v))
+            If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
+        End If
+        Return v
+    End Function
+
+    Public Overrides Function GetValues(ByVal values As Object()) As Integer
+        Dim n = Math.Min(values.Length, FieldCount)
+        For i = 0 To n - 1 : values(i) = GetValue(i) : Next
+        Return n
+    End Function
+
+    Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
+        If _guid(ordinal) Then Return GetType(Guid)
+        Return _inner.GetFieldType(ordinal)
+    End Function
+
+    Public Overrides Function GetSchemaTable() As DataTable
+        Dim t = _inner.GetSchemaTable()
+        If t IsNot Nothing Then
+            For Each row As DataRow In t.Rows
+                Dim i = CInt(row("ColumnOrdinal"))
+                If _guid(i) Then row("DataType") = GetType(Guid)
+            Next
+        End If
+        Return t
+    End Function
+
+    Public Overrides Function GetGuid(ByVal ordinal As Integer) As Guid
+        Return CType(GetValue(ordinal), Guid)
+    End Function
+
+    Default Public Overrides ReadOnly Property Item(ByVal ordinal As Integer) As Object
+        Get
+            Return GetValue(ordinal)
+        End Get
+    End Property
+
+    Default Public Overrides ReadOnly Property Item(ByVal name As String) As Object
+        Get
+            Return GetValue(GetOrdinal(name))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Depth As Integer
+        Get
+            Return _inner.Depth
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldCount As Integer
+        Get
+            Return _inner.FieldCount
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property HasRows As Boolean
+        Get
+            Return _inner.HasRows
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property IsClosed As Boolean
+        Get
+            Return _inner.IsClosed
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property RecordsAffected As Integer
+        Get
+            Return _inner.RecordsAffected
+        End Get
+    End Property
+
+    Public Overrides Sub Close()
+        _inner.Close()
+    End Sub
+
+    Public Overrides Function Read() As Boolean
+        Return _inner.Read()
+    End Function
+
+    Public Overrides Function NextResult() As Boolean
+        Return _inner.NextResult()
+    End Function
+
+    Public Overrides Function GetBoolean(ByVal ordinal As Integer) As Boolean
+        Return Convert.ToBoolean(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetByte(ByVal ordinal As Integer) As Byte
+        Return Convert.ToByte(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetBytes(ByVal ordinal As Integer, ByVal dataOffset As Long, ByVal buffer As Byte(), ByVal bufferOffset As Integer, ByVal length As Integer) As Long
+        Return _inner.GetBytes(ordinal, dataOffset, buffer, bufferOffset, length)
+    End Function
+
+    Public Overrides Function GetChar(ByVal ordinal As Integer) As Char
+        Return Convert.ToChar(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetChars(ByVal ordinal As Integer, ByVal dataOffset As Long, ByVal buffer As Char(), ByVal bufferOffset As Integer, ByVal length As Integer) As Long
+        Return _inner.GetChars(ordinal, dataOffset, buffer, bufferOffset, length)
+    End Function
+
+    Public Overrides Function GetDataTypeName(ByVal ordinal As Integer) As String
+        Return _inner.GetDataTypeName(ordinal)
+    End Function
+
+    Public Overrides Function GetDateTime(ByVal ordinal As Integer) As Date
+        Return Convert.ToDateTime(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetDecimal(ByVal ordinal As Integer) As Decimal
+        Return Convert.ToDecimal(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetDouble(ByVal ordinal As Integer) As Double
+        Return Convert.ToDouble(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetFloat(ByVal ordinal As Integer) As Single
+        Return Convert.ToSingle(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetInt16(ByVal ordinal As Integer) As Short
+        Return Convert.ToInt16(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetInt32(ByVal ordinal As Integer) As Integer
+        Return Convert.ToInt32(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetInt64(ByVal ordinal As Integer) As Long
+        Return Convert.ToInt64(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function GetName(ByVal ordinal As Integer) As String
+        Return _inner.GetName(ordinal)
+    End Function
+
+    Public Overrides Function GetOrdinal(ByVal name As String) As Integer
+        Return _inner.GetOrdinal(name)
+    End Function
+
+    Public Overrides Function GetString(ByVal ordinal As Integer) As String
+        Return Convert.ToString(GetValue(ordinal))
+    End Function
+
+    Public Overrides Function IsDBNull(ByVal ordinal As Integer) As Boolean
+        Return _inner.IsDBNull(ordinal)
+    End Function
+
+    Public Overrides Function GetEnumerator() As IEnumerator
+        Return New DbEnumerator(Me)
+    End Function
+End Class
+
+Public Class OleDbRowUpdatingEventArgs
+    Inherits RowUpdatingEventArgs
+    Public Sub New(ByVal row As DataRow, ByVal command As IDbCommand, ByVal statementType As StatementType, ByVal tableMapping As DataTableMapping)
+        MyBase.New(row, command, statementType, tableMapping)
+    End Sub
+End Class
+
+Public Class OleDbRowUpdatedEventArgs
+    Inherits RowUpdatedEventArgs
+    Public Sub New(ByVal row As DataRow, ByVal command As IDbCommand, ByVal statementType As StatementType, ByVal tableMapping As DataTableMapping)
+        MyBase.New(row, command, statementType, tableMapping)
+    End Sub
+End Class
+
+Public Class OleDbDataAdapter
+    Inherits DbDataAdapter
+    Implements IDbDataAdapter
+
+    Private _select, _insert, _update, _delete As OleDbCommand
+
+    Public Event RowUpdating(ByVal sender As Object, ByVal e As OleDbRowUpdatingEventArgs)
+    Public Event RowUpdated(ByVal sender As Object, ByVal e As OleDbRowUpdatedEventArgs)
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal selectCommand As OleDbCommand)
+        _select = selectCommand
+    End Sub
+
+    Public Sub New(ByVal selectCommandText As String, ByVal selectConnection As OleDbConnection)
+        _select = New OleDbCommand(selectCommandText, selectConnection)
+    End Sub
+
+    Public Sub New(ByVal selectCommandText As String, ByVal selectConnectionString As String)
+        _select = New OleDbCommand(selectCommandText, New OleDbConnection(selectConnectionString))
+    End Sub
+
+    Public Shadows Property SelectCommand As OleDbCommand
+        Get
+            Return _select
+        End Get
+        Set(ByVal value As OleDbCommand)
+            _select = value
+        End Set
+    End Property
+
+    Public Shadows Property InsertCommand As OleDbCommand
+        Get
+            Return _insert
+        End Get
+        Set(ByVal value As OleDbCommand)
+            _insert = value
+        End Set
+    End Property
+
+    Public Shadows Property UpdateCommand As OleDbCommand
+        Get
+            Return _update
+        End Get
+        Set(ByVal value As OleDbCommand)
+            _update = value
+        End Set
+    End Property
+
+    Public Shadows Property DeleteCommand As OleDbCommand
+        Get
+            Return _delete
+        End Get
+        Set(ByVal value As OleDbCommand)
+            _delete = value
+        End Set
+    End Property
+
+    Private Property IDbSelect As IDbCommand Implements IDbDataAdapter.SelectCommand
+        Get
+            Return _select
+        End Get
+        Set(ByVal value As IDbCommand)
+            _select = CType(value, OleDbCommand)
+        End Set
+    End Property
+
+    Private Property IDbInsert As IDbCommand Implements IDbDataAdapter.InsertCommand
+        Get
+            Return _insert
+        End Get
+        Set(ByVal value As IDbCommand)
+            _insert = CType(value, OleDbCommand)
+        End Set
+    End Property
+
+    Private Property IDbUpdate As IDbCommand Implements IDbDataAdapter.UpdateCommand
+        Get
+            Return _update
+        End Get
+        Set(ByVal value As IDbCommand)
+            _update = CType(value, OleDbCommand)
+        End Set
+    End Property
+
+    Private Property IDbDelete As IDbCommand Implements IDbDataAdapter.DeleteCommand
+        Get
+            Return _delete
+        End Get
+        Set(ByVal value As IDbCommand)
+            _delete = CType(value, OleDbCommand)
+        End Set
+    End Property
+
+    Protected Overrides Function CreateRowUpdatingEvent(ByVal dataRow As DataRow, ByVal command As IDbCommand, ByVal statementType As StatementType, ByVal tableMapping As DataTableMapping) As RowUpdatingEventArgs
+        Return New OleDbRowUpdatingEventArgs(dataRow, command, statementType, tableMapping)
+    End Function
+
+    Protected Overrides Function CreateRowUpdatedEvent(ByVal dataRow As DataRow, ByVal command As IDbCommand, ByVal statementType As StatementType, ByVal tableMapping As DataTableMapping) As RowUpdatedEventArgs
+        Return New OleDbRowUpdatedEventArgs(dataRow, command, statementType, tableMapping)
+    End Function
+
+    Protected Overrides Sub OnRowUpdating(ByVal value As RowUpdatingEventArgs)
+        RaiseEvent RowUpdating(Me, CType(value, OleDbRowUpdatingEventArgs))
+    End Sub
+
+    Protected Overrides Sub OnRowUpdated(ByVal value As RowUpdatedEventArgs)
+        RaiseEvent RowUpdated(Me, CType(value, OleDbRowUpdatedEventArgs))
+    End Sub
+End Class
+
+Public Class OleDbCommandBuilder
+    Inherits DbCommandBuilder
+
+    Public Sub New()
+        QuotePrefix = "["
+        QuoteSuffix = "]"
+    End Sub
+
+    Public Sub New(ByVal adapter As OleDbDataAdapter)
+        Me.New()
+        DataAdapter = adapter
+    End Sub
+
+    Public Shadows Property DataAdapter As OleDbDataAdapter
+        Get
+            Return CType(MyBase.DataAdapter, OleDbDataAdapter)
+        End Get
+        Set(ByVal value As OleDbDataAdapter)
+            MyBase.DataAdapter = value
+        End Set
+    End Property
+
+    Public Shadows Function GetInsertCommand() As OleDbCommand
+        Return CType(MyBase.GetInsertCommand(), OleDbCommand)
+    End Function
+
+    Public Shadows Function GetUpdateCommand() As OleDbCommand
+        Return CType(MyBase.GetUpdateCommand(), OleDbCommand)
+    End Function
+
+    Public Shadows Function GetDeleteCommand() As OleDbCommand
+        Return CType(MyBase.GetDeleteCommand(), OleDbCommand)
+    End Function
+
+    Protected Overrides Sub ApplyParameterInfo(ByVal parameter As DbParameter, ByVal datarow As DataRow, ByVal statementType As StatementType, ByVal whereClause As Boolean)
+    End Sub
+
+    Protected Overrides Function GetParameterName(ByVal parameterOrdinal As Integer) As String
+        Return "p" & parameterOrdinal
+    End Function
+
+    Protected Overrides Function GetParameterName(ByVal parameterName As String) As String
+        Return parameterName
+    End Function
+
+    Protected Overrides Function GetParameterPlaceholder(ByVal parameterOrdinal As Integer) As String
+        Return "?"
+    End Function
+
+    Protected Overrides Sub SetRowUpdatingHandler(ByVal adapter As DbDataAdapter)
+        Dim a = CType(adapter, OleDbDataAdapter)
+        If adapter Is MyBase.DataAdapter Then
+            RemoveHandler a.RowUpdating, AddressOf OnRowUpdating
+        Else
+            AddHandler a.RowUpdating, AddressOf OnRowUpdating
+        End If
+    End Sub
+
+    Private Sub OnRowUpdating(ByVal sender As Object, ByVal e As OleDbRowUpdatingEventArgs)
+        RowUpdatingHandler(e)
+    End Sub
+End Class
