@@ -1292,17 +1292,17 @@ Public Class ActivityCodes
             'validate other fields
             If Not (objCustomUIActivity.ValidateOtherFieldsForTypes(Me.Page)) Then Exit Sub
 
-            Dim MyDataAdapter As OleDb.OleDbDataAdapter
+            Dim MyDataAdapter As OleDbDataAdapter
             Dim Mydatatable As New DataTable
             Dim MyRow As DataRow
-            Dim MycommandBuilder As OleDb.OleDbCommandBuilder
+            Dim MycommandBuilder As OleDbCommandBuilder
             Dim strCodeSub As String = String.Empty
 
             ' WHERE 1 = 2 returns no rows but fills the table with the Activity columns.
             ' OleDbCommandBuilder needs those columns to generate the INSERT that Update runs.
             SQLStr = "SELECT * FROM Activity WHERE 1 = 2 ;" ' Issue 1202
-            MyDataAdapter = New OleDb.OleDbDataAdapter(SQLStr, Session("cnGlobal"))
-            MycommandBuilder = New OleDb.OleDbCommandBuilder(MyDataAdapter)
+            MyDataAdapter = New OleDbDataAdapter(SQLStr, Session("cnGlobal"))
+            MycommandBuilder = New OleDbCommandBuilder(MyDataAdapter)
             MyDataAdapter.Fill(Mydatatable)
 
             ' Issue 1202
@@ -1691,9 +1691,9 @@ Public Class ActivityCodes
 
 #Region "Find Rows From Table"
 
-    Public Function ff_findRows(ByRef pcnGlobal As OleDb.OleDbConnection, ByVal SQL As String) As System.Data.DataTable
+    Public Function ff_findRows(ByRef pcnGlobal As OleDbConnection, ByVal SQL As String) As System.Data.DataTable
         Dim dt As New DataTable
-        Dim dp As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter(SQL, pcnGlobal)
+        Dim dp As OleDbDataAdapter = New OleDbDataAdapter(SQL, pcnGlobal)
         dp.Fill(dt)
         ' Fill opens the connection if it is closed and returns it to its previous state.
         Return dt

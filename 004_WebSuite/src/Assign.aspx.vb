@@ -33,10 +33,10 @@ Partial Public Class Project_Assign
             fp_GetAssignsOwnSecurity()
             Session("ScheduleID") = ""
             Session("fs_AssignFSWhere") = ""
-            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
+            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
             ' This is the per-user saved sort, stored by SortCommand as, for example, "ProjectName
             ' DESC", which gives "ORDER BY ProjectName DESC". It defaults to projectID.
-            Session("fs_AssignFSOrderBy") = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AssgnFS_GRID_SORTFLD", "projectID", True, Session("gs_UserID").ToUpper)
+            Session("fs_AssignFSOrderBy") = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "AssgnFS_GRID_SORTFLD", "projectID", True, Session("gs_UserID").ToUpper)
             fp_FillViewByCombo()
             fp_FillAjax()
             fp_ImpementCutombels()
@@ -79,7 +79,7 @@ Partial Public Class Project_Assign
         Next
 
         If Session.Item("gb_SecurityOn") = True Then
-            Dim szSecurity As String = gf_GetSecuritySettings(16, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+            Dim szSecurity As String = gf_GetSecuritySettings(16, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
             szSecurity = szSecurity.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
             If Left(szSecurity, 1) = "|" Then
                 szSecurity = Mid(szSecurity, 2, szSecurity.Length - 2)
@@ -198,13 +198,13 @@ Partial Public Class Project_Assign
             Session("ViewBy") = cmbViewBy.SelectedItem
             Select Case cmbViewBy.SelectedIndex
                 Case 0
-                    fp_Build_ddTables("FeeSchedule", True, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    fp_Build_ddTables("FeeSchedule", True, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
                 Case 1
-                    fp_Build_ddTables("FeeScheduleExp", True, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    fp_Build_ddTables("FeeScheduleExp", True, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
                 Case 2
-                    fp_Build_ddTables("Budget", False, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    fp_Build_ddTables("Budget", False, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
                 Case 3
-                    fp_Build_ddTables("BudgetEst", False, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    fp_Build_ddTables("BudgetEst", False, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
             End Select
         Catch ex As Exception
         End Try
@@ -223,7 +223,7 @@ Partial Public Class Project_Assign
 
         '    Filling CG Filters Global Table
 
-        Session("CGs") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strGlobalCGOpts, True)
+        Session("CGs") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strGlobalCGOpts, True)
 
         If UCase(Session("gs_DataProvider")) = "SQL" Then
             strGlobalCGOpts = "SELECT  PGID + ' |. ' + coalesce(PGNAME,'') + ' |. ' + (CASE WHEN ProjectGroup.IsInActive= '-1' THEN '-1' ELSE '0' END) AS ID, PGNAME AS NAME from ProjectGroup WHERE ProjectGroup.IsInActive <> -1 ;"
@@ -235,7 +235,7 @@ Partial Public Class Project_Assign
 
         '    Filling PG Filters Global Table
 
-        Session("PGs") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strGlobalCGOpts, True)
+        Session("PGs") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strGlobalCGOpts, True)
 
     End Sub
     Sub fp_Set_Grid()
@@ -288,7 +288,7 @@ Partial Public Class Project_Assign
             gridAssignFS.CurrentPageIndex = e.NewPageIndex
             ' Reuses the SQL saved by the last populate or sort, so paging keeps the current
             ' filters and order.
-            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("fs_AssignFS_SQL"), e.NewPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
+            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_AssignFS_SQL"), e.NewPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
             fp_UpdateDtableFields(dt)
         Catch ex As Exception
         End Try
@@ -333,10 +333,10 @@ Partial Public Class Project_Assign
             Session("fs_projOrderBy") = " ORDER BY " & SortBy
             Session("dvSortFld") = SortBy
             Session("fs_AssignFS_SQL") = Session("fs_AssignFSSelect") & Session("fs_AssignFSWhere") & Session("fs_projOrderBy") & ";"
-            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("fs_AssignFS_SQL"), gridAssignFS.CurrentPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
+            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_AssignFS_SQL"), gridAssignFS.CurrentPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
             Session("fs_AssignFSLastSortField") = e.SortExpression.ToString()
             gridAssignFS.SelectedIndex = -1
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AssgnFS_GRID_SORTFLD", SortBy, True, Session("gs_UserID").ToUpper)
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "AssgnFS_GRID_SORTFLD", SortBy, True, Session("gs_UserID").ToUpper)
             fp_UpdateDtableFields(dt)
 
 
@@ -386,7 +386,7 @@ Partial Public Class Project_Assign
 
                 ' IIf evaluates both arguments, so the setting is read from the database even when
                 ' dvSortFld is already set.
-                Session("dvSortFld") = IIf(IsNothing(Session("dvSortFld")) = True, gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AssgnFS_GRID_SORTFLD", "projectID", True, Session("gs_UserID").ToUpper), Session("dvSortFld"))
+                Session("dvSortFld") = IIf(IsNothing(Session("dvSortFld")) = True, gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "AssgnFS_GRID_SORTFLD", "projectID", True, Session("gs_UserID").ToUpper), Session("dvSortFld"))
                 ' A bare field name gets DESC appended, so the default "projectID" becomes
                 ' "projectID DESC". A value like "Assign DESC" keeps its direction.
                 If Session("dvSortFld").ToString().Split(" ").Length > 1 Then
@@ -562,7 +562,7 @@ Partial Public Class Project_Assign
             ' The page count comes from all Active projects, whatever the view type or filters.
             ' iRowCount is at least 1, so an empty table still gives one page and the grid is
             ' always enabled below.
-            TR = CInt(gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project where ProjectStatus = 'Active'", CType(Session("cnGlobal"), OleDb.OleDbConnection), "Double"))
+            TR = CInt(gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project where ProjectStatus = 'Active'", CType(Session("cnGlobal"), OleDbConnection), "Double"))
             If TR > 0 Then iRowCount = TR Else iRowCount = 1
 
             gridAssignFS.VirtualItemCount = iRowCount
@@ -640,7 +640,7 @@ Partial Public Class Project_Assign
                     strOrderBy = "  ORDER BY Project.projectID ASC"
                 End If
                 Session("fs_AssignFS_SQL") = sqlCmd & " " & strOrderBy & ";"
-                dtTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("fs_AssignFS_SQL"), PageNumber, ddRows.SelectedValue, Session("MaximumRecords"), False)
+                dtTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_AssignFS_SQL"), PageNumber, ddRows.SelectedValue, Session("MaximumRecords"), False)
                 fp_UpdateDtableFields(dtTable)
             Catch ex As Exception
             Finally
@@ -837,7 +837,7 @@ Partial Public Class Project_Assign
 
     End Sub
 
-    Private Sub fp_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String, ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDb.OleDbConnection)
+    Private Sub fp_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String, ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDbConnection)
         Dim sSQLQuery As String = String.Empty
         Dim t As New DataTable
         Try
@@ -996,7 +996,7 @@ Partial Public Class Project_Assign
 
         ' With security off, every flag stays 1 and all actions are allowed.
         If Session.Item("gb_SecurityOn") = True Then
-            Dim szSecurity As String = gf_GetSecuritySettings(52, Session("gs_UserID").ToString(), CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+            Dim szSecurity As String = gf_GetSecuritySettings(52, Session("gs_UserID").ToString(), CType(Session("cnGlobal"), OleDbConnection), True, False)
             ' An empty slot between pipes counts as allowed. Replace does not overlap matches, so
             ' one pass turns "|||" into "|1||", and the next pass completes it to "|1|1|".
             szSecurity = szSecurity.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")

@@ -80,10 +80,10 @@ Public Class AutoComplete
     End Sub
     Private Sub fp_GetLastUserInfo()
         Try
-            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
-            ViewState("SQLOrderBy") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AUTOCOMP_GRID_ORDERBY", "ACompID ASC", True, Session("gs_UserID").ToUpper())
-            ViewState("LastSortedField") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AUTOCOMP_GRID_SORTFLD", "ACompID", True, Session("gs_UserID").ToUpper())
-            ViewState("LastSortOrder") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AUTOCOMP_GRID_SORTORDER", "ASC", True, Session("gs_UserID").ToUpper())
+            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
+            ViewState("SQLOrderBy") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "AUTOCOMP_GRID_ORDERBY", "ACompID ASC", True, Session("gs_UserID").ToUpper())
+            ViewState("LastSortedField") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "AUTOCOMP_GRID_SORTFLD", "ACompID", True, Session("gs_UserID").ToUpper())
+            ViewState("LastSortOrder") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "AUTOCOMP_GRID_SORTORDER", "ASC", True, Session("gs_UserID").ToUpper())
         Catch ex As Exception
 
         End Try
@@ -92,9 +92,9 @@ Public Class AutoComplete
 
     Private Sub fp_SaveDisplaySettings()
         Try
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AUTOCOMP_GRID_ORDERBY", Me.ViewState("SQLOrderBy"), True, Session("gs_UserID").ToUpper())
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AUTOCOMP_GRID_SORTFLD", Me.ViewState("LastSortedField"), True, Session("gs_UserID").ToUpper())
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "AUTOCOMP_GRID_SORTORDER", Me.ViewState("LastSortOrder"), True, Session("gs_UserID").ToUpper())
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "AUTOCOMP_GRID_ORDERBY", Me.ViewState("SQLOrderBy"), True, Session("gs_UserID").ToUpper())
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "AUTOCOMP_GRID_SORTFLD", Me.ViewState("LastSortedField"), True, Session("gs_UserID").ToUpper())
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "AUTOCOMP_GRID_SORTORDER", Me.ViewState("LastSortOrder"), True, Session("gs_UserID").ToUpper())
         Catch ex As Exception
             Throw ex
         End Try
@@ -120,7 +120,7 @@ Public Class AutoComplete
             Next
 
             If Session("gb_SecurityOn") = True And UID.ToUpper() <> "SUPERVISOR" Then
-                s_SecStr = gf_GetSecuritySettings(ICopyRights.AutoComplete, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+                s_SecStr = gf_GetSecuritySettings(ICopyRights.AutoComplete, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
                 s_SecStr = s_SecStr.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
                 If Left(s_SecStr, 1) = "|" Then
@@ -196,7 +196,7 @@ Public Class AutoComplete
             End If
 
             strSQLQueryCountString = "SELECT COUNT(*) FROM AutoComplete;"
-            strRecordCount = gf_ExecuteQueryScalar(strSQLQueryCountString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            strRecordCount = gf_ExecuteQueryScalar(strSQLQueryCountString, CType(Session("cnGlobal"), OleDbConnection))
 
             If String.IsNullOrEmpty(strRecordCount) Then strRecordCount = 1
             gridAutoComp.VirtualItemCount = CInt(strRecordCount)
@@ -205,9 +205,9 @@ Public Class AutoComplete
 
             'Set the datagrid datasource
             If Not Page.IsPostBack Then
-                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQueryString, PageNumber, CShort(ddRows.SelectedValue), fs_MaxRecords, True)
+                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQueryString, PageNumber, CShort(ddRows.SelectedValue), fs_MaxRecords, True)
             Else
-                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQueryString, PageNumber, CShort(ddRows.SelectedValue), fs_MaxRecords, False)
+                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQueryString, PageNumber, CShort(ddRows.SelectedValue), fs_MaxRecords, False)
             End If
 
             dv = dt.DefaultView
@@ -219,7 +219,7 @@ Public Class AutoComplete
             End If
             If dv.Count = 0 AndAlso (gridAutoComp.CurrentPageIndex <= gridAutoComp.PageCount) And (gridAutoComp.CurrentPageIndex > 0) Then
                 gridAutoComp.CurrentPageIndex = gridAutoComp.CurrentPageIndex - 1
-                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQueryString, gridAutoComp.CurrentPageIndex, CShort(ddRows.SelectedValue), fs_MaxRecords, True)
+                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQueryString, gridAutoComp.CurrentPageIndex, CShort(ddRows.SelectedValue), fs_MaxRecords, True)
                 gridAutoComp.DataSource = dt
                 gridAutoComp.DataBind()
             End If
@@ -322,13 +322,13 @@ Public Class AutoComplete
                 strSQLQueryString = "SELECT * FROM AutoComplete WHERE EmployeeID='" & fp_SqlText(Session("gs_UserID").ToString.ToUpper()) & "' OR IsShared <> 0 ORDER BY " & ViewState("SQLOrderBy") & ";"
             End If
 
-            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQueryString, CShort(gridAutoComp.CurrentPageIndex), CShort(ddRows.SelectedValue), CInt(Session("MaximumRecords")), False)
+            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQueryString, CShort(gridAutoComp.CurrentPageIndex), CShort(ddRows.SelectedValue), CInt(Session("MaximumRecords")), False)
 
             If dt.Rows.Count = 0 Then
                 strSQLQueryString = "SELECT * FROM AutoComplete ORDER BY " & ViewState("SQLOrderBy") & ";"
                 dt = Nothing
 
-                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), CType(Session("fs_CliesSQL"), String), CShort(gridAutoComp.CurrentPageIndex), CShort(ddRows.SelectedValue), CInt(Session("MaximumRecords")), False)
+                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), CType(Session("fs_CliesSQL"), String), CShort(gridAutoComp.CurrentPageIndex), CShort(ddRows.SelectedValue), CInt(Session("MaximumRecords")), False)
             End If
 
             BindGrid(gridAutoComp, dt)
@@ -445,7 +445,7 @@ Public Class AutoComplete
                     If Session("gs_UserID").ToString.ToUpper() = "SUPERVISOR" Then
                         strSQLQuery = "DELETE FROM AutoComplete WHERE EmployeeID='" & fp_SqlText(s_selectedEmployeeID.ToString.ToUpper()) + "' AND ACompID='" & fp_SqlText(s_selectedAutoComID) & "';"
 
-                        If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQuery) > 0 Then
+                        If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQLQuery) > 0 Then
                             iRecordsAffected = -1
                             'Write to Event Log File 
                             Call WriteToEventLogFile(Session("gs_UserID").ToString(), "Auto Complete", "Delete", s_selectedAutoComID)
@@ -459,7 +459,7 @@ Public Class AutoComplete
                             If Session("AllowAutocomplete_delete") Then
                                 strSQLQuery = "DELETE FROM AutoComplete WHERE EmployeeID='" & fp_SqlText(s_selectedEmployeeID.ToString.ToUpper()) + "' AND ACompID='" & fp_SqlText(s_selectedAutoComID) & "';"
 
-                                If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQuery) > 0 Then
+                                If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQLQuery) > 0 Then
                                     iRecordsAffected = -1
                                     'Write to Event Log File 
                                     Call WriteToEventLogFile(Session("gs_UserID").ToString(), "Auto Complete", "Delete", s_selectedAutoComID)
@@ -471,7 +471,7 @@ Public Class AutoComplete
                         ElseIf Session("AllowAutocomplete_delete") And Session("AllowAutocomplete_deleteshared") Then
                             strSQLQuery = "DELETE FROM AutoComplete WHERE EmployeeID='" & fp_SqlText(s_selectedEmployeeID.ToString.ToUpper()) + "' AND ACompID='" & fp_SqlText(s_selectedAutoComID) & "';"
 
-                            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQuery) > 0 Then
+                            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQLQuery) > 0 Then
                                 iRecordsAffected = -1
                                 'Write to Event Log File 
                                 Call WriteToEventLogFile(Session("gs_UserID").ToString(), "Auto Complete", "Delete", s_selectedAutoComID)
@@ -540,7 +540,7 @@ Public Class AutoComplete
                 gridAutoComp.CurrentPageIndex = 0
             End If
 
-            exportTabDataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQueryString, CShort(gridAutoComp.CurrentPageIndex), CShort(ddRows.SelectedValue), fs_MaxRecords, True)
+            exportTabDataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQueryString, CShort(gridAutoComp.CurrentPageIndex), CShort(ddRows.SelectedValue), fs_MaxRecords, True)
             currentContext.Response.Clear()
             For Each column As DataColumn In exportTabDataTable.Columns
                 currentContext.Response.Write(column.ColumnName + vbTab)
@@ -697,7 +697,7 @@ Public Class AutoComplete
         Try
             If (pIsExisting = True) Then
 
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), s_SQLstmt)
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), s_SQLstmt)
                 ff_Update = True
                 'Write to Event Log File 
                 Call WriteToEventLogFile(Session("gs_UserID").ToString(), "Auto Complete", "Modify", txtAutoCompID.Text.Trim())
@@ -707,7 +707,7 @@ Public Class AutoComplete
             End If
 
             'only new record:
-            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), s_SQLstmt) > 0 Then
+            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), s_SQLstmt) > 0 Then
 
                 pIsExisting = True
             End If
@@ -735,7 +735,7 @@ Public Class AutoComplete
     End Function
 
     Public Function fp_CheckForDupeID(ByVal pACompID As String, ByVal pEmpID As String) As Boolean
-        Dim ldt_table As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM AutoComplete WHERE ACompID='" & fp_SqlText(pACompID) & "' AND EmployeeID='" & fp_SqlText(pEmpID) & "';", True)
+        Dim ldt_table As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM AutoComplete WHERE ACompID='" & fp_SqlText(pACompID) & "' AND EmployeeID='" & fp_SqlText(pEmpID) & "';", True)
         ldt_table.CaseSensitive = True ' Making case sensitive 'REDMINE:1967
         Dim foundRows() As DataRow = ldt_table.Select("ACompID = '" + fp_SqlText(pACompID) + "'")
         If foundRows.Length > 0 Then

@@ -192,7 +192,7 @@ Partial Public Class Client_Edit
                   & "WHERE ClientID='" & Replace(CStr(Session("cClientID")), "'", "''") & "';"
 
             ' The count comes back as "Double" and is converted to Integer on assignment.
-            l_iCountTrans = gf_ExecuteQueryScalar(l_Sql, CType(Session("cnGlobal"), OleDb.OleDbConnection), "Double")
+            l_iCountTrans = gf_ExecuteQueryScalar(l_Sql, CType(Session("cnGlobal"), OleDbConnection), "Double")
 
             If l_iCountTrans > 0 Then
                 ff_CheckClientHistoryExist = True
@@ -406,7 +406,7 @@ Partial Public Class Client_Edit
             ' Single quotes in the client ID are doubled before the ID is placed inside the quoted
             ' SQL literal.
             l_i_Query = gf_ExecuteQueryScalar("SELECT Count(*) FROM Project " _
-            & "WHERE ClientID = '" & Replace(Trim(Session("cClientID")), "'", "''") & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection), "Double")
+            & "WHERE ClientID = '" & Replace(Trim(Session("cClientID")), "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection), "Double")
 
             ' Any project linked to this client blocks the delete. The alert wording comes from
             ' the custom client and project labels held in Session.
@@ -416,7 +416,7 @@ Partial Public Class Client_Edit
                 ' when the delete is refused.
                 Exit Sub
             Else
-                l_i_Deleted = gf_DeleteRecord(CStr(Session("cClientID")), "ClientID", "Client", CStr(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                l_i_Deleted = gf_DeleteRecord(CStr(Session("cClientID")), "ClientID", "Client", CStr(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
                 Try
                     ' The delete is logged whatever gf_DeleteRecord returned. A logging failure is
                     ' swallowed so it cannot skip the success message.

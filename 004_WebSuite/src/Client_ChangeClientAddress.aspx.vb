@@ -54,7 +54,7 @@ Public Class Client_ChangeClientAddress
             Dim ls_sql As String = ""
             ls_sql = "SELECT * FROM Client WHERE ClientID = '" & Replace(txtClientID.Text.Trim(), "'", "''") & "';"
 
-            rdClientRead = gf_ExecuteReader(ls_sql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            rdClientRead = gf_ExecuteReader(ls_sql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
             rdClientRead.Read()
             ddClientSalute.SelectedValue = rdClientRead.Item("ClientMainSalt").ToString
@@ -123,7 +123,7 @@ Public Class Client_ChangeClientAddress
             ls_sql &= " LastUpdated='" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "' WHERE ClientID='" & Replace(txtClientID.Text.Trim, "'", "''") & "';"
         End If
 
-        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_sql)
+        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_sql)
 
         WriteToEventLogFile(Session("gs_UserID").ToString(), "Client", "Modify", txtClientID.Text.Trim())
 
@@ -162,7 +162,7 @@ Public Class Client_ChangeClientAddress
              i_ReqObj & "&reqtextbxName=" & ls_ReqTxtBxName & "&flts=True" & _
              "&SkipEmployeeControl=" & lb_RDPermisison & "&ShowActiveClientsOnly=yes','divFullList','txtClientID')" & ";swapDivFullList('#txtClientID');")
 
-            Dim ldt_table As DataTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), ls_Sql, 1, 10, CInt(Session("MaximumRecords")), True)
+            Dim ldt_table As DataTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), ls_Sql, 1, 10, CInt(Session("MaximumRecords")), True)
             Session("ChangeClientAddressTableAjax") = ldt_table
         Catch ex As Exception
 

@@ -153,7 +153,7 @@ Partial Public Class Client_Edit
                 strSQL += "#" & dtmTo & "#;"
         End Select
 
-        rtnValue = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        rtnValue = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDbConnection))
         ' An empty string from the scalar query is taken as zero, as CDbl cannot convert "".
         If rtnValue = "" Then
             dw_TimeSpent = 0
@@ -195,7 +195,7 @@ Partial Public Class Client_Edit
         dw_ActualHours = 0
         Try
             Try
-                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 ' Flags are stored as 0 and -1, and a Boolean True also compares equal to -1 in
                 ' VB. Cost uses actual hours times cost rate. Billed and unbilled amounts use
                 ' TEHours times bill rate, raised by the three tax percents. Example: 10 hours at
@@ -308,7 +308,7 @@ Partial Public Class Client_Edit
             dw_ExpBillAmt = 0
 
             Try
-                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 ' ELXtra and ELBillable use the same 0/-1 convention. Cost is ELCost times units.
                 ' Billable and unbilled figures use ELChgAmt, the charge, with no unit multiplier.
                 While rtnDataReader.Read
@@ -415,7 +415,7 @@ Partial Public Class Client_Edit
             dw_NetAmtBilled = 0
             cur_TmpPreTaxBilled = 0
             Try
-                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 While rtnDataReader.Read
                     strInvNum = rtnDataReader.Item("TransactionInvNum") & ""
                     ' Rows with no invoice number, or with "0", add nothing to billed, pre-tax or
@@ -498,7 +498,7 @@ Partial Public Class Client_Edit
             End Select
 
             Try
-                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 While rtnDataReader.Read
                     If Not IsDBNull(rtnDataReader.Item("PayAmt")) Then
                         ' Every retainer payment with an amount counts toward dw_RetainerPaid,
@@ -544,7 +544,7 @@ Partial Public Class Client_Edit
             End Select
 
             Try
-                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                rtnDataReader = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 Dim dw_InvRetainerAmtApplied As Double 'Gross amount of Retainer Applied.
                 dw_InvRetainerAmtApplied = 0
 
@@ -588,7 +588,7 @@ Partial Public Class Client_Edit
             End Select
             ' Payments with PayMethod 'A' are summed as advances, and an empty result counts as
             ' zero. Advances are subtracted only in lblTotAmtBilled.
-            strTmpField = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            strTmpField = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDbConnection))
             If strTmpField = "" Then
                 strTmpField = "0"
             End If

@@ -11,7 +11,7 @@ Partial Public Class CollectionInvoices
     ''' Session("CollectionListTable"), the key the text boxes pass to GetItems. An unknown table
     ''' name returns Nothing and leaves the session entry as it was.
     ''' </summary>
-    Private Function ff_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String, ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDb.OleDbConnection) As DataTable
+    Private Function ff_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String, ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDbConnection) As DataTable
         Dim lsSQL As String = String.Empty
         Dim lsFilterList As String
         ff_Build_ddTables = New DataTable
@@ -200,7 +200,7 @@ Partial Public Class CollectionInvoices
             ' empty and the joint check is skipped.
             lsSql = "SELECT TransactionJointInv FROM TransactionTable WHERE (PayID IS NULL) AND (ProjectID = '" & Replace(pProjectID, "'", "''") & "') "
             lsSql = lsSql & "AND (TransactionInvNum = '" & Replace(pInvNum, "'", "''") & "');"
-            lsTransJointInv = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            lsTransJointInv = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
             ' The order sets precedence: joint, then manual, then the project's custom file, then
             ' the contract type. The first stage that applies returns.
@@ -209,7 +209,7 @@ Partial Public Class CollectionInvoices
                 ' empty and falls to the standard joint file.
                 lsSql = "SELECT ProjectJointInvFile FROM Project WHERE (ProjectJointInvType = 'Custom') AND "
                 lsSql = lsSql & "(ProjectID = '" & Replace(pProjectID, "'", "''") & "');"
-                lsInvFile = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                lsInvFile = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 If lsInvFile <> "" Then
                     Return lsInvFile
                 Else
@@ -219,14 +219,14 @@ Partial Public Class CollectionInvoices
 
             lsSql = "SELECT TransactionManInv FROM TransactionTable WHERE (PayID IS NULL) AND (ProjectID = '" & Replace(pProjectID, "'", "''") & "') "
             lsSql = lsSql & "AND (TransactionInvNum = '" & Replace(pInvNum, "'", "''") & "');"
-            lsTransManualInv = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            lsTransManualInv = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
             ' The -1 string is the stored true value of the flag. Any other value, including
             ' empty, means not manual.
             If lsTransManualInv = "-1" Then 'Manual Invoice Selected on PreInvoice Screen
                 lsSql = "SELECT ProjectMIFile FROM Project WHERE (ProjectMIType = 'Custom') AND "
                 lsSql = lsSql & "(ProjectID = '" & Replace(pProjectID, "'", "''") & "');"
-                lsInvFile = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                lsInvFile = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 If lsInvFile <> "" Then
                     Return lsInvFile
                 Else
@@ -236,13 +236,13 @@ Partial Public Class CollectionInvoices
 
             lsSql = "SELECT ProjectInvoiceFile FROM Project WHERE (ProjectInvoiceType = 'Custom') AND "
             lsSql = lsSql & "(ProjectID = '" & Replace(pProjectID, "'", "''") & "');"
-            lsTransCustomInv = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            lsTransCustomInv = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             If lsTransCustomInv <> "" Then
                 Return lsTransCustomInv
             End If
 
             lsSql = "SELECT ProjectConType FROM Project WHERE ProjectID = '" & Replace(pProjectID, "'", "''") & "';"
-            lsSProviderType = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            lsSProviderType = mdlGDataAccess.gf_ExecuteQueryScalar(lsSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             If lsSProviderType = "" Then
                 Return "Hourly Invoices\Hourly Invoice.rpc"
             End If
@@ -250,24 +250,24 @@ Partial Public Class CollectionInvoices
             ' Contract types are matched without regard to case.
             Select Case lsSProviderType.ToUpper
                 Case "FIXED"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_FIXEDINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_FIXEDINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
                 Case "HOURLY"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HOURLYINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_HOURLYINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
                 Case "HOURLY NOT TO EXCEED"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HNTEINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_HNTEINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
                 Case "MARKETING"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
                 Case "OVERHEAD"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_OVERHEADINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_OVERHEADINV", "Hourly Invoices\Hourly Invoice.rpc", False, "")
                 Case "PERCENTAGE"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_PERCENTAGEINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_PERCENTAGEINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
                 ' All three recurring types share the fixed invoice setting.
                 Case "RECURRING", "RECURRING WITH CAP", "RECURRING + EXPENSE"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_FIXEDINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_FIXEDINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
                 Case "RETAINER"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RNTEINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_RNTEINV", "Fixed Invoices\Fixed Invoice.rpc", False, "")
                 Case "COST + FIXED FEE", "COST + PERCENTAGE"
-                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_COSTPLUSINV", "Cost Plus Invoices\Cost Plus(by emp title).rpc", False, "")
+                    Return mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_COSTPLUSINV", "Cost Plus Invoices\Cost Plus(by emp title).rpc", False, "")
                 Case Else
                     ' An unrecognised contract type gets the account-summary variant. An empty
                     ' type gets the plain hourly file above instead.

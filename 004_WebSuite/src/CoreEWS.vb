@@ -100,7 +100,7 @@ Public Class CoreEWS
 
             ' Fetch the server timezone to be used for fetching the calendars
             Dim lsServerTimeZone As String
-            lsServerTimeZone = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_TIMEZONE", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsServerTimeZone = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_TIMEZONE", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
 
             For Each lApptMasterObject As Appointment In myAppointments
 
@@ -214,23 +214,23 @@ Public Class CoreEWS
 
 
         If IsFromGS Then
-            lsServerURL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_WEB_SERVICE_URL", "", False, "")
-            lsServerDomain = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_DOMAIN_NAME", "", False, "")
-            lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_VERSION", "", False, "")
-            lsServerEmailAddress = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_EMAIL_ACCOUNT", "", False, "")
-            lsServerUserName = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_LOGIN_ID", "", False, "")
-            lsServerPassword = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_EMAIL_PASSWORD", "", False, "")
+            lsServerURL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_WEB_SERVICE_URL", "", False, "")
+            lsServerDomain = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_DOMAIN_NAME", "", False, "")
+            lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_VERSION", "", False, "")
+            lsServerEmailAddress = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_EMAIL_ACCOUNT", "", False, "")
+            lsServerUserName = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_LOGIN_ID", "", False, "")
+            lsServerPassword = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_EMAIL_PASSWORD", "", False, "")
 
             If lsServerPassword <> "" Then
                 lsServerPassword = DoDecrypt(lsServerPassword)
             End If
         Else
-            lsServerURL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_URL", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
-            lsServerDomain = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_DOMAIN", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
-            lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_VERSION", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
-            lsServerEmailAddress = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_EMAIL_ADDRESS", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
-            lsServerUserName = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_LOGIN_ID", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
-            lsServerPassword = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_PASSWORD", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsServerURL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_URL", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsServerDomain = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_DOMAIN", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_VERSION", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsServerEmailAddress = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_EMAIL_ADDRESS", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsServerUserName = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_LOGIN_ID", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+            lsServerPassword = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_PASSWORD", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
 
             If lsServerPassword <> "" Then
                 lsServerPassword = DoDecrypt(lsServerPassword)
@@ -274,27 +274,27 @@ Public Class CoreEWS
     Private Shared Function GetExchangeCredentials(ByRef Email As String, ByRef UserName As String, ByRef Password As String, ByRef Domian As String, ByRef URL As String, ByRef ExchangeVersionUsed As Integer)
 
         ExchangeVersionUsed = GetExchangeVersionUsed()
-        UserName = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_LOGIN_ID", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
-        Password = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_PASSWORD", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+        UserName = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_LOGIN_ID", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+        Password = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_PASSWORD", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
         If Password = "" Then
-            Password = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_EMAIL_PASSWORD", "", False, "")
+            Password = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_EMAIL_PASSWORD", "", False, "")
         End If
         If Password <> "" Then
             Password = DoDecrypt(Password)
         End If
-        Domian = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_DOMAIN", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+        Domian = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_DOMAIN", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
         If Domian = "" Then
-            Domian = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_DOMAIN_NAME", "", False, "")
+            Domian = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_DOMAIN_NAME", "", False, "")
         End If
 
-        Email = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_EMAIL_ADDRESS", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+        Email = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_EMAIL_ADDRESS", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
         If Email = "" Then
-            Email = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_EMAIL_ACCOUNT", "", False, "")
+            Email = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_EMAIL_ACCOUNT", "", False, "")
         End If
 
-        URL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_URL", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+        URL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_URL", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
         If URL = "" Then
-            URL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_WEB_SERVICE_URL", "", False, "")
+            URL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_WEB_SERVICE_URL", "", False, "")
         End If
 
     End Function
@@ -306,10 +306,10 @@ Public Class CoreEWS
         'To get the Exchange version check in gs table and get what user has user
         Dim lsExchangeVersion As String = ""
 
-        lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "CALENDAR_SERVER_VERSION", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
+        lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "CALENDAR_SERVER_VERSION", "", True, HttpContext.Current.Session("gs_UserID").ToUpper)
 
         If lsExchangeVersion = "" Then
-            lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "EXCHANGE_VERSION", "", False, "")
+            lsExchangeVersion = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_VERSION", "", False, "")
         End If
 
         Select Case lsExchangeVersion

@@ -74,10 +74,10 @@ Public Class CustomLabel
     End Sub
 
     Private Sub fillCustomListCombo()
-        Dim objCon As OleDb.OleDbConnection
+        Dim objCon As OleDbConnection
         Dim objdRow As DataRow
         Dim objdTable As DataTable
-        objCon = CType(Session("cnGlobal"), OleDb.OleDbConnection)
+        objCon = CType(Session("cnGlobal"), OleDbConnection)
         objdTable = gf_GetDataTable2(objCon, "SELECT ListID, ListName FROM CustomddList", True)
         objdRow = Nothing
         objdRow = objdTable.NewRow()
@@ -110,7 +110,7 @@ Public Class CustomLabel
         cmbMask.DataSource = Nothing
         Try
             strQry = "SELECT DISTINCT cFieldMask FROM CustomLabel WHERE cFieldMask IS NOT Null AND cFieldMask <> ''"
-            objDr = gf_ExecuteReader(strQry, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            objDr = gf_ExecuteReader(strQry, CType(Session("cnGlobal"), OleDbConnection))
             While objDr.Read()
                 If Array.IndexOf(structPreDefinedMasks, objDr.Item("cFieldMask")) = -1 Then
                     iCount = iCount + 1
@@ -129,7 +129,7 @@ Public Class CustomLabel
     Private Sub getCustomLabelStatus()
         Try
             Dim sFieldName As String
-            Dim objDa As OleDb.OleDbDataAdapter
+            Dim objDa As OleDbDataAdapter
             Dim objdtCustomLabel As DataTable
             Dim iTableIndex As Integer
             Dim iNodeindex As Integer
@@ -144,7 +144,7 @@ Public Class CustomLabel
             Try
                 objdtCustomLabel = New DataTable
                 ssql = "SELECT cFieldCaption, cFieldMask, cFieldName, cFieldType, cTableName, CustomLabelID, FieldSize, UIType, ListID FROM CustomLabel"
-                objDa = New OleDb.OleDbDataAdapter(ssql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                objDa = New OleDbDataAdapter(ssql, CType(Session("cnGlobal"), OleDbConnection))
                 objDa.Fill(objdtCustomLabel)
                 tnRoot = trvCustomLabel.Nodes(0)
                 tnRoot.NavigateUrl = "javascript:clearControls(""Custom Label"",this)"
@@ -208,7 +208,7 @@ Public Class CustomLabel
             arrUserSecurity(iCount) = CByte("1")
         Next
 
-        sSql = gf_GetSecuritySettings(30, Session("gs_UserID"), CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+        sSql = gf_GetSecuritySettings(30, Session("gs_UserID"), CType(Session("cnGlobal"), OleDbConnection), True, False)
         sSql = sSql.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
         For iSecOn = 0 To Len(Trim(sSql)) - 1 Step 2
@@ -235,7 +235,7 @@ Public Class CustomLabel
     Private Function fp_saveCustomLabel() As Boolean
         Dim objCmd As OleDbCommandBuilder
         Dim dtable As DataTable
-        Dim dao As OleDb.OleDbDataAdapter
+        Dim dao As OleDbDataAdapter
         Dim sOprStatus As String
         Dim sSqlStmt As String
         Dim nosOfTableIndex As Integer
@@ -285,7 +285,7 @@ Public Class CustomLabel
         End If
 
         sSqlStmt = "SELECT * FROM CustomLabel;"
-        dao = New OleDb.OleDbDataAdapter(sSqlStmt, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+        dao = New OleDbDataAdapter(sSqlStmt, CType(Session("CnGlobal"), OleDbConnection))
         dtable = New DataTable
         objCmd = New OleDbCommandBuilder(dao)
         dao.Fill(dtable)
@@ -768,7 +768,7 @@ Public Class CustomLabel
                     sDeleteQry = "DELETE FROM CustomLabel WHERE cTableName='" & Replace(sTableName, "'", "''") & "'"
                     sFieldName = "ALL"
             End Select
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), sDeleteQry)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sDeleteQry)
             fp_updateCustomSession(sTableName.Trim, sFieldName.Trim, "")
             WriteToEventLogFile(Session("gs_UserID").ToString, "Settings", "Delete", "Custom Label")
         Catch

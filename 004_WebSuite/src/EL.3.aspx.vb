@@ -308,7 +308,7 @@ Partial Public Class EL1
                 ' Quotes are doubled before the invoice number and project ID go into the SQL
                 ' text. Only transactions with no PayID match.
                 Dim lsqueryTransId As String = "SELECT TransactionID FROM TransactionTable WHERE TransactionInvNum='" & Replace(Request.QueryString("InvoiceNo"), "'", "''") & "' AND ProjectID='" & Replace(txtEmpProj.Text.Trim(), "'", "''") & "' AND PayID IS NULL;"
-                Dim strTransId As String = mdlGDataAccess.gf_ExecuteQueryScalar(lsqueryTransId, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                Dim strTransId As String = mdlGDataAccess.gf_ExecuteQueryScalar(lsqueryTransId, CType(Session("cnGlobal"), OleDbConnection))
                 strTransId = "{" & strTransId & "}"
 
                 ls_SelFormula = "({ExpenseLog.TransactionID}='" & strTransId & "') "
@@ -503,9 +503,9 @@ Partial Public Class EL1
                     lsAccProjectId(i) = dgItem.Cells(2).Text
                     objExpense = Nothing
                     If Session("gs_DataProvider").ToString().ToUpper() = "JET" Then
-                        objExpense = New BQExpenseLog.ExpenseEntry(CType(Session("cnGlobal"), OleDb.OleDbConnection), BQExpenseLog.DataBaseType.MSAccess)
+                        objExpense = New BQExpenseLog.ExpenseEntry(CType(Session("cnGlobal"), OleDbConnection), BQExpenseLog.DataBaseType.MSAccess)
                     Else
-                        objExpense = New BQExpenseLog.ExpenseEntry(CType(Session("cnGlobal"), OleDb.OleDbConnection), BQExpenseLog.DataBaseType.SQL)
+                        objExpense = New BQExpenseLog.ExpenseEntry(CType(Session("cnGlobal"), OleDbConnection), BQExpenseLog.DataBaseType.SQL)
                     End If
                     objExpense.ELID = lsAccProjectId(i)
                     'Retrieve the properties value from the DB
@@ -546,7 +546,7 @@ Partial Public Class EL1
                             End If
                             ' The setting is read again for every entry that reaches this point,
                             ' with "0" passed as its default.
-                            objExpense.EvaluateTEBillableOnly = CBool(mdlGProc.gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_B_HOURS_ONLY", "0", False, ""))
+                            objExpense.EvaluateTEBillableOnly = CBool(mdlGProc.gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_B_HOURS_ONLY", "0", False, ""))
                             blnApproved = objExpense.UpdateExpenseEntry()
                             ' The workflow record and the notification are written only after the
                             ' update succeeds.
@@ -559,7 +559,7 @@ Partial Public Class EL1
                                 ' No notification is sent for an entry with no employee, or when
                                 ' no recipient list can be built.
                                 If objExpense.EmployeeID <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(larrUsers, objExpense.EmployeeID) Then
-                                    gf_SendNotification(Page, larrUsers, Session("gs_UserID"), "APPROVE EXPENSE", CType(Session("cnGlobal"), OleDb.OleDbConnection), "", Nothing)
+                                    gf_SendNotification(Page, larrUsers, Session("gs_UserID"), "APPROVE EXPENSE", CType(Session("cnGlobal"), OleDbConnection), "", Nothing)
                                 End If
                             End If
                         End If

@@ -84,7 +84,7 @@ Partial Public Class EL1
             & "INNER JOIN Project ON ExpenseLog.ProjectID = Project.ProjectID " _
             & "WHERE ExpenseLog.ELID={guid {" & sELID _
             & "}};"
-            dtTemp = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), False)
+            dtTemp = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), False)
         Else
             sSQL = "SELECT Project.ProjectName, " _
             & "ExpenseLog.CurrencyID AS CurrencyID, " _
@@ -95,7 +95,7 @@ Partial Public Class EL1
             & "INNER JOIN Project ON ExpenseLog.ProjectID = Project.ProjectID " _
             & "WHERE ExpenseLog.ELID='{" & sELID _
             & "}';"
-            dtTemp = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), False)
+            dtTemp = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), False)
         End If
         '-----------------------------------------------------------------------------------------------------
 

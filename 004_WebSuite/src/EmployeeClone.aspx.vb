@@ -57,7 +57,7 @@ Public Class EmployeeClone
         End If
 
         strSQL = strSQL & " FROM Employee WHERE IsSub <>-1  "
-        Session("EmpCloneData") = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, Session("MaximumRecords"), True)
+        Session("EmpCloneData") = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, Session("MaximumRecords"), True)
     End Sub
 
     Private Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -111,9 +111,9 @@ Public Class EmployeeClone
             sql = "SELECT Employee.* FROM Employee WHERE EmployeeID='" & Replace(NewEmpID, "'", "''") & "';"
 
             ' Create the data adapters and tables.
-            Dim da As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter(sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            Dim da As OleDbDataAdapter = New OleDbDataAdapter(sql, CType(Session("cnGlobal"), OleDbConnection))
             Dim dt As DataTable = New DataTable()
-            Dim cb As New OleDb.OleDbCommandBuilder(da)
+            Dim cb As New OleDbCommandBuilder(da)
             da.Fill(dt)
             Dim NewRow As DataRow = dt.NewRow
             NewRow.ItemArray = dt.Rows(0).ItemArray
@@ -138,7 +138,7 @@ Public Class EmployeeClone
             cb = Nothing
 
             NewRow = Nothing
-            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), Me.txtCloneID.Text.Trim(), "Employee", Session("gs_DataProvider"), "")
+            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Me.txtCloneID.Text.Trim(), "Employee", Session("gs_DataProvider"), "")
             '--------------------- Security Setup
             fp_SecuritySave(True, Me.txtCloneID.Text)
             Page.ClientScript.RegisterClientScriptBlock(GetType(EmployeeClone), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
@@ -271,7 +271,7 @@ Public Class EmployeeClone
                 Dim stgModuleSecurity As String = String.Empty
                 Dim strSetting As String = ""
                 Dim dt As New DataTable
-                Dim da As OleDb.OleDbDataAdapter = Nothing
+                Dim da As OleDbDataAdapter = Nothing
                 Dim lnCount As Integer
                 Dim lsSetting As String
                 Try
@@ -286,7 +286,7 @@ Public Class EmployeeClone
 
                     'To get Templates Setting for each for each module
                     stgUpdate = "SELECT ModuleID, Settings From EmpSecurityTemplate Where SettingName='" & Replace(stgSecurityMode, "'", "''") & "';"
-                    da = New OleDb.OleDbDataAdapter(stgUpdate, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    da = New OleDbDataAdapter(stgUpdate, CType(Session("cnGlobal"), OleDbConnection))
                     da.Fill(dt)
                     ' put security settings for each module from template into string to send to SecurityTable for updating
                     Dim strMsg As String = String.Empty

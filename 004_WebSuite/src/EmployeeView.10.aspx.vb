@@ -61,8 +61,8 @@ Partial Public Class Employee_EmployeeView
     '
     Private Sub fp_FillList()
 
-        Dim lcmd As OleDb.OleDbCommand
-        Dim ldr As OleDb.OleDbDataReader
+        Dim lcmd As OleDbCommand
+        Dim ldr As OleDbDataReader
         Dim ls_sql As String
         Dim ls_SQL1 As String
         Dim ls_Filters As String

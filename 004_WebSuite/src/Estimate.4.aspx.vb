@@ -26,7 +26,7 @@ Partial Public Class Estimate
                         "WHERE cTableName = 'Estimate'"
 
         Try
-            l_Reader = gf_ExecuteReader(l_str_Select, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            l_Reader = gf_ExecuteReader(l_str_Select, CType(Session("cnGlobal"), OleDbConnection))
 
             While (l_Reader.Read())
                 ' Matching is case-insensitive; field names other than OTHER1 to OTHER3 are
@@ -75,12 +75,12 @@ Partial Public Class Estimate
         ' VendorType is not 0, whatever its Status.
         lstr_sql = lstr_sql & " FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CStr(0) & ")))"
 
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
         ' This session entry gets the wider list above; EstVenEmpTableAJAX below gets only active
         ' employees.
         Session("EstEmployeeTableAJAX") = dt
 
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_SELECT, 1, 10, CInt(Session("MaximumRecords")), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_SELECT, 1, 10, CInt(Session("MaximumRecords")), True)
         Session("EstVenEmpTableAJAX") = dt
 
 
@@ -91,7 +91,7 @@ Partial Public Class Estimate
         Dim lstr_SQLstr_sql As String
 
         ' Read once per session; later calls reuse the cached value.
-        If Session("TURN_OFF_AUTOCOMPLETE") Is Nothing Then Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TURN_OFF_AUTOCOMPLETE", "0", True, CStr(Session("gs_UserID").ToUpper)))
+        If Session("TURN_OFF_AUTOCOMPLETE") Is Nothing Then Session("TURN_OFF_AUTOCOMPLETE") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "TURN_OFF_AUTOCOMPLETE", "0", True, CStr(Session("gs_UserID").ToUpper)))
 
 
         ' Compared as the string "False"; any other value leaves the estimate list unfilled.
@@ -117,7 +117,7 @@ Partial Public Class Estimate
             lstr_SQLstr_sql += " ON Activity.ActivityID = EC.ControlID "
         End If
         lstr_SQLstr_sql = lstr_SQLstr_sql & " WHERE IsInActive = 0 "
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_SQLstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_SQLstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
         Session("EstActTableAJAX") = dt
 
 
@@ -138,7 +138,7 @@ Partial Public Class Estimate
         lstr_SQLstr_sql = lstr_SQLstr_sql & " WHERE IsInActive = 0 "
         ' ASP.NET session keys are case-insensitive, so "CnGlobal" reads the same entry as
         ' "cnGlobal".
-        dt = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lstr_SQLstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
+        dt = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lstr_SQLstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
         Session("EstExpTableAJAX") = dt
 
     End Sub
@@ -156,7 +156,7 @@ Partial Public Class Estimate
         lstr_SqlStr = lstr_SqlStr & " FROM Budget WHERE IsEstimate = -1"
         budgetCombo.DataValueField = "BudgetID"
         budgetCombo.DataTextField = "myText"
-        budgetCombo.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_SqlStr, 1, 10, CInt(Session("MaximumRecords")), True)
+        budgetCombo.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_SqlStr, 1, 10, CInt(Session("MaximumRecords")), True)
         budgetCombo.DataBind()
         ' The blank first item is added after DataBind, which would otherwise replace it, so no
         ' estimate is chosen at first.
@@ -178,7 +178,7 @@ Partial Public Class Estimate
         lstr_sql = lstr_sql & " FROM Employee WHERE Status ='Active'"
         dg.DataValueField = "EmployeeID"
         dg.DataTextField = "myText"
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
         ' A blank first row with an empty EmployeeID lets the list start unselected.
         dr = dt.NewRow()
         dr(0) = ""
@@ -206,7 +206,7 @@ Partial Public Class Estimate
 
         ddAGID.DataValueField = "AGID"
         ddAGID.DataTextField = "ID"
-        Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
+        Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
         ' The blank row lets the user pick no activity group.
         Dim dr As DataRow = dt.NewRow
         dt.Rows.InsertAt(dr, 0)
@@ -228,7 +228,7 @@ Partial Public Class Estimate
         lstr_sql = lstr_sql & " WHERE IsInActive = 0 "
         ddXGID.DataValueField = "XGID"
         ddXGID.DataTextField = "ID"
-        Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
+        Dim dt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
         ' The blank row lets the user pick no expense group.
         Dim dr As DataRow = dt.NewRow
         dt.Rows.InsertAt(dr, 0)
@@ -327,7 +327,7 @@ Partial Public Class Estimate
 
         Try
 
-            f_Reader = gf_ExecuteReader(lstr_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            f_Reader = gf_ExecuteReader(lstr_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             ' With several matching rows the last one wins. With none, the fields keep their
             ' previous values.

@@ -49,7 +49,7 @@ Public Class ExpenseCodesBatchChange
         Dim dr As DataRow = Nothing
         Try
 
-            dt_Accounts = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, 1, 10, CInt(Session("MaximumRecords")), True)
+            dt_Accounts = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, 1, 10, CInt(Session("MaximumRecords")), True)
             cmbChangeIncAccID.DataSource = dt_Accounts
             cmbChangeIncAccID.DataTextField = "ActName"
             cmbChangeIncAccID.DataValueField = "ID"
@@ -77,11 +77,11 @@ Public Class ExpenseCodesBatchChange
         'Date Created:  1/30/06
         '*************************************************************
         Dim ls_SQL As String = String.Empty
-        Dim da_UpdateChanges As OleDb.OleDbDataAdapter = Nothing
+        Dim da_UpdateChanges As OleDbDataAdapter = Nothing
         Dim li_RowCount As Short
         Dim slSQL As New StringBuilder
         Dim dt_Expenses As New DataTable
-        Dim lo_Command As OleDb.OleDbCommandBuilder
+        Dim lo_Command As OleDbCommandBuilder
         li_RowCount = 0
         Try
             slSQL.Append("SELECT Expense.* FROM Expense WHERE ExpID IN(")
@@ -91,8 +91,8 @@ Public Class ExpenseCodesBatchChange
                 Next
                 ls_SQL = slSQL.ToString.Substring(0, slSQL.ToString.Length - 1) + ")"
             End If
-            da_UpdateChanges = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            lo_Command = New OleDb.OleDbCommandBuilder(da_UpdateChanges)
+            da_UpdateChanges = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
+            lo_Command = New OleDbCommandBuilder(da_UpdateChanges)
             lo_Command.ConflictOption = ConflictOption.OverwriteChanges
             da_UpdateChanges.SelectCommand.CommandText = ls_SQL
 

@@ -333,14 +333,14 @@ Public Class ExpenseFeeSchedule
             Dim dt As DataTable
             dt = Nothing
 
-            dt = gf_GetDataTable(CType(Current.Session("cnGlobal"), OleDb.OleDbConnection), "SELECT EGID FROM EmployeeGroup WHERE IsInActive <> -1;", 0, 1000, Current.Session("MaximumRecords"), True)
+            dt = gf_GetDataTable(CType(Current.Session("cnGlobal"), OleDbConnection), "SELECT EGID FROM EmployeeGroup WHERE IsInActive <> -1;", 0, 1000, Current.Session("MaximumRecords"), True)
             ddEGID.DataSource = dt
             ddEGID.DataValueField = "EGID"
             ddEGID.DataBind()
             ddEGID.Items.Insert(0, "")
             dt = Nothing
 
-            dt = gf_GetDataTable(CType(Current.Session("cnGlobal"), OleDb.OleDbConnection), "SELECT XGID FROM ExpenseGroup WHERE IsInActive <> -1;", 0, 1000, Current.Session("MaximumRecords"), True)
+            dt = gf_GetDataTable(CType(Current.Session("cnGlobal"), OleDbConnection), "SELECT XGID FROM ExpenseGroup WHERE IsInActive <> -1;", 0, 1000, Current.Session("MaximumRecords"), True)
             ddXGID.DataSource = dt
             ddXGID.DataValueField = "XGID"
             ddXGID.DataBind()
@@ -357,10 +357,10 @@ Public Class ExpenseFeeSchedule
         Try
             ' The ORDER BY comes from the user's GRIDSORTFIELD_EFS setting, defaulting to
             ' EmployeeID. Grid sorting and priority changes both rewrite this setting.
-            Dim orderByClause As String = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_EFS", "EmployeeID", True, Session("gs_UserID").ToUpper)
+            Dim orderByClause As String = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_EFS", "EmployeeID", True, Session("gs_UserID").ToUpper)
             Dim dataTable As DataTable
-            Dim objDataAdapter As OleDb.OleDbDataAdapter
-            Dim dataCommandBuilder As OleDb.OleDbCommandBuilder
+            Dim objDataAdapter As OleDbDataAdapter
+            Dim dataCommandBuilder As OleDbCommandBuilder
             Dim strSQL_FSDetails As String
 
             dataTable = New DataTable()
@@ -372,11 +372,11 @@ Public Class ExpenseFeeSchedule
             End If
             strSQL_FSDetails += orderByClause
 
-            objDataAdapter = New OleDb.OleDbDataAdapter(strSQL_FSDetails, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            objDataAdapter = New OleDbDataAdapter(strSQL_FSDetails, CType(Session("cnGlobal"), OleDbConnection))
             ' The builder is never read, but constructing it attaches INSERT, UPDATE and DELETE
             ' generation to the adapter. The later Update calls on the cached adapter depend on
             ' this, and the SELECT must return a key column for it to work.
-            dataCommandBuilder = New OleDb.OleDbCommandBuilder(objDataAdapter)
+            dataCommandBuilder = New OleDbCommandBuilder(objDataAdapter)
             objDataAdapter.Fill(dataTable)
 
             ' When SessionExpired is not "False", the data is only cached and not bound. The grid
@@ -399,15 +399,15 @@ Public Class ExpenseFeeSchedule
 
         Try
 
-            Dim objDataAdapter As OleDb.OleDbDataAdapter
-            Dim dataCommandBuilder As OleDb.OleDbCommandBuilder
+            Dim objDataAdapter As OleDbDataAdapter
+            Dim dataCommandBuilder As OleDbCommandBuilder
             Dim dataTable As DataTable
             dataTable = New DataTable()
 
-            objDataAdapter = New OleDb.OleDbDataAdapter("Select FSExpID,FSNAME,Status from FeeScheduleExp", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            objDataAdapter = New OleDbDataAdapter("Select FSExpID,FSNAME,Status from FeeScheduleExp", CType(Session("cnGlobal"), OleDbConnection))
 
             objDataAdapter.Fill(dataTable)
-            dataCommandBuilder = New OleDb.OleDbCommandBuilder(objDataAdapter)
+            dataCommandBuilder = New OleDbCommandBuilder(objDataAdapter)
 
             ' With no schedules, the page switches to its no-records state. It opens the add
             ' window only if the user may add and the list did not become empty through deleting a
@@ -715,7 +715,7 @@ Public Class ExpenseFeeSchedule
             If txtExp.Text <> "" Then
 
                 'Expense information is already existing
-                dtExpense = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM Expense", True)
+                dtExpense = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Expense", True)
 
                 dtRowCopy = dtExpense.Select("ExpID='" & txtExp.Text.Trim().Replace("'", "''") & "'")
 
@@ -820,7 +820,7 @@ Public Class ExpenseFeeSchedule
             dtRow.Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
 
             CType(Session("dt_ExpScheduleDetails"), DataTable).Rows.Add(dtRow)
-            CType(Session("da_ExpScheduleDetails"), OleDb.OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
+            CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
 
             fp_floodGrid()
 
@@ -965,7 +965,7 @@ Public Class ExpenseFeeSchedule
             foundrows(0).Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
 
             foundrows(0).EndEdit()
-            CType(Session("da_ExpScheduleDetails"), OleDb.OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
+            CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
 
             strOrigOrdinal = ""
             strUpdatedOrdinal = ""
@@ -981,7 +981,7 @@ Public Class ExpenseFeeSchedule
                     strUpdatedOrdinal = "PriorityNumber Asc"
                     ' After a priority move, the user's sort is set to ascending priority before
                     ' fp_floodGrid reads it, so the grid reloads in the new order.
-                    gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_EFS", strUpdatedOrdinal, True, Session("gs_UserID").ToUpper)
+                    gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_EFS", strUpdatedOrdinal, True, Session("gs_UserID").ToUpper)
                 End If
             End If
 
@@ -1003,9 +1003,9 @@ Public Class ExpenseFeeSchedule
     ''' of that, the grid must list every row of the schedule in ascending priority.
     ''' </summary>
     Private Function ff_UpdatePriorityNumber() As Boolean
-        Dim objDataAdapter As OleDb.OleDbDataAdapter = Nothing
+        Dim objDataAdapter As OleDbDataAdapter = Nothing
         Dim dataTable As New DataTable()
-        Dim objDataCommandBuilder As OleDb.OleDbCommandBuilder = Nothing
+        Dim objDataCommandBuilder As OleDbCommandBuilder = Nothing
         Dim origPriorityNumber As String
         Dim reqOrdinal As Integer
         Dim intSelectedPriorityNumber As String
@@ -1029,9 +1029,9 @@ Public Class ExpenseFeeSchedule
         End If
 
         Try
-            objDataAdapter = New OleDb.OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetailExp WHERE FSExpID='" + ddScheduleID.SelectedValue.Replace("'", "''") + "' ORDER BY PriorityNumber ASC", CType(Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            objDataAdapter = New OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetailExp WHERE FSExpID='" + ddScheduleID.SelectedValue.Replace("'", "''") + "' ORDER BY PriorityNumber ASC", CType(Current.Session("cnGlobal"), OleDbConnection))
             objDataAdapter.Fill(dataTable)
-            objDataCommandBuilder = New OleDb.OleDbCommandBuilder(objDataAdapter)
+            objDataCommandBuilder = New OleDbCommandBuilder(objDataAdapter)
 
             ' SelectedIndex is kept as a string and converted back wherever it is compared or used
             ' as an index.
@@ -1128,8 +1128,8 @@ Public Class ExpenseFeeSchedule
     End Sub
     Private Sub fp_DelRecord()
         Dim objDataCommandorig As New DataTable()
-        Dim objDataAdapter As OleDb.OleDbDataAdapter = Nothing
-        Dim objDataCommandBuilder As OleDb.OleDbCommandBuilder = Nothing
+        Dim objDataAdapter As OleDbDataAdapter = Nothing
+        Dim objDataCommandBuilder As OleDbCommandBuilder = Nothing
         Dim selectedIndex As Integer = -1
         Dim idx As Integer
 
@@ -1139,12 +1139,12 @@ Public Class ExpenseFeeSchedule
             ' holds only while the grid was bound from that table in the same order, as
             ' fp_floodGrid does.
             CType(Session("dt_ExpScheduleDetails"), DataTable).Rows(selectedIndex).Delete()
-            CType(Session("da_ExpScheduleDetails"), OleDb.OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
+            CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
 
             Try
-                objDataAdapter = New OleDb.OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetailExp WHERE FSExpID='" + ddScheduleID.SelectedValue.Replace("'", "''") + "' ORDER BY PriorityNumber ASC", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                objDataAdapter = New OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetailExp WHERE FSExpID='" + ddScheduleID.SelectedValue.Replace("'", "''") + "' ORDER BY PriorityNumber ASC", CType(Session("cnGlobal"), OleDbConnection))
                 objDataAdapter.Fill(objDataCommandorig)
-                objDataCommandBuilder = New OleDb.OleDbCommandBuilder(objDataAdapter)
+                objDataCommandBuilder = New OleDbCommandBuilder(objDataAdapter)
                 With objDataCommandorig
                     ' Renumbers the remaining rows of the schedule to 1..n in priority order so no
                     ' number is left unused. For example, after deleting priority 3 from
@@ -1244,7 +1244,7 @@ Public Class ExpenseFeeSchedule
             ' Deletes by drop-down position, which matches the cached table because the list was
             ' bound from that table.
             CType(Session("dt_ExpSchedule"), DataTable).Rows(ddScheduleID.SelectedIndex).Delete()
-            CType(Session("da_ExpSchedule"), OleDb.OleDbDataAdapter).Update(CType(Session("dt_ExpSchedule"), DataTable))
+            CType(Session("da_ExpSchedule"), OleDbDataAdapter).Update(CType(Session("dt_ExpSchedule"), DataTable))
 
             gp_ChangeIDHistoryAddRecord(1, "FeeScheduleExp", ddScheduleID.Text.Trim(), ddScheduleID.Text.Trim(), Session("gs_UserID").ToString())
             fp_floodScheduleIdsDropDown()
@@ -1260,7 +1260,7 @@ Public Class ExpenseFeeSchedule
             strSql = "UPDATE Project "
             strSql += "SET FSExpID = '' "
             strSql += "WHERE FSExpID = '" + CStr(ViewState("efsid")).Replace("'", "''") + "';"
-            gf_ExecuteQuery(CType(Current.Session("cnGlobal"), OleDb.OleDbConnection), strSql)
+            gf_ExecuteQuery(CType(Current.Session("cnGlobal"), OleDbConnection), strSql)
 
             ' Type 12 is the same type passed for attachments in lnkAttachFiles_Click.
             gf_GetLinkFilesCount(12, ViewState("efsid"), FileCount)
@@ -1404,8 +1404,8 @@ Public Class ExpenseFeeSchedule
 
     End Sub
     Private Sub grdExpenseFeeSchedule_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles grdExpenseFeeSchedule.SortCommand
-        Dim objDataCommandBuilder As OleDb.OleDbCommandBuilder
-        Dim objDataAdapter As OleDb.OleDbDataAdapter
+        Dim objDataCommandBuilder As OleDbCommandBuilder
+        Dim objDataAdapter As OleDbDataAdapter
         Dim dataTable As DataTable
         Dim dataView As DataView
         Dim strSql As String
@@ -1426,9 +1426,9 @@ Public Class ExpenseFeeSchedule
             End If
             strSql += ";"
 
-            objDataAdapter = New OleDb.OleDbDataAdapter(strSql, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+            objDataAdapter = New OleDbDataAdapter(strSql, CType(Session("CnGlobal"), OleDbConnection))
             dataTable = New DataTable()
-            objDataCommandBuilder = New OleDb.OleDbCommandBuilder(objDataAdapter)
+            objDataCommandBuilder = New OleDbCommandBuilder(objDataAdapter)
             objDataAdapter.Fill(dataTable)
 
             dataView = New DataView(dataTable)
@@ -1451,7 +1451,7 @@ Public Class ExpenseFeeSchedule
 
             ViewState("l_StrSort") = l_StrSort
             ' The chosen sort becomes the user's saved default, which fp_floodGrid reads.
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_EFS", l_StrSort, True, Session("gs_UserID").ToUpper)
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_EFS", l_StrSort, True, Session("gs_UserID").ToUpper)
 
         Catch ex As Exception
 
@@ -1520,7 +1520,7 @@ Public Class ExpenseFeeSchedule
             dt_SFS_row(0).Item("FSName") = txtDescription.Text.Trim()
             dt_SFS_row(0).Item("Status") = ddStatus.SelectedItem.Text.Trim()
             dt_SFS_row(0).EndEdit()
-            CType(Session("da_ExpSchedule"), OleDb.OleDbDataAdapter).Update(CType(Session("dt_ExpSchedule"), DataTable))
+            CType(Session("da_ExpSchedule"), OleDbDataAdapter).Update(CType(Session("dt_ExpSchedule"), DataTable))
         End If
     End Sub
     Private Sub Assignvals()
@@ -1533,7 +1533,7 @@ Public Class ExpenseFeeSchedule
     Private Sub fp_BuildAJAXDataTables()
         ' Populate datatable for AJAX auto-complete extender
         Dim strSQLstring As String = String.Empty
-        Dim cnTemp As OleDb.OleDbConnection = New OleDb.OleDbConnection()
+        Dim cnTemp As OleDbConnection = New OleDbConnection()
 
         cnTemp = Session("cnGlobal")
 
@@ -1598,7 +1598,7 @@ Public Class ExpenseFeeSchedule
         Else
             strSQLstring = "SELECT  EGID & "" |. ""  & EGNAME & "" |. ""  & IsInActive AS ID, EGNAME AS NAME from EmployeeGroup;"
         End If
-        Session("FeeSchEmployeeGrpTable") = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLstring, 0, 10, 0, True)
+        Session("FeeSchEmployeeGrpTable") = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLstring, 0, 10, 0, True)
 
         'Expense Groups
         If UCase(Session("gs_DataProvider")) = "SQL" Then
@@ -1606,7 +1606,7 @@ Public Class ExpenseFeeSchedule
         Else
             strSQLstring = "SELECT  XGID & "" |. ""  & XGNAME& "" |. ""  & IsInActive AS ID, XGNAME AS NAME from ExpenseGroup;"
         End If
-        Session("FeeSchExpenseGrpTable") = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLstring, 0, 10, 0, True)
+        Session("FeeSchExpenseGrpTable") = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLstring, 0, 10, 0, True)
 
     End Sub
     Private Sub fp_CheckNo_EFS()
@@ -1874,7 +1874,7 @@ Public Class ExpenseFeeSchedule
             strSQL += " ) as tblTemp"
             strSQL += " WHERE Classification is not null"
         End If
-        cmboClassification.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, True)
+        cmboClassification.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strSQL, True)
         cmboClassification.DataTextField = "Classification"
         cmboClassification.DataValueField = "Classification"
         cmboClassification.DataBind()
@@ -1891,7 +1891,7 @@ Public Class ExpenseFeeSchedule
 
         strSQL = "SELECT DISTINCT PriorityNumber FROM "
         strSQL += "FeeScheduleDetailExp ORDER BY PriorityNumber ASC"
-        ddPriorityNum.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, True)
+        ddPriorityNum.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strSQL, True)
         ddPriorityNum.DataTextField = "PriorityNumber"
         ddPriorityNum.DataValueField = "PriorityNumber"
         ddPriorityNum.DataBind()

@@ -539,7 +539,7 @@ Partial Public Class FileAttach_FileAttach
       bytPageSecurity(intCounter) = CType("1", Byte)
     Next
 
-    strUserSecurity = gf_GetSecuritySettings(51, Session("gs_UserID"), CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+    strUserSecurity = gf_GetSecuritySettings(51, Session("gs_UserID"), CType(Session("cnGlobal"), OleDbConnection), True, False)
 
     strUserSecurity = strUserSecurity.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 

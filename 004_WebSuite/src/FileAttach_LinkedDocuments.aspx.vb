@@ -360,7 +360,7 @@ Public Class FileAttach_LinkedDocuments
 
             lsSelect = "SELECT * FROM LinkedFiles " & lsSelect & pSortField & ";"
 
-            ldTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lsSelect, pCurrentPage, pPageSize, Session("MaximumRecords"), False)
+            ldTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsSelect, pCurrentPage, pPageSize, Session("MaximumRecords"), False)
 
             If ddViewBy.SelectedIndex <> 0 Then
                 gridLinkedDocuments.Columns(4).HeaderText = ddViewBy.SelectedItem.Text
@@ -451,7 +451,7 @@ Public Class FileAttach_LinkedDocuments
             Else
                 lsUserSettings = lsUserSettings + ","
             End If 'fs_LastSortField
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "LinkedDocument_DisplaySettings", lsUserSettings, True, lsUserName)
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "LinkedDocument_DisplaySettings", lsUserSettings, True, lsUserName)
         Catch ex As Exception
         End Try
     End Sub
@@ -462,7 +462,7 @@ Public Class FileAttach_LinkedDocuments
         Dim laUserSettings() As String
 
         lsUserName = UCase(Session("gs_UserID"))
-        lsUserSettings = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "LinkedDocument_DisplaySettings", "0", True, lsUserName)
+        lsUserSettings = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "LinkedDocument_DisplaySettings", "0", True, lsUserName)
         laUserSettings = Split(lsUserSettings, ",")
         If UBound(laUserSettings) > 0 Then
             ddViewBy.SelectedIndex = laUserSettings(0)
@@ -500,7 +500,7 @@ Public Class FileAttach_LinkedDocuments
 
                     'code to extract and include the Filters
                     lsSQL = lsSQL & " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
-                    lsProjectIDs = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "PROJ_FILTERS", "", True, UCase(Session("gs_UserID")))
+                    lsProjectIDs = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "PROJ_FILTERS", "", True, UCase(Session("gs_UserID")))
                     If lsProjectIDs.EndsWith(",") = True Then
                         lsProjectIDs = lsProjectIDs.Substring(0, lsProjectIDs.Length - 1)
                     End If
@@ -635,7 +635,7 @@ Public Class FileAttach_LinkedDocuments
             End If
 
 
-            ldTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lsSQL, 1, 10, Session("MaximumRecords"), True)
+            ldTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsSQL, 1, 10, Session("MaximumRecords"), True)
             Session("LinkedDocumentsTableAjax") = ldTable
         Catch ex As Exception
         Finally

@@ -63,7 +63,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
                     " WHERE LF_Invs.LinkedFileID IS NULL) AS ExistingLinkedFiles ON Project.ProjectID = ExistingLinkedFiles.LinkedRecordID"
             ls_SQL += " WHERE (((TransactionTable.TransactionInvNum)='" & Replace(CStr(ViewState("IR_InvNum")), "'", "''") & "') AND ((TransactionTable.PayID) Is Null)) ORDER BY Project.ProjectID;"
 
-            ldt_Tmp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, True)
+            ldt_Tmp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, True)
 
             If ldt_Tmp.Rows.Count > 0 Then
                 TreeView1.Visible = True
@@ -146,7 +146,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
 
             ls_SQL += " WHERE TransactionTable.TransactionInvNum='" & Replace(CStr(ViewState("IR_InvNum")), "'", "''") & "';"
 
-            ldt_Tmp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, True)
+            ldt_Tmp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, True)
 
             If ldt_Tmp.Rows.Count > 0 Then
                 TreeView1.Visible = True
@@ -219,7 +219,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
 
             ls_SQL += " WHERE TransactionTable.TransactionInvNum='" & Replace(CStr(ViewState("IR_InvNum")), "'", "''") & "';"
 
-            ldt_Tmp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, True)
+            ldt_Tmp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, True)
 
             If ldt_Tmp.Rows.Count > 0 Then
                 TreeView1.Visible = True
@@ -299,18 +299,18 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
 
     Private Sub fp_Save()
         Dim lds_Attach As DataSet
-        Dim lda_Attach As OleDb.OleDbDataAdapter
-        Dim lcb_Attach As OleDb.OleDbCommandBuilder
+        Dim lda_Attach As OleDbDataAdapter
+        Dim lcb_Attach As OleDbCommandBuilder
         Dim lrw_Attach As DataRow
         Dim lsql As String
         Dim arrData() As String
         Try
             lds_Attach = New DataSet()
             lsql = "SELECT * FROM LinkEdFiles WHERE 1=2"
-            lda_Attach = New OleDb.OleDbDataAdapter(lsql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            lda_Attach = New OleDbDataAdapter(lsql, CType(Session("cnGlobal"), OleDbConnection))
             lda_Attach.FillSchema(lds_Attach, SchemaType.Source)
 
-            lcb_Attach = New OleDb.OleDbCommandBuilder(lda_Attach)
+            lcb_Attach = New OleDbCommandBuilder(lda_Attach)
             lda_Attach.InsertCommand = lcb_Attach.GetInsertCommand
 
             'Write the new row for all linked records should use the same link and project id.

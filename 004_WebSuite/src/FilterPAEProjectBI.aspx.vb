@@ -78,7 +78,7 @@ Public Class FilterPaeProjectBI
             End If
             ls_COUNTsql += "WHERE ProjectStatus = 'Active';"
 
-            ll_Count = CInt(gf_ExecuteQueryScalar(ls_COUNTsql, CType(Session("cnGlobal"), OleDb.OleDbConnection), "Double"))
+            ll_Count = CInt(gf_ExecuteQueryScalar(ls_COUNTsql, CType(Session("cnGlobal"), OleDbConnection), "Double"))
             ' The pager works from this count while only one page of rows is fetched. The count
             ' must use the same filter as the row query, or the page count will not match the
             ' rows.
@@ -93,7 +93,7 @@ Public Class FilterPaeProjectBI
             ls_SQL += "WHERE ProjectStatus = 'Active' ORDER BY ProjectID;"
 
             dt.BeginLoadData()
-            dt = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, 0, 100, CInt(Session("MaximumRecords")), True)
+            dt = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, 0, 100, CInt(Session("MaximumRecords")), True)
             dt.EndLoadData()
             gridProject.DataSource = dt
             gridProject.DataBind()
@@ -194,7 +194,7 @@ Public Class FilterPaeProjectBI
         li_RecordCount = Me.gridProject.Items.Count
 
         If (blnPageFound = True) Then
-            ls_All_Projects = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "PROJ_FILTERS", "", True, UCase(Session("gs_UserID")))
+            ls_All_Projects = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "PROJ_FILTERS", "", True, UCase(Session("gs_UserID")))
         Else
             ls_All_Projects = CStr(Session("ProjFilter_" & PageNumber))
         End If
@@ -318,7 +318,7 @@ Public Class FilterPaeProjectBI
                 ' Only trailing commas are removed, giving e.g. 'A','B','C'.
                 ls_MaxPage = ls_MaxPage.TrimEnd(",")
 
-                gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "PROJ_FILTERS", ls_MaxPage, True, CStr(Session("gs_UserID").ToUpper))
+                gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "PROJ_FILTERS", ls_MaxPage, True, CStr(Session("gs_UserID").ToUpper))
 
             End If
 
@@ -351,7 +351,7 @@ Public Class FilterPaeProjectBI
             ls_SQL += "ON Project.ProjectID = EC.ControlID "
         End If
         ls_SQL += "WHERE ProjectStatus = 'Active' ORDER BY ProjectID;"
-        dt = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, CShort(e.NewPageIndex), 100, CInt(Session("MaximumRecords")), False)
+        dt = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, CShort(e.NewPageIndex), 100, CInt(Session("MaximumRecords")), False)
         mdlWebUI.gp_BindGrid(gridProject, dt)
 
         gridProject.SelectedIndex = -1
@@ -397,7 +397,7 @@ Public Class FilterPaeProjectBI
         End If
         ls_SQL += "WHERE ProjectStatus = 'Active' ORDER BY " & ls_sort & ";"
 
-        ldt = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, 0, 10, CInt(Session("MaximumRecords")), True)
+        ldt = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, 0, 10, CInt(Session("MaximumRecords")), True)
         gridProject.DataSource = ldt
         gridProject.DataBind()
 
@@ -483,7 +483,7 @@ Public Class FilterPaeProjectBI
 
             If Session("gb_SecurityOn") = True And Session("gs_UserID").ToString().ToUpper() <> "SUPERVISOR" Then
 
-                ls_TokenIn = mdlGProc.gf_GetSecuritySettings(16, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+                ls_TokenIn = mdlGProc.gf_GetSecuritySettings(16, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
 
                 ' Empty fields "||" become "|1|", so a missing value counts as allowed. Replace
                 ' does not overlap matches, so runs of pipes need repeated passes: "|||" becomes

@@ -18,7 +18,7 @@ Partial Public Class GlobalSettings
             lsSQL = lsSQL & " FROM Activity WHERE IsInActive = 0 ORDER BY ActivityID; "
 
 
-            dtActivity = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lsSQL, 1, 100, CType(Session("MaximumRecords"), Integer), True)
+            dtActivity = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsSQL, 1, 100, CType(Session("MaximumRecords"), Integer), True)
             ddVacationTime.DataValueField = "ActivityID"
             ddVacationTime.DataTextField = "ID"
             ddVacationTime.DataSource = dtActivity
@@ -60,11 +60,11 @@ Partial Public Class GlobalSettings
 
         If TimeZone.CurrentTimeZone.ToUniversalTime(Now()) > Session("gs_ClosingDate") Then
             lsSQL = "UPDATE PROJECT SET AutoApproveTE = " & ytz & ";"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
 
             If HiddenTETab.Value = "1" Then
                 lsSQL = "UPDATE TimeEntry SET TEPosted = -1 WHERE (TEPosted IS NULL) OR (TEPosted = 0);"
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
             End If
         Else
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalSettings), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entries with date prior to the closing date cannot be updated.'); </script>")
@@ -81,11 +81,11 @@ Partial Public Class GlobalSettings
         End If
         If TimeZone.CurrentTimeZone.ToUniversalTime(Now()) > Session("gs_ClosingDate") Then
             lsSQL = "UPDATE PROJECT SET AutoApproveEL = " & ytz & ";"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
 
             If HiddenTETab.Value = "1" Then
                 lsSQL = "UPDATE ExpenseLog SET ELPosted = -1 WHERE (ELPosted IS NULL) OR(ELPosted = 0);"
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
             End If
         Else
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalSettings), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entries with date prior to the closing date cannot be updated.'); </script>")
@@ -106,7 +106,7 @@ Partial Public Class GlobalSettings
 
         Return str.ToUpper()
     End Function
-    Friend Function fp_SendEmail(ByVal pToAddress As String, ByVal pCCAddress As String, ByVal pBCCAddress As String, ByVal pFromAddress As String, ByVal pSubject As String, ByVal pMessage As String, ByVal conn As OleDb.OleDbConnection) As String
+    Friend Function fp_SendEmail(ByVal pToAddress As String, ByVal pCCAddress As String, ByVal pBCCAddress As String, ByVal pFromAddress As String, ByVal pSubject As String, ByVal pMessage As String, ByVal conn As OleDbConnection) As String
         Dim strReturnValue As String
         Dim smtp As New System.Net.Mail.SmtpClient
         Dim msg As New System.Net.Mail.MailMessage
@@ -133,7 +133,7 @@ Partial Public Class GlobalSettings
 
             smtp.UseDefaultCredentials = False
 
-            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTPUSEAUTHENTICATION", "", False, "")
+            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPUSEAUTHENTICATION", "", False, "")
             If lssmtpServer.Trim = "" Or lssmtpServer.Trim = "0" Then
                 lssmtpServer = CStr(True)
             End If
@@ -147,7 +147,7 @@ Partial Public Class GlobalSettings
                     lssmtpServerIP = lssmtpServer
                 End If
 
-                lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTPPORTNO", "", False, "")
+                lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPPORTNO", "", False, "")
                 If lssmtpServer <> "" Then
                     smtp.Port = CInt(lssmtpServer)
                     lssmtpServerPort = lssmtpServer
@@ -157,7 +157,7 @@ Partial Public Class GlobalSettings
                 End If
 
 
-                lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTPDELIVERYMETHOD", "", False, "")
+                lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPDELIVERYMETHOD", "", False, "")
 
                 If lssmtpServer <> "" Then
 
@@ -167,7 +167,7 @@ Partial Public Class GlobalSettings
                             smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
 
                         Case "2"
-                            smtp.PickupDirectoryLocation = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTPPICKUPDIRNAME", "", False, "")
+                            smtp.PickupDirectoryLocation = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPPICKUPDIRNAME", "", False, "")
                             smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory
 
                         Case "3"
@@ -180,7 +180,7 @@ Partial Public Class GlobalSettings
                 End If
 
 
-                lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTPAUTHTYPE", "", False, "")
+                lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPAUTHTYPE", "", False, "")
 
                 If lssmtpServer <> "" Then
 
@@ -197,13 +197,13 @@ Partial Public Class GlobalSettings
                             Dim strUserName As String = ""
 
                             smtp.UseDefaultCredentials = True
-                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "smtpLoginID", "", False, "")
+                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpLoginID", "", False, "")
 
                             If lssmtpServer <> "" Then
                                 objCred.UserName = lssmtpServer
                             End If
 
-                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "smtpPassword", "", False, "")
+                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpPassword", "", False, "")
                             If lssmtpServer <> "" Then
                                 objCred.Password = DoDecrypt(lssmtpServer)
                             End If
@@ -212,13 +212,13 @@ Partial Public Class GlobalSettings
 
                         Case Else
                             smtp.UseDefaultCredentials = False
-                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "smtpLoginID", "", False, "")
+                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpLoginID", "", False, "")
 
                             If lssmtpServer <> "" Then
                                 objCred.UserName = lssmtpServer
                             End If
 
-                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "smtpPassword", "", False, "")
+                            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpPassword", "", False, "")
                             If lssmtpServer <> "" Then
                                 objCred.Password = DoDecrypt(lssmtpServer)
                             End If
@@ -229,7 +229,7 @@ Partial Public Class GlobalSettings
                 End If
             End If
 
-            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTPUSESSL", "", False, "")
+            lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPUSESSL", "", False, "")
 
             If lssmtpServer <> "" Then
                 smtp.EnableSsl = CBool(lssmtpServer)
@@ -294,8 +294,8 @@ Partial Public Class GlobalSettings
     Protected Sub cmdTestSMTP_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdTestSMTP.Click
         Dim vResult, lsFrom, lsTo, lsText, lsSubject As String
 
-        lsFrom = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SMTP_EMAIL_FROM", "", False, "")
-        lsTo = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "smtpLoginID", "", False, "")
+        lsFrom = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTP_EMAIL_FROM", "", False, "")
+        lsTo = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpLoginID", "", False, "")
         If lsFrom = "" Then
             Alert.Show("Please specify Email From Address.", "", False, "", Me.Page.Title)
         Else
@@ -313,7 +313,7 @@ Partial Public Class GlobalSettings
                     lsText = lsText + ("Check our Promise Package [http://www.vendorsite.example/Services.asp?pageId=Promise] to ensure you are up and running with " + Session("gs_MyProductName") + " as quickly as possible.")
                 End If
 
-                vResult = fp_SendEmail(lsTo, "", "", lsFrom, Session("MyProductName") & " Test Message", lsText, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                vResult = fp_SendEmail(lsTo, "", "", lsFrom, Session("MyProductName") & " Test Message", lsText, CType(Session("cnGlobal"), OleDbConnection))
 
                 Alert.Show(vResult, "Alert Message", True, "MID", "Alert Panel")
 
@@ -334,11 +334,11 @@ Partial Public Class GlobalSettings
 
         If TimeZone.CurrentTimeZone.ToUniversalTime(Now()) > Session("gs_ClosingDate") Then
             lsSQL = "UPDATE Employee SET AutoApproveTime = " & ytz & ";"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
 
             If HiddenTETab.Value = "1" Then
                 lsSQL = "UPDATE TimeEntry SET TEPosted = -1 WHERE (TEPosted IS NULL) OR (TEPosted = 0);"
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
                 HiddenTETab.Value = "0"
             End If
 
@@ -359,12 +359,12 @@ Partial Public Class GlobalSettings
         If TimeZone.CurrentTimeZone.ToUniversalTime(Now()) > Session("gs_ClosingDate") Then
 
             lsSQL = "UPDATE Employee SET AutoApproveExpense = " & ytz & ";"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
 
             If HiddenTETab.Value = "1" Then
                 lsSQL = "UPDATE ExpenseLog SET ELPosted = -1 WHERE (ELPosted IS NULL) OR(ELPosted = 0);"
 
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsSQL)
                 HiddenTETab.Value = "0"
             End If
 
@@ -398,7 +398,7 @@ Partial Public Class GlobalSettings
             pstrGlobalSetting = "GENERAL_DCAAPASSWORD"
             ViewState("IsClosingDatePassword") = False
         End If
-        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), pstrGlobalSetting, "", False, "")
+        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), pstrGlobalSetting, "", False, "")
 
         If lspassword = "" Then
 
@@ -432,7 +432,7 @@ Partial Public Class GlobalSettings
             pstrGlobalSetting = "GENERAL_DCAAPASSWORD"
         End If
 
-        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), pstrGlobalSetting, "", False, "")
+        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), pstrGlobalSetting, "", False, "")
 
         lspassword = DoDecrypt(lspassword)
 
@@ -500,7 +500,7 @@ Partial Public Class GlobalSettings
             ViewState("IsClosingDatePassword") = False
         End If
 
-        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), pstrGlobalSetting, "", False, "")
+        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), pstrGlobalSetting, "", False, "")
         lspassword = DoDecrypt(lspassword)
 
         If lspassword = "" Then
@@ -543,7 +543,7 @@ Partial Public Class GlobalSettings
         Else
             pstrGlobalSetting = "GENERAL_DCAAPASSWORD"
         End If
-        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), pstrGlobalSetting, "", False, "")
+        lspassword = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), pstrGlobalSetting, "", False, "")
         lspassword = DoDecrypt(lspassword)
 
 
@@ -568,7 +568,7 @@ Partial Public Class GlobalSettings
         End If
 
         lspassword = DoEncrypt(txtNewPass.Text)
-        gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), pstrGlobalSetting, lspassword, False, "")
+        gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), pstrGlobalSetting, lspassword, False, "")
 
         pnlChangePassword.Visible = False
 

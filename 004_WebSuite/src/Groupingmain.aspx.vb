@@ -28,8 +28,8 @@ Public Class GroupingMain
     Private fs_Header5 As String = String.Empty
     Private fs_GrpTbl As String = String.Empty
     Private fs_Desc As String = String.Empty
-    Dim f_dAdapter As OleDb.OleDbDataAdapter
-    Dim f_cmdBldr As OleDb.OleDbCommandBuilder
+    Dim f_dAdapter As OleDbDataAdapter
+    Dim f_cmdBldr As OleDbCommandBuilder
 
     Private fs_ReportName As String = String.Empty
 
@@ -695,7 +695,7 @@ Public Class GroupingMain
     End Sub
     Private Sub BindCombo(ByVal SSQL As String, Optional ByVal sortfield As String = "ORDER BY ID;")
         Try
-            f_dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), SSQL, 0, 100, CInt(Session("MaximumRecords")), False)
+            f_dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), SSQL, 0, 100, CInt(Session("MaximumRecords")), False)
             Session("ProjGroupData") = f_dt
         Catch ex As Exception
 
@@ -815,8 +815,8 @@ Public Class GroupingMain
         fp_initializeControlValues()
     End Sub
     Private Sub fp_saveRecord(ByVal sSQL1 As String, ByVal SQLCount As String)
-        Dim oDa As OleDb.OleDbDataAdapter
-        Dim oCB As OleDb.OleDbCommandBuilder
+        Dim oDa As OleDbDataAdapter
+        Dim oCB As OleDbCommandBuilder
         Dim oDT As New DataTable
         Dim oDR As DataRow
 
@@ -826,9 +826,9 @@ Public Class GroupingMain
         Try
 
             If Not ff_IsDuplicateID(SQLCount) Then
-                oDa = New OleDb.OleDbDataAdapter(sSQL1, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+                oDa = New OleDbDataAdapter(sSQL1, CType(Session("CnGlobal"), OleDbConnection))
 
-                oCB = New OleDb.OleDbCommandBuilder(oDa)
+                oCB = New OleDbCommandBuilder(oDa)
                 oDa.Fill(oDT)
 
                 oDR = oDT.NewRow
@@ -873,7 +873,7 @@ Public Class GroupingMain
     Private Sub fp_UpdateRecord(ByVal strBuilder As String)
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strBuilder)
     End Sub
-    Public Function ff_findRows(ByRef pcnGlobal As OleDb.OleDbConnection, ByVal pSQL As String) As DataTable
+    Public Function ff_findRows(ByRef pcnGlobal As OleDbConnection, ByVal pSQL As String) As DataTable
         Return gf_GetDataTable2(pcnGlobal, pSQL, True)
     End Function
     Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNew.Click
@@ -975,8 +975,8 @@ Public Class GroupingMain
             sSql = "SELECT * FROM " & fs_DetailTable & " WHERE 1=2;"
             tbl = New DataTable
 
-            f_dAdapter = New OleDb.OleDbDataAdapter(sSql, CType(Session("CnGlobal"), OleDb.OleDbConnection))
-            f_cmdBldr = New OleDb.OleDbCommandBuilder(f_dAdapter)
+            f_dAdapter = New OleDbDataAdapter(sSql, CType(Session("CnGlobal"), OleDbConnection))
+            f_cmdBldr = New OleDbCommandBuilder(f_dAdapter)
             f_dAdapter.Fill(tbl)
             drReader = gf_ExecuteReader(fs_ungroupedSQL, Session("cnGlobal"))
             While drReader.Read
@@ -1070,8 +1070,8 @@ Public Class GroupingMain
             sSql = "SELECT * From " & fs_DetailTable & " WHERE 1=2;"
             dt = New DataTable
 
-            f_dAdapter = New OleDb.OleDbDataAdapter(sSql, CType(Session("CnGlobal"), OleDb.OleDbConnection))
-            f_cmdBldr = New OleDb.OleDbCommandBuilder(f_dAdapter)
+            f_dAdapter = New OleDbDataAdapter(sSql, CType(Session("CnGlobal"), OleDbConnection))
+            f_cmdBldr = New OleDbCommandBuilder(f_dAdapter)
             f_dAdapter.Fill(dt)
 
             strArr = sSelectedIDs.Trim().Split(";")
@@ -1140,8 +1140,8 @@ Public Class GroupingMain
 
             tbl = New DataTable
 
-            f_dAdapter = New OleDb.OleDbDataAdapter(sSql, CType(Session("CnGlobal"), OleDb.OleDbConnection))
-            f_cmdBldr = New OleDb.OleDbCommandBuilder(f_dAdapter)
+            f_dAdapter = New OleDbDataAdapter(sSql, CType(Session("CnGlobal"), OleDbConnection))
+            f_cmdBldr = New OleDbCommandBuilder(f_dAdapter)
             f_dAdapter.Fill(tbl)
 
             strArr = sSelectedIDs.Split(";")

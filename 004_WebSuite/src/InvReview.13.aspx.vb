@@ -45,7 +45,7 @@ Partial Public Class InvReview
         Dim lstrTransInvNum As String = ""
         Dim lstrTransTable As String = ""
         Dim lstrPrevTrans As String = ""
-        Dim lcnGlobal As OleDb.OleDbConnection
+        Dim lcnGlobal As OleDbConnection
         Dim lstrSQL As String = ""
         Dim lblnSkipIR As Boolean
         Dim lstrCoName As String

@@ -10,7 +10,7 @@ Partial Public Class InvReview
 
         Dim sqlStmt As String = String.Empty
         Dim dFilters As Boolean = chkFilters.Checked
-        Dim cnTemp As OleDb.OleDbConnection
+        Dim cnTemp As OleDbConnection
 
         cnTemp = Session("cnGlobal")
 
@@ -123,7 +123,7 @@ Partial Public Class InvReview
 
         If isDraft Then sqlStmt = " SELECT Distinct(TransactionInvNum) AS ID From TransactionTable WHERE TransactionInvNum <> '0' AND isDraft = -1 ORDER BY TransactionInvNum;" _
         Else sqlStmt = " SELECT Distinct(TransactionInvNum) AS ID From TransactionTable WHERE TransactionInvNum <> '0'  AND ((IsDraft = 0) Or (IsDraft Is Null)) ORDER BY TransactionInvNum;"
-        Session("InvReviewInvoiceTableAJAX") = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sqlStmt, 0, 10, Session("MaximumRecords"), True)
+        Session("InvReviewInvoiceTableAJAX") = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sqlStmt, 0, 10, Session("MaximumRecords"), True)
 
     End Sub
 

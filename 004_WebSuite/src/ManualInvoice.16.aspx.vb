@@ -8,7 +8,7 @@ Partial Public Class ManualInvoice
         'Assumes: this is part of the new transaction save.  This is called for
         '     new transactions only.  Transaction doesn't exist unless a BS entry is
         '     associated with the project.       
-        Dim daBSD As OleDb.OleDbDataAdapter
+        Dim daBSD As OleDbDataAdapter
         Dim strQuery As String
         Dim strBSDCtr As String
         Dim strMessage As String
@@ -64,7 +64,7 @@ Partial Public Class ManualInvoice
     ''' </summary>
     Private Sub fp_CalcInvTotals(ByRef transaction As System.Guid, ByRef project As String, ByRef rsTrans2 As DataTable, pPaidToday As Decimal)
         Dim rsTotals As New DataSet
-        Dim daTotals As OleDb.OleDbDataAdapter = Nothing
+        Dim daTotals As OleDbDataAdapter = Nothing
         Dim cmd As OleDbCommand
         Dim strSQL As String
         Dim int_Cntr As Integer
@@ -137,7 +137,7 @@ Partial Public Class ManualInvoice
             strTempLastBillDate = ""
             'Bring in all data from Payment table
             strSQL = "SELECT PayID, PayMethod, PayDate FROM Payment;"
-            daTotals = New OleDb.OleDbDataAdapter(strSQL, Session("cnGlobal"))
+            daTotals = New OleDbDataAdapter(strSQL, Session("cnGlobal"))
             daTotals.Fill(rsTotals, "Payment")
             'Bring in all data from transaction table
             strSQL = "SELECT * FROM TransactionTable"

@@ -79,7 +79,7 @@ Public Class NSS
 
     Private Function fp_GetDataTable(ByVal SQL As String) As DataTable
 
-        Dim objDataAdapter As New OleDb.OleDbDataAdapter(SQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+        Dim objDataAdapter As New OleDbDataAdapter(SQL, CType(Session("CnGlobal"), OleDbConnection))
         Dim objDatatable As New DataTable
 
         ' On failure the error is swallowed and the function returns Nothing, so callers must
@@ -101,11 +101,11 @@ Public Class NSS
 
     Private Sub fp_SaveTemp()
 
-        Dim dataAdapter As OleDb.OleDbDataAdapter = Nothing
+        Dim dataAdapter As OleDbDataAdapter = Nothing
         Dim f_Reader As IDataReader = Nothing
 
         Dim str_SQL As String
-        Dim builder As OleDb.OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         Dim table1 As DataTable
 
         Dim b_All As Boolean
@@ -117,14 +117,14 @@ Public Class NSS
                 ' Replacing a profile removes all of its rows first, so the inserts below do not
                 ' add a second set under the same name.
                 str_SQL = "DELETE FROM EmpSecurityTemplate WHERE SettingName='" & fp_SqlText(txtTemplate.Text.Trim()) & "';"
-                Call gf_ExecuteQueryScalar(str_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                Call gf_ExecuteQueryScalar(str_SQL, CType(Session("cnGlobal"), OleDbConnection))
             End If
 
             str_SQL = "SELECT EmpSecurityTemplate.* FROM EmpSecurityTemplate"
 
-            dataAdapter = New OleDb.OleDbDataAdapter(str_SQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+            dataAdapter = New OleDbDataAdapter(str_SQL, CType(Session("CnGlobal"), OleDbConnection))
             table1 = New DataTable
-            builder = New OleDb.OleDbCommandBuilder(dataAdapter)
+            builder = New OleDbCommandBuilder(dataAdapter)
             b_All = False
             dataAdapter.Fill(table1)
 
@@ -135,14 +135,14 @@ Public Class NSS
             End If
 
             str_SQL = "SELECT DISTINCT ModuleId FROM SecurityTable;"
-            f_Reader = gf_ExecuteReader(str_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            f_Reader = gf_ExecuteReader(str_SQL, CType(Session("cnGlobal"), OleDbConnection))
 
             Dim li_app As Integer
 
             While f_Reader.Read
                 li_app = CType(f_Reader("ModuleID"), Integer)
 
-                Dim ls_Settings As String = gf_GetSecuritySettings(li_app, f_user, CType(Session("CnGlobal"), OleDb.OleDbConnection), False, b_All)
+                Dim ls_Settings As String = gf_GetSecuritySettings(li_app, f_user, CType(Session("CnGlobal"), OleDbConnection), False, b_All)
                 ' Modules for which the user has no settings are left out of the profile.
                 If ls_Settings = "" Then
                 Else
@@ -231,13 +231,13 @@ Public Class NSS
         Dim strEmp As String = ""
         Dim Split1() As String = Nothing
         Dim EmpData As New DataTable
-        Dim dataAdapter As OleDb.OleDbDataAdapter = Nothing
+        Dim dataAdapter As OleDbDataAdapter = Nothing
 
         Try
             'The code below is done to skip the user settings
 
             strSQL = "SELECT Settings FROM SecurityTable WHERE ModuleID=0 AND EmployeeID = '" & fp_SqlText(f_user) & "';"
-            strEmp = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            strEmp = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDbConnection))
             If strEmp.Trim = "" Then
                 ' If the user has no module 0 row, the identity segment is built from the
                 ' encrypted user name instead.
@@ -249,7 +249,7 @@ Public Class NSS
             End If
             'end of getting the security name
             strSQL = "SELECT ModuleID, Settings FROM EmpSecurityTemplate WHERE SettingName='" & fp_SqlText(cmdTemplate.Text) & "';"
-            dataAdapter = New OleDb.OleDbDataAdapter(strSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+            dataAdapter = New OleDbDataAdapter(strSQL, CType(Session("CnGlobal"), OleDbConnection))
             dataAdapter.Fill(EmpData)
 
             'then we fix all the other values
@@ -283,7 +283,7 @@ Public Class NSS
                 strSQL += ", LastUpdated = " & gf_GetDecimalDate(TimeZone.CurrentTimeZone.ToUniversalTime(Now))
             End If
             strSQL += " WHERE EmployeeID='" & fp_SqlText(f_user) & "';"
-            gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strSQL)
+            gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSQL)
 
 
         Catch exc As Exception
@@ -314,7 +314,7 @@ Public Class NSS
     Sub fp_deleteSecTempl()
 
         Dim strSQL As String
-        Dim dataAdapter As OleDb.OleDbDataAdapter
+        Dim dataAdapter As OleDbDataAdapter
         Dim SecTempl As DataTable
         Dim UsersForTemp As DataTable
         Dim selectSettings As String
@@ -341,7 +341,7 @@ Public Class NSS
             ' The template rows are deleted first. If a later step fails, the employees keep the
             ' deleted name in EmpNSS.
             strSQL = "DELETE FROM EmpSecurityTemplate WHERE SettingName='" & fp_SqlText(cmdTemplate.Text.Trim()) & "';"
-            gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strSQL)
+            gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSQL)
 
             Dim usersSettings As String
             Dim l_security As String = String.Empty
@@ -353,15 +353,15 @@ Public Class NSS
             Dim Split1() As String
 
             selectSettings = "SELECT ModuleID, Settings From EmpSecurityTemplate Where SettingName='" & StandardSec & "';"
-            dataAdapter = New OleDb.OleDbDataAdapter(selectSettings, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            dataAdapter = New OleDbDataAdapter(selectSettings, CType(Session("cnGlobal"), OleDbConnection))
             dataAdapter.Fill(SecTempl)
-            UsersForTemp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT EmployeeID FROM Employee WHERE EmpNSS = '" & fp_SqlText(cmdTemplate.Text.Trim) & "';", True)
+            UsersForTemp = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), "SELECT EmployeeID FROM Employee WHERE EmpNSS = '" & fp_SqlText(cmdTemplate.Text.Trim) & "';", True)
 
             'get the values for each module
             For Each emp As DataRow In UsersForTemp.Rows
                 'The code below is done to skip the user settings
                 selectSettings = "SELECT Settings FROM SecurityTable WHERE ModuleID=0 AND EmployeeID = '" & fp_SqlText(emp(0)) & "'"
-                empSettings = gf_ExecuteQueryScalar(selectSettings, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                empSettings = gf_ExecuteQueryScalar(selectSettings, CType(Session("cnGlobal"), OleDbConnection))
                 If empSettings.Trim = "" Then
                     empSettings = DoEncrypt(f_user) & "|"
                 Else
@@ -384,7 +384,7 @@ Public Class NSS
                     ' Only existing SecurityTable rows are rewritten here; a module the employee
                     ' has no row for gets none.
                     updateSettings = "UPDATE SecurityTable SET Settings='" + fp_SqlText(usersSettings) + "' WHERE ModuleID=" & SecTempl.Rows(li_cnt).Item(0) & "  AND EmployeeID='" & fp_SqlText(emp(0)) & "';"
-                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), updateSettings)
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), updateSettings)
                 Next
             Next
 
@@ -393,7 +393,7 @@ Public Class NSS
             ' This must run after the employee query above, because that query finds the employees
             ' by their old EmpNSS value.
             updateSettings = "UPDATE Employee SET EmpNSS='" & StandardSec & "' WHERE  EmpNSS='" & fp_SqlText(cmdTemplate.Text) & "';"
-            gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), updateSettings)
+            gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), updateSettings)
 
             fp_PopulateNSSCombo()
 
@@ -451,7 +451,7 @@ Public Class NSS
             Else
                 ls_SQL = "SELECT EmpNSS FROM Employee WHERE EmployeeID='" & fp_SqlText(f_user.Trim) & "'"
 
-                Dim ls_profile As String = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                Dim ls_profile As String = gf_ExecuteQueryScalar(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
                 ' Setting SelectedValue to a name that is not in the list throws, and the handler
                 ' below deals with it.
                 cmdTemplate.SelectedValue = ls_profile

@@ -796,7 +796,7 @@ Partial Public Class Project
     End Sub
     Private Sub ff_Emp_Cli_Exists()
 
-        Dim cmdObj As OleDb.OleDbCommand
+        Dim cmdObj As OleDbCommand
         Dim iExist As Integer
 
         'TimeLock 11922: only active employees count

@@ -143,7 +143,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 ' This only matches when the view-by text is the project label plus "s", e.g.
                 ' "Project" gives "Projects". For any other view, dtCustom stays an empty table.
                 Case Session("gs_Project_CusLabels_0") & "s"
-                    dtCustom = ff_Build_ddTables("Projects", blnFilter, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    dtCustom = ff_Build_ddTables("Projects", blnFilter, UCase(Session("gs_UserID")), Session("MaximumRecords"), UCase(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
             End Select
 
             If Session("SessionExpired") = "False" Then
@@ -185,7 +185,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
     ''' Returns Nothing for any table name other than "Projects".
     ''' </summary>
     Private Function ff_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String, _
-                                             ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDb.OleDbConnection) As DataTable
+                                             ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDbConnection) As DataTable
 
         Dim SqlCustomerSQL As String = String.Empty
         ff_Build_ddTables = New DataTable

@@ -12,7 +12,7 @@ Public Class ProjectClone
     Inherits System.Web.UI.Page
     'Storing the Datatable in a Private variable to be used across the form.
     Private f_dtProject As DataTable
-    Dim OleDbDataAdapter1 As New OleDb.OleDbDataAdapter
+    Dim OleDbDataAdapter1 As New OleDbDataAdapter
 
 #Region " Web Form Designer Generated Code "
 
@@ -130,7 +130,7 @@ Public Class ProjectClone
         sql = sql & " ORDER BY ProjectID;"
 
 
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sql, 0, 10, CType(Session("MaximumRecords"), Integer), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sql, 0, 10, CType(Session("MaximumRecords"), Integer), True)
 
         Session("ProjCloneData") = dt
 
@@ -142,8 +142,8 @@ Public Class ProjectClone
 #Region " Create Clone "
     Private Sub fp_CreateClone()
         Dim ldsProject As DataTable
-        Dim objSqlAdapter As OleDb.OleDbDataAdapter
-        Dim objSqlBuilder As OleDb.OleDbCommandBuilder
+        Dim objSqlAdapter As OleDbDataAdapter
+        Dim objSqlBuilder As OleDbCommandBuilder
         Dim drNewItem As DataRow
         Dim lsSQL As String
         Dim lstrErrMsg As String = String.Empty
@@ -171,11 +171,11 @@ Public Class ProjectClone
             End If
             lsSQL = "SELECT * FROM Project WHERE ProjectID='" & Replace(Trim(Session("ProjectID")), "'", "''") & "' "
 
-            objSqlAdapter = New OleDb.OleDbDataAdapter(lsSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+            objSqlAdapter = New OleDbDataAdapter(lsSQL, CType(Session("CnGlobal"), OleDbConnection))
 
 
             ldsProject = New DataTable
-            objSqlBuilder = New OleDb.OleDbCommandBuilder(objSqlAdapter)
+            objSqlBuilder = New OleDbCommandBuilder(objSqlAdapter)
             objSqlAdapter.Fill(ldsProject)
 
             If chklistProjectCloneSetting.Items(0).Selected = True And ldsProject.Rows.Count > 0 Then
@@ -219,7 +219,7 @@ Public Class ProjectClone
                     If IsDBNull(ldsProject.Rows(0).Item("ClassID")) = False AndAlso CType(ldsProject.Rows(0).Item("ClassID"), Guid) <> Guid.Empty Then
                         drNewItem("ClassID") = ldsProject.Rows(0).Item("ClassID")
                     Else
-                        Dim ls_ClassID As String = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
+                        Dim ls_ClassID As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
                         If ls_ClassID <> "" Then
                             drNewItem("ClassID") = Guid.Parse(ls_ClassID)
                         Else
@@ -239,13 +239,13 @@ Public Class ProjectClone
 
                 'Time and Expense Defaults
                 If chklistProjectCloneSetting.Items(2).Selected = False Then
-                    drNewItem("SkipTEEVal") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_SKIP_EVAL", "0", False, ""))
-                    drNewItem("SkipELEval") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMEXPLOG_AUTOPOST", "0", False, ""))
-                    drNewItem("TEMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_TE_MEMO_REQUIRED", "0", False, ""))
-                    drNewItem("ELMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_EL_MEMO_REQUIRED", "0", False, ""))
-                    drNewItem("ShowACTSummary") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_SHOW_ACCOUNT_SUMMARY", "-1", False, ""))
-                    drNewItem("ShowGST") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_SHOW_GST", "0", False, ""))
-                    drNewItem("ACRateSwitch") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_USE_RATES_IN_ACTIVITY_CODES", "0", False, ""))
+                    drNewItem("SkipTEEVal") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_SKIP_EVAL", "0", False, ""))
+                    drNewItem("SkipELEval") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_AUTOPOST", "0", False, ""))
+                    drNewItem("TEMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_TE_MEMO_REQUIRED", "0", False, ""))
+                    drNewItem("ELMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_EL_MEMO_REQUIRED", "0", False, ""))
+                    drNewItem("ShowACTSummary") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_SHOW_ACCOUNT_SUMMARY", "-1", False, ""))
+                    drNewItem("ShowGST") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_SHOW_GST", "0", False, ""))
+                    drNewItem("ACRateSwitch") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_USE_RATES_IN_ACTIVITY_CODES", "0", False, ""))
                     drNewItem("StopatLimit") = 0
                     drNewItem("Use_EmpfromBudgetOnly") = 0
                     drNewItem("ProjectControlOff") = 0
@@ -302,7 +302,7 @@ Public Class ProjectClone
 
                 strDBQuery = "SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" & Replace(strNewCode, "'", "''") & "' AND ProjectIsPhase = -1;"
 
-                strLastPhaseChar = gf_ExecuteQueryScalar(strDBQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                strLastPhaseChar = gf_ExecuteQueryScalar(strDBQuery, CType(Session("cnGlobal"), OleDbConnection))
 
                 If strLastPhaseChar <> "" And strLastPhaseChar <> "0" Then
 
@@ -319,7 +319,7 @@ Public Class ProjectClone
                 ldsProject.Clear()
                 lsSQL = "SELECT Project.* FROM Project WHERE ProjectID='" & Replace(Trim(Session("ProjectID")), "'", "''") & "'"
                 objSqlAdapter.SelectCommand.CommandText = lsSQL
-                objSqlBuilder = New OleDb.OleDbCommandBuilder(objSqlAdapter)
+                objSqlBuilder = New OleDbCommandBuilder(objSqlAdapter)
                 objSqlAdapter.Fill(ldsProject)
                 '-----------------------------------------------------------------------'
                 'Get a new row for the curr table
@@ -367,7 +367,7 @@ Public Class ProjectClone
                     If IsDBNull(ldsProject.Rows(0).Item("ClassID")) = False AndAlso CType(ldsProject.Rows(0).Item("ClassID"), Guid) <> Guid.Empty Then
                         drNewItem("ClassID") = ldsProject.Rows(0).Item("ClassID")
                     Else
-                        Dim ls_ClassID As String = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
+                        Dim ls_ClassID As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
                         If ls_ClassID <> "" Then
                             drNewItem("ClassID") = Guid.Parse(ls_ClassID)
                         Else
@@ -387,13 +387,13 @@ Public Class ProjectClone
 
                 'Time and Expense Defaults
                 If chklistProjectCloneSetting.Items(2).Selected = False Then
-                    drNewItem("SkipTEEVal") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_SKIP_EVAL", "0", False, ""))
-                    drNewItem("SkipELEval") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMEXPLOG_AUTOPOST", "0", False, ""))
-                    drNewItem("TEMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_TE_MEMO_REQUIRED", "0", False, ""))
-                    drNewItem("ELMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_EL_MEMO_REQUIRED", "0", False, ""))
-                    drNewItem("ShowACTSummary") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_SHOW_ACCOUNT_SUMMARY", "-1", False, ""))
-                    drNewItem("ShowGST") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_SHOW_GST", "0", False, ""))
-                    drNewItem("ACRateSwitch") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_USE_RATES_IN_ACTIVITY_CODES", "0", False, ""))
+                    drNewItem("SkipTEEVal") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_SKIP_EVAL", "0", False, ""))
+                    drNewItem("SkipELEval") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_AUTOPOST", "0", False, ""))
+                    drNewItem("TEMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_TE_MEMO_REQUIRED", "0", False, ""))
+                    drNewItem("ELMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_EL_MEMO_REQUIRED", "0", False, ""))
+                    drNewItem("ShowACTSummary") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_SHOW_ACCOUNT_SUMMARY", "-1", False, ""))
+                    drNewItem("ShowGST") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_SHOW_GST", "0", False, ""))
+                    drNewItem("ACRateSwitch") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_USE_RATES_IN_ACTIVITY_CODES", "0", False, ""))
                     drNewItem("StopatLimit") = 0
                     drNewItem("Use_EmpfromBudgetOnly") = 0
                     drNewItem("ProjectControlOff") = 0
@@ -444,7 +444,7 @@ Public Class ProjectClone
                 'Copy group association
                 If chklistProjectCloneSetting.Items(1).Selected = True Then
                     'Ensure new item is added to the group tables before attempting to create actual links
-                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), txtCloneID.Text.Trim, "Project", CType(Session("gs_DataProvider"), String), "")
+                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), txtCloneID.Text.Trim, "Project", CType(Session("gs_DataProvider"), String), "")
                     fp_CloneProjectGroupAssociations(lsCloneToVal, txtCloneID.Text.Trim)
                 End If
 
@@ -496,7 +496,7 @@ Public Class ProjectClone
         Dim strDBQuery As String
         Dim cnt As Integer
         strDBQuery = "SELECT Count(*) FROM Project WHERE ProjectID='" & Replace(Trim(ProjID), "'", "''") & "';"
-        cnt = gf_ExecuteQueryScalar(strDBQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection), "Double")
+        cnt = gf_ExecuteQueryScalar(strDBQuery, CType(Session("cnGlobal"), OleDbConnection), "Double")
         If cnt > 0 Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Me.Page.Title & "','You have entered a duplicate Project ID. Code and Phase combination must be unique.'); </script>")
             Return True
@@ -557,7 +557,7 @@ Public Class ProjectClone
             While ql.Count >= DepthCount
 
                 strQuery = "SELECT ProjectID from Project WHERE ParentProjectID = '" & Replace(ql(DepthCount - 1) & "", "'", "''") & "';"
-                drChildNode = gf_ExecuteReader(strQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                drChildNode = gf_ExecuteReader(strQuery, CType(Session("cnGlobal"), OleDbConnection))
 
                 While drChildNode.Read
 
@@ -565,7 +565,7 @@ Public Class ProjectClone
                     strBuilder.Append("'" & drChildNode("ProjectID") & "',")
 
                     strQuery = " SELECT ProjectID from Project WHERE ParentProjectID = '" & Replace(drChildNode("ProjectID") & "", "'", "''") & "';"
-                    drChildNode2 = gf_ExecuteReader(strQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    drChildNode2 = gf_ExecuteReader(strQuery, CType(Session("cnGlobal"), OleDbConnection))
 
                     While drChildNode2.Read
                         ql.Add(drChildNode2("ProjectID"))
@@ -625,7 +625,7 @@ Public Class ProjectClone
 
         Dim sqlStr As String = "SELECT ProjectID, ProjectPhase FROM Project WHERE ParentProjectID = '" & Replace(strProjectID, "'", "''") & "' AND ProjectIsPhase = -1;"
 
-        Dim da As New OleDb.OleDbDataAdapter(sqlStr, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        Dim da As New OleDbDataAdapter(sqlStr, CType(Session("cnGlobal"), OleDbConnection))
         Dim dt As New DataTable
 
         da.Fill(dt)
@@ -650,9 +650,9 @@ Public Class ProjectClone
                 also = 1
                 'Clone project children
                 Do
-                    If CInt(gf_ExecuteQueryScalar("SELECT COUNT(ProjectID) FROM Project WHERE ProjectID='" & Replace(strNewID, "'", "''") & "'", CType(Session("cnGlobal"), OleDb.OleDbConnection))) <= 0 Then
+                    If CInt(gf_ExecuteQueryScalar("SELECT COUNT(ProjectID) FROM Project WHERE ProjectID='" & Replace(strNewID, "'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))) <= 0 Then
                         If CType(Session("ProjCloneData"), DataTable).Select("ProjectID='" & strNewID & "'").Length <= 0 Then
-                            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), strNewID, "Project", CType(Session("gs_DataProvider"), String), "")
+                            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), strNewID, "Project", CType(Session("gs_DataProvider"), String), "")
                             Exit Do
                         End If
                     End If
@@ -696,7 +696,7 @@ Public Class ProjectClone
                 'Copy group association
                 If chklistProjectCloneSetting.Items(1).Selected = True Then
                     'Ensure new item is added to the group tables before attempting to create actual links
-                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), strNewCode & ":" & strNewPhase, "Project", CType(Session("gs_DataProvider"), String), "")
+                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), strNewCode & ":" & strNewPhase, "Project", CType(Session("gs_DataProvider"), String), "")
                     fp_CloneProjectGroupAssociations(strProjectID, strNewCode & ":" & strNewPhase)
                 End If
 
@@ -728,8 +728,8 @@ Public Class ProjectClone
 
             Dim ls_ClientID As String = ""
 
-            Dim cmdBuilder As OleDb.OleDbCommandBuilder = Nothing
-            Dim daChild As New OleDb.OleDbDataAdapter
+            Dim cmdBuilder As OleDbCommandBuilder = Nothing
+            Dim daChild As New OleDbDataAdapter
             Dim ls_NewProjectID As String = cloneToCode & ":" & cloneToPhase
             Dim strDBQuery As String
             Dim dsChild As New DataSet()
@@ -738,8 +738,8 @@ Public Class ProjectClone
             strDBQuery = "SELECT Project.*  FROM Project WHERE ProjectID = '" & Replace(cloneFrom, "'", "''") & "';"
 
 
-            daChild = New OleDb.OleDbDataAdapter(strDBQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            cmdBuilder = New OleDb.OleDbCommandBuilder(daChild)
+            daChild = New OleDbDataAdapter(strDBQuery, CType(Session("cnGlobal"), OleDbConnection))
+            cmdBuilder = New OleDbCommandBuilder(daChild)
 
             If Not dsChild.Tables("TempClone") Is Nothing Then
                 dsChild.Tables("TempClone").Clear()
@@ -763,7 +763,7 @@ Public Class ProjectClone
                         'look up ClientID from ParentProjectID
                         strDBQuery = "SELECT ClientID FROM PROJECT WHERE ProjectID = '" & gf_CleanString(ls_ParentProjectID) & "';"
 
-                        ls_ClientID = gf_ExecuteQueryScalar(strDBQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                        ls_ClientID = gf_ExecuteQueryScalar(strDBQuery, CType(Session("cnGlobal"), OleDbConnection))
 
                         If ls_ClientID <> "" Then
 
@@ -815,13 +815,13 @@ Public Class ProjectClone
                     End If
                     If chklistProjectCloneSetting.Items(2).Selected = False Then
                         'Time and Expense Defaults
-                        drCopy("SkipTEEVal") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_SKIP_EVAL", "0", False, ""))
-                        drCopy("SkipELEval") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMEXPLOG_AUTOPOST", "0", False, ""))
-                        drCopy("TEMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_TE_MEMO_REQUIRED", "0", False, ""))
-                        drCopy("ELMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_EL_MEMO_REQUIRED", "0", False, ""))
-                        drCopy("ShowACTSummary") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_SHOW_ACCOUNT_SUMMARY", "-1", False, ""))
-                        drCopy("ShowGST") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_SHOW_GST", "0", False, ""))
-                        drCopy("ACRateSwitch") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPROJECT_USE_RATES_IN_ACTIVITY_CODES", "0", False, ""))
+                        drCopy("SkipTEEVal") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_SKIP_EVAL", "0", False, ""))
+                        drCopy("SkipELEval") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_AUTOPOST", "0", False, ""))
+                        drCopy("TEMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_TE_MEMO_REQUIRED", "0", False, ""))
+                        drCopy("ELMemoRequired") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_EL_MEMO_REQUIRED", "0", False, ""))
+                        drCopy("ShowACTSummary") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_SHOW_ACCOUNT_SUMMARY", "-1", False, ""))
+                        drCopy("ShowGST") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_SHOW_GST", "0", False, ""))
+                        drCopy("ACRateSwitch") = CInt(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPROJECT_USE_RATES_IN_ACTIVITY_CODES", "0", False, ""))
                         drCopy("StopatLimit") = 0
                         drCopy("Use_EmpfromBudgetOnly") = 0
                         drCopy("ProjectControlOff") = 0
@@ -863,7 +863,7 @@ Public Class ProjectClone
             dsChild.Tables("TempClone").Dispose()
 
             Try
-                gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("ProjectID").ToString, "Project", CType(Session("gs_DataProvider"), String), "")
+                gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Session("ProjectID").ToString, "Project", CType(Session("gs_DataProvider"), String), "")
 
             Catch ex As Exception
 
@@ -890,7 +890,7 @@ Public Class ProjectClone
         dtTblCTRL = Nothing
 
         Try
-            dtTblCTRL = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strCTRL_Table, True)
+            dtTblCTRL = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strCTRL_Table, True)
 
             If Not dtTblCTRL Is Nothing Then
                 If dtTblCTRL.Rows.Count > 0 Then
@@ -929,7 +929,7 @@ Public Class ProjectClone
 
                         strCTRL_Table = strCTRL_Table & ");"
 
-                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strCTRL_Table)
+                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strCTRL_Table)
 
                     Next
                 End If
@@ -949,19 +949,19 @@ Public Class ProjectClone
         Dim strSQL As String
         Dim oDS As New DataSet
         Dim oDT As New DataTable
-        Dim da As OleDb.OleDbDataAdapter
-        Dim cmdBuilder As OleDb.OleDbCommandBuilder
+        Dim da As OleDbDataAdapter
+        Dim cmdBuilder As OleDbCommandBuilder
         Dim newRow As DataRow
         Dim curRow As DataRow
         Try
             strSQL = "SELECT * FROM ToDoTable WHERE LinkedRecordID='" & Replace(pSourceProjectID, "'", "''") & "' AND EntryType=3;"
 
-            oDT = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, True)
+            oDT = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strSQL, True)
 
             If Not oDT Is Nothing Then
                 If oDT.Rows.Count > 0 Then
-                    da = New OleDb.OleDbDataAdapter("SELECT * FROM ToDoTable WHERE 1=2;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
-                    cmdBuilder = New OleDb.OleDbCommandBuilder(da)
+                    da = New OleDbDataAdapter("SELECT * FROM ToDoTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
+                    cmdBuilder = New OleDbCommandBuilder(da)
                     cmdBuilder.ConflictOption = ConflictOption.OverwriteChanges
                     da.Fill(oDS, "ToDo")
 
@@ -1014,7 +1014,7 @@ Public Class ProjectClone
         Dim i As Integer
 
         strSQL = "SELECT * FROM ProjectGroup WHERE PGID IN (Select PGID from ProjectGroupDetail where ProjectID='" & Replace(pID, "'", "''") & "');"
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 0, 0, True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 0, 0, True)
         If Not dt Is Nothing Then
             If dt.Rows.Count > 0 Then
                 For i = 0 To dt.Rows.Count - 1
@@ -1026,7 +1026,7 @@ Public Class ProjectClone
                         strSQL += " VALUES ('{" & Guid.NewGuid().ToString & "}','" & Replace(clonedPid, "'", "''") & "','" & Replace(dt.Rows(i).Item("PGID") & "", "'", "''") & "',#" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#);"
 
                     End If
-                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL)
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQL)
                 Next
             End If
         End If
@@ -1037,19 +1037,19 @@ Public Class ProjectClone
         Dim strSQL As String
         Dim oDS As New DataSet
         Dim oDT As New DataTable
-        Dim Dtableadap As OleDb.OleDbDataAdapter
-        Dim cmdBuilder As OleDb.OleDbCommandBuilder
+        Dim Dtableadap As OleDbDataAdapter
+        Dim cmdBuilder As OleDbCommandBuilder
         Dim newRow As DataRow
         Dim curRow As DataRow
         Try
             strSQL = "SELECT * FROM EmployeeProjectData WHERE ProjectID='" & Replace(pSourceProjectID, "'", "''") & "';"
 
-            oDT = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, True)
+            oDT = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strSQL, True)
 
             If Not oDT Is Nothing Then
                 If oDT.Rows.Count > 0 Then
-                    Dtableadap = New OleDb.OleDbDataAdapter("SELECT * FROM EmployeeProjectData WHERE 1=2;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
-                    cmdBuilder = New OleDb.OleDbCommandBuilder(Dtableadap)
+                    Dtableadap = New OleDbDataAdapter("SELECT * FROM EmployeeProjectData WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
+                    cmdBuilder = New OleDbCommandBuilder(Dtableadap)
                     cmdBuilder.ConflictOption = ConflictOption.OverwriteChanges
                     Dtableadap.Fill(oDS, "EmployeeProjectData")
 

@@ -50,7 +50,7 @@ Partial Public Class Project_ProjectEdit
                     strSQL = "SELECT * FROM Project where ParentProjectID = '" & strProject.Replace("'", "''") & "' and PhasePercent <> NULL"
                 End If
                 Dim dt As New DataTable
-                Dim da As New OleDb.OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                Dim da As New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 Try
                     da.Fill(dt)
                     If dt.Rows.Count > 0 Then

@@ -38,7 +38,7 @@ Partial Class Project_ProjectJournalCategory
 
         Dim dr As Object = Nothing
 
-        dtJournal = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), "Select * from ProjectJournaltype where IsSystemType <> -1 order by " & pOrderBy, CShort(PageNumber), 15, Session("MaximumRecords"), False)
+        dtJournal = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), "Select * from ProjectJournaltype where IsSystemType <> -1 order by " & pOrderBy, CShort(PageNumber), 15, Session("MaximumRecords"), False)
         dr = gf_ExecuteQueryScalar("SELECT count(JTypeID) FROM ProjectJournaltype where IsSystemType <> -1", Session("cnGlobal"))
         If dr <> "" Then
             gridJournalCategory.VirtualItemCount = CInt(dr)

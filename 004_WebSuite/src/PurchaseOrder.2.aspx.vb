@@ -68,7 +68,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             Str &= "WHERE (Activity.IsInActive<>-1) "
         End If
 
-        ActivityIDs = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_FILTERS", "", True, UCase(Session("gs_UserID")))
+        ActivityIDs = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_FILTERS", "", True, UCase(Session("gs_UserID")))
 
         ' The user's saved filter narrows the list only when the filter box is checked and the
         ' setting is not empty.
@@ -95,7 +95,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             Str &= "WHERE (Expense.IsInActive<>-1)"
         End If
 
-        ExpensIDs = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "EXPENSE_FILTERS", "", True, UCase(Session("gs_UserID")))
+        ExpensIDs = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "EXPENSE_FILTERS", "", True, UCase(Session("gs_UserID")))
 
         If chkFilters.Checked = True Then
 
@@ -105,7 +105,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
         End If
 
-        tduact = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), Str, 1, 50, 1000, True)
+        tduact = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), Str, 1, 50, 1000, True)
 
         ' The autocomplete reads the combined list from this session key.
         Session("ActivityExpenseTableAjx") = tduact
@@ -221,11 +221,11 @@ Partial Public Class PurchaseOrder_PurchaseOrder
     ''' created, not for each number handed out.
     ''' </summary>
     Private Function ff_getPONum() As String
-        OldPNum = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "LASTPONUM", " ", False, "")
+        OldPNum = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "LASTPONUM", " ", False, "")
         If OldPNum Is String.Empty Then
             ' With no stored value, 1000 is saved as the base and numbering starts at 1001.
             OldPNum = 1000
-            mdlGProc.gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "LASTPONUM", OldPNum, False, "")
+            mdlGProc.gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "LASTPONUM", OldPNum, False, "")
             OldPNum += 1
         Else
             OldPNum = CInt(OldPNum) + 1
@@ -236,7 +236,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             Dim _oList As Object
 
             CntStr = "Select Count(*) from PurchaseOrder where PONumber='" + OldPNum.ToString() + "'"
-            _oList = mdlGDataAccess.gf_ExecuteQueryScalar(CntStr, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            _oList = mdlGDataAccess.gf_ExecuteQueryScalar(CntStr, CType(Session("cnGlobal"), OleDbConnection))
 
             ' An empty result or a count of 0 means the number is free.
             If (_oList.ToString() <> "" And _oList.ToString() <> "0") Then
@@ -327,7 +327,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
             strSel &= " FROM Employee WHERE ( IsSub = -1 AND (Status IS NULL OR Status='Active')) "
 
-            VendorIDs = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "EMP_FILTERS", "", True, UCase(Session("gs_UserID")))
+            VendorIDs = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "EMP_FILTERS", "", True, UCase(Session("gs_UserID")))
 
             ' The saved employee filter applies only when the filter box is checked and the
             ' setting is not empty.
@@ -340,7 +340,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
             strSel &= " ORDER BY EmployeeID;"
 
-            dt = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), strSel, 1, 10, 1000, True)
+            dt = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), strSel, 1, 10, 1000, True)
 
             ' If any step above throws, this key keeps whatever value it held before.
             Session("VendorIDsTableAjax") = dt

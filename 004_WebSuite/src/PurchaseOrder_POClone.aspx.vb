@@ -57,7 +57,7 @@ Partial Public Class PurchaseOrder_POClone
                 strSelectQuery = "SELECT PONumber FROM PurchaseOrder WHERE POID = {guid {" & ff_GuidText(strtmpPOID) & "}};"
             End If
 
-            Me.TxtBxAjxListPON.Text = gf_ExecuteQueryScalar(strSelectQuery, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection)).ToString()
+            Me.TxtBxAjxListPON.Text = gf_ExecuteQueryScalar(strSelectQuery, DirectCast(Session("cnGlobal"), OleDbConnection)).ToString()
             Session("POIDToCloneFromAjxList") = strtmpPOID
             Me.HiddenFieldPOID.Value = "3"
             fp_FillPurchaseOrder()
@@ -98,7 +98,7 @@ Partial Public Class PurchaseOrder_POClone
         Try
             SQLQry = "SELECT TermID, Name, GraceDays FROM TermsTable;"
 
-            lOleDbDataAdapter = New OleDbDataAdapter(SQLQry, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            lOleDbDataAdapter = New OleDbDataAdapter(SQLQry, DirectCast(Session("cnGlobal"), OleDbConnection))
             If Not dtTable Is Nothing Then
                 dtTable.Rows.Clear()
             End If
@@ -185,7 +185,7 @@ Partial Public Class PurchaseOrder_POClone
             End If
 
 
-            txtShipAddress.Text = gf_ExecuteQueryScalar(strSQLQuery, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            txtShipAddress.Text = gf_ExecuteQueryScalar(strSQLQuery, DirectCast(Session("cnGlobal"), OleDbConnection))
 
         End If
 
@@ -212,7 +212,7 @@ Partial Public Class PurchaseOrder_POClone
 
             End If
 
-            txtShipAddress.Text = gf_ExecuteQueryScalar(strSQLQuery, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            txtShipAddress.Text = gf_ExecuteQueryScalar(strSQLQuery, DirectCast(Session("cnGlobal"), OleDbConnection))
 
         End If
         If cmbShipTo.SelectedIndex = 2 And txtShipToAjx.Text.Trim <> "" Then
@@ -234,7 +234,7 @@ Partial Public Class PurchaseOrder_POClone
                 strSQLQuery = strSQLQuery & " FROM Project WHERE Project.ProjectID='" & txtShipToAjx.Text.Trim.Replace("'", "''") & "';"
             End If
 
-            txtShipAddress.Text = gf_ExecuteQueryScalar(strSQLQuery, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            txtShipAddress.Text = gf_ExecuteQueryScalar(strSQLQuery, DirectCast(Session("cnGlobal"), OleDbConnection))
 
         End If
 
@@ -258,7 +258,7 @@ Partial Public Class PurchaseOrder_POClone
                                         "FROM PurchaseOrder order by PONumber "
             End If
 
-            dt = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDb.OleDbConnection), SQLQry, 1, 100, 1000, True)
+            dt = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDbConnection), SQLQry, 1, 100, 1000, True)
 
             Session("POIDTableAjaxPOClone") = dt
             Dim dt1 As DataTable
@@ -273,7 +273,7 @@ Partial Public Class PurchaseOrder_POClone
                 SQLQry = SQLQry & "WHERE IsSub=-1 AND Status='Active'"
                 SQLQry = SQLQry & " ORDER BY EmployeeID;"
 
-                dt1 = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDb.OleDbConnection), SQLQry, 1, 10, 1000, True)
+                dt1 = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDbConnection), SQLQry, 1, 10, 1000, True)
 
                 'this is the ajaxtable which contains the Subcontractors
                 Session("VendorIDsTableAjaxPOClone") = dt1
@@ -357,7 +357,7 @@ Partial Public Class PurchaseOrder_POClone
                     lsTemp = lsTemp + " ORDER BY Client.ClientID;"
                 End If
 
-                dt = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
+                dt = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
                 Session("cClientTableAjaxPOClone") = dt
 
                 txtShipToAjx.Attributes.Add("onkeyup", "javascript:GetItems(this,event,'cClientTableAjaxPOClone',true,PrevTextCli,'cmbPaymentTerm')")
@@ -379,7 +379,7 @@ Partial Public Class PurchaseOrder_POClone
                     lsTemp = lsTemp + "ON Project.ProjectID = EC2.ControlID) EC "
                     lsTemp = lsTemp + "ON ClientContact.ClientID = EC.ClientID "
                 End If
-                dt = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
+                dt = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
                 Session("POcClientContactTableAjaxPOClone") = dt
 
                 txtShipToAjx.Attributes.Add("onkeyup", "javascript:GetItems(this,event,'POcClientContactTableAjaxPOClone',true,PrevTextCli,'cmbPaymentTerm')")
@@ -401,7 +401,7 @@ Partial Public Class PurchaseOrder_POClone
                 End If
                 lsTemp = lsTemp + " WHERE (ProjectStatus IS NULL OR ProjectStatus='Active') "
                 lsTemp = lsTemp + " ORDER BY ProjectID;"
-                dt = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDb.OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
+                dt = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
                 Session("cProjectTableAjaxPOClone") = dt
 
                 txtShipToAjx.Attributes.Add("onkeyup", "javascript:GetItems(this,event,'cProjectTableAjaxPOClone',true,PrevTextCli,'cmbPaymentTerm')")
@@ -455,7 +455,7 @@ Partial Public Class PurchaseOrder_POClone
 
 
         Try
-            dt = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDb.OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
+            dt = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDbConnection), lsTemp, 1, 10, CInt(Session("MaximumRecords")), True)
             Session("cProjectTableAjaxForPoDetailsPOClone") = dt
 
         Catch ex As Exception
@@ -506,11 +506,11 @@ Partial Public Class PurchaseOrder_POClone
     Private Function ff_getPONum() As String
         Dim strQuery As String, PONo As Object
 
-        OldPNum = gf_GetSettings(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "LASTPONUM", " ", False, "")
+        OldPNum = gf_GetSettings(DirectCast(Session("cnGlobal"), OleDbConnection), "LASTPONUM", " ", False, "")
 
         If OldPNum Is String.Empty Then
             OldPNum = 1000
-            gf_WriteSettings(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "LASTPONUM", CStr(OldPNum), False, "")
+            gf_WriteSettings(DirectCast(Session("cnGlobal"), OleDbConnection), "LASTPONUM", CStr(OldPNum), False, "")
             OldPNum = OldPNum + 1
         Else
             OldPNum = CInt(OldPNum) + 1
@@ -520,7 +520,7 @@ Partial Public Class PurchaseOrder_POClone
         Do
             'selects a record where pono= oldnum
             strQuery = "Select Count(*) from PurchaseOrder where PONumber='" & OldPNum.ToString & "'"
-            PONo = gf_ExecuteQueryScalar(strQuery, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            PONo = gf_ExecuteQueryScalar(strQuery, DirectCast(Session("cnGlobal"), OleDbConnection))
 
             If PONo.ToString <> "" And PONo.ToString <> "0" Then
                 OldPNum = CInt(OldPNum) + 1
@@ -589,7 +589,7 @@ Partial Public Class PurchaseOrder_POClone
                        "}};"
             End If
 
-            dataAdapter = New OleDbDataAdapter(SQLQry, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            dataAdapter = New OleDbDataAdapter(SQLQry, DirectCast(Session("cnGlobal"), OleDbConnection))
             cmdBuilder = New OleDbCommandBuilder(dataAdapter)
 
             dataTable = New DataTable
@@ -644,9 +644,9 @@ Partial Public Class PurchaseOrder_POClone
             dataTableDetail = New DataTable
             dataTableDetailCheck = New DataTable
 
-            SQLQry = "SELECT PurchaseOrderDetail.* FROM PurchaseOrderDetail WHERE POID='" & Replace(gf_ExecuteQueryScalar("SELECT POID FROM PurchaseOrder WHERE PONumber='" & TxtBxAjxListPON.Text.Trim.Replace("'", "''") & "'", DirectCast(Session("cnGlobal"), OleDb.OleDbConnection)), "'", "''") & "';"
+            SQLQry = "SELECT PurchaseOrderDetail.* FROM PurchaseOrderDetail WHERE POID='" & Replace(gf_ExecuteQueryScalar("SELECT POID FROM PurchaseOrder WHERE PONumber='" & TxtBxAjxListPON.Text.Trim.Replace("'", "''") & "'", DirectCast(Session("cnGlobal"), OleDbConnection)), "'", "''") & "';"
 
-            dataAdapterDetail = New OleDbDataAdapter(SQLQry, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            dataAdapterDetail = New OleDbDataAdapter(SQLQry, DirectCast(Session("cnGlobal"), OleDbConnection))
             dataAdapterDetail.SelectCommand.CommandText = SQLQry
 
             'stores the results of the select statement so datatable can be updated after podetailstable is populated below.
@@ -683,7 +683,7 @@ Partial Public Class PurchaseOrder_POClone
                     'Adds conditions to the SQLEmpSelect string to look for the current ProjID
                     SQLEmpSelect = SQLEmpSelect + " AND ControlID in('" & Replace(dataTableDetailCheck.Rows.Item(i).Item(2) & "", "'", "''") & "','" & Replace(dataTableDetailCheck.Rows.Item(i).Item(5) & "", "'", "''") & "')"
                     'creates the counter from the SQL string created above.
-                    If gf_ExecuteQueryScalar(SQLEmpSelect, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection)) = "2" Then
+                    If gf_ExecuteQueryScalar(SQLEmpSelect, DirectCast(Session("cnGlobal"), OleDbConnection)) = "2" Then
                         ' --do nothing; just Continue this selects both project id and client id. 
                     Else 'if the current Project ID is not in the employeecontrol table, doesn't appear in the podetail table at all.
                         SQLEmpSelect = SQLEmpSelecttmp 'returns the SQLEmp to it's original form.
@@ -747,7 +747,7 @@ Partial Public Class PurchaseOrder_POClone
     Private Function ff_IsDuplicateTxtPONO(ByVal NewTxtPONO As String) As Boolean
         Dim noOfRowsAffected As Integer
 
-        noOfRowsAffected = gf_ExecuteQueryScalar("SELECT Count(*) FROM PurchaseOrder WHERE PONumber='" & Replace(Trim(NewTxtPONO), "'", "''") & "';", DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "Double")
+        noOfRowsAffected = gf_ExecuteQueryScalar("SELECT Count(*) FROM PurchaseOrder WHERE PONumber='" & Replace(Trim(NewTxtPONO), "'", "''") & "';", DirectCast(Session("cnGlobal"), OleDbConnection), "Double")
 
         If noOfRowsAffected > 0 Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(PurchaseOrder_POClone), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','You have entered a duplicate PONumber,PONumber must be a unique value.'); </script>")
@@ -779,7 +779,7 @@ Partial Public Class PurchaseOrder_POClone
                        "}};"
             End If
 
-            lolddatareader = gf_ExecuteReader(SQLQry, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+            lolddatareader = gf_ExecuteReader(SQLQry, DirectCast(Session("cnGlobal"), OleDbConnection))
 
             If lolddatareader.Read Then
                 TxtAjxVendor.Text = lolddatareader("VendorID")

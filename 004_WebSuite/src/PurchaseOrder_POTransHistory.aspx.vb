@@ -169,7 +169,7 @@ Public Class PurchaseOrder_POTransHistory
                 lsSQLSTMT = lsSQLSTMT & " FROM PurchaseOrder order by PONumber "
             End If
 
-            Ds = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lsSQLSTMT, 1, 50, 1000, True)
+            Ds = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsSQLSTMT, 1, 50, 1000, True)
             Session.Item("POIDTableAjax_POHist") = Ds
 
         Catch ex As Exception
@@ -230,7 +230,7 @@ Public Class PurchaseOrder_POTransHistory
                 lsSql = "SELECT * FROM PurchaseOrder WHERE POID = {guid {" & Me.ViewState("POID") & "}};"
             End If
 
-            dr = gf_ExecuteReader(lsSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            dr = gf_ExecuteReader(lsSql, CType(Session("cnGlobal"), OleDbConnection))
 
             If dr.Read Then
 
@@ -266,7 +266,7 @@ Public Class PurchaseOrder_POTransHistory
 
             ' Setting the text box to the PO number makes a PO opened by POID, from the query
             ' string or the hidden field, show its number.
-            TxtBxAjxListPON.Text = gf_ExecuteQueryScalar(lsSql, CType(Session("cnGlobal"), OleDb.OleDbConnection)).ToString()
+            TxtBxAjxListPON.Text = gf_ExecuteQueryScalar(lsSql, CType(Session("cnGlobal"), OleDbConnection)).ToString()
 
 
 
@@ -511,7 +511,7 @@ Public Class PurchaseOrder_POTransHistory
 
         Try
 
-            ds = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, CShort(PageNumber), 10, 5000, True)
+            ds = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, CShort(PageNumber), 10, 5000, True)
 
             If ds IsNot Nothing Then
                 'fp_fillPayments and append the expense log entries to above dataset
@@ -547,7 +547,7 @@ Public Class PurchaseOrder_POTransHistory
         ' are not inactive and have ApprovalStatus 2. With it off, the value is "1" for an active
         ' PO and "" otherwise. The receive-screen links are added only when the value is neither
         ' "0" nor "".
-        Dim lqcheck As Boolean = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, "")
+        Dim lqcheck As Boolean = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, "")
         Dim dt As DataTable
         ApprovalCountPO = ""
         If lqcheck = True Then
@@ -557,7 +557,7 @@ Public Class PurchaseOrder_POTransHistory
             Else
                 lsSQL = "SELECT COUNT(*) FROM PurchaseOrder WHERE POID=  {guid {" & Me.ViewState("POID") & "}} AND IsInActive <> -1 AND ApprovalStatus=2;"
             End If
-            ApprovalCountPO = gf_ExecuteQueryScalar(lsSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            ApprovalCountPO = gf_ExecuteQueryScalar(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
 
         Else
             ' IsPOInActive is set only when fp_FillPurchaseOrder read a row, so a PO that was not
@@ -719,7 +719,7 @@ Public Class PurchaseOrder_POTransHistory
         ' GROUP BY returns each transaction ID once.
         strSQL = strSQL & " GROUP BY TransactionID"
 
-        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
         adapter.Fill(ds, "TimeEntry")
 
         '2.Get all Expense log transactions for PO
@@ -739,7 +739,7 @@ Public Class PurchaseOrder_POTransHistory
 
         strSQL = strSQL & " GROUP BY TransactionID"
 
-        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
         adapter.Fill(ds, "ExpenseLog")
 
         '3.Get all the Payment Detail transactions
@@ -748,7 +748,7 @@ Public Class PurchaseOrder_POTransHistory
         strSQL = strSQL & "TransactionTable.TransactionPayAmtApplied AS AmtPaid, Payment.PayMemo,Payment.PayID AS PID, Payment.LastUpdated AS CreatedOn FROM TransactionTable LEFT JOIN "
         strSQL = strSQL & "Payment ON TransactionTable.PayID = Payment.PayID ORDER BY TransactionTable.TransactionInvBillAmt DESC"
 
-        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        adapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
         adapter.Fill(ds, "TransactionTable")
 
         lqInvoiceTotal = 0

@@ -19,9 +19,9 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
     'vendor bill related
     Dim dsVendorBill As New DataSet
-    Dim daExpenseLog As OleDb.OleDbDataAdapter
-    Dim daTimeEntry As OleDb.OleDbDataAdapter
-    Dim daVendorBill As OleDb.OleDbDataAdapter
+    Dim daExpenseLog As OleDbDataAdapter
+    Dim daTimeEntry As OleDbDataAdapter
+    Dim daVendorBill As OleDbDataAdapter
     Shared VendorGuid As Guid
     Dim OldVBNum
 
@@ -644,8 +644,8 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
             Dim POReceiveID As Guid
             Dim lsReceivedOrderSql As String = "SELECT * FROM PurchaseOrderReceived WHERE 1=2;"
-            Dim ldaPurchaseOrderReceived As New OleDb.OleDbDataAdapter(lsReceivedOrderSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            Dim cbCreateReceived As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(ldaPurchaseOrderReceived)
+            Dim ldaPurchaseOrderReceived As New OleDbDataAdapter(lsReceivedOrderSql, CType(Session("cnGlobal"), OleDbConnection))
+            Dim cbCreateReceived As OleDbCommandBuilder = New OleDbCommandBuilder(ldaPurchaseOrderReceived)
             ldaPurchaseOrderReceived.Fill(dutPODRDet)
 
             Dim drCurRow As DataRow = dutPODRDet.NewRow
@@ -696,9 +696,9 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         Dim sSql = "SELECT VendorBill.* FROM VendorBill where 1=2"
         Try
             'fill dataset
-            daVendorBill = New OleDb.OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            daVendorBill = New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
             daVendorBill.Fill(dsVendorBill, "VendorBill")
-            Dim cbCreateReceived As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(daVendorBill)
+            Dim cbCreateReceived As OleDbCommandBuilder = New OleDbCommandBuilder(daVendorBill)
 
             'create new GUID 
             VendorGuid = System.Guid.NewGuid()
@@ -727,9 +727,9 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             sSql = sSql & " FROM ExpenseLog WHERE 1=2;"
 
             'fill dataset
-            daExpenseLog = New OleDb.OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            daExpenseLog = New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
             daExpenseLog.Fill(dsVendorBill, "EL")
-            Dim cbCreateReceived As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(daExpenseLog)
+            Dim cbCreateReceived As OleDbCommandBuilder = New OleDbCommandBuilder(daExpenseLog)
 
         Catch ex As Exception
 
@@ -748,9 +748,9 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             sSql = sSql & " TimeEntry.LastUpdated,TimeEntry.TEXtraWork,CreatedOn,TimeEntry.TETaxFlag, ShowMemoOnInvoice, ShowMemoOnJournal,Classification,IncomeAccountID,ExpenseAccountID, ClassID FROM TimeEntry WHERE 1=2;"
 
             'fill dataset
-            daTimeEntry = New OleDb.OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            daTimeEntry = New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
             daTimeEntry.Fill(dsVendorBill, "TE")
-            Dim cbCreateReceived As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(daTimeEntry)
+            Dim cbCreateReceived As OleDbCommandBuilder = New OleDbCommandBuilder(daTimeEntry)
         Catch ex As Exception
 
         End Try
@@ -1711,7 +1711,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
     End Sub
     Private Sub fp_Save(Optional ByRef pSaveStatus As Boolean = True)
         Dim sdtPodetgird As DataTable = New DataTable
-        Dim sdaDetails As OleDb.OleDbDataAdapter = Nothing
+        Dim sdaDetails As OleDbDataAdapter = Nothing
         Dim bAnyChecked As Boolean
         bAnyChecked = False
         Dim sErrMsg As String = ""
@@ -1745,8 +1745,8 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
             Dim POReceiveID As Guid
             Dim lsReceivedOrderSql As String = "SELECT * FROM PurchaseOrderReceived WHERE 1=2;"
-            sdaDetails = New OleDb.OleDbDataAdapter(lsReceivedOrderSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            Dim cbCreateReceived As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(sdaDetails)
+            sdaDetails = New OleDbDataAdapter(lsReceivedOrderSql, CType(Session("cnGlobal"), OleDbConnection))
+            Dim cbCreateReceived As OleDbCommandBuilder = New OleDbCommandBuilder(sdaDetails)
             sdaDetails.Fill(sdtPodetgird)
 
             Dim drCurRow As DataRow

@@ -514,7 +514,7 @@ HasRecord:
         Try
             Dim ls_ProjID As String = ""
             Dim ls_ClientID As String = ""
-            Dim lo_DataAdap As OleDb.OleDbDataAdapter
+            Dim lo_DataAdap As OleDbDataAdapter
             Dim ls_RetainerCombined As String
 
             Dim dr As IDataReader = Nothing

@@ -164,7 +164,7 @@ Partial Public Class Reviewer
             If Session("giTERUDNUrTEs") = False Then
                 If Session("gi_TEAllow_RUD_EmpMNGR") = True Then
                     Dim ls_Rud_emp As String = ""
-                    Dim ldt_details As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT EmployeeID FROM Employee WHERE EmpManager = '" & Session("gs_UserID") & "';", True)
+                    Dim ldt_details As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), "SELECT EmployeeID FROM Employee WHERE EmpManager = '" & Session("gs_UserID") & "';", True)
                     If ldt_details IsNot Nothing Then
                         For intCnt As Integer = 0 To ldt_details.Rows.Count - 1
                             If ls_Rud_emp = "" Then

@@ -115,7 +115,7 @@ Partial Public Class Security
             If GrdModule.SelectedIndex = -1 Then
 
                 Try
-                    kk = CInt(mdlGDataAccess.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM SecurityTable WHERE EmployeeID ='" & fp_SqlText(txtEmployee.Text.Trim) & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection), "Double"))
+                    kk = CInt(mdlGDataAccess.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM SecurityTable WHERE EmployeeID ='" & fp_SqlText(txtEmployee.Text.Trim) & "';", CType(Session("cnGlobal"), OleDbConnection), "Double"))
 
                     If kk = 0 Then
                         lssettingtobeupdate = ""
@@ -167,7 +167,7 @@ Partial Public Class Security
             End If
 
             If f_sSQl <> "" Then
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), f_sSQl)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), f_sSQl)
             End If
 
             supFlag = False
@@ -286,7 +286,7 @@ Partial Public Class Security
                     End If
 
                     sSQl = sSQl & " WHERE EmployeeID='" & fp_SqlText(txtEmployee.Text.ToUpper) & "';"
-                    mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQl)
+                    mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQl)
                 End If
 
                 fs_pSettings = lspass & "|" & fs_SecurityBitPattern & "|" & fs_pSettings
@@ -366,7 +366,7 @@ Partial Public Class Security
                     End If
 
                     sSQl = sSQl & " WHERE EmployeeID='" & fp_SqlText(txtEmployee.Text.ToUpper) & "';"
-                    mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQl)
+                    mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQl)
                 End If
                 lspin = DoEncrypt(fs_Pwd)
                 fs_pSettings = lspin & "|" & fs_SecurityBitPattern & "|" & fs_pSettings
@@ -385,7 +385,7 @@ Partial Public Class Security
                 lssecChkSettings = "0" & Chr(254) & fs_pSettings & Chr(254) & "Custom"
             Catch exp As Exception
             End Try
-            mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), f_sSQl)
+            mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), f_sSQl)
             If supFlag = True Then
 
                 Session("Security_UpdateValues") = lsSetting & Chr(251) & lssecChkSettings & Chr(254) & Me.hddChangeUserSecurity.Value

@@ -152,12 +152,12 @@ Partial Public Class ServiceFeeSchedule
 
         sSQL = "SELECT FSID,FSName,Status FROM FeeSchedule "
 
-        FSCount = gf_ExecuteQueryScalar("SELECT COUNT(FSID) FROM FeeSchedule", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        FSCount = gf_ExecuteQueryScalar("SELECT COUNT(FSID) FROM FeeSchedule", CType(Session("cnGlobal"), OleDbConnection))
         If Me.chkActiveSfs.Checked = True Then
             sSQL = sSQL & "Where Status='Active'"
         End If
 
-        tbl = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 10, 0, True)
+        tbl = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 10, 0, True)
 
         ' The schedule list is cached in session, and Refresh_SFSDT reuses it. A refresh therefore
         ' shows whatever the last fill loaded, including its Active filter.
@@ -237,11 +237,11 @@ Partial Public Class ServiceFeeSchedule
 
         ' The sort column comes from the per-user GRIDSORTFIELD_SFS setting, defaulting to
         ' EmployeeID. It is appended to the SQL as returned.
-        SFSgridsort = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_SFS", "EmployeeID", True, Session("gs_UserID").ToUpper)
+        SFSgridsort = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_SFS", "EmployeeID", True, Session("gs_UserID").ToUpper)
 
         ' Single quotes in the schedule ID are doubled before it is embedded in the SQL literal.
         sSQLSFSDT = "Select FScounter,EmployeeID,EGID,ActivityID,AGID,FSBillRate,FSCostRate,FSOTMulti,FSDirectMulti,FSBRMarkup,FSMinHours,FSMemo,classification,PriorityNumber,Tax1_Rate,Tax2_Rate,Tax3_Rate from FeeScheduledetail where FSID='" & sFSID.Replace("'", "''") & "' " & SFSgridsort
-        tblSFSDetail = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQLSFSDT, 0, 10, 0, True)
+        tblSFSDetail = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQLSFSDT, 0, 10, 0, True)
 
         Me.SFSGrid.DataSource = tblSFSDetail
 
@@ -271,7 +271,7 @@ Partial Public Class ServiceFeeSchedule
         If Session("FSTable") IsNot Nothing Then
             tbl = Session("FSTable")
         Else
-            tbl = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 10, 0, True)
+            tbl = mdlGDataAccess.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 10, 0, True)
             Session("FSTable") = tbl
         End If
 
@@ -323,18 +323,18 @@ Partial Public Class ServiceFeeSchedule
         Dim sSQLSFSDT As String
         Dim tblSFSDetail As DataTable
 
-        Me.TxtSFSName.Text = gf_ExecuteQueryScalar("SELECT FSName FROM FeeSchedule where FSID='" & Me.FSID.SelectedValue.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        Me.TxtSFSName.Text = gf_ExecuteQueryScalar("SELECT FSName FROM FeeSchedule where FSID='" & Me.FSID.SelectedValue.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))
 
         sFSID = Me.FSID.SelectedValue
 
         ' The status list is set by value to the stored Status text, so the list's item values
         ' must match the strings kept in FeeSchedule.Status.
-        Me.SFSStatus.SelectedValue = gf_ExecuteQueryScalar("SELECT Status from FeeSchedule where FSID='" & Me.FSID.SelectedValue.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        Me.SFSStatus.SelectedValue = gf_ExecuteQueryScalar("SELECT Status from FeeSchedule where FSID='" & Me.FSID.SelectedValue.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))
 
-        SFSgridsort = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_SFS", "EmployeeID", True, Session("gs_UserID").ToUpper)
+        SFSgridsort = "ORDER BY " & gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_SFS", "EmployeeID", True, Session("gs_UserID").ToUpper)
 
         sSQLSFSDT = "Select FSCounter,EmployeeID,EGID,ActivityID,AGID,FSBillRate,FSCostRate,FSOTMulti,FSDirectMulti,FSBRMarkup,FSMinHours,FSMemo,classification,Tax1_Rate,Tax2_Rate,Tax3_Rate,PriorityNumber FROM FeeScheduledetail WHERE FSID='" & sFSID.Replace("'", "''") & "'" & SFSgridsort
-        tblSFSDetail = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQLSFSDT, 0, 10, 0, True)
+        tblSFSDetail = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQLSFSDT, 0, 10, 0, True)
         Me.SFSGrid.DataSource = tblSFSDetail
         Me.SFSGrid.DataBind()
 
@@ -413,7 +413,7 @@ Partial Public Class ServiceFeeSchedule
             tbl = Session("FSEmp_Table")
         Else
             ' The row count is capped by the session's MaximumRecords value.
-            tbl = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 1000, CInt(HttpContext.Current.Session("MaximumRecords")), True)
+            tbl = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL, 0, 1000, CInt(HttpContext.Current.Session("MaximumRecords")), True)
             Session("FSEmp_Table") = tbl
         End If
 

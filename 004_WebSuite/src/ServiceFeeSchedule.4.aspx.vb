@@ -54,7 +54,7 @@ Partial Public Class ServiceFeeSchedule
         If Not Session("FSEmpGrp_Table") Is Nothing Then
             tblFillControls = Session("FSEmpGrp_Table")
         Else
-            tblFillControls = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, 0, True)
+            tblFillControls = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, 0, True)
             Session("FSEmpGrp_Table") = tblFillControls
         End If
 
@@ -80,7 +80,7 @@ Partial Public Class ServiceFeeSchedule
         If Not Session("FSActivityGrp_Table") Is Nothing Then
             tblFillControls = Session("FSActivityGrp_Table")
         Else
-            tblFillControls = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, 0, True)
+            tblFillControls = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, 0, True)
             Session("FSActivityGrp_Table") = tblFillControls
         End If
 
@@ -104,7 +104,7 @@ Partial Public Class ServiceFeeSchedule
         If Not Session("FSActivity_Table") Is Nothing Then
             tblFillControls = Session("FSActivity_Table")
         Else
-            tblFillControls = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, 0, True)
+            tblFillControls = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, 0, True)
             Session("FSActivity_Table") = tblFillControls
         End If
 
@@ -230,7 +230,7 @@ Partial Public Class ServiceFeeSchedule
 
         strOrderBy = "ORDER BY "
         ' The sort comes from a per-user setting and defaults to EmployeeID.
-        strOrderBy = strOrderBy & gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_SFS", "EmployeeID", True, Session("gs_UserID").ToUpper())
+        strOrderBy = strOrderBy & gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_SFS", "EmployeeID", True, Session("gs_UserID").ToUpper())
 
         'Changed the query to suit the new structure of the table
         strSQL = "Select FSCounter,EmployeeID,EGID,ActivityID,AGID,FSBillRate,FSCostRate,FSOTMulti,FSDirectMulti,FSBRMarkup,FSMinHours,FSMemo,Classification,Tax1_Rate,Tax2_Rate,Tax3_Rate,PriorityNumber from FeeScheduledetail where FSID='" & Replace(strFSID, "'", "''") & "'" 'v4.3.18
@@ -242,7 +242,7 @@ Partial Public Class ServiceFeeSchedule
         End If
         strSQL = strSQL & " " & strOrderBy
 
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, 0, True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, 0, True)
 
         SFSGrid.DataSource = dt
         SFSGrid.DataBind()
@@ -442,7 +442,7 @@ Partial Public Class ServiceFeeSchedule
                         strOrderByClause = "PriorityNumber ASC"
                         ' After a successful reorder, this user's grid sort is saved as ascending
                         ' priority, which fp_RefreshGrid then uses.
-                        gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_SFS", strOrderByClause, True, Session("gs_UserID").ToUpper())
+                        gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_SFS", strOrderByClause, True, Session("gs_UserID").ToUpper())
                     End If
 
                 End If
@@ -617,9 +617,9 @@ Partial Public Class ServiceFeeSchedule
 
         ' Moves the selected row to the priority chosen in ddPriorityNum and renumbers the rows in
         ' between. It returns True only after the changes are written.
-        Dim dtad As OleDb.OleDbDataAdapter = Nothing
+        Dim dtad As OleDbDataAdapter = Nothing
         Dim dt As DataTable = New DataTable()
-        Dim cmb As OleDb.OleDbCommandBuilder = Nothing
+        Dim cmb As OleDbCommandBuilder = Nothing
         Dim strSQL As String
         Dim i As Integer
         Dim strSelIndex As String
@@ -646,12 +646,12 @@ Partial Public Class ServiceFeeSchedule
                 ' positions. SFSGrid.SelectedIndex and ddPriorityNum.SelectedIndex are both used
                 ' as positions in dt, so the dropdown entries must line up one-to-one with the
                 ' rows in priority order.
-                dtad = New OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetail WHERE FSID='" & Replace(FSID.SelectedValue, "'", "''") & "' ORDER BY PriorityNumber ASC", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                dtad = New OleDbDataAdapter("SELECT FSCounter,PriorityNumber FROM FeeScheduleDetail WHERE FSID='" & Replace(FSID.SelectedValue, "'", "''") & "' ORDER BY PriorityNumber ASC", CType(Session("cnGlobal"), OleDbConnection))
 
                 dtad.Fill(dt)
                 ' The command builder supplies the UPDATE used by dtad.Update. It needs FSCounter
                 ' in the SELECT to identify each row, and it must exist before Update is called.
-                cmb = New OleDb.OleDbCommandBuilder(dtad)
+                cmb = New OleDbCommandBuilder(dtad)
 
                 strSelIndex = SFSGrid.SelectedIndex
 

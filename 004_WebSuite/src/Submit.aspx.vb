@@ -17,12 +17,12 @@ Partial Public Class SubmitForm
 
     Friend Function cmdSubmit_ClickTC(ByVal conn As OleDbConnection) As Boolean
         Dim dataTE As DataSet
-        Dim cmd As OleDb.OleDbCommandBuilder
+        Dim cmd As OleDbCommandBuilder
         Dim sSQL As String
         Dim sValue As String
         Dim sEmpId As String
         Dim sEmpEntryBelongTo As String
-        Dim [daTE] As OleDb.OleDbDataAdapter
+        Dim [daTE] As OleDbDataAdapter
         Dim sMsgID As String
         Dim rowTE() As DataRow
 
@@ -64,10 +64,10 @@ Partial Public Class SubmitForm
             End If
         End If
 
-        [daTE] = New OleDb.OleDbDataAdapter(sSQL, conn)
+        [daTE] = New OleDbDataAdapter(sSQL, conn)
         ' The builder derives the UPDATE used at the end from this single-table SELECT. The column
         ' list must keep a key column, and every column written below must be selected.
-        cmd = New OleDb.OleDbCommandBuilder([daTE])
+        cmd = New OleDbCommandBuilder([daTE])
 
         dataTE.EnforceConstraints = False
         [daTE].Fill(dataTE, "dataTE")

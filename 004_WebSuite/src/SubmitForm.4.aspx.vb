@@ -9,7 +9,7 @@ Inherits System.Web.UI.Page
 
 #Region " Submit Expense Log "
 
-  	Friend Function cmdSubmit_ClickEL(ByVal conn As OleDb.OleDbConnection) As Boolean
+  	Friend Function cmdSubmit_ClickEL(ByVal conn As OleDbConnection) As Boolean
 		' This Fx will return a false if the Expense Log Submit operation resulted in an error
 		Dim LineItem() As String
 		Dim Ds As DataSet
@@ -17,8 +17,8 @@ Inherits System.Web.UI.Page
 		Dim valELID As String
 		Dim ApprovalStatus As String = ""
 		Dim Specified_Approver_ID As String
-		Dim cmdBuilder As OleDb.OleDbCommandBuilder
-		Dim oAdapter As OleDb.OleDbDataAdapter
+		Dim cmdBuilder As OleDbCommandBuilder
+		Dim oAdapter As OleDbDataAdapter
 		Dim strSQLString As String
 		Dim strHeader As String
 		Dim str_Message As String
@@ -47,10 +47,10 @@ Inherits System.Web.UI.Page
       strSQLString += Session("EL_Where")
     End If
 
-    oAdapter = New OleDb.OleDbDataAdapter(strSQLString, conn)
+    oAdapter = New OleDbDataAdapter(strSQLString, conn)
     ' The update after the loop relies on the commands this builder generates from the SELECT
     ' above.
-    cmdBuilder = New OleDb.OleDbCommandBuilder(oAdapter)
+    cmdBuilder = New OleDbCommandBuilder(oAdapter)
     oAdapter.Fill(ds, "DataEL")
     strHeader = "Selected entries were successfully Submitted for Approval"
 

@@ -56,7 +56,7 @@ Partial Public Class SubmitForm
             End If
         End If
     End Sub
-    Private Sub fp_SubmitPO(ByVal conn As OleDb.OleDbConnection)
+    Private Sub fp_SubmitPO(ByVal conn As OleDbConnection)
         Try
             Dim lsql As String
 
@@ -261,7 +261,7 @@ Partial Public Class SubmitForm
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub fp_SubmitVB(ByVal conn As OleDb.OleDbConnection)
+    Private Sub fp_SubmitVB(ByVal conn As OleDbConnection)
         Try
             Dim lsql As String
 

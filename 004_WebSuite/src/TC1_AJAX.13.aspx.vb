@@ -412,7 +412,7 @@ Partial Public Class TC1_AJAX
 
         ls_SQLselect = ls_selectstr(0) & ls_proj_cond(0) & ls_whereclause(0) & ls_orderby(0)
 
-        fda_CopyPaste = New OleDb.OleDbDataAdapter(ls_SQLselect, CType(Session("cnGlobal"), OleDbConnection))
+        fda_CopyPaste = New OleDbDataAdapter(ls_SQLselect, CType(Session("cnGlobal"), OleDbConnection))
         cmdBuilder = New OleDbCommandBuilder(fda_CopyPaste)
         fda_CopyPaste.SelectCommand.CommandText = ls_SQLselect
         fdt_PasteTC = New DataTable

@@ -111,10 +111,10 @@ Partial Public Class TC1_AJAX
         strEmpID2 = String.Empty
         strActivityG = txtActivity.Text
 
-        Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
-        Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
-        Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
-        Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
+        Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
+        Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
+        Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
+        Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
 
         '*****7.0.588
         'IF activity eq VAC, SICK, HOL, COMP, don't evaluate OT Rates.  Get straight time rate, no OT rate should be evaluated.
@@ -132,28 +132,28 @@ Partial Public Class TC1_AJAX
         '**** 7.0.588
         Dim myTEntry As BQWS_TimeEntry.TimeEntry
         If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-            myTEntry = New BQWS_TimeEntry.TimeEntry(CType(Session("cnGlobal"), OleDb.OleDbConnection), BQENUMS.BQWS_DataBaseType.MSAccess)
+            myTEntry = New BQWS_TimeEntry.TimeEntry(CType(Session("cnGlobal"), OleDbConnection), BQENUMS.BQWS_DataBaseType.MSAccess)
         Else
-            myTEntry = New BQWS_TimeEntry.TimeEntry(CType(Session("cnGlobal"), OleDb.OleDbConnection), BQENUMS.BQWS_DataBaseType.SQL)
+            myTEntry = New BQWS_TimeEntry.TimeEntry(CType(Session("cnGlobal"), OleDbConnection), BQENUMS.BQWS_DataBaseType.SQL)
         End If
 
         myTEntry.AllowOverTime = Session("gi_TEAllow_OT")
         myTEntry.EvaluateTEBillableOnly = fb_EvaluateTEBillableOnly
         myTEntry.EvaluateApplyToBHoursOnly = fb_ApplyToBHoursOnly
 
-        myTEntry.ActivityTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM Activity WHERE ActivityID='" & Replace(txtActivity.Text, "'", "''") & "'", 0, 10, 10, False)
+        myTEntry.ActivityTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Activity WHERE ActivityID='" & Replace(txtActivity.Text, "'", "''") & "'", 0, 10, 10, False)
 
         If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
-            myTEntry.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM Employee WHERE EmployeeID='" & Replace(txtEmpProj.Text, "'", "''") & "'", 0, 10, 10, False)
-            myTEntry.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM Project WHERE ProjectID='" & Replace(txtEmpProj2.Text, "'", "''") & "'", 0, 10, 10, False)
+            myTEntry.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Employee WHERE EmployeeID='" & Replace(txtEmpProj.Text, "'", "''") & "'", 0, 10, 10, False)
+            myTEntry.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Project WHERE ProjectID='" & Replace(txtEmpProj2.Text, "'", "''") & "'", 0, 10, 10, False)
 
 
             strEmpID = txtEmpProj.Text.Trim
             strEmpID2 = txtEmpProj2.Text.Trim
 
         Else
-            myTEntry.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM Employee WHERE EmployeeID='" & Replace(txtEmpProj2.Text, "'", "''") & "'", 0, 10, 10, False)
-            myTEntry.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT * FROM Project WHERE ProjectID='" & Replace(txtEmpProj.Text, "'", "''") & "'", 0, 10, 10, False)
+            myTEntry.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Employee WHERE EmployeeID='" & Replace(txtEmpProj2.Text, "'", "''") & "'", 0, 10, 10, False)
+            myTEntry.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Project WHERE ProjectID='" & Replace(txtEmpProj.Text, "'", "''") & "'", 0, 10, 10, False)
 
 
             strEmpID = txtEmpProj2.Text.Trim
@@ -352,7 +352,7 @@ Partial Public Class TC1_AJAX
                 myTEntry.StopTime = Nothing
             End If
 
-            If gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_START_STOP_B_HOURS_ONLY", "-1", False, "") = True Then
+            If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_START_STOP_B_HOURS_ONLY", "-1", False, "") = True Then
                 Dim doubletxtTEHours As Double = CDbl(txtTEHours.Text)
 
                 If doubletxtTEHours > 0 Then

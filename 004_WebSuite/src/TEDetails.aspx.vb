@@ -81,7 +81,7 @@ Public Class TEDetails
             'increment default setting
             txtSmallestTimeIncrement.Style("visibility") = "hidden"
             ' The default is 0.25 when no FRMTIMECARD_TIMEINCR setting exists.
-            txtSmallestTimeIncrement.Text = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_TIMEINCR", 0.25)
+            txtSmallestTimeIncrement.Text = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_TIMEINCR", 0.25)
         End If
 
         ' On first load fp_ApplySecurity has just refreshed this flag. On postbacks the last
@@ -189,7 +189,7 @@ Public Class TEDetails
     ' Modified    :               16-Dec-2005      BRID185/Changes For:Review comments
     '***********************************************************************************************************
     Private Sub fp_PopulateGrid()
-        Dim dtrBR As OleDb.OleDbDataAdapter
+        Dim dtrBR As OleDbDataAdapter
         Dim dtbSelectedBills As New DataTable
 
         Try
@@ -234,7 +234,7 @@ Public Class TEDetails
 
             'Changes for give the select time entry by session variable
 
-            dtrBR = New OleDb.OleDbDataAdapter(SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            dtrBR = New OleDbDataAdapter(SQL, CType(Session("cnGlobal"), OleDbConnection))
             ' OLE DB parameters are positional, so the name "?" is ignored. This value binds to
             ' the single ? in ProjectID=?.
             dtrBR.SelectCommand.Parameters.AddWithValue("?", Session("BR_TEDProjectID").ToString())
@@ -309,8 +309,8 @@ Public Class TEDetails
 
 
     Private Sub fp_UpdateTimeEntries()
-        Dim drBR As OleDb.OleDbDataAdapter
-        Dim __oclbCommandBuilder As OleDb.OleDbCommandBuilder
+        Dim drBR As OleDbDataAdapter
+        Dim __oclbCommandBuilder As OleDbCommandBuilder
         Dim dtSourceTemp As DataTable
         Dim drFindDataRows As DataRow()
         Dim blnExclude As Boolean
@@ -328,11 +328,11 @@ Public Class TEDetails
             sql.Append("SELECT TEID, TEBillStatus, TEBill, TEMemo, ")
             sql.Append("BRID, ")
             sql.Append("TEHours, TEBillRate, TEMemoExists FROM TimeEntry ")
-            drBR = New OleDb.OleDbDataAdapter(sql.ToString(), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            drBR = New OleDbDataAdapter(sql.ToString(), CType(Session("cnGlobal"), OleDbConnection))
             ' The command builder derives the UPDATE from the SELECT above, so a column edited
             ' below is saved only if it is listed there. TEID must stay in that list as the key
             ' column.
-            __oclbCommandBuilder = New OleDb.OleDbCommandBuilder(drBR)
+            __oclbCommandBuilder = New OleDbCommandBuilder(drBR)
 
             'Added code for update Memo field
             ' Update the selected Memo of grid  

@@ -127,7 +127,7 @@ Partial Public Class Terms
         End If
     End Sub
     Private Sub BindGrid(Optional ByVal sortfield As String = "ORDER BY Name;", Optional ByVal pageIndex As Integer = 0)
-        Dim lobjAdp As OleDb.OleDbDataAdapter
+        Dim lobjAdp As OleDbDataAdapter
         Dim lstr_sql As String
         Try
             Dim dt As New DataTable
@@ -204,8 +204,8 @@ Partial Public Class Terms
     End Sub
     Private Sub fp_saveTerm(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs)
 
-        Dim lobjCmb As OleDb.OleDbCommandBuilder
-        Dim lobjAdp As OleDb.OleDbDataAdapter
+        Dim lobjCmb As OleDbCommandBuilder
+        Dim lobjAdp As OleDbDataAdapter
         Dim lobjRow As DataRow
         Dim ldt As DataTable
         Dim lstr_sql As String
@@ -245,10 +245,10 @@ Partial Public Class Terms
         Try
             lstr_sql = "SELECT * FROM TermsTable where 1=0;"
 
-            lobjAdp = New OleDb.OleDbDataAdapter(lstr_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            lobjAdp = New OleDbDataAdapter(lstr_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             ldt = New DataTable
-            lobjCmb = New OleDb.OleDbCommandBuilder(lobjAdp)
+            lobjCmb = New OleDbCommandBuilder(lobjAdp)
             lobjAdp.Fill(ldt)
 
             lobjRow = ldt.NewRow

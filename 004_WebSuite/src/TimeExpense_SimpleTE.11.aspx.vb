@@ -18,11 +18,11 @@ Partial Public Class TimeExpense_SimpleTE
         Dim lstrArrayMissedTimeEntries() As String
         Dim drNewRows() As DataRow
         Dim dsSaveTE As DataSet
-        Dim ocbMissedTE As OleDb.OleDbCommandBuilder
+        Dim ocbMissedTE As OleDbCommandBuilder
         Dim intArraySize As Integer
         Dim shtArrayPosition As Short
         Dim l_lstrWFEmpID As String
-        Dim ods As OleDb.OleDbDataAdapter
+        Dim ods As OleDbDataAdapter
         Dim strSQLString As String
         Dim l_row As DataRow
 
@@ -107,10 +107,10 @@ Partial Public Class TimeExpense_SimpleTE
         strSQLString = "SELECT TimeEntry.ProjectID, TimeEntry.EmployeeID,TimeEntry.TEPosted, TimeEntry.LastUpdated,TimeEntry.TEBillStatus,TimeEntry.TEID,TimeEntry.ApprovedBy, TimeEntry.ApprovalStatus FROM TimeEntry "
         ' TCST_Where limits which entries can be matched. An ID outside it finds no row.
         strSQLString = strSQLString + Session("TCST_Where")
-        ods = New OleDb.OleDbDataAdapter(strSQLString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        ods = New OleDbDataAdapter(strSQLString, CType(Session("cnGlobal"), OleDbConnection))
         ' The command builder derives the UPDATE from this SELECT. It must stay a single-table
         ' query that includes the table's key, or ods.Update cannot build its command.
-        ocbMissedTE = New OleDb.OleDbCommandBuilder(ods)
+        ocbMissedTE = New OleDbCommandBuilder(ods)
         dsSaveTE.EnforceConstraints = False
         ods.Fill(dsSaveTE, "dataTE")
 
@@ -242,7 +242,7 @@ Partial Public Class TimeExpense_SimpleTE
             lstrSettingValue = lstrSettingValue & " .| " & CInt(chkShowControlHours.Checked)
             lstrSettingValue = lstrSettingValue & " .| " & ddApplyFilters.SelectedIndex
 
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TCST_DisplaySettings", lstrSettingValue, True, l_strSettingName)
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "TCST_DisplaySettings", lstrSettingValue, True, l_strSettingName)
 
         Catch ex As Exception
 
@@ -266,7 +266,7 @@ Partial Public Class TimeExpense_SimpleTE
         lstrUserID = UCase(Session("gs_UserID"))
 
         lstrSettingValue = ""
-        lstrSettingValue = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TCST_DisplaySettings", "0", True, lstrUserID)
+        lstrSettingValue = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "TCST_DisplaySettings", "0", True, lstrUserID)
 
         larySplit = Split(lstrSettingValue, " .| ")
 
@@ -324,7 +324,7 @@ Partial Public Class TimeExpense_SimpleTE
         ' The per-user DEFAULT_CURRENT_WEEK flag "-1" replaces any restored period with today. It
         ' is read only when the session has not expired.
         If Session("SessionExpired") = "False" Then
-            lstrSettingValue = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("gs_UserID").ToString.ToUpper & "_DEFAULT_CURRENT_WEEK", "0", False, "")
+            lstrSettingValue = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), Session("gs_UserID").ToString.ToUpper & "_DEFAULT_CURRENT_WEEK", "0", False, "")
             If lstrSettingValue = "-1" Then
                 datDateTime = Date.Today
                 datDateTime.AddDays(Now.Day - 1)
@@ -389,7 +389,7 @@ Partial Public Class TimeExpense_SimpleTE
             obj_GetDataTable.MaximumRecords = 1000
         End If
         If Session("STC_TempProjectID_PC") IsNot Nothing Then
-            Session("UseProjectCtrl") = gf_IsProjectControlON(Session("STC_TempProjectID_PC").ToString.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            Session("UseProjectCtrl") = gf_IsProjectControlON(Session("STC_TempProjectID_PC").ToString.Trim, CType(Session("cnGlobal"), OleDbConnection))
         End If
         If Session("UseProjectCtrl") IsNot Nothing Then
             obj_GetDataTable.ProjectControl = CBool(Session("UseProjectCtrl"))

@@ -185,7 +185,7 @@ Partial Public Class UserManagement
             ddShowList.Items(1).Text = Session("gs_Employee_CusLabels_0") & " Only"
             ddShowList.Items(2).Text = Session("VNDRCustonLabel") & " Only"
             ' Kept in ViewState so postbacks can check it without another settings lookup.
-            ViewState("SetStrongPassword") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GENERAL_STRONG_PWD", "0", False, ""))
+            ViewState("SetStrongPassword") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_STRONG_PWD", "0", False, ""))
         End If
     End Sub
     Private Sub fp_AddAttributesToControls()
@@ -219,12 +219,12 @@ Partial Public Class UserManagement
         End If
         ' The returned table is bound to the grid and kept in the session, so paging and saving
         ' work from this copy.
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sql, intCurrentPage, 10, Session("MaximumRecords"), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sql, intCurrentPage, 10, Session("MaximumRecords"), True)
 
         ' The stored assigned count covers every WebUsers row for the product, not just the rows
         ' in the grid.
         sql = "SELECT COUNT(WebUsers.EmployeeID) FROM WebUsers WHERE (WebUsers.ProductID='" & Session("ProdCode") & "');"
-        intAssignedUsers = CInt(gf_ExecuteQueryScalar(sql, CType(CType(Session("cnGlobal"), OleDb.OleDbConnection), OleDb.OleDbConnection), "Double"))
+        intAssignedUsers = CInt(gf_ExecuteQueryScalar(sql, CType(CType(Session("cnGlobal"), OleDbConnection), OleDbConnection), "Double"))
         Session("IntAssignedUsers") = intAssignedUsers
 
         igridWebUsers.DataSource = dt
@@ -344,18 +344,18 @@ Partial Public Class UserManagement
         ' comma separated, for example IN ('E1','E2','E3').
         If ((strEmpToRemove.Length = 1) And (strEmpToRemove.Length > 0)) Then
             strSql = strSql & "'" & fp_SqlText(strEmpToRemove(0)) & "');"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSql)
         ElseIf (strEmpToRemove.Length = 0) Then
         Else
             For k = 0 To strEmpToRemove.Length - 2
                 strSql = strSql & "'" & fp_SqlText(strEmpToRemove(k)) & "',"
             Next
             strSql = strSql & "'" & fp_SqlText(strEmpToRemove(strEmpToRemove.Length - 1)) & "')"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSql)
         End If
         j1 = 0 : k = 0
         strSql = "SELECT WebUsers.EmployeeID FROM WebUsers WHERE WebUsers.ProductID='" & Session("ProdCode") & "';"
-        dt2 = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql, 0, 10, Session("MaximumRecords"), True)
+        dt2 = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSql, 0, 10, Session("MaximumRecords"), True)
         Dim dr2() As DataRow
         ' Only IDs not already held for this product are kept for insertion. When the product has
         ' no WebUsers rows at all, every ticked ID is kept.
@@ -396,7 +396,7 @@ Partial Public Class UserManagement
                 strSql = strSql & "FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID=Employee.EmployeeID "
                 strSql = strSql & "WHERE  (WebUsers.ProductID='" & Session("ProdCode") & "' OR WebUsers.ProductID IS NULL);"
             End If
-            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql, 0, 10, Session("MaximumRecords"), True)
+            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSql, 0, 10, Session("MaximumRecords"), True)
             Session("EmpDT") = dt
         End If
 
@@ -467,7 +467,7 @@ Partial Public Class UserManagement
                 strSql += " VALUES('" & fp_SqlText(strEmpToAdd(i)) & "','" & Session("ProdCode") & "', '" & fp_SqlText(HttpContext.Current.Session("gs_ClientIPAddress")) & "',#" & MakeUSDATE(Date.UtcNow, True) & "#,'" & Session("ProdCode") & "');"
             End If
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSql)
             itxtNoOfAssignedUsers.Text = CStr(CType(Session("EmpDT"), DataTable).Select("IsWebSuiteUser=-1").Length)
             ' This per-row figure is overwritten by the recount after the loop.
             Session("IntAssignedUsers") = CDbl(itxtNoOfAssignedUsers.Text) + 1
@@ -475,8 +475,8 @@ Partial Public Class UserManagement
             ' An employee without a LoginID gets one from gf_ValidateID, seeded with their
             ' EmployeeID.
             If (strEmpLoginIDToAdd(i) = "") Then
-                strLoginID = gf_ValidateID("Employee", "LoginID", 50, strEmpToAdd(i) & "", CType(Session("cnGlobal"), OleDb.OleDbConnection), False, "")
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE Employee SET LoginID = '" & fp_SqlText(strLoginID) & "' WHERE EmployeeID='" & fp_SqlText(strEmpToAdd(i)) & "';")
+                strLoginID = gf_ValidateID("Employee", "LoginID", 50, strEmpToAdd(i) & "", CType(Session("cnGlobal"), OleDbConnection), False, "")
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE Employee SET LoginID = '" & fp_SqlText(strLoginID) & "' WHERE EmployeeID='" & fp_SqlText(strEmpToAdd(i)) & "';")
             End If
 
         Next
@@ -494,7 +494,7 @@ Partial Public Class UserManagement
         End If
 
 
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql, 0, 15, Session("MaximumRecords"), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSql, 0, 15, Session("MaximumRecords"), True)
 
         If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
             itxtNoOfAssignedUsers.Text = CStr(dt.Select("IsWebSuiteUser=-1").Length)
@@ -611,7 +611,7 @@ Partial Public Class UserManagement
             End If
 
         End If
-        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sql, 0, 10, Session("MaximumRecords"), True)
+        dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sql, 0, 10, Session("MaximumRecords"), True)
         Session("EmpDT") = dt
         igridWebUsers.DataSource = dt
         igridWebUsers.DataBind()
@@ -735,7 +735,7 @@ Partial Public Class UserManagement
         End If
 
         Try
-            strPwd = gf_GetSecuritySettings(0, strEmpId, CType(Session("cnGlobal"), OleDb.OleDbConnection), False, False)
+            strPwd = gf_GetSecuritySettings(0, strEmpId, CType(Session("cnGlobal"), OleDbConnection), False, False)
             ' Only the part before the first "|" is replaced. For example, "old|a|b" becomes the
             ' new encrypted value followed by "|a|b". A value without "|" is replaced entirely.
             If strPwd.Trim <> "" Then
@@ -753,14 +753,14 @@ Partial Public Class UserManagement
 
             strSettings = strpassword & strTemp
             strSql = "UPDATE SecurityTable SET Settings='" & fp_SqlText(strSettings) & "' WHERE ModuleID=0 AND EmployeeID='" & fp_SqlText(strEmpId) & "';"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSql)
 
             If (UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL") Then
                 strSql = "UPDATE Employee SET LastModifiedOn='" + MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) + "' WHERE EmployeeID='" & fp_SqlText(strEmpId) & "'"
             Else
                 strSql = "UPDATE Employee SET LastModifiedOn=#" + MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) + "# WHERE EmployeeID='" & fp_SqlText(strEmpId) & "'"
             End If
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSql)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSql)
             Alert.Show("Password changed successfully.", "", False, "", Me.Page.Title)
             WriteToEventLogFile(Session("gs_UserID").ToString, "Settings", "Modify", "Password Change")
         Catch ex As Exception
@@ -780,7 +780,7 @@ Partial Public Class UserManagement
         strSql = ""
         strFinalWarning = ""
         strSql = "SELECT COUNT(WebUsers.EmployeeID) FROM WebUsers WHERE (WebUsers.ProductID='" & Session("ProdCode") & "');"
-        intCurrentWebUsers = CInt(gf_ExecuteQueryScalar(strSql, CType(CType(Session("cnGlobal"), OleDb.OleDbConnection), OleDb.OleDbConnection), "Double"))
+        intCurrentWebUsers = CInt(gf_ExecuteQueryScalar(strSql, CType(CType(Session("cnGlobal"), OleDbConnection), OleDbConnection), "Double"))
         If (intCurrentWebUsers > HttpContext.Current.Session("gvi_NumOfPaidWebUsers") And HttpContext.Current.Session("InEvalMode") = False) Then
             strFinalWarning = " Number of purchased licenses = " & CStr(HttpContext.Current.Session("gvi_NumOfPaidWebUsers")) & "\n"
             strFinalWarning = strFinalWarning & " Number of Employees marked as Web Users in your company data file = " & intCurrentWebUsers & "\n\n"

@@ -472,7 +472,7 @@ Partial Public Class frmVendorBills
                     chkXtra.Enabled = True
                     Dim objRet As String
                     sSQL = "SELECT ExpPartofContract FROM PROJECT WHERE PROJECTID= '" & txtProj.Text.Replace("'", "''") & "'"
-                    objRet = gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+                    objRet = gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDbConnection))
                     ' "-1" means the project's expenses are part of the contract, so they are
                     ' never marked extra work.
                     If objRet = "-1" Then 'If Expense is part of Contract Set the Xtra flag to unchecked
@@ -505,7 +505,7 @@ Partial Public Class frmVendorBills
         ' Set to True below only when the project's class is found in the class list.
         ViewState("ClassFromProject") = False
         sSQL = "SELECT ClassID FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';"
-        ClassID = gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
+        ClassID = gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDbConnection))
         If ClassID <> "" Then
             If gf_IsClassFound(ClassID) Then
                 ' An inactive class is shown by name in the read-only text box instead of being

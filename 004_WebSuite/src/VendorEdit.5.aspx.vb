@@ -207,8 +207,8 @@ Partial Class Vendor_VendorEdit
         lnkCovertToEmp.Enabled = False
         ' Standard week and day hours come from stored settings, with "0" passed as the fallback
         ' value.
-        txtEmpPerWeek.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMEMP_STDWEEKHRS", "0", False, "")
-        txtEmpPerDay.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMEMP_STDDAYHRS", "0", False, "")
+        txtEmpPerWeek.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEMP_STDWEEKHRS", "0", False, "")
+        txtEmpPerDay.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEMP_STDDAYHRS", "0", False, "")
         fp_FillReminderForDD()
         fp_SetDefaultCulture()
         fp_EnableDisableControls()
@@ -484,7 +484,7 @@ Partial Class Vendor_VendorEdit
                 Call gp_CloseReader(drReader)
             End Try
 
-            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLstring, 1, 10, CInt(Session("MaximumRecords")), True)
+            dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLstring, 1, 10, CInt(Session("MaximumRecords")), True)
 
             gridVendor.DataSource = dt
             ' CountHiddenField is set only when at least one row is selected. With none selected,
@@ -509,7 +509,7 @@ Partial Class Vendor_VendorEdit
     ''' </summary>
     Private Sub fp_FillReminderForDD()
         Dim strSelSql As String = ""
-        Dim adap As OleDb.OleDbDataAdapter = Nothing
+        Dim adap As OleDbDataAdapter = Nothing
         Dim ds As New DataSet
 
         Try
@@ -527,7 +527,7 @@ Partial Class Vendor_VendorEdit
                 strSelSql = strSelSql & " ORDER BY IsGroup;"
             End If
 
-            adap = New OleDb.OleDbDataAdapter(strSelSql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            adap = New OleDbDataAdapter(strSelSql, CType(Session("cnGlobal"), OleDbConnection))
 
             If Not ds.Tables("EmployeeMgr") Is Nothing Then
                 ds.Tables("EmployeeMgr").Rows.Clear()

@@ -69,7 +69,7 @@ Partial Public Class Vendor_VendorEdit
                 sSQL = "SELECT ModuleID, Settings From EmpSecurityTemplate " & _
                        "Where SettingName='" & Replace(CStr(Session("ddEmpSecurity")), "'", "''") & "';"
 
-                rdoFrom = New OleDb.OleDbDataAdapter(sSQL, CType(Session("cnGlobal"), OleDbConnection))
+                rdoFrom = New OleDbDataAdapter(sSQL, CType(Session("cnGlobal"), OleDbConnection))
                 rdoFrom.Fill(dtSecurityRecord)
 
                 Dim strTempSettings As String

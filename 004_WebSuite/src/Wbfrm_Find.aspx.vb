@@ -961,7 +961,7 @@ Partial Public Class Wbfrm_Find
         End Select
 
 
-        DA = New OleDbDataAdapter(n_criteria2, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+        DA = New OleDbDataAdapter(n_criteria2, DirectCast(Session("cnGlobal"), OleDbConnection))
         dtCmbFields = Nothing
         dtCmbFields = New DataTable("Fields")
         DA.Fill(dtCmbFields)
@@ -1169,7 +1169,7 @@ SkipNumbersInTransactions:
 
         End Select
 
-        DA = New OleDbDataAdapter(sSQL, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
+        DA = New OleDbDataAdapter(sSQL, DirectCast(Session("cnGlobal"), OleDbConnection))
         dtCmbFields = Nothing
         dtCmbFields = New DataTable("Fields")
         DA.Fill(dtCmbFields)

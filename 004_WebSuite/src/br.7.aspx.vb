@@ -44,7 +44,7 @@ Partial Public Class br
         Dim NewGuid As Guid
         Dim TransactionGuid As Guid
 
-        Dim cmd As New OleDb.OleDbCommand
+        Dim cmd As New OleDbCommand
         Dim ls_BillSchedID As String = "0"
         Dim ls_SkipSched As Boolean = False
 
@@ -161,10 +161,10 @@ Already:
                     If fs_BillSched(i) = True Then
                         ls_SQLcmd = "SELECT BillingScheduleDetail.* FROM BillingScheduleDetail "
                         ls_SQLcmd = ls_SQLcmd & " WHERE BSDCounter = ?;"
-                        Dim cmdSchedule As New OleDb.OleDbCommand(ls_SQLcmd, CType(Session("cnGlobal"), OleDbConnection))
+                        Dim cmdSchedule As New OleDbCommand(ls_SQLcmd, CType(Session("cnGlobal"), OleDbConnection))
                         cmdSchedule.Parameters.AddWithValue("?", Me.fs_BSDCounter(i).ToString)
-                        Dim daSchedule As New OleDb.OleDbDataAdapter(cmdSchedule)
-                        Dim Schedcmd As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(daSchedule)
+                        Dim daSchedule As New OleDbDataAdapter(cmdSchedule)
+                        Dim Schedcmd As OleDbCommandBuilder = New OleDbCommandBuilder(daSchedule)
                         ' ds is shared by every row of the loop and Fill appends to the same
                         ' BillSched table, so rows from earlier projects stay in it; the schedule
                         ' number is taken from the last row.

@@ -31,7 +31,7 @@ Partial Public Class br
 
             strSQL = "SELECT COUNT(*) FROM TransactionTable "
             strSQL = strSQL & " WHERE TransactionInvNum = '" & Replace(Trim(strInvNum), "'", "''") & "' AND TransactionJointInv <> -1;"
-            dgridCnt = CInt(gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection), "Number"))
+            dgridCnt = CInt(gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDbConnection), "Number"))
 
             If dgridCnt > 0 Then
                 Return True
@@ -59,7 +59,7 @@ Partial Public Class br
         ByRef project As String, _
         ByRef rsTrans2 As DataTable)
 
-        Dim daTrans As OleDb.OleDbDataAdapter                           'Data Adapter Object
+        Dim daTrans As OleDbDataAdapter                           'Data Adapter Object
         Dim dsEmp As New DataSet                                        'Dataset Object
         Dim rowArray() As DataRow                                       'Datarow Array (Payment)
         Dim rowArrayTrans() As DataRow                                  'Datarow Array (Transaction)
@@ -124,17 +124,17 @@ Partial Public Class br
             strLastBillDate = ""
 
             Dim strSQLPayment As String
-            Dim cnTran As OleDb.OleDbConnection
+            Dim cnTran As OleDbConnection
             Dim rsTemp As DataTable
             Dim rsPayment As DataTable
 
             'OPEN UP CONNECTION
-            cnTran = CType(Session("cnGlobal"), OleDb.OleDbConnection)
+            cnTran = CType(Session("cnGlobal"), OleDbConnection)
 
             ' The whole Payment table is read once and searched in memory for each payment row.
             strSQLPayment = "SELECT PayID, PayMethod, PayDate FROM Payment;"
 
-            daTrans = New OleDb.OleDbDataAdapter(strSQLPayment, cnTran)
+            daTrans = New OleDbDataAdapter(strSQLPayment, cnTran)
             daTrans.Fill(dsEmp, "Payment")
 
             rsPayment = dsEmp.Tables("Payment")
@@ -291,7 +291,7 @@ Partial Public Class br
             Dim dblFieldValueBT As Double
 
             'Stores the query result into the double variable dblFieldValueBT
-            dblFieldValueBT = gf_ExecuteQueryScalar(strSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection), "Double")
+            dblFieldValueBT = gf_ExecuteQueryScalar(strSQL, CType(Session("CnGlobal"), OleDbConnection), "Double")
 
             dblHoursWorked = 0
             If Not IsDBNull(dblFieldValueBT) Then
@@ -316,7 +316,7 @@ Partial Public Class br
 
             'Stores the query result into the double variable dblFieldValueBT
             dblFieldValueBT = 0
-            dblFieldValueBT = gf_ExecuteQueryScalar(strSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection), "Double")
+            dblFieldValueBT = gf_ExecuteQueryScalar(strSQL, CType(Session("CnGlobal"), OleDbConnection), "Double")
 
             ' The hours-times-rate total is rounded to gs_DecimalPlacesForAmounts places.
             dblFieldValueBT = FormatNumber(dblFieldValueBT, gs_DecimalPlacesForAmounts, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
@@ -330,7 +330,7 @@ Partial Public Class br
             strSQL = strSQL & "((ExpenseLog.ElBilled)='P'));"
 
             dblFieldValueBT = 0
-            dblFieldValueBT = gf_ExecuteQueryScalar(strSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection), "Double")
+            dblFieldValueBT = gf_ExecuteQueryScalar(strSQL, CType(Session("CnGlobal"), OleDbConnection), "Double")
 
             dblAmountBillableCalc = dblAmountBillableCalc + dblFieldValueBT
 
@@ -600,7 +600,7 @@ Partial Public Class br
 
                 ' Each project is updated by its own statement, so an error leaves the earlier
                 ' updates in place.
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL)
+                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQL)
 
             Next m_Int
 

@@ -95,7 +95,7 @@ Public Class clsCollection_DataStore
 
             ' Reads the connection stored in the session as "cnGlobal", so this only works inside
             ' a request with that session value set.
-            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, True)
+            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_SQL, True)
         Catch ex As Exception
             ' Failures are handled without rethrowing, so callers get the unfilled table rather
             ' than an exception.

@@ -64,7 +64,7 @@ Public Class filterPageClient
 
             dtClient = New DataTable
             dtClient.BeginLoadData()
-            dtClient = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), True)
+            dtClient = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), True)
             gridClient.DataSource = dtClient
             dtClient.EndLoadData()
 
@@ -87,7 +87,7 @@ Public Class filterPageClient
 
         iRowCount = gridClient.Items.Count()
 
-        sFilters = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "CLIENT_FILTERS", "", True, UCase(Session("gs_UserID")))
+        sFilters = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "CLIENT_FILTERS", "", True, UCase(Session("gs_UserID")))
 
         If sFilters <> "" Then
             For i = 0 To iRowCount - 1
@@ -167,7 +167,7 @@ Public Class filterPageClient
 
             ' With nothing checked, an empty string is written. fp_LoadFilters then treats it as
             ' no filter and leaves every box unchecked.
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "CLIENT_FILTERS", sFilters, True, Session("gs_UserID").ToUpper)
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "CLIENT_FILTERS", sFilters, True, Session("gs_UserID").ToUpper)
 
             Label2.Visible = True
 
@@ -279,7 +279,7 @@ Public Class filterPageClient
         End If
         sSQL = sSQL & "WHERE Status = 'Active' ORDER BY Client." & sSortField & ";"
 
-        dtClient = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), True)
+        dtClient = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSQL, 0, 10, Session("MaximumRecords"), True)
         gridClient.DataSource = dtClient
         gridClient.DataBind()
 
@@ -341,7 +341,7 @@ Public Class filterPageClient
 
             ' Get the Security Settings for this User & Object
             If (Session("gb_SecurityOn") = True And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR") Then
-                sSecValues = gf_GetSecuritySettings(eSecurityType.Client, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+                sSecValues = gf_GetSecuritySettings(eSecurityType.Client, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
 
                 ' Empty slots count as allowed. Each pass fills only every other gap, so runs need
                 ' repeats: "1|||0|" becomes "1|1||0|", then "1|1|1|0|".

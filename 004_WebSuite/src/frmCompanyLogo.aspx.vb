@@ -13,7 +13,7 @@ Public Class frmCompanyLogo
         lvs_SQL = "SELECT CompanyLogo FROM Company;"
         Try
             Dim lvdt_Company As DataTable
-            lvdt_Company = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lvs_SQL, 0, 0, 100, True)
+            lvdt_Company = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lvs_SQL, 0, 0, 100, True)
             Dim lvay_Photo As Byte()
             Dim lvi_Photo As Drawing.Image
             Dim lvm_Map As IO.MemoryStream

@@ -246,7 +246,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
 
     Private Sub BindPurchaseOrders()
 
-        Dim da_PODetail As OleDb.OleDbDataAdapter
+        Dim da_PODetail As OleDbDataAdapter
         Dim dt_PODetail, dt_grouped, dt As DataTable
         Dim lv_projectId, str_sql As String
         Dim dr_grouped, dr_child_1, dr_Parent, dr_child_2, dr_child_3 As DataRow
@@ -280,7 +280,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
                 & ";"
 
             dt_PODetail = New DataTable
-            da_PODetail = New OleDb.OleDbDataAdapter(str_sql, CType(Session("cnGlobal"), OleDbConnection))
+            da_PODetail = New OleDbDataAdapter(str_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             da_PODetail.Fill(dt_PODetail)
             _dsVendorBillsAndPruchaseOrder.Tables.Add(dt_PODetail)

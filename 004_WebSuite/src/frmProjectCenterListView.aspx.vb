@@ -48,7 +48,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
   'pass value change 18 oct 2010
   Dim f_dtProject As New DataTable
-  Dim da_Dest As OleDb.OleDbDataAdapter
+  Dim da_Dest As OleDbDataAdapter
   Dim fs_HierarchyData As String = String.Empty
   Dim fs_ChildNodes As New ArrayList
   Dim fdt_ProjectFlags As New DataTable
@@ -166,7 +166,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
       ' When a page number is passed in, the grid is rebuilt from the SQL saved in
       ' Session("pfs_sSQL"). Otherwise it is populated from the grid's current page.
       If Request.Params("CurrentPageNo") <> "" Then
-        fdt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("pfs_sSQL"), Request.Params("CurrentPageNo"), ddRows.SelectedValue, Session("MaximumRecords"), False)
+        fdt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("pfs_sSQL"), Request.Params("CurrentPageNo"), ddRows.SelectedValue, Session("MaximumRecords"), False)
         fp_RefreshGrid(fdt, False, Request.Params("CurrentPageNo"), False)
       Else
         fp_PopulateProjectGrid(gridProject.CurrentPageIndex)

@@ -54,7 +54,7 @@ Partial Public Class frmProjectChange
         lblOther7.Text = Session("gs_Project_CusLabels_7")
     End Sub
     Public Sub fp_FillDropDownLists()
-        Dim daEmp As OleDb.OleDbDataAdapter
+        Dim daEmp As OleDbDataAdapter
         Dim dsGlobal As New DataSet
         Dim strSQLQuery As String
         Dim dtblTemp As DataTable = Nothing
@@ -68,7 +68,7 @@ Partial Public Class frmProjectChange
             End If
             strSQLQuery = strSQLQuery & " FROM Employee WHERE (  (Status IS NULL OR Status='Active')) "
             strSQLQuery = strSQLQuery & " ORDER BY EmployeeID;"
-            daEmp = New OleDb.OleDbDataAdapter(strSQLQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            daEmp = New OleDbDataAdapter(strSQLQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             daEmp.Fill(dsGlobal, "Employee")
             Session("ProjChangeEmployeeID") = dsGlobal.Tables("Employee")
 
@@ -88,7 +88,7 @@ Partial Public Class frmProjectChange
             strSQLQuery = strSQLQuery & " WHERE (Status = 'Active'  OR Status Is Null) "
             strSQLQuery = strSQLQuery & " ORDER BY Client.ClientID;"
             If daEmp Is Nothing Then
-                daEmp = New OleDb.OleDbDataAdapter(strSQLQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                daEmp = New OleDbDataAdapter(strSQLQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             Else
                 daEmp.SelectCommand.CommandText = strSQLQuery
             End If
@@ -103,7 +103,7 @@ Partial Public Class frmProjectChange
                     strSQLQuery = "SELECT FSID, FSID & "" |. ""  & FSName   as myText "
                 End If
                 strSQLQuery = strSQLQuery & " FROM FeeSchedule WHERE (status IS NULL OR status = 'Active') ORDER BY FSID;"
-                dtblTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQuery, 0, 10, CInt(Session("MaximumRecords")), True)
+                dtblTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 10, CInt(Session("MaximumRecords")), True)
                 Dim drRow As DataRow
                 drRow = dtblTemp.NewRow
                 drRow.Item(0) = ""
@@ -125,7 +125,7 @@ Partial Public Class frmProjectChange
                 End If
                 strSQLQuery = strSQLQuery & " FROM Budget WHERE IsEstimate = 0 AND (status IS NULL OR status = 'Active') ORDER BY BudgetID;"
                 dtblTemp = Nothing
-                dtblTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQuery, 0, 10, CInt(Session("MaximumRecords")), True)
+                dtblTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 10, CInt(Session("MaximumRecords")), True)
                 Dim drRow As DataRow
                 drRow = dtblTemp.NewRow
                 drRow.Item(0) = ""
@@ -146,7 +146,7 @@ Partial Public Class frmProjectChange
                 End If
                 strSQLQuery = strSQLQuery & " FROM FeeScheduleExp WHERE (status IS NULL OR status = 'Active') ORDER BY FSExpID;"
                 dtblTemp = Nothing
-                dtblTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLQuery, 0, 10, CInt(Session("MaximumRecords")), True)
+                dtblTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQuery, 0, 10, CInt(Session("MaximumRecords")), True)
                 Dim drRow As DataRow
                 drRow = dtblTemp.NewRow
                 drRow.Item(0) = ""
@@ -190,7 +190,7 @@ Partial Public Class frmProjectChange
         Try
             strSQL = "SELECT CliConID FROM ClientContact WHERE ClientID = '" & txtClientID.Text.Trim.Replace("'", "''") & "' ORDER BY CliConID;"
             dtblContact = Nothing
-            dtblContact = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, CInt(Session("MaximumRecords")), True)
+            dtblContact = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, CInt(Session("MaximumRecords")), True)
             drRow = dtblContact.NewRow
             drRow.Item(0) = ""
             dtblContact.Rows.InsertAt(drRow, 0)
@@ -210,7 +210,7 @@ Partial Public Class frmProjectChange
             strSQL = "SELECT Country FROM CurrencyMultiplier;"
             cboCurrency.DataValueField = "Country"
             cboCurrency.DataTextField = "Country"
-            dtblTemp = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), strSQL, 1, 10, CInt(Session("MaximumRecords")), True)
+            dtblTemp = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), strSQL, 1, 10, CInt(Session("MaximumRecords")), True)
             drRow = dtblTemp.NewRow
             drRow.Item(0) = ""
             dtblTemp.Rows.InsertAt(drRow, 0)
@@ -230,7 +230,7 @@ Partial Public Class frmProjectChange
         End Try
     End Sub
     Private Sub GetProjects()
-        Dim da As OleDb.OleDbDataAdapter
+        Dim da As OleDbDataAdapter
         Dim sSQLQuery As String
 
 
@@ -249,7 +249,7 @@ Partial Public Class frmProjectChange
             sSQLQuery = "SELECT ProjectID, ProjectName, ClientID, EmployeeID,0 AS SEL FROM Project ORDER BY ProjectID;"
         End If
         If da Is Nothing Then
-            da = New OleDb.OleDbDataAdapter(sSQLQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            da = New OleDbDataAdapter(sSQLQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         Else
             da.SelectCommand.CommandText = sSQLQuery
         End If
@@ -291,7 +291,7 @@ Partial Public Class frmProjectChange
         End If
         Try
 
-            dtTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 100, CInt(Session("MaximumRecords")), False)
+            dtTemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 100, CInt(Session("MaximumRecords")), False)
             Session("ProjChangeProjGroupData") = dtTemp
 
         Catch ex As Exception
@@ -436,7 +436,7 @@ Partial Public Class frmProjectChange
         Dim strEmp As String
         Dim blnChgStatus As Boolean
 
-        Dim daModify As OleDb.OleDbDataAdapter = Nothing
+        Dim daModify As OleDbDataAdapter = Nothing
         If optProjects.Checked = True Then
             If txtSelectProj.Text = "" Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(frmProjectChange), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Me.Page.Title & "','Please select Project to be changed.' ); </script>")
@@ -476,7 +476,7 @@ Partial Public Class frmProjectChange
         End If
 
         Image1.Focus()
-        Dim cbADQ As OleDb.OleDbCommandBuilder
+        Dim cbADQ As OleDbCommandBuilder
 
         Dim strSQL As String = ""
 
@@ -505,8 +505,8 @@ Partial Public Class frmProjectChange
                 strCondition.Append(" WHERE (ProjectGroupDetail.PGID IN('" & txtProjGroups.Text.Replace("'", "''") & "')))")
                 strSQL = strCondition.ToString
             End If
-            daModify = New OleDb.OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            cbADQ = New OleDb.OleDbCommandBuilder(daModify)
+            daModify = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
+            cbADQ = New OleDbCommandBuilder(daModify)
             cbADQ.ConflictOption = ConflictOption.OverwriteChanges
             daModify.SelectCommand.CommandText = strSQL
             cbADQ.QuotePrefix = "["
@@ -514,7 +514,7 @@ Partial Public Class frmProjectChange
 
             daModify.Fill(Table)
 
-            Dim cmb As New OleDb.OleDbCommand()
+            Dim cmb As New OleDbCommand()
             cmb.Connection = Session("cnGlobal")
 
             For j = 0 To Table.Rows.Count - 1
@@ -561,7 +561,7 @@ Partial Public Class frmProjectChange
                 If chkName.Checked = True And txtName.Text <> "" Then
                     'Update TimeEntry Name if Project Name is changed
                     Table.Rows(j)("ProjectName") = txtName.Text.Trim
-                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE TimeEntry SET ProjectName = '" & txtName.Text.Trim.Replace("'", "''") & "' WHERE ProjectID = '" & Table.Rows(j)("ProjectID").ToString.Replace("'", "''") & "';")
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE TimeEntry SET ProjectName = '" & txtName.Text.Trim.Replace("'", "''") & "' WHERE ProjectID = '" & Table.Rows(j)("ProjectID").ToString.Replace("'", "''") & "';")
 
                 End If
 
@@ -793,7 +793,7 @@ Partial Public Class frmProjectChange
 
                 If chkTerm.Checked = True And cboTerms.Text <> "" Then
                     strSQL = "SELECT TermID FROM TermsTable WHERE Name = '" & cboTerms.SelectedValue.Replace("'", "''") & "'"
-                    Table.Rows(j)("TermID") = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    Table.Rows(j)("TermID") = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDbConnection))
                 End If
                 If chkClassChng.Checked = True And ddClassChng.SelectedValue <> "" Then
                     Table.Rows(j)("ClassID") = ddClassChng.SelectedValue
@@ -807,7 +807,7 @@ Partial Public Class frmProjectChange
                     Dim strCurrencyID As String
                     Dim gdGUID As Guid
 
-                    strCurrencyID = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    strCurrencyID = gf_ExecuteQueryScalar(strSQL, CType(Session("cnGlobal"), OleDbConnection))
 
                     If Guid.TryParseExact(strCurrencyID, "D", gdGUID) Then
                         If UCase(Session("gs_DataProvider")) = "SQL" Then
@@ -832,7 +832,7 @@ Partial Public Class frmProjectChange
                         'status
                         Table.Rows(j)("ProjectMIFile") = gf_ValidateConstraints(gf_CleanString(txtMIFile.Text), "String")
                     Else
-                        txtMIFile.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MANUALINV", "Manual Invoices\Manual Invoice.rpc", False, "")
+                        txtMIFile.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_MANUALINV", "Manual Invoices\Manual Invoice.rpc", False, "")
                     End If
                 End If
 
@@ -841,7 +841,7 @@ Partial Public Class frmProjectChange
                         'status
                         Table.Rows(j)("ProjectJointInvFile") = gf_ValidateConstraints(gf_CleanString(txtJointFile.Text), "String")
                     Else
-                        txtJointFile.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_JOINTINV", "Joint Invoices\Joint Invoice.rpc", False, "")
+                        txtJointFile.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "REPORTS_JOINTINV", "Joint Invoices\Joint Invoice.rpc", False, "")
                     End If
                 End If
 

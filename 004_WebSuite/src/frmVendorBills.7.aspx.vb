@@ -29,8 +29,8 @@ Partial Public Class frmVendorBills
             '-----------------------------------------------------------------------------
             Dim lr_row As DataRow
             Dim lt_Table As DataTable
-            Dim lda_adapter As OleDb.OleDbDataAdapter
-            Dim lcb_Builder As OleDb.OleDbCommandBuilder
+            Dim lda_adapter As OleDbDataAdapter
+            Dim lcb_Builder As OleDbCommandBuilder
             Dim ls_Sql As String = ""
             Dim lb_TERecordExists As Boolean = False
             Dim ls_prevTEID As String
@@ -103,11 +103,11 @@ Partial Public Class frmVendorBills
             Else
                 ls_Sql = "SELECT * FROM TimeEntry WHERE 1 = 2 ;"
             End If
-            lda_adapter = New OleDb.OleDbDataAdapter(ls_Sql, Session("cnGlobal"))
+            lda_adapter = New OleDbDataAdapter(ls_Sql, Session("cnGlobal"))
 
             lt_Table = New DataTable
 
-            lcb_Builder = New OleDb.OleDbCommandBuilder(lda_adapter)
+            lcb_Builder = New OleDbCommandBuilder(lda_adapter)
             lda_adapter.Fill(lt_Table)
             Dim ldec_currentBillRate, ldec_OCM As Double
 
@@ -470,13 +470,13 @@ Partial Public Class frmVendorBills
                 lr_row("TECompTime") = 0 'PT 49815315
 
                 'PT#169998121
-                If mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARDMEMO_MEMOONINVOICES", "-1", False, "") Then
+                If mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARDMEMO_MEMOONINVOICES", "-1", False, "") Then
                     lr_row("ShowMemoOnInvoice") = -1
                 Else
                     lr_row("ShowMemoOnInvoice") = 0
                 End If
 
-                If mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARDMEMO_MEMOONJOURNAL", "0", False, "") Then
+                If mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARDMEMO_MEMOONJOURNAL", "0", False, "") Then
                     lr_row("ShowMemoOnJournal") = -1
                 Else
                     lr_row("ShowMemoOnJournal") = 0

@@ -448,10 +448,10 @@ Partial Public Class frmVendorBills
             Else
                 'insert new time sheet into EL
 
-                Dim oleDBDataAdapExpLog As New OleDb.OleDbDataAdapter(ls_sql, Session("cnGlobal"))
+                Dim oleDBDataAdapExpLog As New OleDbDataAdapter(ls_sql, Session("cnGlobal"))
                 Dim oleDBDSExpLog As New DataTable
                 Dim oleDBDSExpLogBackup As New DataTable
-                Dim oleDBCMDBExpLog As New OleDb.OleDbCommandBuilder(oleDBDataAdapExpLog)
+                Dim oleDBCMDBExpLog As New OleDbCommandBuilder(oleDBDataAdapExpLog)
                 Dim oleDBDRExpLog As DataRow
                 oleDBDataAdapExpLog.Fill(oleDBDSExpLog)
                 oleDBDRExpLog = oleDBDSExpLog.NewRow

@@ -132,8 +132,8 @@ Partial Class Vendor_frmVendorHistory
             ls_SQL = ls_SQL & " VendorID='" & Replace(ls_VendorId.Trim(), "'", "''") & "' ORDER BY PODate"
             li_Pagesize = 1000
             If Not Page.IsPostBack Then
-                ldt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_VendorBill, PageNumber, li_Pagesize, 15, False)
-                dtPurchaseOrder = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL, PageNumber, li_Pagesize, 15, False)
+                ldt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_VendorBill, PageNumber, li_Pagesize, 15, False)
+                dtPurchaseOrder = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, PageNumber, li_Pagesize, 15, False)
 
                 ' Status and Amount are added after the fill and their DefaultValue is set
                 ' afterwards, so rows already loaded hold DBNull in them. The DBNull checks
@@ -148,11 +148,11 @@ Partial Class Vendor_frmVendorHistory
                 dtPurchaseOrder.Columns("Amount").DefaultValue = 0
 
                 Dim dsPOPR As New DataSet
-                Dim dpaPOPR As OleDb.OleDbDataAdapter
+                Dim dpaPOPR As OleDbDataAdapter
                 ' Every detail line is loaded, not only this vendor's. Lines are matched to each
                 ' order in memory by POID.
                 ls_SQL = "SELECT PODetailID, POID, Units, Rate, (Units * Rate) AS Amount FROM PurchaseOrderDetail"
-                dpaPOPR = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                dpaPOPR = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
                 dpaPOPR.Fill(dsPOPR, "PurchaseOrderDetail")
 
                 ' PODetailID is unique within each group, so MAX just returns it. On SQL it is
@@ -166,8 +166,8 @@ Partial Class Vendor_frmVendorHistory
 
                 ls_SQL = ls_SQL & " AS PODetailID, SUM(UnitsReceived) AS UnitsReceived FROM PurchaseOrderReceived GROUP BY PODetailID"
 
-                Dim dpaPOPRD As OleDb.OleDbDataAdapter
-                dpaPOPRD = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                Dim dpaPOPRD As OleDbDataAdapter
+                dpaPOPRD = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
                 dpaPOPRD.Fill(dsPOPR, "PurchaseOrderReceived")
 
                 ' For each detail line: with no receipt, the order becomes Open, or Partial
@@ -205,27 +205,27 @@ Partial Class Vendor_frmVendorHistory
                 Next
 
                 dsVendorBill = New DataSet
-                Dim dpaVendorStatus As OleDb.OleDbDataAdapter
+                Dim dpaVendorStatus As OleDbDataAdapter
 
                 ls_SQL = "SELECT TransactionID, VendorBillID, TEBillStatus,"
                 ls_SQL = ls_SQL & "(TEHours * TECostRate) AS TEAmount "
                 ls_SQL = ls_SQL & "FROM TimeEntry WHERE VendorBillID IN (SELECT VendorBillID FROM VendorBill)"
-                dpaVendorStatus = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-                Dim cbbTimeEntry As New OleDb.OleDbCommandBuilder(dpaVendorStatus)
+                dpaVendorStatus = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
+                Dim cbbTimeEntry As New OleDbCommandBuilder(dpaVendorStatus)
                 dpaVendorStatus.Fill(dsVendorBill, "TimeEntry")
 
                 ls_SQL = "SELECT TransactionID, VendorBillID, ELBilled, ELChgAmt FROM ExpenseLog WHERE VendorBillID IN (SELECT VendorBillID FROM VendorBill)"
-                dpaVendorStatus = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                dpaVendorStatus = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
                 dpaVendorStatus.Fill(dsVendorBill, "ExpenseLog")
 
                 ' Draft transactions are left out, so they count neither as invoiced nor as
                 ' payments.
                 ls_SQL = "SELECT TransactionID, PayId, TransactionInvBillAmt, TransactionPayAmtApplied, TransactionInvNum FROM TransactionTable WHERE (IsDraft=0 OR IsDraft IS NULL)"
-                dpaVendorStatus = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                dpaVendorStatus = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
                 dpaVendorStatus.Fill(dsVendorBill, "TransactionTable")
 
                 ls_SQL = "SELECT PayId, PayAmt FROM Payment"
-                dpaVendorStatus = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                dpaVendorStatus = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
                 dpaVendorStatus.Fill(dsVendorBill, "Payment")
 
                 Dim li_IntVendorBillID, li_IntPayID As String
@@ -337,7 +337,7 @@ Partial Class Vendor_frmVendorHistory
                     Session("TotAmt") += ldt.Rows(l_IntCnt)("Amount")
                 Next
             Else
-                ldt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_VendorBill, PageNumber, li_Pagesize, 10, False)
+                ldt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_VendorBill, PageNumber, li_Pagesize, 10, False)
             End If
 
             ' The bound tables are kept in Session so the sort handlers can re-sort them without
@@ -410,7 +410,7 @@ Partial Class Vendor_frmVendorHistory
             ls_Sql += "LEFT JOIN APCreditUsed CU ON AP.APTransactionID=CU.BillCreditTransactionID "
             ls_Sql += "WHERE TransactionType=7 AND PayeeID='" & Replace(CStr(Session("VendorID")), "'", "''") & "' "
             ls_Sql += "GROUP BY APTransactionID ORDER BY MAX(AP.TransactionDate);"
-            ldt = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, True)
+            ldt = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_Sql, True)
             Session("Credit") = ldt
             gridVendorCredit.DataSource = ldt
             gridVendorCredit.DataBind()

@@ -142,7 +142,7 @@ Partial Public Class Workflow_frmWorkflow
             End If
             strSQL += " ORDER BY EmployeeID;"
 
-            dtView = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDb.OleDbConnection), strSQL, 1, 10, CInt(Session("MaximumRecords")), True)
+            dtView = gf_GetDataTable(DirectCast(Session("CnGlobal"), OleDbConnection), strSQL, 1, 10, CInt(Session("MaximumRecords")), True)
 
             myrow = Nothing
             myrow = dtView.NewRow()

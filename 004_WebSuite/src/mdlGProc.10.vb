@@ -168,7 +168,7 @@ Partial Public Module mdlGProc
                                 cnGlobal.Open()
                             End If
                             System.Web.HttpContext.Current.Session("cnGlobal") = cnGlobal
-                        Catch ex As OleDb.OleDbException
+                        Catch ex As OleDbException
 
                             Msg = System.Web.HttpContext.Current.Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
                             Msg = Msg & "Database Connection String : " & System.Web.HttpContext.Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
@@ -186,7 +186,7 @@ Partial Public Module mdlGProc
                             cnGlobal.Open()
                         End If
                         System.Web.HttpContext.Current.Session("cnGlobal") = cnGlobal
-                    Catch ex As OleDb.OleDbException
+                    Catch ex As OleDbException
                         ' Compared without ToUpper, so only the exact value JET matches. Each
                         ' recognised password message ends the response inside its If, so the
                         ' generic message below is written only for other OleDb errors.
@@ -710,7 +710,7 @@ Partial Public Module mdlGProc
             System.Web.HttpContext.Current.Session("gs_EmpNSS") = gf_ExecuteQueryScalar("SELECT EMPNSS FROM Employee WHERE EmployeeID='" & Replace(System.Web.HttpContext.Current.Session("gs_UserID") & "", "'", "''") & "';", System.Web.HttpContext.Current.Session("cnGlobal"))
 
             ' The default "0" converts to False. A stored value CBool cannot read throws.
-            System.Web.HttpContext.Current.Session("AllowNegTE") = CBool(gf_GetSettings(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_ALLOW_NEGATIVE_ENTRY", "0", False, ""))
+            System.Web.HttpContext.Current.Session("AllowNegTE") = CBool(gf_GetSettings(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_ALLOW_NEGATIVE_ENTRY", "0", False, ""))
 
             ' Runs after the company currency symbol was applied to the thread culture above.
             gp_InitializeGlobilization()

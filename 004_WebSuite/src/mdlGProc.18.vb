@@ -142,7 +142,7 @@ Partial Public Module mdlGProc
 
         ls_sql += ";"
 
-        ds = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), ls_sql, True)
+        ds = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_sql, True)
 
         ' The text shows name and type, as "Cash | Bank", while the value stays the bare
         ' AccountID.
@@ -178,7 +178,7 @@ Partial Public Module mdlGProc
                 ls_Sql = "SELECT *  FROM ClassList WHERE InActive IS NULL OR InActive = 0;"
             End If
 
-            ds = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, True)
+            ds = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_Sql, True)
 
             ds.Rows.InsertAt(ds.NewRow, 0)
             cmb.DataSource = ds
@@ -221,7 +221,7 @@ Partial Public Module mdlGProc
 
         ls_sql += ";"
 
-        Dim dsAccounts As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), ls_sql, True)
+        Dim dsAccounts As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_sql, True)
 
         ' A failed query returns Nothing, without the blank first row.
         If dsAccounts Is Nothing Then
@@ -251,7 +251,7 @@ Partial Public Module mdlGProc
                 ls_Sql = "SELECT *  FROM ClassList WHERE (InActive = 0)"
             End If
 
-            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, True)
+            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_Sql, True)
 
             dt.Rows.InsertAt(dt.NewRow, 0)
 
@@ -283,7 +283,7 @@ Partial Public Module mdlGProc
             sSQL = sSQL & " WHERE ClassID = " & gf_JetGuidLiteral(classID)
         End If
 
-        ds = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        ds = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         ' Any result other than "0" counts as inactive, including Jet's -1 for True.
         If ds <> "0" Then
             gf_IsClassInActive = True
@@ -302,7 +302,7 @@ Partial Public Module mdlGProc
             sSQL = sSQL & " WHERE ClassID = " & gf_JetGuidLiteral(classID)
         End If
 
-        ds = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        ds = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         '//If the Key Already Exists, Return True. Else, Return False.
         If ds <> "0" Then
             gf_IsClassFound = True
@@ -340,12 +340,12 @@ Partial Public Module mdlGProc
 
         ' The class stored as GENERAL_PROJECT_CLASS is reported in use even when no rows reference
         ' it.
-        Dim obj As Object = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
+        Dim obj As Object = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
         If obj.ToString() = classID Then
             FoundDefault = True
         End If
 
-        ds = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        ds = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         '//If the Key Already Exists, Return True. Else, Return False.
         If ds <> "0" OrElse FoundDefault Then
             Return True
@@ -362,7 +362,7 @@ Partial Public Module mdlGProc
             ' Only Employee rows with IsSub=-1 match. Errors go to gp_ExceptionHandler and return
             ' "".
             ls_Sql = "SELECT APAccountID FROM Employee WHERE EmployeeID='" & Replace(vendorID.Trim(), "'", "''") & "' AND IsSub=-1;"
-            Return gf_ExecuteQueryScalar(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            Return gf_ExecuteQueryScalar(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")
@@ -376,7 +376,7 @@ Partial Public Module mdlGProc
             Dim ls_Sql As String = String.Empty
 
             ls_Sql = "SELECT SubmittedBy FROM Budget WHERE BudgetID='" & Replace(BudgetID.Trim(), "'", "''") & "';"
-            Return gf_ExecuteQueryScalar(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            Return gf_ExecuteQueryScalar(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")
@@ -413,7 +413,7 @@ Partial Public Module mdlGProc
             Dim ls_Sql As String = String.Empty
 
             ls_Sql = "SELECT AccountID FROM AccountMapping WHERE MapTypeID='" & Replace(mapTypeId.Trim(), "'", "''") & "';"
-            Return gf_ExecuteQueryScalar(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            Return gf_ExecuteQueryScalar(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")
@@ -463,7 +463,7 @@ Partial Public Module mdlGProc
         sSQL = sSQL & "OR (ParamName = 'GENERAL_PROJECT_CLASS') "
         sSQL = sSQL & ";"
 
-        rstData = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQL, True)
+        rstData = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL, True)
 
         If rstData Is Nothing Then Exit Sub
 
@@ -569,7 +569,7 @@ Partial Public Module mdlGProc
 
             ' Each statement runs on its own. An exception skips the rest, and statements already
             ' run are not undone here.
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strProjSQL)
+            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strProjSQL)
 
             strProjSQL = "UPDATE ExpenseLog SET " & strSQl & strAcct & " WHERE ProjectID = '" & ls_ProjectID & "' AND  " _
                         & If(ExpenseAccount, " (ExpenseAccountID='" & oldAccountId & "'  OR ExpenseAccountID IS NULL) ", " (IncomeAccountID='" & oldAccountId & "'  OR IncomeAccountID IS NULL)")
@@ -580,7 +580,7 @@ Partial Public Module mdlGProc
                 strProjSQL = strProjSQL + " AND   (ELBilled='N' OR  ELBilled IS NULL)"
             End If
 
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strProjSQL)
+            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strProjSQL)
 
             ' Transaction rows move only for income accounts; the expense case leaves
             ' TransactionTable alone.
@@ -592,7 +592,7 @@ Partial Public Module mdlGProc
 
                 strProjSQL = " UPDATE TransactionTable SET " & strSQl & strAcct &
                     " WHERE ProjectID='" & ls_ProjectID & "' AND (IncomeAccountID ='" & oldAccountId & "' OR IncomeAccountID IS NULL) "
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strProjSQL)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strProjSQL)
             End If
 
             If HttpContext.Current.Session("gs_DataProvider").ToUpper = "SQL" Then
@@ -610,7 +610,7 @@ Partial Public Module mdlGProc
                 strProjSQL &= If(ExpenseAccount, "(ManInvDetail.ExpenseAccountID ='" & oldAccountId & "' OR ManInvDetail.ExpenseAccountID IS NULL)", " (ManInvDetail.IncomeAccountID ='" & oldAccountId & "' OR ManInvDetail.IncomeAccountID IS NULL) ")
             End If
 
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strProjSQL)
+            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strProjSQL)
 
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")

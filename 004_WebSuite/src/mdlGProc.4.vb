@@ -218,30 +218,30 @@ Partial Public Module mdlGProc
 
         'set the session value for the maximum number of records
         HttpContext.Current.Session("MaximumRecords") = _
-            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "MAX_RECORDS", "3000", False, "")
+            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", "3000", False, "")
 
         'set the gs_SICK_VAC_HOL value to show VAC for a vacation type record 4/16/2010 Add for database typed expense form
         HttpContext.Current.Session("gs_DefaultGENVAC") = _
-            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
+            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
 
         'set the gs_SICK_VAC_HOL value to show SICK for a Sick type record  4/16/2010 Add for database typed expense form
         HttpContext.Current.Session("gs_DefaultGENSICK") = _
-            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
+            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
 
         ' Holiday activity code, read the same way as the vacation, sick and comp codes.
         HttpContext.Current.Session("gs_DefaultGENHOL") = _
-            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
+            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
 
         'set the gs_SICK_VAC_HOL value to show COMP for a Comp time record  4/16/2010 Add for database typed expense form
         HttpContext.Current.Session("gs_DefaultGENCOMP") = _
-            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
+            gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "ACTIVITY_COMP", "GEN:COMP", False, "")
 
         'set the experiense session state for the 100% Role
         HttpContext.Current.Session("EmployeeRole") = "0"
         Dim strSQL As String
         strSQL = "SELECT EmpRole FROM Employee " & _
                 "WHERE EmployeeID = '" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';"
-        Dim RoleId As String = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        Dim RoleId As String = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         ' A blank role leaves EmployeeRole at "0", the same value set before the query.
         If RoleId.Trim <> "" Then
             HttpContext.Current.Session("EmployeeRole") = RoleId

@@ -87,8 +87,8 @@ Partial Module mdlGProc
     ''' </summary>
     Public Sub gp_SetLstGroup(ByVal pID As String, ByVal TableName As String _
         , ByRef lstGroups As CheckBoxList)
-        Dim daAcc As OleDb.OleDbDataAdapter = Nothing
-        Dim DbAccCommand As OleDb.OleDbCommandBuilder = Nothing
+        Dim daAcc As OleDbDataAdapter = Nothing
+        Dim DbAccCommand As OleDbCommandBuilder = Nothing
         Dim ds As DataSet = New DataSet
         Dim drAcc As DataRow = Nothing
         Dim iIndex As Short
@@ -107,8 +107,8 @@ Partial Module mdlGProc
                     ' 1=2 returns the table schema with no rows. The command builder needs that
                     ' schema to generate the INSERT used by Update.
                     InStrSQL = "SELECT ProjectGroupDetail.* FROM  ProjectGroupDetail where 1=2;"
-                    daAcc = New OleDb.OleDbDataAdapter(InStrSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
-                    DbAccCommand = New OleDb.OleDbCommandBuilder(daAcc)
+                    daAcc = New OleDbDataAdapter(InStrSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+                    DbAccCommand = New OleDbCommandBuilder(daAcc)
                     daAcc.Fill(ds, "tblPGD")
 
                     For iIndex = 0 To LstMax
@@ -129,8 +129,8 @@ Partial Module mdlGProc
                     InStrSQL = "DELETE FROM ClientGroupDetail where ClientID ='" & Replace(pID, "'", "''") & "' AND CGID <> 'ALL';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), InStrSQL)
                     InStrSQL = "SELECT ClientGroupDetail.* FROM  ClientGroupDetail where 1=2;"
-                    daAcc = New OleDb.OleDbDataAdapter(InStrSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
-                    DbAccCommand = New OleDb.OleDbCommandBuilder(daAcc)
+                    daAcc = New OleDbDataAdapter(InStrSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+                    DbAccCommand = New OleDbCommandBuilder(daAcc)
                     daAcc.Fill(ds, "tblPGD")
 
                     For iIndex = 0 To LstMax
@@ -152,8 +152,8 @@ Partial Module mdlGProc
                     InStrSQL = "DELETE FROM EmployeeGroupDetail where EmployeeID ='" & Replace(pID, "'", "''") & "' AND EGID <> 'ALL' AND EGID <> 'All Vendors';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), InStrSQL)
                     InStrSQL = "SELECT EmployeeGroupDetail.* FROM  EmployeeGroupDetail where 1=2;"
-                    daAcc = New OleDb.OleDbDataAdapter(InStrSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
-                    DbAccCommand = New OleDb.OleDbCommandBuilder(daAcc)
+                    daAcc = New OleDbDataAdapter(InStrSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+                    DbAccCommand = New OleDbCommandBuilder(daAcc)
                     daAcc.Fill(ds, "tblPGD")
 
                     For iIndex = 0 To LstMax

@@ -733,7 +733,7 @@ PROC_EXIT:
             If cn.Database <> "" Then
 
                 Dim lConnStr As String
-                Dim cnArk As OleDb.OleDbConnection
+                Dim cnArk As OleDbConnection
                 If pPassword = "" Then
                     pPassword = DoDecrypt(ff_GetSettings("APPSETTINGS", "Password", HttpContext.Current.Session("gs_SettingPath")))
                 End If
@@ -741,7 +741,7 @@ PROC_EXIT:
                 If lConnStr.Contains(";Password") = False AndAlso lConnStr.Contains(";Integrated Security = SSPI") = False AndAlso lConnStr.Contains(";Integrated Security = true") = False Then
                     lConnStr = lConnStr & "Password = " + pPassword + ";"
                 End If
-                cnArk = New OleDb.OleDbConnection(lConnStr)
+                cnArk = New OleDbConnection(lConnStr)
                 Try
                     cnArk.Open()
                     gf_CreateSQLAccountsQueries(cnArk)

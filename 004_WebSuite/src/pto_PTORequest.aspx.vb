@@ -167,7 +167,7 @@ Partial Public Class PTO_PTORequest
                 ls_SQLStmt += " AND isSUB = 0 "
             End If
             ls_SQLStmt += " ORDER BY EmployeeID;"
-            mdt_Data = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), ls_SQLStmt, 1, 10, Session("MaximumRecords"), True)
+            mdt_Data = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), ls_SQLStmt, 1, 10, Session("MaximumRecords"), True)
             Session("PTOTableAjax") = mdt_Data
 
             Dim mdt1 As New DataTable
@@ -176,7 +176,7 @@ Partial Public Class PTO_PTORequest
                 ls_SQLStmt = ls_SQLStmt.Replace(ViewState("gs_EmpFilter"), "")
             End If
 
-            mdt1 = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), ls_SQLStmt, 1, 10, Session("MaximumRecords"), True)
+            mdt1 = mdlGDataAccess.gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), ls_SQLStmt, 1, 10, Session("MaximumRecords"), True)
             Session("PTOTableAjax_ReqTo") = mdt1
         Catch ex As Exception
         Finally
@@ -286,10 +286,10 @@ Partial Public Class PTO_PTORequest
 
             Dim blnNotify As Boolean = False
             'get notify status
-            blnNotify = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), txtEmpTo.Text.Trim.ToUpper & "_NOTIFY_PTO_VIA_EMAIL", "0", False, "")
+            blnNotify = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), txtEmpTo.Text.Trim.ToUpper & "_NOTIFY_PTO_VIA_EMAIL", "0", False, "")
             'get messaging status
             Dim MessageStat As String = String.Empty
-            Dim strMessageStatus As String = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), txtEmpTo.Text.Trim.ToUpper & "_SEND_BQMESSAGES_FOR_NOTIFICATIONS", "0", False, "")
+            Dim strMessageStatus As String = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), txtEmpTo.Text.Trim.ToUpper & "_SEND_BQMESSAGES_FOR_NOTIFICATIONS", "0", False, "")
             If strMessageStatus = "1" Then
                 MessageStat = "Email"
             ElseIf strMessageStatus = "2" Then
@@ -342,7 +342,7 @@ Partial Public Class PTO_PTORequest
 
             If blnNotify Then
                 If MessageStat.ToUpper = "BOTH" OrElse MessageStat.ToUpper = "EMAIL" Then
-                    Dim lstrSQLAddress As String = mdlGProc.gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "SMTP_EMAIL_FROM", "", False, "")
+                    Dim lstrSQLAddress As String = mdlGProc.gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "SMTP_EMAIL_FROM", "", False, "")
                     Dim lstrEmail As String = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT EmpEmail FROM Employee WHERE EmployeeID = '" & txtEmpTo.Text.Trim.Replace("'", "''") & "';", Session("cnGlobal"))
 
                     If lstrEmail <> "" Then

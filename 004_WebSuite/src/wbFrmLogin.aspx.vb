@@ -247,7 +247,7 @@ Public Partial Class wbFrmLogin
                     ''  End of specific code for this application
 
                     Dim strRet As String = "SELECT CoName FROM Company;"
-                    Dim lscoName As String = gf_ExecuteQueryScalar(strRet, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    Dim lscoName As String = gf_ExecuteQueryScalar(strRet, CType(Session("cnGlobal"), OleDbConnection))
 
                     If lscoName = "" Then
                         lblLoginCompany.Text = ""

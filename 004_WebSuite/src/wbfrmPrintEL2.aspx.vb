@@ -61,7 +61,7 @@ Public Class wbfrmPrintEL2
                 ' every other ViewBy is treated as a project view.
                 If ViewBy = gs_Employee_CusLabels_0 Or ViewBy = VndrCstButtonCaption Then
                     sqlString = "SELECT EmpFName + ' ' + EmpLName as ID FROM Employee WHERE EmployeeID='" & Replace(Me.lblID.Text, "'", "''") & "'"
-                    Dim ProjNameText As String = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    Dim ProjNameText As String = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDbConnection))
 
                     ' The name is appended only after the lookup, because the lookup reads
                     ' lblID.Text as a bare ID.
@@ -85,7 +85,7 @@ Public Class wbfrmPrintEL2
                     ' report.
                     Try
                         sqlString = "SELECT ProjectName FROM Project WHERE ProjectID='" & Replace(Me.lblID.Text, "'", "''") & "'"
-                        Me.lblProjNameText.Text = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                        Me.lblProjNameText.Text = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDbConnection))
                     Catch ex As Exception
                     End Try
                 End If
@@ -142,7 +142,7 @@ Public Class wbfrmPrintEL2
 
                 Dim dtQE As New DataTable
 
-                dtQE = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sqlString, 0, 10, CInt(Session("MaximumRecords")), True)
+                dtQE = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sqlString, 0, 10, CInt(Session("MaximumRecords")), True)
 
                 'get the grid TotalValue
                 If CStr(Session("gs_DataProvider")).ToUpper = "SQL" Then 'SQL
@@ -153,7 +153,7 @@ Public Class wbfrmPrintEL2
                     sqlString = "SELECT SUM(FORMAT(ExpenseLog.ELchgAmt,'" & PNumFormat & "')) FROM ExpenseLog " & Session("EL_Where") & sEmpFilter & ";"
                 End If
 
-                Dim tv As String = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                Dim tv As String = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDbConnection))
 
                 Dim oRowElchgAmt As DataRow
                 ' The totals row is built from the grid table's own schema; an empty sum leaves
@@ -171,7 +171,7 @@ Public Class wbfrmPrintEL2
                     sqlString = "SELECT SUM(FORMAT(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)),'" & PNumFormat & "')) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & sEmpFilter & ";"
                 End If
 
-                tv = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                tv = gf_ExecuteQueryScalar(sqlString, CType(Session("cnGlobal"), OleDbConnection))
 
                 If tv <> "" Then
                     tv = FormatNumber(tv, CInt(Session("No_Decimals")))
@@ -298,7 +298,7 @@ Public Class wbfrmPrintEL2
 
         dtQE = New DataTable
 
-        dtQE = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sFieldQ, 0, 10, CInt(Session("MaximumRecords")), True)
+        dtQE = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sFieldQ, 0, 10, CInt(Session("MaximumRecords")), True)
         'get the grid TotalValue
         If CStr(Session("gs_DataProvider")).ToUpper = "SQL" Then 'SQL
             sSqlQ = "SELECT SUM(ROUND(CAST(ExpenseLog.ELchgAmt AS DECIMAL(14,4))," & Session("No_Decimals") & ")) FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
@@ -306,7 +306,7 @@ Public Class wbfrmPrintEL2
             sSqlQ = "SELECT SUM(FORMAT(ExpenseLog.ELchgAmt,'" & PNumFormat & "')) FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
         End If
 
-        Dim tv As String = gf_ExecuteQueryScalar(sSqlQ, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        Dim tv As String = gf_ExecuteQueryScalar(sSqlQ, CType(Session("cnGlobal"), OleDbConnection))
         Dim oRow As DataRow
         oRow = dtQE.NewRow
 
@@ -322,7 +322,7 @@ Public Class wbfrmPrintEL2
             sSqlQ = "SELECT SUM(FORMAT(-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid)),'" & PNumFormat & "')) as ELSumReimbAmt FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
         End If
 
-        tv = gf_ExecuteQueryScalar(sSqlQ, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        tv = gf_ExecuteQueryScalar(sSqlQ, CType(Session("cnGlobal"), OleDbConnection))
 
         If tv <> "" Then
             tv = FormatNumber(tv, CInt(Session("No_Decimals")))

@@ -8,14 +8,14 @@ Partial Public Class MoreReports
         Dim myData As New DataSet
         Dim strReportQuery As String = ""
         Dim strDBsels As String = "-1"
-        Dim adp As OleDb.OleDbDataAdapter
-        Dim cb As OleDb.OleDbCommandBuilder
+        Dim adp As OleDbDataAdapter
+        Dim cb As OleDbCommandBuilder
         '   TRACKING OF SELECTIONS /////////////////////////////////////////
         strReportQuery = "SELECT * FROM Query WHERE 1 = 2 ;"
         ' The WHERE clause matches no rows, so Fill loads only the Query table's columns and the
         ' later Update inserts just the one row built here.
-        adp = New OleDb.OleDbDataAdapter(strReportQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-        cb = New OleDb.OleDbCommandBuilder(adp)
+        adp = New OleDbDataAdapter(strReportQuery, CType(Session("cnGlobal"), OleDbConnection))
+        cb = New OleDbCommandBuilder(adp)
         ' With OverwriteChanges the generated update and delete commands match rows on the primary
         ' key alone rather than on every original column value.
         cb.ConflictOption = ConflictOption.OverwriteChanges
@@ -395,7 +395,7 @@ Partial Public Class MoreReports
             strQuery = "SELECT DISTINCT MemorizedGroup FROM Query WHERE MemorizedGroup IS NOT NULL AND MemorizedGroup <> '' ORDER BY MemorizedGroup;"
             ddReportGroupList.DataValueField = "MemorizedGroup"
             ddReportGroupList.DataTextField = "MemorizedGroup"
-            ddReportGroupList.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDb.OleDbConnection), strQuery, True)
+            ddReportGroupList.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strQuery, True)
             ddReportGroupList.DataBind()
             ' With no existing groups the panel defaults to typing a new group name.
             If ddReportGroupList.Items.Count > 0 Then

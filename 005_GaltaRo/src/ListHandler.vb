@@ -93,7 +93,7 @@ Partial Public Class ListHandler : Implements System.Web.IHttpHandler, System.We
 
                 sSortBy = ""
                 ' The saved sort is read per upper-cased user ID, with "ID ASC" as the default.
-                sSortBy = gf_GetSettings(CType(context.Session("cnGlobal"), OleDb.OleDbConnection), "FrmList_GRID_SORTFLD", "ID ASC", True, context.Session("gs_UserID").ToUpper())
+                sSortBy = gf_GetSettings(CType(context.Session("cnGlobal"), OleDbConnection), "FrmList_GRID_SORTFLD", "ID ASC", True, context.Session("gs_UserID").ToUpper())
 
 
                 ' This sort value has no direction, so the line below records it as DESC.
@@ -188,7 +188,7 @@ Partial Public Class ListHandler : Implements System.Web.IHttpHandler, System.We
         Try
             ' The page size of 30 is passed here separately from PageSize. A failed query returns
             ' Nothing, and then nothing is written.
-            tDT = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), HttpContext.Current.Session("lstsSQL"), CType(pPageNumber, Short), 30, HttpContext.Current.Session("MaximumRecords"), True)
+            tDT = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), HttpContext.Current.Session("lstsSQL"), CType(pPageNumber, Short), 30, HttpContext.Current.Session("MaximumRecords"), True)
         Catch ex As Exception
 
         End Try
@@ -251,7 +251,7 @@ Partial Public Class ListHandler : Implements System.Web.IHttpHandler, System.We
 
 
         Try
-            tDT = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), HttpContext.Current.Session("lstsSQL"), CType(pPageNo, Short), 30, HttpContext.Current.Session("MaximumRecords"), True)
+            tDT = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), HttpContext.Current.Session("lstsSQL"), CType(pPageNo, Short), 30, HttpContext.Current.Session("MaximumRecords"), True)
 
         Catch ex As Exception
 

@@ -97,11 +97,11 @@ Partial Public Class MoreReports
         End If
 
         Dim rv As Object
-        Dim cnGlobal As OleDb.OleDbConnection = CType(Session("cnGlobal"), OleDb.OleDbConnection)
+        Dim cnGlobal As OleDbConnection = CType(Session("cnGlobal"), OleDbConnection)
 
         ' OleDb parameters are positional, so the "?" name is ignored and only the order of
         ' AddWithValue calls matters.
-        Using cmdCount As New OleDb.OleDbCommand("SELECT COUNT(QueryName) FROM Query WHERE QueryName=?;", cnGlobal)
+        Using cmdCount As New OleDbCommand("SELECT COUNT(QueryName) FROM Query WHERE QueryName=?;", cnGlobal)
             cmdCount.Parameters.AddWithValue("?", txtMemorizeReportName.Text.Trim())
             ' The session-held connection is opened on demand and is not closed here, so it stays
             ' open for later requests in the session.

@@ -29,7 +29,7 @@ Partial Public Class MoreReports
                 lCond = "MemorizedGroup=" + "'" + gf_CleanString(tvMemorized.SelectedNode.Text) + "';"
             End If
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "DELETE FROM Query" + " WHERE " + lCond)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "DELETE FROM Query" + " WHERE " + lCond)
 
             'remove the row from the data table
             If lsNodeValue.Contains(".rpt") Then

@@ -109,7 +109,7 @@ Public Module mdlGDataAccess
                         If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                             gp_cnGlobalSQLNative(Flag)
                         End If
-                    Catch ex As OleDb.OleDbException
+                    Catch ex As OleDbException
                         ls_ErrMsg = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                         Dim ls_ConnString As String = ""
                         If HttpContext.Current.Session("gs_ConnectString") <> "" Then
@@ -149,7 +149,7 @@ Public Module mdlGDataAccess
                     If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                         gp_cnGlobalSQLNative(Flag)
                     End If
-                Catch ex As OleDb.OleDbException
+                Catch ex As OleDbException
                     Dim ls_ConnString As String
                     ' This comparison is case-sensitive, unlike the ToUpper checks elsewhere. A
                     ' provider stored as "Jet" skips the data-file password message and is tested
@@ -349,7 +349,7 @@ Public Module mdlGDataAccess
 
                         'WA02289 - if already have cnGlobal object then dun create again.
                         HttpContext.Current.Session("cnGlobalSQLNative") = cn
-                    Catch ex As OleDb.OleDbException
+                    Catch ex As OleDbException
                         ls_ErrMsg = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                         Dim ls_ConnString As String = ""
                         If HttpContext.Current.Session("gs_ConnectStringSQLNative") <> "" Then
@@ -380,7 +380,7 @@ Public Module mdlGDataAccess
                 Dim cn As New Data.SqlClient.SqlConnection(HttpContext.Current.Session("gs_ConnectStringSQLNative"))
                 Try
                     HttpContext.Current.Session("cnGlobalSQLNative") = cn
-                Catch ex As OleDb.OleDbException
+                Catch ex As OleDbException
                     Dim ls_ConnString As String
                     If HttpContext.Current.Session("gs_DataProvider") = "JET" Then
                         If ex.Message.ToLower().Contains("not a valid password") Then

@@ -227,7 +227,7 @@ Partial Public Module mdlGProc
                 strExpSQL2 = strExpSQL2 & " LinkedFiles LF INNER JOIN ExpenseLog EL ON EL.ELID= LF.LinkedRecordID WHERE EL.TransactionID={guid {" & gf_IsGuidMalformed(pTransactionID) & "}};"
                 ' The non-SQL path reads the rows first and inserts them one at a time, with GUIDs
                 ' made here and # date delimiters.
-                DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strExpSQL2, True)
+                DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strExpSQL2, True)
                 For i = 0 To DT.Rows.Count - 1
                     strExpSQL2 = "INSERT INTO LinkedFiles Values('" & System.Guid.NewGuid().ToString() & "','" _
                             & Replace(pInvoiceNum & "", "'", "''") & "'," _
@@ -257,7 +257,7 @@ Partial Public Module mdlGProc
             Else
                 strSQL = "SELECT LF.* FROM "
                 strSQL = strSQL & " LinkedFiles LF INNER JOIN TimeEntry TE ON TE.TEID= LF.LinkedRecordID WHERE TE.TransactionID={guid {" & gf_IsGuidMalformed(pTransactionID) & "}};"
-                DT2 = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strSQL, True)
+                DT2 = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSQL, True)
                 For j = 0 To DT2.Rows.Count - 1
                     strSQL = "INSERT INTO LinkedFiles Values('" & System.Guid.NewGuid().ToString() & "','" _
                             & Replace(pInvoiceNum & "", "'", "''") & "'," _
@@ -285,7 +285,7 @@ Partial Public Module mdlGProc
         Try
             strProjectID = Replace(pProjectID & "", "'", "''")
             'get the node level
-            ProjectNodeLevel = CType(gf_ExecuteQueryScalar("SELECT NodeLevel FROM ProjectNodelevel WHERE ProjectID='" & strProjectID & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection)), Integer)
+            ProjectNodeLevel = CType(gf_ExecuteQueryScalar("SELECT NodeLevel FROM ProjectNodelevel WHERE ProjectID='" & strProjectID & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection)), Integer)
             strSQL = ""
             ' Adds one SELECT per level, from the project's own level down to 3, joined by UNION,
             ' which also drops duplicates. The tree is read through four fixed levels, 0 to 3. A
@@ -304,7 +304,7 @@ Partial Public Module mdlGProc
                 If j < 3 Then strSQL += " UNION "
             Next j
             'run the query 
-            DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strSQL, True)
+            DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSQL, True)
             'create the where clause
             strConditionClause = " ("
 
@@ -342,7 +342,7 @@ Partial Public Module mdlGProc
 
         'GET PARENTPROJECTID OF SELECTED PROJECT
         strSql = "SELECT ParentProjectID FROM Project WHERE ProjectID = '" & Replace(strProjectID & "", "'", "''") & "';"
-        strParentProjectID = gf_ExecuteQueryScalar(strSql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        strParentProjectID = gf_ExecuteQueryScalar(strSql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         If strParentProjectID = "" Then
             Return 1
@@ -352,7 +352,7 @@ Partial Public Module mdlGProc
         strProjectID = strParentProjectID
         'GET PARENTPROJECTID OF SELECTED PROJECT
         strSql = "SELECT ParentProjectID FROM Project WHERE ProjectID = '" & Replace(strProjectID & "", "'", "''") & "';"
-        strParentProjectID = gf_ExecuteQueryScalar(strSql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        strParentProjectID = gf_ExecuteQueryScalar(strSql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         If strParentProjectID = "" Then
             Return 2
@@ -362,7 +362,7 @@ Partial Public Module mdlGProc
         strProjectID = strParentProjectID
         'GET PARENTPROJECTID OF SELECTED PROJECT
         strSql = "SELECT ParentProjectID FROM Project WHERE ProjectID = '" & Replace(strProjectID & "", "'", "''") & "';"
-        strParentProjectID = gf_ExecuteQueryScalar(strSql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        strParentProjectID = gf_ExecuteQueryScalar(strSql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         If strParentProjectID = "" Then
             Return 3
@@ -388,7 +388,7 @@ Partial Public Module mdlGProc
                 Control.DataValueField = "Name"
             End If
             Control.DataTextField = "Name"
-            DT = gf_GetDataTable(CType(HttpContext.Current.Session("CnGlobal"), OleDb.OleDbConnection),
+            DT = gf_GetDataTable(CType(HttpContext.Current.Session("CnGlobal"), OleDbConnection),
                                  strSQL, 1, 10,
                                  CType(HttpContext.Current.Session("MaximumRecords"), Integer), True)
             DR = DT.NewRow
@@ -421,7 +421,7 @@ Partial Public Module mdlGProc
             strSQL = "SELECT Country FROM CurrencyMultiplier;"
             Control.DataValueField = "Country"
             Control.DataTextField = "Country"
-            DT = gf_GetDataTable(CType(HttpContext.Current.Session("CnGlobal"), OleDb.OleDbConnection),
+            DT = gf_GetDataTable(CType(HttpContext.Current.Session("CnGlobal"), OleDbConnection),
                                  strSQL, 1, 10,
                                  CType(HttpContext.Current.Session("MaximumRecords"), Integer), True)
             DR = DT.NewRow
@@ -456,7 +456,7 @@ Partial Public Module mdlGProc
             Else
                 strSQL = "SELECT GraceDays FROM TermsTable WHERE TermID='{" & Replace(pTermID & "", "'", "''") & "}';"
             End If
-            strGraceDays = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            strGraceDays = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             ' An empty result counts as 0 grace days.
             If strGraceDays = String.Empty Then strGraceDays = 0
 
@@ -508,7 +508,7 @@ Partial Public Module mdlGProc
                         End If
                 End Select
 
-                DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strSearchSQL, True)
+                DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSearchSQL, True)
                 If Not DT Is Nothing Then
                     If DT.Rows.Count > 0 Then
                         ldr.AddRange(DT.Rows.OfType(Of DataRow)())
@@ -527,7 +527,7 @@ Partial Public Module mdlGProc
                 ' "WHERE" on is cut and replaced by "WHERE 1=2". If sSQl has no "WHERE",
                 ' LastIndexOf gives -1, Remove throws and the Catch returns Nothing.
                 sSQl = sSQl.Remove(sSQl.LastIndexOf("WHERE"), sSQl.Length - sSQl.LastIndexOf("WHERE")) & "  WHERE 1=2;"
-                DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQl, True)
+                DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQl, True)
                 Return DT
             End If
 

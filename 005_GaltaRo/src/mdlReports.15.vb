@@ -71,7 +71,7 @@ Partial Public Module mdlReports
                     ls_Sql = ls_Sql + ls_PGIDList
                 End If
 
-                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 pDataSet.Tables.Add(l_dt)
 
                 If pDetailField = "" Then
@@ -100,7 +100,7 @@ Partial Public Module mdlReports
                     ls_Sql = ls_Sql + ls_CLIDList
                 End If
 
-                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 pDataSet.Tables.Add(l_dt)
 
                 If pDetailField = "" Then
@@ -129,7 +129,7 @@ Partial Public Module mdlReports
                     ls_Sql = ls_Sql + ls_AGIDList
                 End If
 
-                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 pDataSet.Tables.Add(l_dt)
 
                 If pDetailField = "" Then
@@ -156,7 +156,7 @@ Partial Public Module mdlReports
                     ls_Sql = ls_Sql + ls_XG_CrossStudyList
                 End If
 
-                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 pDataSet.Tables.Add(l_dt)
 
                 If pDetailField = "" Then
@@ -183,7 +183,7 @@ Partial Public Module mdlReports
                     ls_Sql = ls_Sql + ls_EGIDList
                 End If
 
-                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 pDataSet.Tables.Add(l_dt)
 
                 If pDetailField = "" Then
@@ -210,7 +210,7 @@ Partial Public Module mdlReports
                     ls_Sql = ls_Sql + ls_VNGIDList
                 End If
 
-                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                l_dt = gf_GetDataTable_NoDataSet(ls_Sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 pDataSet.Tables.Add(l_dt)
 
                 If pDetailField = "" Then
@@ -228,12 +228,12 @@ Partial Public Module mdlReports
         'PARAMETERS:  pSQL which determines which table to get, pConn the connection to query
         'RETURNS:      Datatable
         Dim lt_Table As DataTable = Nothing
-        Dim lda_DA As OleDb.OleDbDataAdapter = Nothing
+        Dim lda_DA As OleDbDataAdapter = Nothing
         gf_GetDataTable_NoDataSet = Nothing        '//Initialize function return value
 
         Try
             lt_Table = New DataTable
-            lda_DA = New OleDb.OleDbDataAdapter(pSQL, pConn)
+            lda_DA = New OleDbDataAdapter(pSQL, pConn)
             lt_Table.BeginLoadData()
             lda_DA.Fill(lt_Table)
             lt_Table.EndLoadData()

@@ -282,13 +282,13 @@ Public Module mdlWebUI
                                           ByVal psSQL As String, ByVal pbln_InitalizVirtCount As Boolean, _
                                           ByVal pPageSize As Integer, ByVal pSkipDataSource As Boolean, _
                                           Optional ByRef pDT As DataTable = Nothing)
-        Dim oCommand As OleDb.OleDbDataAdapter
+        Dim oCommand As OleDbDataAdapter
         Dim DataTable As DataTable = Nothing
         Dim virtItemCount As Integer = 0
         Dim ds As New DataSet
         Try
             If pbln_InitalizVirtCount Then
-                oCommand = New OleDb.OleDbDataAdapter(psSQL, CType(Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                oCommand = New OleDbDataAdapter(psSQL, CType(Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 oCommand.Fill(ds, "DtTemp")
                 virtItemCount = ds.Tables("DtTemp").Rows.Count
                 pGrid.PageSize = pPageSize
@@ -311,7 +311,7 @@ Public Module mdlWebUI
             Else
                 pGrid.CurrentPageIndex = pCurrentPageIndex
             End If
-            Dim cnGlobal As OleDb.OleDbConnection = Web.HttpContext.Current.Session.Item("cnGlobal")
+            Dim cnGlobal As OleDbConnection = Web.HttpContext.Current.Session.Item("cnGlobal")
             DataTable = gf_GetDataTable(cnGlobal, psSQL, CType(pCurrentPageIndex, Int16), CType(pPageSize, Int16), 10000, False)
 
             If pSkipDataSource = False Then
@@ -762,7 +762,7 @@ Public Module mdlWebUI
     '      session: session variable
     Public Sub gp_SetColumnChooserSettings(ByRef grid As DataGrid, ByVal Session As System.Web.SessionState.HttpSessionState, ByVal ls_PageName As String)
         Try
-            Dim cnGlobal As OleDb.OleDbConnection = Session("cnGlobal")
+            Dim cnGlobal As OleDbConnection = Session("cnGlobal")
 
             'Get settings by cscKey
             Dim cscKey As String = "CC" & grid.ID & ls_PageName
@@ -829,7 +829,7 @@ Public Module mdlWebUI
 
     Public Sub gp_SetDefaultColumnChooserSettings(ByRef grid As DataGrid, ByVal Session As System.Web.SessionState.HttpSessionState, ByVal ls_PageName As String, ByVal pDefaultColChooserSettings As String)
         Try
-            Dim cnGlobal As OleDb.OleDbConnection = Session("cnGlobal")
+            Dim cnGlobal As OleDbConnection = Session("cnGlobal")
 
             'Get settings by cscKey
             Dim cscKey As String = "CC" & grid.ID & ls_PageName
@@ -871,7 +871,7 @@ Public Module mdlWebUI
 
     Public Function gf_CheckInColumnChooser(ByVal grid As DataGrid, ByVal pColumnToSearch As String, ByVal Session As System.Web.SessionState.HttpSessionState, ByVal ls_PageName As String) As Boolean
         Try
-            Dim cnGlobal As OleDb.OleDbConnection = Session("cnGlobal")
+            Dim cnGlobal As OleDbConnection = Session("cnGlobal")
 
             'Get settings by cscKey
             Dim cscKey As String = "CC" & grid.ID & ls_PageName

@@ -159,7 +159,7 @@ Partial Public Class wbFrmLogin
                                     lcn.Open()
                                 End If
                                 HttpContext.Current.Session("cnGlobal") = lcn
-                            Catch oExcep As OleDb.OleDbException
+                            Catch oExcep As OleDbException
                                 ls_Message = Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                                 ls_Message = ls_Message + "Database Connection String : " + CStr(HttpContext.Current.Session("gs_ConnectStringWithoutPassword")) + "<BR>"
                                 ls_Message = ls_Message + "Error Message:-  " + oExcep.Message + "<BR>"
@@ -178,7 +178,7 @@ Partial Public Class wbFrmLogin
                                 lcn.Open()
                             End If
                             HttpContext.Current.Session("cnGlobal") = lcn
-                        Catch oExcep As OleDb.OleDbException
+                        Catch oExcep As OleDbException
                             'problem with open password protected dbase file
                             'showing incorrect error msg 
                             If HttpContext.Current.Session("gs_DataProvider") = "JET" Then
@@ -579,7 +579,7 @@ Partial Public Class wbFrmLogin
         Dim ls_SecVAl As String
         Dim ll_SecVAl As Short
 
-        ls_SecVAl = gf_GetSecuritySettings(0, "SUPERVISOR", CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
+        ls_SecVAl = gf_GetSecuritySettings(0, "SUPERVISOR", CType(Session("cnGlobal"), OleDbConnection), True, False)
         If ls_SecVAl = "" Then
 
             ' No setup in BQ.
@@ -632,7 +632,7 @@ Partial Public Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENCOMP") = "GEN:COMP"
         Try
             ls_sql = "SELECT ParamValue FROM BQSTable WHERE ParamName = 'ACTIVITY_COMP' ;"
-            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             If ls_Whatval.Trim() <> "" Then
                 HttpContext.Current.Session("gs_DefaultGENCOMP") = ls_Whatval
@@ -647,7 +647,7 @@ Partial Public Class wbFrmLogin
             ls_sql = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_HOL';"
 
 
-            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             If ls_Whatval.Trim() <> "" Then
                 HttpContext.Current.Session("gs_DefaultGENHOL") = ls_Whatval
@@ -659,7 +659,7 @@ Partial Public Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENSICK") = "GEN:SICK"
         Try
             ls_sql = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_SICK';"
-            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             If ls_Whatval.Trim() <> "" Then
                 HttpContext.Current.Session("gs_DefaultGENSICK") = ls_Whatval
@@ -671,7 +671,7 @@ Partial Public Class wbFrmLogin
         HttpContext.Current.Session("gs_DefaultGENVAC") = "GEN:VAC"
         Try
             ls_sql = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_VAC';"
-            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             If ls_Whatval.Trim() <> "" Then
                 HttpContext.Current.Session("gs_DefaultGENVAC") = ls_Whatval
@@ -684,7 +684,7 @@ Partial Public Class wbFrmLogin
         Session("No_Decimals") = 2
         Try
             ls_sql = "SELECT ParamValue FROM BQSTable WHERE ParamName ='MISC_DECIMAL_PLACES';"
-            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            ls_Whatval = gf_ExecuteQueryScalar(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             If ls_Whatval.Trim() <> "" Then
                 Session("No_Decimals") = CInt(ls_Whatval)

@@ -383,7 +383,7 @@ Partial Public Class BQAccounting
                 Dim strSQLCategoryTrans As String = "SELECT *  FROM ARTransactionDetails WHERE 1=2;"
                 Dim dta As OleDbDataAdapter
                 Dim dtb As OleDbCommandBuilder
-                dta = New OleDb.OleDbDataAdapter(strSQLCategoryTrans, cnGlobalBQAccounting)
+                dta = New OleDbDataAdapter(strSQLCategoryTrans, cnGlobalBQAccounting)
                 dtb = New OleDbCommandBuilder(dta)
                 dtb.ConflictOption = ConflictOption.OverwriteChanges
                 Dim dtARCaseTransaction As New DataTable

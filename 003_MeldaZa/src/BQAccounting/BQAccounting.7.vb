@@ -441,7 +441,7 @@ Namespace BQAccounting
         ''' or "0" when returnNumber is True. Blank command text returns "" before that
         ''' substitution, even with returnNumber set. The timeout is fixed at 90 seconds.
         ''' </summary>
-        Function gf_ExecuteQueryScalar(ByVal pString As String, Optional ByRef pCN As OleDb.OleDbConnection = Nothing, Optional ByVal returnNumber As Boolean = False) As String
+        Function gf_ExecuteQueryScalar(ByVal pString As String, Optional ByRef pCN As OleDbConnection = Nothing, Optional ByVal returnNumber As Boolean = False) As String
             Dim lcScalar As String = ""
             Dim lcValue As Object
             Dim lcCmd As OleDbCommand
@@ -483,7 +483,7 @@ Namespace BQAccounting
         ''' Returns the affected row count. It returns -1 when the command text is Nothing or blank,
         ''' or when execution raises an error, because retVal keeps its initial value.
         ''' </summary>
-        Function gf_ExecuteQuery(ByVal pString As String, Optional ByRef pCN As OleDb.OleDbConnection = Nothing, Optional ByVal cmdTimeOut As Integer = 90) As Integer
+        Function gf_ExecuteQuery(ByVal pString As String, Optional ByRef pCN As OleDbConnection = Nothing, Optional ByVal cmdTimeOut As Integer = 90) As Integer
             Dim retVal As Integer = -1
             Dim lcCmd As OleDbCommand
 
@@ -517,7 +517,7 @@ Namespace BQAccounting
         ''' </summary>
         ''' <param name="pSQL">String containing the sql query/ non-stored procedure command</param>
         ''' <remarks>refer to connections of Global pConn</remarks>
-        Public Function gf_GetDataTable(ByVal pSQL As String, ByRef pConn As OleDb.OleDbConnection) As DataTable
+        Public Function gf_GetDataTable(ByVal pSQL As String, ByRef pConn As OleDbConnection) As DataTable
             Dim lcAdapter As OleDbDataAdapter = Nothing
             Try
                 ' BeginLoadData suspends notifications, index upkeep and constraint checks while
@@ -544,7 +544,7 @@ Namespace BQAccounting
         Public Function gf_GetSettings(ByRef AppName As String, ByRef KeyName As String, Optional ByVal pType As String = "String", Optional ByVal pDefault As String = "") As String
             On Error Resume Next
 
-            Dim lcCmd As OleDb.OleDbCommand
+            Dim lcCmd As OleDbCommand
             Dim lcTempSQL As String
 
             If KeyName = "BQDBPASSWORD" Or AppName = "" Then
@@ -555,7 +555,7 @@ Namespace BQAccounting
                 lcTempSQL = "SELECT ParamValue FROM BQSTable WHERE ParamName = '" & Replace(AppName, "'", "''") & "_" & Replace(KeyName, "'", "''") & "';"
             End If
 
-            lcCmd = New OleDb.OleDbCommand(lcTempSQL, cnGlobalBQAccounting)
+            lcCmd = New OleDbCommand(lcTempSQL, cnGlobalBQAccounting)
 
             lcTempSQL = lcCmd.ExecuteScalar & ""
 

@@ -117,12 +117,12 @@ Partial Public Class Project_AllocateHrsUnits
     ''' the project. Each row is inserted as soon as it is built, with no transaction.
     ''' </summary>
     Private Sub fp_getBudgetedHrsToEmpProjData(ByVal strProjectID As String, ByVal lsBudgetID As String)
-        Dim odbdaBudgetedData As OleDb.OleDbDataAdapter = Nothing
+        Dim odbdaBudgetedData As OleDbDataAdapter = Nothing
         Dim odtEmployeeData As DataTable = Obj_ProjCtrl2.GetEmployeeProjectData
         Dim sSelectBudgetedData As String = String.Empty
         Dim drNewBudgetRow As DataRow = Nothing
         Dim dr As IDataReader = Nothing
-        Dim oCommandBuilder As OleDb.OleDbCommandBuilder
+        Dim oCommandBuilder As OleDbCommandBuilder
         Dim isExpense As Integer = 0
         Dim bdtEmpOrGrp As String
         ' Single quotes are doubled so the budget ID can sit inside the quoted SQL literals below.
@@ -141,8 +141,8 @@ Partial Public Class Project_AllocateHrsUnits
                    "BudgetActivity ON Budget.BudgetID =  BudgetActivity.BudgetID where BudgetActivity.BudgetID='" & sSafeBudgetID & "';"
             ' WHERE 1=2 returns no rows. The adapter only gives the command builder the table
             ' schema it needs to generate the INSERT command.
-            odbdaBudgetedData = New OleDb.OleDbDataAdapter("Select * FROM EmployeeProjectData WHERE 1=2", CType(Session("CnGlobal"), OleDb.OleDbConnection))
-            oCommandBuilder = New OleDb.OleDbCommandBuilder(odbdaBudgetedData)
+            odbdaBudgetedData = New OleDbDataAdapter("Select * FROM EmployeeProjectData WHERE 1=2", CType(Session("CnGlobal"), OleDbConnection))
+            oCommandBuilder = New OleDbCommandBuilder(odbdaBudgetedData)
             odbdaBudgetedData.InsertCommand = oCommandBuilder.GetInsertCommand
             oCommandBuilder.ConflictOption = ConflictOption.OverwriteChanges
             oCommandBuilder = Nothing

@@ -217,7 +217,7 @@ Public Class BL_Payments
             ' A missing connection is replaced by a new, unopened one built from the session's
             ' gs_ConnectString. Most queries in this class run on the session's cnGlobal
             ' connection instead; only RetrieveProjectClient(ProjId) uses this one.
-            Connection = New OleDb.OleDbConnection
+            Connection = New OleDbConnection
             Connection.ConnectionString = Current.Session("gs_ConnectString")
         End If
         '**

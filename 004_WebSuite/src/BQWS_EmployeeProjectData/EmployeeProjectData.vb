@@ -35,15 +35,15 @@ Namespace BQWS_EmployeeProjectData
     Private _CreatedOn As String = String.Empty
     Private _AllocateMemo As String = String.Empty
     Private _lastUpdated As Date = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
-    Private _Connection As OleDb.OleDbConnection = Nothing
+    Private _Connection As OleDbConnection = Nothing
     ''' <summary>
     ''' Any type other than SQL gets Access syntax in the budget queries, with # dates and guid
     ''' literals.
     ''' </summary>
     Private _DatabaseType As BQENUMS.BQWS_DataBaseType = BQENUMS.BQWS_DataBaseType.MSAccess
     Private _dt_EmployeeProjectData As DataTable = Nothing
-    Private _da_EmployeeProjectData As OleDb.OleDbDataAdapter = Nothing
-    Private _cb_Transaction As OleDb.OleDbCommandBuilder
+    Private _da_EmployeeProjectData As OleDbDataAdapter = Nothing
+    Private _cb_Transaction As OleDbCommandBuilder
     Private _SortString As String = String.Empty
     Private _StartDate As String = String.Empty   'April2018
     Private _EndDate As String = String.Empty     'April2018
@@ -55,7 +55,7 @@ Namespace BQWS_EmployeeProjectData
     ''' after the load because the load replaces the table object; in the reverse order, the schema
     ''' would go into a table that is then discarded.
     ''' </summary>
-    Public Sub New(ByVal connection As OleDb.OleDbConnection, ByVal databaseType As BQENUMS.BQWS_DataBaseType)
+    Public Sub New(ByVal connection As OleDbConnection, ByVal databaseType As BQENUMS.BQWS_DataBaseType)
       _Connection = connection
       _DatabaseType = databaseType
       _dt_EmployeeProjectData = New DataTable
@@ -316,7 +316,7 @@ Namespace BQWS_EmployeeProjectData
 
     Private Sub GetEmployeeProjectDataTableSchema()
       'to get the table schema for EmployeeProjectData
-      _da_EmployeeProjectData = New OleDb.OleDbDataAdapter("SELECT * FROM EmployeeProjectData WHERE 1=2;", _Connection)
+      _da_EmployeeProjectData = New OleDbDataAdapter("SELECT * FROM EmployeeProjectData WHERE 1=2;", _Connection)
       ' The select returns columns only. The first fill is retried once after a second, and a
       ' second failure propagates out of the constructor.
       Try
@@ -334,7 +334,7 @@ Namespace BQWS_EmployeeProjectData
       ' the last save wins over concurrent edits. The table needs a primary key, or the builder
       ' cannot generate these commands.
       If _cb_Transaction Is Nothing Then
-        _cb_Transaction = New OleDb.OleDbCommandBuilder(_da_EmployeeProjectData)
+        _cb_Transaction = New OleDbCommandBuilder(_da_EmployeeProjectData)
         _cb_Transaction.ConflictOption = ConflictOption.OverwriteChanges
       End If
 

@@ -46,12 +46,12 @@ Partial Public Class Payment
     ''' before use.
     ''' </summary>
     Protected da_applypayments As OleDbDataAdapter
-    Protected da_Transaction As OleDb.OleDbDataAdapter
+    Protected da_Transaction As OleDbDataAdapter
     ''' <summary>
     ''' A command builder generates insert, update and delete commands only for the adapter it is
     ''' built on, and it needs that adapter's select to return a primary key or unique column.
     ''' </summary>
-    Protected cb_Transaction As OleDb.OleDbCommandBuilder
+    Protected cb_Transaction As OleDbCommandBuilder
 
 
     ''' <summary>

@@ -426,7 +426,7 @@ Partial Public Class CreditMemo
 
     Public Sub fp_InitailizeGridPagingAttributes(ByVal pGrid As DataGrid, ByVal pCurrentPageIndex As Integer, ByVal psSQL As String, ByVal pbln_InitalizVirtCount As Boolean, ByVal pPageSize As Integer, ByVal pskipAssignDSource As Boolean, Optional ByRef pDT As DataTable = Nothing)
         'Handle paging - InitailizeGridPagingAttributes ("Snip")
-        Dim adp As OleDb.OleDbDataAdapter
+        Dim adp As OleDbDataAdapter
         Dim ds As New DataSet
         Dim DTemp As DataTable
         Dim iTotalRows As Integer
@@ -434,7 +434,7 @@ Partial Public Class CreditMemo
         Try
 
             If pbln_InitalizVirtCount = True Then
-                adp = New OleDb.OleDbDataAdapter(psSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+                adp = New OleDbDataAdapter(psSQL, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                 adp.Fill(ds, "DtTemp")
                 iTotalRows = ds.Tables("DtTemp").Rows.Count
                 pGrid.PageSize = pPageSize

@@ -40,7 +40,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         End Get
     End Property
 
-    Sub New(ByVal Connection As OleDb.OleDbConnection, Optional ByVal pGetSchema As Boolean = False)
+    Sub New(ByVal Connection As OleDbConnection, Optional ByVal pGetSchema As Boolean = False)
 
         If Connection Is Nothing Then
             Connection = New OleDbConnection
@@ -78,7 +78,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         Try
 
             m_TransactionPayAmtApplied = gf_ExecuteQueryScalar(m_Query, _
-                                    CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "Double")
+                                    CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "Double")
 
             Return m_TransactionPayAmtApplied
 
@@ -96,17 +96,17 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         Try
             If IsVoid = "0" Then
                 m_Query = "DELETE FROM Payment WHERE Payment.PayID =" & m_PrevPayID
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), m_Query)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
 
                 Dim sqlStr As String = "SELECT TransactionID FROM TransactionTable WHERE " & _
                                         " PayID=" & Me.m_PrevPayID.ToString
 
-                lnTransactionID = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                lnTransactionID = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
                 Call gp_DeleteARTransactionDetail(lnTransactionID)
 
                 m_Query = "DELETE FROM TransactionTable WHERE TransactionTable.PayID =" & m_PrevPayID
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), m_Query)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
 
                 _rtnMessage = "Payment " & OperationDone & " successfully."
 
@@ -114,17 +114,17 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
             ElseIf IsVoid = "1" Then
                 m_Query = "DELETE FROM PaymentArchive WHERE PaymentArchive.PayID =" & m_PrevPayID
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), m_Query)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
 
                 Dim sqlStr As String = "SELECT TransactionID FROM TransactionArchive WHERE " & _
                                         "PayID=" & Me.m_PrevPayID.ToString
 
-                lnTransactionID = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                lnTransactionID = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
                 Call gp_DeleteARTransactionDetail(lnTransactionID)
 
                 m_Query = "DELETE FROM TransactionArchive WHERE TransactionArchive.PayID =" & m_PrevPayID
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), m_Query)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
 
                 _rtnMessage = "Payment " & OperationDone & " successfully."
 
@@ -134,7 +134,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
             If Not isEditmode Then
                 m_Query = "DELETE FROM LinkedFiles WHERE LinkedFiles.LinkedRecordID =" & m_PrevPayID
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), m_Query)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
             End If
 
         Catch ex As Exception
@@ -259,8 +259,8 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
             lNewRow("IncomeAccountID") = m_IncomeAccount
 
             Try
-                lNewRow("ReferenceNum") = gf_ExecuteQueryScalar("SELECT MAX(ReferenceNum) FROM TransactionTable WHERE TransactionInvNum = '" & gf_CleanString(m_InvoiceNo) & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
-                lNewRow("RFNumber") = gf_ExecuteQueryScalar("SELECT MAX(RFNumber) FROM TransactionTable WHERE TransactionInvNum = '" & gf_CleanString(m_InvoiceNo) & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                lNewRow("ReferenceNum") = gf_ExecuteQueryScalar("SELECT MAX(ReferenceNum) FROM TransactionTable WHERE TransactionInvNum = '" & gf_CleanString(m_InvoiceNo) & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+                lNewRow("RFNumber") = gf_ExecuteQueryScalar("SELECT MAX(RFNumber) FROM TransactionTable WHERE TransactionInvNum = '" & gf_CleanString(m_InvoiceNo) & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
             End Try
@@ -325,7 +325,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
             lNewRow("CurrentMultiplier") = m_CurrentMultiplier
             lNewRow("CurrencyDataFormat") = m_CurrencyDataFormat
 
-            Dim rslt_LiabiltyAcct As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "SELECT LiabilityAccountID,ClassID FROM PROJECT WHERE ProjectID='" & gf_CleanString(m_ProjectID) & "';", True)
+            Dim rslt_LiabiltyAcct As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "SELECT LiabilityAccountID,ClassID FROM PROJECT WHERE ProjectID='" & gf_CleanString(m_ProjectID) & "';", True)
 
             If Not (rslt_LiabiltyAcct Is Nothing) Then
                 If rslt_LiabiltyAcct.Rows.Count > 0 Then
@@ -420,7 +420,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         'Check that the payment amount applied is not greater than the available retainer
         'Split payment amount applied to project and client
 
-        obj_BL_Payment = New BQENUMS.BL_Payments(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), False)
+        obj_BL_Payment = New BQENUMS.BL_Payments(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), False)
 
         Try
             Dim ldbl_ClientRetainerApplied As Double
@@ -550,7 +550,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
             End If
 
             Try
-                dt_timeExp = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("CnGlobal"), OleDb.OleDbConnection), SqlQry, True)
+                dt_timeExp = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("CnGlobal"), OleDbConnection), SqlQry, True)
                 If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
 
                     fdt_PayDetails.Merge(dt_timeExp, False, MissingSchemaAction.Ignore)
@@ -645,7 +645,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
         End If
 
-        dt_PayDetails = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), SqlQry, True)
+        dt_PayDetails = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection), SqlQry, True)
 
         dt_PayDetails = UpdatePaidColumn(dt_PayDetails, pPaid, pNetBill, dt_PayDetails, True)
 
@@ -676,15 +676,15 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
                         If dtTemp.Rows(lintRecno)("Type") = "1" Then
                             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = {guid {" & dtTemp.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = {guid {" & dtTemp.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             Else
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = '" & "{" & dtTemp.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = '" & "{" & dtTemp.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             End If
                         Else
                             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = {guid {" & dtTemp.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = {guid {" & dtTemp.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             Else
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = '" & "{" & dtTemp.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = '" & "{" & dtTemp.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             End If
                         End If
 
@@ -749,7 +749,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         sSQL = sSQL & "AND (ProjectID = '" & gf_CleanString(pProjectID) & "') "
         sSQL = sSQL & " AND (PayID IS NULL);"
         Dim dtMainTotals As DataTable = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), _
-                                                                    OleDb.OleDbConnection), sSQL, True)
+                                                                    OleDbConnection), sSQL, True)
         Dim expAmount As Decimal = Nothing
         Dim expTaxAmount As Decimal = Nothing
         Dim mainExpenseAmount As Decimal = Nothing
@@ -782,16 +782,16 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                     Try
                         If fdt_Paydetails.Rows(lintRecno)("Type") = "1" Then    'T
                             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = {guid {" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = {guid {" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             Else
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = '" & "{" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=1 AND TEELID = '" & "{" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             End If
                             fdt_Paydetails.Rows(lintRecno)("Amount") = fdt_Paydetails.Rows(lintRecno)("Amount") * serviceSurchargeMultiplier
                         Else    'E
                             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = {guid {" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = {guid {" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}};", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             Else
-                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = '" & "{" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                                ls_PaidAmount = gf_ExecuteQueryScalar("SELECT SUM(Amount) FROM PaymentDisbursement WHERE EntryType=0 AND TEELID = '" & "{" & fdt_Paydetails.Rows(lintRecno)("ID").ToString & "}" & "';", DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                             End If
                             fdt_Paydetails.Rows(lintRecno)("Amount") = fdt_Paydetails.Rows(lintRecno)("Amount") * expSurchargeMultiplier
                         End If
@@ -888,9 +888,9 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                 dma_PayDetail = Nothing
                 dmb_PayDetail = Nothing
 
-                dma_PayDetail = New OleDbDataAdapter(SqlQry, DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+                dma_PayDetail = New OleDbDataAdapter(SqlQry, DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
-                dm_PayDetail = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), SqlQry, True)
+                dm_PayDetail = gf_GetDataTable2(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection), SqlQry, True)
                 dma_PayDetail.Fill(dm_PayDetail)
 
                 dmb_PayDetail = New OleDbCommandBuilder(dma_PayDetail)
@@ -903,7 +903,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
                 End If
 
-                dt_TrID = gf_GetDataTable(DirectCast(HttpContext.Current.Session("CnGlobal"), OleDb.OleDbConnection), SqlQry, 1, 100, 1000, True)
+                dt_TrID = gf_GetDataTable(DirectCast(HttpContext.Current.Session("CnGlobal"), OleDbConnection), SqlQry, 1, 100, 1000, True)
 
                 If Not (dt_TrID Is Nothing) AndAlso dt_TrID.Rows.Count > 0 Then
                     For lintRecord = 0 To dt_TrID.Rows.Count - 1
@@ -958,7 +958,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                 ls_Query += "PayID='{" & ls_PayID & "}';"
 
             End If
-            gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), ls_Query)
+            gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_Query)
 
 
         Catch ex As Exception
@@ -995,7 +995,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
         Try
 
-            obj_BL_Payment = New BQENUMS.BL_Payments(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), False)
+            obj_BL_Payment = New BQENUMS.BL_Payments(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), False)
             ldbl_ProjectRetainerPaid = obj_BL_Payment.ProjectRetainerPaid
 
             m_Query = "SELECT * FROM Project WHERE ProjectID = ?;"
@@ -1012,7 +1012,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                     projectStatus = .Rows(0)("ProjectStatus")
                     'updating the project table to account for the new retainer total
                     m_Query = "UPDATE Project SET ProjectConRetainer=" & ldbl_ProjectRetainerPaid & " WHERE ProjectID = '" & gf_CleanString(.Rows(0)("ProjectID").ToString) & "'"
-                    gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), m_Query)
+                    gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
                 End If
             End With
             'Update Project Phases  (If Exist)
@@ -1067,7 +1067,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         End If
 
         Dim ls_CurID As Object
-        ls_CurID = gf_ExecuteQueryScalar(m_Query, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        ls_CurID = gf_ExecuteQueryScalar(m_Query, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
         Dim lguidCurID As System.Guid
         If System.Guid.TryParseExact(ls_CurID, "D", lguidCurID) Then
@@ -1156,7 +1156,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
         m_CurrentMultiplier = 1
         m_CurrencyDataFormat = "$|,|."
-        rsTable = gf_ExecuteReader(m_Query, CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+        rsTable = gf_ExecuteReader(m_Query, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         Try
             Dim s As String = ""
             Do While rsTable.Read()
@@ -1177,16 +1177,16 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
         Dim strSQL As New StringBuilder
         strSQL.Append("UPDATE TransactionTable SET TransactionInvSendBillFlag='B' WHERE TransactionInvNum='" & gf_CleanString(m_InvoiceNo) & "' ")
         strSQL.Append("AND TransactionTable.ProjectID='" & gf_CleanString(m_ProjectID) & "' AND PayID IS NULL;")
-        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), strSQL.ToString)
+        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSQL.ToString)
         strSQL = Nothing
 
     End Sub
 
     Private Sub GetTransactionTableSchema()
 
-        da_Transaction = New OleDb.OleDbDataAdapter("SELECT * FROM TransactionTable WHERE 1=2", Me.m_OledbConnection)
+        da_Transaction = New OleDbDataAdapter("SELECT * FROM TransactionTable WHERE 1=2", Me.m_OledbConnection)
         da_Transaction.Fill(m_dt_Transaction)
-        cb_Transaction = New OleDb.OleDbCommandBuilder(da_Transaction)
+        cb_Transaction = New OleDbCommandBuilder(da_Transaction)
 
     End Sub
 

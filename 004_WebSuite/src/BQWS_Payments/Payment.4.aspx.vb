@@ -312,7 +312,7 @@ Partial Public Class Payment
             ' 1=2 returns no rows but gives the table's schema, which the command builder needs to
             ' generate the INSERT.
             lo_SqlString = "SELECT * FROM TransactionTable WHERE 1=2"
-            lo_DataAdapter = New OleDb.OleDbDataAdapter(lo_SqlString, CType(Session("cnGlobal"), OleDbConnection))
+            lo_DataAdapter = New OleDbDataAdapter(lo_SqlString, CType(Session("cnGlobal"), OleDbConnection))
             lo_CmBuilder = New OleDbCommandBuilder(lo_DataAdapter)
             lo_DataAdapter.Fill(lo_DataSet, "TransactionTable")
             Dim intRow As Integer = 0
@@ -330,7 +330,7 @@ Partial Public Class Payment
             ' as a second table.
             lo_DataSet.Clear()
             lo_SqlString = "SELECT * FROM Payment WHERE 1=2"
-            lo_DataAdapter = New OleDb.OleDbDataAdapter(lo_SqlString, CType(Session("cnGlobal"), OleDbConnection))
+            lo_DataAdapter = New OleDbDataAdapter(lo_SqlString, CType(Session("cnGlobal"), OleDbConnection))
             lo_CmBuilder = New OleDbCommandBuilder(lo_DataAdapter)
             lo_DataAdapter.Fill(lo_DataSet, "Payment")
             For intRow = 0 To Me.ViewState("dt_PaymentTable").Rows.Count - 1

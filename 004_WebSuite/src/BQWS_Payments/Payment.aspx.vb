@@ -75,8 +75,8 @@ Partial Public Class Payment
             Response.Write(gs_SecurityPermissionMessage)
             Response.End()
         End If
-        Obj_BL_Payment = New BL_Payments(CType(Session("cnGlobal"), OleDb.OleDbConnection), False)
-        Obj_DL_Payment = New DL_Payments(CType(Session("cnGlobal"), OleDb.OleDbConnection), False)
+        Obj_BL_Payment = New BL_Payments(CType(Session("cnGlobal"), OleDbConnection), False)
+        Obj_DL_Payment = New DL_Payments(CType(Session("cnGlobal"), OleDbConnection), False)
         If Session("gs_DataProvider").ToUpper = "JET" Then
 
             Obj_BL_Payment.DatabaseType = BQWS_DataBaseType.MSAccess
@@ -95,8 +95,8 @@ Partial Public Class Payment
         fp_CreateDataTableForDetails()
         If Page.IsPostBack = False Then
 
-            Obj_BL_Payment = New BL_Payments(CType(Session("cnGlobal"), OleDb.OleDbConnection), True)
-            Obj_DL_Payment = New DL_Payments(CType(Session("cnGlobal"), OleDb.OleDbConnection), True)
+            Obj_BL_Payment = New BL_Payments(CType(Session("cnGlobal"), OleDbConnection), True)
+            Obj_DL_Payment = New DL_Payments(CType(Session("cnGlobal"), OleDbConnection), True)
             If Session("gs_DataProvider").ToUpper = "JET" Then
                 Obj_BL_Payment.DatabaseType = BQWS_DataBaseType.MSAccess
 
@@ -287,7 +287,7 @@ Partial Public Class Payment
             s_Value = s_Value & s_Temp & txtProjectID.Text
 
 
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Payment_DisplaySettings", s_Value, True, s_UserID)
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "Payment_DisplaySettings", s_Value, True, s_UserID)
 
         Catch ex As Exception
 

@@ -43,7 +43,7 @@ Public Class RatesForTimeEntry
 
 #Region " Constructors & Destructor "
 
-    Public Sub New(ByVal connection As OleDb.OleDbConnection)
+    Public Sub New(ByVal connection As OleDbConnection)
         MyBase.New()
         _connection = connection
     End Sub

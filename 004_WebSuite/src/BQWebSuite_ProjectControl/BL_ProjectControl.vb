@@ -69,13 +69,13 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
         Dim j As Short
 
         If Fg = WebSuite.BQENUMS.BQWS_FillGridAS.Employee Then
-            Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+            Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
             DtGrid = mdlGDataAccess.gf_GetDataTable(cnn, EmployeeQuery(), _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
         ElseIf Fg = WebSuite.BQENUMS.BQWS_FillGridAS.Project Then
-            Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+            Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
             DtGrid = mdlGDataAccess.gf_GetDataTable(cnn, ProjectQuery(), _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
         ElseIf Fg = WebSuite.BQENUMS.BQWS_FillGridAS.Activity Then
-            Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+            Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
             DtGrid = mdlGDataAccess.gf_GetDataTable(cnn, ActivityQuery(), _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
 
             Try
@@ -94,7 +94,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
                 mdlGProc.gp_ExceptionHandler(ex, False, "")
             End Try
         ElseIf Fg = WebSuite.BQENUMS.BQWS_FillGridAS.Expense Then
-            Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+            Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
             DtGrid = mdlGDataAccess.gf_GetDataTable(cnn, ExpenseQuery(), _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
             Try
                 For j = 0 To DtGrid.Rows.Count - 1
@@ -697,7 +697,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
         ' UnAssignedEmp.Length of them.
         ReDim strItemToRemove(UnAssignedEmp.Length - 1)
         '=========================================================================
-        Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+        Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
         ' Only unchecked employees that already have a stored type-1 row for this project are
         ' queued for removal. Unchecked items with no row need no delete.
         dt = mdlGDataAccess.gf_GetDataTable(cnn, "SELECT * FROM ProjectControl WHERE (ControlType=1 AND ProjectID='" & SqlText(_ProjectID) & "')", _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
@@ -768,7 +768,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
 
         ReDim strItemToRemove(UnAssignedEmp.Length - 1)
         '=========================================================================
-        Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+        Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
         ' In EmployeeControl, ControlType 1 is used for projects, matching ProjectQuery, while
         ' ProjectControl uses 1 for employees. In both tables, 2 is used for activities and 3 for
         ' expenses.
@@ -828,7 +828,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
 
         ReDim strItemToRemove(UnAssignedActivities.Length - 1)
         '=========================================================================
-        Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+        Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
         dt = mdlGDataAccess.gf_GetDataTable(cnn, "SELECT * FROM ProjectControl WHERE (ControlType=2 AND ProjectID='" & SqlText(_ProjectID) & "')", _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
         ' Errors anywhere in this save are caught and passed to gp_ExceptionHandler. Deletes
         ' already issued are not undone here.
@@ -904,7 +904,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
 
         ReDim strItemToRemove(UnAssignedActivities.Length - 1)
         '=========================================================================
-        Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+        Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
         dt = mdlGDataAccess.gf_GetDataTable(cnn, "SELECT * FROM EmployeeControl WHERE (ControlType=2 AND EmployeeID='" & SqlText(_EmployeeID) & "')", _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
         For Each dr In dt.Rows
             For i = 0 To UnAssignedActivities.Length - 1
@@ -961,7 +961,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
 
         ReDim strItemToRemove(UnAssignedExp.Length - 1)
         '=========================================================================
-        Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+        Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
         dt = mdlGDataAccess.gf_GetDataTable(cnn, "SELECT * FROM ProjectControl WHERE (ControlType=3 AND ProjectID='" & SqlText(_ProjectID) & "')", _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
         For Each dr In dt.Rows
             For i = 0 To UnAssignedExp.Length - 1
@@ -1025,7 +1025,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
 
         ReDim strItemToRemove(UnAssignedExp.Length - 1)
         '=========================================================================
-        Dim cnn As OleDb.OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
+        Dim cnn As OleDbConnection = HttpContext.Current.Session.Item("cnGlobal")
         dt = mdlGDataAccess.gf_GetDataTable(cnn, "SELECT * FROM EmployeeControl WHERE (ControlType=3 AND EmployeeID='" & SqlText(_EmployeeID) & "')", _CurrentPage, _PageSize, HttpContext.Current.Session.Item("MaximumRecords"), _GetAllRows)
         For Each dr In dt.Rows
             For i = 0 To UnAssignedExp.Length - 1

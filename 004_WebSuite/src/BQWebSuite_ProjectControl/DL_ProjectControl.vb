@@ -474,8 +474,8 @@ Public Class DL_ProjectControl
         Dim sSettings As String = String.Empty
         Dim sCleanSettings As String = String.Empty
         Dim str_Connect As String
-        Dim oCmdBuilder As OleDb.OleDbCommandBuilder
-        Dim oDataAdapter As OleDb.OleDbDataAdapter
+        Dim oCmdBuilder As OleDbCommandBuilder
+        Dim oDataAdapter As OleDbDataAdapter
         Dim oDataRow As DataRow
         Dim oDataSet As DataSet
         Try
@@ -483,10 +483,10 @@ Public Class DL_ProjectControl
 
             'Now create a DataSet And retrieve Items From the Database table
             oDataSet = New DataSet()
-            oDataAdapter = New OleDb.OleDbDataAdapter _
-                       (New OleDb.OleDbCommand(str_Connect, pcnGlobal))
+            oDataAdapter = New OleDbDataAdapter _
+                       (New OleDbCommand(str_Connect, pcnGlobal))
 
-            oCmdBuilder = New OleDb.OleDbCommandBuilder(oDataAdapter)
+            oCmdBuilder = New OleDbCommandBuilder(oDataAdapter)
 
             oDataAdapter.Fill(oDataSet, "Security")
             ' The generated UPDATE matches on the primary key only, so it overwrites concurrent

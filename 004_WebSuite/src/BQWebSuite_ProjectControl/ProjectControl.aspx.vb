@@ -985,7 +985,7 @@ Partial Public Class ProjectControl : Inherits BasePage
         End If
         ' Rows whose IsInActive is -1 are left out of the group lookup.
         strSelect = strSelect + " WHERE IsInActive <> -1"
-        Session("GroupFilterAjaxTable") = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSelect, 0, 10, Session("MaximumRecords"), True)
+        Session("GroupFilterAjaxTable") = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSelect, 0, 10, Session("MaximumRecords"), True)
     End Sub
     Private Sub fp_fillMoreFilterSessions()
         fp_FromToAjaxTextBoxes()
@@ -1064,7 +1064,7 @@ Partial Public Class ProjectControl : Inherits BasePage
                 ddlPCClassification = CType(GridProjectControl.Items(i).FindControl("ddPCClassification"), DropDownList)
                 ' Each row gets its own copy of the distinct classification list, with an empty
                 ' first entry, so a row without a classification shows blank.
-                dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "Select DISTINCT Employee.EmpTitle as EClassification from Employee where Employee.EmpTitle <>'' UNION Select DISTINCT ProjectControl.Classification as EClassification from ProjectControl  where  ProjectControl.Classification  <>'';", True)
+                dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "Select DISTINCT Employee.EmpTitle as EClassification from Employee where Employee.EmpTitle <>'' UNION Select DISTINCT ProjectControl.Classification as EClassification from ProjectControl  where  ProjectControl.Classification  <>'';", True)
                 dr = dt.NewRow()
                 dr(0) = ""
                 dt.Rows.InsertAt(dr, 0)
@@ -1462,7 +1462,7 @@ Partial Public Class ProjectControl : Inherits BasePage
         s = ss.Split(",")
         Dim k As Short
         For k = 0 To s.Length - 1 Step 2
-            If (obj1.fp_GetSpecificSecurity(CType(Session("cnGlobal"), OleDb.OleDbConnection), CType(s(k), Short), CType(s(k + 1), Short), 1, s_UserID) = True) Then
+            If (obj1.fp_GetSpecificSecurity(CType(Session("cnGlobal"), OleDbConnection), CType(s(k), Short), CType(s(k + 1), Short), 1, s_UserID) = True) Then
                 Return True
             End If
         Next

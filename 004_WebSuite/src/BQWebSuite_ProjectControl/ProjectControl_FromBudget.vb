@@ -60,7 +60,7 @@ Namespace BQWebSuite_ProjectControl
             ' Single quotes are doubled so the ID stays inside the SQL literal.
             m_Query = "SELECT BudgetID FROM PROJECT WHERE PROJECTID='" & Replace(_ProjectID, "'", "''") & "'"
             Try
-                m_BudgetID = gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                m_BudgetID = gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 If m_BudgetID <> String.Empty Then
                     Return True
                 End If
@@ -78,7 +78,7 @@ Namespace BQWebSuite_ProjectControl
         Private Function IsBudgetIDExisting() As Boolean
             m_Query = "SELECT * FROM Budget WHERE BudgetID='" & Replace(m_BudgetID, "'", "''") & "'"
             Try
-                If gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection)) = String.Empty Then
+                If gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)) = String.Empty Then
                     Return False
                 Else
                     Return True
@@ -112,7 +112,7 @@ Namespace BQWebSuite_ProjectControl
                         "(EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN " & _
                         "EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))"
-            m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection)), Integer)
+            m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)), Integer)
             If m_RecordCount <= 0 Then
                 m_Query = String.Empty
                 m_RecordCount = 0
@@ -133,7 +133,7 @@ Namespace BQWebSuite_ProjectControl
                         "EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))"
             Try
-                rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rd.Read = True
                     Result(i, 0) = rd("EmployeeID")
                     ' Appending "" turns a DBNull title into an empty string.
@@ -169,7 +169,7 @@ Namespace BQWebSuite_ProjectControl
                         "(ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN " & _
                         "ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))"
-            m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection)), Integer)
+            m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)), Integer)
             If m_RecordCount <= 0 Then
                 m_Query = String.Empty
                 m_RecordCount = 0
@@ -185,7 +185,7 @@ Namespace BQWebSuite_ProjectControl
                         "ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))"
             Try
-                rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rd.Read = True
                     Result(i, 0) = rd("ActivityID")
                     Result(i, 1) = rd("ActivityBillable")
@@ -221,7 +221,7 @@ Namespace BQWebSuite_ProjectControl
                         "OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN " & _
                         "ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))"
-            m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection)), Integer)
+            m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)), Integer)
             If m_RecordCount <= 0 Then
                 m_Query = String.Empty
                 m_RecordCount = 0
@@ -237,7 +237,7 @@ Namespace BQWebSuite_ProjectControl
                         "ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))"
             Try
-                rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rd.Read = True
                     Result(i, 0) = rd("ExpID")
                     Result(i, 1) = rd("ExpBillable")
@@ -383,7 +383,7 @@ Namespace BQWebSuite_ProjectControl
                 Dim cbEmpProjData As OleDbCommandBuilder
                 ' The full table is loaded only to give the DataSet its schema. The command
                 ' builder also needs this select to generate the INSERT used by Update.
-                dAdptEmpProjData = New OleDbDataAdapter("SELECT EmployeeProjectData.* FROM EmployeeProjectData", CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                dAdptEmpProjData = New OleDbDataAdapter("SELECT EmployeeProjectData.* FROM EmployeeProjectData", CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 cbEmpProjData = New OleDbCommandBuilder(dAdptEmpProjData)
                 dsProjEmpData = New DataSet()
                 dAdptEmpProjData.Fill(dsProjEmpData, "EmpProjData")
@@ -400,7 +400,7 @@ Namespace BQWebSuite_ProjectControl
                 lsSQL &= " UNION SELECT BudgetActivity.BAHours AS Units, BudgetActivity.EmployeeID AS EmployeeID, BudgetActivity.ActivityID AS ID, "
                 lsSQL &= " '0' AS IsExpense, BudgetActivity.EGID as EG, BudgetActivity.AGID as GID  FROM Budget INNER JOIN BudgetActivity ON Budget.BudgetID =  BudgetActivity.BudgetID where BudgetActivity.BudgetID='" & Replace(lsBudgetID, "'", "''") & "';"
                 liTotalRecs = 0
-                rstBud = gf_ExecuteReader(lsSQL, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDb.OleDbConnection))
+                rstBud = gf_ExecuteReader(lsSQL, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rstBud.Read()
                     If rstBud.Item("EmployeeID").ToString.Trim <> String.Empty Then
                         drProjEmp = dsProjEmpData.Tables("EmpProjData").NewRow

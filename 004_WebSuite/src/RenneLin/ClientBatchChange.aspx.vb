@@ -130,7 +130,7 @@ Partial Public Class ClientBatchChange
 
     Private Sub fp_FillClientsForDD()
         Dim ls_SQL As String = ""
-        Dim loDataAdapter As OleDb.OleDbDataAdapter = Nothing
+        Dim loDataAdapter As OleDbDataAdapter = Nothing
         Dim ds As New DataSet
         Dim loParams As New List(Of Object)
 
@@ -150,7 +150,7 @@ Partial Public Class ClientBatchChange
 
             ls_SQL &= "ORDER BY Client.ClientID;"
 
-            loDataAdapter = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            loDataAdapter = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             For Each loParam As Object In loParams
                 loDataAdapter.SelectCommand.Parameters.AddWithValue("?", loParam)
             Next
@@ -197,7 +197,7 @@ Partial Public Class ClientBatchChange
                 .DataValueField = "TermID"
                 .DataTextField = "Name"
 
-                loView = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSql, 1, 10, Session("MaximumRecords"), True)
+                loView = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSql, 1, 10, Session("MaximumRecords"), True)
 
                 loNewRow = loView.NewRow
                 loNewRow(0) = Guid.Empty
@@ -213,7 +213,7 @@ Partial Public Class ClientBatchChange
                 .DataValueField = "CurrencyID"
                 .DataTextField = "Country"
 
-                loView = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSql, 1, 10, Session("MaximumRecords"), True)
+                loView = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSql, 1, 10, Session("MaximumRecords"), True)
 
                 loNewRow = loView.NewRow
                 loNewRow(0) = Guid.Empty
@@ -253,7 +253,7 @@ Partial Public Class ClientBatchChange
     Private Sub fp_ApplyBatchChange()
 
         Dim ls_SQL As String = ""
-        Dim loDataAdapter As OleDb.OleDbDataAdapter = Nothing
+        Dim loDataAdapter As OleDbDataAdapter = Nothing
         Dim loSqlBuilder As New StringBuilder
         Dim loClientTable As New DataTable
         Dim loParams As New List(Of Object)
@@ -310,12 +310,12 @@ Partial Public Class ClientBatchChange
                 End If
             End With
 
-            loDataAdapter = New OleDb.OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            loDataAdapter = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
             For Each loParam As Object In loParams
                 loDataAdapter.SelectCommand.Parameters.AddWithValue("?", loParam)
             Next
 
-            Dim loCommandBuilder As New OleDb.OleDbCommandBuilder(loDataAdapter)
+            Dim loCommandBuilder As New OleDbCommandBuilder(loDataAdapter)
 
             'Fill the Table
             loCommandBuilder.ConflictOption = ConflictOption.OverwriteChanges
