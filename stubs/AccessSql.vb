@@ -1,8 +1,8 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
-' [names], "text" and 'text', #date# literals, {guid {...}} literals, & joins, TOP n, DISTINCTROW,
-' True/False (Access stores Yes as -1), Mod, DELETE * FROM, @@IDENTITY, @name and ? parameters, and
-' calls of Access functions, which run as the SQLite function acc('NAME', args...) below.
+' [names], "text" and 'text', #date# literals, {guid {...}} literals, & and text + joins, TOP n,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, @@IDENTITY, @name and ?
+' parameters, and calls of Access functions, which run as the SQLite function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
 ' '{UPPER-CASE}'.
 Imports System.Globalization
@@ -125,7 +125,13 @@ Friend Module AccessSql
                 sb.Append(sql, i, j - i) : i = j : lastWord = "" : Continue While
             End If
             Select Case c
-                Case "&"c : sb.Append(" || ")
+                Case "&"c : sb.Append(Amp)
+                Case "+"c
+                    ' + beside a text literal joins text in Access.
+                    Dim k = i + 1
+                    While k < n AndAlso Char.IsWhiteSpace(sql(k)) : k += 1 : End While
+                    Dim joins = sb.ToString().TrimEnd().EndsWith("'") OrElse (k < n AndAlso (sql(k) = "'"c OrElse sql(k) = """"c))
+                    sb.Append(If(joins, "||", "+"))
                 Case "("c : depth += 1 : sb.Append(c)
                 Case ")"c
                     If limits.ContainsKey(depth) Then sb.Append(limits(depth)) : limits.Remove(depth)
@@ -139,7 +145,76 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return sb.ToString()
+        Return JoinText(sb.ToString())
+    End Function
+
+    Private Const Amp As String = ChrW(1)
+    Private ReadOnly Token As New Regex("\s+|'(?:[^']|'')*'|""(?:[^""]|"""")*""|[A-Za-z_][A-Za-z0-9_]*|[0-9][A-Za-z0-9.]*|<=|>=|<>|\|\||.", RegexOptions.Singleline)
+    Private ReadOnly Keywords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "SELECT", "DISTINCT", "AS", "FROM", "WHERE", "AND", "OR", "NOT", "ON", "WHEN", "THEN", "ELSE",
+        "END", "CASE", "BY", "SET", "VALUES", "LIKE", "IS", "IN", "BETWEEN", "HAVING", "UNION", "JOIN", "ORDER", "GROUP", "LIMIT"}
+
+    ''' <summary>
+    ''' Access's &amp; joins text, counts Null as "" and binds looser than arithmetic: each operand,
+    ''' with the arithmetic around it, becomes IFNULL(operand,'') joined by ||.
+    ''' </summary>
+    Private Function JoinText(ByVal sql As String) As String
+        If Not sql.Contains(Amp) Then Return sql
+        Dim t As New List(Of String)
+        For Each m As Match In Token.Matches(sql) : t.Add(m.Value) : Next
+        Dim k = t.IndexOf(Amp)
+        While k >= 0
+            Dim a = Operand(t, k, -1), b = Operand(t, k, 1)
+            Dim left = String.Concat(t.GetRange(a, k - a)).Trim(), right = String.Concat(t.GetRange(k + 1, b - k)).Trim()
+            t.RemoveRange(a, b - a + 1)
+            t.Insert(a, " " & Wrap(left) & " || " & Wrap(right) & " ")
+            k = t.IndexOf(Amp)
+        End While
+        Return String.Concat(t)
+    End Function
+
+    Private Function Wrap(ByVal operand As String) As String
+        If operand = "" OrElse operand.StartsWith("IFNULL(") OrElse operand.StartsWith("'") Then Return operand
+        Return "IFNULL(" & operand & ",'')"
+    End Function
+
+    Private Function IsName(ByVal s As String) As Boolean
+        Return (Char.IsLetter(s(0)) OrElse s(0) = "_"c OrElse s(0) = """"c) AndAlso Not Keywords.Contains(s)
+    End Function
+
+    ''' <summary>Index of the far end of the operand beside token k, going in direction d.</summary>
+    Private Function Operand(ByVal t As List(Of String), ByVal k As Integer, ByVal d As Integer) As Integer
+        Dim i = k + d, last = k
+        Dim open = If(d > 0, "(", ")"), close = If(d > 0, ")", "(")
+        Dim inRange = Function(x As Integer) x >= 0 AndAlso x < t.Count
+        Do
+            While inRange(i) AndAlso t(i).Trim() = "" : i += d : End While
+            If Not inRange(i) Then Exit Do
+            If d > 0 AndAlso t(i) = "-" Then i += 1 : Continue Do
+            If t(i) = open Then
+                Dim depth = 0
+                Do
+                    If t(i) = open Then depth += 1
+                    If t(i) = close Then depth -= 1
+                    If depth = 0 Then Exit Do
+                    i += d
+                Loop While inRange(i)
+                If Not inRange(i) Then Exit Do
+                If d < 0 AndAlso i > 0 AndAlso IsName(t(i - 1)) Then i -= 1
+            ElseIf IsName(t(i)) OrElse t(i)(0) = "'"c OrElse Char.IsDigit(t(i)(0)) Then
+                If d > 0 AndAlso i + 1 < t.Count AndAlso t(i + 1) = "(" Then i += 1 : Continue Do
+            Else
+                Exit Do
+            End If
+            last = i
+            i += d
+            While inRange(i + d) AndAlso t(i) = "." : last = i + d : i += 2 * d : End While
+            Dim j = i
+            While inRange(j) AndAlso t(j).Trim() = "" : j += d : End While
+            If Not inRange(j) OrElse t(j).Length <> 1 OrElse Not "+-*/%".Contains(t(j)) Then Exit Do
+            i = j + d
+        Loop
+        Return last
     End Function
 
     Private Function IsNullValue(ByVal v As Object) As Boolean
