@@ -1,8 +1,9 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} literals, & and text + joins, TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, @@IDENTITY, @name and ?
-' parameters, and calls of Access functions, which run as the SQLite function acc('NAME', args...).
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
+' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
+' function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
 ' '{UPPER-CASE}'.
 Imports System.Globalization
@@ -145,7 +146,25 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return JoinText(sb.ToString())
+        Return UpdateFrom(JoinText(sb.ToString()))
+    End Function
+
+    Private Const Name As String = "(\w+|""[^""]+"")"
+    Private ReadOnly UpdateJoin As New Regex("^\s*UPDATE\s+" & Name & "\s+INNER\s+JOIN\s+" & Name & "\s+ON\s+(.*?)\s+SET\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+
+    ''' <summary>
+    ''' Access's UPDATE A INNER JOIN B ON c SET T.x = ... WHERE w becomes SQLite's
+    ''' UPDATE T SET x = ... FROM (the other table) WHERE (c) AND (w); T is the table the SET names.
+    ''' </summary>
+    Private Function UpdateFrom(ByVal sql As String) As String
+        Dim m = UpdateJoin.Match(sql)
+        If Not m.Success Then Return sql
+        Dim a = m.Groups(1).Value, b = m.Groups(2).Value, sets = m.Groups(4).Value
+        Dim target = If(sets.TrimStart().StartsWith(b & ".", StringComparison.OrdinalIgnoreCase), b, a)
+        Dim other = If(target = a, b, a)
+        sets = Regex.Replace(sets, "(^|,)\s*" & Regex.Escape(target) & "\.", "$1 ", RegexOptions.IgnoreCase)
+        Dim where = "(" & m.Groups(3).Value & ")" & If(m.Groups(5).Success, " AND (" & m.Groups(5).Value & ")", "")
+        Return "UPDATE " & target & " SET " & sets & " FROM " & other & " WHERE " & where
     End Function
 
     Private Const Amp As String = ChrW(1)
