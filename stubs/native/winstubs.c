@@ -3,8 +3,9 @@
  *   kernel32            GetPrivateProfileStringA / WritePrivateProfileStringA: INI files read and
  *                       written for real (backslash paths accepted).
  *   BQNewDB2015x64      gf_CreateAccessDatabase: creates a company database, a SQLite file, by running
- *                       the schema file (schema.sql: $WEBSUITE_SCHEMA, else strPath, else App_Data
- *                       of the site the library sits in); gf_CreateSQLDatabase refuses (no SQL Server).
+ *                       the schema file: $WEBSUITE_SCHEMA, else schema.sql in strPath, else
+ *                       004_WebSuite/site/App_Data/schema.sql found from where this library sits
+ *                       (stubs/obj/native or a site's bin); gf_CreateSQLDatabase refuses (no SQL Server).
  *   BQConnection2015x64 GetDBConnectString: no connection string is registered here, so it fails.
  *   BQTimeLock2015x64   the licence library: every call refuses (nonzero).
  * Strings arrive as VB "ByVal As String" buffers: a text written back never passes their length. */
