@@ -147,6 +147,10 @@ Public Class OleDbConnection
         Return New OleDbTransaction(Me, Inner.BeginTransaction(isolationLevel))
     End Function
 
+    Public Overrides Function GetSchema(ByVal collectionName As String) As DataTable
+        Return Inner.GetSchema(collectionName)
+    End Function
+
     Public Shadows Function CreateCommand() As OleDbCommand
         Return New OleDbCommand("", Me)
     End Function
