@@ -1,0 +1,344 @@
+' Stand-in for System.Web.UI.DataVisualization.Charting (the ASP.NET chart control, which Mono
+' does not have): a plain web control holding the series, points, areas and titles that the code
+' sets, and rendering them as HTML tables, so a chart page shows the numbers the code computed.
+' Only the types and members that the program calls are here; style settings are kept, not drawn.
+Imports System.Collections.ObjectModel
+Imports System.ComponentModel
+Imports System.Drawing
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+
+Namespace System.Web.UI.DataVisualization.Charting
+
+    Public Enum SeriesChartType
+        Point
+        FastPoint
+        Bubble
+        Line
+        Spline
+        StepLine
+        FastLine
+        Bar
+        StackedBar
+        StackedBar100
+        Column
+        StackedColumn
+        StackedColumn100
+        Area
+        SplineArea
+        StackedArea
+        StackedArea100
+        Pie
+        Doughnut
+    End Enum
+
+    Public Enum GradientStyle
+        None
+        LeftRight
+        TopBottom
+        Center
+        DiagonalLeft
+        DiagonalRight
+        HorizontalCenter
+        VerticalCenter
+    End Enum
+
+    Public Enum Docking
+        Top
+        Right
+        Bottom
+        Left
+    End Enum
+
+    ''' <summary>A named collection: items by position or by their Name.</summary>
+    Public Class NamedCollection(Of T As {ChartNamedElement})
+        Inherits Collection(Of T)
+
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As T
+            Get
+                For Each e As T In Me
+                    If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
+                Next
+                Throw New ArgumentException("A chart element with the name '" & name & "' could not be found in the '" & GetType(T).Name & "' collection.")
+            End Get
+        End Property
+
+        Public Function FindByName(ByVal name As String) As T
+            For Each e As T In Me
+                If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
+            Next
+            Return Nothing
+        End Function
+    End Class
+
+    Public MustInherit Class ChartNamedElement
+        Public Property Name As String = ""
+    End Class
+
+    Public Class SeriesCollection
+        Inherits NamedCollection(Of Series)
+    End Class
+
+    Public Class ChartAreaCollection
+        Inherits NamedCollection(Of ChartArea)
+    End Class
+
+    Public Class TitleCollection
+        Inherits NamedCollection(Of Title)
+    End Class
+
+    Public Class DataPoint
+        Public Property XValue As Double
+        Public Property YValues As Double() = New Double() {0}
+        Public Property AxisLabel As String = ""
+        Public Property ToolTip As String = ""
+        Public Property Label As String = ""
+        Public Property IsValueShownAsLabel As Boolean
+        Public Property Color As Color = Color.Empty
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal xValue As Double, ByVal yValue As Double)
+            Me.XValue = xValue
+            Me.YValues = New Double() {yValue}
+        End Sub
+
+        ''' <summary>Sets X (a number, a date, or any other value shown as the axis label) and the Y values.</summary>
+        Public Sub SetValueXY(ByVal xValue As Object, ByVal ParamArray yValue As Object())
+            If TypeOf xValue Is Date Then
+                Me.XValue = CDate(xValue).ToOADate()
+                Me.AxisLabel = CDate(xValue).ToShortDateString()
+            ElseIf xValue IsNot Nothing AndAlso Not TypeOf xValue Is String AndAlso IsNumeric(xValue) Then
+                Me.XValue = CDbl(xValue)
+            Else
+                Me.AxisLabel = If(xValue Is Nothing OrElse IsDBNull(xValue), "", xValue.ToString())
+            End If
+            Dim ys As New List(Of Double)
+            For Each y As Object In yValue
+                If TypeOf y Is Double() Then
+                    ys.AddRange(DirectCast(y, Double()))
+                ElseIf y Is Nothing OrElse IsDBNull(y) Then
+                    ys.Add(0)
+                Else
+                    ys.Add(CDbl(y))
+                End If
+            Next
+            Me.YValues = ys.ToArray()
+        End Sub
+
+        ''' <summary>The text shown for X: the axis label, else the number.</summary>
+        Friend Function XText() As String
+            If AxisLabel <> "" Then Return AxisLabel
+            Return XValue.ToString()
+        End Function
+    End Class
+
+    Public Class DataPointCollection
+        Inherits Collection(Of DataPoint)
+
+        ''' <summary>Adds a point and returns its index.</summary>
+        Public Function AddXY(ByVal xValue As Object, ByVal ParamArray yValue As Object()) As Integer
+            Dim p As New DataPoint()
+            p.SetValueXY(xValue, yValue)
+            Me.Add(p)
+            Return Me.Count - 1
+        End Function
+
+        Public Function AddY(ByVal ParamArray yValue As Object()) As Integer
+            Return AddXY(Me.Count + 1, yValue)
+        End Function
+    End Class
+
+    <ParseChildren(True), PersistChildren(False)>
+    Public Class Series
+        Inherits ChartNamedElement
+
+        Private ReadOnly mPoints As New DataPointCollection()
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal name As String)
+            Me.Name = name
+        End Sub
+
+        <PersistenceMode(PersistenceMode.InnerProperty)>
+        Public ReadOnly Property Points As DataPointCollection
+            Get
+                Return mPoints
+            End Get
+        End Property
+
+        Public Property ChartType As SeriesChartType = SeriesChartType.Column
+        Public Property ChartArea As String = ""
+        Public Property XValueMember As String = ""
+        Public Property YValueMembers As String = ""
+        Public Property ToolTip As String = ""
+        Public Property Label As String = ""
+        Public Property LegendText As String = ""
+        Public Property IsValueShownAsLabel As Boolean
+        Public Property MarkerSize As Integer = 5
+        Public Property BorderColor As Color = Color.Empty
+        Public Property BorderWidth As Integer = 1
+        Public Property Color As Color = Color.Empty
+        Public Property BackSecondaryColor As Color = Color.Empty
+        Public Property BackGradientStyle As GradientStyle = GradientStyle.None
+        Public Property LabelAngle As Integer
+    End Class
+
+    Public Class Grid
+        Public Property Enabled As Boolean = True
+        Public Property LineColor As Color = Color.Black
+    End Class
+
+    Public Class TickMark
+        Inherits Grid
+    End Class
+
+    Public Class LabelStyle
+        Public Property ForeColor As Color = Color.Black
+        Public Property Angle As Integer
+        Public Property Interval As Double
+        Public Property Format As String = ""
+    End Class
+
+    Public Class Axis
+        Public Property Title As String = ""
+        Public ReadOnly Property MajorGrid As New Grid()
+        Public ReadOnly Property MajorTickMark As New TickMark()
+        Public ReadOnly Property LabelStyle As New LabelStyle()
+    End Class
+
+    Public Class ChartArea
+        Inherits ChartNamedElement
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal name As String)
+            Me.Name = name
+        End Sub
+
+        Public ReadOnly Property AxisX As New Axis()
+        Public ReadOnly Property AxisY As New Axis()
+    End Class
+
+    Public Class Title
+        Inherits ChartNamedElement
+
+        Public Property Text As String = ""
+        Public Property Docking As Docking = Docking.Top
+        Public Property Font As Font
+        Public Property ForeColor As Color = Color.Black
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal text As String)
+            Me.Text = text
+        End Sub
+
+        Public Sub New(ByVal text As String, ByVal docking As Docking, ByVal font As Font, ByVal color As Color)
+            Me.Text = text
+            Me.Docking = docking
+            Me.Font = font
+            Me.ForeColor = color
+        End Sub
+    End Class
+
+    ''' <summary>The chart control: series declared in markup or added by code, bound from DataSource
+    ''' through XValueMember/YValueMembers, rendered as one HTML table per series.</summary>
+    <ParseChildren(True), PersistChildren(False)>
+    Public Class Chart
+        Inherits DataBoundControl
+
+        Private ReadOnly mSeries As New SeriesCollection()
+        Private ReadOnly mChartAreas As New ChartAreaCollection()
+        Private ReadOnly mTitles As New TitleCollection()
+
+        <PersistenceMode(PersistenceMode.InnerProperty)>
+        Public ReadOnly Property Series As SeriesCollection
+            Get
+                Return mSeries
+            End Get
+        End Property
+
+        <PersistenceMode(PersistenceMode.InnerProperty)>
+        Public ReadOnly Property ChartAreas As ChartAreaCollection
+            Get
+                Return mChartAreas
+            End Get
+        End Property
+
+        <PersistenceMode(PersistenceMode.InnerProperty)>
+        Public ReadOnly Property Titles As TitleCollection
+            Get
+                Return mTitles
+            End Get
+        End Property
+
+        ''' <summary>Each series with a YValueMembers gets one point per data row.</summary>
+        Protected Overrides Sub PerformDataBinding(ByVal data As IEnumerable)
+            MyBase.PerformDataBinding(data)
+            If data Is Nothing Then Return
+            For Each s As Series In mSeries
+                If s.YValueMembers = "" Then Continue For
+                s.Points.Clear()
+                Dim members As String() = s.YValueMembers.Split(","c)
+                Dim n As Integer = 0
+                For Each row As Object In data
+                    n += 1
+                    Dim x As Object = If(s.XValueMember = "", CObj(n), DataBinder.GetPropertyValue(row, s.XValueMember))
+                    Dim ys As New List(Of Object)
+                    For Each m As String In members
+                        ys.Add(DataBinder.GetPropertyValue(row, m.Trim()))
+                    Next
+                    s.Points.AddXY(x, ys.ToArray())
+                Next
+            Next
+        End Sub
+
+        Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
+            Get
+                Return HtmlTextWriterTag.Div
+            End Get
+        End Property
+
+        Protected Overrides Sub RenderContents(ByVal writer As HtmlTextWriter)
+            For Each t As Title In mTitles
+                writer.RenderBeginTag(HtmlTextWriterTag.Strong)
+                writer.WriteEncodedText(t.Text)
+                writer.RenderEndTag()
+                writer.WriteBreak()
+            Next
+            For Each s As Series In mSeries
+                writer.AddAttribute(HtmlTextWriterAttribute.Title, s.ToolTip)
+                writer.RenderBeginTag(HtmlTextWriterTag.Table)
+                writer.RenderBeginTag(HtmlTextWriterTag.Caption)
+                writer.WriteEncodedText(If(s.LegendText <> "", s.LegendText, s.Name))
+                writer.RenderEndTag()
+                For Each p As DataPoint In s.Points
+                    If p.ToolTip <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Title, p.ToolTip)
+                    writer.RenderBeginTag(HtmlTextWriterTag.Tr)
+                    writer.RenderBeginTag(HtmlTextWriterTag.Th)
+                    writer.WriteEncodedText(p.XText())
+                    writer.RenderEndTag()
+                    For Each y As Double In p.YValues
+                        writer.RenderBeginTag(HtmlTextWriterTag.Td)
+                        writer.WriteEncodedText(y.ToString())
+                        writer.RenderEndTag()
+                    Next
+                    If p.Label <> "" Then
+                        writer.RenderBeginTag(HtmlTextWriterTag.Td)
+                        writer.WriteEncodedText(p.Label)
+                        writer.RenderEndTag()
+                    End If
+                    writer.RenderEndTag()
+                Next
+                writer.RenderEndTag()
+            Next
+        End Sub
+    End Class
+
+End Namespace
