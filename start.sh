@@ -152,7 +152,8 @@ start() {
   for _ in $(seq 50); do [ -S "$SOCK" ] && break; sleep 0.2; done
   [ -S "$SOCK" ] || { echo "fastcgi-mono-server4 did not start: see $RUN/fastcgi.out"; exit 1; }
   chmod 666 "$SOCK"
-  nginx -c "$RUN/nginx.conf" -p "$RUN" -e "$RUN/nginx-error.log"
+  nginx -c "$RUN/nginx.conf" -p "$RUN" -e "$RUN/nginx-error.log" \
+    || { stop >/dev/null; echo "nginx did not start (port $PORT taken?): see $RUN/nginx-error.log"; exit 1; }
   echo "$PORT" >"$RUN/port"
   echo "WebSuite:      http://127.0.0.1:$PORT/"
   echo "Report Center: http://127.0.0.1:$PORT/ReportCenter/Default.aspx"
