@@ -142,6 +142,10 @@ Public Class OleDbConnection
         Return CType(BeginDbTransaction(IsolationLevel.Unspecified), OleDbTransaction)
     End Function
 
+    Public Shadows Function BeginTransaction(ByVal isolationLevel As IsolationLevel) As OleDbTransaction
+        Return CType(BeginDbTransaction(isolationLevel), OleDbTransaction)
+    End Function
+
     Protected Overrides Function BeginDbTransaction(ByVal isolationLevel As IsolationLevel) As DbTransaction
         If IsJet Then Return New OleDbTransaction(Me, Inner.BeginTransaction())
         Return New OleDbTransaction(Me, Inner.BeginTransaction(isolationLevel))
