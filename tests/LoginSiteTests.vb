@@ -9,13 +9,13 @@ Public Class LoginSiteTests
         LoginSite = pSite
     End Sub
 
-    <Fact(Skip:="enabled when wbFrmLogin compiles: WebSuite.wbFrmLogin is still in the Compile Remove list, so Default.aspx fails to parse")>
+    <Fact>
     Public Sub EmptyUserIdShowsThePagesStatus()
         Dim page As String = LoginSite.PostLogin("", "")
         Assert.Contains("Please enter a valid User ID", page)
     End Sub
 
-    <Fact(Skip:="enabled when wbFrmLogin compiles: WebSuite.wbFrmLogin is still in the Compile Remove list, so Default.aspx fails to parse")>
+    <Fact>
     Public Sub UserIdAndPasswordStopAtTheLicenceRefusal()
         Dim page As String = LoginSite.PostLogin("supervisor", "supervisor")
         Assert.Contains(LoginSite.LicenceRefusalText, page)
@@ -30,7 +30,7 @@ Public Class LoginSite
     Implements IDisposable
 
     ' What the login page shows when gf_IsLicencedCopy refuses.
-    Public Const LicenceRefusalText As String = "licen"
+    Public Const LicenceRefusalText As String = "Your Evaluation period has expired."
 
     Private ReadOnly msBaseUrl As New Lazy(Of String)(AddressOf fs_StartSite)
     Private msStartedIn As String = ""
