@@ -174,8 +174,9 @@ Friend Module AccessSql
         "END", "CASE", "BY", "SET", "VALUES", "LIKE", "IS", "IN", "BETWEEN", "HAVING", "UNION", "JOIN", "ORDER", "GROUP", "LIMIT"}
 
     ''' <summary>
-    ''' Access's &amp; joins text, counts Null as "" and binds looser than arithmetic: each operand,
-    ''' with the arithmetic around it, becomes IFNULL(operand,'') joined by ||.
+    ''' Access's &amp; joins text, counts Null as "", writes 12.0 as 12 and binds looser than
+    ''' arithmetic: each operand, with the arithmetic around it, becomes IFNULL(CStr(operand),'')
+    ''' joined by ||.
     ''' </summary>
     Private Function JoinText(ByVal sql As String) As String
         If Not sql.Contains(Amp) Then Return sql
@@ -194,7 +195,7 @@ Friend Module AccessSql
 
     Private Function Wrap(ByVal operand As String) As String
         If operand = "" OrElse operand.StartsWith("IFNULL(") OrElse operand.StartsWith("'") Then Return operand
-        Return "IFNULL(" & operand & ",'')"
+        Return "IFNULL(acc('CSTR', " & operand & "),'')"
     End Function
 
     Private Function IsName(ByVal s As String) As Boolean
