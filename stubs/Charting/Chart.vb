@@ -50,25 +50,114 @@ Namespace System.Web.UI.DataVisualization.Charting
         Left
     End Enum
 
-    ''' <summary>A named collection: items by position or by their Name.</summary>
+    ''' <summary>A named collection: items by position or by their Name. One indexer only (by
+    ''' Object), so that the page parser finds the item type of a collection written in markup.</summary>
     Public Class NamedCollection(Of T As {ChartNamedElement})
-        Inherits Collection(Of T)
+        Implements IList, IEnumerable(Of T)
 
-        Default Public Overloads ReadOnly Property Item(ByVal name As String) As T
+        Private ReadOnly mItems As New List(Of T)
+
+        Default Public ReadOnly Property Item(ByVal key As Object) As T
             Get
-                For Each e As T In Me
-                    If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
-                Next
-                Throw New ArgumentException("A chart element with the name '" & name & "' could not be found in the '" & GetType(T).Name & "' collection.")
+                If TypeOf key Is String Then
+                    Dim found As T = FindByName(CStr(key))
+                    If found Is Nothing Then Throw New ArgumentException("A chart element with the name '" & CStr(key) & "' could not be found in the '" & GetType(T).Name & "' collection.")
+                    Return found
+                End If
+                Return mItems(CInt(key))
             End Get
         End Property
 
         Public Function FindByName(ByVal name As String) As T
-            For Each e As T In Me
+            For Each e As T In mItems
                 If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
             Next
             Return Nothing
         End Function
+
+        Public Sub Add(ByVal item As T)
+            mItems.Add(item)
+        End Sub
+
+        Public ReadOnly Property Count As Integer Implements ICollection.Count
+            Get
+                Return mItems.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return mItems.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return mItems.GetEnumerator()
+        End Function
+
+        Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
+            mItems.Add(DirectCast(value, T))
+            Return mItems.Count - 1
+        End Function
+
+        Private Sub IList_Clear() Implements IList.Clear
+            mItems.Clear()
+        End Sub
+
+        Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
+            Return mItems.Contains(TryCast(value, T))
+        End Function
+
+        Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
+            Return mItems.IndexOf(TryCast(value, T))
+        End Function
+
+        Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+            mItems.Insert(index, DirectCast(value, T))
+        End Sub
+
+        Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
+            mItems.Remove(TryCast(value, T))
+        End Sub
+
+        Private Sub IList_RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+            mItems.RemoveAt(index)
+        End Sub
+
+        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
+            Get
+                Return mItems(index)
+            End Get
+            Set(value As Object)
+                mItems(index) = DirectCast(value, T)
+            End Set
+        End Property
+
+        Private ReadOnly Property IList_IsReadOnly As Boolean Implements IList.IsReadOnly
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property IList_IsFixedSize As Boolean Implements IList.IsFixedSize
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private Sub ICollection_CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
+            DirectCast(mItems, ICollection).CopyTo(array, index)
+        End Sub
+
+        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
+            Get
+                Return DirectCast(mItems, ICollection).SyncRoot
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
+            Get
+                Return False
+            End Get
+        End Property
     End Class
 
     Public MustInherit Class ChartNamedElement
@@ -313,7 +402,7 @@ Namespace System.Web.UI.DataVisualization.Charting
                 writer.WriteBreak()
             Next
             For Each s As Series In mSeries
-                writer.AddAttribute(HtmlTextWriterAttribute.Title, s.ToolTip)
+                If s.ToolTip <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Title, s.ToolTip)
                 writer.RenderBeginTag(HtmlTextWriterTag.Table)
                 writer.RenderBeginTag(HtmlTextWriterTag.Caption)
                 writer.WriteEncodedText(If(s.LegendText <> "", s.LegendText, s.Name))
