@@ -68,7 +68,7 @@ Namespace System.Web.UI.DataVisualization.Charting
             End Get
         End Property
 
-        Public Function FindByName(ByVal name As String) As T
+        Private Function FindByName(ByVal name As String) As T
             For Each e As T In mItems
                 If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
             Next
@@ -179,19 +179,10 @@ Namespace System.Web.UI.DataVisualization.Charting
     Public Class DataPoint
         Public Property XValue As Double
         Public Property YValues As Double() = New Double() {0}
-        Public Property AxisLabel As String = ""
+        Friend AxisLabel As String = ""
         Public Property ToolTip As String = ""
         Public Property Label As String = ""
         Public Property IsValueShownAsLabel As Boolean
-        Public Property Color As Color = Color.Empty
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal xValue As Double, ByVal yValue As Double)
-            Me.XValue = xValue
-            Me.YValues = New Double() {yValue}
-        End Sub
 
         ''' <summary>Sets X (a number, a date, or any other value shown as the axis label) and the Y values.</summary>
         Public Sub SetValueXY(ByVal xValue As Object, ByVal ParamArray yValue As Object())
@@ -234,9 +225,6 @@ Namespace System.Web.UI.DataVisualization.Charting
             Return Me.Count - 1
         End Function
 
-        Public Function AddY(ByVal ParamArray yValue As Object()) As Integer
-            Return AddXY(Me.Count + 1, yValue)
-        End Function
     End Class
 
     <ParseChildren(True), PersistChildren(False)>
@@ -244,13 +232,6 @@ Namespace System.Web.UI.DataVisualization.Charting
         Inherits ChartNamedElement
 
         Private ReadOnly mPoints As New DataPointCollection()
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal name As String)
-            Me.Name = name
-        End Sub
 
         <PersistenceMode(PersistenceMode.InnerProperty)>
         Public ReadOnly Property Points As DataPointCollection
@@ -260,13 +241,9 @@ Namespace System.Web.UI.DataVisualization.Charting
         End Property
 
         Public Property ChartType As SeriesChartType = SeriesChartType.Column
-        Public Property ChartArea As String = ""
         Public Property XValueMember As String = ""
         Public Property YValueMembers As String = ""
         Public Property ToolTip As String = ""
-        Public Property Label As String = ""
-        Public Property LegendText As String = ""
-        Public Property IsValueShownAsLabel As Boolean
         Public Property MarkerSize As Integer = 5
         Public Property BorderColor As Color = Color.Empty
         Public Property BorderWidth As Integer = 1
@@ -289,11 +266,9 @@ Namespace System.Web.UI.DataVisualization.Charting
         Public Property ForeColor As Color = Color.Black
         Public Property Angle As Integer
         Public Property Interval As Double
-        Public Property Format As String = ""
     End Class
 
     Public Class Axis
-        Public Property Title As String = ""
         Public ReadOnly Property MajorGrid As New Grid()
         Public ReadOnly Property MajorTickMark As New TickMark()
         Public ReadOnly Property LabelStyle As New LabelStyle()
@@ -301,13 +276,6 @@ Namespace System.Web.UI.DataVisualization.Charting
 
     Public Class ChartArea
         Inherits ChartNamedElement
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal name As String)
-            Me.Name = name
-        End Sub
 
         Public ReadOnly Property AxisX As New Axis()
         Public ReadOnly Property AxisY As New Axis()
@@ -322,10 +290,6 @@ Namespace System.Web.UI.DataVisualization.Charting
         Public Property ForeColor As Color = Color.Black
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal text As String)
-            Me.Text = text
         End Sub
 
         Public Sub New(ByVal text As String, ByVal docking As Docking, ByVal font As Font, ByVal color As Color)
@@ -405,7 +369,7 @@ Namespace System.Web.UI.DataVisualization.Charting
                 If s.ToolTip <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Title, s.ToolTip)
                 writer.RenderBeginTag(HtmlTextWriterTag.Table)
                 writer.RenderBeginTag(HtmlTextWriterTag.Caption)
-                writer.WriteEncodedText(If(s.LegendText <> "", s.LegendText, s.Name))
+                writer.WriteEncodedText(s.Name)
                 writer.RenderEndTag()
                 For Each p As DataPoint In s.Points
                     If p.ToolTip <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Title, p.ToolTip)

@@ -108,7 +108,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
     ''' <summary>A table of the report, with the logon that says which database it reads.</summary>
     Public Class Table
         Public Property Name As String = ""
-        Public Property Location As String = ""
         Public Property LogOnInfo As New TableLogOnInfo()
         Public ReadOnly Property Fields As New DatabaseFieldDefinitions()
 
@@ -139,7 +138,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public Property RecordSelectionFormula As String = ""
         Public Property GroupSelectionFormula As String = ""
         Public ReadOnly Property FormulaFields As New FormulaFieldDefinitions()
-        Public ReadOnly Property ParameterFields As New ParameterFields()
         Public ReadOnly Property SortFields As New List(Of SortField)
     End Class
 
@@ -152,7 +150,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
             Public Property Name As String = ""
             Public Property ObjectFormat As New ObjectFormat()
             Public Property Top As Integer
-            Public Property Left As Integer
             Public Property Width As Integer
             Public Property Height As Integer
             Public Overridable ReadOnly Property Kind As ReportObjectKind
@@ -170,8 +167,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
         End Class
 
         Public Class Border
-            Public Property BorderColor As Drawing.Color
-            Public Property BackgroundColor As Drawing.Color
             Public Property BottomLineStyle As LineStyle
             Public Property TopLineStyle As LineStyle
             Public Property LeftLineStyle As LineStyle
@@ -334,9 +329,22 @@ Namespace CrystalDecisions.CrystalReports.Engine
             End Set
         End Property
 
+        ''' <summary>The parameters given through the client document, with their values.</summary>
         Public ReadOnly Property ParameterFields As ParameterFields
             Get
-                Return DataDefinition.ParameterFields
+                Dim res As New ParameterFields()
+                For Each f As ReportAppServer.DataDefModel.Field In ReportClientDocument.DataDefController.DataDefinition.ParameterFields
+                    Dim p As New ParameterField With {.Name = f.Name}
+                    Dim rp As ReportAppServer.DataDefModel.ParameterField = TryCast(f, ReportAppServer.DataDefModel.ParameterField)
+                    If rp IsNot Nothing Then
+                        For Each v As Object In rp.CurrentValues
+                            Dim d As ReportAppServer.DataDefModel.ParameterFieldDiscreteValue = TryCast(v, ReportAppServer.DataDefModel.ParameterFieldDiscreteValue)
+                            p.CurrentValues.Add(If(d IsNot Nothing, d.Value, v))
+                        Next
+                    End If
+                    res.Add(p)
+                Next
+                Return res
             End Get
         End Property
 
@@ -383,11 +391,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
                     Throw New CrystalReportsException("Invalid export destination type.")
             End Select
         End Sub
-
-        Public Function ExportToStream(ByVal formatType As ExportFormatType) As Stream
-            If mFileName = "" Then Throw New LoadSaveReportException("Load report failed.")
-            Return New MemoryStream(ReportExport.Render(Me, formatType))
-        End Function
 
         ' Nothing is held open: the document keeps what it was given.
         Public Sub Close()

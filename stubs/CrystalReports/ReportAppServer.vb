@@ -102,7 +102,7 @@ Namespace CrystalDecisions.ReportAppServer.DataDefModel
             End Get
         End Property
 
-        Public Function Clone(Optional ByVal deep As Boolean = True) As PropertyBag
+        Friend Function Clone() As PropertyBag
             Dim c As New PropertyBag()
             For Each kv In mValues
                 c.mValues(kv.Key) = kv.Value
@@ -146,9 +146,7 @@ Namespace CrystalDecisions.ReportAppServer.DataDefModel
 
     Public Class Field
         Public Property Name As String = ""
-        Public Property LongName As String = ""
         Public Property Description As String = ""
-        Public Property HeadingText As String = ""
         Public Property Type As CrFieldValueTypeEnum = CrFieldValueTypeEnum.crFieldValueTypeStringField
         Public Property Usage As Integer
 
@@ -188,9 +186,7 @@ Namespace CrystalDecisions.ReportAppServer.DataDefModel
         Public Property AllowMultiValue As Boolean
         Public Property AllowCustomCurrentValues As Boolean = True
         Public Property AllowNullValue As Boolean
-        Public Property ReportName As String = ""
         Public Property CurrentValues As New Values()
-        Public Property DefaultValues As New Values()
 
         Public Overrides ReadOnly Property FormulaForm As String
             Get
@@ -234,7 +230,6 @@ Namespace CrystalDecisions.ReportAppServer.DataDefModel
     Public Class CommandTable
         Inherits Table
         Public Property CommandText As String = ""
-        Public Property Parameters As New Fields()
     End Class
 
     Public Class Tables
@@ -790,21 +785,11 @@ Namespace CrystalDecisions.ReportAppServer.ClientDoc
             Name = report.Name
         End Sub
 
-        ''' <summary>Adds to the export what the code gave through this model.</summary>
+        ''' <summary>Adds to the export the formulas and tables the code gave through this model
+        ''' (its parameters are listed through ReportDocument.ParameterFields).</summary>
         Friend Sub AddRows(ByVal r As List(Of String()))
             For Each f As Field In DataDefController.DataDefinition.FormulaFields
                 r.Add({"Formula", f.Name, TryCast(f, FormulaField)?.Text})
-            Next
-            For Each f As Field In DataDefController.DataDefinition.ParameterFields
-                Dim p As DataDefModel.ParameterField = TryCast(f, DataDefModel.ParameterField)
-                Dim vals As New List(Of String)
-                If p IsNot Nothing Then
-                    For Each v As Object In p.CurrentValues
-                        Dim d As ParameterFieldDiscreteValue = TryCast(v, ParameterFieldDiscreteValue)
-                        vals.Add(If(d IsNot Nothing, Convert.ToString(d.Value), Convert.ToString(v)))
-                    Next
-                End If
-                r.Add({"Parameter", f.Name, String.Join("; ", vals)})
             Next
             For Each t As DataDefModel.Table In DatabaseController.Database.Tables
                 Dim cmd As CommandTable = TryCast(t, CommandTable)

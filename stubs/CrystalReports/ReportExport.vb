@@ -21,8 +21,8 @@ Namespace CrystalDecisions.CrystalReports.Engine
             For Each f As FormulaFieldDefinition In doc.DataDefinition.FormulaFields
                 r.Add({"Formula", f.Name, f.Text})
             Next
-            For Each p As ParameterField In doc.DataDefinition.ParameterFields
-                r.Add({"Parameter", p.Name, String.Join("; ", p.CurrentValues.Select(Function(v) v.ToString()))})
+            For Each p As ParameterField In doc.ParameterFields
+                r.Add({"Parameter", p.Name, String.Join("; ", p.CurrentValues.Select(Function(v) Convert.ToString(v)))})
             Next
             For Each t As Table In doc.Database.Tables
                 r.Add({"Table", t.Name, t.LogOnInfo.ConnectionInfo.ServerName})

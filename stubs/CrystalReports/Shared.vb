@@ -85,9 +85,6 @@ Namespace CrystalDecisions.Shared
 
     Public Class PdfRtfWordFormatOptions
         Inherits ExportFormatOptions
-        Public Property UsePageRange As Boolean
-        Public Property FirstPageNumber As Integer
-        Public Property LastPageNumber As Integer
     End Class
 
     Public Class PdfFormatOptions
@@ -96,9 +93,6 @@ Namespace CrystalDecisions.Shared
 
     Public Class ExcelFormatOptions
         Inherits ExportFormatOptions
-        Public Property ExcelUseConstantColumnWidth As Boolean
-        Public Property ExcelTabHasColumnHeadings As Boolean
-        Public Property ExportPageHeadersAndFooters As CrExportPageAreaKindEnum
     End Class
 
     Public Class XmlExportFormatOptions
@@ -111,8 +105,6 @@ Namespace CrystalDecisions.Shared
 
     Public Class CharacterSeparatedValuesFormatOptions
         Inherits ExportFormatOptions
-        Public Property SeparatorText As String = ","
-        Public Property Delimiter As String = """"
     End Class
 
     ''' <summary>Where and in which format a report is exported.</summary>
@@ -120,7 +112,6 @@ Namespace CrystalDecisions.Shared
         Public Property ExportFormatType As ExportFormatType
         Public Property ExportDestinationType As ExportDestinationType
         Public Property ExportDestinationOptions As ExportDestinationOptions
-        Public Property ExportFormatOptions As ExportFormatOptions
 
         Public Property DestinationOptions As ExportDestinationOptions
             Get
@@ -128,15 +119,6 @@ Namespace CrystalDecisions.Shared
             End Get
             Set(value As ExportDestinationOptions)
                 ExportDestinationOptions = value
-            End Set
-        End Property
-
-        Public Property FormatOptions As ExportFormatOptions
-            Get
-                Return ExportFormatOptions
-            End Get
-            Set(value As ExportFormatOptions)
-                ExportFormatOptions = value
             End Set
         End Property
 
@@ -172,14 +154,10 @@ Namespace CrystalDecisions.Shared
     ''' <summary>The database a report's table reads from.</summary>
     Public Class ConnectionInfo
         Public Property ServerName As String = ""
-        Public Property DatabaseName As String = ""
-        Public Property UserID As String = ""
         Public Property Password As String = ""
-        Public Property IntegratedSecurity As Boolean
     End Class
 
     Public Class TableLogOnInfo
-        Public Property TableName As String = ""
         Public Property ConnectionInfo As New ConnectionInfo()
     End Class
 
@@ -187,56 +165,14 @@ Namespace CrystalDecisions.Shared
         Inherits List(Of TableLogOnInfo)
     End Class
 
-    Public MustInherit Class ParameterValue
-    End Class
-
-    Public Class ParameterDiscreteValue
-        Inherits ParameterValue
-        Public Property Value As Object
-
-        Public Overrides Function ToString() As String
-            Return If(Value Is Nothing, "", Value.ToString())
-        End Function
-    End Class
-
-    Public Class ParameterRangeValue
-        Inherits ParameterValue
-        Public Property StartValue As Object
-        Public Property EndValue As Object
-
-        Public Overrides Function ToString() As String
-            Return String.Format("{0} .. {1}", StartValue, EndValue)
-        End Function
-    End Class
-
-    Public Class ParameterValues
-        Inherits List(Of ParameterValue)
-
-        Public Overloads Sub AddValue(ByVal value As Object)
-            Add(New ParameterDiscreteValue With {.Value = value})
-        End Sub
-    End Class
-
     ''' <summary>A report parameter and the values given to it.</summary>
     Public Class ParameterField
         Public Property Name As String = ""
-        Public Property ParameterFieldName As String = ""
-        Public Property PromptText As String = ""
-        Public Property CurrentValues As New ParameterValues()
-        Public Property DefaultValues As New ParameterValues()
+        Public Property CurrentValues As New List(Of Object)
     End Class
 
     Public Class ParameterFields
         Inherits List(Of ParameterField)
-
-        Default Public Overloads ReadOnly Property Item(ByVal name As String) As ParameterField
-            Get
-                For Each p As ParameterField In Me
-                    If String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase) Then Return p
-                Next
-                Throw New ArgumentException("Invalid parameter name: " & name)
-            End Get
-        End Property
     End Class
 
 End Namespace

@@ -9,13 +9,10 @@ Namespace CrystalDecisions.Web
 
     Public Class ViewerEventArgs
         Inherits EventArgs
-        Public Property Handled As Boolean
     End Class
 
     Public Class NavigateEventArgs
         Inherits ViewerEventArgs
-        Public Property CurrentPageNumber As Integer
-        Public Property NewPageNumber As Integer
     End Class
 
     Public Delegate Sub NavigateEventHandler(ByVal source As Object, ByVal e As NavigateEventArgs)

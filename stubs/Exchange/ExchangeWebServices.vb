@@ -202,7 +202,7 @@ Namespace Microsoft.Exchange.WebServices.Data
     Public Class PropertySet
         Public Property BasePropertySet As BasePropertySet = BasePropertySet.IdOnly
         Public Property RequestedBodyType As BodyType? = Nothing
-        Public ReadOnly Property AdditionalProperties As New List(Of PropertyDefinitionBase)
+        Friend ReadOnly AdditionalProperties As New List(Of PropertyDefinitionBase)
 
         Public Sub New()
         End Sub
@@ -252,7 +252,6 @@ Namespace Microsoft.Exchange.WebServices.Data
 
     Public Class EmailAddress
         Public Property Address As String
-        Public Property Name As String
 
         Public Sub New(ByVal address As String)
             Me.Address = address
@@ -365,9 +364,8 @@ Namespace Microsoft.Exchange.WebServices.Data
     Public Class FindItemsResults(Of TItem As Item)
         Implements IEnumerable(Of TItem)
 
-        Public ReadOnly Property Items As New List(Of TItem)
+        Friend ReadOnly Items As New List(Of TItem)
         Public Property TotalCount As Integer
-        Public Property MoreAvailable As Boolean
 
         Public Function GetEnumerator() As IEnumerator(Of TItem) Implements IEnumerable(Of TItem).GetEnumerator
             Return Items.GetEnumerator()
@@ -470,10 +468,6 @@ Namespace Microsoft.Exchange.WebServices.Data
             SaveTo(WellKnownFolderName.SentItems)
         End Sub
 
-        Friend Overrides Function Copy() As Item
-            Dim c As EmailMessage = DirectCast(MyBase.Copy(), EmailMessage)
-            Return c
-        End Function
     End Class
 
     Public Class Appointment
@@ -558,7 +552,6 @@ Namespace Microsoft.Exchange.WebServices.Data
                 Dim max As Integer = If(view.MaxItemsReturned.HasValue, view.MaxItemsReturned.Value, Integer.MaxValue)
                 res.Items.AddRange(found.Take(max))
                 res.TotalCount = res.Items.Count
-                res.MoreAvailable = found.Count > res.Items.Count
             End SyncLock
             Return res
         End Function
@@ -602,7 +595,6 @@ Namespace Microsoft.Exchange.WebServices.Data
                     End If
                 Next
                 res.TotalCount = n
-                res.MoreAvailable = n > res.Items.Count
             End SyncLock
             Return res
         End Function
