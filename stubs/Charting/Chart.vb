@@ -50,25 +50,114 @@ Namespace System.Web.UI.DataVisualization.Charting
         Left
     End Enum
 
-    ''' <summary>A named collection: items by position or by their Name.</summary>
+    ''' <summary>A named collection: items by position or by their Name. One indexer only (by
+    ''' Object), so that the page parser finds the item type of a collection written in markup.</summary>
     Public Class NamedCollection(Of T As {ChartNamedElement})
-        Inherits Collection(Of T)
+        Implements IList, IEnumerable(Of T)
 
-        Default Public Overloads ReadOnly Property Item(ByVal name As String) As T
+        Private ReadOnly mItems As New List(Of T)
+
+        Default Public ReadOnly Property Item(ByVal key As Object) As T
             Get
-                For Each e As T In Me
-                    If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
-                Next
-                Throw New ArgumentException("A chart element with the name '" & name & "' could not be found in the '" & GetType(T).Name & "' collection.")
+                If TypeOf key Is String Then
+                    Dim found As T = FindByName(CStr(key))
+                    If found Is Nothing Then Throw New ArgumentException("A chart element with the name '" & CStr(key) & "' could not be found in the '" & GetType(T).Name & "' collection.")
+                    Return found
+                End If
+                Return mItems(CInt(key))
             End Get
         End Property
 
-        Public Function FindByName(ByVal name As String) As T
-            For Each e As T In Me
+        Private Function FindByName(ByVal name As String) As T
+            For Each e As T In mItems
                 If String.Equals(e.Name, name, StringComparison.OrdinalIgnoreCase) Then Return e
             Next
             Return Nothing
         End Function
+
+        Public Sub Add(ByVal item As T)
+            mItems.Add(item)
+        End Sub
+
+        Public ReadOnly Property Count As Integer Implements ICollection.Count
+            Get
+                Return mItems.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return mItems.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return mItems.GetEnumerator()
+        End Function
+
+        Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
+            mItems.Add(DirectCast(value, T))
+            Return mItems.Count - 1
+        End Function
+
+        Private Sub IList_Clear() Implements IList.Clear
+            mItems.Clear()
+        End Sub
+
+        Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
+            Return mItems.Contains(TryCast(value, T))
+        End Function
+
+        Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
+            Return mItems.IndexOf(TryCast(value, T))
+        End Function
+
+        Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+            mItems.Insert(index, DirectCast(value, T))
+        End Sub
+
+        Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
+            mItems.Remove(TryCast(value, T))
+        End Sub
+
+        Private Sub IList_RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+            mItems.RemoveAt(index)
+        End Sub
+
+        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
+            Get
+                Return mItems(index)
+            End Get
+            Set(value As Object)
+                mItems(index) = DirectCast(value, T)
+            End Set
+        End Property
+
+        Private ReadOnly Property IList_IsReadOnly As Boolean Implements IList.IsReadOnly
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property IList_IsFixedSize As Boolean Implements IList.IsFixedSize
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private Sub ICollection_CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
+            DirectCast(mItems, ICollection).CopyTo(array, index)
+        End Sub
+
+        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
+            Get
+                Return DirectCast(mItems, ICollection).SyncRoot
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
+            Get
+                Return False
+            End Get
+        End Property
     End Class
 
     Public MustInherit Class ChartNamedElement
@@ -90,19 +179,10 @@ Namespace System.Web.UI.DataVisualization.Charting
     Public Class DataPoint
         Public Property XValue As Double
         Public Property YValues As Double() = New Double() {0}
-        Public Property AxisLabel As String = ""
+        Friend AxisLabel As String = ""
         Public Property ToolTip As String = ""
         Public Property Label As String = ""
         Public Property IsValueShownAsLabel As Boolean
-        Public Property Color As Color = Color.Empty
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal xValue As Double, ByVal yValue As Double)
-            Me.XValue = xValue
-            Me.YValues = New Double() {yValue}
-        End Sub
 
         ''' <summary>Sets X (a number, a date, or any other value shown as the axis label) and the Y values.</summary>
         Public Sub SetValueXY(ByVal xValue As Object, ByVal ParamArray yValue As Object())
@@ -145,9 +225,6 @@ Namespace System.Web.UI.DataVisualization.Charting
             Return Me.Count - 1
         End Function
 
-        Public Function AddY(ByVal ParamArray yValue As Object()) As Integer
-            Return AddXY(Me.Count + 1, yValue)
-        End Function
     End Class
 
     <ParseChildren(True), PersistChildren(False)>
@@ -155,13 +232,6 @@ Namespace System.Web.UI.DataVisualization.Charting
         Inherits ChartNamedElement
 
         Private ReadOnly mPoints As New DataPointCollection()
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal name As String)
-            Me.Name = name
-        End Sub
 
         <PersistenceMode(PersistenceMode.InnerProperty)>
         Public ReadOnly Property Points As DataPointCollection
@@ -171,13 +241,9 @@ Namespace System.Web.UI.DataVisualization.Charting
         End Property
 
         Public Property ChartType As SeriesChartType = SeriesChartType.Column
-        Public Property ChartArea As String = ""
         Public Property XValueMember As String = ""
         Public Property YValueMembers As String = ""
         Public Property ToolTip As String = ""
-        Public Property Label As String = ""
-        Public Property LegendText As String = ""
-        Public Property IsValueShownAsLabel As Boolean
         Public Property MarkerSize As Integer = 5
         Public Property BorderColor As Color = Color.Empty
         Public Property BorderWidth As Integer = 1
@@ -200,11 +266,9 @@ Namespace System.Web.UI.DataVisualization.Charting
         Public Property ForeColor As Color = Color.Black
         Public Property Angle As Integer
         Public Property Interval As Double
-        Public Property Format As String = ""
     End Class
 
     Public Class Axis
-        Public Property Title As String = ""
         Public ReadOnly Property MajorGrid As New Grid()
         Public ReadOnly Property MajorTickMark As New TickMark()
         Public ReadOnly Property LabelStyle As New LabelStyle()
@@ -212,13 +276,6 @@ Namespace System.Web.UI.DataVisualization.Charting
 
     Public Class ChartArea
         Inherits ChartNamedElement
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal name As String)
-            Me.Name = name
-        End Sub
 
         Public ReadOnly Property AxisX As New Axis()
         Public ReadOnly Property AxisY As New Axis()
@@ -233,10 +290,6 @@ Namespace System.Web.UI.DataVisualization.Charting
         Public Property ForeColor As Color = Color.Black
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal text As String)
-            Me.Text = text
         End Sub
 
         Public Sub New(ByVal text As String, ByVal docking As Docking, ByVal font As Font, ByVal color As Color)
@@ -313,10 +366,10 @@ Namespace System.Web.UI.DataVisualization.Charting
                 writer.WriteBreak()
             Next
             For Each s As Series In mSeries
-                writer.AddAttribute(HtmlTextWriterAttribute.Title, s.ToolTip)
+                If s.ToolTip <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Title, s.ToolTip)
                 writer.RenderBeginTag(HtmlTextWriterTag.Table)
                 writer.RenderBeginTag(HtmlTextWriterTag.Caption)
-                writer.WriteEncodedText(If(s.LegendText <> "", s.LegendText, s.Name))
+                writer.WriteEncodedText(s.Name)
                 writer.RenderEndTag()
                 For Each p As DataPoint In s.Points
                     If p.ToolTip <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Title, p.ToolTip)
