@@ -7,7 +7,8 @@
 #   ./start.sh stop      stop what ./start.sh started
 #   ./start.sh status    say whether it runs
 #
-# PORT (default 8080) sets the port. Logs, pids and the generated nginx configuration are in run/.
+# PORT (default 8080) sets the port; BUILD=0 skips the build. Logs, pids and the generated nginx
+# configuration are in run/.
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")" && pwd)
 RUN=$ROOT/run
@@ -31,6 +32,7 @@ stop() {
 }
 
 build() {
+  [ "${BUILD:-}" = 0 ] && return
   local dll=$WS/bin/WebSuite.dll
   if [ ! -f "$dll" ] || [ -n "$(find "$ROOT"/00*/src "$ROOT/stubs" "$ROOT/Directory.Build.props" \( -name '*.vb' \
        -o -name '*.vbproj' -o -name '*.c' -o -name '*.props' \) -newer "$dll" -print -quit)" ]; then

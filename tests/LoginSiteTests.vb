@@ -99,6 +99,8 @@ Public Class LoginSite
         Dim lpInfo As New System.Diagnostics.ProcessStartInfo("bash", "start.sh " & psCommand)
         lpInfo.WorkingDirectory = psRoot
         lpInfo.UseShellExecute = False
+        ' dotnet test has just built the sites.
+        lpInfo.EnvironmentVariables("BUILD") = "0"
         If psPort <> "" Then lpInfo.EnvironmentVariables("PORT") = psPort
         Using lpStart As System.Diagnostics.Process = System.Diagnostics.Process.Start(lpInfo)
             lpStart.WaitForExit()
