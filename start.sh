@@ -45,7 +45,8 @@ build() {
 database() {
   [ -f "$DB" ] && return
   [ -f "$SCHEMA" ] || { echo "no schema at $SCHEMA: cannot create the company database"; exit 1; }
-  sqlite3 "$DB.new" <"$SCHEMA"
+  rm -f "$DB.new"
+  sqlite3 -bail "$DB.new" <"$SCHEMA"
   mv "$DB.new" "$DB"
   echo "created the company database $DB"
 }
