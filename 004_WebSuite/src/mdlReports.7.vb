@@ -188,30 +188,6 @@ Partial Public Module mdlReports
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Returns pdefValue when the query yields an empty string or throws. A stored empty value
-    ''' therefore cannot be told apart from a missing row.
-    ''' </summary>
-    Public Function gf_GetSingleCustomLabelSetting(ByVal pTableName As String, ByVal pFieldName As String, ByVal pColumnName As String, ByVal pdefValue As String) As String
-        Dim sSQL As String
-        Dim ls_ReturnValue As String
-        Try
-
-            ' The column name is escaped by doubling "]" and the values by doubling "'". For
-            ' example, a column "a]b" becomes [a]]b] and a value O'Neil becomes 'O''Neil'.
-            sSQL = "SELECT [" & Replace(pColumnName, "]", "]]") & "] FROM CustomLabel WHERE cTableName='" & Replace(pTableName, "'", "''") & "' AND cFieldName='" & Replace(pFieldName, "'", "''") & "';"
-            ls_ReturnValue = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
-            If ls_ReturnValue = "" Then
-                Return pdefValue
-            Else
-                Return ls_ReturnValue
-            End If
-        Catch ex As Exception
-            Return pdefValue
-        End Try
-
-
-    End Function
 
     ''' <summary>
     ''' Loads defaults first and then overrides them with CustomLabel rows for the Company table.

@@ -461,7 +461,7 @@ Partial Public Module mdlReports
                                 If lstrResult <> "" Then
                                     ' Passwords are stored encrypted and decrypted only to build
                                     ' the credential.
-                                    lNetCredential.Password = mdlGProc.DoDecrypt(lstrResult)
+                                    lNetCredential.Password = mdlEncryption.DoDecrypt(lstrResult)
                                 End If
 
 
@@ -488,7 +488,7 @@ Partial Public Module mdlReports
 
                                 End If
                                 If lstrResult <> "" Then
-                                    lNetCredential.Password = mdlGProc.DoDecrypt(lstrResult)
+                                    lNetCredential.Password = mdlEncryption.DoDecrypt(lstrResult)
                                 End If
 
                                 ' The stored login is applied to the client only in this branch.
