@@ -479,20 +479,20 @@ Public Class BRINOMEXProductSubscription
 
         'Loop through the string value >> ls_FinalProductSubsciptionResult
         If ls_FinalProductSubsciptionResult <> "" Then
-            Dim reader As Newtonsoft.Json.JsonTextReader = Nothing
+            Dim reader As JsonTextReader = Nothing
             Try
-                reader = New Newtonsoft.Json.JsonTextReader(New StringReader(ls_FinalProductSubsciptionResult))
-                While reader.Read() And reader.TokenType <> Newtonsoft.Json.JsonToken.EndObject
-                    Select Case (reader.Value & "").ToUpper()
+                reader = New JsonTextReader(New StringReader(ls_FinalProductSubsciptionResult))
+                While reader.Read() And reader.Token <> JsonToken.EndObject
+                    Select Case reader.Text.ToUpper()
                         Case "EXP_DATE"
                             reader.Read()
-                            gs_ExpirationDateFromAPI = reader.Value
+                            gs_ExpirationDateFromAPI = reader.Text
                         Case "NUM_OF_USERS"
                             reader.Read()
-                            gs_NumberOfUsersFromAPI = reader.Value
+                            gs_NumberOfUsersFromAPI = reader.Text
                         Case "COMPANY"
                             reader.Read()
-                            gs_CompanyNameFromAPI = reader.Value
+                            gs_CompanyNameFromAPI = reader.Text
                     End Select
                 End While
             Catch exError As Exception
