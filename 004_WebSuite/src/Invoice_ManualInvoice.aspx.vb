@@ -1000,7 +1000,7 @@ Public Class CreateManualInvoice
         ' Set last invoice number for auto increment
         gp_GetLastInvNum(HttpContext.Current.Session, -1)
 
-        Dim fs_NewTransInvNumpre As String = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "INV_NEXT")
+        Dim fs_NewTransInvNumpre As String = gf_AutoIncrement(Session, gs_LastInvNum, "LastInvNum", False, "INV_NEXT")
         Dim fdr_InvDetail As DataRow
 
 
