@@ -639,27 +639,27 @@ Public Class frmNewdatabase
 
             Dim lo_DS As DataSet = New DataSet
             Dim lo_NewRow As DataRow
-            Dim lo_DataAdapter As OleDb.OleDbDataAdapter
-            Dim lo_Cmd As OleDb.OleDbCommand
-            Dim lo_Reader As OleDb.OleDbDataReader
+            Dim lo_DataAdapter As OleDbDataAdapter
+            Dim lo_Cmd As OleDbCommand
+            Dim lo_Reader As OleDbDataReader
             Dim ls_Connstring As String
-            Dim lo_CmdBuilder As OleDb.OleDbCommandBuilder
+            Dim lo_CmdBuilder As OleDbCommandBuilder
 
             Dim ls_DBName As String
             ls_DBName = Server.MapPath(".") & "\Setting\Activity.cdb"
             ls_Connstring = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & ls_DBName & ""
 
-            Dim lo_ReportConn As OleDb.OleDbConnection = New OleDb.OleDbConnection(ls_Connstring)
+            Dim lo_ReportConn As OleDbConnection = New OleDbConnection(ls_Connstring)
             lo_ReportConn.Open()
 
-            lo_Cmd = New OleDb.OleDbCommand("SELECT ReportList.* FROM ReportList;", lo_ReportConn)
+            lo_Cmd = New OleDbCommand("SELECT ReportList.* FROM ReportList;", lo_ReportConn)
 
             lo_Reader = lo_Cmd.ExecuteReader
 
-            lo_DataAdapter = New OleDb.OleDbDataAdapter("SELECT ReportList.* FROM ReportList;", CType(Session("cnGlobal"), OleDbConnection))
+            lo_DataAdapter = New OleDbDataAdapter("SELECT ReportList.* FROM ReportList;", CType(Session("cnGlobal"), OleDbConnection))
             lo_DataAdapter.Fill(lo_DS, "ReportList")
 
-            lo_CmdBuilder = New OleDb.OleDbCommandBuilder(lo_DataAdapter)
+            lo_CmdBuilder = New OleDbCommandBuilder(lo_DataAdapter)
 
             While lo_Reader.Read
 

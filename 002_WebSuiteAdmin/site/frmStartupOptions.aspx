@@ -1,0 +1,34 @@
+<%@ Page Inherits="WebSuiteAdmin.frmStartupOptions" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Web Suite - Company File Options</title>
+</head>
+<body>
+  <asp:Label ID="lblVersion" runat="server" />
+  <asp:HyperLink ID="Hyperlink1" runat="server" NavigateUrl="../Default.aspx" Text="Web Suite" />
+  <form id="Form1" runat="server">
+    <asp:Label ID="txtMessage" runat="server" />
+    <asp:Label ID="lblStatus" runat="server" />
+    <asp:Panel ID="pnlLogin" runat="server">
+      <asp:Panel ID="Panel3" runat="server">
+        <asp:Label ID="lblCaption" runat="server" Text="Company File Options" />
+        <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      </asp:Panel>
+      <asp:RadioButtonList ID="radCompanyFileOptions" runat="server" AutoPostBack="true">
+        <asp:ListItem Value="0" Text="Open an existing company file" />
+        <asp:ListItem Value="1" Text="Create a new company file" />
+        <asp:ListItem Value="2" Text="Open the sample company file" />
+      </asp:RadioButtonList>
+      <asp:Panel ID="Panel1" runat="server">
+        <asp:RadioButton ID="radStandard" runat="server" GroupName="DataProvider" Checked="true" Text="Standard (company data file)" />
+        <asp:RadioButton ID="radSQL" runat="server" GroupName="DataProvider" Text="SQL Server" />
+      </asp:Panel>
+      <asp:Panel ID="Panel2" runat="server">
+        <asp:LinkButton ID="cmdCancel" runat="server" Text="Cancel" />
+        <asp:LinkButton ID="cmdOK" runat="server" Text="OK" />
+      </asp:Panel>
+    </asp:Panel>
+  </form>
+</body>
+</html>
