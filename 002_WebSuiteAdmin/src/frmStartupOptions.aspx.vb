@@ -295,8 +295,8 @@ Public Class frmStartupOptions
             cn.Close()
             cn = Nothing
 
-            ff_WriteSettings("APPSETTINGS", "Password", DoEncrypt(ls_saPWD), Session("gs_SettingPath"))
-            ff_WriteSettings("APPSETTINGS", "ProdCode", DoEncrypt("WS2015E"), Session("gs_SettingPath"))
+            ff_WriteSettings("APPSETTINGS", "Password", mdlEncryption.DoEncrypt(ls_saPWD), Session("gs_SettingPath"))
+            ff_WriteSettings("APPSETTINGS", "ProdCode", mdlEncryption.DoEncrypt("WS2015E"), Session("gs_SettingPath"))
             ff_WriteSettings("APPSETTINGS", "BQAPPMODE", "Exists", Session("gs_SettingPath"))
             ff_WriteSettings("APPSETTINGS", "DataProvider", "JET", Session("gs_SettingPath"))
             ff_WriteSettings("APPSETTINGS", "DBName", ls_sampledatafile, Session("gs_SettingPath"))
