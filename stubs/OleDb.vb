@@ -142,9 +142,17 @@ Public Class OleDbConnection
         Return CType(BeginDbTransaction(IsolationLevel.Unspecified), OleDbTransaction)
     End Function
 
+    Public Shadows Function BeginTransaction(ByVal isolationLevel As IsolationLevel) As OleDbTransaction
+        Return CType(BeginDbTransaction(isolationLevel), OleDbTransaction)
+    End Function
+
     Protected Overrides Function BeginDbTransaction(ByVal isolationLevel As IsolationLevel) As DbTransaction
         If IsJet Then Return New OleDbTransaction(Me, Inner.BeginTransaction())
         Return New OleDbTransaction(Me, Inner.BeginTransaction(isolationLevel))
+    End Function
+
+    Public Overrides Function GetSchema(ByVal collectionName As String) As DataTable
+        Return Inner.GetSchema(collectionName)
     End Function
 
     Public Shadows Function CreateCommand() As OleDbCommand

@@ -150,7 +150,7 @@ Public Class BRINOMEXProductSubscription
         'Overloaded instantiation with parameters.
         gs_CompanyName = CompanyName
         gs_ProductCode = ProductCode
-        gs_ConnectionString = ConnectionString
+        SetConnectionString = ConnectionString
     End Sub
 
     Public Function ValidateProductSubscription() As Boolean
