@@ -2,7 +2,6 @@
 ' options and the new company database, posted as a browser does. Each test names its own WebSuite
 ' folder in ReturnPath, so the settings file it writes is <that folder>\Setting\BQWEBIS2015.ini;
 ' only the test of the new JET database names WebSuite's own folder, and puts its file back after.
-<Collection("AdminSite")>
 Public Class AdminTests
     Implements IClassFixture(Of AdminSite), IDisposable
 
@@ -88,11 +87,6 @@ Public Class AdminTests
         Assert.Null(Settings("DataProvider"))
     End Sub
 
-End Class
-
-' Runs alone: the new JET test rewrites WebSuite's settings file for a moment.
-<CollectionDefinition("AdminSite", DisableParallelization:=True)>
-Public Class AdminSiteCollection
 End Class
 
 ' Uses the site that ./start.sh runs, or starts one on a free port and stops it when done.
