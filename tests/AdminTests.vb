@@ -5,11 +5,6 @@
 Public Class AdminTests
     Implements IClassFixture(Of AdminSite), IDisposable
 
-    ' Until WebSuite mends two things: mdlOptimize is a Friend module, so frmNewdatabase can't reach
-    ' gf_CreateSQLAccounts and stays out of the build; and ff_GetSettings with a Nothing path (the
-    ' version fallback on every first visit) raises NullReferenceException in Mono's marshalling.
-    Private Const Waits As String = "enabled when WebSuite's mdlOptimize is Public and ff_GetSettings takes a Nothing path"
-
     Private ReadOnly Site As AdminSite
     Private ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "admin-" & Guid.NewGuid().ToString("N"))
 
@@ -35,7 +30,7 @@ Public Class AdminTests
 
     ' Company file options, an existing company file: fp_checkValidDB passes it and the settings
     ' file that WebSuite reads names it; the page then sends the browser to WebSuite's login.
-    <Fact(Skip:=Waits)>
+    <Fact>
     Public Sub OpenAnExistingCompanyFile()
         IO.File.Copy(IO.Path.Combine(Site.Root, "002_WebSuiteAdmin", "site", "Setting", "Sample_Datafile2015.mdb"), IO.Path.Combine(Dir, "Old.mdb"))
         Dim page As String = Site.CompanyFile(Dir, "0", "radStandard", "txtDatabaseName=" & Win("Old.mdb"), "txtFileAttachment=" & Win("files\"), "txtLogPath=" & Win("log\"))
@@ -45,7 +40,7 @@ Public Class AdminTests
     End Sub
 
     ' The page's own messages: no file name, a file that isn't there, a file of another version.
-    <Fact(Skip:=Waits)>
+    <Fact>
     Public Sub EmptyOrInvalidEntryShowsThePagesMessage()
         Assert.Contains("Please provide your company data file name.", Site.CompanyFile(Dir, "0", "radStandard", "txtDatabaseName="))
         Assert.Contains("does not exists", Site.CompanyFile(Dir, "0", "radStandard", "txtDatabaseName=" & Win("None.mdb")))
@@ -63,7 +58,7 @@ Public Class AdminTests
 
     ' A new JET company database, made from the schema by the BQNewDB stand-in, is the one that
     ' WebSuite's login then opens: the login shows its company name.
-    <Fact(Skip:=Waits)>
+    <Fact>
     Public Sub NewJetDatabaseIsTheOneWebSuiteOpens()
         Dim lsWebSuite As String = IO.Path.Combine(Site.Root, "004_WebSuite", "site")
         Dim lsIni As String = IO.Path.Combine(lsWebSuite, "Setting", "BQWEBIS2015.ini")
@@ -80,7 +75,7 @@ Public Class AdminTests
     End Sub
 
     ' A new SQL Server database: the stand-in refuses (no SQL Server here) and the page says so.
-    <Fact(Skip:=Waits)>
+    <Fact>
     Public Sub NewSqlDatabaseShowsTheRefusal()
         Dim page As String = Site.CompanyFile(Dir, "1", "radSQL", "txtCompanyName=Co", "txtSQLServerName=db", "txtDatabaseName=Co", "txtSQLUserID=sa", "txtSQLPassword=pw", "chkSQLDB=on")
         Assert.Contains("An error occurred while creating data base ( No SQL Server", page)

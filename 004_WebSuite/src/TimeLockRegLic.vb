@@ -411,7 +411,7 @@ Public Module TimeLockRegLic
         Dim strDefault As String = ""  'Default string value if not found
 
         ' The returned length is ignored. The unused part of the buffer stays filled with Chr(0).
-        GetPrivateProfileString(AppName, KeyName, strDefault, strBuffer, Len(strBuffer), filename)
+        GetPrivateProfileString(AppName, KeyName, strDefault, strBuffer, Len(strBuffer), filename & "")
 
         'Get just the part that was found
         strBuffer = MyTrim(strBuffer)

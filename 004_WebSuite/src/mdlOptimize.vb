@@ -7,7 +7,7 @@ Imports System.Configuration
 
 Imports WebSuite.TimeLockRegLic
 
-Module mdlOptimize
+Public Module mdlOptimize
     Public Sub gp_OptimizeOtherTables()
 
         Dim lData As DataTable
