@@ -1,6 +1,7 @@
 ' Data jobs of WebSuite's own modules on Mono: the settings file through kernel32's INI calls
 ' (stubs/native), the company database made from the schema file and opened by gp_cnGlobal from
-' those settings, and mdlGDataAccess's paging, scalar and keyed delete on it.
+' those settings, and mdlGDataAccess's paging, scalar and keyed delete on it; the shipped schema
+' opens a company and answers the code's own SELECTs from every area.
 Public Class DataAccessWebSuiteTests
     Implements IDisposable
 
@@ -85,6 +86,49 @@ Public Class DataAccessWebSuiteTests
         Assert.Equal(0S, WebSuite.mdlGDataAccess.gf_DeleteRecord(gone.ToString(), "GUID", "TEID", "TimeEntry", "JET", cn))
         Assert.Equal("k", WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT TEMemo FROM TimeEntry", cn))
         Assert.Equal(1.0, WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Count(*) FROM TimeEntry", cn, "Int"))
+    End Sub
+
+    ''' <summary>The schema that WebSuite ships (004_WebSuite/site/App_Data/schema.sql).</summary>
+    Private Shared Function ShippedSchema() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until IO.File.Exists(IO.Path.Combine(dir, "004_WebSuite", "site", "App_Data", "schema.sql"))
+            dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
+        Loop
+        Return IO.File.ReadAllText(IO.Path.Combine(dir, "004_WebSuite", "site", "App_Data", "schema.sql"))
+    End Function
+
+    ' What gf_LoginValidateCode reads for the administrator: the version, the web user count for the
+    ' product code that the settings file carries, and the password kept in module 0 of SecurityTable.
+    <Fact>
+    Public Sub AdministratorOpensTheCompany()
+        Dim cn = OpenCompany(ShippedSchema())
+        Assert.Equal("16.00", WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Miscellaneous.VersionNum FROM Miscellaneous;", cn))
+        Assert.Equal("1", WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM WebUsers WHERE  WebUsers.ProductID = 'WS2015E';", cn))
+        Dim settings As String = WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Settings FROM SecurityTable WHERE ModuleID=0 AND EmployeeID='SUPERVISOR';", cn)
+        Assert.Equal("supervisor", WebSuite.DoDecrypt(settings.Substring(0, settings.IndexOf("|"))))
+    End Sub
+
+    ' SELECTs of the time entry, expense, invoice, payment, client, employee and account screens.
+    <Fact>
+    Public Sub CodeSelectsFromEveryAreaRun()
+        Dim selects() As String = {
+            "SELECT TEID, TEDate, TimeEntry.ProjectID, TimeEntry.EmployeeID, ActivityID, aHours, TEHours, TEDescription, TimeEntry.ProjectName, TEBill, TEPosted, TEBillStatus, TEMemoExists,CreatedOn,TransactionID,ApprovalStatus FROM TimeEntry INNER JOIN Project ON TimeEntry.ProjectID=Project.ProjectID",
+            "SELECT ELID, ELDate, ProjectID, EmployeeID, ExpID, ELUnits, ELCost, ELDescription, ELChgAmt, ELBillable, ELPosted, ELBilled, ELMemoFlag, ExpenseLog.VendorBillID, ExpenseLog.CreatedOn,ExpenseLog.ApprovalStatus,VendorBill.IsSystem FROM ExpenseLog LEFT JOIN VendorBill ON VendorBill.VendorBillID = ExpenseLog.VendorBillID ;",
+            "SELECT COUNT(ExpenseLog.ExpID) FROM (ExpenseLog INNER JOIN Project ON  ExpenseLog.ProjectID = Project.ProjectID) INNER JOIN TransactionTable ON ExpenseLog.TransactionID=TransactionTable.TransactionID ",
+            "SELECT DISTINCT TransactionTable.ClientID FROM (TransactionTable INNER JOIN Project ON TransactionTable.ProjectID=Project.ProjectID) INNER JOIN Client ON Client.ClientID=TransactionTable.ClientID  ",
+            "SELECT TransactionID, PayId, TransactionInvBillAmt, TransactionPayAmtApplied, TransactionInvNum FROM TransactionTable WHERE (IsDraft=0 OR IsDraft IS NULL)",
+            "SELECT  TransactionID,PayID  FROM TransactionTable TT LEFT JOIN ARTransactionDetails AR ON TT.TransactionID=AR.LinkedRecordID WHERE AR.TransactionDetailID IS NULL;",
+            "SELECT PayID, PayMethod, PayDate FROM Payment;",
+            "SELECT Client.ClientID,Client.ClientCompany,Client.ClientFName,Client.ClientLName, Client.Status,Client.EmployeeID FROM Client ",
+            "SELECT Client.EmployeeID FROM Client LEFT JOIN ClientContact ON Client.ClientID=ClientContact.ClientID where ClientContact.CliConID='x'",
+            "SELECT EmployeeID,EmpLName,EmpFName, EmpTitle,0 AS SEL FROM Employee WHERE (IsSub = -1  or IsSub Is NULL) ",
+            "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmployeeID='SUPERVISOR'",
+            "SELECT AccountTypeName FROM AccountList INNER JOIN AccountTypeList ON AccountTypeList.AccountTypeID=AccountList.AccountTypeID WHERE AccountID='x'",
+            "SELECT CurrencyMultiplier.CurrencySymbol FROM Company INNER JOIN CurrencyMultiplier ON Company.CurrencyID = CurrencyMultiplier.CurrencyID;"}
+        Dim cn = OpenCompany(ShippedSchema())
+        For Each sql As String In selects
+            Assert.NotNull(WebSuite.mdlGDataAccess.gf_GetDataTable(cn, sql, 0, 0, 0, True))
+        Next
     End Sub
 
 End Class
