@@ -164,7 +164,7 @@ Public Class ActivityCodes
     End Sub
     Private Sub fp_GetCount_Attachments()
         If gridActivity.SelectedIndex <> -1 Then
-            Dim FileLinkValue As Integer = FileLink.Activity
+            Dim FileLinkValue As Integer = FileAttachmentEntryType.Activity
             ' Cell 1 of every row holds the ActivityID key. All row lookups on this page read it.
             Dim ActivityID As String = gridActivity.SelectedItem.Cells(1).Text.Trim
             Dim AttachedFiles As String, FilesCount As Integer = 0
@@ -1301,7 +1301,7 @@ Public Class ActivityCodes
             ' WHERE 1 = 2 returns no rows but fills the table with the Activity columns.
             ' OleDbCommandBuilder needs those columns to generate the INSERT that Update runs.
             SQLStr = "SELECT * FROM Activity WHERE 1 = 2 ;" ' Issue 1202
-            MyDataAdapter = New OleDbDataAdapter(SQLStr, Session("cnGlobal"))
+            MyDataAdapter = New OleDbDataAdapter(SQLStr, CType(Session("cnGlobal"), OleDbConnection))
             MycommandBuilder = New OleDbCommandBuilder(MyDataAdapter)
             MyDataAdapter.Fill(Mydatatable)
 
@@ -2005,7 +2005,7 @@ Public Class ActivityCodes
             End If
 
             Dim strJscript As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?" & "ID=" & Uri.EscapeDataString(ActivityID) & ""
-            strJscript += "&Type=" & FileLink.Activity & "'"
+            strJscript += "&Type=" & FileAttachmentEntryType.Activity & "'"
             If ActivityID <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "MyWin", strJscript & "," & "'FileAttach'" & "," & CType(Session("FileLinkingWindowsOpenParams"), String) & ");Wnd.focus()" & "<" & "/script>")
             End If

@@ -2,7 +2,6 @@ Imports System.Data
 Imports System.Data.OleDb
 Imports System.Web.UI.WebControls
 Imports System.Data.SqlClient
-Imports System.String
 
 Public Class ActivityCodesBatchChange
     Inherits System.Web.UI.Page

@@ -120,7 +120,7 @@ Public Class AutoComplete
             Next
 
             If Session("gb_SecurityOn") = True And UID.ToUpper() <> "SUPERVISOR" Then
-                s_SecStr = gf_GetSecuritySettings(ICopyRights.AutoComplete, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
+                s_SecStr = gf_GetSecuritySettings(SecurityModuleID.AutoComplete, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
                 s_SecStr = s_SecStr.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
                 If Left(s_SecStr, 1) = "|" Then

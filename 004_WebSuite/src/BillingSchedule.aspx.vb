@@ -361,7 +361,7 @@ Partial Public Class Billing_BillingSchedule
                     txtRetAmt.Text = Decimal.Round(CDec(dblClientRetainerBillings) - CDec(dblClientRetainerRevAppliedAmt), gs_DecimalPlaces)
                 End If
                 gp_CloseReader(drProjectValue)
-                txtNetBillable.Text = Decimal.Round(Val(txtContractAmt.Text) - Convert.ToDouble(CDec(Val(txtRetAmt.Text)) + CDec(Val(txtClientRetainer.Text))), 2)
+                txtNetBillable.Text = Decimal.Round(CDec(Val(txtContractAmt.Text) - Convert.ToDouble(CDec(Val(txtRetAmt.Text)) + CDec(Val(txtClientRetainer.Text)))), 2)
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
             Finally

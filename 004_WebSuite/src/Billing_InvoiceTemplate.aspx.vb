@@ -204,7 +204,7 @@ Partial Class Billing_InvoiceTemplate
                     System.IO.File.Delete(ls_InvoicePath)
                 End If
 
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Custom Invoice deleted successfully','MID'); </script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_InvoiceTemplate), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Custom Invoice deleted successfully','MID'); </script>")
             End If
             ' Rebuilt so a deleted template drops out of the tree. This runs whether or not the
             ' session is in host mode.

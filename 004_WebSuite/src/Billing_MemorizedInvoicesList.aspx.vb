@@ -413,7 +413,7 @@ Partial Class Billing_MemorizedInvoicesList
                     gf_ExecuteQuery(fcn_Connection, "UPDATE Project SET InvNum='" & fp_SqlText(ls_Number) & "' WHERE ProjectID='" & fp_SqlText(pProjectID) & "';")
                 End If
             Else
-                lsInvoiceNumber = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "INV")
+                lsInvoiceNumber = gf_AutoIncrement(Session, gs_LastInvNum, "LastInvNum", False, "INV")
 
                 If lsInvoiceNumber.Trim() <> "" AndAlso lsInvoiceNumber.Length > 95 Then
                     lsInvoiceNumber = lsInvoiceNumber.Substring(0, 95)

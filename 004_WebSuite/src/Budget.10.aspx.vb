@@ -273,7 +273,7 @@ Partial Public Class Budget
         If ddBudgetId.SelectedIndex <> -1 Then
             ls_IdName = ddBudgetId.SelectedItem.Value
             ls_Str = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & System.Uri.EscapeDataString(ls_IdName)
-            ls_Str = ls_Str & "&Type=" & enm_File.BudgetHead & "'"
+            ls_Str = ls_Str & "&Type=" & FileAttachmentEntryType.Budget & "'"
             If ls_IdName <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(Budget), "MyWin", ls_Str & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
             End If

@@ -83,7 +83,7 @@ Partial Public Class ChangeID
                     ' rather than after them.
                     fs_SQL &= " ORDER BY ClientID;"
 
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
 
                     ' The table is cleared first because Fill adds rows to an existing table.
                     ' Without this, rows from an earlier selection of the same type would pile up.
@@ -174,7 +174,7 @@ Partial Public Class ChangeID
                     ' 'ALL' to separate it from ORDER BY.
                     fs_SQL &= "ORDER BY ActivityID;"
 
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
 
                     If Not f_dsCommon.Tables("Activity") Is Nothing Then f_dsCommon.Tables("Activity").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "Activity")
@@ -246,7 +246,7 @@ Partial Public Class ChangeID
 
                     fs_SQL &= " ORDER BY EmployeeID;"
 
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     ' Employees and vendors share the "Emp" table name. Each selection clears what
                     ' the other one loaded.
                     If Not f_dsCommon.Tables("Emp") Is Nothing Then f_dsCommon.Tables("Emp").Clear()
@@ -292,7 +292,7 @@ Partial Public Class ChangeID
                     ' Fee schedules have no groups and no per-user control, so every schedule is
                     ' listed.
                     fs_SQL = "SELECT FSID, FSName FROM FeeSchedule ORDER BY FSID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("SFS") Is Nothing Then f_dsCommon.Tables("SFS").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "SFS")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "SFS")
@@ -337,7 +337,7 @@ Partial Public Class ChangeID
                     ' Time budgets and estimates share the Budget table and are told apart by
                     ' IsEstimate: 0 here, -1 for estimates.
                     fs_SQL = "SELECT BudgetID, BudgetGroupDesc FROM Budget WHERE IsEstimate=0 ORDER BY BudgetID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("BUDGET") Is Nothing Then f_dsCommon.Tables("BUDGET").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "BUDGET")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "BUDGET")
@@ -410,7 +410,7 @@ Partial Public Class ChangeID
                     fs_SQL &= " UNION "
                     fs_SQL &= " SELECT PGID as ProjectID, PGName as ProjectName, -1 as IsGroup FROM ProjectGroup WHERE PGID <> 'ALL'"
                     fs_SQL &= " ORDER BY ProjectID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("Project") Is Nothing Then f_dsCommon.Tables("Project").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "Project")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "Project")
@@ -478,7 +478,7 @@ Partial Public Class ChangeID
                     fs_SQL &= " UNION "
                     fs_SQL &= " SELECT XGID as ExpID, XGName as ExpDescription, -1 as IsGroup FROM ExpenseGroup WHERE XGID <> 'ALL'"
                     fs_SQL &= " ORDER BY ExpID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("Expense") Is Nothing Then f_dsCommon.Tables("Expense").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "Expense")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "Expense")
@@ -533,7 +533,7 @@ Partial Public Class ChangeID
                     fs_SQL &= " SELECT EGID as EmployeeID, '' as EmpLName, EGName as EmpFName, IsVendorGroup as IsSub, -1 as IsGroup FROM EmployeeGroup WHERE EGID <> 'All Vendors' AND IsVendorGroup = -1 "
                     fs_SQL &= " ORDER BY EmployeeID;"
 
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("Emp") Is Nothing Then f_dsCommon.Tables("Emp").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "Emp")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "Emp")
@@ -579,7 +579,7 @@ Partial Public Class ChangeID
 
                     ' Expense fee schedules have no groups and no per-user control.
                     fs_SQL = "SELECT FSExpID, FSName FROM FeeScheduleExp ORDER BY  FSExpID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("EFS") Is Nothing Then f_dsCommon.Tables("EFS").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "EFS")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "EFS")
@@ -624,7 +624,7 @@ Partial Public Class ChangeID
                     ' Estimates are the Budget rows with IsEstimate -1. They use their own
                     ' "ESTIMATE" table, so budget and estimate lists do not overwrite each other.
                     fs_SQL = "SELECT BudgetID, BudgetGroupDesc FROM Budget WHERE IsEstimate=-1 ORDER BY BudgetID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("ESTIMATE") Is Nothing Then f_dsCommon.Tables("ESTIMATE").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "ESTIMATE")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "ESTIMATE")
@@ -679,7 +679,7 @@ Partial Public Class ChangeID
                     ' renamed or merged.
                     fs_SQL &= " WHERE ( IsSystemType IS NULL OR IsSystemType  = 0 ) "
                     fs_SQL &= " ORDER BY AccountID;"
-                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, Session("cnGlobal"))
+                    fileOleDbDataAdapter = New OleDbDataAdapter(fs_SQL, CType(Session("cnGlobal"), OleDbConnection))
                     If Not f_dsCommon.Tables("COA") Is Nothing Then f_dsCommon.Tables("COA").Clear()
                     fileOleDbDataAdapter.Fill(f_dsCommon, "COA")
                     fileOleDbDataAdapter.FillSchema(f_dsCommon, SchemaType.Mapped, "COA")

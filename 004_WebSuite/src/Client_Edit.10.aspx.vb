@@ -90,7 +90,7 @@ Partial Public Class Client_Edit
 
             If Not txtcClientManager.Text = String.Empty Then
                 If Not mdlGProc.gf_IsEmployeeExists(txtcClientManager.Text.Trim) Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','The manager you have entered does not exist in the database.' ); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','The manager you have entered does not exist in the database.' ); </script>")
                     Exit Sub
                 End If
             End If

@@ -237,7 +237,7 @@ Partial Public Class Client_Edit
         Dim strID As String = txtCliID.Text.Trim
         Dim strAttach As String = ""
         strAttach = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Uri.EscapeDataString(strID)
-        strAttach += "&Type=" & FileLinkingType.Clients & "'"
+        strAttach += "&Type=" & FileAttachmentEntryType.Client & "'"
         ' No popup is registered for an unsaved client with an empty ID.
         If strID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "MyWin", strAttach & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")

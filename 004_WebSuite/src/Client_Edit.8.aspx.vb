@@ -57,7 +57,7 @@ Partial Public Class Client_Edit
             If (txtcClientManager.Text.Trim() <> String.Empty AndAlso gf_IsEmployeeExists(txtcClientManager.Text.Trim()) = False) Then
                 Dim l_strscript As String
                 l_strscript = "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','The manager you have entered does not exist in the database.' ); </script>"
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", l_strscript)
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", l_strscript)
                 Exit Sub
             End If
 
@@ -76,7 +76,7 @@ Partial Public Class Client_Edit
             ' The 1 = 2 filter returns no rows but still gives the table the Client columns, so a
             ' new row can be built and inserted without reading existing clients.
             l_strSQLStatement = "SELECT Client.* FROM Client WHERE 1 = 2 ;"
-            l_DA = New OleDbDataAdapter(l_strSQLStatement, Session("cnGlobal"))
+            l_DA = New OleDbDataAdapter(l_strSQLStatement, CType(Session("cnGlobal"), OleDbConnection))
             l_DT = New DataTable
             ' The command builder derives the INSERT from the SELECT above. It has to exist before
             ' Update, or the adapter has no insert command for the added row.

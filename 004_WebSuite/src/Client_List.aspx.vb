@@ -1120,7 +1120,7 @@ Partial Public Class Client
                 ' The count found matches but the page fetch returned none, so the same alert as
                 ' for no match is shown.
                 If fi_RecCnt = 0 Then
-                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_Employee), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','Your search did not return any data. Please enter correct search value. To display data without any search criterion, leave the search box blank and click on Find.'); </script>")
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Client), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','Your search did not return any data. Please enter correct search value. To display data without any search criterion, leave the search box blank and click on Find.'); </script>")
                 End If
                 fp_RefreshGrid(f_dt, , gridClient.CurrentPageIndex, True)
                 gridClient.SelectedIndex = -1

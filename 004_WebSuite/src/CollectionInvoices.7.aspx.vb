@@ -183,7 +183,7 @@ Partial Public Class CollectionInvoices
             ' Due date is the invoice date in column 3 plus the grace days, e.g. the 1st plus "30"
             ' gives the 31st. A grace value that Double.Parse rejects throws here and is handled
             ' by the Catch below, leaving columns 15 and 16 as bound.
-            e.Item.Cells(15).Text = DateAdd(DateInterval.Day, Double.Parse(lstr_GraceDays), e.Item.Cells(3).Text)
+            e.Item.Cells(15).Text = DateAdd(DateInterval.Day, Double.Parse(lstr_GraceDays), CDate(e.Item.Cells(3).Text))
             ' Days overdue run from the due date to now, e.g. due on the 10th and viewed on the
             ' 25th gives 15. Not-yet-due invoices come out negative and are clamped to 0 next.
             e.Item.Cells(16).Text = DateDiff(DateInterval.Day, CType(e.Item.Cells(15).Text, Date), Now, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1).ToString()

@@ -668,7 +668,7 @@ Public Class Collection_Journal
             ln_Ret = gf_DeleteRecord(grdProjectJournal.SelectedItem.Cells(1).Text, "JournalID", "ProjectJournal", CStr(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
 
             If ln_Ret = 0 Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data Deleted Successfully';</script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Collection_Journal), "Alert Message", "<script language=Javascript>window.status='Data Deleted Successfully';</script>")
                 fp_PopulateProjectJournalGrid()
                 grdProjectJournal.SelectedIndex = -1
 
@@ -677,7 +677,7 @@ Public Class Collection_Journal
             'Write to event log file....
             WriteToEventLogFile(Session("gs_UserID").ToString, "Project Journal", "Delete", txtProjectID.Text)
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to delete  data';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Collection_Journal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to delete  data';</script>")
         End Try
 
     End Sub
@@ -728,7 +728,7 @@ Public Class Collection_Journal
             End If
 
             'Set Messages for User
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Collection_Journal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
         Catch ex As Exception
             Page.ClientScript.RegisterClientScriptBlock(GetType(Collection_Journal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to save data';</script>")
         End Try

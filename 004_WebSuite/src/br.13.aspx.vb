@@ -218,7 +218,7 @@ Partial Public Class br
         Dim lb_MakeTEBillable As Boolean
         Try
             lstr_Selectclause.Append("SELECT * FROM TimeEntry WHERE 1=2;")
-            la_TimeEntry = New OleDbDataAdapter(lstr_Selectclause.ToString, Session("cnGlobal"))
+            la_TimeEntry = New OleDbDataAdapter(lstr_Selectclause.ToString, CType(Session("cnGlobal"), OleDbConnection))
             la_TimeEntryCommand = New OleDbCommandBuilder(la_TimeEntry)
             la_TimeEntryCommand.ConflictOption = ConflictOption.OverwriteChanges
             For li_Index = 0 To gridTEDetails.Rows.Count - 1
@@ -298,7 +298,7 @@ Partial Public Class br
 
         Try
             lstr_Selectclause.Append("SELECT * FROM ExpenseLog WHERE 1=2;")
-            la_ExpenseLog = New OleDbDataAdapter(lstr_Selectclause.ToString, Session("cnGlobal"))
+            la_ExpenseLog = New OleDbDataAdapter(lstr_Selectclause.ToString, CType(Session("cnGlobal"), OleDbConnection))
             la_ExpenseLogCommand = New OleDbCommandBuilder(la_ExpenseLog)
             la_ExpenseLogCommand.ConflictOption = ConflictOption.OverwriteChanges
             For li_Index = 0 To gridTEDetails.Rows.Count - 1

@@ -101,12 +101,12 @@ Partial Public Class br
                         fi_GroupCount = fi_GroupCount + 1
                         fs_GroupID(fi_GroupCount) = Me.fs_Grp(i)
                         If fb_DraftInvoice Then
-                            ls_InvNum = gf_AutoIncrement(Session("LastInvNum"), "LastInvNum", False, "DRAFT")
+                            ls_InvNum = gf_AutoIncrement(Session, Session("LastInvNum"), "LastInvNum", False, "DRAFT")
                         Else
                             If drProject("UseCustomInvNum") = -1 Then
                                 ls_InvNum = fp_GetNextInvNo(fs_ProjID(i))
                             Else
-                                ls_InvNum = gf_AutoIncrement(Session("LastInvNum"), "LastInvNum", False, "INV")
+                                ls_InvNum = gf_AutoIncrement(Session, Session("LastInvNum"), "LastInvNum", False, "INV")
                             End If
                         End If
                         ' Braces are stripped and the number is cut to 95 characters; a
@@ -123,12 +123,12 @@ Partial Public Class br
                         fs_GroupCLient(fi_GroupCount) = fs_ClientID(i)
                     Else
                         If fb_DraftInvoice Then
-                            ls_InvNum = gf_AutoIncrement(Session("LastInvNum"), "LastInvNum", False, "DRAFT")
+                            ls_InvNum = gf_AutoIncrement(Session, Session("LastInvNum"), "LastInvNum", False, "DRAFT")
                         Else
                             If drProject("UseCustomInvNum") = -1 Then
                                 ls_InvNum = fp_GetNextInvNo(fs_ProjID(i))
                             Else
-                                ls_InvNum = gf_AutoIncrement(Session("LastInvNum"), "LastInvNum", False, "INV")
+                                ls_InvNum = gf_AutoIncrement(Session, Session("LastInvNum"), "LastInvNum", False, "INV")
                             End If
                         End If
                         ls_InvNum = ls_InvNum.Replace("{", "")
@@ -142,7 +142,7 @@ Partial Public Class br
                 Else
                     ' With no joint flag the standard INV sequence is always used, whatever the
                     ' draft or custom number settings.
-                    ls_InvNum = gf_AutoIncrement(Session("LastInvNum"), "LastInvNum", False, "INV")
+                    ls_InvNum = gf_AutoIncrement(Session, Session("LastInvNum"), "LastInvNum", False, "INV")
                     ls_InvNum = ls_InvNum.Replace("{", "")
                     ls_InvNum = ls_InvNum.Replace("}", "")
                     If ls_InvNum.Length > 95 Then
