@@ -1,0 +1,26 @@
+<%@ Page Inherits="WebSuite.changePwd" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlTop" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:Panel ID="pnlMiddle" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtID" runat="server" />
+    <asp:Label ID="lblOldPwd" runat="server" />
+    <asp:TextBox ID="txtPW" runat="server" TextMode="Password" />
+    <asp:Label ID="lblNewPwd" runat="server" />
+    <asp:TextBox ID="txtNewPwd" runat="server" TextMode="Password" />
+    <asp:Label ID="lblConfirmPwd" runat="server" />
+    <asp:TextBox ID="txtConfirmPwd" runat="server" TextMode="Password" />
+    <asp:Label ID="lblStatus" runat="server" />
+    <asp:HiddenField ID="hdnPasswordStrengthResult" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,101 @@
+<%@ Page Inherits="WebSuite.Billing_BillingSchedule" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkEditClose" runat="server" Text="EditClose" />
+    <asp:Label ID="lblRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtProj" runat="server" />
+    <asp:Image ID="lstproj" runat="server" />
+    <asp:LinkButton ID="lnkProjFilter" runat="server" Text="ProjFilter" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtContractAmt" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:TextBox ID="txtContractType" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="txtRetAmt" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:TextBox ID="txtNetBillable" runat="server" />
+    <asp:TextBox ID="txtClientRetainer" runat="server" />
+    <asp:Panel ID="pnlEditPanel" runat="server" />
+    <asp:HiddenField ID="Hidden2" runat="server" />
+    <asp:Label ID="lblBill" runat="server" />
+    <asp:TextBox ID="txtBill" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:TextBox ID="txtRemainderDate" runat="server" />
+    <asp:Label ID="lblchgAmt" runat="server" />
+    <asp:TextBox ID="txtAmtEdtble" runat="server" />
+    <asp:Label ID="Label6" runat="server" />
+    <asp:TextBox ID="txtRetEdtble" runat="server" />
+    <asp:Label ID="Label7" runat="server" />
+    <asp:TextBox ID="txtNetBilEdble" runat="server" />
+    <asp:Label ID="Label8" runat="server" />
+    <asp:TextBox ID="txtPerCntAmtEdtble" runat="server" />
+    <asp:Label ID="Label9" runat="server" />
+    <asp:TextBox ID="txtPerRetAmtEdtble" runat="server" />
+    <asp:CheckBox ID="chkExp" runat="server" />
+    <asp:CheckBox ID="chkExt" runat="server" />
+    <asp:CheckBox ID="ChkShwNotes" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:TextBox ID="txtBSNotesEdtble" runat="server" />
+    <asp:HiddenField ID="HiddenField1" runat="server" />
+    <asp:Panel ID="pnlGrid" runat="server" />
+    <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlBillSummary" runat="server" />
+    <asp:Label ID="Label12" runat="server" />
+    <asp:Label ID="Label13" runat="server" />
+    <asp:TextBox ID="txtSumryBillAmount" runat="server" />
+    <asp:TextBox ID="txtSumryAmtPercnt" runat="server" />
+    <asp:Label ID="Label14" runat="server" />
+    <asp:Label ID="Label15" runat="server" />
+    <asp:TextBox ID="txtSumRetAmt" runat="server" />
+    <asp:TextBox ID="txtSumRetPer" runat="server" />
+    <asp:Label ID="Label17" runat="server" />
+    <asp:Label ID="Label16" runat="server" />
+    <asp:TextBox ID="txtSumNetAmt" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,28 @@
+<%@ Page Inherits="WebSuite.Billing_InvoiceTemplate" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlTB" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkAddInvoice" runat="server" Text="AddInvoice" />
+    <asp:LinkButton ID="lnkDeleteCustomInvoices" runat="server" Text="DeleteCustomInvoices" />
+    <asp:LinkButton ID="lnkOk" runat="server" Text="Ok" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <div id="pnlHide" runat="server"></div>
+    <div id="DivleftTree" runat="server"></div>
+    <asp:Panel ID="pnlTreeView" runat="server" />
+    <asp:TreeView ID="tv" runat="server" />
+    <div id="divInfo" runat="server"></div>
+    <asp:LinkButton ID="lnkAssignToStandard" runat="server" Text="AssignToStandard" />
+    <asp:LinkButton ID="lnkAssignToJoint" runat="server" Text="AssignToJoint" />
+    <asp:LinkButton ID="lnkAssignToManual" runat="server" Text="AssignToManual" />
+    <asp:TextBox ID="txtFind" runat="server" />
+    <asp:HiddenField ID="VScrollPos" runat="server" />
+    <asp:HiddenField ID="hdnSelectedInvoiceImage" runat="server" />
+  </form>
+</body>
+</html>

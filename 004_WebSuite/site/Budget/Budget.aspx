@@ -1,0 +1,156 @@
+<%@ Page Inherits="WebSuite.Budget" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Label ID="Label12" runat="server" />
+    <asp:DropDownList ID="ddEFS" runat="server" />
+    <asp:CheckBox ID="chkShowVendors" runat="server" />
+    <asp:CheckBox ID="chkApprove" runat="server" />
+    <asp:LinkButton ID="lnkbtnshowEst" runat="server" Text="btnshowEst" />
+    <asp:CheckBox ID="ChkApprovedOnly" runat="server" />
+    <asp:Panel ID="pnlTotalSummary" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtLabTotal" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtExpTotal" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:TextBox ID="txtMiscAmt" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="txtTotal" runat="server" />
+    <asp:CheckBox ID="chkGetRatesFromActivity" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:LinkButton ID="btnService" runat="server" Text="Service" />
+    <asp:LinkButton ID="btnExpense" runat="server" Text="Expense" />
+    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlToolBarNewEdit" runat="server" />
+    <asp:LinkButton ID="lnkHelpPnlEdit" runat="server" Text="HelpPnlEdit" />
+    <asp:LinkButton ID="lnkPrintPnlEdit" runat="server" Text="PrintPnlEdit" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkAddNewExpPnlEdit" runat="server" Text="AddNewExpPnlEdit" />
+    <asp:LinkButton ID="lnkAddNewActPnlEdit" runat="server" Text="AddNewActPnlEdit" />
+    <asp:LinkButton ID="lnkNewClose" runat="server" Text="NewClose" />
+    <asp:Panel ID="pnlEditPanel" runat="server" />
+    <asp:Label ID="Label25" runat="server" />
+    <asp:Label ID="Label13" runat="server" />
+    <asp:TextBox ID="txtEmp" runat="server" />
+    <asp:Image ID="lnkEmpList" runat="server" />
+    <asp:Label ID="lblEC" runat="server" />
+    <asp:TextBox ID="txtExp" runat="server" />
+    <asp:Image ID="lnkExpList" runat="server" />
+    <asp:Label ID="lblAC" runat="server" />
+    <asp:TextBox ID="txtact" runat="server" />
+    <asp:Image ID="lnkactList" runat="server" />
+    <asp:Label ID="lblHrs" runat="server" />
+    <asp:TextBox ID="txtHrs" runat="server" />
+    <asp:Label ID="lblUnit" runat="server" />
+    <asp:TextBox ID="txtUnit" runat="server" />
+    <asp:Label ID="Label14" runat="server" />
+    <asp:DropDownList ID="ddEmpGroupId" runat="server" />
+    <asp:Label ID="lblAGID" runat="server" />
+    <asp:DropDownList ID="ddAGID" runat="server" />
+    <asp:Label ID="lblXGID" runat="server" />
+    <asp:DropDownList ID="ddXGID" runat="server" />
+    <asp:Label ID="lblCost" runat="server" />
+    <asp:TextBox ID="txtCost" runat="server" />
+    <asp:Label ID="lblCostRate" runat="server" />
+    <asp:TextBox ID="TxtCostRate" runat="server" />
+    <asp:Label ID="Label17" runat="server" />
+    <asp:TextBox ID="txtDesc" runat="server" />
+    <asp:Label ID="lblRate" runat="server" />
+    <asp:TextBox ID="txtRate" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:Panel ID="PanelCustomFields22" runat="server" />
+    <asp:Label ID="Lbl1Other1" runat="server" />
+    <asp:TextBox ID="TxtOther1" runat="server" />
+    <asp:Image ID="imgCustom1" runat="server" />
+    <asp:Label ID="Lbl1Other2" runat="server" />
+    <asp:TextBox ID="TxtOther2" runat="server" />
+    <asp:Image ID="imgCustom2" runat="server" />
+    <asp:Label ID="Lbl1Other3" runat="server" />
+    <asp:TextBox ID="TxtOther3" runat="server" />
+    <asp:Image ID="imgCustom3" runat="server" />
+    <asp:Label ID="lblTax1" runat="server" />
+    <asp:TextBox ID="txtTax1" runat="server" />
+    <asp:Label ID="Label24" runat="server" />
+    <asp:TextBox ID="txtDone" runat="server" />
+    <asp:Label ID="lblCProjectID" runat="server" />
+    <asp:DropDownList ID="ddCProjectID" runat="server" />
+    <asp:Label ID="lblTax2" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <div id="toolbar" runat="server"></div>
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrintBud" runat="server" Text="PrintBud" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkDeleteBudget" runat="server" Text="DeleteBudget" />
+    <asp:LinkButton ID="lnkInvoice" runat="server" Text="Invoice" />
+    <asp:LinkButton ID="lnkAssign" runat="server" Text="Assign" />
+    <asp:LinkButton ID="lnkCreateEst" runat="server" Text="CreateEst" />
+    <asp:LinkButton ID="lnkWorkflow" runat="server" Text="Workflow" />
+    <asp:Panel ID="pnlCumulative" runat="server" />
+    <asp:LinkButton ID="lnkAddActivityCumulative" runat="server" Text="AddActivityCumulative" />
+    <asp:LinkButton ID="lnkAddExpenseCumulative" runat="server" Text="AddExpenseCumulative" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblBudgetID" runat="server" />
+    <asp:DropDownList ID="ddBudgetId" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:DropDownList ID="ddStatus" runat="server" />
+    <asp:Label ID="Label8" runat="server" />
+    <asp:TextBox ID="txtCreatedby" runat="server" />
+    <asp:Image ID="lstEmp" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:TextBox ID="txtBudgetDesc" runat="server" />
+    <asp:Label ID="Label9" runat="server" />
+    <asp:DropDownList ID="ddSFS" runat="server" />
+    <asp:TextBox ID="txtTax2" runat="server" />
+    <asp:Label ID="lblMU" runat="server" />
+    <asp:TextBox ID="txtMU" runat="server" />
+    <asp:Label ID="lblTax3" runat="server" />
+    <asp:TextBox ID="txtTax3" runat="server" />
+    <asp:Label ID="Label6" runat="server" />
+    <asp:Panel ID="Panel8" runat="server" />
+    <asp:TextBox ID="txtBudget_ItemMemo" runat="server" />
+    <asp:LinkButton ID="lnkCancel0" runat="server" Text="Cancel0" />
+    <asp:LinkButton ID="lnkShowCustomFields" runat="server" Text="ShowCustomFields" />
+    <asp:Image ID="imgBudget" runat="server" />
+    <asp:HiddenField ID="txtDecPlaces" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,44 @@
+<%@ Page Inherits="WebSuite.Client" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title id="title1" runat="server"></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:TextBox ID="txtFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkPrintClientDetailList" runat="server" Text="PrintClientDetailList" />
+    <asp:LinkButton ID="lnkPrintClientList" runat="server" Text="PrintClientList" />
+    <asp:LinkButton ID="lnkPrintClientWorkInHand" runat="server" Text="PrintClientWorkInHand" />
+    <asp:LinkButton ID="lnkPrintClientInvRegister" runat="server" Text="PrintClientInvRegister" />
+    <asp:LinkButton ID="lnkPrintClientGraphServices" runat="server" Text="PrintClientGraphServices" />
+    <asp:LinkButton ID="lnkPrintClientTranDetails" runat="server" Text="PrintClientTranDetails" />
+    <asp:LinkButton ID="lnkPrintClientRetainerStatus" runat="server" Text="PrintClientRetainerStatus" />
+    <asp:LinkButton ID="lnkPrintClientTESummary" runat="server" Text="PrintClientTESummary" />
+    <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
+    <asp:LinkButton ID="lnkMerge" runat="server" Text="Merge" />
+    <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:CheckBox ID="chk_Status" runat="server" />
+    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:HiddenField ID="hdnScrollPos" runat="server" />
+    <asp:HiddenField ID="hidSelectedRow" runat="server" />
+  </form>
+</body>
+</html>

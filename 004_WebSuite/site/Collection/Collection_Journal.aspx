@@ -1,0 +1,60 @@
+<%@ Page Inherits="WebSuite.Collection_Journal" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title id="title1" runat="server"></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:HiddenField ID="HiddenMultiProjectCountField" runat="server" />
+    <asp:Panel ID="pnlProjJournal1" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkLinkFile" runat="server" Text="LinkFile" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:Label ID="Label8" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:Panel ID="PnlProjCtlFilters" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:CheckBox ID="chkActiveJournals" runat="server" />
+    <asp:ListBox ID="lstReporttypes" runat="server" />
+    <asp:Panel ID="Panel3" runat="server" />
+    <asp:TextBox ID="txtJournalNotes" runat="server" />
+    <asp:Label ID="lblJournalNotes" runat="server" />
+    <asp:CheckBox ID="chkEditJournalActive" runat="server" />
+    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlNewProjJoornal" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:LinkButton ID="lnkNewJournalHelp" runat="server" Text="NewJournalHelp" />
+    <asp:LinkButton ID="lnkNewLinkFile" runat="server" Text="NewLinkFile" />
+    <asp:LinkButton ID="lnkNewJournalSave" runat="server" Text="NewJournalSave" />
+    <asp:LinkButton ID="lnkNewJournalClose" runat="server" Text="NewJournalClose" />
+    <asp:Panel ID="panel2" runat="server" />
+    <asp:Label ID="lblDate" runat="server" />
+    <asp:TextBox ID="txtJournalDate" runat="server" />
+    <asp:Label ID="lblType" runat="server" />
+    <asp:Label ID="lblProjID" runat="server" />
+    <asp:TextBox ID="txtProjID" runat="server" />
+    <asp:Image ID="lstNewProjID" runat="server" />
+    <asp:Label ID="lblEmployee" runat="server" />
+    <asp:Label ID="txtEmployee" runat="server" />
+    <asp:Panel ID="Panel4" runat="server" />
+    <asp:TextBox ID="txtNewJournalNote" runat="server" />
+    <asp:Label ID="lblJournalNote" runat="server" />
+    <asp:CheckBox ID="chkNewJournalActive" runat="server" />
+    <asp:DropDownList ID="ddJournalType" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+  </form>
+</body>
+</html>
