@@ -1,0 +1,105 @@
+' Jobs of WebSuite's A-C pages, run in process on a company database made from the schema that
+' ships with WebSuite: the page's controls stand as they would after a postback, and its own save
+' handler runs against the session's connection.
+Public Class Pages1Tests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "p1" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _cn As OleDbConnection
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(IO.Path.Combine(_dir, "Setting"))
+        Dim ctx As New Web.HttpContext(New Web.HttpRequest("", "http://localhost/", ""), New Web.HttpResponse(New IO.StringWriter))
+        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(ctx, New Web.SessionState.HttpSessionStateContainer("t",
+            New Web.SessionState.SessionStateItemCollection, New Web.HttpStaticObjectsCollection, 20, True,
+            Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
+        Web.HttpContext.Current = ctx
+        Dim ini As String = _dir & "\Setting\BQWEBIS2015.ini"
+        ctx.Session("gs_SettingPath") = ini
+        IO.File.Copy(IO.Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "004_WebSuite", "site", "App_Data", "schema.sql"), IO.Path.Combine(_dir, "schema.sql"))
+        Dim db As String = _dir & "\Company.mdb"
+        Assert.Equal(0, WebSuite.TimeLockRegLic.gf_CreateAccessDatabase("BQ2015", db, Space(100), _dir))
+        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataProvider", "JET", ini)
+        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DBName", db, ini)
+        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ProdCode", WebSuite.DoEncrypt("WS2015E"), ini)
+        WebSuite.mdlGDataAccess.gp_cnGlobal()
+        _cn = ctx.Session("cnGlobal")
+        ctx.Session("gs_DataProvider") = "JET"
+        ctx.Session("gs_UserID") = "SUPERVISOR"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _cn.Close()
+        Web.HttpContext.Current = Nothing
+        IO.Directory.Delete(_dir, True)
+    End Sub
+
+    Private Function Scalar(ByVal sql As String) As String
+        Return WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar(sql, _cn)
+    End Function
+
+    Private Shared Sub SetControl(ByVal page As Object, ByVal name As String, ByVal control As Web.UI.Control)
+        page.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, control)
+    End Sub
+
+    ' The page reads the web configuration when it is made; outside a request it reads the host's,
+    ' so it is made before the request context is put back.
+    Private Shared Function NewPage(Of T As New)() As T
+        Dim ctx As Web.HttpContext = Web.HttpContext.Current
+        Web.HttpContext.Current = Nothing
+        Dim page As New T
+        Web.HttpContext.Current = ctx
+        Return page
+    End Function
+
+    ''' <summary>ChangeID: with the client option chosen, Save renames the client everywhere its ID stands.</summary>
+    Private Function ChangeClientID(ByVal oldID As String, ByVal newID As String) As WebSuite.ChangeID
+        ' The page reads the web configuration when it is made; outside a request it reads the
+        ' host's, so it is made before the request context is put back.
+        Dim page As WebSuite.ChangeID = NewPage(Of WebSuite.ChangeID)()
+        Dim options As New Web.UI.WebControls.RadioButtonList
+        For Each item In {"Client", "Activity", "Employee", "SFS", "Budget", "Project", "Expense", "Vendor", "EFS", "Estimate", "COA"}
+            options.Items.Add(item)
+        Next
+        options.SelectedIndex = 0
+        SetControl(page, "SelectIDtoChange", options)
+        SetControl(page, "txtOldID", New Web.UI.WebControls.TextBox With {.Text = oldID})
+        SetControl(page, "txtNewID", New Web.UI.WebControls.TextBox With {.Text = newID})
+        SetControl(page, "CmbMergeID", New Web.UI.WebControls.TextBox)
+        SetControl(page, "chkMerge", New Web.UI.WebControls.CheckBox)
+        page.GetType().GetMethod("lnkSave_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, {Nothing, EventArgs.Empty})
+        Return page
+    End Function
+
+    <Fact>
+    Public Sub ChangeIDRenamesAClientInItsProjectsAndContacts()
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Client (ClientID, Status) VALUES ('OLDCO', 'Active')")
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Project (ProjectID, ClientID) VALUES ('P1', 'OLDCO')")
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO ClientContact (CliConID, ClientID) VALUES ('C1', 'OLDCO')")
+        ChangeClientID("OLDCO", "NEWCO")
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM Client WHERE ClientID = 'OLDCO'"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Client WHERE ClientID = 'NEWCO'"))
+        Assert.Equal("NEWCO", Scalar("SELECT ClientID FROM Project WHERE ProjectID = 'P1'"))
+        Assert.Equal("NEWCO", Scalar("SELECT ClientID FROM ClientContact WHERE CliConID = 'C1'"))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeIDWithoutANewIDChangesNothing()
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Client (ClientID, Status) VALUES ('OLDCO', 'Active')")
+        ChangeClientID("OLDCO", " ")
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Client WHERE ClientID = 'OLDCO'"))
+    End Sub
+
+    <Fact>
+    Public Sub CopyToGivesTheTargetTheSourcesModuleAndReportRights()
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('FROMEMP', 6, '|1|0|1|0|'), ('TOEMP', 6, '|1|1|1|1|')")
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO ReportControl (EmployeeID, ReportID) VALUES ('FROMEMP', 'R1'), ('FROMEMP', 'R2'), ('TOEMP', 'R9')")
+        Dim page As WebSuite.CopyTo = NewPage(Of WebSuite.CopyTo)()
+        SetControl(page, "txtCopyFrom", New Web.UI.WebControls.TextBox With {.Text = "FROMEMP"})
+        SetControl(page, "txtCopyTo", New Web.UI.WebControls.TextBox With {.Text = "TOEMP"})
+        page.GetType().GetMethod("lnkSave_Click1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).Invoke(page, {Nothing, EventArgs.Empty})
+        Assert.Equal("|1|0|1|0|", Scalar("SELECT Settings FROM SecurityTable WHERE EmployeeID = 'TOEMP' AND ModuleID = 6"))
+        Assert.Equal("R1,R2", Scalar("SELECT group_concat(ReportID) FROM (SELECT ReportID FROM ReportControl WHERE EmployeeID = 'TOEMP' ORDER BY ReportID)"))
+    End Sub
+
+End Class
