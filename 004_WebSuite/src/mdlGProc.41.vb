@@ -33,7 +33,9 @@ Partial Public Module mdlGProc
     ''' </summary>
     Public Function gf_GetLinkFilesCount(ByVal pEntryType As Integer, ByVal pLinkedRecordID As String, Optional ByRef pCount As Integer = 0) As String
         pCount = fp_CountLinked("SELECT COUNT(*) FROM LinkedFiles WHERE EntryType = ? AND LinkedRecordID = ?", pEntryType, pLinkedRecordID)
-        Return "Attached Files (" & pCount & ")"
+        ' MessageList compares with the text for no file.
+        If pCount = 0 Then Return "No file attached to this record."
+        Return pCount & " file(s) attached to this record."
     End Function
 
     ''' <summary>
