@@ -934,7 +934,7 @@ Module mdlDashboard
         ' flags keep the defaults set above.
         If HttpContext.Current.Session("gb_SecurityOn") = True AndAlso HttpContext.Current.Session("gs_UserID").ToString <> "SUPERVISOR" Then
             ' Get the user's security string out of the database
-            ls_TmpSecuritySettings = gf_GetSecuritySettings(ModuleEnum.DashBoard_Charts, HttpContext.Current.Session("gs_UserID").ToString, HttpContext.Current.Session("cnGlobal"), True, False)
+            ls_TmpSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.Dashboard, HttpContext.Current.Session("gs_UserID").ToString, HttpContext.Current.Session("cnGlobal"), True, False)
 
             'Remove any non-numeric data.
             ls_TmpSecuritySettings = ls_TmpSecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")

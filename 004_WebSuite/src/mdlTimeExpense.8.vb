@@ -233,6 +233,13 @@ Partial Public Module mdlTimeExpense
 
     End Function
 
+    ' The time and expense pages' "View By" choices, in the order of their cmbViewBy items.
+    Enum es_TimeExpVendor
+        EMPLOYEE = 0
+        PROJECT = 1
+        VENDOR = 2
+    End Enum
+
     '*************************************************************************************************
     'Parameters:   Takes the selected index of the ViewBy dropdown and validates whether or not the user is still active in that list
     '
