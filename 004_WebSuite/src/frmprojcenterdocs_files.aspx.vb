@@ -122,19 +122,19 @@ Public Class ProjectCenter_frmprojcenterdocs_files
                     gp_UpdateHasLinkedFiles("Client", "ClientID", "String", ViewState("LinkedRecordID"), True)
                 ElseIf enType = CStr(FileAttachmentEntryType.Employee) Then
                     gp_UpdateHasLinkedFiles("Employee", "EmployeeID", "String", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.User) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.Vendor) Then
                     gp_UpdateHasLinkedFiles("Employee", "EmployeeID", "String", ViewState("LinkedRecordID"), True)
                 ElseIf enType = CStr(FileAttachmentEntryType.VendorBill) Then
                     gp_UpdateHasLinkedFiles("VendorBill", "VendorBillID", "GUID", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.PurchaseOrder) Then    'Purchase Order
+                ElseIf enType = CStr(FileAttachmentEntryType.Purchase_Order) Then    'Purchase Order
                     gp_UpdateHasLinkedFiles("PurchaseOrder", "POID", "GUID", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.Transaction) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.Invoice) Then
                     gp_UpdateHasLinkedFiles("TransactionTable", "TransactionID", "GUID", ViewState("LinkedRecordID"), True)
                 ElseIf enType = CStr(FileAttachmentEntryType.Payment) Then
                     gp_UpdateHasLinkedFiles("Payment", "PayID", "GUID", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.FeeSchedule) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.ServiceFeeSchedule) Then
                     gp_UpdateHasLinkedFiles("FeeSchedule", "FSID", "String", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.FeeScheduleExp) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.ExpenseFeeSchedule) Then
                     gp_UpdateHasLinkedFiles("FeeScheduleExp", "FSExpID", "String", ViewState("LinkedRecordID"), True)
                 ElseIf enType = CStr(FileAttachmentEntryType.Budget) Then
                     gp_UpdateHasLinkedFiles("Budget", "BudgetID", "String", ViewState("LinkedRecordID"), True)
@@ -142,11 +142,11 @@ Public Class ProjectCenter_frmprojcenterdocs_files
                     gp_UpdateHasLinkedFiles("Budget", "BudgetID", "String", ViewState("LinkedRecordID"), True)
                 ElseIf enType = CStr(FileAttachmentEntryType.ClientContact) Then
                     gp_UpdateHasLinkedFiles("ClientContact", "CliConID", "String", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.Messages) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.Messaging) Then
                     gp_UpdateHasLinkedFiles("MessageTable", "MessageID", "GUID", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.Journal) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.ProjectJournal) Then
                     gp_UpdateHasLinkedFiles("ProjectJournal", "JournalID", "String", ViewState("LinkedRecordID"), True)
-                ElseIf enType = CStr(FileAttachmentEntryType.TimeOff) Then
+                ElseIf enType = CStr(FileAttachmentEntryType.PTO) Then
                     gp_UpdateHasLinkedFiles("PTORequests", "PTOID", "GUID", ViewState("LinkedRecordID"), True)
                 ElseIf enType = CStr(FileAttachmentEntryType.Activity) Then
                     gp_UpdateHasLinkedFiles("Activity", "ActivityID", "String", ViewState("LinkedRecordID"), True)
