@@ -352,7 +352,7 @@ Partial Class frmComp
 
         'Finds the string containing the security allocated for the specific user
         If Session("gb_SecurityOn") = True Then
-            chracter = gf_GetSecuritySettings(TblEnum.tbcompany, UID, Session("cnGlobal"), True, False)
+            chracter = gf_GetSecuritySettings(SecurityModuleID.Company, UID, Session("cnGlobal"), True, False)
             chracter = chracter.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
             If (Left(chracter, 1) = "|") Then
 
