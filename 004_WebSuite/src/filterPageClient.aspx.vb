@@ -341,7 +341,7 @@ Public Class filterPageClient
 
             ' Get the Security Settings for this User & Object
             If (Session("gb_SecurityOn") = True And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR") Then
-                sSecValues = gf_GetSecuritySettings(eSecurityType.Client, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
+                sSecValues = gf_GetSecuritySettings(SecurityModuleID.Client, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
 
                 ' Empty slots count as allowed. Each pass fills only every other gap, so runs need
                 ' repeats: "1|||0|" becomes "1|1||0|", then "1|1|1|0|".
