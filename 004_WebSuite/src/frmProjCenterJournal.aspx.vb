@@ -1005,7 +1005,7 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
             txtJournalNotes.Text = IIf(grdProjectJournal.SelectedItem.Cells(2).Text.Trim = "&nbsp;", "", CRTF2Text(grdProjectJournal.SelectedItem.Cells(2).Text.Trim))
             chkEditJournalActive.Checked = CType(grdProjectJournal.SelectedItem.FindControl("chkActive"), CheckBox).Checked
 
-            ls_Val = gf_GetLinkFilesCount(LinkedFileType.ProjectJournal,
+            ls_Val = gf_GetLinkFilesCount(FileAttachmentEntryType.ProjectJournal,
                                                  grdProjectJournal.SelectedItem.Cells(1).Text,
                                                  0)
             lnkLinkFile.ToolTip = ls_Val
@@ -1066,9 +1066,9 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
         '------------------------------------------------------------------------------------------------------------------------------------------------------------
         If Session("PJOpenedFrom") IsNot Nothing Then
             Session.Remove("PJOpenedFrom")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(true); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(true); </script>")
         Else
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
         End If
     End Sub
 
@@ -1081,14 +1081,14 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
             li_result = gf_DeleteRecord(grdProjectJournal.SelectedItem.Cells(1).Text, "JournalID", "ProjectJournal", CStr(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
 
             If li_result = 0 Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data Deleted Successfully';</script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Data Deleted Successfully';</script>")
                 fp_PopulateProjectJournalGrid()
                 grdProjectJournal.SelectedIndex = -1
             End If
             WriteToEventLogFile(Session("gs_UserID").ToString, "Project Journal", "Delete", txtProjectID.Text)
 
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to delete  data';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to delete  data';</script>")
         End Try
     End Sub
     '-------------------------------------------------------------------------------------------------
@@ -1169,7 +1169,7 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
             If target <> "" Then fp_SaveDisplaySettings()
             lnkLinkFile.ToolTip = ""
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred!';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred!';</script>")
 
         End Try
     End Sub
@@ -1200,10 +1200,10 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                 End If
             End If
 
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
 
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to save data';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to save data';</script>")
         End Try
     End Sub
 
@@ -1258,7 +1258,7 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
 
     Protected Sub lnkNewJournalClose_Click(sender As Object, e As EventArgs) Handles lnkNewJournalClose.Click
         If Not Request.QueryString("JType") Is Nothing Then
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(true); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(true); </script>")
         Else
             pnlNewProjJoornal.Visible = False
             grdProjectJournal.Visible = True
@@ -1348,7 +1348,7 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Project Journal", "Modify", txtProjectID.Text)
             Else
                 If txtProjID.Text.Trim = "" Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("gs_Project_CusLabels_0") & " Center','Please enter a " & Session("gs_Project_CusLabels_0") & " ID.'); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("gs_Project_CusLabels_0") & " Center','Please enter a " & Session("gs_Project_CusLabels_0") & " ID.'); </script>")
                     Exit Sub
                 Else
 
@@ -1486,11 +1486,11 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                 fp_SaveRecord()
             End If
             lnkNewLinkFile.Enabled = True
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
 
         Catch ex As Exception
 
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to save data';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to save data';</script>")
         End Try
     End Sub
 
@@ -1530,7 +1530,7 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                     Session("giProject_SkipEmployeeControl") = True
                 Else
                     Session("giProject_SkipEmployeeControl") = gf_GetSingleSecuritySetting(SecurityModuleID.Project,
-                                                                                           SecurityModuleValues.ProjectNoEmployeeFiltering)
+                                                                                           14)
                 End If
             End If
 
@@ -1546,10 +1546,10 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
         If grdProjectJournal.SelectedIndex <> -1 Then
             Dim lscript As String = ""
             lscript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Uri.EscapeDataString(CStr(grdProjectJournal.SelectedItem.Cells(1).Text))
-            lscript = lscript & "&Type=" & CStr(LinkedFileType.ProjectJournal) & "'"
-            If ID <> "" Then Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", lscript & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
+            lscript = lscript & "&Type=" & CStr(FileAttachmentEntryType.ProjectJournal) & "'"
+            If ID <> "" Then Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "MyWin", lscript & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
         Else
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Please select an entry prior to linking file.'); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Please select an entry prior to linking file.'); </script>")
         End If
     End Sub
 
@@ -1578,8 +1578,8 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
         If ViewState("fo_NewlyAddedUpdatedID") <> Nothing Then
             Dim lscript As String = ""
             lscript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Uri.EscapeDataString(CStr(ViewState("fo_NewlyAddedUpdatedID") & ""))
-            lscript = lscript & "&Type=" & CStr(LinkedFileType.ProjectJournal) & "'"
-            If ID <> "" Then Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", lscript & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
+            lscript = lscript & "&Type=" & CStr(FileAttachmentEntryType.ProjectJournal) & "'"
+            If ID <> "" Then Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjCenterJournal), "MyWin", lscript & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
         Else
             Alert.Show("Please save the note prior to linking files", "", False, "", Me.Page.Title)
             Exit Sub
