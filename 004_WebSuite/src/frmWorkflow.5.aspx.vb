@@ -67,7 +67,7 @@ Partial Public Class Workflow_frmWorkflow
 
                 ls_sql += " AND LinkedRecordID = '" & Me.ViewState("LinkedRecordID") & "'"
 
-                ls_sql += " AND WorkFlowAction = " & Button_Action.Create
+                ls_sql += " AND WorkFlowAction = " & enWorkFlowAction.Submit
 
 
                 ls_sql = ls_sql & ";"
@@ -113,7 +113,7 @@ Partial Public Class Workflow_frmWorkflow
                 'Added to check for all work flow entries.....
                 ls_sql = ls_sql & " AND WorkFlowType = '" & v_WorkFlowType(lintRecordsVB) & "'"
 
-                ls_sql = ls_sql & " AND WorkFlowAction = " & Button_Action.Approve
+                ls_sql = ls_sql & " AND WorkFlowAction = " & enWorkFlowAction.Approve
 
                 ls_sql = ls_sql & ";"
 
@@ -162,7 +162,7 @@ Partial Public Class Workflow_frmWorkflow
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
-                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.TimeEntry, Button_Action.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.TimeEntry, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
 
                     If Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                         ls_NotificationText = "APPROVE TIME"
@@ -212,7 +212,7 @@ Partial Public Class Workflow_frmWorkflow
 
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
-                gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.ExpenseLog, Button_Action.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.ExpenseLog, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
 
                 If Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                     ls_NotificationText = "APPROVE EXPENSE"
@@ -227,7 +227,7 @@ Partial Public Class Workflow_frmWorkflow
 
                     'Changed from update to add on 11/03/2010
                     '-- write approval to workflow
-                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Invoices, Button_Action.Approve, Session("gs_UserID"), "", "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Invoices, enWorkFlowAction.Approve, Session("gs_UserID"), "", "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
 
 
                     ' Send notification and email to user who last said that it is ready for approval
@@ -235,7 +235,7 @@ Partial Public Class Workflow_frmWorkflow
                     ' added check for empty EMP
                     ls_Approver = gf_ExecuteQueryScalar("SELECT ActionBy FROM WorkFlow " & _
                                                         "WHERE EntryType=" & enWorkFlowScreens.Invoices & " " & _
-                                                        "AND WorkFlowAction=" & Button_Action.Create & " " & _
+                                                        "AND WorkFlowAction=" & enWorkFlowAction.Submit & " " & _
                                                         "AND LinkedRecordID='" & Me.ViewState("LinkedRecordID").ToString.Trim & "'", Session("cnGlobal"))
 
                     If ls_Approver <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, ls_Approver.Trim) Then
@@ -260,7 +260,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_sql = ls_sql & ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
-                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.PTO, Button_Action.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.PTO, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
 
                     If Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                         ls_NotificationText = "APPROVE PTO"
@@ -282,7 +282,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_sql = ls_sql & ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
-                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Purchase_Order, Button_Action.Approve, Session("gs_UserID"), "", "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Purchase_Order, enWorkFlowAction.Approve, Session("gs_UserID"), "", "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
 
 
                 ElseIf Me.ViewState("EntryType") = enWorkFlowScreens.VendorBill _
@@ -298,14 +298,14 @@ Partial Public Class Workflow_frmWorkflow
 
                     ls_sql = ls_sql & ";"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
-                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.VendorBill, Button_Action.Approve, Session("gs_UserID"), "", "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.VendorBill, enWorkFlowAction.Approve, Session("gs_UserID"), "", "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
 
                 ElseIf Me.ViewState("EntryType") = enWorkFlowScreens.Budget _
             AndAlso Session("fbBudgetAllowApprove") = True Then
 
                     If gf_GetSingleSecuritySetting(SecurityModuleID.Budget, 10) = True Then
                         fpApproveBudget()
-                        gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Budget, Button_Action.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                        gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Budget, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
                     Else
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','You do not have permission to approve the budget'); </script>")
                     End If
@@ -321,7 +321,7 @@ Partial Public Class Workflow_frmWorkflow
 
                     If gf_GetSingleSecuritySetting(SecurityModuleID.Estimate, 10) = True Then
                         fpApproveBudget()
-                        gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Estimates, Button_Action.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
+                        gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Estimates, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
                     Else
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Estimate_CustomLabel") & "','You do not have permission to approve the estimate'); </script>")
                     End If

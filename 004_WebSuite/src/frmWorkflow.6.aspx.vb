@@ -52,7 +52,7 @@ Partial Public Class Workflow_frmWorkflow
                 End If
                 strSQL += " EntryType = " & ViewState("EntryType")
                 strSQL += " AND LinkedRecordID = '" & fp_SqlText(ViewState("LinkedRecordID")) & "'"
-                strSQL += " AND WorkFlowAction = " & enWorkFlowActions.Submitted
+                strSQL += " AND WorkFlowAction = " & enWorkFlowAction.Submit
                 strSQL += ";"
                 dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), strSQL, True)
                 For I = 0 To dt.Rows.Count - 1
@@ -84,8 +84,8 @@ Partial Public Class Workflow_frmWorkflow
                 strSQL += " EntryType = " & ViewState("EntryType")
                 strSQL += " AND WorkFlow.LinkedRecordID = '" & fp_SqlText(ViewState("LinkedRecordID")) & "'"
                 strSQL += " AND WorkFlowType = '" & fp_SqlText(arrWorkFlowTypeList(J)) & "'"
-                strSQL += " AND (WorkFlowAction = " & enWorkFlowActions.Submitted & _
-                    " OR WorkFlowAction = " & enWorkFlowActions.Pending & ")"
+                strSQL += " AND (WorkFlowAction = " & enWorkFlowAction.Submit & _
+                    " OR WorkFlowAction = " & enWorkFlowAction.Forward & ")"
                 strSQL += ";"
                 ' The count comes back as text and is kept in strSQL, so the test below compares
                 ' against the string "0".
@@ -106,7 +106,7 @@ Partial Public Class Workflow_frmWorkflow
                     strSQL += " EntryType = " & ViewState("EntryType")
                     strSQL += " AND WorkFlow.LinkedRecordID = '" & fp_SqlText(ViewState("LinkedRecordID")) & "'"
                     strSQL += " AND WorkFlowType = '" & fp_SqlText(arrWorkFlowTypeList(J)) & "'"
-                    strSQL += " AND WorkFlowAction = " & enWorkFlowActions.Rejected
+                    strSQL += " AND WorkFlowAction = " & enWorkFlowAction.Reject
                     strSQL += ";"
                     strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
 
@@ -140,7 +140,7 @@ Partial Public Class Workflow_frmWorkflow
                                 End If
                                 strSQL += ";"
                                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.TimeEntry, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.TimeEntry, enWorkFlowAction.Reject,
                                                    Session("gs_UserID"), ViewState("EmpID"), "",
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 ' A notification type is set only when EmpID is non-empty and the
@@ -169,7 +169,7 @@ Partial Public Class Workflow_frmWorkflow
 
                                 strSQL += ";"
                                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.ExpenseLog, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.ExpenseLog, enWorkFlowAction.Reject,
                                                    Session("gs_UserID"), ViewState("EmpID"), "",
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 If ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, ViewState("EmpID")) = True Then
@@ -189,7 +189,7 @@ Partial Public Class Workflow_frmWorkflow
                                 strSQL += " TransactionInvNum= '" & fp_SqlText(ViewState("LinkedRecordID")) & "' AND (PayID IS NULL) "
                                 strSQL += ";"
                                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Invoices, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Invoices, enWorkFlowAction.Reject,
                                                    Session("gs_UserID"), ViewState("EmpID"), "",
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 ' The recipient here is the ActionBy of the workflow row with
@@ -212,7 +212,7 @@ Partial Public Class Workflow_frmWorkflow
                                 End If
                                 strSQL += ";"
                                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.PTO, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.PTO, enWorkFlowAction.Reject,
                                                    Session("gs_UserID"), ViewState("EmpID"), "",
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 If ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, ViewState("EmpID")) = True Then
@@ -230,7 +230,7 @@ Partial Public Class Workflow_frmWorkflow
                                 End If
                                 strSQL += ";"
                                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Purchase_Order, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Purchase_Order, enWorkFlowAction.Reject,
                                                    Session("gs_UserID"), ViewState("EmpID"), "",
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 If ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, ViewState("EmpID")) = True Then
@@ -249,7 +249,7 @@ Partial Public Class Workflow_frmWorkflow
 
                                 strSQL += ";"
                                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.VendorBill, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.VendorBill, enWorkFlowAction.Reject,
                                                    Session("gs_UserID"), ViewState("EmpID"), "",
                                                    arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 If ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, ViewState("EmpID")) = True Then
@@ -261,7 +261,7 @@ Partial Public Class Workflow_frmWorkflow
                             ' applied in this method for budgets.
                             Case enWorkFlowScreens.Budget
                                 fpRejectBudget()
-                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Budget, enWorkFlowActions.Rejected,
+                                gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Budget, enWorkFlowAction.Reject,
                                                      Session("gs_UserID"), ViewState("EmpID"), "",
                                                      arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                 If ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, ViewState("EmpID")) = True Then
@@ -275,7 +275,7 @@ Partial Public Class Workflow_frmWorkflow
                                 ' whatever value it already had.
                                 If Session("fbEstimateAllowApprove") = True Then
                                     fpRejectBudget()
-                                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Estimates, enWorkFlowActions.Rejected,
+                                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Estimates, enWorkFlowAction.Reject,
                                                          Session("gs_UserID"), ViewState("EmpID"), "",
                                                          arrWorkFlowTypeList(J), Nothing, Nothing, "", -1)
                                     If ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(sEmailList, ViewState("EmpID")) = True Then
