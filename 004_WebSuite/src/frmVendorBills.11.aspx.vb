@@ -352,7 +352,7 @@ Partial Public Class frmVendorBills
                     'Delete approvals
                     gf_DeleteFromWorkFlow(ls_VendorBillGuidID_AsString, True, Nothing, 11)
 
-                    gp_ChangeIDHistoryAddRecord(ChngIDEntityType.VendorBill, "VendorBill", ls_VendorBillGuidID_AsString, ls_VendorBillGuidID_AsString, Session("gs_UserID").ToString)
+                    gp_ChangeIDHistoryAddRecord(1, "VendorBill", ls_VendorBillGuidID_AsString, ls_VendorBillGuidID_AsString, Session("gs_UserID").ToString)
                 End If
             Else
                 If chk_DeleteTEndEXP_OnVendorBillDelelete.Checked = True Then
@@ -412,13 +412,13 @@ Partial Public Class frmVendorBills
                     'Delete approvals
                     gf_DeleteFromWorkFlow(ls_VendorBillGuidID_AsString, True, Nothing, 11)
 
-                    gp_ChangeIDHistoryAddRecord(ChngIDEntityType.VendorBill, "VendorBill", ls_VendorBillGuidID_AsString, ls_VendorBillGuidID_AsString, Session("gs_UserID").ToString)
+                    gp_ChangeIDHistoryAddRecord(1, "VendorBill", ls_VendorBillGuidID_AsString, ls_VendorBillGuidID_AsString, Session("gs_UserID").ToString)
                 End If
             End If
 
             ' The deleted ID is recorded even when no row was removed.
             ViewState("VBNumberDeletd") = ls_VendorBillGuidID_AsString
-            gf_GetLinkFilesCount(tabLinkFileType.VendorBill, ls_VendorBillGuidID_AsString, li_FileCount)
+            gf_GetLinkFilesCount(FileAttachmentEntryType.VendorBill, ls_VendorBillGuidID_AsString, li_FileCount)
             If li_FileCount > 0 Then
                 BQJavaScriptGlobalLib.Confirm("There are one or more files linked." & "\n" & "The links to the file(s) will be removed. ", "hid_f")
             End If
@@ -559,7 +559,7 @@ Partial Public Class frmVendorBills
                     gp_InsertVBIntoAPTables(Session("ls_GridVBGuid"), PayeeType.VENDOR)
                 End If
 
-                gp_ChangeIDHistoryAddRecord(ChngIDEntityType.VendorBill, ls_LogTable, Session("ls_GridGuid").ToString, Session("ls_GridGuid").ToString, Session("gs_UserID").ToString)
+                gp_ChangeIDHistoryAddRecord(1, ls_LogTable, Session("ls_GridGuid").ToString, Session("ls_GridGuid").ToString, Session("gs_UserID").ToString)
 
                 Dim li_Vb As String = Session("ls_GridVBGuid")
                 fp_fillGridVendorBillItems(li_Vb, gridVendorBillsItems.CurrentPageIndex)

@@ -259,7 +259,7 @@ Partial Class frmVendorBills
         Dim vsString As String = ViewState("VendorBillGuidID_AsString").ToString()
         Dim asString As String
         asString = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" + vsString
-        asString = asString + "&Type=" + CStr(TypeOfWorkID.FromVendorBills) & "'"
+        asString = asString + "&Type=" + CStr(FileAttachmentEntryType.VendorBill) & "'"
         ' The window opens only for a bill that has an ID.
         If Not vsString = "" Then
             ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "MyWin", asString & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
@@ -286,8 +286,8 @@ Partial Class frmVendorBills
             ' Any AP detail row for this bill that is not type 6, a voucher check header or a
             ' professional invoice counts as a payment.
             ls_Criteria = "SELECT COUNT(*) FROM APTransactionDetails WHERE  TransactionType<>6  AND  "
-            ls_Criteria = ls_Criteria & "TransactionType<>" & CStr(TransactionTypes.TYPE_35_VoucherCheckHeader) & "  AND   "
-            ls_Criteria = ls_Criteria & "TransactionType<>" & CStr(TransactionTypes.TYPE_20_VendProfInvoice) & "  AND VendorBillID = "
+            ls_Criteria = ls_Criteria & "TransactionType<>" & CStr(TransactionType.PurchaseTax) & "  AND   "
+            ls_Criteria = ls_Criteria & "TransactionType<>" & CStr(TransactionType.JRNL_PARENT_ENTRY) & "  AND VendorBillID = "
 
             ' The GUID literal differs by provider: SQL takes a quoted '{...}' value, and other
             ' providers use the ODBC {guid {...}} escape.

@@ -103,7 +103,7 @@ Partial Public Class frmVendorBills
             Else
                 ls_Sql = "SELECT * FROM TimeEntry WHERE 1 = 2 ;"
             End If
-            lda_adapter = New OleDbDataAdapter(ls_Sql, Session("cnGlobal"))
+            lda_adapter = New OleDbDataAdapter(ls_Sql, CType(Session("cnGlobal"), OleDbConnection))
 
             lt_Table = New DataTable
 

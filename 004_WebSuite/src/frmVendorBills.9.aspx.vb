@@ -448,7 +448,7 @@ Partial Public Class frmVendorBills
             Else
                 'insert new time sheet into EL
 
-                Dim oleDBDataAdapExpLog As New OleDbDataAdapter(ls_sql, Session("cnGlobal"))
+                Dim oleDBDataAdapExpLog As New OleDbDataAdapter(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
                 Dim oleDBDSExpLog As New DataTable
                 Dim oleDBDSExpLogBackup As New DataTable
                 Dim oleDBCMDBExpLog As New OleDbCommandBuilder(oleDBDataAdapExpLog)
