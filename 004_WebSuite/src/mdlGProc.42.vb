@@ -1,0 +1,18 @@
+Imports Microsoft.VisualBasic
+Imports System.Data.OleDb
+Imports System
+Imports System.Data
+Imports System.Web
+Imports System.Web.UI.WebControls
+
+' Members that the pages call and that no copy of mdlGProc holds, written from their callers
+' (EmployeeClone, Employee_Employee, Employee_EmployeeView, Home, InvReview, ...).
+Partial Public Module mdlGProc
+
+    ' Module IDs of SecurityTable rows: the header row (ModuleID 0) holds the encrypted
+    ' employee ID and password before its first "|".
+    Enum enumSecurityModules
+        Header = 0
+    End Enum
+
+End Module
