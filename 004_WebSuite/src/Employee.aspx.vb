@@ -118,7 +118,7 @@ Partial Class Employee_Employee
             End If
 
             'Display alert message
-            gp_MessageAlert(Alert.Employee, Page, False)
+            gp_MessageAlert(5, Page, False)
 
         End If
         'Enable/Disable Add New
@@ -829,7 +829,7 @@ Partial Class Employee_Employee
             ' The ID history entry depends only on the result of the group-detail delete.
             If iReturn = 0 Then
 
-                gp_ChangeIDHistoryAddRecord(EnumIDHistory.Employee, "Employee", Session("txtEmpID"), Session("txtEmpID"), Session("gs_UserID").ToString())
+                gp_ChangeIDHistoryAddRecord(1, "Employee", Session("txtEmpID"), Session("txtEmpID"), Session("gs_UserID").ToString())
 
                 fp_CopyEmpIDToHashtable(dt)
             End If
