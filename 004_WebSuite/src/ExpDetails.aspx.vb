@@ -570,7 +570,7 @@ Partial Public Class ExpDetails
             Dim l_sSecurity As String
             Dim saSecuritySettings() As String
 
-            l_sSecurity = gf_GetSecuritySettings(mds2.EnumProcess.tmeEntry, UID, CType(Session.Item("cnGlobal"), OleDbConnection), True, False)
+            l_sSecurity = gf_GetSecuritySettings(SecurityModuleID.TimeEntry, UID, CType(Session.Item("cnGlobal"), OleDbConnection), True, False)
 
             ' The settings come back as one "|"-separated string. Field 16 controls memo editing
             ' and field 1 controls updates, and both are read only when more than 16 fields are
