@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Base of the WebSuite pages. It holds what the pages call on MyBase beyond System.Web.UI.Page.
 ''' </summary>
-Public Class BasePage
+Partial Public Class BasePage
     Inherits System.Web.UI.Page
 
     ''' <summary>
