@@ -132,7 +132,7 @@ Partial Public Class Billing_InvoiceDetails
                 Dim strSql As String = "SELECT DISTINCT TransactionTable.ProjectID AS ID, Project.ProjectName AS NAME "
                 strSql = strSql & " FROM TransactionTable INNER JOIN Project ON TransactionTable.ProjectID = Project.ProjectID WHERE "
                 strSql = strSql & "TransactionTable.TransactionInvNum  ='" & fp_SqlSafe(lblInvNum.Text.Trim) & "';"
-                lblProject.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSql, , , , True)
+                lblProject.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSql, 0, 0, 0, True)
                 lblProject.DataTextField = "NAME"
                 lblProject.DataValueField = "ID"
                 lblProject.DataBind()

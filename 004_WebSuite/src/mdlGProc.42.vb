@@ -15,4 +15,18 @@ Partial Public Module mdlGProc
         Header = 0
     End Enum
 
+    ' Slots of a module's security string, as the pages read them (FileAttach, LinkedDocuments,
+    ' project center documents): 0 read, 1 update, 2 delete, 3 read other users' entries.
+    Enum SecurityOperation
+        View = 0
+        Modify = 1
+        Delete = 2
+    End Enum
+
+    Enum SecurityUserPermission
+        [ReadOnly] = 0
+        UpdateData = 1
+        EntryPermissions = 3
+    End Enum
+
 End Module
