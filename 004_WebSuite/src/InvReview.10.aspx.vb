@@ -126,9 +126,9 @@ Partial Public Class InvReview
                 ls_ProjectInvoiceFileForPrint = System.IO.Path.GetFileNameWithoutExtension(ls_FileName)
             End If
             If userEnteredInvoiceTemaplte <> "" Then
-                gp_PrintReportNET(PRorPV, userEnteredInvoiceTemaplte, ls_PartSelectionFormula, li_Index, ls_ParamNames, ls_ParamVals)
+                gp_PrintReportNET(PRorPV, userEnteredInvoiceTemaplte, ls_PartSelectionFormula, li_Index, ls_ParamNames, ls_ParamVals, "", True)
             Else
-                gp_PrintReportNET(PRorPV, ls_FileName, ls_PartSelectionFormula, li_Index, ls_ParamNames, ls_ParamVals)
+                gp_PrintReportNET(PRorPV, ls_FileName, ls_PartSelectionFormula, li_Index, ls_ParamNames, ls_ParamVals, "", True)
             End If
         Catch ex As Exception
             gp_ExceptionHandler(ex)

@@ -416,7 +416,7 @@ Partial Public Class InvReview
     Next liSubSecIndex
     'Get the Security String on this User
     If Session("gb_SecurityOn") = True Then
-      lstrSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.IR, UID, Session("cnGlobal"), True, False)
+      lstrSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.InvoiceReview, UID, Session("cnGlobal"), True, False)
       ' One Replace pass cannot fill every empty slot, because matches do not overlap: "|||"
       ' becomes "|1||" after the first pass and "|1|1|" after the second. Each empty slot ends up
       ' as "1", meaning allowed.
@@ -523,7 +523,7 @@ Partial Public Class InvReview
         Me.ViewState("AllowEditNetBillAmountOnLateFee_IR") = False
       End If
       'Check BillingReg for Security Level
-      lstrSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.BillingReg, UID, Session("cnGlobal"), True, False)
+      lstrSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.BillingFunction, UID, Session("cnGlobal"), True, False)
       lstrSecuritySettings = lstrSecuritySettings.Replace("||", "|1|").ToString.Replace("||", "|1|").Replace("||", "|1|")
       If Left(lstrSecuritySettings, 1) = "|" Then lstrSecuritySettings = Mid(lstrSecuritySettings, 2, lstrSecuritySettings.Length - 2)
       liSubSecIndex = 0

@@ -177,4 +177,28 @@ Partial Public Class InvReview
     ''' </summary>
     Public Sub New()
     End Sub
+    ''' <summary>
+    ''' Rebuilds the type-ahead lists of the filter boxes (project managers, project groups,
+    ''' projects, clients, client groups) under the filter setting now checked, stored in Session
+    ''' like the invoice list beside them, and the invoice list itself.
+    ''' </summary>
+    Private Sub fp_FloodDropDownCombos()
+        For Each ls_Name As String In New String() {"PM", "PG", "Project", "Client", "CG"}
+            Session("InvReview" & ls_Name & "TableAJAX") = ff_GetDropDownDataTable(ls_Name)
+        Next
+        fp_FillInvoiceCombos(chkDraftInv.Checked)
+    End Sub
+
+    ''' <summary>
+    ''' Counts the recurring schedules (RecurringSchedules, the memorized invoices) made from the
+    ''' invoice's transaction; the memorize link asks to confirm when there are any.
+    ''' </summary>
+    Private Function fp_CheckScheduledMemorizedInvoices(ByVal pTransactionID As String) As Integer
+        Dim lo_ID As Guid
+        If Not Guid.TryParse(pTransactionID & "", lo_ID) Then Return 0
+        Using lo_Cmd As New OleDbCommand("SELECT COUNT(*) FROM RecurringSchedules WHERE TransactionID = ?", CType(Session("cnGlobal"), OleDbConnection))
+            lo_Cmd.Parameters.AddWithValue("TransactionID", lo_ID)
+            Return CInt(lo_Cmd.ExecuteScalar())
+        End Using
+    End Function
 End Class
