@@ -160,7 +160,7 @@ Partial Public Class Employee_EmployeeView
                         End If
                         ls_SELECT = "SELECT ModuleID, Settings FROM EmpSecurityTemplate WHERE SettingName='" & Replace(ddEmpSecurity.Text, "'", "''") & "';"
 
-                        adp_GData = New OleDbDataAdapter(ls_SELECT, Session("cnGlobal"))
+                        adp_GData = New OleDbDataAdapter(ls_SELECT, CType(Session("cnGlobal"), OleDbConnection))
                         adp_GData.Fill(dt)
                         For ll_rows = 0 To dt.Rows.Count - 1
                             If CShort(dt.Rows(ll_rows).Item(0)) = 0 Then
@@ -356,7 +356,7 @@ Partial Public Class Employee_EmployeeView
         End Try
     End Sub
     '
-    Protected Sub lnkAssign_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkAssign_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkAssign.Click
         PanelToShow.Text = 0
         Session("ViewBYAssign") = Session("gs_Employee_CusLabels_0")
     End Sub
@@ -409,7 +409,7 @@ Partial Public Class Employee_EmployeeView
     '
     ' Click Event of Attach link button for filing Image 
     '
-    Protected Sub lnkAttachFiles_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkAttachFiles_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkAttachFiles.Click
         Dim lstrEncryptedEmployeeID As String
         Dim lstrScript As String
         lstrEncryptedEmployeeID = txtEmpID.Text
@@ -417,7 +417,7 @@ Partial Public Class Employee_EmployeeView
         ' The ID is escaped because it goes into a query string. No window opens when the ID
         ' box is empty.
         lstrScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & System.Uri.EscapeDataString(lstrEncryptedEmployeeID)
-        lstrScript = lstrScript & "&Type=" & CInt(BQDocumentEntryType.BQDocEntryType_Employee) & "'"
+        lstrScript = lstrScript & "&Type=" & CInt(FileAttachmentEntryType.Employee) & "'"
         If lstrEncryptedEmployeeID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "MyWin", lstrScript & ",'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus()</script>")
         End If
@@ -429,7 +429,7 @@ Partial Public Class Employee_EmployeeView
         gp_OpenFilterWindow("Employee", Me.Page, "txtMangr")
 
     End Sub
-    Protected Sub lnkPrevious_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrevious_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkPrevious.Click
         'This click event enabling or disabling the next or previous link button
 
         lnkNext.Enabled = True
@@ -470,7 +470,7 @@ Partial Public Class Employee_EmployeeView
         End Try
 
     End Sub
-    Protected Sub lnkNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub lnkNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNext.Click
 
         lnkPrevious.Enabled = True
         'Increasing the ViewState by 1, so that we get the value of next record
@@ -570,7 +570,7 @@ Partial Public Class Employee_EmployeeView
     ''
     ' redirect to view tasks in view tasks page
     '
-    Protected Sub lnkViewTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkViewTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkViewTasks.Click
         fp_RedirecttoToDo()
     End Sub
     Private Sub fp_RedirecttoToDo()
@@ -584,7 +584,7 @@ Partial Public Class Employee_EmployeeView
 
     End Sub
     '
-    Protected Sub lnkTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkTasks.Click
         ' This handler only warns when access is denied. It does nothing else.
         If gf_GetSingleSecuritySetting(SecurityModuleID.ToDoTasks, 1) = False Then
             Alert.Show("You need a higher level of permissions to access this feature.", "", False, "", Me.Page.Title)

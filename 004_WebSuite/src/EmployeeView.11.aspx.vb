@@ -72,35 +72,35 @@ Partial Class Employee_EmployeeView
         gp_PrintReportWithFilters(rptName, sel, Nothing, Nothing)
     End Sub
 
-    Private Sub lnkPrintEmpDetailList_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpDetailList_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpDetailList.Click
         fp_PrintReport("\Employee\Employee Master File(detail).rpt")
     End Sub
 
-    Private Sub lnkPrintEmpPerformance_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpPerformance_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpPerformance.Click
         fp_PrintReport("\Employee\Employee Performance Tab.rpt")
     End Sub
 
-    Private Sub lnkPrintEmpTCardSumm_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpTCardSumm_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpTCardSumm.Click
         fp_PrintReport("\Employee\Employee Time Card Summary.rpt")
     End Sub
 
-    Private Sub lnkPrintEmpVacHolCmp_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpVacHolCmp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpVacHolCmp.Click
         fp_PrintReport("\Employee\Employee Vac Sick Holiday(Comparison).rpt")
     End Sub
 
-    Private Sub lnkPrintEmpGrps_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpGrps_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpGrps.Click
         fp_PrintReport("\Employee\Employee Master File By Groups.rpt")
     End Sub
 
-    Private Sub lnkPrintEmpDailTCard_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpDailTCard_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpDailTCard.Click
         fp_PrintReport("\Employee\Employee Time Card(daily).rpt")
     End Sub
 
-    Private Sub lnkPrintEmpMonTCard_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkPrintEmpMonTCard_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPrintEmpMonTCard.Click
         fp_PrintReport("\Employee\Employee Time Card(Monthly).rpt")
     End Sub
 
-    Private Sub chkFilters_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub chkFilters_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkFilters.CheckedChanged
         ' Stored per user under FILTER_SWITCH_EMP before the list is refilled, so the choice
         ' persists for that user.
         gf_WriteSettings(Session("cnGlobal"), "FILTER_SWITCH_EMP", chkFilters.Checked.ToString, True, Session("gs_UserID").ToString)

@@ -98,7 +98,7 @@ Partial Public Class Employee_EmployeeView
     ''' This setup runs in Init so the custom-field object exists before any Load-stage code touches
     ''' it. IsPostBack is already set at this point in the page life cycle.
     ''' </summary>
-    Protected Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Init
         ' This count must match the number of boxes in the array below: five fields, five boxes.
         ' Adding or removing a field means changing both.
         gi_CustomCount = 5

@@ -11,7 +11,7 @@ Partial Public Class Employee_EmployeeView
 
 #End Region
 
-    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' ViewState("EmpOPMode") holds the mode saved at the end of the last request. Copying it
         ' back before the timeout handler runs lets an Edit or new-record session resume after the
         ' session was lost.
@@ -147,7 +147,7 @@ Partial Public Class Employee_EmployeeView
             Dim strAttachCnt, strEmpTaskCnt As String
             ' The tooltips show counts for the ID now in the box, so they must be read after the
             ' record or the blank record is loaded.
-            strAttachCnt = gf_GetLinkFilesCount(ModuleEnum.Employee, txtEmpID.Text.Trim, 0)
+            strAttachCnt = gf_GetLinkFilesCount(FileAttachmentEntryType.Employee, txtEmpID.Text.Trim, 0)
             lnkAttachFiles.ToolTip = strAttachCnt
 
             strEmpTaskCnt = gf_GetTodoListsCount(0, txtEmpID.Text.Trim, 0)
@@ -221,7 +221,7 @@ Partial Public Class Employee_EmployeeView
 
     Private Sub fp_GetCount_Attachments()
         Dim strAttachCnt, strEmpTaskCnt As String
-        strAttachCnt = gf_GetLinkFilesCount(ModuleEnum.Employee, txtEmpID.Text.Trim, 0)
+        strAttachCnt = gf_GetLinkFilesCount(FileAttachmentEntryType.Employee, txtEmpID.Text.Trim, 0)
         lnkAttachFiles.ToolTip = strAttachCnt
 
         strEmpTaskCnt = gf_GetTodoListsCount(0, txtEmpID.Text.Trim, 0)

@@ -82,7 +82,7 @@ Partial Public Class Employee_EmployeeView
             Exit Function
         ElseIf txtMangr.Text <> String.Empty Then
             If gf_IsEmployeeExists(txtMangr.Text.Trim()) = False Then
-                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("gs_Employee_CusLabels_0") & "','The manager you have entered does not exist in the database.' ); </script>")
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("gs_Employee_CusLabels_0") & "','The manager you have entered does not exist in the database.' ); </script>")
                 Exit Function
             End If
         End If
@@ -113,7 +113,7 @@ Partial Public Class Employee_EmployeeView
             ' this single-table SELECT.
             ls_Select = "SELECT Employee.* FROM Employee WHERE 1 = 2 ;"
 
-            da_EmpInfo = New OleDbDataAdapter(ls_Select, Session("cnGlobal"))
+            da_EmpInfo = New OleDbDataAdapter(ls_Select, CType(Session("cnGlobal"), OleDbConnection))
 
             dt_EmpInfo = New DataTable
             ' The builder must be attached before Update runs, since da_EmpInfo has no

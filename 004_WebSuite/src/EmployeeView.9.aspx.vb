@@ -60,7 +60,7 @@ Partial Public Class Employee_EmployeeView
         '''''''''''''''''''''''''''''''''''''
         If Not txtMangr.Text = String.Empty Then
             If Not gf_IsEmployeeExists(txtMangr.Text.Trim) Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), _
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), _
                 "Alert Message", "<script language=Javascript> " & "BRINOMEXShowModalAlert('" & Session.Item("gs_Employee_CusLabels_0") & "','The manager you have entered does not exist in the database.' ); " & "</script>")
                 Exit Sub
             End If

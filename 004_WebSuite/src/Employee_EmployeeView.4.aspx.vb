@@ -8,7 +8,7 @@ Partial Public Class Employee_EmployeeView
 
 #Region "Control Events"
 
-    Public Sub lnkClose_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub lnkClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkClose.Click
 
 
         Session("ViewBYAssign") = ""
@@ -175,7 +175,7 @@ Partial Public Class Employee_EmployeeView
         Session.Remove("gs_Employee_CusLabels_12")
 
     End Sub
-    Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNew.Click
         PanelToShow.Text = 1
         fp_ClickNew()
         fp_HideShowControls()
@@ -309,7 +309,7 @@ Partial Public Class Employee_EmployeeView
 
     End Sub
 
-    Protected Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
         ' The save is skipped only when both hidden fields hold exactly these lowercase strings.
         If Me.hdnConfirmStatus.Value = "false" And Me.hdnFSDirectMulti.Value = "true" Then
             Exit Sub
@@ -371,7 +371,7 @@ Partial Public Class Employee_EmployeeView
         txtEmpID.BackColor = Color.LightGray
 
     End Sub
-    Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         If chkFilters.Checked = True Then
             ' The filter flag travels in the list request, so it is rebuilt on every render from
             ' the checkbox state.

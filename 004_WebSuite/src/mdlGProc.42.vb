@@ -29,4 +29,28 @@ Partial Public Module mdlGProc
         EntryPermissions = 3
     End Enum
 
+    ' Slots of the Security module's string that EmployeeView checks before the security profile
+    ' may change (1 update, 3 add new, as in ModuleFuncParameter).
+    Enum SecurityMode
+        Update = 1
+        Insert = 3
+    End Enum
+
+    ' Read and update slots of a module's security string (Employee_EmployeeView's fee schedule
+    ' check).
+    Enum SecurityRowID
+        rowRead = 0
+        rowUpdate = 1
+    End Enum
+
+    ' EntryType of the to-do pages (Tasks.aspx, TasksNew.aspx): 0 employee, 1 vendor, 2 client,
+    ' 3 project, as their callers pass them.
+    Enum ToDoTasks_EntryPoint
+        Team = 0
+    End Enum
+
+    Enum EnumTaskVoucherType
+        Employee = 0
+    End Enum
+
 End Module
