@@ -827,7 +827,7 @@ Public Class Home
                     For liCounter = 0 To 13
                         lbytAccessType(lbytPosition) = "1"
                     Next liCounter
-                    lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.EmployeeReminder, Session("gs_UserID"), Session("cnGlobal"), True, False)
+                    lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.Employee, Session("gs_UserID"), Session("cnGlobal"), True, False)
                     lsSecuritySettings = lsSecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
                     If Left(lsSecuritySettings, 1) = "|" Then lsSecuritySettings = Mid(lsSecuritySettings, 2, lsSecuritySettings.Length - 2)
 
@@ -852,7 +852,7 @@ Public Class Home
                         lbytAccessType(liCounter) = "1"
 
                     Next liCounter
-                    lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.VendorReminder, Session("gs_UserID"), Session("cnGlobal"), True, False)
+                    lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.Vendor, Session("gs_UserID"), Session("cnGlobal"), True, False)
                     lsSecuritySettings = lsSecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
                     If Left(lsSecuritySettings, 1) = "|" Then lsSecuritySettings = Mid(lsSecuritySettings, 2, lsSecuritySettings.Length - 2)
                     Try
@@ -893,7 +893,7 @@ Public Class Home
             For liCounter = 0 To 3
                 lbytAccessType(liCounter) = "1"
             Next liCounter
-            lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.Messaging, Session("gs_UserID"), Session("cnGlobal"), True, False)
+            lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.Message, Session("gs_UserID"), Session("cnGlobal"), True, False)
             lsSecuritySettings = lsSecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
             For liCounter = 0 To Len(Trim(lsSecuritySettings)) - 1 Step 2
@@ -926,7 +926,7 @@ Public Class Home
         Next liCounter
         'Get securities and read each into the access array.
         If Session("gb_SecurityOn") = True Then
-            lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.Invoice, UID, Session("cnGlobal"), True, False)
+            lsSecuritySettings = gf_GetSecuritySettings(SecurityModuleID.InvoiceReview, UID, Session("cnGlobal"), True, False)
             lsSecuritySettings = lsSecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
             If Left(lsSecuritySettings, 1) = "|" Then lsSecuritySettings = Mid(lsSecuritySettings, 2, lsSecuritySettings.Length - 2)
             For liCounter As Short = 0 To Len(Trim(lsSecuritySettings)) - 1 Step 2
@@ -1551,10 +1551,10 @@ Public Class Home
         lsVariableSQL = lsVariableSQL & " (SELECT DISTINCT WorkFlow.LinkedRecordID,WorkFlow.WorkFlowAction"
         lsVariableSQL = lsVariableSQL & " FROM WorkFlow      INNER JOIN"
         lsVariableSQL = lsVariableSQL & " (SELECT WorkFlow.LinkedRecordID, WorkFlow.WorkFlowType, Max(WorkFlow.LastUpdated) AS MaxOfLastUpdated"
-        lsVariableSQL = lsVariableSQL & "  FROM WorkFlow  WHERE (WorkFlow.EntryType = " & TimeLockEntryIDs.Budget & ") GROUP BY WorkFlow.LinkedRecordID, WorkFlow.WorkFlowType) LastWFItems "
+        lsVariableSQL = lsVariableSQL & "  FROM WorkFlow  WHERE (WorkFlow.EntryType = " & enTables.Budget & ") GROUP BY WorkFlow.LinkedRecordID, WorkFlow.WorkFlowType) LastWFItems "
         lsVariableSQL = lsVariableSQL & " ON (WorkFlow.LinkedRecordID = LastWFItems.LinkedRecordID"
         lsVariableSQL = lsVariableSQL & " AND WorkFlow.WorkFlowType = LastWFItems.WorkFlowType AND WorkFlow.LastUpdated = LastWFItems.MaxofLastUpdated)"
-        lsVariableSQL = lsVariableSQL & "  WHERE (WorkFlow.EntryType = " & TimeLockEntryIDs.Budget & ")  AND (WorkFlow.WorkFlowAction=1  OR WorkFlow.WorkFlowAction=3)"
+        lsVariableSQL = lsVariableSQL & "  WHERE (WorkFlow.EntryType = " & enTables.Budget & ")  AND (WorkFlow.WorkFlowAction=1  OR WorkFlow.WorkFlowAction=3)"
         If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL = lsVariableSQL & " AND (WorkFlow.SentTo='" & Session("gs_UserID").ToString & "')"
         End If
@@ -1622,10 +1622,10 @@ Public Class Home
         lsVariableSQL = lsVariableSQL & " (SELECT DISTINCT WorkFlow.LinkedRecordID,WorkFlow.WorkFlowAction"
         lsVariableSQL = lsVariableSQL & " FROM WorkFlow      INNER JOIN"
         lsVariableSQL = lsVariableSQL & " (SELECT WorkFlow.LinkedRecordID, WorkFlow.WorkFlowType, Max(WorkFlow.LastUpdated) AS MaxOfLastUpdated"
-        lsVariableSQL = lsVariableSQL & "  FROM WorkFlow  WHERE (WorkFlow.EntryType = " & TimeLockEntryIDs.Estimate & ") GROUP BY WorkFlow.LinkedRecordID, WorkFlow.WorkFlowType) LastWFItems "
+        lsVariableSQL = lsVariableSQL & "  FROM WorkFlow  WHERE (WorkFlow.EntryType = " & enTables.Estimates & ") GROUP BY WorkFlow.LinkedRecordID, WorkFlow.WorkFlowType) LastWFItems "
         lsVariableSQL = lsVariableSQL & " ON (WorkFlow.LinkedRecordID = LastWFItems.LinkedRecordID"
         lsVariableSQL = lsVariableSQL & " AND WorkFlow.WorkFlowType = LastWFItems.WorkFlowType AND WorkFlow.LastUpdated = LastWFItems.MaxofLastUpdated)"
-        lsVariableSQL = lsVariableSQL & "  WHERE (WorkFlow.EntryType = " & TimeLockEntryIDs.Estimate & ")  AND (WorkFlow.WorkFlowAction=1  OR WorkFlow.WorkFlowAction=3)"
+        lsVariableSQL = lsVariableSQL & "  WHERE (WorkFlow.EntryType = " & enTables.Estimates & ")  AND (WorkFlow.WorkFlowAction=1  OR WorkFlow.WorkFlowAction=3)"
         If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL = lsVariableSQL & " AND (WorkFlow.SentTo='" & Session("gs_UserID").ToString & "')"
         End If

@@ -53,4 +53,37 @@ Partial Public Module mdlGProc
         Employee = 0
     End Enum
 
+    ' Slots of the security strings that the home page reads, as the module's own pages read
+    ' them. The home page indexes its arrays with these less 1; the project slot goes to
+    ' gf_GetSingleSecuritySetting as it is (bit 14 lets a user see projects outside their employee
+    ' control, as mdlGProc's time submit list reads it). The employee and vendor modules' 11th
+    ' slot allows reminders (EmployeeView, VendorEdit); messages read, send, delete as MessageList;
+    ' the invoice review's 12th skips employee control (InvReview); reminders read 1st, delete 3rd.
+    Enum ProjectModuleIDs
+        MiscExpensesEmployeeControl = 14
+    End Enum
+
+    Enum ReminderModuleIDs
+        Reminder_Read = 1
+        Reminder_Delete = 3
+    End Enum
+
+    Enum EmployeeReminderModuleIDs
+        Employee_Reminder_DeleteAlert = 11
+    End Enum
+
+    Enum VendorReminderModuleIDs
+        Vendor_Reminder_Delete = 11
+    End Enum
+
+    Enum MessageModuleIDs
+        Message_Read = 1
+        Message_Send = 2
+        Message_Delete = 3
+    End Enum
+
+    Enum InvoiceModuleIDs
+        IR_SkipEmployeeMgrAccess = 12
+    End Enum
+
 End Module
