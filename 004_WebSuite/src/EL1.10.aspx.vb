@@ -202,7 +202,7 @@ Partial Public Class EL1
     End Sub
 
     Private Sub Page_LoadComplete(ByVal sender As Object, ByVal e As System.EventArgs)
-        fp_ValidateEntry()
+        ff_CheckELRequiredFields()
     End Sub
 
 #End Region

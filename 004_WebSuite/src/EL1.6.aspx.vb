@@ -128,7 +128,7 @@ Partial Public Class EL1
 
         '*** Check date format
         mNewDate = gf_ConvertDateToString(CDate(txtNewDate.Text).Day, CDate(txtNewDate.Text).Month, CDate(txtNewDate.Text).Year)
-        mDateDiff = DateDiff(DateInterval.Day, CDate(mNewDate), Now.ToShortDateString())
+        mDateDiff = DateDiff(DateInterval.Day, CDate(mNewDate), CDate(Now.ToShortDateString()))
 
         ' *** Validate expense date
         ' *** Compare ExpenseLog date with Expense Older and GreaterThan date

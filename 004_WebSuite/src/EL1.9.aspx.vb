@@ -150,7 +150,7 @@ Partial Public Class EL1
         ' reported as skipped.
         sSQLSelect += Session("EL_Where")
 
-        dadContacts = New OleDbDataAdapter(sSQLSelect, Session("cnGlobal"))
+        dadContacts = New OleDbDataAdapter(sSQLSelect, CType(Session("cnGlobal"), OleDbConnection))
         ' The command builder generates the UPDATE used below. It needs the select to return a
         ' key column, here ELID.
         dacmbBuilder = New OleDbCommandBuilder(dadContacts)

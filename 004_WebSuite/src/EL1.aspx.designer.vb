@@ -153,4 +153,8 @@ Partial Public Class EL1
     '''</remarks>
     Protected WithEvents chkApproved As Global.System.Web.UI.WebControls.CheckBox
 
+    Protected WithEvents hdnFromHome As Global.System.Web.UI.WebControls.HiddenField
+
+    Protected WithEvents lnkHelp As Global.System.Web.UI.WebControls.LinkButton
+
 End Class

@@ -90,4 +90,17 @@ Partial Public Class EL1
 
 #End Region
 
+    ''' <summary>
+    ''' The custom fields of the expense log (built in Page_Init, rendered in PreRender).
+    ''' </summary>
+    Private objCustomUIExpenseLog As clsCustomFields
+
+    ''' <summary>
+    ''' Puts the classifications of expense entries in Session("Classification") for the
+    ''' classification box's list, as TimeEntryBatchChange does for time entries.
+    ''' </summary>
+    Private Sub fp_PopulateClassification()
+        Session("Classification") = gf_GetClassificationTE_EL("EL")
+    End Sub
+
 End Class
