@@ -2,7 +2,7 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Data.OleDb
-Partial Class Employee_Employee
+Partial Public Class Employee_Employee
     Inherits System.Web.UI.Page
 
     Dim dt As New DataTable

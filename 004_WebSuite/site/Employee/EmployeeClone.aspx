@@ -1,0 +1,21 @@
+<%@ Page Inherits="WebSuite.EmployeeClone" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Clone</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtEmpClone" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtCloneID" runat="server" />
+    <asp:Image ID="imgList" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+  </form>
+</body>
+</html>

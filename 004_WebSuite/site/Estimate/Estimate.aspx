@@ -1,0 +1,157 @@
+<%@ Page Inherits="WebSuite.Estimate" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Estimate</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <div id="toolbar" runat="server"></div>
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrintEst" runat="server" Text="PrintEst" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkDeleteEstimate" runat="server" Text="DeleteEstimate" />
+    <asp:LinkButton ID="lnkInvoice" runat="server" Text="Invoice" />
+    <asp:LinkButton ID="lnkAssign" runat="server" Text="Assign" />
+    <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
+    <asp:LinkButton ID="lnkCreatebudget" runat="server" Text="Createbudget" />
+    <asp:LinkButton ID="lnkWorkflow" runat="server" Text="Workflow" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblEstimateID" runat="server" />
+    <asp:DropDownList ID="ddEstimateId" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:TextBox ID="txEstimateDesc" runat="server" />
+    <asp:Label ID="Label8" runat="server" />
+    <asp:TextBox ID="txtcreatedby" runat="server" />
+    <asp:Image ID="lstEmp" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:DropDownList ID="ddStatus" runat="server" />
+    <asp:CheckBox ID="chkApprove" runat="server" />
+    <asp:LinkButton ID="lnkbtnshowbudget" runat="server" Text="btnshowbudget" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:CustomValidator ID="CVMiscAmt" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtLabTotal" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtExpTotal" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:TextBox ID="txtMiscAmt" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="txtTotal" runat="server" />
+    <asp:Panel ID="Paneltab" runat="server" />
+    <asp:Panel ID="Panel3" runat="server" />
+    <asp:LinkButton ID="lnkservices" runat="server" Text="services" />
+    <asp:Panel ID="Panel4" runat="server" />
+    <asp:LinkButton ID="lnkExpenses" runat="server" Text="Expenses" />
+    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+      </Columns>
+    </asp:DataGrid>
+    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlEditTB" runat="server" />
+    <asp:LinkButton ID="lnkHelpEditTB" runat="server" Text="HelpEditTB" />
+    <asp:LinkButton ID="lnkPrintEditTB" runat="server" Text="PrintEditTB" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkAddNewExpenseEditTB" runat="server" Text="AddNewExpenseEditTB" />
+    <asp:LinkButton ID="lnkAddNewActivityEditTB" runat="server" Text="AddNewActivityEditTB" />
+    <asp:LinkButton ID="lnkReturnEditTB" runat="server" Text="ReturnEditTB" />
+    <asp:Panel ID="pnlEditPanel" runat="server" />
+    <asp:Label ID="Label25" runat="server" />
+    <asp:Label ID="lblAC" runat="server" />
+    <asp:Label ID="lblEC" runat="server" />
+    <asp:TextBox ID="txtExp" runat="server" />
+    <asp:Image ID="lstexp" runat="server" />
+    <asp:TextBox ID="txtact" runat="server" />
+    <asp:Image ID="lstact" runat="server" />
+    <asp:Label ID="lblActivityGrp" runat="server" />
+    <asp:DropDownList ID="ddAGID" runat="server" />
+    <asp:Label ID="lblExpGrp" runat="server" />
+    <asp:DropDownList ID="ddXGID" runat="server" />
+    <asp:Label ID="lblUnit" runat="server" />
+    <asp:TextBox ID="txtUnit" runat="server" />
+    <asp:Label ID="lblHrs" runat="server" />
+    <asp:TextBox ID="txtHrs" runat="server" />
+    <asp:Label ID="lblTax1" runat="server" />
+    <asp:TextBox ID="txtTax1" runat="server" />
+    <asp:Label ID="Label17" runat="server" />
+    <asp:TextBox ID="txtDesc" runat="server" />
+    <asp:Label ID="lblRate" runat="server" />
+    <asp:TextBox ID="txtRate" runat="server" />
+    <asp:Label ID="lblCost" runat="server" />
+    <asp:TextBox ID="txtCost" runat="server" />
+    <asp:Label ID="lblTax2" runat="server" />
+    <asp:TextBox ID="txtTax2" runat="server" />
+    <asp:Label ID="Label24" runat="server" />
+    <asp:TextBox ID="txtDone" runat="server" />
+    <asp:Label ID="lblTax3" runat="server" />
+    <asp:TextBox ID="txtTax3" runat="server" />
+    <asp:Label ID="lblMU" runat="server" />
+    <asp:TextBox ID="txtMU" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:Panel ID="PanelCustomFields22" runat="server" />
+    <asp:Label ID="Lbl1Other1" runat="server" />
+    <asp:Label ID="Lbl1Other2" runat="server" />
+    <asp:TextBox ID="TxtOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px" />
+    <asp:Label ID="Lbl1Other3" runat="server" />
+    <asp:TextBox ID="TxtOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px" />
+    <asp:Image ID="imgCustom1" runat="server" />
+    <asp:Image ID="imgCustom2" runat="server" />
+    <asp:Image ID="imgCustom3" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <asp:Panel ID="PanelMemo" runat="server" />
+    <asp:TextBox ID="txtEstimateItemMemo" runat="server" />
+    <asp:CustomValidator ID="CVDone" runat="server" />
+    <asp:CustomValidator ID="CVMu" runat="server" />
+    <asp:CustomValidator ID="CVTax3" runat="server" />
+    <asp:CustomValidator ID="CVTax2" runat="server" />
+    <asp:CustomValidator ID="CVTax1" runat="server" />
+    <asp:CustomValidator ID="CVCost" runat="server" />
+    <asp:CustomValidator ID="CVRate" runat="server" />
+    <asp:CustomValidator ID="CVUnit" runat="server" />
+    <asp:CustomValidator ID="CVHrs" runat="server" />
+    <asp:LinkButton ID="lnkExpandMemo" runat="server" Text="ExpandMemo" />
+    <asp:LinkButton ID="lnkShowCustomFields" runat="server" Text="ShowCustomFields" />
+    <asp:HiddenField ID="txtDecPlaces" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <div id="Conformationdiv" runat="server"></div>
+  </form>
+</body>
+</html>

@@ -1,0 +1,95 @@
+<%@ Page Inherits="WebSuite.ExpenseFeeSchedule" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Expense Fee Schedule</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrintEFS" runat="server" Text="PrintEFS" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+    <asp:LinkButton ID="lnkNewScheduleID" runat="server" Text="NewScheduleID" />
+    <asp:LinkButton ID="lnkSaveEFS" runat="server" Text="SaveEFS" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkdelsched" runat="server" Text="delsched" />
+    <asp:LinkButton ID="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
+    <asp:LinkButton ID="lnkExpensFilters" runat="server" Text="ExpensFilters" />
+    <asp:LinkButton ID="LnkAssign" runat="server" Text="LnkAssign" />
+    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:Panel ID="pnlSchedule" runat="server" />
+    <asp:Label ID="lblShID" runat="server" />
+    <asp:DropDownList ID="ddScheduleID" runat="server" />
+    <asp:Label ID="lblDesc" runat="server" />
+    <asp:TextBox ID="txtDescription" runat="server" />
+    <asp:Label ID="lblstatus" runat="server" />
+    <asp:DropDownList ID="ddStatus" runat="server" />
+    <div id="DivMoreFilters" runat="server"></div>
+    <asp:Panel ID="pnlMore" runat="server" />
+    <asp:CheckBox ID="chkEmployee" runat="server" />
+    <asp:TextBox ID="txtEmployee" runat="server" />
+    <asp:Image ID="lnklistEmployee" runat="server" />
+    <asp:CheckBox ID="chkEmployeeGrp" runat="server" />
+    <asp:TextBox ID="txtEmpGrpID" runat="server" />
+    <asp:Image ID="lnklistEmployeeGrpID" runat="server" />
+    <asp:CheckBox ID="chkFExpense" runat="server" />
+    <asp:TextBox ID="txtFExpense" runat="server" />
+    <asp:Image ID="lnklistExpense" runat="server" />
+    <asp:CheckBox ID="chkFExpenseGrp" runat="server" />
+    <asp:TextBox ID="txtFExpenseGrp" runat="server" />
+    <asp:Image ID="lnklistFExpenseGrp" runat="server" />
+    <asp:DataGrid ID="grdExpenseFeeSchedule" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:TextBox ID="txtEmp" runat="server" />
+    <asp:Image ID="imgListEmp" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:DropDownList ID="ddEGID" runat="server" />
+    <asp:Label ID="Label12" runat="server" />
+    <asp:TextBox ID="txtExp" runat="server" />
+    <asp:Image ID="ImgListExpense" runat="server" />
+    <asp:Label ID="Label13" runat="server" />
+    <asp:DropDownList ID="ddXGID" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtMarkup" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtcost" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="txtTax1" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:TextBox ID="txtTax2" runat="server" />
+    <asp:Label ID="Label6" runat="server" />
+    <asp:TextBox ID="txtTax3" runat="server" />
+    <asp:CheckBox ID="chkReimb" runat="server" />
+    <asp:DropDownList ID="cmboClassification" runat="server" />
+    <asp:Label ID="lblClassification" runat="server" />
+    <asp:TextBox ID="txtAddComboItem" runat="server" />
+    <asp:LinkButton ID="lnkShowCombo" runat="server" Text="ShowCombo" />
+    <asp:DropDownList ID="ddPriorityNum" runat="server" />
+    <asp:Label ID="lblPriority" runat="server" />
+    <asp:TextBox ID="TxtFSAssigned" runat="server" />
+    <asp:Label ID="lblWarning" runat="server" />
+    <asp:HiddenField ID="txtDecPlaces" runat="server" />
+    <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,204 @@
+<%@ Page Inherits="WebSuite.EL1" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Expense Log</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:DropDownList ID="cmbPeriod" runat="server" />
+    <asp:TextBox ID="txtDateFromEL" runat="server" />
+    <asp:TextBox ID="txtDateToEL" runat="server" />
+    <asp:Label ID="lblEmpProj" runat="server" />
+    <asp:Label ID="lblEmpProj2" runat="server" />
+    <asp:TextBox ID="txtExpense" runat="server" />
+    <asp:CheckBox ID="chkBillStatus" runat="server" />
+    <asp:CheckBox ID="chkCostIncludesPurchaseTax" runat="server" />
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="WorkFlow" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+    <asp:TextBox ID="txtProjectName" runat="server" />
+    <asp:TextBox ID="txtClass" runat="server" />
+    <asp:TextBox ID="txtClassification" runat="server" />
+    <asp:TextBox ID="txtddMonthPaid" runat="server" />
+    <asp:CheckBox ID="chkPaid" runat="server" />
+    <asp:TextBox ID="TxtCstm1" runat="server" style="position:absolute; top:600px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtCstm2" runat="server" style="position:absolute; top:625px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtCstm3" runat="server" style="position:absolute; top:650px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtCstm4" runat="server" style="position:absolute; top:675px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtCstm5" runat="server" style="position:absolute; top:700px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtCstm6" runat="server" style="position:absolute; top:725px; left:0px; width:150px" />
+    <asp:CheckBox ID="chkSubmit" runat="server" />
+    <asp:CheckBox ID="chkELXtra" runat="server" />
+    <asp:CheckBox ID="chkFlag2" runat="server" />
+    <asp:CheckBox ID="chkFlag3" runat="server" />
+    <asp:Label ID="lblVB" runat="server" />
+    <asp:Image ID="imgVB" runat="server" />
+    <div id="txtMsg" runat="server"></div>
+    <asp:TextBox ID="txtELID" runat="server" />
+    <asp:HiddenField ID="hdnIsLocked" runat="server" />
+    <asp:HiddenField ID="hdnActualMU" runat="server" />
+    <asp:HiddenField ID="hdnActualUnits" runat="server" />
+    <asp:HiddenField ID="hdnActualForeignAmount" runat="server" />
+    <asp:HiddenField ID="hdnActualChargeAmt" runat="server" />
+    <asp:HiddenField ID="hdnActualForeignCost" runat="server" />
+    <asp:HiddenField ID="hdnisBilledSelected" runat="server" />
+    <asp:Label ID="lblClassification" runat="server" />
+    <asp:Label ID="lblExpenseAccount" runat="server" />
+    <asp:Label ID="lblIncomeAcount" runat="server" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:TextBox ID="txtIncomeAccount" runat="server" />
+    <asp:Image ID="lstIncomeAccount" runat="server" />
+    <asp:TextBox ID="txtExpenseAccount" runat="server" />
+    <asp:Image ID="lstExpenseAccount" runat="server" />
+    <asp:Image ID="lstClassification" runat="server" />
+    <asp:Label ID="LblExpnsOthr1" runat="server" />
+    <asp:Label ID="LblExpnsOthr2" runat="server" />
+    <asp:Label ID="LblExpnsOthr3" runat="server" />
+    <asp:Label ID="LblExpnsOthr4" runat="server" />
+    <asp:Label ID="LblExpnsOthr5" runat="server" />
+    <asp:Label ID="LblExpnsOthr6" runat="server" />
+    <asp:HiddenField ID="hdn_gi_ELShowCostAmount" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkMatchByName" runat="server" />
+    <asp:DropDownList ID="cmbViewBy" runat="server" />
+    <asp:TextBox ID="txtEmpProj" runat="server" />
+    <asp:DataGrid ID="gridEL" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+      </Columns>
+    </asp:DataGrid>
+    <asp:TextBox ID="txtEmpProj2" runat="server" />
+    <asp:Label ID="lblForeignAmount" runat="server" />
+    <asp:TextBox ID="txtForeignAmount" runat="server" />
+    <asp:Label ID="lblPurchaseTaxRate" runat="server" />
+    <asp:TextBox ID="txtELPurchaseTaxRate" runat="server" />
+    <asp:Label ID="lblELTax1" runat="server" />
+    <asp:TextBox ID="txtELTax1" runat="server" />
+    <asp:Label ID="lblELTax2" runat="server" />
+    <asp:TextBox ID="txtELTax2" runat="server" />
+    <asp:Label ID="lblELTax3" runat="server" />
+    <asp:TextBox ID="txtELTax3" runat="server" />
+    <asp:CheckBox ID="chkApproved" runat="server" />
+    <asp:HiddenField ID="hdnFromHome" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
+    <asp:LinkButton ID="lnkFind" runat="server" Text="Find" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkReturn" runat="server" Text="Return" />
+    <asp:LinkButton ID="lnkPrintEL1" runat="server" Text="PrintEL1" />
+    <asp:LinkButton ID="lnkPrintEL2" runat="server" Text="PrintEL2" />
+    <asp:LinkButton ID="lnkPrintEL3" runat="server" Text="PrintEL3" />
+    <asp:LinkButton ID="lnkPrintEL4" runat="server" Text="PrintEL4" />
+    <asp:LinkButton ID="lnkPrintEL5" runat="server" Text="PrintEL5" />
+    <asp:CheckBox ID="chkShowTotals" runat="server" />
+    <asp:CheckBox ID="chkShowControlUnits" runat="server" />
+    <asp:Label ID="lblRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:LinkButton ID="lnkClear" runat="server" Text="Clear" />
+    <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
+    <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" />
+    <asp:LinkButton ID="lnkNext" runat="server" Text="Next" />
+    <asp:Panel ID="pnlSelection" runat="server" />
+    <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="LnkEmpProjFilters" />
+    <asp:Label ID="lblViewBy" runat="server" />
+    <asp:Image ID="lstcmbEmp1" runat="server" />
+    <div id="pnlinnerSelection" runat="server"></div>
+    <asp:Label ID="lblPeriod" runat="server" />
+    <asp:Label ID="lblPeriodIncl" runat="server" />
+    <asp:TextBox ID="periodIncludingDate" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:DropDownList ID="ddApplyFilters" runat="server" />
+    <a id="divLink" runat="server"></a>
+    <asp:Panel ID="pnlEdit" runat="server" />
+    <asp:Label ID="lblTEDate" runat="server" />
+    <asp:TextBox ID="txtNewDate" runat="server" />
+    <asp:Image ID="lstcmbEmp2" runat="server" />
+    <asp:LinkButton ID="lnkEmpProj2Filters" runat="server" Text="EmpProj2Filters" />
+    <asp:Label ID="lblExpenseID" runat="server" />
+    <asp:Image ID="lstExpense" runat="server" />
+    <asp:LinkButton ID="lnkExpenseFilters" runat="server" Text="ExpenseFilters" />
+    <asp:Label ID="lblUnits" runat="server" />
+    <asp:TextBox ID="txtUnits" runat="server" />
+    <asp:Label ID="lblCost" runat="server" />
+    <asp:TextBox ID="txtForeignCost" runat="server" />
+    <asp:TextBox ID="txtCost" runat="server" />
+    <asp:Label ID="lblmu" runat="server" />
+    <asp:TextBox ID="txtMU" runat="server" />
+    <asp:Label ID="lblchgAmt" runat="server" />
+    <asp:TextBox ID="txtchgAmt" runat="server" />
+    <asp:Label ID="lblELDescription" runat="server" />
+    <asp:TextBox ID="txtELDescription" runat="server" />
+    <asp:Label ID="lblCostAmt" runat="server" />
+    <asp:TextBox ID="txtCostAmt" runat="server" />
+    <div id="pnlMemo" runat="server"></div>
+    <asp:Label ID="Label1" runat="server" />
+    <img id="memoTimeStamp" runat="server" alt="" />
+    <asp:TextBox ID="txtELMemo" runat="server" />
+    <asp:CheckBox ID="chkShowELMemoOnInvoice" runat="server" />
+    <asp:CheckBox ID="chkShowELMemoOnJournal" runat="server" />
+    <asp:CheckBox ID="chkReimb" runat="server" />
+    <asp:CheckBox ID="chkBillable" runat="server" />
+    <asp:CheckBox ID="chkFlag1" runat="server" />
+    <asp:Label ID="lblCurrency" runat="server" />
+    <asp:DropDownList ID="ddELCurrency" runat="server" />
+    <asp:Label ID="lblCM" runat="server" />
+    <asp:TextBox ID="txtCurrencyMultiplier" runat="server" />
+    <asp:Label ID="lblProjectName" runat="server" />
+    <asp:Label ID="lblClass" runat="server" />
+    <asp:Image ID="lstClass" runat="server" />
+    <asp:Label ID="lblPaidDate" runat="server" />
+    <div id="TaxPanel" runat="server"></div>
+    <asp:HiddenField ID="txtDecPlaces" runat="server" />
+    <asp:HiddenField ID="txtBufferState" runat="server" />
+    <asp:HiddenField ID="hdnClassID" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="CallFromFrmList" runat="server" />
+    <asp:Panel ID="pnlTotal" runat="server" />
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" />
+    <asp:Label ID="lblTotalBillablePerc" runat="server" />
+    <asp:Label ID="lblCaptionBillableUnits" runat="server" />
+    <asp:Label ID="lblBillableUnits" runat="server" />
+    <asp:Label ID="lblCaptionNonBillableUnits" runat="server" />
+    <asp:Label ID="lblNonBillableUnits" runat="server" />
+    <asp:Label ID="lblCaptionTotalCostAmount" runat="server" />
+    <asp:Label ID="lblTotalCostAmt" runat="server" />
+    <asp:Label ID="lblCaptionTotalUnits" runat="server" />
+    <asp:Label ID="lblTotalUnits" runat="server" />
+    <asp:Label ID="lblCaptionTotalBillableAmt" runat="server" />
+    <asp:Label ID="lblTotalBillableAmt" runat="server" />
+    <asp:Label ID="lblCaptionTotalNonBillableAmt" runat="server" />
+    <asp:Label ID="lblTotalNonBillableAmt" runat="server" />
+    <asp:Panel ID="pnlSummary" runat="server" />
+    <asp:Label ID="lblSummary" runat="server" />
+    <asp:HiddenField ID="hdnBatchChangeIDs" runat="server" />
+    <asp:HiddenField ID="hdnShowZeroCostMsg" runat="server" />
+    <asp:HiddenField ID="hdnUserInput" runat="server" />
+    <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+  </form>
+</body>
+</html>
