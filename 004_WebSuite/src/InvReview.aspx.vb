@@ -201,4 +201,25 @@ Partial Public Class InvReview
             Return CInt(lo_Cmd.ExecuteScalar())
         End Using
     End Function
+
+    ''' <summary>
+    ''' The page's Load, written from what its pieces leave to it: an expired session gets only the
+    ''' expiry message (as the other pages), fp_GetIRSecurity refuses a user without invoice review
+    ''' rights and sets the page's rights; the first load sets the rows per page from the user's
+    ''' settings, fills the filter lists and retrieves the invoices.
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Session("ID") <> Session.SessionID Then
+            Me.MaintainScrollPositionOnPostBack = False
+            gp_DisplaySessionTimeOutMessage("")
+            Response.Write(gs_SessionExpireMessage)
+            Response.End()
+        End If
+        fp_GetIRSecurity(Session("gs_UserID").ToString)
+        If Not Page.IsPostBack Then
+            fp_GetIRSettings()
+            fp_FloodDropDownCombos()
+            fp_RetrieveInvoices(False)
+        End If
+    End Sub
 End Class
