@@ -137,7 +137,7 @@ Partial Public Class ManualInvoice
             strTempLastBillDate = ""
             'Bring in all data from Payment table
             strSQL = "SELECT PayID, PayMethod, PayDate FROM Payment;"
-            daTotals = New OleDbDataAdapter(strSQL, Session("cnGlobal"))
+            daTotals = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
             daTotals.Fill(rsTotals, "Payment")
             'Bring in all data from transaction table
             strSQL = "SELECT * FROM TransactionTable"

@@ -539,4 +539,15 @@ ff_Reverse_Error:
 
     End Sub
 
+    ''' <summary>
+    ''' The number of memorized-invoice schedules (RecurringSchedules rows) made from the invoice.
+    ''' </summary>
+    Private Function fp_CheckScheduledMemorizedInvoices(ByVal pTransactionID As String) As Integer
+        Dim lo_Cn As OleDbConnection = CType(Session("cnGlobal"), OleDbConnection)
+        If lo_Cn.State = ConnectionState.Closed Then lo_Cn.Open()
+        Using lo_Cmd As New OleDbCommand("SELECT COUNT(*) FROM RecurringSchedules WHERE TransactionID = ?", lo_Cn)
+            lo_Cmd.Parameters.AddWithValue("?", pTransactionID & "")
+            Return CInt(lo_Cmd.ExecuteScalar())
+        End Using
+    End Function
 End Class

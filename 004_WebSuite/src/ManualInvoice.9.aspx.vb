@@ -305,7 +305,7 @@ Partial Public Class ManualInvoice
         ' Payment entry needs both the module edit-level setting and
         ' Session("MainSecurity_PAYMENT"). Without both, the link shows an alert and mskPaidToday
         ' is disabled.
-        If gf_GetSingleSecuritySetting(SecurityModuleID.Payment, SecurityLevelID.EditLevel) = True Then
+        If gf_GetSingleSecuritySetting(SecurityModuleID.Payment, 1) = True Then
             If Session("MainSecurity_PAYMENT") = True Then
                 lblPaidToday.Attributes.Add("href", "JavaScript:var Nwnd= window.open('../Billing/frmPaymentDetail.aspx?pPaidToday=" + fp_JsUrlValue(mskPaidToday.Text) + "&pTotal=" & fp_JsUrlValue(lblTotal.Text) & "','PaymentDetail','status=0,top=230,left=250,toolbar=0,scrollbars=0,resizable=0,width=660,Height=390'); Nwnd.focus();")
                 mskPaidToday.Enabled = True
