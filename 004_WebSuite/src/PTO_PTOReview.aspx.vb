@@ -660,13 +660,13 @@ Public Class PTO_PTOReview
             'Setting up images for columns
             If e.Item.FindControl("imgStatusButton") IsNot Nothing Then
                 If e.Item.Cells(12).Text = "1" Then
-                    CType(e.Item.FindControl("imgStatusButton"), Image).ToolTip = "Submitted"
+                    CType(e.Item.FindControl("imgStatusButton"), System.Web.UI.WebControls.Image).ToolTip = "Submitted"
                 ElseIf e.Item.Cells(12).Text = "2" Then
-                    CType(e.Item.FindControl("imgStatusButton"), Image).ToolTip = "Approved"
+                    CType(e.Item.FindControl("imgStatusButton"), System.Web.UI.WebControls.Image).ToolTip = "Approved"
                 ElseIf e.Item.Cells(12).Text = "3" Then
-                    CType(e.Item.FindControl("imgStatusButton"), Image).ToolTip = "Forward"
+                    CType(e.Item.FindControl("imgStatusButton"), System.Web.UI.WebControls.Image).ToolTip = "Forward"
                 ElseIf e.Item.Cells(12).Text = "4" Then
-                    CType(e.Item.FindControl("imgStatusButton"), Image).ToolTip = "Rejected"
+                    CType(e.Item.FindControl("imgStatusButton"), System.Web.UI.WebControls.Image).ToolTip = "Rejected"
                 End If
             End If
         End If
