@@ -545,7 +545,7 @@ HasRecord:
 
             ls_RetainerCombined &= ";"
 
-            lo_DataAdap = New OleDbDataAdapter(ls_RetainerCombined, Session("cnGlobal"))
+            lo_DataAdap = New OleDbDataAdapter(ls_RetainerCombined, CType(Session("cnGlobal"), OleDbConnection))
             If Not lo_ds.Tables("RetRec") Is Nothing Then lo_ds.Tables("RetRec").Clear()
             lo_DataAdap.Fill(lo_ds, "RetRec")
 
@@ -813,7 +813,7 @@ HasRecord:
                     " AND  ProjectStatus <> 'Inactive';"
 
 
-            ldt_Group = New OleDbDataAdapter(ls_sql, Session("cnGlobal"))
+            ldt_Group = New OleDbDataAdapter(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
 
             If Not lds_Project.Tables("Groups") Is Nothing Then
                 lds_Project.Tables("Groups").Rows.Clear()
@@ -1024,7 +1024,7 @@ HasRecord:
         If Not pIsEmail Then
             gp_PrintReportWithFilters(ls_appPath, ls_formula, lsa_formulaFields, lsa_formulaValues)
         Else
-            gp_PrintReportNET("EMAIL", ls_appPath, ls_formula, lsa_formulaFields.Length, lsa_formulaFields, lsa_formulaValues)
+            gp_PrintReportNET("EMAIL", ls_appPath, ls_formula, lsa_formulaFields.Length, lsa_formulaFields, lsa_formulaValues, "", True)
         End If
 
     End Sub
