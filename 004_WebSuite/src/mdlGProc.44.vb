@@ -15,4 +15,13 @@ Partial Public Module mdlGProc
         RecordUpdate = 1
         RecordDelete = 8
     End Enum
+
+    ''' <summary>
+    ''' Counts the files linked to a record (LinkedFiles of that entry type and record ID), puts the
+    ''' count in pFilesCount and returns the tooltip the pages show on their attachment links.
+    ''' </summary>
+    Public Function gf_GetLinkFilesCount(ByVal pEntryType As Integer, ByVal pLinkedRecordID As String, ByRef pFilesCount As Integer) As String
+        pFilesCount = Math.Max(gf_GetCountofAttachments(pLinkedRecordID & "", "gf_GetLinkFilesCount", pEntryType), 0)
+        Return "Attachments [" & pFilesCount & "]"
+    End Function
 End Module

@@ -3,38 +3,12 @@ Imports System.Web.UI.WebControls
 Imports System.Threading
 Imports System.Data.OleDb
 
-Namespace DORVEDOR_Payments
+Namespace BQWS_Payments
 Partial Public Class Payment
     Inherits BasePage
 
 #Region "All Variables"
 
-    ''' <summary>
-    ''' Set True when the entered retainer amount was more than the available retainer and was cut
-    ''' down to it.
-    ''' </summary>
-    Protected obj_PM As Boolean
-    Protected Obj_DL_Payment As DL_Payments
-    ''' <summary>
-    ''' Shared, so a single table serves every request and user in the application, not one per page
-    ''' instance.
-    ''' </summary>
-    Friend Shared fdt_PayDetails As DataTable
-
-    Protected WithEvents lnkCancel As Global.System.Web.UI.WebControls.LinkButton
-    Protected WithEvents ddViewBy As Global.System.Web.UI.WebControls.DropDownList
-    Protected WithEvents chkApplyRet As Global.System.Web.UI.WebControls.CheckBox
-    Protected WithEvents ddPayMethod As Global.System.Web.UI.WebControls.DropDownList
-    Protected WithEvents chkAutoApply As Global.System.Web.UI.WebControls.CheckBox
-    Protected WithEvents txtAmount As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtPaymentDate As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtrem As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtReference As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtMemo As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtInv_ClientID As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtProjectID As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents grdApplyPayments As Global.System.Web.UI.WebControls.DataGrid
-    Protected WithEvents hdnjson As Global.System.Web.UI.WebControls.HiddenField
 
 #End Region
 
@@ -73,9 +47,9 @@ Partial Public Class Payment
         '*********************************************************************************
         Select Case ddViewBy.SelectedIndex
 
-            ' SelectedIndex is compared with DORVEDOR_ViewBY values, so the order of the ddViewBy
+            ' SelectedIndex is compared with BQWS_ViewBY values, so the order of the ddViewBy
             ' items must match that enum.
-            Case BQENUMS.DORVEDOR_ViewBY.Client, BQENUMS.DORVEDOR_ViewBY.Project
+            Case BQENUMS.BQWS_ViewBY.Client, BQENUMS.BQWS_ViewBY.Project
                 Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
                 Obj_DL_Payment.ClientID = txtInv_ClientID.Text.Trim
                 If txtInv_ClientID.Text.Trim.Length <= 0 Then
@@ -85,7 +59,7 @@ Partial Public Class Payment
                     ' save.
                     Return Nothing
                 End If
-            Case WebSuite.BQENUMS.DORVEDOR_ViewBY.Invoice
+            Case WebSuite.BQENUMS.BQWS_ViewBY.Invoice
                 ' The session value is used once and then cleared, so a later save cannot pick up
                 ' a client from an earlier lookup.
                 If Not IsNothing(Session("Projects_ClientForInvoiceMode")) Then
@@ -94,7 +68,7 @@ Partial Public Class Payment
                     Session("Projects_ClientForInvoiceMode") = Nothing
                 End If
                 If txtInv_ClientID.Text <> String.Empty Then Obj_DL_Payment.InvoiceNo = txtInv_ClientID.Text.Trim
-            Case WebSuite.BQENUMS.DORVEDOR_ViewBY.Reference
+            Case WebSuite.BQENUMS.BQWS_ViewBY.ReferenceNum
                 If Not IsNothing(Session("Projects_ClientForReferenceMode")) Then
                     Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
                     Obj_DL_Payment.ClientID = CType(Session("Projects_ClientForReferenceMode"), String)
@@ -117,14 +91,14 @@ Partial Public Class Payment
         ' UseRetainer, Credit and Debit post to the project's income account; a Retainer payment
         ' puts the liability account into IncomeAccount; every other method goes to undeposited
         ' funds.
-        If PaymentMethod() = WebSuite.BQENUMS.DORVEDOR_PayMethod.UseRetainer Or PaymentMethod() = WebSuite.BQENUMS.DORVEDOR_PayMethod.Credit Or PaymentMethod() = WebSuite.BQENUMS.DORVEDOR_PayMethod.Debit Then
+        If PaymentMethod() = WebSuite.BQENUMS.BQWS_PayMethod.UseRetainer Or PaymentMethod() = WebSuite.BQENUMS.BQWS_PayMethod.Credit Or PaymentMethod() = WebSuite.BQENUMS.BQWS_PayMethod.Debit Then
             strQueryIncomeAccount = gf_ExecuteQueryScalar("SELECT IncomeAccountID FROM PROJECT WHERE ProjectID='" & Replace(txtProjectID.Text.Trim, "'", "''") & "';", System.Web.HttpContext.Current.Session("cnGlobal"))
             If (CType(strQueryIncomeAccount, String) <> "") Then
                 Obj_DL_Payment.IncomeAccount = CType(strQueryIncomeAccount, String)
             Else
                 Obj_DL_Payment.IncomeAccount = cDefaultIncomeAccount
             End If
-        ElseIf PaymentMethod() = WebSuite.BQENUMS.DORVEDOR_PayMethod.Retainer Then
+        ElseIf PaymentMethod() = WebSuite.BQENUMS.BQWS_PayMethod.UseRetainer Then
             strLiabilityAccount = gf_ExecuteQueryScalar("SELECT LiabilityAccountID FROM PROJECT WHERE ProjectID='" & Replace(txtProjectID.Text.Trim, "'", "''") & "';", System.Web.HttpContext.Current.Session("cnGlobal"))
             If (CType(strLiabilityAccount, String) <> "") Then
                 Obj_DL_Payment.IncomeAccount = CType(strLiabilityAccount, String)
@@ -154,7 +128,7 @@ Partial Public Class Payment
 
         ' Only Retainer payments are checked against the available retainer, and this check runs
         ' before anything is saved.
-        If PaymentMethod() = WebSuite.BQENUMS.DORVEDOR_PayMethod.Retainer Then
+        If PaymentMethod() = WebSuite.BQENUMS.BQWS_PayMethod.UseRetainer Then
             Obj_DL_Payment.PayAmtApplied = gf_ConvertUSNumToGlobalDecimal(txtAmount.Text.Trim)
             ' After a failed check, the message and txtAmount both use PayAmtApplied as the
             ' available retainer amount.
@@ -331,9 +305,9 @@ Partial Public Class Payment
 
         ' The previous-payments grid is reloaded only for the Client and Project views.
         If ddViewBy.SelectedIndex = 0 Then
-            Call GridPreviousPaymentsLoad(DORVEDOR_ViewBY.Client)
+            Call GridPreviousPaymentsLoad(BQWS_ViewBY.Client)
         ElseIf ddViewBy.SelectedIndex = 1 Then
-            Call GridPreviousPaymentsLoad(DORVEDOR_ViewBY.Project)
+            Call GridPreviousPaymentsLoad(BQWS_ViewBY.Project)
         End If
 
     End Function
@@ -349,12 +323,12 @@ Partial Public Class Payment
             lsSQL = "UPDATE LinkedFiles "
             lsSQL &= "SET LinkedRecordID = '" & Replace(pNewLinkRecID, "'", "''") & "' "
             lsSQL &= "WHERE (LinkedRecordID = '" & Replace(OldlinkedRecID, "'", "''") & "') "
-            lsSQL &= "AND (EntryType = " & CInt(EntryType.Clients) & ");"
+            lsSQL &= "AND (EntryType = " & CInt(FileAttachmentEntryType.Payment) & ");"
         Else
             lsSQL = "UPDATE LinkedFiles "
             lsSQL &= "SET LinkedRecordID = '" & Replace(pNewLinkRecID, "'", "''") & "' "
             lsSQL &= "WHERE (LinkedRecordID = '{}UnSavedPaymentAttachments{}') "
-            lsSQL &= "AND (EntryType = " & CInt(EntryType.Clients) & ");"
+            lsSQL &= "AND (EntryType = " & CInt(FileAttachmentEntryType.Payment) & ");"
         End If
 
         Call gf_ExecuteQuery(Session("cnGlobal"), lsSQL)
@@ -541,18 +515,18 @@ Partial Public Class Payment
         'Reference Mode: TransactionTable.ReferenceNum <- Reference Entered
         '*********************************************************************************
         Select Case ddViewBy.SelectedIndex
-            Case BQENUMS.DORVEDOR_ViewBY.Client
+            Case BQENUMS.BQWS_ViewBY.Client
                 Obj_DL_Payment.ClientID = txtInv_ClientID.Text.Trim
                 Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
-            Case DORVEDOR_ViewBY.Project
+            Case BQWS_ViewBY.Project
                 Obj_DL_Payment.ClientID = txtInv_ClientID.Text.Trim
                 Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
-            Case BQENUMS.DORVEDOR_ViewBY.Invoice
+            Case BQENUMS.BQWS_ViewBY.Invoice
                 If txtInv_ClientID.Text <> String.Empty Then Obj_DL_Payment.InvoiceNo = txtInv_ClientID.Text.Trim
                 ' In Invoice and Reference views, the header is keyed by the number entered, so
                 ' ProjectID is cleared.
                 Obj_DL_Payment.ProjectID = String.Empty
-            Case BQENUMS.DORVEDOR_ViewBY.Reference
+            Case BQENUMS.BQWS_ViewBY.ReferenceNum
                 If txtInv_ClientID.Text <> String.Empty Then Obj_DL_Payment.ReferenceNum = txtInv_ClientID.Text.Trim
                 Obj_DL_Payment.ProjectID = String.Empty
         End Select
@@ -631,10 +605,10 @@ Partial Public Class Payment
         '***********************************************************************************************
         '//For Client or Reference or Invoice selection
         '***********************************************************************************************
-        If ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Client Or ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Invoice Or ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Reference Then
+        If ddViewBy.SelectedIndex = BQWS_ViewBY.Client Or ddViewBy.SelectedIndex = BQWS_ViewBY.Invoice Or ddViewBy.SelectedIndex = BQWS_ViewBY.ReferenceNum Then
             Call txtInv_ClientID_TextChanged(Nothing, Nothing)
 
-        ElseIf ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Project Then
+        ElseIf ddViewBy.SelectedIndex = BQWS_ViewBY.Project Then
             Call txtProjectID_TextChanged(Nothing, Nothing)
 
         End If
