@@ -154,9 +154,9 @@ Partial Public Class PaymentDisbursement
             Case ListItemType.AlternatingItem, ListItemType.Item, ListItemType.EditItem
                 If e.Item.FindControl("imgType") IsNot Nothing Then
                     If e.Item.Cells(12).Text = "1" Then
-                        CType(e.Item.FindControl("imgType"), Image).ImageUrl = "../Theme/CustomImages/time16x16.png"
+                        CType(e.Item.FindControl("imgType"), System.Web.UI.WebControls.Image).ImageUrl = "../Theme/CustomImages/time16x16.png"
                     Else
-                        CType(e.Item.FindControl("imgType"), Image).ImageUrl = "../Theme/CustomImages/expenselog16x16.png"
+                        CType(e.Item.FindControl("imgType"), System.Web.UI.WebControls.Image).ImageUrl = "../Theme/CustomImages/expenselog16x16.png"
                     End If
                 End If
                 CType(e.Item.FindControl("AmountApplied"), TextBox).Attributes.Add("onkeypress", "javascript:return NumericOnly(event)")
@@ -214,7 +214,7 @@ Partial Public Class PaymentDisbursement
                             Dim ls_Replace As Decimal = gf_ConvertUSNumToGlobalDecimal(gf_ConvertNumToUSDecimal(CType(gridDetails.Items(CI - li_Rows).FindControl("AmountApplied"), TextBox).Text.Trim))
                             CType(IIf(Me.ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).Rows(CI)("AmountApplied") = ls_Replace
                             CType(IIf(Me.ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).Rows(CI)("Apply") = IIf(CType(gridDetails.Items(CI - li_Rows).FindControl("chkApply"), CheckBox).Checked = True, 1, 0)
-                            CType(IIf(Me.ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).Rows(CI)("Type") = IIf(CType(gridDetails.Items(CI - li_Rows).FindControl("imgType"), Image).ImageUrl = "../Theme/CustomImages/time16x16.png", 1, 0)
+                            CType(IIf(Me.ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).Rows(CI)("Type") = IIf(CType(gridDetails.Items(CI - li_Rows).FindControl("imgType"), System.Web.UI.WebControls.Image).ImageUrl = "../Theme/CustomImages/time16x16.png", 1, 0)
                             CType(IIf(Me.ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).Rows(CI).EndEdit()
                             CType(IIf(Me.ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).AcceptChanges()
                         End If
