@@ -422,7 +422,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder : Inherits BasePage
         Dim lnkFilesID As String = ViewState("guidPOID")
         Dim url As String
         url = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & lnkFilesID
-        url &= "&Type=" & enumLinkedFilesType.PurchaseOrder & "'"
+        url &= "&Type=" & FileAttachmentEntryType.Purchase_Order & "'"
         ' Nothing opens until the PO has a guidPOID. A missing ViewState entry is Nothing, and
         ' Nothing <> "" is False in VB.
         If lnkFilesID <> "" Then
@@ -513,7 +513,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder : Inherits BasePage
             Try
                 ' This starts at 0, so the label reads "[0]" if the call leaves it unchanged.
                 lnkFilesCount = 0
-                lnkFilesToolTip = gf_GetLinkFilesCount(enumLinkedFilesType.PurchaseOrder, lsPOID.Trim, lnkFilesCount)
+                lnkFilesToolTip = gf_GetLinkFilesCount(FileAttachmentEntryType.Purchase_Order, lsPOID.Trim, lnkFilesCount)
                 lnkAttachFiles.ToolTip = lnkFilesToolTip
                 lnkAttachFiles.Text = "Attachments [" & lnkFilesCount & "]"
 
