@@ -6,25 +6,14 @@ Imports System.Data
 Imports System.Data.OleDb
 Partial Public Module mdlGProc
     ''' <summary>
-    ''' Security bit numbers that the pages pass to gf_GetSingleSecuritySetting by name. Bit 0 is a
-    ''' module's access flag and bit 1 its full access; the Utilities menu grants the employee
-    ''' re-assign (its record delete) at bit 8, the bit the Project Control page checks before it
-    ''' enables the Re-Assign button.
+    ''' Slots of a module's security string that the pages pass to gf_GetSingleSecuritySetting by
+    ''' name, in the order gf_GetClientSecurity reads a module's slots: 0 use, 1 update, 2 delete.
     ''' </summary>
     Enum ModuleAuthority
         AccessOK = 0
         RecordUpdate = 1
-        RecordDelete = 8
+        RecordDelete = 2
     End Enum
-
-    ''' <summary>
-    ''' Counts the files linked to a record (LinkedFiles of that entry type and record ID), puts the
-    ''' count in pFilesCount and returns the tooltip the pages show on their attachment links.
-    ''' </summary>
-    Public Function gf_GetLinkFilesCount(ByVal pEntryType As Integer, ByVal pLinkedRecordID As String, ByRef pFilesCount As Integer) As String
-        pFilesCount = Math.Max(gf_GetCountofAttachments(pLinkedRecordID & "", "gf_GetLinkFilesCount", pEntryType), 0)
-        Return "Attachments [" & pFilesCount & "]"
-    End Function
 
     ''' <summary>
     ''' Fills the Time and Expense Reviewer's period list with the ranges gp_selStaticDate turns into
