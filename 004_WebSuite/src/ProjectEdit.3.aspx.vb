@@ -74,10 +74,10 @@ Partial Public Class Project_ProjectEdit
         btnTemplates.Attributes.Add("onclick", "javascript: showPanel('pnlTemplates','btnTemplates');setTextValue('5');return false;")
         btnDefaults.Attributes.Add("onclick", "javascript: showPanel('pnlDefaults','btnDefaults');setTextValue('7');return false;")
         lnkHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/Project_Details.htm',false); return false;")
-        If mdlGProc.gf_GetSingleSecuritySetting(SecurityModuleID.ToDoTasks, SetRight.Enable) = True Then
+        If mdlGProc.gf_GetSingleSecuritySetting(SecurityModuleID.ToDoTasks, AccessLevel.AccessFullControl) = True Then
             ' The project ID is URL-encoded so that characters such as & or = in it cannot split
             ' the query string of the task window.
-            lnkTasks.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../ToDo/TasksNew.aspx?EntryType=" & EntryType.Projects & "&pLinkedrecordID=" & Server.UrlEncode(Session("ProjectID")) & "&pCalledFrom=Project','TasksNew','status=0,top=50,left=212,toolbar=0,height=650,scrollbars=0,resizable=0, width=825'); Nwnd.focus();  return false;")
+            lnkTasks.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../ToDo/TasksNew.aspx?EntryType=" & mdlGProc.enTables.Projects & "&pLinkedrecordID=" & Server.UrlEncode(Session("ProjectID")) & "&pCalledFrom=Project','TasksNew','status=0,top=50,left=212,toolbar=0,height=650,scrollbars=0,resizable=0, width=825'); Nwnd.focus();  return false;")
 
         Else
             lnkTasks.Attributes.Add("onclick", "JavaScript:BRINOMEXShowModalAlert('" & Session("gs_Project_CusLabels_0") & "','You need a higher level of permissions to access this feature.'); return false;")

@@ -242,7 +242,7 @@ Partial Public Class Project_ProjectEdit
             End If
             '' Create a SELECT command.
             strSQL = "SELECT Project.* FROM Project WHERE 1 = 2 ;"
-            daProject = New OleDbDataAdapter(strSQL, Session("CnGlobal"))
+            daProject = New OleDbDataAdapter(strSQL, CType(Session("CnGlobal"), OleDbConnection))
             dtProject = New DataTable()
             ' Create the CommandBuilder - to INSERT a new record into the table
             cbProject = New OleDbCommandBuilder(daProject)
@@ -451,7 +451,7 @@ Partial Public Class Project_ProjectEdit
                 If Val(txtPhasePercent.Text) > 0 Then
                     strSQL = "SELECT Project.ProjectConAmt FROM Project WHERE ProjectID = '" & txtProjPhase.Text.Replace("'", "''") & "'"
                     Dim dblProjectConAmt As Double = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"), "Double")
-                    txtContractAmt.Text = Decimal.Round((CDbl(txtPhasePercent.Text) * dblProjectConAmt / 100), gs_DecimalPlacesForAmounts)
+                    txtContractAmt.Text = Decimal.Round(CDec(CDbl(txtPhasePercent.Text) * dblProjectConAmt / 100), gs_DecimalPlacesForAmounts)
                 End If
             Catch ex As Exception
             End Try

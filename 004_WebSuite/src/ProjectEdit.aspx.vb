@@ -295,13 +295,13 @@ Partial Public Class Project_ProjectEdit
 
         ' Session("ProjectID") must be set, or ToString throws. The task count below uses the
         ' query string instead and falls back to "".
-        strTotal = gf_GetLinkFilesCount(ModuleTypeID.Project, Session("ProjectID").ToString, intEmailCount)
+        strTotal = gf_GetLinkFilesCount(FileAttachmentEntryType.Project, Session("ProjectID").ToString, intEmailCount)
 
 
         lnkAttachFiles.ToolTip = strTotal
         ' The count is reset to zero before it is passed to the task count.
         intEmailCount = 0
-        strTotalTodoLists = gf_GetTodoListsCount(mdlGProc.ModuleTypeID.Project, IIf(Request.QueryString("ProjectID") = Nothing, "", Request.QueryString("ProjectID")),
+        strTotalTodoLists = gf_GetTodoListsCount(mdlGProc.enTables.Projects, IIf(Request.QueryString("ProjectID") = Nothing, "", Request.QueryString("ProjectID")),
                                    intEmailCount)
 
         lnkViewTasks.ToolTip = strTotalTodoLists

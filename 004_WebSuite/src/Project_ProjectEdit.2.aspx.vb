@@ -124,7 +124,7 @@ Partial Class Project_ProjectEdit
 
             End If	'-------------------------------------------------------------- use security
 
-            Session("AllowRead_Class") = gf_GetSingleSecuritySetting(SecurityModuleID.Classes, perType.Read)
+            Session("AllowRead_Class") = gf_GetSingleSecuritySetting(SecurityModuleID.Classes, ModuleFuncParameter.ReadSelf)
 
         Catch ex As Exception
         End Try

@@ -48,7 +48,7 @@ Partial Public Class Project_ProjectEdit
             End If
 
             dt = New DataTable
-            da = New OleDbDataAdapter(pSQL2, Session("cnGlobal"))
+            da = New OleDbDataAdapter(pSQL2, CType(Session("cnGlobal"), OleDbConnection))
             da.Fill(dt)
 
             If dt.Rows.Count > 0 Then
@@ -249,7 +249,7 @@ Partial Public Class Project_ProjectEdit
             pSql = "SELECT * FROM Project WHERE ProjectID = '" & Session("ProjectID").ToString & "'"
 
             pDt = New DataTable
-            pDa = New OleDbDataAdapter(pSql, Session("cnGlobal"))
+            pDa = New OleDbDataAdapter(pSql, CType(Session("cnGlobal"), OleDbConnection))
             pDa.Fill(pDt)
 
             pDr = pDt.AsEnumerable()(0)

@@ -266,7 +266,7 @@ Partial Public Class Project_ProjectEdit
         ' The redirect happens only with To-Do permission. Otherwise the user stays on the page
         ' with an alert.
         If gf_GetSingleSecuritySetting(SecurityModuleID.ToDoTasks, 0) = True Then
-            strParam = "../ToDo/Tasks.aspx?ProjectID=" & Server.UrlEncode(Session("ProjectID")) & "&pParticularLinkedRecordID=" & Server.UrlEncode(lblID.Text) & "&EntryType=" & Enums.ToDo.ProjectEdit
+            strParam = "../ToDo/Tasks.aspx?ProjectID=" & Server.UrlEncode(Session("ProjectID")) & "&pParticularLinkedRecordID=" & Server.UrlEncode(lblID.Text) & "&EntryType=" & mdlGProc.enTables.Projects
             Response.Redirect(strParam)
         Else
             Alert.Show("You need a higher level of permissions to access this feature.", "", False, "", Page.Title)
@@ -356,7 +356,7 @@ Partial Public Class Project_ProjectEdit
         lsID = lblID.Text 'Set the id
 
         lsScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Uri.EscapeDataString(lsID)
-        lsScript = lsScript & "&Type=" & Enums.LinkedRecord.Project & "'"
+        lsScript = lsScript & "&Type=" & FileAttachmentEntryType.Project & "'"
 
         'if there is a valid ID send it to the attach files window
         If lsID <> "" Then
@@ -436,12 +436,12 @@ Partial Public Class Project_ProjectEdit
     '*******************************************************************
     Private Sub fp_BindAccountCombo()
         'Accounts Receivable Account ....
-        gp_fillAccountsCombo(ddAccountsReceivable, Enums.AccountType.AcctTypeReceivable, "", False, False)
+        gp_fillAccountsCombo(ddAccountsReceivable, AccountType.AcctTypeReceivable, "", False, False)
         'Income and Expense Accounts ....
-        gp_fillAccountsCombo(ddIncomeAccount, Enums.AccountType.AcctTypeIncome, "", False, False)
-        gp_fillAccountsCombo(ddExpenseAccount, Enums.AccountType.AcctTypeExpense, "", False, False)
+        gp_fillAccountsCombo(ddIncomeAccount, AccountType.AcctTypeIncome, "", False, False)
+        gp_fillAccountsCombo(ddExpenseAccount, AccountType.AcctTypeExpense, "", False, False)
         'Retainer Liability Account ....
-        gp_fillAccountsCombo(ddRetLiabilityAcct, Enums.AccountType.AcctTypeLiability, "", False, False)
+        gp_fillAccountsCombo(ddRetLiabilityAcct, AccountType.AcctTypeLiability, "", False, False)
 
 
     End Sub
