@@ -145,7 +145,7 @@ Partial Public Class Project_AllocateHrsUnits
 
             Case "NOTIFICATIONS"
                 ls_SQL = "SELECT EmployeeID,IsGroup,NotificationMethod,NotifyUpon FROM NotificationMembers "
-                ls_SQL = ls_SQL & "WHERE (EntryType = " & Notifications.AllocateUnits & ") "
+                ls_SQL = ls_SQL & "WHERE (EntryType = " & NotificationType.Allocation & ") "
                 ls_SQL = ls_SQL & "AND (LinkedRecordID = '" & Replace(pLineID, "'", "''") & "') "
                 ls_SQL = ls_SQL & " AND NotifyUpon=1"
                 If fb_TaskCompleted Then
