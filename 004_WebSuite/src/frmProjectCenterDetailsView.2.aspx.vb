@@ -79,7 +79,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 		On Error Resume Next
 		dt = Nothing
 		MaintainScrollPositionOnPostBack = False 'on postback, stop the browser from maintaining the scroll position, so the projects list is scrolled to top when the page loads
-		Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+		Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectCenter_frmProjectCenterDetailsView), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
 	End Sub
 
 	'-----------------------------------------------------------------------------------------------

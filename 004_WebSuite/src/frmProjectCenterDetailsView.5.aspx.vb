@@ -12,6 +12,9 @@ Imports System.Drawing.Color
 Partial Class ProjectCenter_frmProjectCenterDetailsView
     Inherits BasePage
 
+    ' Whether the project's budget, or its contract, has amounts (set by the comparison below).
+    Private fb_HasBudgetNumbers, fb_HasContractNumbers As Boolean
+
 #Region " functions "
 
     ''' <summary>
