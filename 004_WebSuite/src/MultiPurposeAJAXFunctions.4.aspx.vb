@@ -182,7 +182,7 @@ Partial Public Class MultiPurposeAJAXFunctions
             ' Percent of the parent's contract amount, rounded to gs_DecimalPlacesForAmounts
             ' places; e.g. phasePercent "25" with ProjectConAmt 10000 gives 2500. A
             ' phasePercent that is not numeric throws, and the catch writes an empty string.
-            strContractAmt = Decimal.Round((CDbl(phasePercent) * projConAmt) / 100, gs_DecimalPlacesForAmounts)
+            strContractAmt = Decimal.Round(CDec((CDbl(phasePercent) * projConAmt) / 100), gs_DecimalPlacesForAmounts)
             Response.Write(strContractAmt)
         Catch ex As Exception
             Response.Write("")

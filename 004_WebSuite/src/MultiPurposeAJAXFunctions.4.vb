@@ -64,12 +64,12 @@ Partial Public Class MultiPurposeAJAXFunctions
                 If Context.Request.Form("yesNo") = "YES" Then '//MODIFIED A VALUE
                     lcDataSet = New DataSet()
                     lSql = "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmpNss='" & lf_SqlText(PreviousValues(2)) & "' AND (SecurityTable.ModuleID=0 OR SecurityTable.ModuleID=" & lf_SqlNumber(PreviousValues(0)) & ");"
-                    lcDataAdapter = New OleDbDataAdapter(lSql, Session("cnGlobal"))
+                    lcDataAdapter = New OleDbDataAdapter(lSql, CType(Session("cnGlobal"), OleDbConnection))
                     lcDataAdapter.Fill(lcDataSet, "SecurityUpdate")
                     If lcDataSet.Tables("SecurityUpdate").Rows.Count > 0 Then
                         Dim loDataAdapter As OleDbDataAdapter
 
-                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", Session("cnGlobal"))
+                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
                         loCommand = New OleDbCommandBuilder(loDataAdapter)
                         loCommand.ConflictOption = ConflictOption.OverwriteChanges
 
@@ -102,12 +102,12 @@ Partial Public Class MultiPurposeAJAXFunctions
                 If Context.Request.Form("yesNo") = "YES" Then '//MODIFIED A VALUE
                     lcDataSet = New DataSet()
                     lSql = "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmpNss='" & lf_SqlText(NewValues(3)) & "' AND (SecurityTable.ModuleID=0 OR SecurityTable.ModuleID=" & lf_SqlNumber(PreviousValues(0)) & ");"
-                    lcDataAdapter = New OleDbDataAdapter(lSql, Session("cnGlobal"))
+                    lcDataAdapter = New OleDbDataAdapter(lSql, CType(Session("cnGlobal"), OleDbConnection))
                     lcDataAdapter.Fill(lcDataSet, "SecurityUpdate")
                     If lcDataSet.Tables("SecurityUpdate").Rows.Count > 0 Then
                         Dim loDataAdapter As OleDbDataAdapter
 
-                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", Session("cnGlobal"))
+                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
                         loCommand = New OleDbCommandBuilder(loDataAdapter)
                         loCommand.ConflictOption = ConflictOption.OverwriteChanges
 
@@ -141,13 +141,13 @@ Partial Public Class MultiPurposeAJAXFunctions
                     '//UPDATE ALL THE EMPLOYEES HAVING THE SAME TEMPLATE
                     Dim lsSQL As String = "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmpNSS = '" & lf_SqlText(PreviousValues(0)) & "'"
                     lsSQL = lsSQL & " ;"
-                    lcDataAdapter = New OleDbDataAdapter(lsSQL, Session("cnGlobal"))
+                    lcDataAdapter = New OleDbDataAdapter(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
                     lcDataSet = New DataSet()
                     lcDataAdapter.Fill(lcDataSet, "SecurityUpdate")
                     If lcDataSet.Tables("SecurityUpdate").Rows.Count > 0 Then   '//EMPLOYEES HAVING THE SAME TEMPLATE EXIST
                         Dim loDataAdapter As OleDbDataAdapter
 
-                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", Session("cnGlobal"))
+                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
                         loCommand = New OleDbCommandBuilder(loDataAdapter)
                         loCommand.ConflictOption = ConflictOption.OverwriteChanges
 
@@ -180,12 +180,12 @@ Partial Public Class MultiPurposeAJAXFunctions
 
                     lcDataSet = New DataSet()
                     lSql = "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmpNss='" & lf_SqlText(NewValues(3)) & "' AND (SecurityTable.ModuleID=0 OR SecurityTable.ModuleID=" & lf_SqlNumber(PreviousValues(0)) & ");"
-                    lcDataAdapter = New OleDbDataAdapter(lSql, Session("cnGlobal"))
+                    lcDataAdapter = New OleDbDataAdapter(lSql, CType(Session("cnGlobal"), OleDbConnection))
                     lcDataAdapter.Fill(lcDataSet, "SecurityUpdate")
                     If lcDataSet.Tables("SecurityUpdate").Rows.Count > 0 Then
                         Dim loDataAdapter As OleDbDataAdapter
 
-                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", Session("cnGlobal"))
+                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
                         loCommand = New OleDbCommandBuilder(loDataAdapter)
                         loCommand.ConflictOption = ConflictOption.OverwriteChanges
 
@@ -220,13 +220,13 @@ Partial Public Class MultiPurposeAJAXFunctions
                     '//UPDATE ALL THE EMPLOYEES HAVING THE SAME TEMPLATE AS THE EMPLOYEE UNDER CONSIDERATION
                     Dim lsSQL As String = "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmpNSS = '" & lf_SqlText(PreviousValues(2)) & "' AND (SecurityTable.ModuleID=0 OR SecurityTable.ModuleID=" & lf_SqlNumber(PreviousValues(0)) & ")"
                     lsSQL = lsSQL & " ;"
-                    lcDataAdapter = New OleDbDataAdapter(lsSQL, Session("cnGlobal"))
+                    lcDataAdapter = New OleDbDataAdapter(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
                     lcDataSet = New DataSet()
                     lcDataAdapter.Fill(lcDataSet, "SecurityUpdate")
                     If lcDataSet.Tables("SecurityUpdate").Rows.Count > 0 Then   '//EMPLOYEES HAVING THE SAME TEMPLATE EXIST
                         Dim loDataAdapter As OleDbDataAdapter
 
-                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", Session("cnGlobal"))
+                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
                         loCommand = New OleDbCommandBuilder(loDataAdapter)
                         loCommand.ConflictOption = ConflictOption.OverwriteChanges
 
@@ -254,12 +254,12 @@ Partial Public Class MultiPurposeAJAXFunctions
                 Else
                     lcDataSet = New DataSet()
                     lSql = "SELECT SecurityTable.* FROM SecurityTable LEFT JOIN Employee ON SecurityTable.EmployeeID = Employee.EmployeeID WHERE Employee.EmployeeID='" & lf_SqlText(NewValues(3)) & "' AND (SecurityTable.ModuleID=0 OR SecurityTable.ModuleID=" & lf_SqlNumber(PreviousValues(0)) & ");"
-                    lcDataAdapter = New OleDbDataAdapter(lSql, Session("cnGlobal"))
+                    lcDataAdapter = New OleDbDataAdapter(lSql, CType(Session("cnGlobal"), OleDbConnection))
                     lcDataAdapter.Fill(lcDataSet, "SecurityUpdate")
                     If lcDataSet.Tables("SecurityUpdate").Rows.Count > 0 Then
                         Dim loDataAdapter As OleDbDataAdapter
 
-                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", Session("cnGlobal"))
+                        loDataAdapter = New OleDbDataAdapter("SELECT * FROM SecurityTable WHERE 1=2;", CType(Session("cnGlobal"), OleDbConnection))
                         loCommand = New OleDbCommandBuilder(loDataAdapter)
                         loCommand.ConflictOption = ConflictOption.OverwriteChanges
 
