@@ -71,6 +71,46 @@ Partial Public Class ManualInvoice
         fp_ED_Click()
     End Sub
 
+    ''' <summary>
+    ''' Stops an expired session and a user without the billing module. On the first request it
+    ''' gives the page its own session key for the entries it marks, builds the grid's table, the
+    ''' account list, the labels and the combos, starts a new invoice with the user's last build
+    ''' dates, applies the security settings, and builds the invoice from the budget or estimate
+    ''' that the budget and estimate pages name in the link.
+    ''' </summary>
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Session("ID") <> Session.SessionID Then
+            Me.MaintainScrollPositionOnPostBack = False
+            gp_DisplaySessionTimeOutMessage("")
+            Response.Write(gs_SessionExpireMessage)
+            Response.End()
+        End If
+
+        fp_GetBRSecurity(Session("gs_UserID"))
+
+        currentDateString.Value = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower.Replace("yyyy", "yy")
+
+        If Not Page.IsPostBack Then
+            ManInv_SessionGUID = Guid.NewGuid
+            Session("ManInv_SessionGUID") = ManInv_SessionGUID
+
+            fp_MICustomLabels()
+            fp_CreateDataStructure()
+            fp_FillAccountCombos()
+            fp_NewMInvoice()
+            fp_GetLastUserInfo()
+            fp_ImplementSecurity()
+
+            If Request.QueryString("BudgetID") <> "" Then
+                fp_CreateInvFromBudget(Request.QueryString("BudgetID"))
+                fp_SetPannelLoadFromVisible()
+            ElseIf Request.QueryString("EstimateID") <> "" Then
+                fp_CreateInvFromEstimate(Request.QueryString("EstimateID"))
+                fp_SetPannelLoadFromVisible()
+            End If
+        End If
+    End Sub
+
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         fp_AddControlAttributes()
     End Sub
