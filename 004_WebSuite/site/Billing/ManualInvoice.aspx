@@ -1,0 +1,154 @@
+<%@ Page Inherits="WebSuite.ManualInvoice" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="Form2" runat="server">
+    <asp:Panel ID="pnlLoadFrom" runat="server" />
+    <asp:DropDownList ID="ddBudget" runat="server" />
+    <asp:DropDownList ID="ddPrevInvoice" runat="server" />
+    <asp:Label ID="lblEstimate" runat="server" />
+    <asp:DropDownList ID="ddEstimate" runat="server" />
+    <asp:Label ID="lblBudget" runat="server" />
+    <asp:Label ID="lblPrevInvoiceNo" runat="server" />
+    <asp:DropDownList ID="ddBillingSchedule" runat="server" />
+    <asp:Label ID="lblBillingSchedule" runat="server" />
+    <asp:Panel ID="pnlLoadFromTE" runat="server" />
+    <asp:Label ID="lblPeriodFrom" runat="server" />
+    <asp:TextBox ID="txtBuildDateFrom" runat="server" />
+    <asp:Label ID="lblPeriodTo" runat="server" />
+    <asp:TextBox ID="txtBuildDateTo" runat="server" />
+    <asp:CheckBox ID="chkNonBilllableItems" runat="server" />
+    <asp:CheckBox ID="chkShowDates" runat="server" />
+    <asp:CheckBox ID="chkGroupbyItem" runat="server" />
+    <asp:DropDownList ID="ddInvNum" runat="server" />
+    <asp:Label ID="Label7" runat="server" />
+    <asp:Label ID="lblDateFrom" runat="server" />
+    <asp:TextBox ID="txtDateFrom" runat="server" />
+    <asp:Label ID="lblDateTo" runat="server" />
+    <asp:TextBox ID="txtDateTo" runat="server" />
+    <asp:Label ID="lblAccount" runat="server" />
+    <asp:DropDownList ID="ddARAccountID_MI" runat="server" />
+    <asp:TextBox ID="txtExemptItemTax" runat="server" />
+    <asp:LinkButton ID="lnkProjFilters" runat="server" Text="ProjFilters" />
+    <div id="dvGrdMI" runat="server"></div>
+    <asp:DataGrid ID="grdManualInv" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:DropDownList ID="DDIncAccntID" runat="server" />
+            <asp:TextBox ID="txtNewItemID" runat="server" />
+            <asp:DropDownList ID="ddExpAccntID" runat="server" />
+            <asp:TextBox ID="txtNewDescription" runat="server" />
+            <asp:TextBox ID="txtNewRate" runat="server" />
+            <asp:TextBox ID="txtNewUnits" runat="server" />
+            <asp:TextBox ID="txtNewAmount" runat="server" />
+            <asp:TextBox ID="txtNewPercentComplete" runat="server" />
+            <asp:TextBox ID="txtNewTaxPerc" runat="server" />
+            <asp:TextBox ID="txtNewTotalAmt" runat="server" />
+            <asp:DropDownList ID="ddClassID_MI" runat="server" />
+            <asp:CheckBox ID="chkNewIsExpense" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
+    <asp:LinkButton ID="lnkAddItem" runat="server" Text="AddItem" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:TextBox ID="lblsubtotal" runat="server" />
+    <asp:Label ID="Label14" runat="server" />
+    <asp:TextBox ID="txtRetAva" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="lblTaxTot" runat="server" />
+    <asp:Label ID="lblTax" runat="server" />
+    <asp:TextBox ID="txtClientRetainer" runat="server" />
+    <asp:Label ID="Label15" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="mskMisc" runat="server" />
+    <asp:Label ID="Label13" runat="server" />
+    <asp:TextBox ID="txtServiceAmt" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:TextBox ID="mskDisc" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtExpAmt" runat="server" />
+    <asp:Label ID="Label8" runat="server" />
+    <asp:TextBox ID="mskRetainer" runat="server" />
+    <asp:Label ID="Label12" runat="server" />
+    <asp:TextBox ID="txtRetainage" runat="server" />
+    <asp:TextBox ID="txtFixedFee" runat="server" />
+    <asp:Label ID="lblFixedFee" runat="server" />
+    <asp:TextBox ID="txtMST" runat="server" />
+    <asp:Label ID="lblMST" runat="server" />
+    <asp:Label ID="lblMET" runat="server" />
+    <asp:TextBox ID="txtMET" runat="server" />
+    <asp:TextBox ID="lblTotal" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:LinkButton ID="lblPaidToday" runat="server" Text="lblPaidToday" />
+    <asp:TextBox ID="mskPaidToday" runat="server" />
+    <asp:TextBox ID="lblBalDue" runat="server" />
+    <asp:Label ID="Label9" runat="server" />
+    <asp:TextBox ID="txtServiceTaxAmt" runat="server" />
+    <asp:TextBox ID="txtExpTaxAmt" runat="server" />
+    <asp:Label ID="Label18" runat="server" />
+    <asp:TextBox ID="TaxAmt" runat="server" />
+    <asp:Panel ID="conformationPanel" runat="server" />
+    <div id="lblconformationCapVal" runat="server"></div>
+    <div id="lblconformationTextVal" runat="server"></div>
+    <asp:Button ID="btnYes" runat="server" Text="Yes" />
+    <asp:Button ID="btnNo" runat="server" Text="No" />
+    <asp:Button ID="btnCancel" runat="server" Text="Cancel" />
+    <asp:Panel ID="pnlMemo" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:Image ID="memoTimeStamp" runat="server" />
+    <asp:Label ID="lblBillTo" runat="server" />
+    <asp:TextBox ID="lblClient" runat="server" />
+    <asp:HiddenField ID="hdnClassID" runat="server" />
+    <asp:HiddenField ID="hdnScrollPos" runat="server" />
+    <asp:HiddenField ID="txtBufferState" runat="server" />
+    <asp:HiddenField ID="hdnLinkTEAttachments" runat="server" />
+    <asp:HiddenField ID="hdnLinkELAttachments" runat="server" />
+    <asp:HiddenField ID="otherfilters" runat="server" />
+    <asp:HiddenField ID="hdnContrilIdToFocus" runat="server" />
+    <asp:HiddenField ID="currentDateCulture" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkProjJournal" runat="server" Text="ProjJournal" />
+    <asp:LinkButton ID="lnkProcess" runat="server" Text="Process" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkRefreshTE" runat="server" Text="RefreshTE" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkPreview" runat="server" Text="Preview" />
+    <asp:LinkButton ID="lnkPP" runat="server" Text="PP" />
+    <asp:LinkButton ID="lnkMemorize" runat="server" Text="Memorize" />
+    <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
+    <asp:Label ID="lblRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:LinkButton ID="lnkTD" runat="server" Text="TD" />
+    <asp:LinkButton ID="lnkExpDetails" runat="server" Text="ExpDetails" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="imgListProjectID" runat="server" />
+    <asp:Label ID="lblInvoiceDate" runat="server" />
+    <asp:TextBox ID="txtInvDate" runat="server" />
+    <asp:Label ID="lblInvoiceNo" runat="server" />
+    <asp:TextBox ID="txtInv" runat="server" />
+    <asp:Panel ID="pnlMainLoad" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,69 @@
+<%@ Page Inherits="WebSuite.ProjectCenter_frmProjCenterAllocateHrsUnits" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pannelTB" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:Panel ID="panelmain2" runat="server" />
+    <asp:Label ID="lblStartDate" runat="server" />
+    <asp:Label ID="lblActivity" runat="server" />
+    <asp:TextBox ID="txtActivity" runat="server" />
+    <asp:Image ID="imgLstAct" runat="server" />
+    <asp:Label ID="lblEndDate" runat="server" />
+    <asp:Label ID="lblExpense" runat="server" />
+    <asp:Label ID="lblControlUnits" runat="server" />
+    <asp:TextBox ID="txtExpense" runat="server" />
+    <asp:Image ID="imgLstExp" runat="server" />
+    <asp:Label ID="lblControlHrs" runat="server" />
+    <asp:TextBox ID="txtControlHours" runat="server" />
+    <asp:TextBox ID="txtControlUnits" runat="server" />
+    <asp:TextBox ID="TxtStartDate" runat="server" />
+    <asp:TextBox ID="TxtEndDate" runat="server" />
+    <asp:Label ID="l" runat="server" />
+    <asp:DataGrid ID="gridEmpControlData" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="panelmain" runat="server" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:TextBox ID="txtProject" runat="server" />
+    <asp:Label ID="lblEmployeeID" runat="server" />
+    <asp:TextBox ID="txtEmployee" runat="server" />
+    <asp:Image ID="imgList" runat="server" />
+    <asp:Image ID="imglstEmp" runat="server" />
+    <asp:Label ID="lblViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:CheckBox ID="chk_Vendor" runat="server" />
+    <asp:HiddenField ID="lineid" runat="server" />
+    <asp:HiddenField ID="hdnMore" runat="server" />
+    <asp:HiddenField ID="hdnAllocateGrid" runat="server" />
+    <asp:HiddenField ID="postback" runat="server" />
+    <asp:HiddenField ID="hdnEmployee" runat="server" />
+    <asp:HiddenField ID="hdnActivity" runat="server" />
+    <asp:HiddenField ID="hdnExpense" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,92 @@
+<%@ Page Inherits="WebSuite.ProjectCenter_frmProjCenterJournal" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+  <title id="title1" runat="server"></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:HiddenField ID="HiddenMultiProjectCountField" runat="server" />
+    <asp:Panel ID="pnlProjJournal1" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkProjJournalEmp" runat="server" Text="ProjJournalEmp" />
+    <asp:LinkButton ID="lnkProjJournalProject" runat="server" Text="ProjJournalProject" />
+    <asp:LinkButton ID="lnkProjJournalType" runat="server" Text="ProjJournalType" />
+    <asp:LinkButton ID="lnkLinkFile" runat="server" Text="LinkFile" />
+    <asp:LinkButton ID="lnkAddJournalCategory" runat="server" Text="AddJournalCategory" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:Panel ID="PnlProjCtlFilters" runat="server" />
+    <asp:Label ID="lblViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="lstProjID" runat="server" />
+    <asp:CheckBox ID="chkShowChildProjectNotes" runat="server" />
+    <asp:Label ID="lblPeriod" runat="server" />
+    <asp:DropDownList ID="ddPeriod" runat="server" />
+    <asp:CheckBox ID="chkActiveJournals" runat="server" />
+    <asp:Panel ID="pnlFromTo" runat="server" />
+    <asp:Label ID="lblFrom" runat="server" />
+    <asp:TextBox ID="txtDateFrom" runat="server" />
+    <asp:Label ID="lblTo" runat="server" />
+    <asp:TextBox ID="txtDateTo" runat="server" />
+    <asp:Panel ID="PanList" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:TextBox ID="txtMultiProjectIDS" runat="server" />
+    <asp:Panel ID="PanListProject" runat="server" />
+    <asp:DataGrid ID="gridProjectList" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="Panel3" runat="server" />
+    <asp:TextBox ID="txtJournalNotes" runat="server" />
+    <asp:Label ID="lblJournalNotes" runat="server" />
+    <asp:CheckBox ID="chkEditJournalActive" runat="server" />
+    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:CheckBox ID="chkActive" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlNewProjJoornal" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:LinkButton ID="lnkNewJournalHelp" runat="server" Text="NewJournalHelp" />
+    <asp:LinkButton ID="lnkNewLinkFile" runat="server" Text="NewLinkFile" />
+    <asp:LinkButton ID="lnkNewJournalSave" runat="server" Text="NewJournalSave" />
+    <asp:LinkButton ID="lnkNewJournalClose" runat="server" Text="NewJournalClose" />
+    <asp:Panel ID="panel2" runat="server" />
+    <asp:Label ID="lblDate" runat="server" />
+    <asp:TextBox ID="txtNewDate" runat="server" />
+    <asp:Label ID="lblType" runat="server" />
+    <asp:Label ID="lblProjID" runat="server" />
+    <asp:Label ID="lblEmployee" runat="server" />
+    <asp:Label ID="txtEmployee" runat="server" />
+    <asp:Panel ID="Panel4" runat="server" />
+    <asp:TextBox ID="txtNewJournalNote" runat="server" />
+    <asp:Label ID="lblJournalNote" runat="server" />
+    <asp:CheckBox ID="chkNewJournalActive" runat="server" />
+    <asp:DropDownList ID="ddJournalType" runat="server" />
+    <asp:TextBox ID="txtProjID" runat="server" />
+    <asp:Image ID="lstNewProjID" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+  </form>
+</body>
+</html>
