@@ -14,9 +14,9 @@
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
     <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridActivity" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridActivity" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -36,6 +36,7 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlEditPanel" runat="server" />
@@ -76,16 +77,16 @@
     <asp:TextBox ID="txtClassID" runat="server" />
     <asp:Label ID="Lbl1Other1" runat="server" />
     <asp:Label ID="Lbl1Other2" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" />
-    <asp:TextBox ID="TxtOther2" runat="server" />
+    <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px" />
+    <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px" />
     <asp:Label ID="Lbl1Other3" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" />
+    <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px" />
     <asp:Label ID="lblOther4" runat="server" />
     <asp:Label ID="lblOther5" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" />
-    <asp:TextBox ID="txtOther5" runat="server" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px" />
     <asp:Label ID="lblOther6" runat="server" />
-    <asp:TextBox ID="txtOther6" runat="server" />
+    <asp:TextBox ID="txtOther6" runat="server" style="top:144px;left:0px;width:150px" />
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:Panel ID="pnlTB" runat="server" />
     <asp:Label ID="lblSelectedActivity" runat="server" />

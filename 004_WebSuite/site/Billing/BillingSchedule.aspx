@@ -16,7 +16,7 @@
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:LinkButton ID="lnkEditClose" runat="server" Text="EditClose" />
     <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkFilters" runat="server" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="Label1" runat="server" />
@@ -55,7 +55,7 @@
     <asp:TextBox ID="txtBSNotesEdtble" runat="server" />
     <asp:HiddenField ID="HiddenField1" runat="server" />
     <asp:Panel ID="pnlGrid" runat="server" />
-    <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -81,6 +81,7 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlBillSummary" runat="server" />

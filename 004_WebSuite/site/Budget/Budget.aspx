@@ -25,7 +25,7 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:LinkButton ID="btnService" runat="server" Text="Service" />
     <asp:LinkButton ID="btnExpense" runat="server" Text="Expense" />
-    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -37,9 +37,10 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -50,6 +51,7 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlToolBarNewEdit" runat="server" />
@@ -93,13 +95,13 @@
     <asp:Label ID="Label5" runat="server" />
     <asp:Panel ID="PanelCustomFields22" runat="server" />
     <asp:Label ID="Lbl1Other1" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" />
+    <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px" />
     <asp:Image ID="imgCustom1" runat="server" />
     <asp:Label ID="Lbl1Other2" runat="server" />
-    <asp:TextBox ID="TxtOther2" runat="server" />
+    <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px" />
     <asp:Image ID="imgCustom2" runat="server" />
     <asp:Label ID="Lbl1Other3" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" />
+    <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px" />
     <asp:Image ID="imgCustom3" runat="server" />
     <asp:Label ID="lblTax1" runat="server" />
     <asp:TextBox ID="txtTax1" runat="server" />

@@ -24,9 +24,9 @@
     <asp:LinkButton ID="lnkMerge" runat="server" Text="Merge" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -35,6 +35,7 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></HeaderTemplate><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></ItemTemplate><FooterTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="hdnScrollPos" runat="server" />

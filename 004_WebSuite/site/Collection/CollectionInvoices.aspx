@@ -12,7 +12,7 @@
     <asp:LinkButton ID="lnkSelectLinkFile" runat="server" Text="SelectLinkFile" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:Label ID="Label8" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
     <asp:LinkButton ID="lnkSelectExisting" runat="server" Text="SelectExisting" />
     <asp:Panel ID="Panel4" runat="server" />
@@ -100,7 +100,7 @@
     <asp:Image ID="lstemp" runat="server" />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
-    <asp:DataGrid ID="gridIRCC" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridIRCC" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -148,6 +148,7 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:LinkButton ID="lstProjJournal" runat="server" /><asp:CheckBox ID="chkIsVoid" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /></HeaderTemplate><ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:LinkButton ID="lstProjJournal" runat="server" /><asp:CheckBox ID="chkIsVoid" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:LinkButton ID="lstProjJournal" runat="server" /><asp:CheckBox ID="chkIsVoid" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />

@@ -15,7 +15,7 @@
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:Label ID="Label8" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:Panel ID="PnlProjCtlFilters" runat="server" />
     <asp:TextBox ID="txtProjectID" runat="server" />
     <asp:CheckBox ID="chkActiveJournals" runat="server" />
@@ -24,7 +24,7 @@
     <asp:TextBox ID="txtJournalNotes" runat="server" />
     <asp:Label ID="lblJournalNotes" runat="server" />
     <asp:CheckBox ID="chkEditJournalActive" runat="server" />
-    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
@@ -32,6 +32,7 @@
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkActive" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" /></ItemTemplate><FooterTemplate><asp:CheckBox ID="chkActive" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlNewProjJoornal" runat="server" />
