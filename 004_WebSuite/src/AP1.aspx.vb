@@ -52,9 +52,9 @@ Partial Public Class EL1
                 ' steps one day forward and then seven back, landing on the previous Monday.
                 If Weekday(ldFrom) <> CInt(Session("FirstDayOfWeek")) Then
                     i = -1 * (Weekday(ldFrom) - CInt(Session("FirstDayOfWeek")))
-                    ldFrom = DateAdd(DateInterval.Day, i, ldFrom)
+                    ldFrom = DateAdd(DateInterval.Day, i, CDate(ldFrom))
                     If i > 0 Then
-                        ldFrom = DateAdd(DateInterval.Day, -7, ldFrom)
+                        ldFrom = DateAdd(DateInterval.Day, -7, CDate(ldFrom))
                     End If
 
                 End If
@@ -65,9 +65,9 @@ Partial Public Class EL1
                 ldFrom = pDate
                 If Weekday(ldFrom) <> CInt(Session("FirstDayOfWeek")) Then
                     iBiWeek = -1 * (Weekday(ldFrom) - CInt(Session("FirstDayOfWeek")))
-                    ldFrom = DateAdd(DateInterval.Day, iBiWeek, ldFrom)
+                    ldFrom = DateAdd(DateInterval.Day, iBiWeek, CDate(ldFrom))
                     If iBiWeek > 0 Then
-                        ldFrom = DateAdd(DateInterval.Day, -7, ldFrom)
+                        ldFrom = DateAdd(DateInterval.Day, -7, CDate(ldFrom))
                     End If
                 End If
                 ' Thirteen days after the week start gives a fourteen-day span.
@@ -78,18 +78,18 @@ Partial Public Class EL1
                 ldTo = pDate
                 ' Steps back to the 1st, so the 17th gives iDays = 16. Adding one month and
                 ' subtracting one day then lands on the month's last day, including 29 February.
-                iDays = Val(CStr(DatePart(DateInterval.Day, ldFrom))) - 1
-                ldFrom = DateAdd(DateInterval.Day, -1 * iDays, ldFrom)
-                ldTo = DateAdd(DateInterval.Month, 1, ldFrom)
-                ldTo = DateAdd(DateInterval.Day, -1, ldTo)
+                iDays = Val(CStr(DatePart(DateInterval.Day, CDate(ldFrom)))) - 1
+                ldFrom = DateAdd(DateInterval.Day, -1 * iDays, CDate(ldFrom))
+                ldTo = DateAdd(DateInterval.Month, 1, CDate(ldFrom))
+                ldTo = DateAdd(DateInterval.Day, -1, CDate(ldTo))
 
             Case "BI-MONTHLY"
                 ldFrom = pDate
                 If Weekday(ldFrom) <> CInt(Session("FirstDayOfWeek")) Then
                     iFDW = -1 * (Weekday(ldFrom) - CInt(Session("FirstDayOfWeek")))
-                    ldFrom = DateAdd(DateInterval.Day, iFDW, ldFrom)
+                    ldFrom = DateAdd(DateInterval.Day, iFDW, CDate(ldFrom))
                     If iFDW > 0 Then
-                        ldFrom = DateAdd(DateInterval.Day, -7, ldFrom)
+                        ldFrom = DateAdd(DateInterval.Day, -7, CDate(ldFrom))
                     End If
                 End If
                 ' The span starts on the week start and ends 59 days later, sixty days inclusive.
@@ -145,7 +145,7 @@ Partial Public Class EL1
                 ' add 12 months to it to get the start of the next fiscal year
                 ldTo = CDate(DateAdd(DateInterval.Month, 12, l_FiscalYearStart))
                 ' go back one day from that to get end date for this year
-                ldTo = DateAdd(DateInterval.Day, -1, ldTo)
+                ldTo = DateAdd(DateInterval.Day, -1, CDate(ldTo))
 
             Case "THIS FISCAL QUARTER"
                 Dim iMonths As Integer
