@@ -196,6 +196,13 @@ Partial Public Class Project_AllocateHrsUnits
         lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/allocate_-_calendar_view.htm','false')")
 
     End Sub
+    ''' <summary>
+    ''' The view and selection handlers switch the action links on; before the page renders, the
+    ''' user's allocation rights (fp_AllocateHrsAndUnitsSecurity) switch off what they do not allow.
+    ''' </summary>
+    Private Sub fp_ImplementUpdateSecurities()
+        fp_AllocateHrsAndUnitsSecurity(CType(Session("gs_UserID"), String))
+    End Sub
     Private Sub fp_EnableDisableButtons(ByVal lb_Value)
         lnkDelete.Enabled = lb_Value
         lnkUpdate.Enabled = lb_Value
