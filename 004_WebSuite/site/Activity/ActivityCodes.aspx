@@ -18,24 +18,24 @@
     <asp:CheckBox ID="chk_Status" runat="server" />
     <asp:DataGrid ID="gridActivity" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="ActivityID" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="ActivityID" />
+        <asp:BoundColumn DataField="ActivityDescription" />
+        <asp:BoundColumn DataField="ActivityBillable" />
+        <asp:BoundColumn DataField="Other1" />
+        <asp:BoundColumn DataField="Other2" />
+        <asp:BoundColumn DataField="Other3" />
+        <asp:BoundColumn DataField="AC_CostRate" />
+        <asp:BoundColumn DataField="AC_BillRate" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="IsInActive" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
         <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>

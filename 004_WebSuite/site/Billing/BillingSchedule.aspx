@@ -57,30 +57,30 @@
     <asp:Panel ID="pnlGrid" runat="server" />
     <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="BSDBillNum" />
+        <asp:BoundColumn DataField="BSDAmount" />
+        <asp:BoundColumn DataField="BSDRetainerAppliedAmt" />
+        <asp:BoundColumn DataField="calc_BSDNetBill" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="BSDBillSchedAmtPerc" />
+        <asp:BoundColumn DataField="BSDRetainerAppliedPerc" />
+        <asp:BoundColumn DataField="BSDDate" />
+        <asp:BoundColumn DataField="BSDNotes" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="BSDCounter" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
         <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>

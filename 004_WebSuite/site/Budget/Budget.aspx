@@ -27,30 +27,30 @@
     <asp:LinkButton ID="btnExpense" runat="server" Text="Expense" />
     <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="BAID" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="ActivityID" />
+        <asp:BoundColumn DataField="AGID" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="BARate" />
+        <asp:BoundColumn DataField="BACostRate" />
         <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="BEID" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="ExpID" />
+        <asp:BoundColumn DataField="XGID" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="BEUnits" />
+        <asp:BoundColumn DataField="BEAmt" />
         <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>

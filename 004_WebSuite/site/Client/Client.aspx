@@ -28,13 +28,13 @@
     <asp:CheckBox ID="chk_Status" runat="server" />
     <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="ClientID" />
+        <asp:BoundColumn DataField="ClientID" />
+        <asp:BoundColumn DataField="ClientCompany" />
+        <asp:BoundColumn DataField="ClientLName" />
+        <asp:BoundColumn DataField="ClientFName" />
+        <asp:BoundColumn DataField="Status" />
         <asp:TemplateColumn><HeaderTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></HeaderTemplate><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></ItemTemplate><FooterTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>

@@ -26,12 +26,12 @@
     <asp:CheckBox ID="chkEditJournalActive" runat="server" />
     <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="" />
         <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkActive" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" /></ItemTemplate><FooterTemplate><asp:CheckBox ID="chkActive" runat="server" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
