@@ -79,7 +79,7 @@ Partial Public Class ServiceFeeSchedule
         End If
         Session("SFS_sSQL") += Session("SFS_OrderBySFS") & ";"
         ' Only the current grid page is fetched, at most MaximumRecords_AC rows.
-        dt = gf_GetDataTable(Session("cnGlobal"), Session("SFS_sSQL"), SFSGrid.CurrentPageIndex, CInt(Session("MaximumRecords_AC")))
+        dt = gf_GetDataTable(Session("cnGlobal"), Session("SFS_sSQL"), SFSGrid.CurrentPageIndex, CInt(Session("MaximumRecords_AC")), 0)
         gp_BindGrid(SFSGrid, dt)
         ' The new expression is stored per user so that the next click on the same column flips
         ' the order.
@@ -118,7 +118,7 @@ Partial Public Class ServiceFeeSchedule
         selectVal = Session("NewSFSID")
 
         sSQL = "SELECT FSID,FSName,Status FROM FeeSchedule ;"
-        dt = gf_GetDataTable(Session("cnGlobal"), sSQL)
+        dt = gf_GetDataTable2(Session("cnGlobal"), sSQL)
 
         Session("FSTable") = dt
         If dt.Rows.Count = 0 Then
@@ -745,7 +745,7 @@ Partial Public Class ServiceFeeSchedule
         Dim EmpBillRate As Double
         Dim EmpCostRate As Double
         Try
-            dtEmp = gf_GetDataTable(Session("cnGlobal"), sSQL)
+            dtEmp = gf_GetDataTable2(Session("cnGlobal"), sSQL)
             EmpBillRate = dtEmp.Rows(0)("EmpBillRate").ToString
             EmpCostRate = dtEmp.Rows(0)("EmpCostRate").ToString
 
