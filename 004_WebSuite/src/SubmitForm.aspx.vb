@@ -41,6 +41,12 @@ Partial Public Class SubmitForm
     Private _ReqPage As Integer = 0
     Private ls_EmpEntryBelongTo As String = ""
 
+    ' The list that a submission comes from, as the page's init sets _ReqPage.
+    Private Enum enumEmployeeListPage
+        TimesheetListEntry = 1
+        ExpenseListEntry = 2
+    End Enum
+
 
 #End Region
 
