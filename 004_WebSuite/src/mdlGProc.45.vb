@@ -10,6 +10,25 @@ Imports System.Web.UI.WebControls
 ' their helpers fp_CountLinked, fp_RunWithParameters) are the same text as h/pages1's mdlGProc.41.vb.
 Partial Public Module mdlGProc
 
+    ' Bits of a module's security string that the Find page reads, numbered as the Security page
+    ' lists them (caption "NN." is bit NN - 1).
+    Enum Client_Permissions
+        ClientContact = 8
+    End Enum
+
+    Enum Activity_Permissions
+        ModifyRates = 10
+    End Enum
+
+    Enum Expense_Permissions
+        ModifyRates = 10
+    End Enum
+
+    Enum ExpenseLog_Permissions
+        ViewCharge = 24
+        ViewCost = 25
+    End Enum
+
     ''' <summary>
     ''' Counts the files linked to a record (LinkedFiles, by entry type and record ID), puts the
     ''' count in pCount and returns the tooltip that the pages show on their attach link.
