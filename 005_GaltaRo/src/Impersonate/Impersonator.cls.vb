@@ -7,7 +7,7 @@ Public Class Impersonator
     Private impersonationContext As System.Security.Principal.WindowsImpersonationContext
 
     ' Security permission demand
-    <Security.Permissions.SecurityPermission(Security.Permissions.SecurityAction.Demand, UnmanagedCode:=True)>
+    <System.Security.Permissions.SecurityPermission(System.Security.Permissions.SecurityAction.Demand, UnmanagedCode:=True)>
     Public Sub Dispose()
         UndoImpersonation()
     End Sub
