@@ -129,7 +129,7 @@ Partial Public Class MoreReports
                 ' matching text in the first segment changes too.
                 If cmbField7.SelectedValue.Contains("^") Then
                     lsReportName = cmbField7.SelectedValue.Split("^")
-                    lsFieldName = cmbField7.SelectedValue.ToString.Replace(lsReportName(1), gf_GetReportFieldName(lsReportName(1)))
+                    lsFieldName = cmbField7.SelectedValue.ToString.Replace(lsReportName(1), gf_GetReportFieldName(lsReportName(1), ""))
                     lrRow("Q7Field") = lsFieldName
                 Else
                     lrRow("Q7Field") = ""
@@ -140,7 +140,7 @@ Partial Public Class MoreReports
             If cmbField8.SelectedValue <> "None" Then
                 If cmbField8.SelectedValue.Contains("^") Then
                     lsReportName = cmbField8.SelectedValue.Split("^")
-                    lsFieldName = cmbField8.SelectedValue.ToString.Replace(lsReportName(1), gf_GetReportFieldName(lsReportName(1)))
+                    lsFieldName = cmbField8.SelectedValue.ToString.Replace(lsReportName(1), gf_GetReportFieldName(lsReportName(1), ""))
                     lrRow("Q8Field") = lsFieldName
                 Else
                     lrRow("Q8Field") = ""

@@ -22,6 +22,7 @@ Partial Public Class GlobalEmail
 
 #Region "Form Specific Variables" 
     Dim f_EmailFormat As String
+    Dim f_ReportObj As ReportDocument
     Public f_AttachmentName As New ArrayList
     Dim lObjAttachment As System.Net.Mail.Attachment = Nothing
 

@@ -331,4 +331,16 @@ Module mdlGProcOnline
         gp_InitializeGlobilization()
     End Sub
 
+    'Custom reports and invoices share the CustomInvoiceReportsPath folder when one is set
+    Public Sub gp_SetCustomReportsInvoicesPath()
+        HttpContext.Current.Session("CustomInvoiceReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "CustomInvoiceReportsPath", HttpContext.Current.Session("gs_SettingPath"))
+        If HttpContext.Current.Session("CustomInvoiceReportsPath") = "" Then
+            HttpContext.Current.Session("gs_CustomInvoicesPath") = HttpContext.Current.Session("InvoicesPath") & ""
+            HttpContext.Current.Session("gs_CustomReportsPath") = HttpContext.Current.Session("ReportsPath") & ""
+        Else
+            HttpContext.Current.Session("gs_CustomInvoicesPath") = HttpContext.Current.Session("CustomInvoiceReportsPath") & ""
+            HttpContext.Current.Session("gs_CustomReportsPath") = HttpContext.Current.Session("CustomInvoiceReportsPath") & ""
+        End If
+    End Sub
+
 End Module
