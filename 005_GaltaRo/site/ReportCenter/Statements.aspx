@@ -1,0 +1,85 @@
+<%@ Page Inherits="GaltaRo.Billing_Statements" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title></title></head>
+<body>
+  <form id="form1" runat="server">
+    <asp:ScriptManager ID="ScriptManager1" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" />
+    <asp:LinkButton ID="lnkPrint" runat="server" />
+    <asp:LinkButton ID="lnkEmail" runat="server" />
+    <asp:LinkButton ID="lnkClose" runat="server" />
+    <asp:LinkButton ID="lnkClient" runat="server" />
+    <asp:LinkButton ID="lnkClientManager" runat="server" />
+    <asp:LinkButton ID="lnkSWPreview" runat="server" />
+    <asp:LinkButton ID="lnkOther" runat="server" />
+    <asp:UpdatePanel ID="UpdatePanel" runat="server" />
+    <asp:Panel ID="Panel2" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:RadioButtonList ID="InvoiceDateFilters" runat="server" />
+    <asp:TextBox ID="cmbStatDate" runat="server" />
+    <asp:DropDownList ID="cmbDateShortCuts" runat="server" />
+    <asp:Label ID="lblFROM" runat="server" />
+    <asp:TextBox ID="dateFrom1" runat="server" />
+    <asp:Label ID="lblTO" runat="server" />
+    <asp:TextBox ID="dateTo1" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:CheckBox ID="chkExclude" runat="server" />
+    <asp:DropDownList ID="cmbDateShortCuts1" runat="server" />
+    <asp:Label ID="lblFROM_EX" runat="server" />
+    <asp:TextBox ID="dateFrom_EX" runat="server" />
+    <asp:Label ID="lblTO_EX" runat="server" />
+    <asp:TextBox ID="dateTo_EX" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:RadioButtonList ID="StatementType" runat="server" />
+    <asp:TextBox ID="cmbTemplates" runat="server" />
+    <asp:ImageButton ID="imgbtnStatementTypes" runat="server" />
+    <asp:Image ID="cmdBrowseReports" runat="server" />
+    <asp:Panel ID="PnlStatementType" runat="server" />
+    <div id="DivStatementType" runat="server"></div>
+    <asp:DataGrid ID="gridStatementTypes" runat="server" />
+    <asp:Panel ID="PanelTabs" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:LinkButton ID="btnBasic" runat="server" />
+    <asp:LinkButton ID="btnGroups" runat="server" />
+    <asp:RadioButtonList ID="Basic_AllClients" runat="server" />
+    <asp:TextBox ID="txtDiscrete1" runat="server" />
+    <asp:ImageButton ID="imgtxtDiscrete1" runat="server" />
+    <asp:RadioButtonList ID="Basic_AllProjects" runat="server" />
+    <asp:TextBox ID="txtDiscrete2" runat="server" />
+    <asp:ImageButton ID="imgtxtDiscrete2" runat="server" />
+    <asp:RadioButtonList ID="Basic_AllManagers" runat="server" />
+    <asp:TextBox ID="txtDiscrete3" runat="server" />
+    <asp:ImageButton ID="imgtxtDiscrete3" runat="server" />
+    <asp:RadioButtonList ID="Groups_AllClients" runat="server" />
+    <asp:TextBox ID="txtDiscrete4" runat="server" />
+    <asp:ImageButton ID="imgtxtDiscrete4" runat="server" />
+    <asp:RadioButtonList ID="Groups_AllProjects" runat="server" />
+    <asp:TextBox ID="txtDiscrete5" runat="server" />
+    <asp:ImageButton ID="imgtxtDiscrete5" runat="server" />
+    <asp:CheckBox ID="chkBalanceCheck" runat="server" />
+    <asp:TextBox ID="txtBalance" runat="server" />
+    <asp:CheckBox ID="ChkActiveClients" runat="server" />
+    <asp:CheckBox ID="ChkActiveProjects" runat="server" />
+    <asp:CheckBox ID="chkAging" runat="server" />
+    <asp:TextBox ID="txtAging" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:CheckBox ID="ChkInActiveClients" runat="server" />
+    <asp:CheckBox ID="ChkInActiveProjects" runat="server" />
+    <asp:TextBox ID="txtMessageonStatement" runat="server" />
+    <asp:Panel ID="PnlStatementType_PC" runat="server" />
+    <div id="DivPnlStatementType_PC" runat="server"></div>
+    <asp:DataGrid ID="gridStatements_PC" runat="server" />
+    <asp:HiddenField ID="hdn_Reportname" runat="server" />
+    <asp:HiddenField ID="otherfilters" runat="server" />
+    <asp:HiddenField ID="advancedfilters" runat="server" />
+    <asp:HiddenField ID="messageOnStatement" runat="server" />
+    <asp:HiddenField ID="postback" runat="server" />
+    <asp:HiddenField ID="imgSender" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="hdnOnmouseout" runat="server" />
+    <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+  </form>
+</body>
+</html>

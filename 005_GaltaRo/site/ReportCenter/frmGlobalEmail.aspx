@@ -1,0 +1,31 @@
+<%@ Page Inherits="GaltaRo.GlobalEmail" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title></title></head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" />
+    <asp:LinkButton ID="lnkSend" runat="server" />
+    <asp:LinkButton ID="lnkAttach" runat="server" />
+    <asp:LinkButton ID="lnkCancel" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Label ID="lblTo" runat="server" />
+    <asp:TextBox ID="txtTo" runat="server" />
+    <asp:Label ID="lblCC" runat="server" />
+    <asp:TextBox ID="txtCC" runat="server" />
+    <asp:Label ID="lblBCC" runat="server" />
+    <asp:TextBox ID="txtBCC" runat="server" />
+    <asp:Label ID="lblSubject" runat="server" />
+    <asp:TextBox ID="txtSubject" runat="server" />
+    <asp:Label ID="lblAttachment" runat="server" />
+    <asp:Label ID="lblAttachmentHyperLinked" runat="server" />
+    <asp:Panel ID="pnlUserAttachments" runat="server" />
+    <asp:TextBox ID="txtMessage" runat="server" />
+    <asp:TextBox ID="txtAttachment" runat="server" />
+    <asp:HiddenField ID="AttachmentTempName" runat="server" />
+    <asp:HiddenField ID="DynamicCheckBoxState" runat="server" />
+    <asp:HiddenField ID="hdnChangeInMailMsg" runat="server" />
+  </form>
+</body>
+</html>
