@@ -343,4 +343,12 @@ Module mdlGProcOnline
         End If
     End Sub
 
+    'Bit numbers of a module's security string (gf_GetSingleSecuritySetting). The Security page
+    'captions Custom Reports as 01. Allow Read;02. Allow Update;03. Allow Delete;04. Allow Add New,
+    'so adding and creating a report both fall on the Add New bit.
+    Public Enum SecurityAction
+        Add = 3
+        Create = 3
+    End Enum
+
 End Module
