@@ -65,7 +65,7 @@ Public Class ContextReportLanding
             ' Finally blocks below still run.
             Response.End()
           End If
-          strReportCenterReportInfo = mdlGProc.DoDecryptSafeMode(strReportCenterReportInfo)
+          strReportCenterReportInfo = mdlEncryption.DoDecryptSafeMode(strReportCenterReportInfo)
           If strReportCenterReportInfo = "" Then
             Response.Write("Report Center Application needs calling application")
             Response.End()
@@ -84,7 +84,7 @@ Public Class ContextReportLanding
           strReportSelectionFormula = If((Not nvcReportCenterReportInfoCol.GetValues("SelectionFormula") Is Nothing), nvcReportCenterReportInfoCol.GetValues("SelectionFormula")(0), "")
 
           ' Decrypt first, then URL-decode; reversing the order would decode ciphertext.
-          strReportSelectionFormula = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(strReportSelectionFormula))
+          strReportSelectionFormula = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(strReportSelectionFormula))
           If strReportSelectionFormula.Contains("BR_SELFOR_") Then
             ' The prefix is taken before the next line overwrites strReportSelectionFormula with
             ' the stored setting. The setting is read before the DELETE removes every row whose
@@ -112,15 +112,15 @@ Public Class ContextReportLanding
           strInvNumber = If((Not nvcReportCenterReportInfoCol.GetValues("pInvNumber") Is Nothing), nvcReportCenterReportInfoCol.GetValues("pInvNumber")(0), "")
 
           ''-->Format strings
-          strFormulaValues = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(strFormulaValues))
+          strFormulaValues = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(strFormulaValues))
 
           If EmailString <> "" Then
-            EmailString = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(EmailString))
+            EmailString = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(EmailString))
           End If
 
          
           If strInvNumber <> "" Then
-            strInvNumber = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(strInvNumber))
+            strInvNumber = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(strInvNumber))
           End If
 
           '--> Infinity Report - New Code

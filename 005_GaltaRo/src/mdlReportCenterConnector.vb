@@ -68,7 +68,7 @@ Friend Module mdlReportCenterConnector
             End If
 
             'If we dont pass encrypted query string information do the comment the following if
-            ls_ReportCenterConfigInfo = mdlGProc.DoDecryptSafeMode(ls_ReportCenterConfigInfo)
+            ls_ReportCenterConfigInfo = mdlEncryption.DoDecryptSafeMode(ls_ReportCenterConfigInfo)
             If ls_ReportCenterConfigInfo = "" Then
                 lc_Response.Write("Report Center Application needs calling application - ReportCenterParams decrypt value return empty string")
                 lc_Response.End()
@@ -99,7 +99,7 @@ Friend Module mdlReportCenterConnector
                 lc_Response.Write("Report Center Application  - ReportCenterParams QueryString DBConString value is empty")
                 lc_Response.End()
             Else
-                li_DBConStr = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(li_DBConStr))
+                li_DBConStr = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(li_DBConStr))
             End If
 
             Dim li_SecurityOn As String = ""
@@ -111,7 +111,7 @@ Friend Module mdlReportCenterConnector
 
             Dim ls_UserID As String = ""
             ls_UserID = If(liQueryCol.GetValues("UserID") IsNot Nothing, liQueryCol.GetValues("UserID")(0), "")
-            ls_UserID = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(ls_UserID))
+            ls_UserID = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(ls_UserID))
 
             If ls_UserID = "" Then
                 lc_Response.Write("Report Center Application  - ReportCenterParams QueryString ls_UserID value is empty")
@@ -147,7 +147,7 @@ Friend Module mdlReportCenterConnector
             ' Check if User password parameter is specified
             Dim ls_UserPassword As String = ""
             ls_UserPassword = If(liQueryCol.GetValues("UserPassword") IsNot Nothing, liQueryCol.GetValues("UserPassword")(0), "")
-            ls_UserPassword = System.Web.HttpUtility.UrlDecode(mdlGProc.DoDecryptSafeMode(ls_UserPassword))
+            ls_UserPassword = System.Web.HttpUtility.UrlDecode(mdlEncryption.DoDecryptSafeMode(ls_UserPassword))
 
 
             System.Web.HttpContext.Current.Session("gs_ConnectString") = li_DBConStr
