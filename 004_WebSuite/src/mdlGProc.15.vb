@@ -293,10 +293,15 @@ LoopBackIp:
     ''' <summary>
     ''' Opens the PDF report viewer page in a new browser window when a report file has been created.
     ''' </summary>
-    Public Sub gf_OpenReportInvoiceAsPDF(pRptWinName As String, pPage As Page, Optional pPageName As String = "")
+    Public Sub gf_OpenReportInvoiceAsPDF(pRptWinName As String, pPage As Page, Optional pPageName As String = "", Optional ByVal pExportType As String = "PDF")
         Dim vExitFile As String = ""
         Dim vScript As String = ""
         Dim queryFilePath As String = ""
+        ' Every type but "PDF" is sent as a file download, and no script is registered.
+        If pExportType <> "PDF" Then
+            fp_DownloadReportExport(pExportType)
+            Exit Sub
+        End If
         queryFilePath = "Report_ViewPDF.aspx"
         ' The URL is relative. InvoiceReview reaches the viewer through ../ReportCenter, while
         ' other callers resolve Report_ViewPDF.aspx against their own folder.
