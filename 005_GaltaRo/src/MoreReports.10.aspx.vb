@@ -792,7 +792,7 @@ Partial Public Class MoreReports
 
                     ls_MStrSQL = "SELECT AccountID AS [Account ID],AccountName AS [Account Name],AccountTypeName AS [Type] "
                     ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
-                    ls_MStrSQL += "FROM AccountList INNER JOIN AccountTypeList ON AccountList.AccountTypeID=AccountTypeList.AccountTypeID ORDER BY " & mdlReports.gf_SetAccountOrderBy(False) & ";"
+                    ls_MStrSQL += "FROM AccountList INNER JOIN AccountTypeList ON AccountList.AccountTypeID=AccountTypeList.AccountTypeID ORDER BY " & mdlGProc.gf_SetAccountOrderBy(False) & ";"
                 Case "Account Type"
                     li_CustomValues = -1
                     li_IsNumericValue = -1
