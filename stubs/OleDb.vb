@@ -43,6 +43,16 @@ Public Class OleDbConnectionStringBuilder
         If TryGetValue(key, v) Then Return CStr(v)
         Return ""
     End Function
+    ' A provider keyword that the string leaves out (or gives no value, such as an empty
+    ' "Jet OLEDB:Database Password=") reads as the provider's default, "", as OLE DB's builder does.
+    Default Public Overrides Property Item(ByVal keyword As String) As Object
+        Get
+            Return Value(keyword)
+        End Get
+        Set(ByVal value As Object)
+            MyBase.Item(keyword) = value
+        End Set
+    End Property
 End Class
 
 Public Class OleDbConnection

@@ -47,7 +47,7 @@ Friend Module mdlReportCenterConnector
         End If
 
         If (System.Web.HttpContext.Current.Session("ReportsPath") Is Nothing) Then
-            System.Web.HttpContext.Current.Session("ReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Session("gs_SettingPath"))
+            System.Web.HttpContext.Current.Session("ReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Session("gs_SettingPath") & "")
         End If
 
         If System.Web.HttpContext.Current.Session("ReportsPath") = "" Then
