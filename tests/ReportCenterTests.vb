@@ -1,6 +1,10 @@
 ' The Report Center through the running site (issue 9). WebSuite hands the company over in the
 ' ReportCenterConfigInfo of the landing URL, built here as gf_BuildReportCenterLandingPageURL
 ' builds it, with the program's own mdlEncryption.
+' The site tests share the one site that ./start.sh runs (its run/ folder): classes that would
+' start it side by side must take turns.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ReportCenterTests
     Implements IClassFixture(Of ReportCenterSite)
 
