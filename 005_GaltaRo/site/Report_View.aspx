@@ -1,0 +1,39 @@
+<%@ Page Inherits="GaltaRo.Report_View" %>
+<%@ Register Assembly="Stubs" Namespace="CrystalDecisions.Web" TagPrefix="CR" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title></title></head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="Panel3" runat="server" />
+    <asp:LinkButton ID="lnkExport" runat="server" />
+    <asp:DropDownList ID="cmbExportType" runat="server" />
+    <asp:ImageButton ID="cmdClose" runat="server" />
+    <asp:LinkButton ID="lnkPrint" runat="server" />
+    <asp:ImageButton ID="cmdPrint" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" />
+    <asp:LinkButton ID="lnkClose" runat="server" />
+    <asp:LinkButton ID="lnkfirst" runat="server" />
+    <asp:LinkButton ID="lnknext" runat="server" />
+    <asp:LinkButton ID="lnkprev" runat="server" />
+    <asp:LinkButton ID="lnklnklast" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Panel ID="pnlReportViewer" runat="server" />
+    <asp:Panel ID="pnlToolBar" runat="server" />
+    <asp:DropDownList ID="cmbSort" runat="server" />
+    <asp:ImageButton ID="btnSortAsc" runat="server" />
+    <asp:ImageButton ID="btnSortDesc" runat="server" />
+    <asp:Label ID="lblTotalRecords" runat="server" />
+    <asp:Label ID="lblSortText" runat="server" />
+    <asp:ListBox ID="ListEmail" runat="server" />
+    <asp:ImageButton ID="cmdEmail" runat="server" />
+    <asp:ImageButton ID="cmdClosepage" runat="server" />
+    <asp:Label ID="lblReportIndex" runat="server" />
+    <CR:CrystalReportViewer ID="CrystalReportViewer1" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Button ID="Button1" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+  </form>
+</body>
+</html>
