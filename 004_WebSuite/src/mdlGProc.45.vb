@@ -1,0 +1,32 @@
+Imports Microsoft.VisualBasic
+Imports System.Data.OleDb
+Imports System
+Imports System.Data
+Imports System.Web
+Imports System.Web.UI.WebControls
+
+' Members that the pages of the S..W group call and that no copy of mdlGProc holds, written from
+' their callers (gf_GetLinkFilesCount, gf_GetTodoListsCount, gf_GetDataRows and gf_ValidateID stand
+' in mdlGProc.41.vb).
+Partial Public Module mdlGProc
+
+    ' Bits of a module's security string that the Find page reads, numbered as the Security page
+    ' lists them (caption "NN." is bit NN - 1).
+    Enum Client_Permissions
+        ClientContact = 8
+    End Enum
+
+    Enum Activity_Permissions
+        ModifyRates = 10
+    End Enum
+
+    Enum Expense_Permissions
+        ModifyRates = 10
+    End Enum
+
+    Enum ExpenseLog_Permissions
+        ViewCharge = 24
+        ViewCost = 25
+    End Enum
+
+End Module
