@@ -331,6 +331,9 @@ Namespace System.Web.UI.DataVisualization.Charting
             End Get
         End Property
 
+        ' Where the drawn image would be kept; the table rendering has no image, so it is only kept.
+        Public Property ImageLocation As String = ""
+
         ''' <summary>Each series with a YValueMembers gets one point per data row.</summary>
         Protected Overrides Sub PerformDataBinding(ByVal data As IEnumerable)
             MyBase.PerformDataBinding(data)

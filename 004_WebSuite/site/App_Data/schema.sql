@@ -1313,6 +1313,7 @@ CREATE TABLE RecurringSchedules (
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
 CREATE TABLE ReportControl (
+  ReportControlID TEXT,
   EmployeeID TEXT,
   LastUpdated DATETIME,
   ReportID TEXT,
@@ -1343,10 +1344,10 @@ CREATE TABLE RetainerHistory (
   TransactionMemo TEXT
 );
 CREATE TABLE SecurityTable (
-  EmployeeID TEXT,
-  LastUpdated DATETIME,
   ModuleID INTEGER,
+  EmployeeID TEXT,
   Settings TEXT,
+  LastUpdated DATETIME,
   PRIMARY KEY (EmployeeID, ModuleID)
 );
 CREATE TABLE TermsTable (
