@@ -198,7 +198,7 @@
     <asp:HiddenField ID="FiltersState" runat="server" />
     <asp:HiddenField ID="HiddenFind" runat="server" />
     <asp:HiddenField ID="hdnBQOnlineCustomReportPath" runat="server" />
-    <asp:HiddenField ID="txtpnl" runat="server" />
+    <asp:HiddenField ID="txtpnl" runat="server" Value="1" />
     <asp:HiddenField ID="VScrollPos" runat="server" />
     <asp:HiddenField ID="HScrollPos" runat="server" />
     <asp:HiddenField ID="hdnFieldPanelGridTop" runat="server" />
