@@ -1,0 +1,45 @@
+<%@ Page Inherits="WebSuite.Client" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title id="title1" runat="server"></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:TextBox ID="txtFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkPrintClientDetailList" runat="server" Text="PrintClientDetailList" />
+    <asp:LinkButton ID="lnkPrintClientList" runat="server" Text="PrintClientList" />
+    <asp:LinkButton ID="lnkPrintClientWorkInHand" runat="server" Text="PrintClientWorkInHand" />
+    <asp:LinkButton ID="lnkPrintClientInvRegister" runat="server" Text="PrintClientInvRegister" />
+    <asp:LinkButton ID="lnkPrintClientGraphServices" runat="server" Text="PrintClientGraphServices" />
+    <asp:LinkButton ID="lnkPrintClientTranDetails" runat="server" Text="PrintClientTranDetails" />
+    <asp:LinkButton ID="lnkPrintClientRetainerStatus" runat="server" Text="PrintClientRetainerStatus" />
+    <asp:LinkButton ID="lnkPrintClientTESummary" runat="server" Text="PrintClientTESummary" />
+    <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
+    <asp:LinkButton ID="lnkMerge" runat="server" Text="Merge" />
+    <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+    <asp:CheckBox ID="chk_Status" runat="server" />
+    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+      <Columns>
+        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn DataField="ClientID" />
+        <asp:BoundColumn DataField="ClientID" />
+        <asp:BoundColumn DataField="ClientCompany" />
+        <asp:BoundColumn DataField="ClientLName" />
+        <asp:BoundColumn DataField="ClientFName" />
+        <asp:BoundColumn DataField="Status" />
+        <asp:TemplateColumn><HeaderTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></HeaderTemplate><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></ItemTemplate><FooterTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></FooterTemplate></asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
+    <asp:HiddenField ID="hdnScrollPos" runat="server" />
+    <asp:HiddenField ID="hidSelectedRow" runat="server" />
+  </form>
+</body>
+</html>
