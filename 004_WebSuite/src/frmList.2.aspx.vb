@@ -50,7 +50,7 @@ Partial Public Class frmList
 
 
     End Sub
-    Private Sub gridlist_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs)
+    Private Sub gridlist_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridlist.SortCommand
 
         Dim tmpView As DataView = New DataView
 

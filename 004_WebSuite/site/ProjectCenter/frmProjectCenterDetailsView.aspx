@@ -17,8 +17,8 @@
     <asp:LinkButton ID="lnkAllocate" runat="server" Text="Allocate" />
     <asp:Panel ID="btnAccount" runat="server" />
     <asp:LinkButton ID="lnkProjHistory" runat="server" Text="ProjHistory" />
-    <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" />
-    <asp:LinkButton ID="lnkNext" runat="server" Text="Next" />
+    <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" OnClick="lnkPrevious_Click" />
+    <asp:LinkButton ID="lnkNext" runat="server" Text="Next" OnClick="lnkNext_Click" />
     <asp:Panel ID="pnlAccountTab" runat="server" />
     <asp:TextBox ID="lblNetLaborCost" runat="server" />
     <asp:TextBox ID="lblExtraLaborCost" runat="server" />
@@ -27,7 +27,7 @@
     <asp:TextBox ID="lblReimbExpCost" runat="server" />
     <asp:TextBox ID="lblTotExpCostAmt" runat="server" />
     <asp:TextBox ID="lblTotalCost" runat="server" />
-    <asp:CheckBox ID="chkCumulativeData" runat="server" />
+    <asp:CheckBox ID="chkCumulativeData" runat="server" OnCheckedChanged="chkCumulativeData_CheckedChanged" />
     <asp:TextBox ID="txtFromDate" runat="server" />
     <asp:TextBox ID="txtToDate" runat="server" />
     <asp:Label ID="Label64" runat="server" />

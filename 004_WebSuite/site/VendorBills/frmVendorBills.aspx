@@ -198,7 +198,7 @@
           <ItemTemplate>
             <asp:LinkButton ID="btnDel2" runat="server" />
             <asp:CheckBox ID="chkService" runat="server" />
-            <asp:ImageButton ID="btnDel" runat="server" />
+            <asp:ImageButton ID="btnDel" runat="server" OnClick="btnDel_Click" />
           </ItemTemplate>
         </asp:TemplateColumn>
       </Columns>
