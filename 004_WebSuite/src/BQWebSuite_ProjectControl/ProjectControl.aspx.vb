@@ -599,9 +599,9 @@ Partial Public Class ProjectControl : Inherits BasePage
                     ' the vendor icon and 0 the employee icon. Any other value leaves the image
                     ' unset.
                     If e.Item.DataItem("Billable") = -1 Then
-                        CType(e.Item.FindControl("imgVendor"), Image).ImageUrl = "~/Theme/CustomImages/vendor_16x16.png"
+                        CType(e.Item.FindControl("imgVendor"), System.Web.UI.WebControls.Image).ImageUrl = "~/Theme/CustomImages/vendor_16x16.png"
                     ElseIf e.Item.DataItem("Billable") = 0 Then
-                        CType(e.Item.FindControl("imgVendor"), Image).ImageUrl = "~/Theme/CustomImages/employee_16x16.png"
+                        CType(e.Item.FindControl("imgVendor"), System.Web.UI.WebControls.Image).ImageUrl = "~/Theme/CustomImages/employee_16x16.png"
                     End If
                 End If
                 If Not e.Item.DataItem Is Nothing Then
@@ -1429,7 +1429,7 @@ Partial Public Class ProjectControl : Inherits BasePage
         End If
 
         'Display confirmation message after creating record.
-        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data saved successfully','MID'); </script>")
+        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectControl), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data saved successfully','MID'); </script>")
         'Write an event log file when modifing the record
         mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Project Control", "Modify", txtProject.Text)
     End Sub
