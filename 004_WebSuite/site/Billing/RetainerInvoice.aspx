@@ -1,0 +1,57 @@
+<%@ Page Inherits="WebSuite.Billing_RetainerInvoice" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
+    <asp:LinkButton ID="lnkPayment" runat="server" Text="Payment" />
+    <asp:LinkButton ID="lnkProcess" runat="server" Text="Process" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkRetainerInvoice1" runat="server" Text="RetainerInvoice1" />
+    <asp:LinkButton ID="lnkRetainerInvoice2" runat="server" Text="RetainerInvoice2" />
+    <asp:LinkButton ID="lnkRetainerInvoice3" runat="server" Text="RetainerInvoice3" />
+    <asp:LinkButton ID="lnkRetainerInvoiceEmail1" runat="server" Text="RetainerInvoiceEmail1" />
+    <asp:LinkButton ID="lnkRetainerInvoiceEmail2" runat="server" Text="RetainerInvoiceEmail2" />
+    <asp:LinkButton ID="lnkRetainerInvoiceEmail3" runat="server" Text="RetainerInvoiceEmail3" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblDate" runat="server" />
+    <asp:TextBox ID="txtDate" runat="server" />
+    <asp:Label ID="lblInvoice" runat="server" />
+    <asp:TextBox ID="txtInvoiceNo" runat="server" />
+    <asp:Label ID="lblProject" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="lnkList" runat="server" />
+    <asp:Label ID="lblRetainerAmount" runat="server" />
+    <asp:TextBox ID="txtRetainerAmount" runat="server" />
+    <asp:Label ID="lblAddress" runat="server" />
+    <asp:TextBox ID="txtAddress" runat="server" />
+    <asp:LinkButton ID="lnkChangeClientAddress" runat="server" Text="ChangeClientAddress" />
+    <asp:Label ID="lblDescription" runat="server" />
+    <asp:TextBox ID="txtDescription" runat="server" />
+    <asp:Label ID="lblRetainerInvoiceFor" runat="server" />
+    <asp:DropDownList ID="ddRetainerInvoiceFor" runat="server" />
+    <asp:DataGrid ID="gridRI" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="PostBackHiddenField" runat="server" />
+    <asp:HiddenField ID="HiddenFieldClientID" runat="server" />
+  </form>
+</body>
+</html>

@@ -1,0 +1,74 @@
+<%@ Page Inherits="WebSuite.PTO_PTOReview" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlCommands" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="WorkFlow" />
+    <asp:LinkButton ID="lnkForward" runat="server" Text="Forward" />
+    <asp:LinkButton ID="lnkUnapprove" runat="server" Text="Unapprove" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkPrintPTO1" runat="server" Text="PrintPTO1" />
+    <asp:LinkButton ID="lnkPrintPTO2" runat="server" Text="PrintPTO2" />
+    <asp:LinkButton ID="lnkPrintPTO3" runat="server" Text="PrintPTO3" />
+    <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
+    <asp:LinkButton ID="lnkReject" runat="server" Text="Reject" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:Label ID="lblFrom" runat="server" />
+    <asp:TextBox ID="txtFrom" runat="server" />
+    <asp:Image ID="imgListFrom" runat="server" />
+    <asp:Label ID="lblTo" runat="server" />
+    <asp:TextBox ID="txtTo" runat="server" />
+    <asp:Image ID="imgListTo" runat="server" />
+    <asp:TextBox ID="txtEmployeeIDS" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:Panel ID="PanFilter" runat="server" />
+    <asp:CheckBox ID="chkApprovedOnly" runat="server" />
+    <asp:CheckBox ID="chkUnApprovedOnly" runat="server" />
+    <asp:CheckBox ID="chkSubmittedOnly" runat="server" />
+    <asp:CheckBox ID="chkRejectedOnly" runat="server" />
+    <asp:Label ID="lblPeriod" runat="server" />
+    <asp:DropDownList ID="ddPTOPeriod" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="txtDateFrom" runat="server" />
+    <asp:Label ID="lblToday" runat="server" />
+    <asp:TextBox ID="txtDateTo" runat="server" />
+    <asp:Panel ID="pnlTextBox" runat="server" />
+    <asp:Label ID="lblRequestText" runat="server" />
+    <textarea id="txtAreaPTORequest" runat="server"></textarea>
+    <asp:Label ID="lblApprovedNote" runat="server" />
+    <textarea id="txtAreaPTOApproval" runat="server"></textarea>
+    <asp:DataGrid ID="gridPTOReview" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:HiddenField ID="HiddenMessage" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+  </form>
+</body>
+</html>

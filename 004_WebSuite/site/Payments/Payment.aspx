@@ -1,0 +1,112 @@
+<%@ Page Inherits="WebSuite.BQWS_Payments.Payment" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkVoid" runat="server" Text="Void" />
+    <asp:LinkButton ID="lnkDeleteAndReenter" runat="server" Text="DeleteAndReenter" />
+    <asp:TextBox ID="txtPreviousPayment" runat="server" />
+    <img id="imgbtnPaymentgrid" runat="server" alt="" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:CheckBox ID="chkHidePaidInvoices" runat="server" />
+    <asp:CheckBox ID="chkAutoApply" runat="server" />
+    <asp:TextBox ID="txtClientRetainerAvailable" runat="server" />
+    <asp:TextBox ID="txtProjectRetainerAvailable" runat="server" />
+    <asp:TextBox ID="txtBalance" runat="server" />
+    <asp:TextBox ID="txtReference" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:ListBox ID="lstbxReference" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:Label ID="lblClient_Inv_ID" runat="server" />
+    <asp:CheckBox ID="chkShowActiveClientOnly" runat="server" />
+    <asp:CheckBox ID="chkShowActiveProjectIDonly" runat="server" />
+    <asp:CheckBox ID="chkApplyRet" runat="server" />
+    <asp:DropDownList ID="ddPayMethod" runat="server" />
+    <asp:TextBox ID="txtAmount" runat="server" />
+    <asp:TextBox ID="txtPaymentDate" runat="server" />
+    <asp:TextBox ID="txtrem" runat="server" />
+    <asp:Label ID="lblprojname" runat="server" />
+    <asp:TextBox ID="txtInv_ClientID" runat="server" />
+    <asp:Image ID="lstclient" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="lstproject" runat="server" />
+    <div id="divPreviousPayment" runat="server"></div>
+    <asp:DataGrid ID="gridPreviousPayments" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:CheckBox ID="ChkShowVoidPayments" runat="server" />
+    <asp:ListBox ID="lstReporttypes" runat="server" />
+    <asp:ListBox ID="lstbxmemo" runat="server" />
+    <div id="DivgridHeaderid" runat="server"></div>
+    <div id="Divgrid" runat="server"></div>
+    <asp:DataGrid ID="grdApplyPayments" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:TextBox ID="lblJsRtn" runat="server" />
+    <asp:HiddenField ID="hdnConfirm" runat="server" />
+    <asp:HiddenField ID="hdnjson" runat="server" />
+    <asp:HiddenField ID="hdnAmountAvailable" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:HiddenField ID="hdnPaymentSavedMode" runat="server" />
+    <asp:HiddenField ID="hdnCompanyClosingDateExpired" runat="server" />
+    <asp:Panel ID="pnlTB" runat="server" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Label ID="lblRows" runat="server" />
+    <asp:Image ID="ImageProgressBars" runat="server" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblReference" runat="server" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Label ID="lblClientRetainerAvailable" runat="server" />
+    <asp:Label ID="lblProjectRetainerAvailable" runat="server" />
+    <asp:Label ID="lblBalance" runat="server" />
+    <asp:Label ID="lblUnUsedPayment" runat="server" />
+    <asp:Label ID="lblPreviousPayments" runat="server" />
+    <asp:Label ID="lblPaymethod" runat="server" />
+    <asp:Label ID="lblAmount" runat="server" />
+    <asp:Image ID="imgbtnReference" runat="server" />
+    <asp:Image ID="imgbtnmemo" runat="server" />
+  </form>
+</body>
+</html>

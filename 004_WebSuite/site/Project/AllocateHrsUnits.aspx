@@ -1,0 +1,110 @@
+<%@ Page Inherits="WebSuite.AllocateHrsUnits.Project_AllocateHrsUnits" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:DropDownList ID="ddViewByCalView" runat="server" />
+    <asp:DropDownList ID="ddInterval" runat="server" />
+    <asp:TextBox ID="txtPeriodIncluding" runat="server" />
+    <asp:CheckBox ID="chk_Conflict" runat="server" />
+    <asp:GridView ID="gridCalview" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundField DataField="!" />
+        <asp:BoundField DataField="!" />
+        <asp:BoundField DataField="!" />
+        <asp:BoundField DataField="!" />
+        <asp:BoundField DataField="!" />
+        <asp:BoundField DataField="!" />
+        <asp:BoundField DataField="!" />
+      </Columns>
+    </asp:GridView>
+    <asp:Panel ID="pannelTB" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="ImgNotifications" runat="server" Text="ImgNotifications" />
+    <asp:LinkButton ID="lnkCopyFromBudget" runat="server" Text="CopyFromBudget" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:Label ID="lblProjectGroup" runat="server" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkPrintAllocation1" runat="server" Text="PrintAllocation1" />
+    <asp:LinkButton ID="lnkPrintAllocation2" runat="server" Text="PrintAllocation2" />
+    <asp:LinkButton ID="lnkPrintAllocation3" runat="server" Text="PrintAllocation3" />
+    <asp:LinkButton ID="lnkAllocationView" runat="server" Text="AllocationView" />
+    <asp:LinkButton ID="lnkCalView" runat="server" Text="CalView" />
+    <div id="toolbar2" runat="server"></div>
+    <asp:LinkButton ID="lnkPrevious7Weeks" runat="server" Text="Previous7Weeks" />
+    <asp:LinkButton ID="lnkNext7Weeks" runat="server" Text="Next7Weeks" />
+    <div id="DivAllocationView" runat="server"></div>
+    <asp:Panel ID="panelmain" runat="server" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:TextBox ID="txtProject" runat="server" />
+    <asp:Image ID="imgList" runat="server" />
+    <asp:Label ID="lblViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:CheckBox ID="chk_Vendor" runat="server" />
+    <asp:Panel ID="panelmain2" runat="server" />
+    <asp:Label ID="lblActivity" runat="server" />
+    <asp:TextBox ID="txtActivity" runat="server" />
+    <asp:Image ID="imgLstAct" runat="server" />
+    <asp:Label ID="lblControlUnits" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtControlUnits" runat="server" />
+    <asp:TextBox ID="txtStartDate" runat="server" />
+    <asp:TextBox ID="txtEndDate" runat="server" />
+    <asp:Label ID="lblDelay" runat="server" />
+    <asp:TextBox ID="txtDelay" runat="server" />
+    <asp:Label ID="lblPercentComplete" runat="server" />
+    <asp:TextBox ID="txtPercentComplete" runat="server" />
+    <asp:Label ID="lblPriority" runat="server" />
+    <asp:DropDownList ID="ddPriority" runat="server" />
+    <asp:Label ID="lblPredecessorTask" runat="server" />
+    <asp:DropDownList ID="ddPredecessorTask" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <img id="memoTimeStamp" runat="server" alt="" />
+    <asp:TextBox ID="txtAllocateMemo" runat="server" />
+    <asp:TextBox ID="txtEmployee" runat="server" />
+    <asp:Image ID="imglstEmp" runat="server" />
+    <asp:Label ID="lblEmployeeID" runat="server" />
+    <asp:DataGrid ID="gridEmpControlData" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="LineID" />
+        <asp:BoundColumn DataField="EmployeeID" />
+        <asp:BoundColumn DataField="ProjectID" />
+        <asp:BoundColumn DataField="ID" />
+        <asp:BoundColumn DataField="Units" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <div id="DivCalendarView" runat="server"></div>
+    <asp:Label ID="lblViewbyCalView" runat="server" />
+    <asp:Label ID="lblInterval" runat="server" />
+    <asp:Label ID="lblPeriodIncluding" runat="server" />
+    <asp:Label ID="lblMode" runat="server" />
+    <asp:DropDownList ID="ddMode" runat="server" />
+    <asp:HiddenField ID="lineid" runat="server" />
+    <asp:HiddenField ID="hdnViewBY" runat="server" />
+    <asp:HiddenField ID="hdnMore" runat="server" />
+    <asp:HiddenField ID="hdnAllocateGrid" runat="server" />
+    <asp:HiddenField ID="postback" runat="server" />
+    <asp:HiddenField ID="hdnEmployee" runat="server" />
+    <asp:HiddenField ID="hdnActivity" runat="server" />
+    <asp:HiddenField ID="hdnExpense" runat="server" />
+    <asp:HiddenField ID="currentDateCulture" runat="server" />
+    <asp:HiddenField ID="hdnEndDate" runat="server" />
+    <asp:HiddenField ID="hdnDelay" runat="server" />
+    <asp:HiddenField ID="hdnPercentComplete" runat="server" />
+    <asp:HiddenField ID="hdnAssociatedBudgetID" runat="server" />
+    <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <asp:HiddenField ID="hdnAllowAddNew" runat="server" />
+    <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+  </form>
+</body>
+</html>
