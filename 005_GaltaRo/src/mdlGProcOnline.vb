@@ -331,4 +331,24 @@ Module mdlGProcOnline
         gp_InitializeGlobilization()
     End Sub
 
+    'Custom reports and invoices share the CustomInvoiceReportsPath folder when one is set
+    Public Sub gp_SetCustomReportsInvoicesPath()
+        HttpContext.Current.Session("CustomInvoiceReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "CustomInvoiceReportsPath", HttpContext.Current.Session("gs_SettingPath"))
+        If HttpContext.Current.Session("CustomInvoiceReportsPath") = "" Then
+            HttpContext.Current.Session("gs_CustomInvoicesPath") = HttpContext.Current.Session("InvoicesPath") & ""
+            HttpContext.Current.Session("gs_CustomReportsPath") = HttpContext.Current.Session("ReportsPath") & ""
+        Else
+            HttpContext.Current.Session("gs_CustomInvoicesPath") = HttpContext.Current.Session("CustomInvoiceReportsPath") & ""
+            HttpContext.Current.Session("gs_CustomReportsPath") = HttpContext.Current.Session("CustomInvoiceReportsPath") & ""
+        End If
+    End Sub
+
+    'Bit numbers of a module's security string (gf_GetSingleSecuritySetting). The Security page
+    'captions Custom Reports as 01. Allow Read;02. Allow Update;03. Allow Delete;04. Allow Add New,
+    'so adding and creating a report both fall on the Add New bit.
+    Public Enum SecurityAction
+        Add = 3
+        Create = 3
+    End Enum
+
 End Module
