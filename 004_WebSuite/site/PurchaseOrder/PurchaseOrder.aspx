@@ -1,0 +1,128 @@
+<%@ Page Inherits="WebSuite.PurchaseOrder_PurchaseOrder" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="CommandPanel" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="LnkNewRecord" runat="server" Text="LnkNewRecord" />
+    <asp:Panel ID="pnlSchedule" runat="server" />
+    <asp:Label ID="LblDetails" runat="server" />
+    <div id="hrDetails" runat="server"></div>
+    <asp:DataGrid ID="gridPreviousPO" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="CreatedOn" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="PanelAlert" runat="server" />
+    <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <a id="lnkOptions" runat="server"></a>
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="WorkFlow" />
+    <asp:LinkButton ID="lnkViewGeneralPOTab" runat="server" Text="ViewGeneralPOTab" />
+    <asp:LinkButton ID="lnkViewPreviousPOTab" runat="server" Text="ViewPreviousPOTab" />
+    <asp:Image ID="ImgListShipToAddress" runat="server" />
+    <asp:Image ID="imgListVendorID" runat="server" />
+    <asp:LinkButton ID="FilterClient" runat="server" Text="FilterClient" />
+    <asp:LinkButton ID="FilterProjAddrs" runat="server" Text="FilterProjAddrs" />
+    <asp:Image ID="ImgListItemForPoDet" runat="server" />
+    <asp:Panel ID="pnlGridPreviousPOs" runat="server" />
+    <asp:Label ID="LblCreatedBy" runat="server" />
+    <asp:HiddenField ID="hdnGetNewPONumber" runat="server" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+    <asp:LinkButton ID="lnkPrintSV1" runat="server" Text="PrintSV1" />
+    <asp:LinkButton ID="lnkPrintSV2" runat="server" Text="PrintSV2" />
+    <asp:LinkButton ID="lnkPrintSV3" runat="server" Text="PrintSV3" />
+    <asp:LinkButton ID="LinkBtnRI" runat="server" Text="LinkBtnRI" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:LinkButton ID="LnkBttnPOhistory" runat="server" Text="LnkBttnPOhistory" />
+    <asp:LinkButton ID="LnkClone" runat="server" Text="LnkClone" />
+    <asp:Label ID="lblVendorID" runat="server" />
+    <asp:TextBox ID="TxtAjxVendor" runat="server" />
+    <asp:DropDownList ID="cmbPaymentTerm" runat="server" />
+    <asp:TextBox ID="TxtPONOAjx" runat="server" />
+    <asp:LinkButton ID="LnkBtnViewPO" runat="server" Text="LnkBtnViewPO" />
+    <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
+    <asp:HiddenField ID="txtDecPlaces" runat="server" />
+    <asp:Label ID="lblTotAmt" runat="server" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+    <asp:Label ID="lblProjID" runat="server" />
+    <asp:CheckBox ID="chkdServiceOrExp" runat="server" />
+    <asp:LinkButton ID="FilterAct" runat="server" Text="FilterAct" />
+    <asp:LinkButton ID="FilterExp" runat="server" Text="FilterExp" />
+    <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:Label ID="lblShipTo" runat="server" />
+    <asp:DropDownList ID="DDPONo" runat="server" />
+    <asp:Panel ID="PanelEditPOdetail" runat="server" />
+    <asp:Image ID="ImgListprojectForPoDet" runat="server" />
+    <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Label ID="lblScheduleStatus" runat="server" />
+    <asp:Label ID="LblEmp" runat="server" />
+    <asp:Image ID="Image1" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Label ID="lblDueDate" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:LinkButton ID="FilterEmpVen" runat="server" Text="FilterEmpVen" />
+    <asp:Label ID="lblOTMul" runat="server" />
+    <asp:Label ID="lblMinHrs" runat="server" />
+    <asp:Label ID="LBLItemID" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:LinkButton ID="FilterProject" runat="server" Text="FilterProject" />
+    <asp:Label ID="Label8" runat="server" />
+    <asp:RadioButton ID="RadExpenseOnly" runat="server" />
+    <asp:RadioButton ID="RadServicesOnly" runat="server" />
+    <asp:RadioButton ID="RadBoth" runat="server" />
+    <asp:Label ID="lblTextDesc" runat="server" />
+    <asp:Button ID="cmdPnlAlertOk" runat="server" />
+    <asp:Button ID="cmdPnlAlertCancel" runat="server" />
+    <asp:LinkButton ID="LnkSave" runat="server" Text="LnkSave" />
+    <asp:LinkButton ID="LnlClose" runat="server" Text="LnlClose" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:Label ID="lblRows" runat="server" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkAddLineItem" runat="server" Text="AddLineItem" />
+    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:TextBox ID="txtShipToAjx" runat="server" />
+    <asp:TextBox ID="txtShipAddress" runat="server" />
+    <asp:DropDownList ID="cmbShipTo" runat="server" />
+    <asp:TextBox ID="txtPODate" runat="server" />
+    <asp:TextBox ID="txtDueDate" runat="server" />
+    <asp:CheckBox ID="ChkIsActive" runat="server" />
+    <asp:Image ID="ImgListPONOS" runat="server" />
+    <asp:Image ID="imgSubmit" runat="server" />
+    <asp:TextBox ID="TxtMemmo" runat="server" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+    <asp:TextBox ID="txtUnits" runat="server" />
+    <asp:TextBox ID="txtrate" runat="server" />
+    <asp:TextBox ID="txtProjectIDajxForPoDet" runat="server" />
+    <asp:TextBox ID="txtItemIDajxForPoDet" runat="server" />
+    <asp:TextBox ID="TxtDescription" runat="server" />
+    <asp:TextBox ID="txtAmount" runat="server" />
+    <asp:TextBox ID="TxtLineItemMemo" runat="server" />
+  </form>
+</body>
+</html>

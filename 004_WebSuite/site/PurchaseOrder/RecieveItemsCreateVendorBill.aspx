@@ -1,0 +1,67 @@
+<%@ Page Inherits="WebSuite.PurchaseOrder_RecieveItemsCreateVendorBill" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:HiddenField ID="currentDateString" runat="server" />
+    <asp:Panel ID="CommandPanel" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="LnlClose" runat="server" Text="LnlClose" />
+    <asp:TextBox ID="TxtBxID_Hidden" runat="server" />
+    <asp:Panel ID="pnlSchedule" runat="server" />
+    <asp:Label ID="lblVendorID" runat="server" />
+    <asp:Label ID="lblScheduleStatus" runat="server" />
+    <asp:Label ID="LblEmp" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Label ID="lblShipTo" runat="server" />
+    <asp:TextBox ID="txtShipToAjx" runat="server" />
+    <asp:TextBox ID="txtShipAddress" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <asp:TextBox ID="TxtAjxVendor" runat="server" />
+    <asp:Label ID="lblReferenceNumber" runat="server" />
+    <asp:TextBox ID="txtReferenceNumber" runat="server" />
+    <asp:DropDownList ID="cmbShipTo" runat="server" />
+    <asp:TextBox ID="txtVBDate" runat="server" />
+    <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
+    <asp:Image ID="ImgListPONOS" runat="server" />
+    <asp:CheckBox ID="ChckShowAllPOS" runat="server" />
+    <asp:Image ID="imgSubmit" runat="server" />
+    <asp:Label ID="lblShipTo0" runat="server" />
+    <asp:TextBox ID="txtApprovedBy" runat="server" />
+    <asp:CheckBox ID="chkShowAll" runat="server" />
+    <asp:CheckBox ID="ChkBxCreateVndrBill" runat="server" />
+    <asp:CheckBox ID="CheckBox1" runat="server" />
+    <asp:Label ID="lblAmount" runat="server" />
+    <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlMemo" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" />
+    <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+  </form>
+</body>
+</html>
