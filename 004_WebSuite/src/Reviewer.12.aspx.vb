@@ -7,116 +7,25 @@ Imports System.Drawing
 ' filters under its own session names (TERevViewBy, TERevEmpFrom, ...), the ones its load reads.
 Partial Public Class Reviewer
     Inherits BasePage
+    Private ReadOnly fd_SelectedIDs As New Dictionary(Of String, String)
+
     ''' <summary>
-    ''' Builds the ID list for one record type and action, one selected ID per call. Static locals
-    ''' belong to this page instance, so each call appends to that instance's list and returns the
-    ''' whole list, which always ends with a comma.
+    ''' Builds the ID list for one record type ("Time" or "Expense") and action, one selected ID
+    ''' per call: each call appends to this page instance's list for that pair and returns the
+    ''' whole list, which always ends with a comma. Non-JET example: two calls with "A" then "B"
+    ''' return "'{A}','{B}',"; under JET the same calls return "{guid {A}},{guid {B}},".
     ''' </summary>
     Private Function ff_getSelectedTEID(ByVal ls_SelectedList As String, ByVal strType As String, ByVal approvalType As ApprovalTypes) As String
-        ' Non-JET example: two calls with "A" then "B" return "'{A}','{B}',". Under JET the same
-        ' calls return "{guid {A}},{guid {B}},".
-        Static ls_ApprovedTEIDs As String = String.Empty
-        Static ls_RejectedTEIDs As String = String.Empty
-        Static ls_UnApprovedTEIDs As String = String.Empty
-        Static ls_ApprovedELIDs As String = String.Empty
-        Static ls_RejectedELIDs As String = String.Empty
-        Static ls_UnApprovedELIDs As String = String.Empty
-
-        ' TO Store TS List Selected For Billing
-        Static ls_BilledTEIDs As String = String.Empty
-        Static ls_UnBilledTEIDs As String = String.Empty
-
-        ' TO Store Expense List Selected For Billing
-        Static ls_BilledELIDs As String = String.Empty
-        Static ls_UnBilledELIDs As String = String.Empty
-
-        Select Case strType
-            Case "Expense"
-                Select Case approvalType
-                    Case ApprovalTypes.APPROVE
-                        ' JET takes GUID literals in {guid {...}} form. Other providers get
-                        ' quoted, braced strings.
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_ApprovedELIDs = ls_ApprovedELIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_ApprovedELIDs = ls_ApprovedELIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_ApprovedELIDs
-                    Case ApprovalTypes.REJECT
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_RejectedELIDs = ls_RejectedELIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_RejectedELIDs = ls_RejectedELIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_RejectedELIDs
-                    Case ApprovalTypes.UNAPPROVE
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_UnApprovedELIDs = ls_UnApprovedELIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_UnApprovedELIDs = ls_UnApprovedELIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_UnApprovedELIDs
-                    Case ApprovalTypes.Billed
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_BilledELIDs = ls_BilledELIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_BilledELIDs = ls_BilledELIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_BilledELIDs
-                    Case ApprovalTypes.UnBilled
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_UnBilledELIDs = ls_UnBilledELIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_UnBilledELIDs = ls_UnBilledELIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_UnBilledELIDs
-                End Select
-
-
-            Case "Time"
-                Select Case approvalType
-                    Case ApprovalTypes.APPROVE
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_ApprovedTEIDs = ls_ApprovedTEIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_ApprovedTEIDs = ls_ApprovedTEIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_ApprovedTEIDs
-                    Case ApprovalTypes.REJECT
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_RejectedTEIDs = ls_RejectedTEIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_RejectedTEIDs = ls_RejectedTEIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_RejectedTEIDs
-                    Case ApprovalTypes.UNAPPROVE
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_UnApprovedTEIDs = ls_UnApprovedTEIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_UnApprovedTEIDs = ls_UnApprovedTEIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_UnApprovedTEIDs
-                    Case ApprovalTypes.Billed
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_BilledTEIDs = ls_BilledTEIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_BilledTEIDs = ls_BilledTEIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_BilledTEIDs
-                    Case ApprovalTypes.UnBilled
-                        If UCase(Session("gs_DataProvider")) = "JET" Then
-                            ls_UnBilledTEIDs = ls_UnBilledTEIDs & "{guid {" & ls_SelectedList & "}},"
-                        Else
-                            ls_UnBilledTEIDs = ls_UnBilledTEIDs & "'{" & ls_SelectedList & "}',"
-                        End If
-                        Return ls_UnBilledTEIDs
-                End Select
-
-
-        End Select
-        ' A type other than "Expense" or "Time", or an unmatched action, adds nothing and returns
-        ' an empty string.
-        Return String.Empty
+        Dim ls_Key As String = strType & "|" & CInt(approvalType)
+        Dim ls_List As String = ""
+        fd_SelectedIDs.TryGetValue(ls_Key, ls_List)
+        If UCase(Session("gs_DataProvider")) = "JET" Then
+            ls_List &= "{guid {" & ls_SelectedList & "}},"
+        Else
+            ls_List &= "'{" & ls_SelectedList & "}',"
+        End If
+        fd_SelectedIDs(ls_Key) = ls_List
+        Return ls_List
     End Function
 
     Private Sub fp_GetReviewerSettings()
