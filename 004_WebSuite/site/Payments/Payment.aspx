@@ -24,12 +24,32 @@
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
     <asp:DropDownList ID="ddRows" runat="server" />
     <asp:ListBox ID="lstbxReference" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server">
+      <asp:ListItem>Client</asp:ListItem>
+      <asp:ListItem>Project</asp:ListItem>
+      <asp:ListItem>Invoice</asp:ListItem>
+      <asp:ListItem>Reference Number</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="lblClient_Inv_ID" runat="server" />
     <asp:CheckBox ID="chkShowActiveClientOnly" runat="server" />
     <asp:CheckBox ID="chkShowActiveProjectIDonly" runat="server" />
     <asp:CheckBox ID="chkApplyRet" runat="server" />
-    <asp:DropDownList ID="ddPayMethod" runat="server" />
+    <asp:DropDownList ID="ddPayMethod" runat="server">
+      <asp:ListItem>Check</asp:ListItem>
+      <asp:ListItem>Cash</asp:ListItem>
+      <asp:ListItem>Credit</asp:ListItem>
+      <asp:ListItem>Writeoff</asp:ListItem>
+      <asp:ListItem>Other</asp:ListItem>
+      <asp:ListItem>Debit</asp:ListItem>
+      <asp:ListItem>Credit Card</asp:ListItem>
+      <asp:ListItem>EFT</asp:ListItem>
+      <asp:ListItem>Money Order</asp:ListItem>
+      <asp:ListItem>Use Retainer</asp:ListItem>
+      <asp:ListItem>NSF</asp:ListItem>
+      <asp:ListItem>Paypal</asp:ListItem>
+      <asp:ListItem>E-Check</asp:ListItem>
+      <asp:ListItem>Wire Transfer</asp:ListItem>
+    </asp:DropDownList>
     <asp:TextBox ID="txtAmount" runat="server" />
     <asp:TextBox ID="txtPaymentDate" runat="server" />
     <asp:TextBox ID="txtrem" runat="server" />

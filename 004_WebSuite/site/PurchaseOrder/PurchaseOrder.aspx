@@ -46,17 +46,20 @@
     <asp:TextBox ID="TxtAjxVendor" runat="server" />
     <asp:DropDownList ID="cmbPaymentTerm" runat="server" />
     <asp:TextBox ID="TxtPONOAjx" runat="server" />
-    <asp:LinkButton ID="LnkBtnViewPO" runat="server" Text="LnkBtnViewPO" />
+    <asp:LinkButton ID="LnkBtnViewPO" runat="server" Text="View Previous POs" />
     <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:Label ID="lblTotAmt" runat="server" />
-    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
     <asp:Label ID="lblProjID" runat="server" />
     <asp:CheckBox ID="chkdServiceOrExp" runat="server" />
     <asp:LinkButton ID="FilterAct" runat="server" Text="FilterAct" />
     <asp:LinkButton ID="FilterExp" runat="server" Text="FilterExp" />
     <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False">
       <Columns>
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
         <asp:BoundColumn DataField="!" />
