@@ -367,6 +367,7 @@ Partial Public Class br
         f_dtBillingReview.Columns.Add("MET", System.Type.GetType("System.Double"))
 
         f_dtBillingReview.Columns.Add("TermID", Type.GetType("System.String"))
+        f_dtBillingReview.Columns.Add("WUD", Type.GetType("System.String"))
         f_dtBillingReview.Columns.Add("PercentComplete", System.Type.GetType("System.Double"))
         f_dtBillingReview.Columns.Add("TotalLabour", System.Type.GetType("System.Double"))
         f_dtBillingReview.Columns.Add("TotalExpense", System.Type.GetType("System.Double"))

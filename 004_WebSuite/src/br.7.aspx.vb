@@ -605,7 +605,7 @@ Already:
                                         If Not lb_Completed Then
                                             Dim ls_MarkCompletedConfirmation As String = "One or more of your " & Session("gs_Project_CusLabels_0") & "(s) have been billed 100% of the Contract Amount." & vbCrLf
                                             ls_MarkCompletedConfirmation = ls_MarkCompletedConfirmation & "Would you like to change the status of such " & Session("gs_Project_CusLabels_0") & "(s) to 'Completed'?"
-                                            Confirm(HttpUtility.JavaScriptStringEncode(ls_MarkCompletedConfirmation), "hid_f")
+                                            BQJavaScriptGlobalLib.Confirm(HttpUtility.JavaScriptStringEncode(ls_MarkCompletedConfirmation), "hid_f")
                                             lb_Completed = True
                                         End If
                                         ' Project ids build up as a quoted, comma-terminated list,
