@@ -2,6 +2,7 @@
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} literals, & and text + joins, TOP n,
 ' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
+' UPDATE T SET T.x = ...,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
@@ -158,13 +159,25 @@ Friend Module AccessSql
     ''' </summary>
     Private Function UpdateFrom(ByVal sql As String) As String
         Dim m = UpdateJoin.Match(sql)
-        If Not m.Success Then Return sql
+        If Not m.Success Then Return UpdateSets(sql)
         Dim a = m.Groups(1).Value, b = m.Groups(2).Value, sets = m.Groups(4).Value
         Dim target = If(sets.TrimStart().StartsWith(b & ".", StringComparison.OrdinalIgnoreCase), b, a)
         Dim other = If(target = a, b, a)
         sets = Regex.Replace(sets, "(^|,)\s*" & Regex.Escape(target) & "\.", "$1 ", RegexOptions.IgnoreCase)
         Dim where = "(" & m.Groups(3).Value & ")" & If(m.Groups(5).Success, " AND (" & m.Groups(5).Value & ")", "")
         Return "UPDATE " & target & " SET " & sets & " FROM " & other & " WHERE " & where
+    End Function
+
+    Private ReadOnly UpdatePlain As New Regex("^(\s*UPDATE\s+" & Name & "\s+SET\s+)(.*?)(\s+WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+
+    ''' <summary>
+    ''' Access's UPDATE T SET T.x = ... names the columns it sets with their table; SQLite takes
+    ''' them bare.
+    ''' </summary>
+    Private Function UpdateSets(ByVal sql As String) As String
+        Dim m = UpdatePlain.Match(sql)
+        If Not m.Success Then Return sql
+        Return m.Groups(1).Value & Regex.Replace(m.Groups(3).Value, "(^|,)\s*" & Regex.Escape(m.Groups(2).Value) & "\.", "$1 ", RegexOptions.IgnoreCase) & m.Groups(4).Value
     End Function
 
     Private Const Amp As String = ChrW(1)

@@ -43,6 +43,8 @@ Partial Public Class br
             cmbViewBy.Items.Add("Contract Type")
 
             subInitiliazeForm()
+            ' The global settings' minimum bill amount, below which fp_RetrieveBills leaves a row out.
+            ViewState("GSMinimumBillAmount") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMBILLREV_MINAMT", "0", False, "")
             fp_GetLastUserInfo()
             fp_FillFromToAjaxText()
             fp_IsBRLocked()
