@@ -51,7 +51,7 @@
       <asp:LinkButton ID="lnkFilter" runat="server" Text="Filter" />
     </asp:Panel>
     <asp:Panel ID="pnlBRGrid" runat="server">
-      <asp:GridView ID="gridBR" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+      <asp:GridView ID="gridBR" runat="server" AutoGenerateColumns="False" ShowFooter="True" ClientIDMode="AutoID">
         <Columns>
           <asp:TemplateField HeaderText="Bill"><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkBill" runat="server" /></ItemTemplate></asp:TemplateField>
           <asp:TemplateField HeaderText="G"><ItemTemplate><asp:TextBox ID="txtGrp" runat="server" Text='<%# Eval("G") %>' /></ItemTemplate></asp:TemplateField>
