@@ -108,19 +108,19 @@ Partial Class TC1_AJAX
         If Session("gs_Employee_CusLabels_0") = "" Then
             Session("gs_Employee_CusLabels_0") = "Employee"
         End If
-        Dim column = gridTE.GetColumnByHeaderText("Project")
-        If Not column Is Nothing Then gridTE.GetColumnByHeaderText("Project").HeaderText = IIf(Session("gs_Project_CusLabels_0") = "", "Project", Session("gs_Project_CusLabels_0"))
-        Dim column1 = gridTE.GetColumnByHeaderText("Employee")
-        If Not column1 Is Nothing Then gridTE.GetColumnByHeaderText("Employee").HeaderText = IIf(Session("gs_Employee_CusLabels_0") = "", "Employee", Session("gs_Employee_CusLabels_0"))
+        Dim column = GetColumnByHeaderText(gridTE, "Project")
+        If Not column Is Nothing Then GetColumnByHeaderText(gridTE, "Project").HeaderText = IIf(Session("gs_Project_CusLabels_0") = "", "Project", Session("gs_Project_CusLabels_0"))
+        Dim column1 = GetColumnByHeaderText(gridTE, "Employee")
+        If Not column1 Is Nothing Then GetColumnByHeaderText(gridTE, "Employee").HeaderText = IIf(Session("gs_Employee_CusLabels_0") = "", "Employee", Session("gs_Employee_CusLabels_0"))
 
         ' TE Lables . . . (grid column header is also changed for Act Caption Change)
-        Dim column2 = gridTE.GetColumnByHeaderText("Activity")
-        If Not column2 Is Nothing Then gridTE.GetColumnByHeaderText("Activity").HeaderText = Session("Activity_CustomLabel")
+        Dim column2 = GetColumnByHeaderText(gridTE, "Activity")
+        If Not column2 Is Nothing Then GetColumnByHeaderText(gridTE, "Activity").HeaderText = Session("Activity_CustomLabel")
 
-        Dim column3 = gridTE.GetColumnByHeaderText("Project Name")
+        Dim column3 = GetColumnByHeaderText(gridTE, "Project Name")
         ' The header is built from the project label. A label of "Job" gives "Job Name". The
         ' defaults above mean it is never just " Name".
-        If Not column3 Is Nothing Then gridTE.GetColumnByHeaderText("Project Name").HeaderText = Session("gs_Project_CusLabels_0") & " Name"
+        If Not column3 Is Nothing Then GetColumnByHeaderText(gridTE, "Project Name").HeaderText = Session("gs_Project_CusLabels_0") & " Name"
 
 
         ' TE Lables . . . 
@@ -294,7 +294,7 @@ Partial Class TC1_AJAX
         ' A selected grid row overrides any bill status found by the lookup above.
         If gridTE IsNot Nothing AndAlso gridTE.Items.Count > 0 AndAlso gridTE.SelectedIndex <> -1 Then
             With gridTE.SelectedItem.Cells
-                str_TEBillStatus = .Item(gridTE.GetDataGridBoundColumnIndexByName("TEBillStatus")).Text
+                str_TEBillStatus = .Item(GetDataGridBoundColumnIndexByName(gridTE, "TEBillStatus")).Text
             End With
         End If
         strStringSES = New StringBuilder
@@ -472,7 +472,7 @@ Partial Class TC1_AJAX
             Else
                 If Not gridTE.DataSource Is Nothing AndAlso gridTE.Items.Count > 0 AndAlso gridTE.SelectedIndex <> -1 Then
                     With gridTE.SelectedItem.Cells
-                        strEmp = .Item(gridTE.GetDataGridBoundColumnIndexByName("EmployeeID")).Text
+                        strEmp = .Item(GetDataGridBoundColumnIndexByName(gridTE, "EmployeeID")).Text
                     End With
                 End If
             End If
@@ -486,7 +486,7 @@ Partial Class TC1_AJAX
             If cmbViewBy.SelectedIndex <> 1 Then
                 If Not gridTE.DataSource Is Nothing AndAlso gridTE.Items.Count > 0 AndAlso gridTE.SelectedIndex <> -1 Then
                     With gridTE.SelectedItem.Cells
-                        strPrjNm = .Item(gridTE.GetDataGridBoundColumnIndexByName("ProjectID")).Text 'ProjectID
+                        strPrjNm = .Item(GetDataGridBoundColumnIndexByName(gridTE, "ProjectID")).Text 'ProjectID
                     End With
                     Session("UseProjectCtrl") = mdlTimeExpense.gf_IsProjectControlON(strPrjNm, CType(Session("cnGlobal"), OleDbConnection))
 

@@ -236,10 +236,10 @@ Partial Public Class TC1_AJAX
             End If
             lsProjBillFlg = lo_TimeEntry.ProjectTable.Select("ProjectID='" & strprojectid & "'")(0).Item("ProjectControlOff") & ""
             If Session("giTE_SkipEmployeeControl") = False Then
-                lsBillableFlg = gf_GetControlBillableFlag("EMPLOYEECONTROL", stempid, sActivity, BQENUMS.BQWS_EntryType.TE)
+                lsBillableFlg = gf_GetControlBillableFlag("EMPLOYEECONTROL", stempid, sActivity, BQENUMS.BQWS_EmployeeControlType.Activity)
             Else
                 If lsProjBillFlg <> "-1" Then
-                    lsBillableFlg = gf_GetControlBillableFlag("PROJECTCONTROL", strprojectid, sActivity, BQENUMS.BQWS_EntryType.TE)
+                    lsBillableFlg = gf_GetControlBillableFlag("PROJECTCONTROL", strprojectid, sActivity, BQENUMS.BQWS_ProjectControlType.Activity)
                 End If
             End If
             If lsBillableFlg <> "" Then
@@ -358,11 +358,11 @@ Partial Public Class TC1_AJAX
             lo_TimeEntry.IsApproved = chkApproved.Checked
 
             lo_TimeEntry.ApprovedBy = UCase(Session("gs_UserID"))
-            lo_TimeEntry.ApprovalStatus = IIf(chkApproved.Checked = False, BQENUMS.BQWS_ITEApprovalStatus.ApprovalDefault, BQENUMS.BQWS_ITEApprovalStatus.ApprovalApproved)
+            lo_TimeEntry.ApprovalStatus = IIf(chkApproved.Checked = False, ApprovalTypes.UNSUBMIT, ApprovalTypes.APPROVE)
             If (chkApproved.Checked) Then
-                gf_WriteToWorkFlow(lo_TimeEntry.TEID.ToString, BQENUMS.BQWSFlowFunctionType.EntryApproved, BQENUMS.BQWSFlowMilestoneTemplate.Approved, Session("gs_UserID"), stempid & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
+                gf_WriteToWorkFlow(lo_TimeEntry.TEID.ToString, enWorkFlowScreens.TimeEntry, enWorkFlowAction.Approve, Session("gs_UserID"), stempid & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
             Else
-                gf_WriteToWorkFlow(lo_TimeEntry.TEID.ToString, BQENUMS.BQWSFlowFunctionType.EntryApproved, BQENUMS.BQWSFlowMilestoneTemplate.NotApproved, Session("gs_UserID"), stempid & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
+                gf_WriteToWorkFlow(lo_TimeEntry.TEID.ToString, enWorkFlowScreens.TimeEntry, enWorkFlowAction.UnApprove, Session("gs_UserID"), stempid & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
                 chkSubmit.Checked = False
             End If
         End If

@@ -6,10 +6,6 @@ Imports System.Web.UI.WebControls
 Partial Public Class TimeExpense_SimpleTE
     Inherits System.Web.UI.Page
 
-    Dim fs_deletedGUIDArray As String
-    Dim fs_notdeletedGUIDArray As String
-    Dim fs_updatedGUIDArray As String
-    Dim fs_notupdatedGUIDArray As String
 
     Protected WithEvents lnkAttachFiles As Global.System.Web.UI.WebControls.LinkButton
     Protected WithEvents chkShowWeekends As Global.System.Web.UI.WebControls.CheckBox

@@ -363,7 +363,7 @@ Partial Public Class TimeExpense_SimpleEL
                 End If
 
                 lo_el.DeleteExpenseEntry(pELID)
-                gf_DeleteFromWorkFlow(pELID, True, Nothing, WFTable.ExpenseLog)
+                gf_DeleteFromWorkFlow(pELID, True, Nothing, enWorkFlowScreens.ExpenseLog)
                 gp_ChangeIDHistoryAddRecord(1, "ExpenseLog", pELID, pELID, Session("gs_UserID"))
 
                 strExpString = pELID & ",This entry was deleted sucessfully."

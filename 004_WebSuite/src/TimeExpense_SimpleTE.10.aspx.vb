@@ -424,7 +424,7 @@ Partial Public Class TimeExpense_SimpleTE
                         ' After the row is removed, the workflow link is cleared and a change-ID
                         ' history record is written with the same TEID as both the old and new
                         ' value.
-                        Call gf_DeleteFromWorkFlow(pTEID, True, Nothing, CStr(BQENUMS.WORKFLOW_OBJECT_ID.OBJECT_ID_TimeEntry))
+                        Call gf_DeleteFromWorkFlow(pTEID, True, Nothing, CStr(enWorkFlowScreens.TimeEntry))
                         Call gp_ChangeIDHistoryAddRecord(BQENUMS.ChangeIDType.TimeEntryID, "TimeEntry", pTEID, pTEID, CStr(Session("gs_UserID")))
 
 

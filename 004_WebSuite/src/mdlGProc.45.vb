@@ -28,4 +28,13 @@ Partial Public Module mdlGProc
         ViewCost = 25
     End Enum
 
+    ''' <summary>
+    ''' Whether the company has QuickBooks Online on, for the main page's QuickBooks menu in HOST
+    ''' mode: the host's QBSyncEnabled flag, which the login keeps in the session (the only QuickBooks
+    ''' Online state the program holds).
+    ''' </summary>
+    Public Function gf_showQBOnlineBlueDotMenu() As Boolean
+        Return (HttpContext.Current.Session("QBSyncEnabled") & "").ToString.ToUpper = "TRUE"
+    End Function
+
 End Module
