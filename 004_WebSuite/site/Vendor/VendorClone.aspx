@@ -1,0 +1,21 @@
+<%@ Page Inherits="WebSuite.VendorClone" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title></title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="lnkCancel" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtEmpClone" runat="server" />
+    <asp:Image ID="imgList" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtCloneID" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+  </form>
+</body>
+</html>
