@@ -29,6 +29,12 @@ Partial Public Module mdlGProc
         ViewCost = 25
     End Enum
 
+    ' The time entry module's bit that the batch change reads: "07. Allow to Approve" on the
+    ' Security page.
+    Enum eTimeEntrySubModuleAccess
+        ApproveTimeEntries = 6
+    End Enum
+
     ''' <summary>
     ''' Whether the company has QuickBooks Online on, for the main page's QuickBooks menu in HOST
     ''' mode: the host's QBSyncEnabled flag, which the login keeps in the session (the only QuickBooks
