@@ -68,7 +68,7 @@ Partial Public Class Vendor_VendorEdit
 
         If txtEmpID.Text.Replace(" ", "").ToUpper = "CURRENTUSER" Then
             ' Spaces are stripped before comparing, so "Current User" is also rejected.
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("VNDRCustonLabel") & "','" & Session("VNDRCustonLabel") & " ID cannot be Current User, It is reserved .'); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("VNDRCustonLabel") & "','" & Session("VNDRCustonLabel") & " ID cannot be Current User, It is reserved .'); </script>")
             fp_ClickNew()
             Exit Function
         ElseIf txtEmpID.Text.ToUpper = "SUPERVISOR" Then
