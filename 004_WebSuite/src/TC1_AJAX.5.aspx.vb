@@ -38,7 +38,7 @@ Partial Public Class TC1_AJAX
         End If
 
         Dim intcount As Integer = 0
-        intcount = DateDiff(DateInterval.Day, CDate(strCurrentDate), Now.ToShortDateString)
+        intcount = DateDiff(DateInterval.Day, CDate(strCurrentDate), CDate(Now.ToShortDateString))
         '=====================================================
 
         Dim intTEDAYSOLD As Integer

@@ -36,7 +36,7 @@ Partial Public Class TimeExpense_SimpleEL
             pCost = "1"
         End If
 
-        Dim li_DateDiff As Integer = DateDiff(DateInterval.Day, CDate(pDate), Now.ToShortDateString)
+        Dim li_DateDiff As Integer = DateDiff(DateInterval.Day, CDate(pDate), CDate(Now.ToShortDateString))
 
         'Enforce the Date entry restriction as per the closing date restriction
         If Session("giELAdjustDateBeyondSystemSettings") = False Then

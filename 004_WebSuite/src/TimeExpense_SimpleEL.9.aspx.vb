@@ -147,7 +147,7 @@ Partial Public Class TimeExpense_SimpleEL
         lstrSQL = lstrSQL + Session("ELST_Where")
 
 
-        lobjda = New OleDbDataAdapter(lstrSQL, Session("cnGlobal"))
+        lobjda = New OleDbDataAdapter(lstrSQL, CType(Session("cnGlobal"), OleDbConnection))
 
         ' The command builder supplies the update command used by lobjda.Update below. Without it
         ' the save cannot run.
