@@ -105,7 +105,7 @@ Partial Public Class TC1_AJAX
     ''' When an activity code is entered, fills an empty classification and the six custom fields
     ''' from the Activity record, according to each field's configured type.
     ''' </summary>
-    Protected Sub txtActivity_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub txtActivity_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtActivity.TextChanged
         Dim dr As IDataReader = Nothing
         Dim ClientID As String
         Dim EmpID As String

@@ -25,7 +25,7 @@ Partial Class TC1_AJAX
     Protected WithEvents txtActivity As System.Web.UI.WebControls.TextBox
     Protected WithEvents txtTEDescription As System.Web.UI.WebControls.TextBox
 
-    Private Sub gridTE_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
+    Private Sub gridTE_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridTE.ItemDataBound
         Select Case e.Item.ItemType
             Case ListItemType.Header
                 'To fix the IE xp sp2 update 
@@ -112,7 +112,7 @@ Partial Class TC1_AJAX
 
     End Sub
 
-    Private Sub lnkCancelAll_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkCancelAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkCancelAll.Click
         'Cancel all functionality will not show dataGrid and clear all controls.
 
         fp_CancelALL(sender)
@@ -141,7 +141,7 @@ Partial Class TC1_AJAX
         txtBufferState.Value = "0"
     End Sub
 
-    Protected Sub txtEmpProj_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub txtEmpProj_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtEmpProj.TextChanged
 
         'NWTA-414 Populate to all Employee/Project controls before populating project mgt fields (Emp ctrl,proj ctrl,task) on TE page
 

@@ -256,7 +256,7 @@ Partial Class TC1_AJAX
     End Sub
 #End Region
 
-    Protected Sub lnkAttachFiles_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkAttachFiles_Click(sender As Object, e As EventArgs) Handles lnkAttachFiles.Click
         fp_AttachFiles()
     End Sub
 

@@ -118,10 +118,10 @@ Partial Public Class TC1_AJAX
         End Try
     End Sub
 
-    Protected Sub lnkNext_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkNext_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkNext.Click
         fp_MoveNext()
     End Sub
-    Protected Sub lnkPrevious_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrevious_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrevious.Click
         fp_MovePrevious()
     End Sub
 
@@ -277,39 +277,39 @@ Partial Public Class TC1_AJAX
         Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" + ls_msg + "','" + "MID" + "'); </script>")
     End Sub
 
-    Protected Sub lnkPrintSV1_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV1.Click
         fp_PrintReport("TimeExpense\Weekview Timecard.rpt")
     End Sub
-    Protected Sub lnkPrintSV3_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV3_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV3.Click
         fp_PrintReport("Employee\Employee Time Card(bi-weekly).rpt")
     End Sub
-    Protected Sub lnkPrintSV4_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV4.Click
         fp_PrintReport("Employee\Employee Time Card(daily).rpt")
     End Sub
-    Protected Sub lnkPrintSV5_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV5_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV5.Click
         fp_PrintReport("Employee\Employee Time Records with Start and Stop Time.rpt")
     End Sub
-    Protected Sub lnkPrintSV6_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV6.Click
         fp_PrintReport("TimeExpense\Time Verification.rpt")
     End Sub
-    Protected Sub lnkPrintSV7_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV7_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV7.Click
         fp_PrintReport("TimeExpense\Time Verification(with memo).rpt")
     End Sub
-    Protected Sub lnkPrintSV8_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV8_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV8.Click
         If (Session("gi_TEShowBill_CostRates") = False Or Session("gi_TEHideCostRate") <> False) And Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
             Alert.Show("Your security settings does not allow you to view this report.", "", False, "", Page.Title)
         Else
             fp_PrintReport("Project\project time records.rpt")
         End If
     End Sub
-    Protected Sub lnkPrintSV9_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV9_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV9.Click
         If (Session("gi_TEShowBill_CostRates") = False Or Session("gi_TEHideCostRate") <> False) And Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
             Alert.Show("Your security settings does not allow you to view this report.", "", False, "", Page.Title)
         Else
             fp_PrintReport("Project\Project Time Records(by emp-activity).rpt")
         End If
     End Sub
-    Protected Sub lnkPrintSV10_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrintSV10_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSV10.Click
         fp_PrintReport("Project\Project Control Hours Comparison.rpt")
     End Sub
     Private Sub fp_PrintReport(Optional ByVal ls_report As String = "")
@@ -377,7 +377,7 @@ Partial Public Class TC1_AJAX
             Session("gs_TC1FocusID") = "DoNotFocus"
         End If
     End Sub
-    Private Sub gridTE_PreRender(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub gridTE_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles gridTE.PreRender
         gp_SpanDataGridFooter(gridTE)
     End Sub
 
@@ -439,7 +439,7 @@ Partial Public Class TC1_AJAX
         ls_TEIDs = ls_TEIDs.Substring(0, ls_TEIDs.LastIndexOf(","))
         Return ls_TEIDs
     End Function
-    Protected Sub LnkPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub LnkPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LnkPaste.Click
         Dim blnRowSelectionFlag As Boolean
         Dim idx As Integer
         Try

@@ -309,7 +309,7 @@ Partial Public Class TC1_AJAX
     End Sub
 
 
-    Private Sub lnkClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkClear.Click
         fp_ClearAll()
     End Sub
 
@@ -318,7 +318,7 @@ Partial Public Class TC1_AJAX
     End Sub
 
 
-    Private Sub lnkApprove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkApprove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkApprove.Click
 
         fp_ApproveTime()
     End Sub

@@ -213,7 +213,7 @@ Partial Public Class TC1_AJAX
     End Sub
 #End Region
 
-    Private Sub lnkRefresh_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkRefresh_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkRefresh.Click
         fp_CallRefresh()
         fp_SaveDisplaySettings()
     End Sub
@@ -225,11 +225,11 @@ Partial Public Class TC1_AJAX
         fp_Refresh(0)
     End Sub
 
-    Private Sub lnkUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkUpdate.Click
         fp_cmdUpdateClick(sender)
     End Sub
 
-    Private Sub ddRows_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ddRows_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddRows.SelectedIndexChanged
         ' Resets to the first page before changing the size, so the current page index cannot
         ' exceed the page count of the new size.
         gridTE.CurrentPageIndex = 0
@@ -252,7 +252,7 @@ Partial Public Class TC1_AJAX
     End Sub
 
 
-    Private Sub lnkNew_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkNew.Click
         hdnisBilledSelected.Value = "False"
         fp_New(sender)
         Page.ClientScript.RegisterStartupScript(GetType(TC1_AJAX), "Alert1Message", "<script language=Javascript>disableElementsOnBilledEntry('EnableAllControls'); </script>")
@@ -288,7 +288,7 @@ Partial Public Class TC1_AJAX
         hdnIsLocked.Value = CStr(False)
     End Sub
 
-    Private Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
         fp_SaveClick()
     End Sub
 
