@@ -21,7 +21,7 @@
     <asp:TextBox ID="txtEmployee" runat="server" />
     <asp:Image ID="imgList" runat="server" />
     <asp:Label ID="lblShow" runat="server" />
-    <asp:DropDownList ID="ddShowList" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Security Profiles</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="ddShowList" runat="server" AutoPostBack="True"><asp:ListItem>Security Profiles</asp:ListItem><asp:ListItem>Employee</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkSecurity" runat="server" />
     <asp:Label ID="lblReType" runat="server" />
     <asp:Label ID="lblPassword" runat="server" />
