@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.wbFrmMain" %>
+<%@ Page Inherits="WebSuite.wbFrmMain" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

@@ -6,9 +6,15 @@ Imports System.Data.OleDb
 Partial Public Class TC1_AJAX
     Inherits System.Web.UI.Page
 
-    ' The list tables that the page's lookups read are built through this engine (fp_Refresh,
-    ' cmbViewBy), on the session's connection.
+    ' The time entry's six custom fields, as the batch change of time entries sets them up (its
+    ' PreRender lays the lists over them), and the engine that builds the list tables the page's
+    ' lookups read (fp_Refresh, cmbViewBy), on the session's connection.
     Private Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+        gi_CustomCount = 6
+        objCustomUITimeEntry = New clsCustomFields()
+        objCustomUITimeEntry.CustomTextBoxes = {txtOther1, txtOther2, txtOther3, txtOther4, txtOther5, txtOther6}
+        objCustomUITimeEntry.CustomModuleID = "Time Entry"
+        objCustomUITimeEntry.IsPagePostBack = Page.IsPostBack
         If Session("gs_DataProvider") Is Nothing Then Exit Sub
         If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
             obj_GetDataTable = New AJAXEngine.GetDataTables(Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.MSAccess)

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.UserPreference" %>
+<%@ Page Inherits="WebSuite.UserPreference" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

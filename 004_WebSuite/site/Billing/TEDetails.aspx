@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.TEDetails" %>
+<%@ Page Inherits="WebSuite.TEDetails" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

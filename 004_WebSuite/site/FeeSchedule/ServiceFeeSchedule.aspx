@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ServiceFeeSchedule" %>
+<%@ Page Inherits="WebSuite.ServiceFeeSchedule" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

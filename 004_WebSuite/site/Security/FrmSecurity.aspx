@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Security" %>
+<%@ Page Inherits="WebSuite.Security" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

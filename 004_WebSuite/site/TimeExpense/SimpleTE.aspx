@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.TimeExpense_SimpleTE" %>
+<%@ Page Inherits="WebSuite.TimeExpense_SimpleTE" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.SubmitForm" %>
+<%@ Page Inherits="WebSuite.SubmitForm" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

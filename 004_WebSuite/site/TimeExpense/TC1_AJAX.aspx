@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.TC1_AJAX" %>
+<%@ Page Inherits="WebSuite.TC1_AJAX" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">
@@ -74,17 +74,17 @@
     <asp:Label ID="lblTEOther1" runat="server" />
     <asp:TextBox ID="txtTEOther1" runat="server" />
     <asp:Label ID="lblOther1" runat="server" />
-    <asp:TextBox ID="txtOther1" runat="server" />
+    <asp:TextBox ID="txtOther1" runat="server" style="top:0px;left:0px;width:120px" />
     <asp:Label ID="lblOther2" runat="server" />
-    <asp:TextBox ID="txtOther2" runat="server" />
+    <asp:TextBox ID="txtOther2" runat="server" style="top:0px;left:0px;width:120px" />
     <asp:Label ID="lblOther3" runat="server" />
-    <asp:TextBox ID="txtOther3" runat="server" />
+    <asp:TextBox ID="txtOther3" runat="server" style="top:0px;left:0px;width:120px" />
     <asp:Label ID="lblOther4" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:0px;left:0px;width:120px" />
     <asp:Label ID="lblOther5" runat="server" />
-    <asp:TextBox ID="txtOther5" runat="server" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:0px;left:0px;width:120px" />
     <asp:Label ID="lblOther6" runat="server" />
-    <asp:TextBox ID="txtOther6" runat="server" />
+    <asp:TextBox ID="txtOther6" runat="server" style="top:0px;left:0px;width:120px" />
     <asp:Label ID="lblTETax1" runat="server" />
     <asp:TextBox ID="txtTETax1" runat="server" />
     <asp:Label ID="lblTETax2" runat="server" />

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.WebiTimer" %>
+<%@ Page Inherits="WebSuite.WebiTimer" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ToDo_TasksNew" %>
+<%@ Page Inherits="WebSuite.ToDo_TasksNew" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Vendor_Vendor" %>
+<%@ Page Inherits="WebSuite.Vendor_Vendor" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">
@@ -16,7 +16,18 @@
     <asp:Label ID="Label3" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server" />
     <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridEmp" runat="server" />
+    <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Vendor ID:" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="EmpCompany" HeaderText="Company" SortExpression="EmpCompany" />
+        <asp:BoundColumn DataField="EmpLName" HeaderText="Last Name" SortExpression="EmpLName" />
+        <asp:BoundColumn DataField="EmpFName" HeaderText="First Name" SortExpression="EmpFName" />
+        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Status" />
+        <asp:BoundColumn DataField="EmpTitle" HeaderText="Title" SortExpression="EmpTitle" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
     <asp:HiddenField ID="hidSelectedRow" runat="server" />
   </form>
 </body>

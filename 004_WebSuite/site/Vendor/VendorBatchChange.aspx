@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.VendorBatchChange" %>
+<%@ Page Inherits="WebSuite.VendorBatchChange" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.VendorClone" %>
+<%@ Page Inherits="WebSuite.VendorClone" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">
