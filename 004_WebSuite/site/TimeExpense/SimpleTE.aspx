@@ -13,7 +13,22 @@
     <asp:DropDownList ID="ddApplyFilters" runat="server" />
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="lnkPrevious" />
     <asp:LinkButton ID="lnkNext" runat="server" Text="lnkNext" />
-    <asp:GridView ID="gridTESimple" runat="server" />
+    <asp:GridView ID="gridTESimple" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
+      <Columns>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtProjectID" runat="server" Text='<%# Eval("ProjectID") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtProjectName" runat="server" Text='<%# Eval("ProjectName") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtActivityID" runat="server" Text='<%# Eval("ActivityID") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtTEDescription" runat="server" Text='<%# Eval("TEDescription") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H0" runat="server" Text='<%# Eval("H0") %>' /><asp:TextBox ID="TEMemo0" runat="server" Text='<%# Eval("TEMemo0") %>' /><asp:TextBox ID="TEID0" runat="server" Text='<%# Eval("TEID0") %>' /><asp:HiddenField ID="hdnSTCMoreOptions0" runat="server" Value='<%# Eval("TEBill0") + "|" + Eval("TEOT0") + "|" + Eval("TEXtraWork0") + "|" + Eval("TEBillStatus0") + "|" + Eval("TEHours0") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H1" runat="server" Text='<%# Eval("H1") %>' /><asp:TextBox ID="TEMemo1" runat="server" Text='<%# Eval("TEMemo1") %>' /><asp:TextBox ID="TEID1" runat="server" Text='<%# Eval("TEID1") %>' /><asp:HiddenField ID="hdnSTCMoreOptions1" runat="server" Value='<%# Eval("TEBill1") + "|" + Eval("TEOT1") + "|" + Eval("TEXtraWork1") + "|" + Eval("TEBillStatus1") + "|" + Eval("TEHours1") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H2" runat="server" Text='<%# Eval("H2") %>' /><asp:TextBox ID="TEMemo2" runat="server" Text='<%# Eval("TEMemo2") %>' /><asp:TextBox ID="TEID2" runat="server" Text='<%# Eval("TEID2") %>' /><asp:HiddenField ID="hdnSTCMoreOptions2" runat="server" Value='<%# Eval("TEBill2") + "|" + Eval("TEOT2") + "|" + Eval("TEXtraWork2") + "|" + Eval("TEBillStatus2") + "|" + Eval("TEHours2") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H3" runat="server" Text='<%# Eval("H3") %>' /><asp:TextBox ID="TEMemo3" runat="server" Text='<%# Eval("TEMemo3") %>' /><asp:TextBox ID="TEID3" runat="server" Text='<%# Eval("TEID3") %>' /><asp:HiddenField ID="hdnSTCMoreOptions3" runat="server" Value='<%# Eval("TEBill3") + "|" + Eval("TEOT3") + "|" + Eval("TEXtraWork3") + "|" + Eval("TEBillStatus3") + "|" + Eval("TEHours3") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H4" runat="server" Text='<%# Eval("H4") %>' /><asp:TextBox ID="TEMemo4" runat="server" Text='<%# Eval("TEMemo4") %>' /><asp:TextBox ID="TEID4" runat="server" Text='<%# Eval("TEID4") %>' /><asp:HiddenField ID="hdnSTCMoreOptions4" runat="server" Value='<%# Eval("TEBill4") + "|" + Eval("TEOT4") + "|" + Eval("TEXtraWork4") + "|" + Eval("TEBillStatus4") + "|" + Eval("TEHours4") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H5" runat="server" Text='<%# Eval("H5") %>' /><asp:TextBox ID="TEMemo5" runat="server" Text='<%# Eval("TEMemo5") %>' /><asp:TextBox ID="TEID5" runat="server" Text='<%# Eval("TEID5") %>' /><asp:HiddenField ID="hdnSTCMoreOptions5" runat="server" Value='<%# Eval("TEBill5") + "|" + Eval("TEOT5") + "|" + Eval("TEXtraWork5") + "|" + Eval("TEBillStatus5") + "|" + Eval("TEHours5") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:TextBox ID="H6" runat="server" Text='<%# Eval("H6") %>' /><asp:TextBox ID="TEMemo6" runat="server" Text='<%# Eval("TEMemo6") %>' /><asp:TextBox ID="TEID6" runat="server" Text='<%# Eval("TEID6") %>' /><asp:HiddenField ID="hdnSTCMoreOptions6" runat="server" Value='<%# Eval("TEBill6") + "|" + Eval("TEOT6") + "|" + Eval("TEXtraWork6") + "|" + Eval("TEBillStatus6") + "|" + Eval("TEHours6") %>' /></ItemTemplate></asp:TemplateField>
+        <asp:BoundField DataField="RowTotal" HeaderText="Total" />
+      </Columns>
+    </asp:GridView>
     <asp:Image ID="lstProject" runat="server" />
     <asp:Image ID="lstActivity" runat="server" />
     <asp:TextBox ID="txtMemo" runat="server" />
@@ -39,7 +54,7 @@
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="lnkAttachFiles" />
     <asp:CheckBox ID="chkShowWeekends" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" />
+    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtEmpProj" runat="server" />
     <asp:TextBox ID="txtMsg" runat="server" />
     <asp:Panel ID="pnlBottom" runat="server" />
