@@ -36,7 +36,7 @@ Partial Public Class TimeExpense_SimpleEL
             pCost = "1"
         End If
 
-        Dim li_DateDiff As Integer = DateDiff(DateInterval.Day, CDate(pDate), Now.ToShortDateString)
+        Dim li_DateDiff As Integer = DateDiff(DateInterval.Day, CDate(pDate), CDate(Now.ToShortDateString))
 
         'Enforce the Date entry restriction as per the closing date restriction
         If Session("giELAdjustDateBeyondSystemSettings") = False Then
@@ -363,7 +363,7 @@ Partial Public Class TimeExpense_SimpleEL
                 End If
 
                 lo_el.DeleteExpenseEntry(pELID)
-                gf_DeleteFromWorkFlow(pELID, True, Nothing, WFTable.ExpenseLog)
+                gf_DeleteFromWorkFlow(pELID, True, Nothing, enWorkFlowScreens.ExpenseLog)
                 gp_ChangeIDHistoryAddRecord(1, "ExpenseLog", pELID, pELID, Session("gs_UserID"))
 
                 strExpString = pELID & ",This entry was deleted sucessfully."
