@@ -79,7 +79,7 @@ Partial Public Module mdlReports
     ''' steps. Replace is case-sensitive, so "project" in lower case is left alone. Because the name
     ''' is passed ByRef, any replacements made before an error stay.
     ''' </summary>
-    Private Sub gp_ApplyCustomLabels_ReportName(ByRef pReportName As String)
+    Public Sub gp_ApplyCustomLabels_ReportName(ByRef pReportName As String)
         Try
             pReportName = pReportName.Replace("Project", HttpContext.Current.Session("gs_Project_CusLabels_0"))
             pReportName = pReportName.Replace("Client", HttpContext.Current.Session("Client_CustomLabel"))

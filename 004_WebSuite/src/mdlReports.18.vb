@@ -132,7 +132,7 @@ Partial Public Module mdlReports
         End If
     End Function
 
-    Private Sub gp_SendReportMail(pReportDoc As ReportDocument, pFormat As String, pTo As String, pSubject As String, Optional ByVal InvoiceNum As String = "", Optional ByVal ReportType As String = "REPORT", Optional ByVal OpenGlobalEmailForm As Boolean = False)
+    Public Sub gp_SendReportMail(pReportDoc As ReportDocument, pFormat As String, pTo As String, pSubject As String, Optional ByVal InvoiceNum As String = "", Optional ByVal ReportType As String = "REPORT", Optional ByVal OpenGlobalEmailForm As Boolean = False)
         Dim pExport As String, pFilenameInEmail As String = "", pReport As String = "", pFile_ext As String = ".pdf"
         Dim pName As String = "", pSqlEmail As String = ""
         Try

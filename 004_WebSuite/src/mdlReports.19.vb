@@ -191,7 +191,7 @@ Partial Public Module mdlReports
 
     End Sub
 
-    Private Sub fp_PassPhone_Fax_Zip_Format(ByRef pRpt As ReportDocument)
+    Public Sub fp_PassPhone_Fax_Zip_Format(ByRef pRpt As ReportDocument)
         Dim subreport As ReportDocument
         Dim formulaField As FormulaFieldDefinition
         Try

@@ -14,7 +14,7 @@ Partial Public Module mdlReports
 
 
 
-	Private Sub fp_ApplyCostRateSecurity_ReportTemplates(ByRef pRpt As CrystalDecisions.CrystalReports.Engine.ReportDocument)
+	Public Sub fp_ApplyCostRateSecurity_ReportTemplates(ByRef pRpt As CrystalDecisions.CrystalReports.Engine.ReportDocument)
 		'Notes:This function will not work in all situations because of db views.  For example the ExpenseLog.ELCost field is in a database view that already has the template applied.
 		Try
             If HttpContext.Current.Session("gb_SecurityOn") = True Then

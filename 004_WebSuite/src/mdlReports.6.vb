@@ -21,7 +21,7 @@ Partial Public Module mdlReports
 
 #Region "This Code Is used to Apply Home Currency to currency fields"
 
-    Private Sub fp_ApplyHomeCurrency_ReportTemplates(ByRef pRpt As ReportDocument, Optional ByRef pIsSubReport As Boolean = False, Optional ByRef pSubReportObject As CrystalDecisions.ReportAppServer.ReportDefModel.SubreportObject = Nothing)
+    Public Sub fp_ApplyHomeCurrency_ReportTemplates(ByRef pRpt As ReportDocument, Optional ByRef pIsSubReport As Boolean = False, Optional ByRef pSubReportObject As CrystalDecisions.ReportAppServer.ReportDefModel.SubreportObject = Nothing)
 
         Try
             ' Templates ending in .RPC or .RPR are left unchanged.
@@ -186,7 +186,7 @@ Partial Public Module mdlReports
     ''' becomes (1=1), which keeps everything. For example, with QuickBooks the token searched for
     ''' is ({.QUICKBOOKS_SYNCED} ...
     ''' </summary>
-    Private Sub fp_ApplySyncFilters_ReportTemplates(ByRef pRS As String, ByRef pRpt As ReportDocument, ByRef pstrSyncSofware As String)
+    Public Sub fp_ApplySyncFilters_ReportTemplates(ByRef pRS As String, ByRef pRpt As ReportDocument, ByRef pstrSyncSofware As String)
         Try
             'Initializations
             Dim bInclude As Boolean

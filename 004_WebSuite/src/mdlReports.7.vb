@@ -395,7 +395,7 @@ Partial Public Module mdlReports
         Return True
     End Function
     'Correct masking
-    Friend Function FormatPhoneNumber(ByVal ls_PhoneNumber As String, ByVal PrefixText As String) As String
+    Public Function FormatPhoneNumber(ByVal ls_PhoneNumber As String, ByVal PrefixText As String) As String
         Dim ls_return As String = ""
         'if error go ahead
         On Error Resume Next

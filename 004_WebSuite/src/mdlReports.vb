@@ -12,11 +12,11 @@ Imports Microsoft.VisualBasic.Interaction
 Public Module mdlReports
     Private _commandSQL As Dictionary(Of String, String)
     Public g_ReportObject As New ArrayList
-    Private gs_ReportDir As String = ""
-    Private gs_Company_CusLabels(21) As String
+    Public gs_ReportDir As String = ""
+    Public gs_Company_CusLabels(21) As String
     Private gs_Company_CusLabelsType(5) As String
-    Private gs_FormulaName(100) As String
-    Private gs_FormulaValue(100) As String
+    Public gs_FormulaName(100) As String
+    Public gs_FormulaValue(100) As String
     Private gi_PrintFormulasLoaded As Boolean = False
     Private _FirstDayWeek As String
     Public Enum LandingModule
@@ -24,7 +24,7 @@ Public Module mdlReports
         ReportCenter = 1
         Statements = 2
     End Enum
-    Friend Sub fp_LoadCustomLabelArrays()
+    Public Sub fp_LoadCustomLabelArrays()
         'Description: Load the custom labels for auto print
 
         Try

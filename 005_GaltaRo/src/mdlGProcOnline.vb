@@ -351,4 +351,22 @@ Module mdlGProcOnline
         Create = 3
     End Enum
 
+    'Bit numbers of the "Show cost related information on the Account/Performance tab" right in
+    'each module's security string, as the Security page captions them (17., 14., 15. and 17.).
+    Public Enum ProjectModuleItemID
+        Accounts = 16
+    End Enum
+
+    Public Enum EmployeeModuleItemID
+        EmployeePerformance = 13
+    End Enum
+
+    Public Enum VendorModuleItemID
+        Accounts = 14
+    End Enum
+
+    Public Enum ClientModuleItemID
+        ClientAccounts = 16
+    End Enum
+
 End Module
