@@ -793,7 +793,7 @@ Partial Public Class MoreReports
             ' depends entirely on the fp_CheckSelectedTreeview call above.
             xReportDoc.Load(xReportPath)
             ' This reads the loaded document, so it has to come after Load.
-            hdnIsParam.Value = mdlReports.fp_CheckParametrizedReport(xReportDoc)
+            hdnIsParam.Value = WebSuite.mdlReports.fp_CheckParametrizedReport(xReportDoc)
 
 
             ' A field is offered only when its table appears in the loaded report. The result is

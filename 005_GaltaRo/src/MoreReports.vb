@@ -228,7 +228,7 @@ Partial Public Class MoreReports
             End Select
             ' The range drop-downs are disabled while a discrete list is being chosen.
             cmbFr.Enabled = False : cmbT.Enabled = False
-            Target = mdlReports.gf_GetReportFieldName(cmbField3.Text.Trim, "NA")
+            Target = WebSuite.mdlReports.gf_GetReportFieldName(cmbField3.Text.Trim, "NA")
             dtRef = gf_GetDataTable_NoDataSet(SQL, CType(Session("cnGlobal"), OleDbConnection))
             ' The table name is the key that every later lookup in ds_Filters uses. This point is
             ' reached only when ds_Filters has no table of that name, so Tables.Add does not hit a
