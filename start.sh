@@ -144,6 +144,8 @@ start() {
   build
   database
   settings
+  # The Report Center's report folder, where its ReportsPath falls back to (mdlReportCenterConnector).
+  mkdir -p "$RC/Reports"
   nginx_conf
   rm -f "$SOCK"
   # The native stand-ins (stubs/) sit next to the assemblies.

@@ -1,8 +1,8 @@
 ' Stand-in for the Crystal Reports engine (CrystalDecisions.CrystalReports.Engine): a report document
 ' that takes what the program gives it (the report file, selection formulas, formula texts,
 ' parameters, logon information, export options) and exports a plain document listing them (see
-' ReportExport.vb). The report file's own layout is not read: a loaded report has the tables,
-' formulas, parameters and objects that the code gives it, no more.
+' ReportExport.vb). The report file's own layout is not read: a loaded report has one table for
+' its data source and the tables, formulas, parameters and objects that the code gives it, no more.
 Imports System.IO
 Imports CrystalDecisions.Shared
 
@@ -361,6 +361,9 @@ Namespace CrystalDecisions.CrystalReports.Engine
                 Throw New LoadSaveReportException("Load report failed.")
             End If
             mFileName = filename
+            ' The layout is not read, so the report's tables are not known: it gets one table
+            ' standing for its data source, whose logon the code then sets.
+            If Database.Tables.Count = 0 Then Database.Tables.Add(New Table With {.Name = "Command"})
         End Sub
 
         ''' <summary>Checks that each table's logon names a database that exists.</summary>
