@@ -144,8 +144,10 @@ start() {
   build
   database
   settings
-  # The Report Center's report folder, where its ReportsPath falls back to (mdlReportCenterConnector).
-  mkdir -p "$RC/Reports"
+  # The Report Center's report folder, where its ReportsPath falls back to, and its settings file
+  # (gs_SettingPath, mdlReportCenterConnector), which names the same company as WebSuite's.
+  mkdir -p "$RC/Reports" "$RC/Setting"
+  ln -sfn "$INI" "$RC/Setting/BQWEBIS2015.ini"
   nginx_conf
   rm -f "$SOCK"
   # The native stand-ins (stubs/) sit next to the assemblies.

@@ -1,0 +1,1 @@
+<%@ Page Inherits="GaltaRo.Report_ViewPDF" %>
