@@ -17,22 +17,46 @@
     <asp:UpdatePanel ID="UpdatePanel" runat="server" />
     <asp:Panel ID="Panel2" runat="server" />
     <asp:Label ID="Label1" runat="server" />
-    <asp:RadioButtonList ID="InvoiceDateFilters" runat="server" />
+    <asp:RadioButtonList ID="InvoiceDateFilters" runat="server">
+      <asp:ListItem Selected="True">All Dates</asp:ListItem>
+      <asp:ListItem>As Of</asp:ListItem>
+      <asp:ListItem>Date Range</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="cmbStatDate" runat="server" />
-    <asp:DropDownList ID="cmbDateShortCuts" runat="server" />
+    <asp:DropDownList ID="cmbDateShortCuts" runat="server">
+      <asp:ListItem Selected="True">This Month</asp:ListItem>
+      <asp:ListItem>This Quarter</asp:ListItem>
+      <asp:ListItem>This Year</asp:ListItem>
+      <asp:ListItem>Last Month</asp:ListItem>
+      <asp:ListItem>Last Quarter</asp:ListItem>
+      <asp:ListItem>Last Year</asp:ListItem>
+      <asp:ListItem>Custom</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="lblFROM" runat="server" />
     <asp:TextBox ID="dateFrom1" runat="server" />
     <asp:Label ID="lblTO" runat="server" />
     <asp:TextBox ID="dateTo1" runat="server" />
     <asp:Label ID="Label4" runat="server" />
     <asp:CheckBox ID="chkExclude" runat="server" />
-    <asp:DropDownList ID="cmbDateShortCuts1" runat="server" />
+    <asp:DropDownList ID="cmbDateShortCuts1" runat="server">
+      <asp:ListItem Selected="True">This Month</asp:ListItem>
+      <asp:ListItem>This Quarter</asp:ListItem>
+      <asp:ListItem>This Year</asp:ListItem>
+      <asp:ListItem>Last Month</asp:ListItem>
+      <asp:ListItem>Last Quarter</asp:ListItem>
+      <asp:ListItem>Last Year</asp:ListItem>
+      <asp:ListItem>Custom</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="lblFROM_EX" runat="server" />
     <asp:TextBox ID="dateFrom_EX" runat="server" />
     <asp:Label ID="lblTO_EX" runat="server" />
     <asp:TextBox ID="dateTo_EX" runat="server" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:RadioButtonList ID="StatementType" runat="server" />
+    <asp:RadioButtonList ID="StatementType" runat="server">
+      <asp:ListItem Selected="True">Statement by Client</asp:ListItem>
+      <asp:ListItem>Statement by Project</asp:ListItem>
+      <asp:ListItem Value="optCustomStat">Custom Statement</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="cmbTemplates" runat="server" />
     <asp:ImageButton ID="imgbtnStatementTypes" runat="server" />
     <asp:Image ID="cmdBrowseReports" runat="server" />
@@ -43,19 +67,34 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:LinkButton ID="btnBasic" runat="server" />
     <asp:LinkButton ID="btnGroups" runat="server" />
-    <asp:RadioButtonList ID="Basic_AllClients" runat="server" />
+    <asp:RadioButtonList ID="Basic_AllClients" runat="server">
+      <asp:ListItem Selected="True">All Clients</asp:ListItem>
+      <asp:ListItem>Selected Clients</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete1" runat="server" />
     <asp:ImageButton ID="imgtxtDiscrete1" runat="server" />
-    <asp:RadioButtonList ID="Basic_AllProjects" runat="server" />
+    <asp:RadioButtonList ID="Basic_AllProjects" runat="server">
+      <asp:ListItem Selected="True">All Projects</asp:ListItem>
+      <asp:ListItem>Selected Projects</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete2" runat="server" />
     <asp:ImageButton ID="imgtxtDiscrete2" runat="server" />
-    <asp:RadioButtonList ID="Basic_AllManagers" runat="server" />
+    <asp:RadioButtonList ID="Basic_AllManagers" runat="server">
+      <asp:ListItem Selected="True">All Managers</asp:ListItem>
+      <asp:ListItem>Selected Managers</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete3" runat="server" />
     <asp:ImageButton ID="imgtxtDiscrete3" runat="server" />
-    <asp:RadioButtonList ID="Groups_AllClients" runat="server" />
+    <asp:RadioButtonList ID="Groups_AllClients" runat="server">
+      <asp:ListItem Selected="True">All Clients</asp:ListItem>
+      <asp:ListItem>Selected Clients</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete4" runat="server" />
     <asp:ImageButton ID="imgtxtDiscrete4" runat="server" />
-    <asp:RadioButtonList ID="Groups_AllProjects" runat="server" />
+    <asp:RadioButtonList ID="Groups_AllProjects" runat="server">
+      <asp:ListItem Selected="True">All Projects</asp:ListItem>
+      <asp:ListItem>Selected Projects</asp:ListItem>
+    </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete5" runat="server" />
     <asp:ImageButton ID="imgtxtDiscrete5" runat="server" />
     <asp:CheckBox ID="chkBalanceCheck" runat="server" />
