@@ -144,9 +144,10 @@ start() {
   build
   database
   settings
-  # The Report Center's report folder, where its ReportsPath falls back to, and its settings file
-  # (gs_SettingPath, mdlReportCenterConnector), which names the same company as WebSuite's.
-  mkdir -p "$RC/Reports" "$RC/Setting"
+  # The Report Center's report and invoice folders, where its ReportsPath falls back to and where
+  # gf_GetCorrectPath looks for a report, and its settings file (gs_SettingPath,
+  # mdlReportCenterConnector), which names the same company as WebSuite's.
+  mkdir -p "$RC/Reports" "$RC/Invoices" "$RC/Setting"
   ln -sfn "$INI" "$RC/Setting/BQWEBIS2015.ini"
   nginx_conf
   rm -f "$SOCK"
