@@ -128,6 +128,7 @@ Public Class ReportCenterTests
             Assert.Contains("Failed to send email.", lsPage)
         Finally
             llServer.Stop()
+            Site.Execute("DELETE FROM BQSTable WHERE ParamName LIKE 'SMTP%'", {})
         End Try
     End Sub
 

@@ -1,0 +1,12 @@
+<%@ Page Inherits="GaltaRo.FolderList" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title></title></head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlTB" runat="server" />
+    <asp:LinkButton ID="LinkButton1" runat="server" />
+    <asp:TreeView ID="tv" runat="server" />
+  </form>
+</body>
+</html>
