@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.FolderList" %>
+<%@ Page Inherits="WebSuite.FolderList" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

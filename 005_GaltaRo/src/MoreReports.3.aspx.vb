@@ -23,7 +23,7 @@ Imports System.Web.Configuration
 Imports System.Security
 Imports System.Security.Permissions
 Imports System.Security.Principal
-Imports GaltaRo.WSExtensions
+Imports WebSuite.WSExtensions
 
 
 #End Region
