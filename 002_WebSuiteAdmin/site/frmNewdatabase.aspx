@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuiteAdmin.frmNewdatabase" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuiteAdmin.frmNewdatabase" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

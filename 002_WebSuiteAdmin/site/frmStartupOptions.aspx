@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuiteAdmin.frmStartupOptions" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuiteAdmin.frmStartupOptions" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

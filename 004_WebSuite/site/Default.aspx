@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.wbFrmLogin" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.wbFrmLogin" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.ContextReportLanding" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ContextReportLanding" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

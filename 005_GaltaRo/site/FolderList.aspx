@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.FolderList" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.FolderList" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.MoreReports" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.MoreReports" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

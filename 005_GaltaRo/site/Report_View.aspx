@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.Report_View" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.Report_View" %>
 <%@ Register Assembly="Stubs" Namespace="CrystalDecisions.Web" TagPrefix="CR" %>
 <!DOCTYPE html>
 <html>

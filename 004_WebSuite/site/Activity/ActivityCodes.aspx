@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ActivityCodes" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ActivityCodes" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

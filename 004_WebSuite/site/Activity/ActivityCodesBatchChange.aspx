@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ActivityCodesBatchChange" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ActivityCodesBatchChange" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

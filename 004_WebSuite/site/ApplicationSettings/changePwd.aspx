@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.changePwd" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.changePwd" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.br" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.br" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Billing_BillingSchedule" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Billing_BillingSchedule" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Billing_InvoiceTemplate" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Billing_InvoiceTemplate" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

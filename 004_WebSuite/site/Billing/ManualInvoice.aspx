@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ManualInvoice" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ManualInvoice" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Billing_RetainerInvoice" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Billing_RetainerInvoice" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Budget" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Budget" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

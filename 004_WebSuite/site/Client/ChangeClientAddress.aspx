@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Client_ChangeClientAddress" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Client_ChangeClientAddress" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

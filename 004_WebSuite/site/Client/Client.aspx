@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Client" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Client" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Client_Edit" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Client_Edit" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

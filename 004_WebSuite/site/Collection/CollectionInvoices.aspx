@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.CollectionInvoices" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.CollectionInvoices" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Collection_Journal" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Collection_Journal" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

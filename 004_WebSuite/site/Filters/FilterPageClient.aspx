@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.filterPageClient" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.filterPageClient" %>
 <!DOCTYPE html>
 <html>
 <head id="head1" runat="server">

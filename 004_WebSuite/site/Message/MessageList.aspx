@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Message_MessageList" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Message_MessageList" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.PTO_PTOReview" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.PTO_PTOReview" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

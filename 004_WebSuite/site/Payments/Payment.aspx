@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.BQWS_Payments.Payment" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.BQWS_Payments.Payment" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.PaymentDisbursement" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.PaymentDisbursement" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

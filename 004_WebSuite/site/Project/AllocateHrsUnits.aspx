@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.AllocateHrsUnits.Project_AllocateHrsUnits" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.AllocateHrsUnits.Project_AllocateHrsUnits" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.BQWebSuite_ProjectControl.ProjectControl" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.BQWebSuite_ProjectControl.ProjectControl" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

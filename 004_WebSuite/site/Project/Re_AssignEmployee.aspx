@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Project_Re_AssignEmployee" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Project_Re_AssignEmployee" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ProjectCenter_frmProjCenterAllocateHrsUnits" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ProjectCenter_frmProjCenterAllocateHrsUnits" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ProjectCenter_frmProjCenterJournal" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ProjectCenter_frmProjCenterJournal" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ProjectCenter_frmProjCenterProjectControl" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ProjectCenter_frmProjCenterProjectControl" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ProjectCenter_frmprojcenterdocs_files" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ProjectCenter_frmprojcenterdocs_files" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.PurchaseOrder_PurchaseOrder" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.PurchaseOrder_PurchaseOrder" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.PurchaseOrder_RecieveItemsCreateVendorBill" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.PurchaseOrder_RecieveItemsCreateVendorBill" %>
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1">

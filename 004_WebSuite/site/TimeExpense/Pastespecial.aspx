@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Pastespecial" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Pastespecial" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Reviewer" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Reviewer" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

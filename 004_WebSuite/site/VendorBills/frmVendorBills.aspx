@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.frmVendorBills" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.frmVendorBills" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.Workflow_frmWorkflow" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Workflow_frmWorkflow" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

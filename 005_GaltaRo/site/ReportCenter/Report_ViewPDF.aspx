@@ -1,1 +1,1 @@
-<%@ Page Inherits="GaltaRo.Report_ViewPDF" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.Report_ViewPDF" %>

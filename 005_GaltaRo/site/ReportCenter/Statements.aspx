@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.Billing_Statements" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.Billing_Statements" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.GlobalEmail" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.GlobalEmail" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

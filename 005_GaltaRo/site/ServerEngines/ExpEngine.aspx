@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.ServerEngines_ExpEngine" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEngines_ExpEngine" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.ServerEngines_empVen" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEngines_empVen" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.ServerEngines_getProjects" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEngines_getProjects" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>

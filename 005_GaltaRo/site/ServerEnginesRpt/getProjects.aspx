@@ -1,4 +1,4 @@
-<%@ Page Inherits="GaltaRo.ServerEnginesRpt_getProjects" %>
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEnginesRpt_getProjects" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title></title></head>
