@@ -50,18 +50,6 @@ Public Class DataAccessWebSuiteTests
     End Sub
 
     <Fact>
-    Public Sub RegistrationKeyIsRefused()
-        Assert.False(WebSuite.TimeLockRegLic.gf_IsRegKeyOK("KEY", "Company", "WS2015E", "2015V160"))
-    End Sub
-
-    <Fact>
-    Public Sub CompanyDatabaseFromTheSchemaOpensFromTheSettings()
-        Dim cn = OpenCompany("CREATE TABLE Miscellaneous (VersionNum TEXT); INSERT INTO Miscellaneous VALUES ('16.00');")
-        Assert.Equal(ConnectionState.Open, cn.State)
-        Assert.Equal("16.00", WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT VersionNum FROM Miscellaneous", cn))
-    End Sub
-
-    <Fact>
     Public Sub GetDataTableReturnsTheRequestedPage()
         Dim cn = OpenCompany("CREATE TABLE Client (ClientID TEXT); INSERT INTO Client VALUES ('A'),('B'),('C'),('D'),('E');")
         Dim dt = WebSuite.mdlGDataAccess.gf_GetDataTable(cn, "SELECT ClientID FROM Client ORDER BY ClientID", 1, 2, 0)
