@@ -2,51 +2,16 @@
 ' expense entry (BQExpenseLog.ExpenseEntry) and mdlGProc's linked-file count and ID check, on a
 ' company database made from WebSuite's schema and opened through the settings file.
 Public Class EnginesTests
-    Implements IDisposable
-
-    Private ReadOnly _dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "eng" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly _cn As OleDbConnection
+    Inherits CompanySession
 
     Public Sub New()
-        IO.Directory.CreateDirectory(IO.Path.Combine(_dir, "Setting"))
-        IO.Directory.CreateDirectory(IO.Path.Combine(_dir, "Data"))
-        Dim ctx As New Web.HttpContext(New Web.HttpRequest("", "http://localhost/", ""), New Web.HttpResponse(New IO.StringWriter))
-        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(ctx, New Web.SessionState.HttpSessionStateContainer("t",
-            New Web.SessionState.SessionStateItemCollection, New Web.HttpStaticObjectsCollection, 20, True,
-            Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
-        Web.HttpContext.Current = ctx
-        Dim ini As String = _dir & "\Setting\BQWEBIS2015.ini"
-        ctx.Session("gs_SettingPath") = ini
-        ctx.Session("gs_UserID") = "ANN"
-
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until IO.File.Exists(IO.Path.Combine(dir, "004_WebSuite", "site", "App_Data", "schema.sql"))
-            dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
-        Loop
-        IO.File.Copy(IO.Path.Combine(dir, "004_WebSuite", "site", "App_Data", "schema.sql"), IO.Path.Combine(_dir, "schema.sql"))
-        Dim db As String = _dir & "\Data\Company.mdb"
-        Assert.Equal(0, WebSuite.TimeLockRegLic.gf_CreateAccessDatabase("BQ2015", db, Space(100), _dir))
-        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataProvider", "JET", ini)
-        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DBName", db, ini)
-        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ProdCode", WebSuite.DoEncrypt("WS2015E"), ini)
-        WebSuite.mdlGDataAccess.gp_cnGlobal()
-        _cn = ctx.Session("cnGlobal")
+        MyBase.New()
+        Session("gs_UserID") = "ANN"
         WebSuite.mdlGProc.gs_DecimalPlacesForAmounts = 2
         Run("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub, LoginID) VALUES ('ANN','Lee','Ann','Active',0,'ANN'), ('BOB','Roe','Bob','Active',0,'BOB'), ('OLD','Gone','Al','Inactive',0,'OLD'), ('VEN','Supply','Co','Active',-1,'VEN')",
             "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID, PreventTEEL) VALUES ('P1','Office','Active','ANN',0), ('P2','Old job','Inactive','ANN',0), ('P3','Bridge','Active','BOB',0)",
             "INSERT INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('DES','Design',-1,0), ('ADM','Admin',0,0), ('OLD','Retired',-1,-1)",
             "INSERT INTO Expense (ExpID, ExpDescription, ExpBillable, ExpCost, ExpMarkup, Reimbursable, IsInActive, Exp_Memo) VALUES ('MIL','Mileage',-1,0.5,10,-1,0,'Trip')")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Web.HttpContext.Current = Nothing
-        IO.Directory.Delete(_dir, True)
-    End Sub
-
-    Private Sub Run(ByVal ParamArray sql() As String)
-        For Each s As String In sql
-            Assert.True(WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, s) > 0, s)
-        Next
     End Sub
 
     Private Shared Function IDs(ByVal dt As DataTable) As String()

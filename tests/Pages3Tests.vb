@@ -1,38 +1,12 @@
 ' Jobs of WebSuite's F and M pieces, run in process on a company database made from the schema that
 ' ships with WebSuite, through the session connection the program opens.
 Public Class Pages3Tests
-    Implements IDisposable
-
-    Private ReadOnly _dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "p3" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly _cn As OleDbConnection
+    Inherits CompanySession
 
     Public Sub New()
-        IO.Directory.CreateDirectory(IO.Path.Combine(_dir, "Setting"))
-        Dim ctx As New Web.HttpContext(New Web.HttpRequest("", "http://localhost/", ""), New Web.HttpResponse(New IO.StringWriter))
-        Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(ctx, New Web.SessionState.HttpSessionStateContainer("t",
-            New Web.SessionState.SessionStateItemCollection, New Web.HttpStaticObjectsCollection, 20, True,
-            Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
-        Web.HttpContext.Current = ctx
-        Dim ini As String = _dir & "\Setting\BQWEBIS2015.ini"
-        ctx.Session("gs_SettingPath") = ini
-        IO.File.Copy(IO.Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "004_WebSuite", "site", "App_Data", "schema.sql"), IO.Path.Combine(_dir, "schema.sql"))
-        Dim db As String = _dir & "\Company.mdb"
-        Assert.Equal(0, WebSuite.TimeLockRegLic.gf_CreateAccessDatabase("BQ2015", db, Space(100), _dir))
-        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataProvider", "JET", ini)
-        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DBName", db, ini)
-        WebSuite.TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ProdCode", WebSuite.DoEncrypt("WS2015E"), ini)
-        WebSuite.mdlGDataAccess.gp_cnGlobal()
-        _cn = ctx.Session("cnGlobal")
-        ctx.Session("gs_DataProvider") = "JET"
-        ctx.Session("gs_UserID") = "SUPERVISOR"
+        MyBase.New()
         WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Employee (EmployeeID, IsSub) VALUES ('EMP1', 0), ('VEN1', -1)")
         WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Project (ProjectID) VALUES ('P1')")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _cn.Close()
-        Web.HttpContext.Current = Nothing
-        IO.Directory.Delete(_dir, True)
     End Sub
 
     ''' <summary>The time and expense pages restore the last employee, project or vendor only while it still stands.</summary>
