@@ -331,4 +331,42 @@ Module mdlGProcOnline
         gp_InitializeGlobilization()
     End Sub
 
+    'Custom reports and invoices share the CustomInvoiceReportsPath folder when one is set
+    Public Sub gp_SetCustomReportsInvoicesPath()
+        HttpContext.Current.Session("CustomInvoiceReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "CustomInvoiceReportsPath", HttpContext.Current.Session("gs_SettingPath"))
+        If HttpContext.Current.Session("CustomInvoiceReportsPath") = "" Then
+            HttpContext.Current.Session("gs_CustomInvoicesPath") = HttpContext.Current.Session("InvoicesPath") & ""
+            HttpContext.Current.Session("gs_CustomReportsPath") = HttpContext.Current.Session("ReportsPath") & ""
+        Else
+            HttpContext.Current.Session("gs_CustomInvoicesPath") = HttpContext.Current.Session("CustomInvoiceReportsPath") & ""
+            HttpContext.Current.Session("gs_CustomReportsPath") = HttpContext.Current.Session("CustomInvoiceReportsPath") & ""
+        End If
+    End Sub
+
+    'Bit numbers of a module's security string (gf_GetSingleSecuritySetting). The Security page
+    'captions Custom Reports as 01. Allow Read;02. Allow Update;03. Allow Delete;04. Allow Add New,
+    'so adding and creating a report both fall on the Add New bit.
+    Public Enum SecurityAction
+        Add = 3
+        Create = 3
+    End Enum
+
+    'Bit numbers of the "Show cost related information on the Account/Performance tab" right in
+    'each module's security string, as the Security page captions them (17., 14., 15. and 17.).
+    Public Enum ProjectModuleItemID
+        Accounts = 16
+    End Enum
+
+    Public Enum EmployeeModuleItemID
+        EmployeePerformance = 13
+    End Enum
+
+    Public Enum VendorModuleItemID
+        Accounts = 14
+    End Enum
+
+    Public Enum ClientModuleItemID
+        ClientAccounts = 16
+    End Enum
+
 End Module

@@ -1,0 +1,1 @@
+<%@ Page AutoEventWireup="false" Inherits="GaltaRo.Report_ViewPDF" %>
