@@ -179,7 +179,15 @@
     <asp:DropDownList ID="ddDecNoRate" runat="server" />
     <asp:DropDownList ID="ddCulture" runat="server" />
     <asp:Label ID="Label44" runat="server" />
-    <asp:DropDownList ID="ddDaysofWeek" runat="server" />
+    <asp:DropDownList ID="ddDaysofWeek" runat="server">
+      <asp:ListItem Value="SUNDAY">Sunday</asp:ListItem>
+      <asp:ListItem Value="MONDAY">Monday</asp:ListItem>
+      <asp:ListItem Value="TUESDAY">Tuesday</asp:ListItem>
+      <asp:ListItem Value="WEDNESDAY">Wednesday</asp:ListItem>
+      <asp:ListItem Value="THURSDAY">Thursday</asp:ListItem>
+      <asp:ListItem Value="FRIDAY">Friday</asp:ListItem>
+      <asp:ListItem Value="SATURDAY">Saturday</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="Label13" runat="server" />
     <asp:TextBox ID="txtYearFirstDay" runat="server" />
     <asp:Label ID="Label14" runat="server" />
@@ -189,7 +197,15 @@
     <asp:Label ID="Label72" runat="server" />
     <asp:Label ID="Label73" runat="server" />
     <asp:Label ID="lblWorkingDays" runat="server" />
-    <asp:CheckBoxList ID="chkDaysOfWeek" runat="server" />
+    <asp:CheckBoxList ID="chkDaysOfWeek" runat="server">
+      <asp:ListItem>Sunday</asp:ListItem>
+      <asp:ListItem>Monday</asp:ListItem>
+      <asp:ListItem>Tuesday</asp:ListItem>
+      <asp:ListItem>Wednesday</asp:ListItem>
+      <asp:ListItem>Thursday</asp:ListItem>
+      <asp:ListItem>Friday</asp:ListItem>
+      <asp:ListItem>Saturday</asp:ListItem>
+    </asp:CheckBoxList>
     <asp:Label ID="Label88" runat="server" />
     <asp:Label ID="lblMaxRecords" runat="server" />
     <asp:TextBox ID="itxtMaxRecords" runat="server" />
@@ -353,9 +369,17 @@
     <asp:Label ID="Label51" runat="server" />
     <asp:CheckBox ID="chkUseSMTPServerAuth" runat="server" />
     <asp:Label ID="Label52" runat="server" />
-    <asp:DropDownList ID="ddAuthenticate" runat="server" />
+    <asp:DropDownList ID="ddAuthenticate" runat="server">
+      <asp:ListItem>Anonymous</asp:ListItem>
+      <asp:ListItem>Basic</asp:ListItem>
+      <asp:ListItem>NTLM</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="Label53" runat="server" />
-    <asp:DropDownList ID="ddDeliveryMethod" runat="server" />
+    <asp:DropDownList ID="ddDeliveryMethod" runat="server">
+      <asp:ListItem>Network</asp:ListItem>
+      <asp:ListItem>Specified Pickup Directory</asp:ListItem>
+      <asp:ListItem>Pickup Directory From IIS</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="Label54" runat="server" />
     <asp:TextBox ID="txtUserName" runat="server" />
     <asp:Label ID="Label55" runat="server" />
