@@ -90,7 +90,7 @@
     <asp:ListBox ID="lbCG" runat="server" />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
-    <asp:DataGrid ID="gridIR" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridIR" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn />
         <asp:BoundColumn />
@@ -115,6 +115,33 @@
         <asp:BoundColumn />
         <asp:BoundColumn />
         <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" /><asp:TextBox ID="txtEditNetAmnt" runat="server" /><asp:TextBox ID="txtClassName" runat="server" /><asp:TextBox ID="txtARAccountName" runat="server" /><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:TextBox ID="txtOther1" runat="server" /><asp:TextBox ID="txtOther2" runat="server" /><asp:TextBox ID="txtOther3" runat="server" /><asp:TextBox ID="txtOther4" runat="server" /><asp:TextBox ID="txtOther5" runat="server" /></ItemTemplate>
+          <EditItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" /><asp:TextBox ID="txtEditNetAmnt" runat="server" /><asp:TextBox ID="txtClassName" runat="server" /><asp:TextBox ID="txtARAccountName" runat="server" /><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:TextBox ID="txtOther1" runat="server" /><asp:TextBox ID="txtOther2" runat="server" /><asp:TextBox ID="txtOther3" runat="server" /><asp:TextBox ID="txtOther4" runat="server" /><asp:TextBox ID="txtOther5" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" /><asp:TextBox ID="txtEditNetAmnt" runat="server" /><asp:TextBox ID="txtClassName" runat="server" /><asp:TextBox ID="txtARAccountName" runat="server" /><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:TextBox ID="txtOther1" runat="server" /><asp:TextBox ID="txtOther2" runat="server" /><asp:TextBox ID="txtOther3" runat="server" /><asp:TextBox ID="txtOther4" runat="server" /><asp:TextBox ID="txtOther5" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />

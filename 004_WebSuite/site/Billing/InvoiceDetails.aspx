@@ -67,7 +67,16 @@
     <asp:Image ID="lblApprovalStatus" runat="server" />
     <asp:Label ID="Label22" runat="server" />
     <asp:TextBox ID="lblApprovedBy" runat="server" />
-    <asp:DataGrid ID="gridLinkedDocuments" runat="server" />
+    <asp:DataGrid ID="gridLinkedDocuments" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+      <Columns>
+        <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:HyperLink ID="FileLink" runat="server" /><asp:Label ID="txtDescription" runat="server" /></ItemTemplate>
+          <EditItemTemplate><asp:HyperLink ID="FileLink" runat="server" /><asp:Label ID="txtDescription" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:HyperLink ID="FileLink" runat="server" /><asp:Label ID="txtDescription" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
   </form>
 </body>
 </html>

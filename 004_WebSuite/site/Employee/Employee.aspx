@@ -22,10 +22,20 @@
     <asp:Label ID="Label2" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server" />
     <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn />
         <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /></ItemTemplate>
+          <EditItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="txtDecPlaces" runat="server" />

@@ -47,7 +47,7 @@
     <asp:LinkButton ID="lnkservices" runat="server" Text="services" />
     <asp:Panel ID="Panel4" runat="server" />
     <asp:LinkButton ID="lnkExpenses" runat="server" Text="Expenses" />
-    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn />
         <asp:BoundColumn />
@@ -60,9 +60,14 @@
         <asp:BoundColumn />
         <asp:BoundColumn />
         <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" Text="Delete" /></ItemTemplate>
+          <EditItemTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn />
         <asp:BoundColumn />
@@ -79,6 +84,11 @@
         <asp:BoundColumn />
         <asp:BoundColumn />
         <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" Text="Delete" /></ItemTemplate>
+          <EditItemTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlEditTB" runat="server" />

@@ -44,7 +44,7 @@
     <asp:CheckBox ID="chkFExpenseGrp" runat="server" />
     <asp:TextBox ID="txtFExpenseGrp" runat="server" />
     <asp:Image ID="lnklistFExpenseGrp" runat="server" />
-    <asp:DataGrid ID="grdExpenseFeeSchedule" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="grdExpenseFeeSchedule" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn />
         <asp:BoundColumn />
@@ -56,6 +56,14 @@
         <asp:BoundColumn />
         <asp:BoundColumn />
         <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnkNew" runat="server" /></ItemTemplate>
+          <EditItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnkNew" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnkNew" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="Panel1" runat="server" />

@@ -63,7 +63,7 @@
     <asp:CheckBox ID="chkMatchByName" runat="server" />
     <asp:DropDownList ID="cmbViewBy" runat="server" />
     <asp:TextBox ID="txtEmpProj" runat="server" />
-    <asp:DataGrid ID="gridEL" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridEL" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:BoundColumn />
         <asp:BoundColumn />
@@ -87,6 +87,11 @@
         <asp:BoundColumn />
         <asp:BoundColumn />
         <asp:BoundColumn />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:CheckBox ID="chkSelected" runat="server" /><asp:LinkButton ID="imgAttachments" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:LinkButton ID="btnDel" runat="server" /></ItemTemplate>
+          <EditItemTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:CheckBox ID="chkSelected" runat="server" /><asp:LinkButton ID="imgAttachments" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:LinkButton ID="btnDel" runat="server" /></EditItemTemplate>
+          <FooterTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:CheckBox ID="chkSelected" runat="server" /><asp:LinkButton ID="imgAttachments" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:LinkButton ID="btnDel" runat="server" /></FooterTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:TextBox ID="txtEmpProj2" runat="server" />
