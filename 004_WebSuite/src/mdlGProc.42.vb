@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Web.UI.WebControls
 
 ' Members that the pages call and that no copy of mdlGProc holds, written from their callers
-' (EmployeeClone, Employee_Employee, Employee_EmployeeView, Home, InvReview, ...).
+' (EmployeeClone, Billing_InvoiceDetails, CreateManualInvoice, Employee_EmployeeView, Home).
 Partial Public Module mdlGProc
 
     ' Module IDs of SecurityTable rows: the header row (ModuleID 0) holds the encrypted
