@@ -147,7 +147,15 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return UpdateFrom(JoinText(sb.ToString()))
+        Return UnionMembers(UpdateFrom(JoinText(sb.ToString())))
+    End Function
+
+    ' Access takes (SELECT ...) UNION (SELECT ...); SQLite takes a bracketed member only as a table.
+    Private ReadOnly UnionMember As New Regex("(^\s*|\bUNION(?:\s+ALL)?\s*)\(\s*(?=SELECT\b)", RegexOptions.IgnoreCase)
+
+    Private Function UnionMembers(ByVal sql As String) As String
+        If sql.IndexOf("UNION", StringComparison.OrdinalIgnoreCase) < 0 Then Return sql
+        Return UnionMember.Replace(sql, "$1SELECT * FROM (")
     End Function
 
     Private Const Name As String = "(\w+|""[^""]+"")"
