@@ -52,7 +52,8 @@ database() {
 }
 
 # The settings file at the path gp_InitializeSettingsFilePath builds, with what the start-up
-# options page writes for a JET company file (frmStartupOptions): the product code is kept
+# options page writes for a JET company file (frmStartupOptions), and the LogEvents flag that the
+# new-database page writes beside them (GlobalSettings reads it): the product code is kept
 # encrypted by the program's own mdlEncryption.DoEncrypt.
 settings() {
   [ -f "$INI" ] && return
@@ -68,6 +69,7 @@ ProdCode=$prodcode
 BQAPPMODE=Exists
 FileAttachmentPath=$WS/App_Data/FileAttachment/
 ShowErrors=-1
+LogEvents=False
 EOF
   echo "wrote the settings file $INI"
 }
