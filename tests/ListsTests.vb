@@ -60,6 +60,14 @@ Public Class ListsTests
         Assert.Equal({"C38", "C39"}, second.Skip(1).Select(Function(r) CStr(r("ID"))).ToArray())
     End Sub
 
+    ''' <summary>A sort request (SortBy) runs the list's query again ordered by that column, flipping the direction.</summary>
+    <Fact>
+    Public Sub SortByNameFlipsTheClientList()
+        Ask("txtBx=5")
+        Dim rows = Newtonsoft.Json.Linq.JArray.Parse(Ask("SortBy=Name"))
+        Assert.Equal({"C2", "C1"}, rows.Skip(1).Select(Function(r) CStr(r("ID"))).ToArray())
+    End Sub
+
     ''' <summary>The time card's class list (txtBx TEELClass) holds the active classes.</summary>
     <Fact>
     Public Sub ClassListHoldsTheActiveClasses()
