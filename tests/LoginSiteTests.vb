@@ -22,18 +22,61 @@ Public Class LoginSiteTests
         Assert.DoesNotContain("wbFrmMain", page)
     End Sub
 
+    ' Behind the login (LoggedInSession): the client list shows a client of the company database.
+    <Fact>
+    Public Sub TheClientListShowsTheCompanysClients()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES (@p0, @p1, 'Lane', 'Ada', 'Active')",
+                          "BEHIND1", "Behind Test Works")
+        Dim lsPage As String = LoginSite.GetPage("Client/Client.aspx", lcSession)
+        Assert.Contains(">Behind Test Works<", lsPage)
+        Assert.Contains(">BEHIND1<", lsPage)
+    End Sub
+
 End Class
 
 ' Uses the site that ./start.sh runs, or starts one on a free port at the first request and stops
-' it when the tests of the class are done.
+' it when the tests of the class are done. For as long as it is in use, the site holds the test
+' handler LoggedInSession (this assembly in its bin and a .ashx naming it), removed at the end.
 Public Class LoginSite
     Implements IDisposable
 
     ' What the login page shows when gf_IsLicencedCopy refuses.
     Public Const LicenceRefusalText As String = "Your Evaluation period has expired."
+    Private Const LoggedInHandler As String = "TestLoggedInSession.ashx"
 
     Private ReadOnly msBaseUrl As New Lazy(Of String)(AddressOf fs_StartSite)
     Private msStartedIn As String = ""
+    Private msSite As String = ""
+
+    ' A browser's session that has passed the login page's part of the login, as a user's does
+    ' after a successful gf_LoginValidateCode (LoggedInSession gives it the rest).
+    Public Function LoggedIn(ByVal psUserID As String, ByVal psPassword As String) As System.Net.CookieContainer
+        Dim lcCookies As New System.Net.CookieContainer
+        fs_Request(msBaseUrl.Value & "Default.aspx", Nothing, lcCookies)
+        Dim lsAnswer As String = fs_Request(msBaseUrl.Value & LoggedInHandler & "?UserID=" & Uri.EscapeDataString(psUserID) &
+            "&Password=" & Uri.EscapeDataString(psPassword), Nothing, lcCookies)
+        If Not lsAnswer.StartsWith("Logged in: ") Then Throw New InvalidOperationException(lsAnswer)
+        Return lcCookies
+    End Function
+
+    Public Function GetPage(ByVal psPath As String, ByVal pcCookies As System.Net.CookieContainer) As String
+        Return fs_Request(msBaseUrl.Value & psPath, Nothing, pcCookies)
+    End Function
+
+    ' A row in the running site's company database.
+    Public Sub Execute(ByVal psSQL As String, ParamArray psValues As String())
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+            cn.Open()
+            Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
+                cmd.CommandText = psSQL
+                For i As Integer = 0 To psValues.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, psValues(i))
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
 
     Public Function PostLogin(ByVal psUserID As String, ByVal psPassword As String) As String
         Dim lcCookies As New System.Net.CookieContainer
@@ -80,6 +123,9 @@ Public Class LoginSite
         Do Until System.IO.File.Exists(System.IO.Path.Combine(lsRoot, "start.sh"))
             lsRoot = System.IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
         Loop
+        msSite = System.IO.Path.Combine(lsRoot, "004_WebSuite", "site")
+        System.IO.File.Copy(GetType(LoggedInSession).Assembly.Location, System.IO.Path.Combine(msSite, "bin", "Tests.dll"), True)
+        System.IO.File.WriteAllText(System.IO.Path.Combine(msSite, LoggedInHandler), "<%@ WebHandler Class=""Tests.LoggedInSession"" %>" & vbLf)
         Dim lsPortFile As String = System.IO.Path.Combine(lsRoot, "run", "port")
         If fn_RunStart(lsRoot, "status", "") = 0 AndAlso System.IO.File.Exists(lsPortFile) Then
             Return "http://127.0.0.1:" & System.IO.File.ReadAllText(lsPortFile).Trim() & "/"
@@ -110,6 +156,10 @@ Public Class LoginSite
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If msStartedIn <> "" Then fn_RunStart(msStartedIn, "stop", "")
+        If msSite <> "" Then
+            System.IO.File.Delete(System.IO.Path.Combine(msSite, LoggedInHandler))
+            System.IO.File.Delete(System.IO.Path.Combine(msSite, "bin", "Tests.dll"))
+        End If
     End Sub
 
 End Class
