@@ -49,8 +49,8 @@ Public Class LoginSite
     Private msStartedIn As String = ""
     Private msSite As String = ""
 
-    ' A browser's session that has passed the login page's part of the login, as a user's does
-    ' after a successful gf_LoginValidateCode (LoggedInSession gives it the rest).
+    ' A browser's session, opened at the login page, that LoggedInSession has given what a
+    ' successful gf_LoginValidateCode gives it.
     Public Function LoggedIn(ByVal psUserID As String, ByVal psPassword As String) As System.Net.CookieContainer
         Dim lcCookies As New System.Net.CookieContainer
         fs_Request(msBaseUrl.Value & "Default.aspx", Nothing, lcCookies)
