@@ -1,7 +1,7 @@
 ' The login through the running site (issue 3): ./start.sh serves WebSuite, and these tests use its
 ' login page as a browser does: GET the page, post the form back with its hidden fields and cmdOK.
+<Collection("Site")>
 Public Class LoginSiteTests
-    Implements IClassFixture(Of LoginSite)
 
     Private ReadOnly LoginSite As LoginSite
 
@@ -35,8 +35,14 @@ Public Class LoginSiteTests
 
 End Class
 
+' The test classes that drive the running site share one LoginSite: <Collection("Site")>.
+<CollectionDefinition("Site")>
+Public Class SiteCollection
+    Implements ICollectionFixture(Of LoginSite)
+End Class
+
 ' Uses the site that ./start.sh runs, or starts one on a free port at the first request and stops
-' it when the tests of the class are done. For as long as it is in use, the site holds the test
+' it when the tests of the collection are done. For as long as it is in use, the site holds the test
 ' handler LoggedInSession (this assembly in its bin and a .ashx naming it), removed at the end.
 Public Class LoginSite
     Implements IDisposable
@@ -62,6 +68,56 @@ Public Class LoginSite
 
     Public Function GetPage(ByVal psPath As String, ByVal pcCookies As System.Net.CookieContainer) As String
         Return fs_Request(msBaseUrl.Value & psPath, Nothing, pcCookies)
+    End Function
+
+    ' The page posted back as a browser does when the user causes psTarget's postback (a
+    ' LinkButton's ID, or "!name" for a submit button): the fields the page holds (enabled inputs,
+    ' checked boxes, selected options, text areas), then psFields ("name=value") that the user typed.
+    Public Function PostBack(ByVal psPath As String, ByVal psPage As String, ByVal psTarget As String,
+                             ByVal pcCookies As System.Net.CookieContainer, ParamArray psFields As String()) As String
+        Dim ldFields As New Dictionary(Of String, String)
+        For Each lmInput As Match In Regex.Matches(psPage, "<input[^>]*>")
+            Dim lsName As String = fs_Attribute(lmInput.Value, "name")
+            Dim lsType As String = If(fs_Attribute(lmInput.Value, "type"), "text").ToLower()
+            If lsName Is Nothing OrElse {"submit", "button", "image", "file"}.Contains(lsType) OrElse Regex.IsMatch(lmInput.Value, "\sdisabled") Then Continue For
+            If (lsType = "checkbox" OrElse lsType = "radio") AndAlso Not lmInput.Value.Contains("checked") Then Continue For
+            ldFields(lsName) = If(fs_Attribute(lmInput.Value, "value"), If(lsType = "checkbox", "on", ""))
+        Next
+        For Each lmSelect As Match In Regex.Matches(psPage, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
+            If Regex.IsMatch(lmSelect.Value.Split(">"c)(0), "\sdisabled") Then Continue For
+            Dim lmOption As Match = Regex.Match(lmSelect.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""")
+            If Not lmOption.Success Then lmOption = Regex.Match(lmSelect.Groups(2).Value, "<option[^>]*value=""([^""]*)""")
+            If lmOption.Success Then ldFields(WebUtility.HtmlDecode(lmSelect.Groups(1).Value)) = WebUtility.HtmlDecode(lmOption.Groups(1).Value)
+        Next
+        For Each lmArea As Match In Regex.Matches(psPage, "<textarea[^>]*name=""([^""]*)""[^>]*>(.*?)</textarea>", RegexOptions.Singleline)
+            ldFields(WebUtility.HtmlDecode(lmArea.Groups(1).Value)) = WebUtility.HtmlDecode(lmArea.Groups(2).Value)
+        Next
+        ldFields("__EVENTTARGET") = If(psTarget.StartsWith("!"), "", psTarget)
+        ldFields("__EVENTARGUMENT") = ""
+        If psTarget.StartsWith("!") Then ldFields(psTarget.Substring(1)) = "x"
+        For Each lsField As String In psFields
+            ldFields(lsField.Substring(0, lsField.IndexOf("="c))) = lsField.Substring(lsField.IndexOf("="c) + 1)
+        Next
+        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) Uri.EscapeDataString(f.Key) & "=" & Uri.EscapeDataString(f.Value))), pcCookies)
+    End Function
+
+    Private Shared Function fs_Attribute(ByVal psTag As String, ByVal psName As String) As String
+        Dim lmValue As Match = Regex.Match(psTag, "\s" & psName & "=""([^""]*)""")
+        Return If(lmValue.Success, WebUtility.HtmlDecode(lmValue.Groups(1).Value), Nothing)
+    End Function
+
+    ' A value of the running site's company database.
+    Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+            cn.Open()
+            Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
+                cmd.CommandText = psSQL
+                For i As Integer = 0 To psValues.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, psValues(i))
+                Next
+                Return Convert.ToString(cmd.ExecuteScalar())
+            End Using
+        End Using
     End Function
 
     ' A row in the running site's company database.
