@@ -77,16 +77,16 @@
     <asp:TextBox ID="txtClassID" runat="server" />
     <asp:Label ID="Lbl1Other1" runat="server" />
     <asp:Label ID="Lbl1Other2" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px" />
-    <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px" />
+    <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px;" />
+    <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px;" />
     <asp:Label ID="Lbl1Other3" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px" />
+    <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px;" />
     <asp:Label ID="lblOther4" runat="server" />
     <asp:Label ID="lblOther5" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px" />
-    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px;" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px;" />
     <asp:Label ID="lblOther6" runat="server" />
-    <asp:TextBox ID="txtOther6" runat="server" style="top:144px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther6" runat="server" style="top:144px;left:0px;width:150px;" />
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:Panel ID="pnlTB" runat="server" />
     <asp:Label ID="lblSelectedActivity" runat="server" />

@@ -14,9 +14,9 @@
     <asp:Label ID="Label9" runat="server" />
     <asp:TextBox ID="txtCliEmail" runat="server" />
     <asp:Label ID="lblClientOther1" runat="server" />
-    <asp:TextBox ID="txtOther1" runat="server" style="top:24px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther1" runat="server" style="top:24px;left:0px;width:150px;" />
     <asp:Label ID="lblClientOther2" runat="server" />
-    <asp:TextBox ID="txtOther2" runat="server" style="top:48px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther2" runat="server" style="top:48px;left:0px;width:150px;" />
     <asp:Label ID="lblMemo" runat="server" />
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:TextBox ID="txtCliMemo" runat="server" />
@@ -65,11 +65,11 @@
     <asp:TextBox ID="txtMobile" runat="server" />
     <asp:Label ID="Label44" runat="server" />
     <asp:Label ID="lblClientOther3" runat="server" />
-    <asp:TextBox ID="txtOther3" runat="server" style="top:72px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther3" runat="server" style="top:72px;left:0px;width:150px;" />
     <asp:Label ID="lblClientOther4" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px;" />
     <asp:Label ID="lblClientOther5" runat="server" />
-    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px;" />
     <asp:Label ID="lblAdditionalcontacts" runat="server" />
     <asp:GridView ID="gridAdditionalContacts" runat="server" />
     <asp:Label ID="lblNoAdditionalContacts" runat="server" />

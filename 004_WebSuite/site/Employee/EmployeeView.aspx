@@ -198,11 +198,11 @@
     <asp:Label ID="lblCTFrequency" runat="server" />
     <asp:DropDownList ID="ddCTFreq" runat="server" />
     <asp:Label ID="lblEmpOther3" runat="server" />
-    <asp:TextBox ID="txtEmpOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px" />
+    <asp:TextBox ID="txtEmpOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" />
     <asp:Label ID="lblEmpOther4" runat="server" />
-    <asp:TextBox ID="txtEmpOther4" runat="server" style="position:absolute; top:675px; left:0px; width:150px" />
+    <asp:TextBox ID="txtEmpOther4" runat="server" style="position:absolute; top:675px; left:0px; width:150px;" />
     <asp:Label ID="lblEmpOther5" runat="server" />
-    <asp:TextBox ID="txtEmpOther5" runat="server" style="position:absolute; top:700px; left:0px; width:150px" />
+    <asp:TextBox ID="txtEmpOther5" runat="server" style="position:absolute; top:700px; left:0px; width:150px;" />
     <asp:CheckBox ID="chkAutoApproveTE" runat="server" />
     <asp:CheckBox ID="chkAutoApproveEL" runat="server" />
     <asp:Label ID="Label12" runat="server" />
@@ -287,9 +287,9 @@
     <asp:Label ID="lblEmpEmail" runat="server" />
     <asp:TextBox ID="txtEmpEmail" runat="server" />
     <asp:Label ID="lblEmpOther1" runat="server" />
-    <asp:TextBox ID="txtEmpOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px" />
+    <asp:TextBox ID="txtEmpOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px;" />
     <asp:Label ID="lblEmpOther2" runat="server" />
-    <asp:TextBox ID="txtEmpOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px" />
+    <asp:TextBox ID="txtEmpOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px;" />
     <asp:Label ID="lblMemo" runat="server" />
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:TextBox ID="txtEmpMemo" runat="server" />

@@ -61,11 +61,11 @@
     <asp:CheckBox ID="chkAutoApproveEL" runat="server" />
     <asp:Label ID="Label12" runat="server" />
     <asp:Label ID="lblEmpOther3" runat="server" />
-    <asp:TextBox ID="txtEmpOther3" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtEmpOther3" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblEmpOther4" runat="server" />
-    <asp:TextBox ID="txtEmpOther4" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtEmpOther4" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblEmpOther5" runat="server" />
-    <asp:TextBox ID="txtEmpOther5" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtEmpOther5" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="Label76" runat="server" />
     <asp:Label ID="Label78" runat="server" />
     <asp:TextBox ID="txtEmpPerDay" runat="server" />
@@ -186,7 +186,7 @@
     <asp:Label ID="lblEmpEmail" runat="server" />
     <asp:TextBox ID="txtEmpEmail" runat="server" />
     <asp:Label ID="lblEmpOther1" runat="server" />
-    <asp:TextBox ID="txtEmpOther1" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtEmpOther1" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblEmpSecurity" runat="server" />
     <asp:DropDownList ID="ddEmpSecurity" runat="server" />
     <asp:Label ID="lblMemo" runat="server" />
@@ -195,7 +195,7 @@
     <asp:CheckBox ID="chkWebUser" runat="server" />
     <asp:CheckBox ID="chkEmpBQUser" runat="server" />
     <asp:Label ID="lblEmpOther2" runat="server" />
-    <asp:TextBox ID="txtEmpOther2" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtEmpOther2" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Table runat="server"><asp:TableHeaderRow><asp:TableHeaderCell ID="thc_Unbilledcost" runat="server" /></asp:TableHeaderRow></asp:Table>
     <asp:Label ID="Label51" runat="server" />
     <asp:TextBox ID="txtTotalVendorProjects" runat="server" />
