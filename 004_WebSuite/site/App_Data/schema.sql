@@ -1703,3 +1703,13 @@ INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('ACTIVITY_COMP', 'GEN:COMP'
 INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, LastUpdated) VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, '2026-01-01 00:00:00');
 INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings, LastUpdated) VALUES (0, 'SUPERVISOR', '1BCC10C9619C5E82AD5F83|0|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|', '2026-01-01 00:00:00');
 INSERT INTO WebUsers (EmployeeID, Misc1, Misc2, LastUpdated, ProductID) VALUES ('SUPERVISOR', 'WS2015E', '127.0.0.1', '2026-01-01 00:00:00', 'WS2015E');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0001-4000-8000-000000000001}', 1, 'Billing Review', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0002-4000-8000-000000000002}', 2, 'Invoice', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0003-4000-8000-000000000003}', 3, 'Payment', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0004-4000-8000-000000000004}', 4, 'Project', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0005-4000-8000-000000000005}', 5, 'Manual Invoice', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0006-4000-8000-000000000006}', 6, 'Refund', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0007-4000-8000-000000000007}', 7, 'Time Entry', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0008-4000-8000-000000000008}', 8, 'Expense Log', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0009-4000-8000-000000000009}', 9, 'Vendor Bill', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0010-4000-8000-000000000010}', 10, 'Purchase Order', 0, -1, '2026-01-01 00:00:00');
