@@ -10,7 +10,7 @@ Imports WebSuite.ProjProgressReview_frmProgessReview
 Partial Class ProjectCenter_frmProjectCenterDetailsView
     Inherits BasePage
 
-    Dim f_dtProject As DataTable
+    Dim f_dtProject As New DataTable
     Private dAdapterDest As OleDbDataAdapter
 
     Public Function ff_GetAllChildNodes(ByVal pSelectedAccID As String) As String

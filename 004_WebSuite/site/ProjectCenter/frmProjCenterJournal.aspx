@@ -21,17 +21,23 @@
     <asp:LinkButton ID="lnkLinkFile" runat="server" Text="LinkFile" />
     <asp:LinkButton ID="lnkAddJournalCategory" runat="server" Text="AddJournalCategory" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:Panel ID="PnlProjCtlFilters" runat="server" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblProjectID" runat="server" />
-    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" AutoPostBack="True" />
     <asp:Image ID="lstProjID" runat="server" />
-    <asp:CheckBox ID="chkShowChildProjectNotes" runat="server" />
+    <asp:CheckBox ID="chkShowChildProjectNotes" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblPeriod" runat="server" />
-    <asp:DropDownList ID="ddPeriod" runat="server" />
-    <asp:CheckBox ID="chkActiveJournals" runat="server" />
+    <asp:DropDownList ID="ddPeriod" runat="server" AutoPostBack="True">
+      <asp:ListItem>This Month</asp:ListItem>
+      <asp:ListItem>Last Month</asp:ListItem>
+      <asp:ListItem>As of Last Month</asp:ListItem>
+      <asp:ListItem>All</asp:ListItem>
+      <asp:ListItem>Custom</asp:ListItem>
+    </asp:DropDownList>
+    <asp:CheckBox ID="chkActiveJournals" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlFromTo" runat="server" />
     <asp:Label ID="lblFrom" runat="server" />
     <asp:TextBox ID="txtDateFrom" runat="server" />
@@ -43,25 +49,30 @@
     <asp:Panel ID="PanListProject" runat="server" />
     <asp:DataGrid ID="gridProjectList" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:CheckBox ID="chkSelect" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="ID" />
+        <asp:BoundColumn DataField="ID" HeaderText="Name" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="Panel3" runat="server" />
-    <asp:TextBox ID="txtJournalNotes" runat="server" />
+    <asp:TextBox ID="txtJournalNotes" runat="server" TextMode="MultiLine" />
     <asp:Label ID="lblJournalNotes" runat="server" />
     <asp:CheckBox ID="chkEditJournalActive" runat="server" />
-    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:TemplateColumn>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="JournalID" Visible="False" />
+        <asp:BoundColumn DataField="Notes" HeaderText="Notes" SortExpression="Notes" />
+        <asp:BoundColumn DataField="jDate" HeaderText="Date" SortExpression="jDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee ID:" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="Description" HeaderText="Type" SortExpression="Description" />
+        <asp:TemplateColumn HeaderText="Active">
           <ItemTemplate>
-            <asp:CheckBox ID="chkActive" runat="server" />
+            <asp:CheckBox ID="chkActive" runat="server" Enabled="False" Checked='<%# Convert.ToInt32(Eval("Status")) != 0 %>' />
           </ItemTemplate>
         </asp:TemplateColumn>
       </Columns>
@@ -80,9 +91,9 @@
     <asp:Label ID="lblEmployee" runat="server" />
     <asp:Label ID="txtEmployee" runat="server" />
     <asp:Panel ID="Panel4" runat="server" />
-    <asp:TextBox ID="txtNewJournalNote" runat="server" />
+    <asp:TextBox ID="txtNewJournalNote" runat="server" TextMode="MultiLine" />
     <asp:Label ID="lblJournalNote" runat="server" />
-    <asp:CheckBox ID="chkNewJournalActive" runat="server" />
+    <asp:CheckBox ID="chkNewJournalActive" runat="server" Checked="True" />
     <asp:DropDownList ID="ddJournalType" runat="server" />
     <asp:TextBox ID="txtProjID" runat="server" />
     <asp:Image ID="lstNewProjID" runat="server" />
