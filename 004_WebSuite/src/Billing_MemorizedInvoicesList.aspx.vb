@@ -1119,6 +1119,40 @@ L1:
 999:
     End Sub
 
+    ' The totals of a time entry that billing has just taken into a transaction: Calc_Total_AHours
+    ' holds its hours, Calc_Total_BHours its billed hours (its hours when it is billable and billed,
+    ' else none). With time approval on (pbApprovingOn), only an approved entry (ApprovalStatus 2)
+    ' carries totals. The entry is found by its ID at the line it held before billing numbered it
+    ' (piLineNumberORG): the caller writes the new line number afterwards.
+    Private Sub ld_CalcTeApproveTotals(ByVal pcnConnection As OleDbConnection, ByVal pTEID As Object, ByVal pbApprovingOn As Object,
+                                       ByVal piLineNumberORG As Integer, ByVal pbBilled As Boolean)
+        Dim ldtTE As New DataTable
+        Dim lcmCommand As New OleDbCommand("SELECT TEHours, TEBill, ApprovalStatus FROM TimeEntry WHERE TEID = ? AND LineNumber = ?;", pcnConnection)
+        lcmCommand.Parameters.AddWithValue("?", pTEID)
+        lcmCommand.Parameters.AddWithValue("?", piLineNumberORG)
+        Dim ldaTE As New OleDbDataAdapter(lcmCommand)
+        ldaTE.Fill(ldtTE)
+        ldaTE.Dispose() : lcmCommand.Dispose()
+        If ldtTE.Rows.Count = 0 Then Exit Sub
+
+        Dim ldAHours As Double = Val(ldtTE.Rows(0)("TEHours") & "")
+        Dim ldBHours As Double = 0
+        If CBool(IIf(IsDBNull(pbApprovingOn) OrElse pbApprovingOn Is Nothing, False, pbApprovingOn)) AndAlso Val(ldtTE.Rows(0)("ApprovalStatus") & "") <> 2 Then
+            ldAHours = 0
+        ElseIf pbBilled AndAlso Val(ldtTE.Rows(0)("TEBill") & "") <> 0 Then
+            ldBHours = ldAHours
+        End If
+
+        lcmCommand = New OleDbCommand("UPDATE TimeEntry SET Calc_Total_AHours = ?, Calc_Total_BHours = ? WHERE TEID = ? AND LineNumber = ?;", pcnConnection)
+        lcmCommand.Parameters.AddWithValue("?", ldAHours)
+        lcmCommand.Parameters.AddWithValue("?", ldBHours)
+        lcmCommand.Parameters.AddWithValue("?", pTEID)
+        lcmCommand.Parameters.AddWithValue("?", piLineNumberORG)
+        lcmCommand.ExecuteNonQuery()
+        lcmCommand.Dispose()
+        ldtTE.Dispose()
+    End Sub
+
     ' 11/22/2011
     'SAR # 1514
     Private Sub fp_ExpProcessedForB(ByVal ls_ProjectID As String, ByVal lg_TransactionID As Guid)
