@@ -1089,7 +1089,7 @@ CREATE TABLE Project (
   TermID TEXT,
   Use_ACfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_ECfromBudgetOnly BOOLEAN DEFAULT 0,
-  Use_EmpfromBudgetOnly BOOLEAN DEFAULT 0,
+  Use_EmpfromBudgetOnly INTEGER DEFAULT 0,
   UseBudgetComparison BOOLEAN DEFAULT 0,
   UseCustomInvNum BOOLEAN DEFAULT 0,
   UseProjectMemoOnInv BOOLEAN DEFAULT 0
