@@ -1034,6 +1034,7 @@ CREATE TABLE Project (
   ProjectCode TEXT,
   ProjectConAmt REAL,
   ProjectconRetainer REAL,
+  ProjectRetainApply REAL,
   ProjectConSettlementPercent REAL,
   ProjectControlOff INTEGER,
   ProjectConType TEXT,
