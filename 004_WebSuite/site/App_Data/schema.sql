@@ -611,7 +611,7 @@ CREATE TABLE Employee (
   EPStatesWH TEXT,
   EPStateW2ID TEXT,
   ExpType INTEGER,
-  IsSub BOOLEAN DEFAULT 0,
+  IsSub INTEGER DEFAULT 0,
   LastModifiedOn TEXT,
   LastUpdated DATETIME,
   LoginID TEXT,
