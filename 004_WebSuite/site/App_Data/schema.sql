@@ -726,7 +726,7 @@ CREATE TABLE ExpenseGroupDetail (
   XGID TEXT
 );
 CREATE TABLE ExpenseLog (
-  ELID TEXT PRIMARY KEY,
+  ELID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   APTransactionID TEXT,
@@ -1358,7 +1358,7 @@ CREATE TABLE TermsTable (
   [Name] TEXT
 );
 CREATE TABLE TimeEntry (
-  TEID TEXT PRIMARY KEY,
+  TEID GUID PRIMARY KEY,
   ActivityID TEXT,
   aHours TEXT,
   ApprovalStatus INTEGER,
