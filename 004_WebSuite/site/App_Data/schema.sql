@@ -611,7 +611,7 @@ CREATE TABLE Employee (
   EPStatesWH TEXT,
   EPStateW2ID TEXT,
   ExpType INTEGER,
-  IsSub BOOLEAN DEFAULT 0,
+  IsSub INTEGER DEFAULT 0,
   LastModifiedOn TEXT,
   LastUpdated DATETIME,
   LoginID TEXT,
@@ -726,7 +726,7 @@ CREATE TABLE ExpenseGroupDetail (
   XGID TEXT
 );
 CREATE TABLE ExpenseLog (
-  ELID TEXT PRIMARY KEY,
+  ELID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   APTransactionID TEXT,
@@ -1034,6 +1034,7 @@ CREATE TABLE Project (
   ProjectCode TEXT,
   ProjectConAmt REAL,
   ProjectconRetainer REAL,
+  ProjectRetainApply REAL,
   ProjectConSettlementPercent REAL,
   ProjectControlOff INTEGER,
   ProjectConType TEXT,
@@ -1089,7 +1090,7 @@ CREATE TABLE Project (
   TermID TEXT,
   Use_ACfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_ECfromBudgetOnly BOOLEAN DEFAULT 0,
-  Use_EmpfromBudgetOnly BOOLEAN DEFAULT 0,
+  Use_EmpfromBudgetOnly INTEGER DEFAULT 0,
   UseBudgetComparison BOOLEAN DEFAULT 0,
   UseCustomInvNum BOOLEAN DEFAULT 0,
   UseProjectMemoOnInv BOOLEAN DEFAULT 0
@@ -1357,7 +1358,7 @@ CREATE TABLE TermsTable (
   [Name] TEXT
 );
 CREATE TABLE TimeEntry (
-  TEID TEXT PRIMARY KEY,
+  TEID GUID PRIMARY KEY,
   ActivityID TEXT,
   aHours TEXT,
   ApprovalStatus INTEGER,
