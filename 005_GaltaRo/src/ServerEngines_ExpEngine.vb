@@ -4,7 +4,7 @@ Imports Jayrock.Json.Conversion
 Imports GaltaRo.mdlGProc
 Imports GaltaRo.mdlGDataAccess
 Imports System.Data.SqlClient
-Class ServerEngines_ExpEngine
+Public Class ServerEngines_ExpEngine
     Inherits System.Web.UI.Page
 
     Private m_DataProvider As String = String.Empty

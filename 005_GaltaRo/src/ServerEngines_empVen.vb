@@ -4,7 +4,7 @@ Imports Jayrock.Json.Conversion
 Imports GaltaRo.mdlGProc
 Imports GaltaRo.mdlGDataAccess
 Imports System.Data.SqlClient
-Class ServerEngines_empVen
+Public Class ServerEngines_empVen
     Inherits System.Web.UI.Page
 
     Private m_dt As DataTable

@@ -4,7 +4,7 @@ Imports Jayrock.Json.Conversion
 Imports GaltaRo.mdlGProc
 Imports GaltaRo.mdlGDataAccess
 
-Class ServerEngines_getProjects
+Public Class ServerEngines_getProjects
     Inherits System.Web.UI.Page
 
     Private m_ProjectControl As Boolean = False
