@@ -21,6 +21,9 @@ DB=$WS/App_Data/Company.mdb
 INI=$WS/Setting/BQWEBIS2015.ini
 SOCK=$RUN/fastcgi.sock
 export MONO_IOMAP=all
+# Mono takes the culture from LANG: under C it is the invariant culture, whose name is empty (the
+# Report Center's hand-over refuses an empty currentCulture); the server runs in a US culture.
+export LANG=en_US.UTF-8
 
 alive() { [ -f "$1" ] && kill -0 "$(cat "$1")" 2>/dev/null; }
 
