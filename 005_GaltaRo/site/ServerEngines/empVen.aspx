@@ -1,9 +1,1 @@
 <%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEngines_empVen" %>
-<!DOCTYPE html>
-<html>
-<head runat="server"><title></title></head>
-<body>
-  <form id="form1" runat="server">
-  </form>
-</body>
-</html>
