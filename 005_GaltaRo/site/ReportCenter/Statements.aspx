@@ -62,7 +62,13 @@
     <asp:Image ID="cmdBrowseReports" runat="server" />
     <asp:Panel ID="PnlStatementType" runat="server" />
     <div id="DivStatementType" runat="server"></div>
-    <asp:DataGrid ID="gridStatementTypes" runat="server" />
+    <asp:DataGrid ID="gridStatementTypes" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="FriendlyName" HeaderText="Statement" />
+        <asp:BoundColumn DataField="FileName" HeaderText="File" />
+      </Columns>
+    </asp:DataGrid>
     <asp:Panel ID="PanelTabs" runat="server" />
     <asp:Panel ID="Panel1" runat="server" />
     <asp:LinkButton ID="btnBasic" runat="server" />
@@ -109,7 +115,15 @@
     <asp:TextBox ID="txtMessageonStatement" runat="server" />
     <asp:Panel ID="PnlStatementType_PC" runat="server" />
     <div id="DivPnlStatementType_PC" runat="server"></div>
-    <asp:DataGrid ID="gridStatements_PC" runat="server" />
+    <asp:DataGrid ID="gridStatements_PC" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:CheckBox ID="chkSel" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
     <asp:HiddenField ID="hdn_Reportname" runat="server" />
     <asp:HiddenField ID="otherfilters" runat="server" />
     <asp:HiddenField ID="advancedfilters" runat="server" />
