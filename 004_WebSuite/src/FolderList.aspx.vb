@@ -85,8 +85,8 @@ Public Class FolderList
             For Each resultstr In allresults
                 subnd = New TreeNode
                 subnd.SelectAction = TreeNodeSelectAction.SelectExpand
-                subnd.Text = resultstr.Substring(resultstr.LastIndexOf("\") + 1, resultstr.Length - (resultstr.LastIndexOf("\") + 1))
-                subnd.Value = resultstr.Substring(resultstr.LastIndexOf("\") + 1, resultstr.Length - (resultstr.LastIndexOf("\") + 1))
+                subnd.Text = Path.GetFileName(resultstr)
+                subnd.Value = Path.GetFileName(resultstr)
                 subnd.Expanded = False
                 subnd.PopulateOnDemand = True
                 nd.ChildNodes.Add(subnd)
@@ -98,7 +98,7 @@ Public Class FolderList
             Session("pRootFolder") = Session("ReportsPath")
             tv.Nodes.Clear()
             nd.Text = "Reports"
-            nd.Value = Session("ReportsPath").Substring(Session("ReportsPath").LastIndexOf("\") + 1, Session("ReportsPath").Length - (Session("ReportsPath").LastIndexOf("\") + 1))
+            nd.Value = Path.GetFileName(Session("ReportsPath"))
             nd.SelectAction = TreeNodeSelectAction.SelectExpand
             tv.Nodes.Add(nd)
         End If
