@@ -394,9 +394,9 @@ Public Module mdlGProc
     End Sub
 
     ''' <summary>
-    ''' Names starting with GENERAL are stored as given, uppercased and shared by everyone. Other
-    ''' names get "BQWS2015_", plus UserID and "_" for user preferences. For example, max_records
-    ''' becomes BQWS2015_MAX_RECORDS, or BQWS2015_U1_MAX_RECORDS for user U1.
+    ''' Names are stored uppercased, under the name gf_GetSettings reads: user preferences get
+    ''' "BQWS2015_", UserID and "_" unless they start with GENERAL. For example, max_records
+    ''' stays MAX_RECORDS, or becomes BQWS2015_U1_MAX_RECORDS for user U1.
     ''' </summary>
     Public Sub gf_WriteSettings(ByRef pcnGlobal As OleDbConnection, ByVal ParamName As String, ByVal pValue As String, Optional ByVal IsUserPref As Boolean = False, Optional ByVal UserID As String = "")
         Dim pSQLCmd As String = String.Empty, pCount As Long = 0, SettingName As String
@@ -412,7 +412,7 @@ Public Module mdlGProc
             If ParamName.ToUpper.StartsWith("GENERAL") Then
                 SettingName = ParamName.ToUpper
             Else
-                SettingName = "BQWS2015_" & ParamName.ToUpper
+                SettingName = ParamName.ToUpper
             End If
         End If
         SettingName = Replace(SettingName, "'", "''")
@@ -449,8 +449,7 @@ Public Module mdlGProc
     End Sub
 
     ''' <summary>
-    ''' Same upsert as gf_WriteSettings, except non-user names are stored without the BQWS2015_
-    ''' prefix, as the Main version key is.
+    ''' Same upsert as gf_WriteSettings, for the Main version key.
     ''' </summary>
     Public Sub gf_WriteSettingsMain(ByRef pcnGlobal As OleDbConnection, ByVal ParamName As String, ByVal pValue As String, Optional ByVal IsUserPref As Boolean = False, Optional ByVal UserID As String = "")
         Dim pSQLCmd As String = String.Empty, pCount As Long = 0, SettingName As String

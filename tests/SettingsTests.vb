@@ -1,0 +1,16 @@
+' The company settings in BQSTable: what gf_WriteSettings stores, gf_GetSettings reads back under
+' the same name (the last PO number that the next purchase order counts on), for the company and
+' for one user.
+Public Class SettingsTests
+    Inherits CompanySession
+
+    <Fact>
+    Public Sub AWrittenSettingIsReadBackForTheCompanyAndForItsUser()
+        WebSuite.gf_WriteSettings(_cn, "LASTPONUM", "PO-0042")
+        WebSuite.gf_WriteSettings(_cn, "SHOW_ACTIVE_PROJECT", "0", True, "SUPERVISOR")
+        Assert.Equal("PO-0042", WebSuite.gf_GetSettings(_cn, "LASTPONUM", " ", False, ""))
+        Assert.Equal("0", WebSuite.gf_GetSettings(_cn, "SHOW_ACTIVE_PROJECT", "1", True, "SUPERVISOR"))
+        Assert.Equal("1", WebSuite.gf_GetSettings(_cn, "SHOW_ACTIVE_PROJECT", "1", True, "OTHER"))
+    End Sub
+
+End Class
