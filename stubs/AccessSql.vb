@@ -17,7 +17,9 @@ Friend Module AccessSql
     Friend ReadOnly US As CultureInfo = CultureInfo.GetCultureInfo("en-US")
     Friend Const DateForm As String = "yyyy-MM-dd HH:mm:ss"
     Private ReadOnly GuidText As New Regex("^\{?([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12})\}?$")
-    Private ReadOnly GuidLiteral As New Regex("^\{guid\s*\{([0-9a-fA-F-]{36})\}\s*\}", RegexOptions.IgnoreCase)
+    ' A GUID that a column without a GUID type hands back as its '{...}' text keeps its braces when
+    ' the code puts it in a {guid {...}} literal (Access hands back a Guid, written without them).
+    Private ReadOnly GuidLiteral As New Regex("^\{guid\s*\{\{?([0-9a-fA-F-]{36})\}?\}\s*\}", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
         "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
