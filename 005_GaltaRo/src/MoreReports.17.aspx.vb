@@ -19,6 +19,8 @@ Partial Public Class MoreReports
     Inherits System.Web.UI.Page
 
     Protected Sub tvMemorized_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tvMemorized.SelectedNodeChanged
+        ' Mono also raises this event when the code clears the tree's selection: then no node is chosen.
+        If tvMemorized.SelectedNode Is Nothing Then Exit Sub
 
         Dim ls_Report As String
         Dim RptIDInfo() As String

@@ -345,6 +345,8 @@ Partial Public Class MoreReports
     ''' in the other trees.
     ''' </summary>
     Protected Sub tvFavorites_SelectedNodeChanged(sender As Object, e As EventArgs) Handles tvFavorites.SelectedNodeChanged
+        ' Mono also raises this event when the code clears the tree's selection: then no node is chosen.
+        If tvFavorites.SelectedNode Is Nothing Then Exit Sub
         ViewState("FilterSettingReportName") = Nothing
         gs_ReportDir = Session("ReportsPath")
         Dim ls_ReportName As String = ""

@@ -8,6 +8,8 @@ Partial Public Class MoreReports
     Inherits System.Web.UI.Page
 
     Protected Sub tv_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tv.SelectedNodeChanged
+        ' Mono also raises this event when the code clears the tree's selection: then no node is chosen.
+        If tv.SelectedNode Is Nothing Then Exit Sub
 
 
         ' Root nodes are group folders with no parent, and selecting one does nothing.
