@@ -71,8 +71,8 @@
     </asp:DataGrid>
     <asp:Panel ID="PanelTabs" runat="server" />
     <asp:Panel ID="Panel1" runat="server" />
-    <asp:LinkButton ID="btnBasic" runat="server" />
-    <asp:LinkButton ID="btnGroups" runat="server" />
+    <asp:LinkButton ID="btnBasic" runat="server" Text="Basic" />
+    <asp:LinkButton ID="btnGroups" runat="server" Text="Groups" />
     <asp:RadioButtonList ID="Basic_AllClients" runat="server">
       <asp:ListItem Selected="True">All Clients</asp:ListItem>
       <asp:ListItem>Selected Clients</asp:ListItem>
