@@ -244,7 +244,7 @@ Partial Public Class SubmitForm
                                         ' For example, "e100|. name" gives "E100". If the
                                         ' separator is missing, Substring throws, the Catch runs,
                                         ' and the method returns False.
-                                        sEmpId = sEmpId.Substring(0, sEmpId.IndexOf("|. "))
+                                        sEmpId = sEmpId.Substring(0, sEmpId.IndexOf("|. ")).Trim
                                     End If
 
                                     sEmpEntryBelongTo = sEmpId

@@ -201,7 +201,7 @@ Inherits System.Web.UI.Page
                   ' The value is upper-cased and trimmed first, then cut at the first "|. ", so
                   ' "AB12|. NAME" gives "AB12". A value without "|. " makes Substring throw, and
                   ' the Catch below returns False.
-                  str_SpecifiedID = str_SpecifiedID.Substring(0, str_SpecifiedID.IndexOf("|. "))
+                  str_SpecifiedID = str_SpecifiedID.Substring(0, str_SpecifiedID.IndexOf("|. ")).Trim
                 End If
 
                 Specified_Approver_ID = str_SpecifiedID

@@ -21,12 +21,12 @@
     <asp:TextBox ID="txtClassification" runat="server" />
     <asp:TextBox ID="txtddMonthPaid" runat="server" />
     <asp:CheckBox ID="chkPaid" runat="server" />
-    <asp:TextBox ID="TxtCstm1" runat="server" style="position:absolute; top:600px; left:0px; width:150px" />
-    <asp:TextBox ID="TxtCstm2" runat="server" style="position:absolute; top:625px; left:0px; width:150px" />
-    <asp:TextBox ID="TxtCstm3" runat="server" style="position:absolute; top:650px; left:0px; width:150px" />
-    <asp:TextBox ID="TxtCstm4" runat="server" style="position:absolute; top:675px; left:0px; width:150px" />
-    <asp:TextBox ID="TxtCstm5" runat="server" style="position:absolute; top:700px; left:0px; width:150px" />
-    <asp:TextBox ID="TxtCstm6" runat="server" style="position:absolute; top:725px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtCstm1" runat="server" style="position:absolute; top:600px; left:0px; width:150px;" />
+    <asp:TextBox ID="TxtCstm2" runat="server" style="position:absolute; top:625px; left:0px; width:150px;" />
+    <asp:TextBox ID="TxtCstm3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" />
+    <asp:TextBox ID="TxtCstm4" runat="server" style="position:absolute; top:675px; left:0px; width:150px;" />
+    <asp:TextBox ID="TxtCstm5" runat="server" style="position:absolute; top:700px; left:0px; width:150px;" />
+    <asp:TextBox ID="TxtCstm6" runat="server" style="position:absolute; top:725px; left:0px; width:150px;" />
     <asp:CheckBox ID="chkSubmit" runat="server" />
     <asp:CheckBox ID="chkELXtra" runat="server" />
     <asp:CheckBox ID="chkFlag2" runat="server" />

@@ -6,15 +6,15 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:RadioButton ID="rbClientmanager" runat="server" />
-    <asp:RadioButton ID="rbProjManager" runat="server" />
-    <asp:RadioButton ID="rbEmpManager" runat="server" />
-    <asp:RadioButton ID="rbSubmitTo" runat="server" />
+    <asp:RadioButton ID="rbClientmanager" runat="server" GroupName="grpSubmit" />
+    <asp:RadioButton ID="rbProjManager" runat="server" GroupName="grpSubmit" />
+    <asp:RadioButton ID="rbEmpManager" runat="server" GroupName="grpSubmit" />
+    <asp:RadioButton ID="rbSubmitTo" runat="server" GroupName="grpSubmit" />
     <asp:DropDownList ID="cmbEmp" runat="server" />
     <asp:DropDownList ID="cmbCustomValidationDropDown" runat="server" />
-    <asp:RadioButton ID="rbApprove" runat="server" />
-    <asp:RadioButton ID="rbReject" runat="server" />
-    <asp:RadioButton ID="rbUnSubmit" runat="server" />
+    <asp:RadioButton ID="rbApprove" runat="server" GroupName="grpSubmit" />
+    <asp:RadioButton ID="rbReject" runat="server" GroupName="grpSubmit" />
+    <asp:RadioButton ID="rbUnSubmit" runat="server" GroupName="grpSubmit" />
     <asp:DropDownList ID="cmbSubmitType" runat="server" />
     <asp:CheckBox ID="chkDisclaimer" runat="server" />
     <asp:TextBox ID="txtMemo" runat="server" />

@@ -74,17 +74,17 @@
     <asp:Label ID="lblTEOther1" runat="server" />
     <asp:TextBox ID="txtTEOther1" runat="server" />
     <asp:Label ID="lblOther1" runat="server" />
-    <asp:TextBox ID="txtOther1" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtOther1" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblOther2" runat="server" />
-    <asp:TextBox ID="txtOther2" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtOther2" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblOther3" runat="server" />
-    <asp:TextBox ID="txtOther3" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtOther3" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblOther4" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblOther5" runat="server" />
-    <asp:TextBox ID="txtOther5" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblOther6" runat="server" />
-    <asp:TextBox ID="txtOther6" runat="server" style="top:0px;left:0px;width:120px" />
+    <asp:TextBox ID="txtOther6" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblTETax1" runat="server" />
     <asp:TextBox ID="txtTETax1" runat="server" />
     <asp:Label ID="lblTETax2" runat="server" />
@@ -167,7 +167,7 @@
     <asp:CheckBox ID="chkShowTotals" runat="server" />
     <asp:CheckBox ID="chkShowControlHours" runat="server" />
     <asp:CheckBox ID="chkMatchByName" runat="server" />
-    <asp:LinkButton ID="LnkPaste" runat="server" Text="LnkPaste" />
+    <asp:LinkButton ID="LnkPaste" runat="server" Text="Copy" />
     <asp:LinkButton ID="LnkPasteSpecial" runat="server" Text="LnkPasteSpecial" />
     <asp:LinkButton ID="lnkFind" runat="server" Text="lnkFind" />
     <asp:Label ID="lblRows" runat="server" />
