@@ -376,12 +376,33 @@ Public Class OleDbCommand
     Public Overrides Function ExecuteNonQuery() As Integer
         Try
             Using cmd = Build()
-                Return cmd.ExecuteNonQuery()
+                ExecuteNonQuery = cmd.ExecuteNonQuery()
+                If _connection.IsJet Then StoreNumbersAsDates(cmd)
             End Using
         Catch ex As Exception When Fail(ex) IsNot ex
             Throw Fail(ex)
         End Try
     End Function
+
+    ''' <summary>Access stores a number written to a Date/Time column (gf_GetDecimalDate's
+    ''' ToOADate) as that date: after an INSERT or UPDATE, the table's date columns that hold a
+    ''' number take the date's text form.</summary>
+    Private Shared Sub StoreNumbersAsDates(ByVal cmd As DbCommand)
+        Dim m = RegularExpressions.Regex.Match(cmd.CommandText, "^\s*(?:INSERT\s+INTO|UPDATE)\s+""?(\w+)", RegularExpressions.RegexOptions.IgnoreCase)
+        If Not m.Success Then Return
+        Dim cols As New List(Of String)
+        Using q = cmd.Connection.CreateCommand()
+            q.CommandText = "SELECT name FROM pragma_table_info('" & m.Groups(1).Value & "') WHERE type LIKE 'DATE%'"
+            Using r = q.ExecuteReader()
+                While r.Read() : cols.Add("""" & r.GetString(0) & """") : End While
+            End Using
+            If cols.Count = 0 Then Return
+            q.CommandText = "UPDATE """ & m.Groups(1).Value & """ SET " &
+                String.Join(", ", cols.Select(Function(c) c & " = CASE WHEN typeof(" & c & ") IN ('real', 'integer') THEN strftime('%Y-%m-%d %H:%M:%S', " & c & " + 2415018.5) ELSE " & c & " END")) &
+                " WHERE " & String.Join(" OR ", cols.Select(Function(c) "typeof(" & c & ") IN ('real', 'integer')"))
+            q.ExecuteNonQuery()
+        End Using
+    End Sub
 
     Public Overrides Function ExecuteScalar() As Object
         Using r = ExecuteReader()
