@@ -1,6 +1,6 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
-' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and text + joins, TOP n,
+' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
 ' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
 ' UPDATE T SET T.x = ...,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
@@ -133,7 +133,7 @@ Friend Module AccessSql
                     Dim k = i + 1
                     While k < n AndAlso Char.IsWhiteSpace(sql(k)) : k += 1 : End While
                     Dim joins = sb.ToString().TrimEnd().EndsWith("'") OrElse (k < n AndAlso (sql(k) = "'"c OrElse sql(k) = """"c))
-                    sb.Append(If(joins, "||", "+"))
+                    sb.Append(If(joins, "||", Plus))
                 Case "("c : depth += 1 : sb.Append(c)
                 Case ")"c
                     If limits.ContainsKey(depth) Then sb.Append(limits(depth)) : limits.Remove(depth)
@@ -147,7 +147,7 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return UnionMembers(UpdateFrom(JoinText(sb.ToString())))
+        Return UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString()))))
     End Function
 
     ' Access takes (SELECT ...) UNION (SELECT ...); SQLite takes a bracketed member only as a table.
@@ -189,6 +189,7 @@ Friend Module AccessSql
     End Function
 
     Private Const Amp As String = ChrW(1)
+    Private Const Plus As String = ChrW(2)
     Private ReadOnly Token As New Regex("\s+|'(?:[^']|'')*'|""(?:[^""]|"""")*""|[A-Za-z_][A-Za-z0-9_]*|[0-9][A-Za-z0-9.]*|<=|>=|<>|\|\||.", RegexOptions.Singleline)
     Private ReadOnly Keywords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "SELECT", "DISTINCT", "AS", "FROM", "WHERE", "AND", "OR", "NOT", "ON", "WHEN", "THEN", "ELSE",
@@ -214,6 +215,32 @@ Friend Module AccessSql
         Return String.Concat(t)
     End Function
 
+    ''' <summary>
+    ''' Access's + between two columns or values joins text and adds numbers: a + b with no * / %
+    ''' beside it becomes acc('PLUS', a, b); beside those it stays arithmetic.
+    ''' </summary>
+    Private Function PlusText(ByVal sql As String) As String
+        If Not sql.Contains(Plus) Then Return sql
+        Dim t As New List(Of String)
+        For Each m As Match In Token.Matches(sql) : t.Add(m.Value) : Next
+        Dim k = t.IndexOf(Plus)
+        While k >= 0
+            Dim a = Operand(t, k, -1, False), b = Operand(t, k, 1, False)
+            Dim p = a - 1, q = b + 1
+            While p >= 0 AndAlso t(p).Trim() = "" : p -= 1 : End While
+            While q < t.Count AndAlso t(q).Trim() = "" : q += 1 : End While
+            If a = k OrElse b = k OrElse (p >= 0 AndAlso "*/%".Contains(t(p))) OrElse (q < t.Count AndAlso "*/%".Contains(t(q))) Then
+                t(k) = "+"
+            Else
+                Dim left = String.Concat(t.GetRange(a, k - a)).Trim(), right = String.Concat(t.GetRange(k + 1, b - k)).Trim()
+                t.RemoveRange(a, b - a + 1)
+                t.Insert(a, "acc('PLUS', " & left & ", " & right & ")")
+            End If
+            k = t.IndexOf(Plus)
+        End While
+        Return String.Concat(t)
+    End Function
+
     Private Function Wrap(ByVal operand As String) As String
         If operand = "" OrElse operand.StartsWith("IFNULL(") OrElse operand.StartsWith("'") Then Return operand
         Return "IFNULL(acc('CSTR', " & operand & "),'')"
@@ -224,7 +251,7 @@ Friend Module AccessSql
     End Function
 
     ''' <summary>Index of the far end of the operand beside token k, going in direction d.</summary>
-    Private Function Operand(ByVal t As List(Of String), ByVal k As Integer, ByVal d As Integer) As Integer
+    Private Function Operand(ByVal t As List(Of String), ByVal k As Integer, ByVal d As Integer, Optional ByVal chain As Boolean = True) As Integer
         Dim i = k + d, last = k
         Dim open = If(d > 0, "(", ")"), close = If(d > 0, ")", "(")
         Dim inRange = Function(x As Integer) x >= 0 AndAlso x < t.Count
@@ -252,7 +279,7 @@ Friend Module AccessSql
             While inRange(i + d) AndAlso t(i) = "." : last = i + d : i += 2 * d : End While
             Dim j = i
             While inRange(j) AndAlso t(j).Trim() = "" : j += d : End While
-            If Not inRange(j) OrElse t(j).Length <> 1 OrElse Not "+-*/%".Contains(t(j)) Then Exit Do
+            If Not chain OrElse Not inRange(j) OrElse t(j).Length <> 1 OrElse Not "+-*/%".Contains(t(j)) Then Exit Do
             i = j + d
         Loop
         Return last
@@ -385,6 +412,18 @@ Friend Module AccessSql
             Case "VAL" : Return Conversion.Val(Str(a(0)))
             Case "STR" : Return If(Num(a(0)) >= 0, " ", "") & Str(a(0))
             Case "CSTR" : Return Str(a(0))
+            Case "PLUS"
+                If IsNullValue(a(1)) Then Return DBNull.Value
+                Dim x As Double, dt As Date
+                Dim xn = Not TypeOf a(0) Is String OrElse Double.TryParse(CStr(a(0)), NumberStyles.Float, CultureInfo.InvariantCulture, x)
+                Dim yn = Not TypeOf a(1) Is String OrElse Double.TryParse(CStr(a(1)), NumberStyles.Float, CultureInfo.InvariantCulture, x)
+                If xn AndAlso yn Then
+                    If TypeOf a(0) Is Long AndAlso TypeOf a(1) Is Long Then Return CLng(a(0)) + CLng(a(1))
+                    Return Num(a(0)) + Num(a(1))
+                End If
+                ' A date and a number add days.
+                If yn AndAlso Date.TryParseExact(CStr(a(0)), DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then Return ToStored(dt.AddDays(Num(a(1))))
+                Return Str(a(0)) & Str(a(1))
             Case "CINT", "CLNG" : Return CLng(Math.Round(Num(a(0)), MidpointRounding.ToEven))
             Case "CDBL", "CCUR", "CSNG" : Return Num(a(0))
             Case "CBOOL" : Return If(Truth(a(0)), -1L, 0L)
