@@ -173,7 +173,7 @@
     <asp:Label ID="lblRows" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkClear" runat="server" Text="lnkClear" />
-    <asp:LinkButton ID="lnkChange" runat="server" Text="lnkChange" />
+    <asp:LinkButton ID="lnkChange" runat="server" Text="lnkChange" PostBackUrl="TimeEntryBatchChange.aspx" />
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="lnkPrevious" />
     <asp:LinkButton ID="lnkNext" runat="server" Text="lnkNext" />
     <a id="divLink" runat="server" href="#">divLink</a>
