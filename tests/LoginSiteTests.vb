@@ -157,6 +157,7 @@ Public Class LoginSite
         lrRequest.Timeout = 180000
         If psForm IsNot Nothing Then
             lrRequest.Method = "POST"
+            lrRequest.Referer = psUrl
             lrRequest.ContentType = "application/x-www-form-urlencoded"
             Dim lbBody As Byte() = System.Text.Encoding.UTF8.GetBytes(psForm)
             Using lsBody As System.IO.Stream = lrRequest.GetRequestStream()
