@@ -1,0 +1,20 @@
+<%@ Page Inherits="WebSuite.PTO_PTOEmail" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkSend" runat="server" Text="Send" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:TextBox ID="txtTo" runat="server" />
+    <asp:Label ID="lblTo" runat="server" />
+    <asp:Label ID="lblBody" runat="server" />
+    <textarea id="txtAreaBody" runat="server"></textarea>
+  </form>
+</body>
+</html>
