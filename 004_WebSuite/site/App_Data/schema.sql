@@ -1142,7 +1142,7 @@ CREATE TABLE ProjectNodelevel (
   ProjectID TEXT
 );
 CREATE TABLE PTORequests (
-  PTOID TEXT PRIMARY KEY,
+  PTOID GUID PRIMARY KEY,
   AdminMemo TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
@@ -1150,6 +1150,7 @@ CREATE TABLE PTORequests (
   DateRequested DATETIME,
   EmployeeID TEXT,
   EndDate DATETIME,
+  HasLinkedFiles BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   PaidHours REAL,
   RequestMemo TEXT,
