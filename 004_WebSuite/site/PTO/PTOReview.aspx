@@ -24,7 +24,7 @@
     <asp:LinkButton ID="lnkReject" runat="server" Text="Reject" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem><asp:ListItem>Employee Group</asp:ListItem><asp:ListItem>Vendor Group</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblFrom" runat="server" />
     <asp:TextBox ID="txtFrom" runat="server" />
     <asp:Image ID="imgListFrom" runat="server" />
@@ -39,7 +39,7 @@
     <asp:CheckBox ID="chkSubmittedOnly" runat="server" />
     <asp:CheckBox ID="chkRejectedOnly" runat="server" />
     <asp:Label ID="lblPeriod" runat="server" />
-    <asp:DropDownList ID="ddPTOPeriod" runat="server" />
+    <asp:DropDownList ID="ddPTOPeriod" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As Of Last Month</asp:ListItem><asp:ListItem>This Year To Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last 2 Months</asp:ListItem><asp:ListItem>Last 3 Months</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label4" runat="server" />
     <asp:TextBox ID="txtDateFrom" runat="server" />
     <asp:Label ID="lblToday" runat="server" />
@@ -49,22 +49,22 @@
     <textarea id="txtAreaPTORequest" runat="server"></textarea>
     <asp:Label ID="lblApprovedNote" runat="server" />
     <textarea id="txtAreaPTOApproval" runat="server"></textarea>
-    <asp:DataGrid ID="gridPTOReview" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridPTOReview" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="PTOID" Visible="False" />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkSelect" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:ButtonColumn CommandName="Select" Text="Edit" />
+        <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgStatusButton" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="ApprovedBy" HeaderText="Send To" SortExpression="ApprovedBy" />
+        <asp:BoundColumn DataField="DateRequested" HeaderText="Requested" SortExpression="DateRequested" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="StartDate" HeaderText="From" SortExpression="StartDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="EndDate" HeaderText="To" SortExpression="EndDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="TotalHours" HeaderText="Hours" SortExpression="TotalHours" />
+        <asp:BoundColumn DataField="PaidHours" HeaderText="Paid" SortExpression="PaidHours" />
+        <asp:BoundColumn DataField="UnPaidHours" HeaderText="Unpaid" SortExpression="UnPaidHours" />
+        <asp:BoundColumn DataField="ApprovalStatus" HeaderText="Status" SortExpression="ApprovalStatus" />
+        <asp:BoundColumn DataField="AdminMemo" Visible="False" />
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="HiddenMessage" runat="server" />
