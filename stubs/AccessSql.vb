@@ -235,6 +235,10 @@ Friend Module AccessSql
                 Dim left = String.Concat(t.GetRange(a, k - a)).Trim(), right = String.Concat(t.GetRange(k + 1, b - k)).Trim()
                 t.RemoveRange(a, b - a + 1)
                 t.Insert(a, "acc('PLUS', " & left & ", " & right & ")")
+                ' A + inside either operand becomes its own token again.
+                Dim joined = String.Concat(t)
+                t.Clear()
+                For Each m As Match In Token.Matches(joined) : t.Add(m.Value) : Next
             End If
             k = t.IndexOf(Plus)
         End While
