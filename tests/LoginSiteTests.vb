@@ -98,7 +98,7 @@ Public Class LoginSite
         For Each lsField As String In psFields
             ldFields(lsField.Substring(0, lsField.IndexOf("="c))) = lsField.Substring(lsField.IndexOf("="c) + 1)
         Next
-        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) Uri.EscapeDataString(f.Key) & "=" & Uri.EscapeDataString(f.Value))), pcCookies)
+        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), pcCookies)
     End Function
 
     Private Shared Function fs_Attribute(ByVal psTag As String, ByVal psName As String) As String
@@ -155,6 +155,7 @@ Public Class LoginSite
         Dim lrRequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(psUrl)
         lrRequest.CookieContainer = pcCookies
         lrRequest.Timeout = 180000
+        lrRequest.UserAgent = "Mozilla/5.0"
         If psForm IsNot Nothing Then
             lrRequest.Method = "POST"
             lrRequest.Referer = psUrl
