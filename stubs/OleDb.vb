@@ -60,6 +60,10 @@ Public Class OleDbConnection
 
     Private _connectionString As String = ""
     Friend Inner As DbConnection
+    Friend Pending As OleDbTransaction
+    Friend ReadOnly Readers As New List(Of DbDataReader)
+    Private _path As String
+    Private Shared ReadOnly _idle As New Dictionary(Of String, Stack(Of DbConnection))
 
     Shared Sub New()
         SqliteFunction.RegisterFunction(GetType(AccessFunction))
@@ -126,9 +130,12 @@ Public Class OleDbConnection
         Dim b As New OleDbConnectionStringBuilder(_connectionString)
         Try
             If IsJet Then
-                Dim path As String = b.DataSource.Replace("\"c, "/"c)
-                If Not IO.File.Exists(path) Then Throw New IO.FileNotFoundException("Could not find file '" & b.DataSource & "'.")
-                Inner = New SqliteConnection("Data Source=" & path & ";FailIfMissing=True;Default Timeout=30")
+                _path = b.DataSource.Replace("\"c, "/"c)
+                If Not IO.File.Exists(_path) Then Throw New IO.FileNotFoundException("Could not find file '" & b.DataSource & "'.")
+                SyncLock _idle
+                    If _idle.ContainsKey(_path) AndAlso _idle(_path).Count > 0 Then Inner = _idle(_path).Pop() : Return
+                End SyncLock
+                Inner = New SqliteConnection("Data Source=" & _path & ";FailIfMissing=True;Default Timeout=30")
             Else
                 b.Remove("Provider")
                 Inner = New SqlClient.SqlConnection(b.ConnectionString)
@@ -140,8 +147,25 @@ Public Class OleDbConnection
         End Try
     End Sub
 
+    ' A JET connection's SQLite connection, with no transaction of this connection left open, waits
+    ' open (its readers closed) for the next Open of the same file: Mono aborts now and then when Mono.Data.Sqlite binds
+    ' AccessFunction to a new SQLite connection while the delegates of closed ones are finalized.
     Public Overrides Sub Close()
-        If Inner IsNot Nothing Then Inner.Close()
+        If Inner Is Nothing Then Return
+        If IsJet AndAlso Inner.State = ConnectionState.Open AndAlso Pending Is Nothing Then
+            For Each r As DbDataReader In Readers
+                If Not r.IsClosed Then r.Close()
+            Next
+            Readers.Clear()
+            SyncLock _idle
+                If Not _idle.ContainsKey(_path) Then _idle(_path) = New Stack(Of DbConnection)
+                _idle(_path).Push(Inner)
+            End SyncLock
+            Inner = Nothing
+        Else
+            Inner.Close()
+            Pending = Nothing
+        End If
     End Sub
 
     Public Overrides Sub ChangeDatabase(ByVal databaseName As String)
@@ -157,7 +181,7 @@ Public Class OleDbConnection
     End Function
 
     Protected Overrides Function BeginDbTransaction(ByVal isolationLevel As IsolationLevel) As DbTransaction
-        If IsJet Then Return New OleDbTransaction(Me, Inner.BeginTransaction())
+        If IsJet Then Pending = New OleDbTransaction(Me, Inner.BeginTransaction()) : Return Pending
         Return New OleDbTransaction(Me, Inner.BeginTransaction(isolationLevel))
     End Function
 
@@ -174,7 +198,7 @@ Public Class OleDbConnection
     End Function
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing AndAlso Inner IsNot Nothing Then Inner.Dispose() : Inner = Nothing
+        If disposing Then Close() : Inner = Nothing
         MyBase.Dispose(disposing)
     End Sub
 End Class
@@ -209,10 +233,12 @@ Public Class OleDbTransaction
 
     Public Overrides Sub Commit()
         Inner.Commit()
+        _connection.Pending = Nothing
     End Sub
 
     Public Overrides Sub Rollback()
         Inner.Rollback()
+        _connection.Pending = Nothing
     End Sub
 End Class
 
@@ -417,7 +443,11 @@ Public Class OleDbCommand
 
     Public Shadows Function ExecuteReader(ByVal behavior As CommandBehavior) As OleDbDataReader
         Try
-            Return New OleDbDataReader(Build().ExecuteReader(behavior), _connection.IsJet)
+            If Not _connection.IsJet Then Return New OleDbDataReader(Build().ExecuteReader(behavior), False)
+            Dim r As DbDataReader = Build().ExecuteReader(behavior And Not CommandBehavior.CloseConnection)
+            _connection.Readers.RemoveAll(Function(o) o.IsClosed)
+            _connection.Readers.Add(r)
+            Return New OleDbDataReader(r, True, If(behavior.HasFlag(CommandBehavior.CloseConnection), _connection, Nothing))
         Catch ex As Exception When Fail(ex) IsNot ex
             Throw Fail(ex)
         End Try

@@ -8,9 +8,12 @@ Public Class OleDbDataReader
 
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
+    ' The connection that Close closes (CommandBehavior.CloseConnection), through OleDbConnection.Close.
+    Private ReadOnly _closes As OleDbConnection
 
-    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
+    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing)
         _inner = inner
+        _closes = closes
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
         If jet Then
             For i = 0 To inner.FieldCount - 1
@@ -99,6 +102,7 @@ Public Class OleDbDataReader
 
     Public Overrides Sub Close()
         _inner.Close()
+        If _closes IsNot Nothing Then _closes.Close()
     End Sub
 
     Public Overrides Function Read() As Boolean
