@@ -760,7 +760,7 @@ Partial Public Class Client
                 ' RowIndexForSelection is the 1-based position over all pages. Page size 10, page
                 ' index 2 and item 3 give 10*2+3+1 = 24. CurrentPageNo lets Page_Load reopen the
                 ' same page.
-                e.Item.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='Client_Edit.aspx?ClientID=" & HttpUtility.UrlEncode(gf_ConvertNullToEmptyString(e.Item.Cells(2).Text)) & " &CurrentPageNo=" & gridClient.CurrentPageIndex & " &pRowindex=" & e.Item.ItemIndex & "&RowIndexForSelection=" & ((gridClient.PageSize * gridClient.CurrentPageIndex) + e.Item.ItemIndex + 1) & "' ")
+                e.Item.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='Client_Edit.aspx?ClientID=" & HttpUtility.UrlEncode(gf_ConvertNullToEmptyString(e.Item.Cells(2).Text)) & "&CurrentPageNo=" & gridClient.CurrentPageIndex & "&pRowindex=" & e.Item.ItemIndex & "&RowIndexForSelection=" & ((gridClient.PageSize * gridClient.CurrentPageIndex) + e.Item.ItemIndex + 1) & "' ")
                 e.Item.Cells(2).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
                 e.Item.Cells(2).ToolTip = "Edit Item"
 
