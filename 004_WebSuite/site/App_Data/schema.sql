@@ -59,7 +59,7 @@ CREATE TABLE Activity (
   ActivityCode TEXT,
   ActivityDescription TEXT,
   ActivitySub TEXT,
-  ClassID TEXT,
+  ClassID GUID,
   DefaultGroupID TEXT,
   ExpenseAccountID TEXT,
   IncomeAccountID TEXT,
@@ -103,7 +103,7 @@ CREATE TABLE APCreditUsed (
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
   APTransactionID TEXT,
-  ClassID TEXT,
+  ClassID GUID,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
   CreditAmount REAL,
@@ -140,7 +140,7 @@ CREATE TABLE APTransactionTable (
 CREATE TABLE ARTransactionDetails (
   TransactionDetailID TEXT PRIMARY KEY,
   CashRatio REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CreditAccountID TEXT,
   CreditAmount REAL,
   Debitaccountid TEXT,
@@ -306,7 +306,7 @@ CREATE TABLE CheckDetails (
   PrintStatus BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClassList (
-  ClassID TEXT PRIMARY KEY,
+  ClassID GUID PRIMARY KEY,
   ClassName TEXT,
   InActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME
@@ -339,7 +339,7 @@ CREATE TABLE Client (
   ClientStreet2 TEXT,
   ClientURL TEXT,
   ClientZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Email_Invoice BOOLEAN DEFAULT 0,
   EmployeeID TEXT,
@@ -359,7 +359,7 @@ CREATE TABLE Client (
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
@@ -422,7 +422,7 @@ CREATE TABLE Company (
   CoTaxID TEXT,
   CoURL TEXT,
   CoZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   LastUpdated DATETIME,
   MainExpenseTax REAL,
   MainServiceTax REAL,
@@ -440,14 +440,14 @@ CREATE TABLE CountryTable (
 CREATE TABLE CurrencyBank (
   Country TEXT,
   CountryCode TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencySymbol TEXT,
   CurrentMultiplier REAL,
   DecimalChar TEXT,
   SeparatorChar TEXT
 );
 CREATE TABLE CurrencyMultiplier (
-  CurrencyID TEXT PRIMARY KEY,
+  CurrencyID GUID PRIMARY KEY,
   Country TEXT,
   CountryCode TEXT,
   CurrencySymbol TEXT,
@@ -459,7 +459,7 @@ CREATE TABLE CurrencyMultiplier (
   MessageOnInvoice TEXT,
   Number INTEGER,
   SeparatorChar TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE CustomddList (
   ListID TEXT PRIMARY KEY,
@@ -517,7 +517,7 @@ CREATE TABLE Employee (
   BQUser INTEGER,
   CompTimeFreq TEXT,
   CompTimeHours REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   EmpAutoDeposit INTEGER,
   EmpBankAcct TEXT,
@@ -628,7 +628,7 @@ CREATE TABLE Employee (
   StandardHours REAL,
   Status TEXT,
   SubmitTo TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorType INTEGER
 );
 CREATE TABLE EmployeeControl (
@@ -684,8 +684,8 @@ CREATE TABLE EmpSecurityTemplate (
 );
 CREATE TABLE Expense (
   ExpID TEXT PRIMARY KEY,
-  ClassID TEXT,
-  CurrencyID TEXT,
+  ClassID GUID,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Exp_Memo TEXT,
   ExpBillable BOOLEAN DEFAULT 0,
@@ -734,10 +734,10 @@ CREATE TABLE ExpenseLog (
   calc_TotalExpBillAmt REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencyMultiplier REAL,
   DatePaid DATETIME,
   ELBillable BOOLEAN DEFAULT 0,
@@ -856,7 +856,7 @@ CREATE TABLE LinkedFiles (
 );
 CREATE TABLE ManInvDetail (
   ManInvDetailID TEXT PRIMARY KEY,
-  ClassID TEXT,
+  ClassID GUID,
   ExpenseAccountID TEXT,
   ExpFlag BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
@@ -979,12 +979,12 @@ CREATE TABLE Project (
   calc_TotLaborCostWOExtra REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   ContractExpAmount REAL,
   ContractLaborAmount REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   Custom TEXT,
   DefaultGroupID TEXT,
   DelayFSTriggerType INTEGER,
@@ -1086,7 +1086,7 @@ CREATE TABLE Project (
   StopatCtrlHrs REAL,
   StopatLimit REAL,
   TEMemoRequired INTEGER,
-  TermID TEXT,
+  TermID GUID,
   Use_ACfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_ECfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_EmpfromBudgetOnly BOOLEAN DEFAULT 0,
@@ -1180,7 +1180,7 @@ CREATE TABLE PurchaseOrder (
   ShipToAddress TEXT,
   ShipToType TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
   VendorID TEXT
@@ -1351,7 +1351,7 @@ CREATE TABLE SecurityTable (
   PRIMARY KEY (EmployeeID, ModuleID)
 );
 CREATE TABLE TermsTable (
-  TermID TEXT PRIMARY KEY,
+  TermID GUID PRIMARY KEY,
   GraceDays INTEGER,
   LastUpdated DATETIME,
   [Name] TEXT
@@ -1369,7 +1369,7 @@ CREATE TABLE TimeEntry (
   calc_TotalExtraLaborBillAmt REAL,
   calc_TotalLaborBillAmtWOExtra REAL,
   calc_TotLaborCostExtra REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
   EmployeeID TEXT,
@@ -1465,7 +1465,7 @@ CREATE TABLE TransactionArchive (
   calcMSTBilledToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1558,7 +1558,7 @@ CREATE TABLE TransactionTable (
   calcMSTBilledToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1656,7 +1656,7 @@ CREATE TABLE VendorBill (
   QBLinkID TEXT,
   SBALinkID TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorID TEXT
 );
 CREATE TABLE WebUser (
