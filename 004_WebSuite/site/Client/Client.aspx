@@ -26,16 +26,25 @@
     <asp:Label ID="Label2" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="ClientID" />
-        <asp:BoundColumn DataField="ClientID" />
-        <asp:BoundColumn DataField="ClientCompany" />
-        <asp:BoundColumn DataField="ClientLName" />
-        <asp:BoundColumn DataField="ClientFName" />
-        <asp:BoundColumn DataField="Status" />
-        <asp:TemplateColumn><HeaderTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></HeaderTemplate><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></ItemTemplate><FooterTemplate><asp:ImageButton ID="ImageP" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ClientID" Visible="False" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="ID" SortExpression="ClientID" />
+        <asp:BoundColumn DataField="ClientCompany" HeaderText="Company" SortExpression="ClientCompany" />
+        <asp:BoundColumn DataField="ClientLName" HeaderText="Last Name" SortExpression="ClientLName" />
+        <asp:BoundColumn DataField="ClientFName" HeaderText="First Name" SortExpression="ClientFName" />
+        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Status" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" />
+          <asp:DataGrid ID="gridClientChild" runat="server" AutoGenerateColumns="False" style="display:none" OnItemDataBound="gridClientChild_ItemDataBound" OnSelectedIndexChanged="gridClientChild_SelectedIndexChanged">
+            <Columns>
+              <asp:ButtonColumn CommandName="Select" Text="Select" />
+              <asp:BoundColumn DataField="ClientID" Visible="False" />
+              <asp:BoundColumn DataField="ProjectID" HeaderText="ID" />
+              <asp:BoundColumn DataField="ProjectName" HeaderText="Name" />
+              <asp:BoundColumn DataField="ProjectStatus" HeaderText="Status" />
+            </Columns>
+          </asp:DataGrid></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="hdnScrollPos" runat="server" />
