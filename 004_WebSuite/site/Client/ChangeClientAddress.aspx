@@ -15,7 +15,7 @@
     <asp:TextBox ID="txtClientID" runat="server" />
     <asp:Image ID="lstClientID" runat="server" />
     <asp:Label ID="Label36" runat="server" />
-    <asp:DropDownList ID="ddClientSalute" runat="server" />
+    <asp:DropDownList ID="ddClientSalute" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label37" runat="server" />
     <asp:TextBox ID="txtFName" runat="server" />
     <asp:Label ID="Label38" runat="server" />

@@ -48,7 +48,7 @@
     <asp:Panel ID="ClientDetails" runat="server" />
     <asp:Label ID="Label35" runat="server" />
     <asp:Label ID="Label36" runat="server" />
-    <asp:DropDownList ID="ddClientSalute" runat="server" />
+    <asp:DropDownList ID="ddClientSalute" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label37" runat="server" />
     <asp:TextBox ID="txtFName" runat="server" />
     <asp:Label ID="Label38" runat="server" />
@@ -167,7 +167,7 @@
     <asp:Label ID="Label6" runat="server" />
     <asp:TextBox ID="txtClientSince" runat="server" />
     <asp:Label ID="Label16" runat="server" />
-    <asp:DropDownList ID="cmbClientStatus" runat="server" />
+    <asp:DropDownList ID="cmbClientStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>InActive</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label94" runat="server" />
     <asp:TextBox ID="txtClientDefaultGroup" runat="server" />
     <asp:Image ID="imgLstDefaultGroup" runat="server" />

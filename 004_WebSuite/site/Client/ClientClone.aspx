@@ -1,0 +1,20 @@
+<%@ Page Inherits="WebSuite.ClientClone" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title id="title1" runat="server">Clone</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkSaveClone" runat="server" Text="SaveClone" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtcClientID" runat="server" />
+    <asp:Image ID="imgListCli" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:TextBox ID="txtCloneID" runat="server" />
+  </form>
+</body>
+</html>
