@@ -1,7 +1,7 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and text + joins, TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, DELETE T WHERE, UPDATE ... INNER JOIN,
 ' UPDATE T SET T.x = ...,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
@@ -18,6 +18,7 @@ Friend Module AccessSql
     Friend Const DateForm As String = "yyyy-MM-dd HH:mm:ss"
     Private ReadOnly GuidText As New Regex("^\{?([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12})\}?$")
     Private ReadOnly GuidLiteral As New Regex("^\{(?:guid\s*\{([0-9a-fA-F-]{36})\}\s*|([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12}))\}", RegexOptions.IgnoreCase)
+    Private ReadOnly DeleteNoFrom As New Regex("^(\w+|\[[^\]]+\])\s*(WHERE\b|;|$)", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
         "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
@@ -103,6 +104,9 @@ Friend Module AccessSql
                 End If
                 If up = "DELETE" AndAlso k < n AndAlso sql(k) = "*"c Then
                     sb.Append(word) : i = k + 1 : lastWord = up : Continue While
+                End If
+                If up = "DELETE" AndAlso DeleteNoFrom.IsMatch(sql.Substring(k)) Then
+                    sb.Append(word).Append(" FROM") : i = j : lastWord = "FROM" : Continue While
                 End If
                 If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso Functions.Contains(up) Then
                     ' Name(args) becomes acc('NAME', args); Name() becomes acc('NAME').
