@@ -159,7 +159,7 @@ Friend Module AccessSql
 
     Private Function UnionMembers(ByVal sql As String) As String
         If sql.IndexOf("UNION", StringComparison.OrdinalIgnoreCase) < 0 Then Return sql
-        Return UnionMember.Replace(sql, "$1SELECT * FROM (")
+        Return UnionMember.Replace(sql, "$1 SELECT * FROM (")
     End Function
 
     Private Const Name As String = "(\w+|""[^""]+"")"
