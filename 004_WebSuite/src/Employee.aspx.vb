@@ -705,7 +705,7 @@ Partial Public Class Employee_Employee
             If e.Item.Cells(1).Text.Replace("&nbsp;", "").Trim <> "" Then
                 ' RowIndexForSelection is the 1-based position across all pages. For example, page
                 ' size 10, page index 2 and item 3 give 24.
-                e.Item.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='EmployeeView.aspx?EmployeeID=" & IIf(IsDBNull(e.Item.Cells(1).Text), "", Server.UrlEncode(e.Item.Cells(1).Text)) & " &CurrentPageNo=" & gridEmp.CurrentPageIndex & " &pRowindex=" & e.Item.ItemIndex & "&RowIndexForSelection=" & (gridEmp.PageSize * gridEmp.CurrentPageIndex + e.Item.ItemIndex + 1) & "' ")
+                e.Item.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='EmployeeView.aspx?EmployeeID=" & IIf(IsDBNull(e.Item.Cells(1).Text), "", Server.UrlEncode(e.Item.Cells(1).Text)) & "&CurrentPageNo=" & gridEmp.CurrentPageIndex & "&pRowindex=" & e.Item.ItemIndex & "&RowIndexForSelection=" & (gridEmp.PageSize * gridEmp.CurrentPageIndex + e.Item.ItemIndex + 1) & "' ")
                 e.Item.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
                 e.Item.Cells(1).ToolTip = "Edit Item"
             Else

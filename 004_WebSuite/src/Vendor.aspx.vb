@@ -524,7 +524,7 @@ Partial Class Vendor_Vendor
         If (e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.AlternatingItem) Then
             If e.Item.Cells(1).Text.Replace("&nbsp;", "").Trim() <> "" Then
                 e.Item.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='VendorEdit.aspx?EmployeeID=" & IIf(IsDBNull(e.Item.Cells(1).Text), "", Server.UrlEncode(e.Item.Cells(1).Text)) &
-                                               " &CurrentPageNo=" & gridEmp.CurrentPageIndex & " &pRowindex=" & e.Item.ItemIndex & "&RowIndexForSelection=" & gridEmp.PageSize * gridEmp.CurrentPageIndex + e.Item.ItemIndex + 1 & "' ")
+                                               "&CurrentPageNo=" & gridEmp.CurrentPageIndex & "&pRowindex=" & e.Item.ItemIndex & "&RowIndexForSelection=" & gridEmp.PageSize * gridEmp.CurrentPageIndex + e.Item.ItemIndex + 1 & "' ")
                 e.Item.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
                 e.Item.Cells(1).ToolTip = "Edit Item"
             Else

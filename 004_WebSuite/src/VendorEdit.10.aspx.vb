@@ -153,7 +153,7 @@ Partial Public Class Vendor_VendorEdit
         End Try
     End Sub
 
-    Protected Sub lnkSave_Click1(sender As Object, e As EventArgs)
+    Protected Sub lnkSave_Click1(sender As Object, e As EventArgs) Handles lnkSave.Click
         ' Nothing is saved when the multi-record confirmation came back "false".
         If (hdnConfirmStatus.Value = "false" And hdnFSDirectMulti.Value = "true") Then Exit Sub
 
@@ -398,7 +398,7 @@ Partial Public Class Vendor_VendorEdit
 
 
 #Region "Attach files"
-    Protected Sub lnkAttachFiles_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkAttachFiles_Click(sender As Object, e As EventArgs) Handles lnkAttachFiles.Click
         'Attach files
         Dim sScript As String
         Dim id As String = txtEmpID.Text
@@ -423,7 +423,7 @@ Partial Public Class Vendor_VendorEdit
     End Sub
 
 
-    Protected Sub lnkPrevious_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkPrevious_Click(sender As Object, e As EventArgs) Handles lnkPrevious.Click
 
         lnkNext.Enabled = True
         ' The index moves first and is checked afterwards. Going below 0 puts it back to 0 and
@@ -453,7 +453,7 @@ Partial Public Class Vendor_VendorEdit
         End Try
     End Sub
 
-    Protected Sub lnkNext_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkNext_Click(sender As Object, e As EventArgs) Handles lnkNext.Click
 
         lnkPrevious.Enabled = True
         ViewState("rowIndex") = ViewState("rowIndex") + 1

@@ -59,7 +59,7 @@ Partial Class Vendor_VendorEdit
 #End Region
 
 #Region "LINK CONTROL"
-    Protected Sub lnkViewTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkViewTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkViewTasks.Click
         fp_RedirecttoToDo()
     End Sub
 
@@ -74,7 +74,7 @@ Partial Class Vendor_VendorEdit
 
     End Sub
 
-    Protected Sub lnkTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkTasks.Click
         If mdlGProc.gf_GetSingleSecuritySetting(mdlGProc.SecurityModuleID.ToDoTasks, eSecurityOptionType.ModuleSecurityLevel) = False Then
             Alert.Show("You need a higher level of permissions to access this feature.", "", False, "", Page.Title)
             Exit Sub
@@ -133,7 +133,7 @@ Partial Class Vendor_VendorEdit
         ddEmpSecurity.DataBind()
     End Sub
 
-    Private Sub chkFilters_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub chkFilters_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFilters.CheckedChanged
         ' Stored as the text "True" or "False".
         mdlGProc.gf_WriteSettings(Session("cnGlobal"), "FILTER_SWITCH_VEN", chkFilters.Checked.ToString, True, Session("gs_UserID").ToString)
     End Sub

@@ -8,7 +8,7 @@ Imports System.Drawing
 Partial Class Vendor_VendorEdit
     Inherits BasePage
 #Region "Button Events"
-    Private Sub lnkClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkClose.Click
         ' The list page is given the stored row index minus one. For example, a stored 5 is sent
         ' as rowIndex=4. The status filter is passed as the trimmed text of the selected status.
         Response.Redirect("Vendor.aspx?CurrentPageNo=" & ViewState("CurrentPageNo") & "&rowIndex=" & (CInt(ViewState("RowIndexForSelection")) - 1) & "&Status=" & ddEmpStatus.SelectedItem.Text.Trim)
@@ -179,7 +179,7 @@ Partial Class Vendor_VendorEdit
         txtEmpID.BackColor = Color.LightYellow
         lnkCovertToEmp.Enabled = Session("AllowAddNew_Emp")
     End Sub
-    Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNew.Click
         PanelToShow.Text = 1
         ' Both the old values and the session cache are cleared before the form is switched to new
         ' mode and this link is turned off.
@@ -244,7 +244,7 @@ Partial Class Vendor_VendorEdit
 #End Region
 
 #Region "Print"
-    Private Sub lnkPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkPrint.Click
 
         Dim strReportName As String
         Dim arrSelFormulas() As String
@@ -347,7 +347,7 @@ Partial Class Vendor_VendorEdit
 #End Region
 
 #Region "Navigation Links"
-    Private Sub lnkHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkHelp.Click
         Session("EmpMode") = ""
     End Sub
 #End Region

@@ -51,7 +51,17 @@
     <asp:TextBox ID="txtRemindersFor" runat="server" />
     <asp:ImageButton ID="Image1" runat="server" />
     <asp:Panel ID="PanVendor" runat="server" />
-    <asp:DataGrid ID="gridVendor" runat="server" />
+    <asp:DataGrid ID="gridVendor" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkSel" runat="server" Checked='<%# Convert.ToBoolean(Eval("Sel")) %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="ID" />
+        <asp:BoundColumn DataField="EmpLName" HeaderText="Last Name" />
+        <asp:BoundColumn DataField="EmpFName" HeaderText="First Name" />
+        <asp:BoundColumn DataField="EmpTitle" HeaderText="Title" />
+        <asp:BoundColumn DataField="EmpVen" HeaderText="Type" />
+        <asp:BoundColumn DataField="IsGroup" HeaderText="Group" />
+      </Columns>
+    </asp:DataGrid>
     <asp:Label ID="Label66" runat="server" />
     <asp:TextBox ID="txtNextReminderDate" runat="server" />
     <asp:CheckBox ID="chkEmpRemind" runat="server" />
@@ -74,7 +84,7 @@
     <asp:Label ID="Label95" runat="server" />
     <asp:CheckBox ID="chkEmpAutoOvertime" runat="server" />
     <asp:Panel ID="VendorAccount" runat="server" />
-    <asp:DropDownList ID="cmbDateShortCuts" runat="server" />
+    <asp:DropDownList ID="cmbDateShortCuts" runat="server" AutoPostBack="True"><asp:ListItem>All Dates</asp:ListItem><asp:ListItem>Today</asp:ListItem><asp:ListItem>As Of</asp:ListItem><asp:ListItem>As of Last Month</asp:ListItem><asp:ListItem>As of Last Year</asp:ListItem><asp:ListItem>This Week to Date</asp:ListItem><asp:ListItem>This Month to Date</asp:ListItem><asp:ListItem>This Quarter to Date</asp:ListItem><asp:ListItem>This Year to Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last Fiscal Year</asp:ListItem><asp:ListItem>Last Fiscal Quarter</asp:ListItem><asp:ListItem>This Fiscal Quarter</asp:ListItem><asp:ListItem>Last Week</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>Last Quarter</asp:ListItem><asp:ListItem>Last Year</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label92" runat="server" />
     <asp:TextBox ID="txtStartDate" runat="server" />
     <asp:Label ID="Label93" runat="server" />
@@ -138,13 +148,13 @@
     <asp:Label ID="lblEmpSS" runat="server" />
     <asp:TextBox ID="txtEmpSS" runat="server" />
     <asp:Label ID="lblEmpRole" runat="server" />
-    <asp:DropDownList ID="ddEmpRole" runat="server" />
+    <asp:DropDownList ID="ddEmpRole" runat="server" DataTextField="VenRole" DataValueField="VenRoleIndex" />
     <asp:Label ID="lblEmpDep" runat="server" />
     <asp:TextBox ID="txtCompany" runat="server" />
     <asp:Label ID="lblSubmitTo" runat="server" />
-    <asp:DropDownList ID="ddSubmitTo" runat="server" />
+    <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Client Manager</asp:ListItem><asp:ListItem>Project Manager</asp:ListItem><asp:ListItem>Employee Manager</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblEmpName" runat="server" />
-    <asp:DropDownList ID="ddEmpName" runat="server" />
+    <asp:DropDownList ID="ddEmpName" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblEmpFName" runat="server" />
     <asp:TextBox ID="txtEmpFName" runat="server" />
     <asp:Label ID="lblEmpMI" runat="server" />
@@ -157,7 +167,7 @@
     <asp:Label ID="lblEmpTitle" runat="server" />
     <asp:TextBox ID="txtEmpTitle" runat="server" />
     <asp:Label ID="lblEmpStatus" runat="server" />
-    <asp:DropDownList ID="ddEmpStatus" runat="server" />
+    <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label94" runat="server" />
     <asp:TextBox ID="txtVendorDefaultGroup" runat="server" />
     <asp:Image ID="imgLstDefaultGroup" runat="server" />
@@ -188,7 +198,7 @@
     <asp:Label ID="lblEmpOther1" runat="server" />
     <asp:TextBox ID="txtEmpOther1" runat="server" style="top:0px;left:0px;width:120px;" />
     <asp:Label ID="lblEmpSecurity" runat="server" />
-    <asp:DropDownList ID="ddEmpSecurity" runat="server" />
+    <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblMemo" runat="server" />
     <img id="memoTimeStamp" runat="server" src="" alt="" />
     <asp:TextBox ID="txtEmpMemo" runat="server" />
@@ -221,7 +231,7 @@
     <asp:TextBox ID="lblTotalSpent" runat="server" />
     <asp:Panel ID="VendorHistory" runat="server" />
     <div id="ifVendorHistory" runat="server"></div>
-    <asp:HiddenField ID="hdnVenEditFocus" runat="server" />
+    <asp:HiddenField ID="hdnVenEditFocus" runat="server" Value="0" />
     <asp:HiddenField ID="txtBufferState" runat="server" />
     <asp:HiddenField ID="HiddenField1" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
