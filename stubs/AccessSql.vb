@@ -17,7 +17,7 @@ Friend Module AccessSql
     Friend ReadOnly US As CultureInfo = CultureInfo.GetCultureInfo("en-US")
     Friend Const DateForm As String = "yyyy-MM-dd HH:mm:ss"
     Private ReadOnly GuidText As New Regex("^\{?([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12})\}?$")
-    Private ReadOnly GuidLiteral As New Regex("^\{(?:guid\s*\{([0-9a-fA-F-]{36})\}\s*|([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12}))\}", RegexOptions.IgnoreCase)
+    Private ReadOnly GuidLiteral As New Regex("^\{(?:guid\s*\{([0-9a-fA-F-]{36})\}\s*|([0-9a-fA-F-]{36}))\}", RegexOptions.IgnoreCase)
     Private ReadOnly DeleteNoFrom As New Regex("^(\w+|\[[^\]]+\])\s*(WHERE\b|;|$)", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
