@@ -21,7 +21,14 @@ Public Class OleDbDataReader
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-        Dim v As Object = _inner.GetValue(ordinal)
+        Dim v As Object
+        Try
+            v = _inner.GetValue(ordinal)
+        Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
+            ' A date column holding text the provider can't read, such as '12/14/2026' that an
+            ' UPDATE wrote between quotes (MakeUSDATE), is read as Access reads it.
+            v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
+        End Try
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
