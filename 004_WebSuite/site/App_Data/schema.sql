@@ -98,6 +98,7 @@ CREATE TABLE ActivityGroupDetail (
   LastUpdated DATETIME
 );
 CREATE TABLE APCreditUsed (
+  Amount REAL,
   BillCreditTransactionID TEXT
 );
 CREATE TABLE APTransactionDetails (
