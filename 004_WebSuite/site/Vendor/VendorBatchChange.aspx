@@ -14,28 +14,36 @@
     <asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" />
     <asp:Panel ID="PnlEmployeeBatchChange" runat="server" />
     <asp:Label ID="lblApplyChangesTo" runat="server" />
-    <asp:RadioButton ID="optEmps" runat="server" />
+    <asp:RadioButton ID="optEmps" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
     <asp:TextBox ID="txtSelectEmp" runat="server" />
     <asp:ImageButton ID="Image1" runat="server" />
     <asp:Panel ID="PanEmp" runat="server" />
-    <asp:DataGrid ID="gridEmployee" runat="server" />
-    <asp:RadioButton ID="optEmpGrp" runat="server" />
+    <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="ID" />
+        <asp:BoundColumn DataField="EmpLName" HeaderText="Last Name" />
+        <asp:BoundColumn DataField="EmpFName" HeaderText="First Name" />
+        <asp:BoundColumn DataField="EmpTitle" HeaderText="Title" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:RadioButton ID="optEmpGrp" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
     <asp:TextBox ID="txtVendorGroups" runat="server" />
     <asp:Image ID="imgListGroups" runat="server" />
     <asp:Label ID="lblMainDetails" runat="server" />
     <asp:CheckBox ID="chkSecurity" runat="server" />
-    <asp:DropDownList ID="ddEmpSecurity" runat="server" />
+    <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkEmpTitle" runat="server" />
     <asp:TextBox ID="txtEmpTitle" runat="server" />
     <asp:CheckBox ID="chkEmpMgr" runat="server" />
     <asp:TextBox ID="txtMangr" runat="server" />
     <asp:Image ID="imgListMangr" runat="server" />
     <asp:CheckBox ID="chkEmpSubmitTo" runat="server" />
-    <asp:DropDownList ID="ddSubmitTo" runat="server" />
+    <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Client Manager</asp:ListItem><asp:ListItem>Project Manager</asp:ListItem><asp:ListItem>Employee Manager</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkEmpRole" runat="server" />
-    <asp:DropDownList ID="ddEmpRole" runat="server" />
+    <asp:DropDownList ID="ddEmpRole" runat="server"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Principal/Management</asp:ListItem><asp:ListItem>Billing</asp:ListItem><asp:ListItem>Time and Expense</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkEmpStatus" runat="server" />
-    <asp:DropDownList ID="ddEmpStatus" runat="server" />
+    <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <div id="Div1" runat="server"></div>
     <asp:Label ID="lblAddressDetails" runat="server" />
     <asp:CheckBox ID="chkEmpCity" runat="server" />
@@ -69,7 +77,7 @@
     <asp:TextBox ID="txtEmpOHF" runat="server" />
     <asp:CheckBox ID="chkMemo" runat="server" />
     <asp:TextBox ID="txtEmpMemo" runat="server" />
-    <asp:RadioButtonList ID="MemoTextOptions" runat="server" />
+    <asp:RadioButtonList ID="MemoTextOptions" runat="server"><asp:ListItem>Append Top</asp:ListItem><asp:ListItem Selected="True">Append Bottom</asp:ListItem><asp:ListItem>Overwrite</asp:ListItem></asp:RadioButtonList>
     <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
   </form>
 </body>
