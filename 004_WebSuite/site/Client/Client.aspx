@@ -24,8 +24,8 @@
     <asp:LinkButton ID="lnkMerge" runat="server" Text="Merge" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chk_Status" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
     <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" /></ItemTemplate></asp:TemplateColumn>

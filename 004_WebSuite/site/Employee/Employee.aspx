@@ -20,20 +20,20 @@
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
-    <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
+    <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="ID:" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="EmpDepartment" HeaderText="Department" SortExpression="EmpDepartment" />
+        <asp:BoundColumn DataField="EmpLName" HeaderText="Last Name" SortExpression="EmpLName" />
+        <asp:BoundColumn DataField="EmpFName" HeaderText="First Name" SortExpression="EmpFName" />
+        <asp:BoundColumn DataField="EmpTitle" HeaderText="Title" SortExpression="EmpTitle" />
+        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Status" />
         <asp:TemplateColumn>
-          <ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /></ItemTemplate>
-          <EditItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /></EditItemTemplate>
+          <ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate>
+          <EditItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></EditItemTemplate>
           <FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /></FooterTemplate>
         </asp:TemplateColumn>
       </Columns>

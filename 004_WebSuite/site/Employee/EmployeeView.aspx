@@ -119,7 +119,7 @@
     <asp:Label ID="lblEmpID" runat="server" />
     <asp:TextBox ID="txtEmpID" runat="server" />
     <asp:Label ID="lblSalutation" runat="server" />
-    <asp:DropDownList ID="ddEmpSalute" runat="server" />
+    <asp:DropDownList ID="ddEmpSalute" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblEmpFName" runat="server" />
     <asp:TextBox ID="txtEmpFName" runat="server" />
     <asp:Label ID="lblEmpMI" runat="server" />
@@ -127,12 +127,12 @@
     <asp:Label ID="lblEmpLName" runat="server" />
     <asp:TextBox ID="txtEmpLName" runat="server" />
     <asp:Label ID="lblEmpStatus" runat="server" />
-    <asp:DropDownList ID="ddEmpStatus" runat="server" />
+    <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblEmpRole" runat="server" />
-    <asp:DropDownList ID="ddEmpRole" runat="server" />
+    <asp:DropDownList ID="ddEmpRole" runat="server" DataTextField="EmpRole" DataValueField="EmpRoleIndex" />
     <asp:ImageButton ID="imgAllocateUnitsHours" runat="server" />
     <asp:Label ID="lblEmpSecurity" runat="server" />
-    <asp:DropDownList ID="ddEmpSecurity" runat="server" />
+    <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label16" runat="server" />
     <asp:TextBox ID="txtLogin" runat="server" />
     <asp:Label ID="Label94" runat="server" />
@@ -143,7 +143,7 @@
     <asp:Label ID="lblEmpTitle" runat="server" />
     <asp:TextBox ID="txtEmpTitle" runat="server" />
     <asp:Label ID="lblSubmitTo" runat="server" />
-    <asp:DropDownList ID="ddSubmitTo" runat="server" />
+    <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Client Manager</asp:ListItem><asp:ListItem>Project Manager</asp:ListItem><asp:ListItem>Employee Manager</asp:ListItem></asp:DropDownList>
     <asp:ImageButton ID="imgEditSecurity" runat="server" />
     <asp:Label ID="lblEmpManager" runat="server" />
     <asp:TextBox ID="txtMangr" runat="server" />
@@ -196,7 +196,7 @@
     <asp:CheckBox ID="chkEmpAutoOvertime" runat="server" />
     <asp:Label ID="Label1" runat="server" />
     <asp:Label ID="lblCTFrequency" runat="server" />
-    <asp:DropDownList ID="ddCTFreq" runat="server" />
+    <asp:DropDownList ID="ddCTFreq" runat="server" DataTextField="Frequency" DataValueField="No" />
     <asp:Label ID="lblEmpOther3" runat="server" />
     <asp:TextBox ID="txtEmpOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" />
     <asp:Label ID="lblEmpOther4" runat="server" />
@@ -320,7 +320,7 @@
     <asp:DropDownList ID="ddEmpCurrency" runat="server" />
     <asp:Label ID="Label14" runat="server" />
     <asp:Label ID="Label40" runat="server" />
-    <asp:DropDownList ID="txtEmpPayPeriod" runat="server" />
+    <asp:DropDownList ID="txtEmpPayPeriod" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Weekly</asp:ListItem><asp:ListItem>Bi-Weekly</asp:ListItem><asp:ListItem>Semi-Monthly</asp:ListItem><asp:ListItem>Monthly</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label42" runat="server" />
     <asp:TextBox ID="txtEmpPayAmt" runat="server" />
     <asp:Label ID="Label80" runat="server" />
@@ -335,11 +335,21 @@
     <asp:TextBox ID="txtRemindersFor" runat="server" />
     <asp:ImageButton ID="Image1" runat="server" />
     <asp:Panel ID="PanEmp" runat="server" />
-    <asp:DataGrid ID="gridEmployee" runat="server" />
+    <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkSel" runat="server" Checked='<%# Convert.ToBoolean(Eval("cSEL")) %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="ID" />
+        <asp:BoundColumn DataField="EmpLName" HeaderText="Last Name" />
+        <asp:BoundColumn DataField="EmpFName" HeaderText="First Name" />
+        <asp:BoundColumn DataField="EmpTitle" HeaderText="Title" />
+        <asp:BoundColumn DataField="EmpVen" HeaderText="Type" />
+        <asp:BoundColumn DataField="IsGroup" HeaderText="Group" />
+      </Columns>
+    </asp:DataGrid>
     <asp:Panel ID="EmployeeTax" runat="server" />
     <asp:Label ID="Label29" runat="server" />
     <asp:Label ID="Label59" runat="server" />
-    <asp:DropDownList ID="ddEmpFedStatus" runat="server" />
+    <asp:DropDownList ID="ddEmpFedStatus" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Single</asp:ListItem><asp:ListItem>Married</asp:ListItem><asp:ListItem Value="HeadofHousehold">Head of Household</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label60" runat="server" />
     <asp:TextBox ID="txtEmpFedAllow" runat="server" />
     <asp:Label ID="Label61" runat="server" />
@@ -352,7 +362,7 @@
     <asp:CheckBox ID="chkEmpPension" runat="server" />
     <asp:Label ID="Label56" runat="server" />
     <asp:Label ID="Label62" runat="server" />
-    <asp:DropDownList ID="ddEmpStateStatus" runat="server" />
+    <asp:DropDownList ID="ddEmpStateStatus" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Single</asp:ListItem><asp:ListItem>Married</asp:ListItem><asp:ListItem Value="HeadofHousehold">Head of Household</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label63" runat="server" />
     <asp:TextBox ID="txtEmpStateAllow" runat="server" />
     <asp:Label ID="Label44" runat="server" />
@@ -367,7 +377,7 @@
     <asp:TextBox ID="txtStateWith" runat="server" />
     <asp:Label ID="Label33" runat="server" />
     <asp:Label ID="Label32" runat="server" />
-    <asp:DropDownList ID="ddEmpLocalStatus" runat="server" />
+    <asp:DropDownList ID="ddEmpLocalStatus" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Single</asp:ListItem><asp:ListItem>Married</asp:ListItem><asp:ListItem Value="HeadofHousehold">Head of Household</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label31" runat="server" />
     <asp:TextBox ID="txtEmpLocalAllow" runat="server" />
     <asp:Label ID="Label30" runat="server" />

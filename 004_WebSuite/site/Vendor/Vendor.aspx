@@ -14,8 +14,8 @@
     <asp:LinkButton ID="lnkChange" runat="server" Text="lnkChange" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="lnkGroup" />
     <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
-    <asp:CheckBox ID="chk_Status" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
     <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
