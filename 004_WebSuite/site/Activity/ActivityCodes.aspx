@@ -14,29 +14,28 @@
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
     <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chk_Status" runat="server" />
-    <asp:DataGrid ID="gridActivity" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
+    <asp:DataGrid ID="gridActivity" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="" />
+        <asp:BoundColumn />
         <asp:BoundColumn DataField="ActivityID" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="ActivityID" />
-        <asp:BoundColumn DataField="ActivityDescription" />
-        <asp:BoundColumn DataField="ActivityBillable" />
-        <asp:BoundColumn DataField="Other1" />
-        <asp:BoundColumn DataField="Other2" />
-        <asp:BoundColumn DataField="Other3" />
-        <asp:BoundColumn DataField="AC_CostRate" />
-        <asp:BoundColumn DataField="AC_BillRate" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="IsInActive" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnk_ActivityID" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ActivityCode" HeaderText="Code" SortExpression="ActivityCode" />
+        <asp:BoundColumn DataField="ActivitySub" HeaderText="Sub" SortExpression="ActivitySub" />
+        <asp:TemplateColumn HeaderText="ID" SortExpression="ActivityID"><ItemTemplate><asp:LinkButton ID="lnk_ActivityID" runat="server" CommandName="Select" CommandArgument="SelectRow" Text='<%# Eval("ActivityID") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ActivityDescription" HeaderText="Description" SortExpression="ActivityDescription" />
+        <asp:BoundColumn DataField="ActivityBillable" HeaderText="Billable" SortExpression="ActivityBillable" />
+        <asp:BoundColumn DataField="Other1" HeaderText="Other1" SortExpression="Other1" />
+        <asp:BoundColumn DataField="Other2" HeaderText="Other2" SortExpression="Other2" />
+        <asp:BoundColumn DataField="Other3" HeaderText="Other3" SortExpression="Other3" />
+        <asp:BoundColumn DataField="AC_CostRate" HeaderText="Cost Rate" SortExpression="AC_CostRate" />
+        <asp:BoundColumn DataField="AC_BillRate" HeaderText="Bill Rate" SortExpression="AC_BillRate" />
+        <asp:BoundColumn DataField="OTBR" HeaderText="OT Bill Rate" SortExpression="OTBR" />
+        <asp:BoundColumn DataField="AC_MinHours" HeaderText="Min Hours" SortExpression="AC_MinHours" />
+        <asp:BoundColumn DataField="IsInActive" HeaderText="Inactive" SortExpression="IsInActive" />
+        <asp:BoundColumn DataField="DefaultGroupID" HeaderText="Group" SortExpression="DefaultGroupID" />
+        <asp:BoundColumn DataField="ClassID" HeaderText="Class" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlEditPanel" runat="server" />
