@@ -699,6 +699,7 @@ CREATE TABLE Expense (
   ExpType INTEGER,
   IncomeAccountID TEXT,
   IsInActive BOOLEAN DEFAULT 0,
+  IsProduct BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
