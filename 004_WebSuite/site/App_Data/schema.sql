@@ -716,10 +716,10 @@ CREATE TABLE Expense (
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
+  XGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   IsInActive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  XGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ExpenseGroupDetail (
   XGDetailID TEXT PRIMARY KEY,
@@ -1108,10 +1108,10 @@ CREATE TABLE ProjectControl (
 );
 CREATE TABLE ProjectGroup (
   PGID TEXT PRIMARY KEY,
+  PGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   isInactive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  PGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ProjectGroupDetail (
   PGDetailID TEXT PRIMARY KEY,
