@@ -834,6 +834,7 @@ Public Class GroupingMain
                 oDR = oDT.NewRow
                 Dim vstrPrevious As String = String.Empty
 
+                oDR(0) = txtGrpID.Text.Trim
                 oDR(1) = txtGrpName.Text.Trim 'txtGrName must be put to 1 for VendorGroup
 
                 If chkInActive.Checked = True Then
