@@ -1,0 +1,26 @@
+<%@ Page Inherits="WebSuite.Groups" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title>Groups</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkOk" runat="server" Text="Ok" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Panel ID="pnlCtrls" runat="server" />
+    <asp:Label ID="LblGroupId" runat="server" />
+    <asp:Label ID="lblGroupName" runat="server" />
+    <asp:TextBox ID="txtGrpID" runat="server" />
+    <asp:TextBox ID="txtGrpName" runat="server" />
+    <asp:CheckBox ID="chkBasedOn" runat="server" />
+    <asp:Label ID="lblBasedOnL" runat="server" />
+    <asp:DropDownList ID="ddBasedOnPrevGrps" runat="server" DataTextField="GNAME" DataValueField="GID" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Label ID="lblTitle" runat="server" />
+    <asp:Label ID="lblBasedOn" runat="server" />
+  </form>
+</body>
+</html>
