@@ -1,0 +1,20 @@
+<%@ Page Inherits="WebSuite.FilterPageExpense" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Expense Filters</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="Panel4" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:LinkButton ID="lnkSaveProjFilters" runat="server" Text="SaveProjFilters" />
+    <asp:LinkButton ID="LinkReturn" runat="server" Text="LinkReturn" />
+    <asp:DataGrid ID="gridExpense" runat="server" AutoGenerateColumns="False">
+      <Columns>
+      </Columns>
+    </asp:DataGrid>
+  </form>
+</body>
+</html>
