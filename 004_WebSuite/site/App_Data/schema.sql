@@ -463,18 +463,18 @@ CREATE TABLE CurrencyMultiplier (
   TermID GUID
 );
 CREATE TABLE CustomddList (
-  ListID TEXT PRIMARY KEY,
+  ListID GUID PRIMARY KEY,
   LastUpdated DATETIME,
   ListName TEXT
 );
 CREATE TABLE CustomddListDetail (
-  ListDetailID TEXT PRIMARY KEY,
+  ListDetailID GUID PRIMARY KEY,
   description TEXT,
   LastUpdated DATETIME,
-  ListID TEXT
+  ListID GUID
 );
 CREATE TABLE CustomLabel (
-  CustomLabelID TEXT PRIMARY KEY,
+  CustomLabelID GUID PRIMARY KEY,
   cFieldCaption TEXT,
   cFieldMask TEXT,
   cFieldName TEXT,
@@ -482,7 +482,7 @@ CREATE TABLE CustomLabel (
   cTableName TEXT,
   FieldSize TEXT,
   LastUpdated DATETIME,
-  ListID TEXT,
+  ListID GUID,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
