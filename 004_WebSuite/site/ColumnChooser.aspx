@@ -7,8 +7,10 @@
 <body>
   <form id="form1" runat="server">
     <asp:Panel ID="pnlColumnChooser" runat="server" />
-    <asp:DataGrid ID="grdShowHideCols" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="grdShowHideCols" runat="server" AutoGenerateColumns="False" AllowSorting="True">
       <Columns>
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkShowHide" runat="server" Checked='<%# Convert.ToBoolean(Eval("IsVisible")) %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="FieldName" HeaderText="Column" SortExpression="FieldName" />
       </Columns>
     </asp:DataGrid>
     <asp:LinkButton ID="lnkReturn" runat="server" Text="Return" />
