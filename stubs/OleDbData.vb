@@ -26,8 +26,13 @@ Public Class OleDbDataReader
             v = _inner.GetValue(ordinal)
         Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
             ' A date column holding text the provider can't read, such as '12/14/2026' that an
-            ' UPDATE wrote between quotes (MakeUSDATE), is read as Access reads it.
-            v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
+            ' UPDATE wrote between quotes (MakeUSDATE), or a number (gf_GetDecimalDate's
+            ' ToOADate), is read as Access reads it.
+            Try
+                v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
+            Catch exNumber As InvalidCastException
+                v = Date.FromOADate(_inner.GetDouble(ordinal))
+            End Try
         End Try
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
