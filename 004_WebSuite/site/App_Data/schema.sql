@@ -1144,7 +1144,7 @@ CREATE TABLE ProjectNodelevel (
   ProjectID TEXT
 );
 CREATE TABLE PTORequests (
-  PTOID TEXT PRIMARY KEY,
+  PTOID GUID PRIMARY KEY,
   AdminMemo TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
@@ -1152,6 +1152,7 @@ CREATE TABLE PTORequests (
   DateRequested DATETIME,
   EmployeeID TEXT,
   EndDate DATETIME,
+  HasLinkedFiles BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   PaidHours REAL,
   RequestMemo TEXT,
@@ -1401,7 +1402,7 @@ CREATE TABLE TimeEntry (
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL,
-  TEBill BOOLEAN DEFAULT 0,
+  TEBill INTEGER DEFAULT 0,
   TEBillRate REAL,
   TEBillStatus TEXT,
   TECompTime INTEGER,
@@ -1421,7 +1422,7 @@ CREATE TABLE TimeEntry (
   TETax2 REAL,
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
-  TEXtraWork BOOLEAN DEFAULT 0,
+  TEXtraWork INTEGER DEFAULT 0,
   TransactionID TEXT,
   TransNumOld TEXT,
   VendorBillID TEXT,
