@@ -11,8 +11,11 @@
     <asp:Label ID="Label2" runat="server" />
     <asp:LinkButton ID="lnkSaveProjFilters" runat="server" Text="SaveProjFilters" />
     <asp:LinkButton ID="LinkReturn" runat="server" Text="LinkReturn" />
-    <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="False" AllowSorting="True" AllowPaging="True" PageSize="10000" PagerStyle-Visible="False">
       <Columns>
+        <asp:BoundColumn DataField="ProjectName" HeaderText="Name" SortExpression="ProjectName" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="ID" SortExpression="ProjectID" />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkProj" runat="server" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
   </form>

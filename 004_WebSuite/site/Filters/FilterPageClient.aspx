@@ -11,15 +11,15 @@
     <asp:Label ID="Label2" runat="server" />
     <asp:LinkButton ID="lnkSaveClieFilters" runat="server" Text="SaveClieFilters" />
     <asp:LinkButton ID="LinkReturn" runat="server" Text="LinkReturn" />
-    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" AllowSorting="True" AllowPaging="True" PageSize="10000" PagerStyle-Visible="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="ClientLName" HeaderText="Last Name" SortExpression="ClientLName" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="ID" SortExpression="ClientID" />
         <asp:TemplateColumn>
-          <HeaderTemplate>
-            <asp:CheckBox ID="chkHeader" runat="server" />
-          </HeaderTemplate>
+          <HeaderTemplate><asp:CheckBox ID="chkHeader" runat="server" /></HeaderTemplate>
+          <ItemTemplate><asp:CheckBox ID="chkClie" runat="server" /></ItemTemplate>
         </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ClientFName" HeaderText="First Name" SortExpression="ClientFName" />
       </Columns>
     </asp:DataGrid>
   </form>

@@ -11,9 +11,13 @@
     <asp:Label ID="Label2" runat="server" />
     <asp:LinkButton ID="lnkSaveProjFilters" runat="server" Text="SaveProjFilters" />
     <asp:LinkButton ID="LinkReturn" runat="server" Text="LinkReturn" />
-    <asp:CheckBox ID="chkVendorOnly" runat="server" />
-    <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False">
+    <asp:CheckBox ID="chkVendorOnly" runat="server" AutoPostBack="True" />
+    <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False" AllowSorting="True" AllowPaging="True" PageSize="10000" PagerStyle-Visible="False">
       <Columns>
+        <asp:BoundColumn DataField="EmpLName" HeaderText="Last Name" SortExpression="EmpLName" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="ID" SortExpression="EmployeeID" />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkEmp" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmpFName" HeaderText="First Name" SortExpression="EmpFName" />
       </Columns>
     </asp:DataGrid>
   </form>

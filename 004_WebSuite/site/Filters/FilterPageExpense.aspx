@@ -11,8 +11,11 @@
     <asp:Label ID="Label2" runat="server" />
     <asp:LinkButton ID="lnkSaveProjFilters" runat="server" Text="SaveProjFilters" />
     <asp:LinkButton ID="LinkReturn" runat="server" Text="LinkReturn" />
-    <asp:DataGrid ID="gridExpense" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridExpense" runat="server" AutoGenerateColumns="False" AllowSorting="True" AllowPaging="True" PageSize="10000" PagerStyle-Visible="False">
       <Columns>
+        <asp:BoundColumn DataField="ExpDescription" HeaderText="Description" SortExpression="ExpDescription" />
+        <asp:BoundColumn DataField="ExpID" HeaderText="ID" SortExpression="ExpID" />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
   </form>
