@@ -12,7 +12,7 @@
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:Panel ID="plnMainPanel" runat="server" />
     <asp:Label ID="lblClientID" runat="server" />
-    <asp:TextBox ID="txtClientID" runat="server" />
+    <asp:TextBox ID="txtClientID" runat="server" AutoPostBack="True" />
     <asp:Image ID="lstClientID" runat="server" />
     <asp:Label ID="Label36" runat="server" />
     <asp:DropDownList ID="ddClientSalute" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
