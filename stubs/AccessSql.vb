@@ -1,7 +1,7 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, DELETE T WHERE, UPDATE ... INNER JOIN,
 ' UPDATE T SET T.x = ...,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
@@ -20,6 +20,7 @@ Friend Module AccessSql
     ' A GUID that a column without a GUID type hands back as its '{...}' text keeps its braces when
     ' the code puts it in a {guid {...}} literal (Access hands back a Guid, written without them).
     Private ReadOnly GuidLiteral As New Regex("^\{(?:guid\s*\{\{?([0-9a-fA-F-]{36})\}?\}\s*|([0-9a-fA-F-]{36}))\}", RegexOptions.IgnoreCase)
+    Private ReadOnly DeleteNoFrom As New Regex("^(\w+|\[[^\]]+\])\s*(WHERE\b|;|$)", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
         "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
@@ -106,6 +107,9 @@ Friend Module AccessSql
                 If up = "DELETE" AndAlso k < n AndAlso sql(k) = "*"c Then
                     sb.Append(word) : i = k + 1 : lastWord = up : Continue While
                 End If
+                If up = "DELETE" AndAlso DeleteNoFrom.IsMatch(sql.Substring(k)) Then
+                    sb.Append(word).Append(" FROM") : i = j : lastWord = "FROM" : Continue While
+                End If
                 If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso Functions.Contains(up) Then
                     ' Name(args) becomes acc('NAME', args); Name() becomes acc('NAME').
                     Dim e = k + 1
@@ -157,7 +161,7 @@ Friend Module AccessSql
 
     Private Function UnionMembers(ByVal sql As String) As String
         If sql.IndexOf("UNION", StringComparison.OrdinalIgnoreCase) < 0 Then Return sql
-        Return UnionMember.Replace(sql, "$1SELECT * FROM (")
+        Return UnionMember.Replace(sql, "$1 SELECT * FROM (")
     End Function
 
     Private Const Name As String = "(\w+|""[^""]+"")"
