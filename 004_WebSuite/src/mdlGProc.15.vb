@@ -190,11 +190,11 @@ LoopBackIp:
 
                 If Not vFields Is Nothing AndAlso vFields.Length > 0 Then
                     For Each vField In vFields
-                        ' Names are trimmed and must exist in pDT, and if none do the result is
-                        ' "". The column's own ColumnName is written, not the caller's spelling.
-                        If Not pDT.Columns.Contains(vField.Trim) Then Continue For
+                        ' Names are trimmed and must exist in pDT (a "Table." prefix aside), and if
+                        ' none do the result is "". The caller's spelling is written.
+                        If Not pDT.Columns.Contains(vField.Trim.Substring(vField.Trim.LastIndexOf(".") + 1)) Then Continue For
                         If vSB.Length > 0 Then vSB.Append(" OR ")
-                        vSB.Append(pDT.Columns(vField.Trim).ColumnName & " LIKE '%" & pSearchString.Replace("'", "''") & "%'")
+                        vSB.Append(vField.Trim & " LIKE '%" & pSearchString.Replace("'", "''") & "%'")
                     Next
                 End If
             End If
