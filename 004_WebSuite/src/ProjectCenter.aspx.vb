@@ -355,7 +355,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
     End Sub
 
     Private Sub lnkNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkNew.Click
-        Response.Redirect("ProjectEdit.aspx")
+        Response.Redirect("../Project/ProjectEdit.aspx")
     End Sub
 
 End Class

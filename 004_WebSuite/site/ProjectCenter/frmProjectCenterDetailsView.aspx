@@ -19,6 +19,7 @@
     <asp:LinkButton ID="lnkProjHistory" runat="server" Text="ProjHistory" />
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" OnClick="lnkPrevious_Click" />
     <asp:LinkButton ID="lnkNext" runat="server" Text="Next" OnClick="lnkNext_Click" />
+    <asp:LinkButton ID="Lnkclose" runat="server" Text="Close" OnClick="Lnkclose_Click" />
     <asp:Panel ID="pnlAccountTab" runat="server" />
     <asp:TextBox ID="lblNetLaborCost" runat="server" />
     <asp:TextBox ID="lblExtraLaborCost" runat="server" />
@@ -27,12 +28,14 @@
     <asp:TextBox ID="lblReimbExpCost" runat="server" />
     <asp:TextBox ID="lblTotExpCostAmt" runat="server" />
     <asp:TextBox ID="lblTotalCost" runat="server" />
-    <asp:CheckBox ID="chkCumulativeData" runat="server" OnCheckedChanged="chkCumulativeData_CheckedChanged" />
+    <asp:CheckBox ID="chkCumulativeData" runat="server" AutoPostBack="True" OnCheckedChanged="chkCumulativeData_CheckedChanged" />
     <asp:TextBox ID="txtFromDate" runat="server" />
     <asp:TextBox ID="txtToDate" runat="server" />
     <asp:Label ID="Label64" runat="server" />
     <asp:Label ID="Label71" runat="server" />
     <asp:DropDownList ID="ddDateRange" runat="server" />
+    <asp:LinkButton ID="cmdRefresh" runat="server" Text="Refresh" OnClick="cmdRefresh_Click" />
+    <asp:LinkButton ID="btnPrint" runat="server" Text="Print" OnClick="btnPrint_Click" />
     <asp:Label ID="LblTotalAHours" runat="server" />
     <asp:Label ID="LblTotalBHours" runat="server" />
     <asp:Label ID="lblBillAmt" runat="server" />
@@ -100,8 +103,11 @@
     <asp:Label ID="lblComparisonHours" runat="server" />
     <asp:Label ID="lblSpentHours" runat="server" />
     <asp:Label ID="lblRemainingHours" runat="server" />
-    <asp:CheckBox ID="chkCumulateOverView" runat="server" />
-    <asp:DropDownList ID="ddl_type" runat="server" />
+    <asp:CheckBox ID="chkCumulateOverView" runat="server" AutoPostBack="True" />
+    <asp:DropDownList ID="ddl_type" runat="server" AutoPostBack="True">
+      <asp:ListItem>Contract Comparison</asp:ListItem>
+      <asp:ListItem>Budget Comparison</asp:ListItem>
+    </asp:DropDownList>
     <asp:LinkButton ID="cmdRefreshAmt" runat="server" Text="RefreshAmt" />
     <asp:LinkButton ID="btnPrintbugeted" runat="server" Text="Printbugeted" />
     <asp:Table ID="Table1" runat="server" />
@@ -117,7 +123,7 @@
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
     <asp:LinkButton ID="Lnkcleartxtmemo" runat="server" Text="cleartxtmemo" />
-    <asp:TextBox ID="txtMemo" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
     <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="hiddenProPercentComp" runat="server" />

@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ToDo_frmTasks" %>
+<%@ Page Inherits="WebSuite.ToDo_frmTasks" AutoEventWireup="false" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
@@ -23,14 +23,22 @@
     <asp:LinkButton ID="lnkPrintToDoEntrType" runat="server" Text="PrintToDoEntrType" />
     <asp:LinkButton ID="lnkPrintToDoPriority" runat="server" Text="PrintToDoPriority" />
     <asp:LinkButton ID="lnkExportToExcel" runat="server" Text="ExportToExcel" />
-    <asp:CheckBox ID="chkActiveOnly" runat="server" />
+    <asp:CheckBox ID="chkActiveOnly" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
-    <asp:DataGrid ID="gridToDoLists" runat="server" AutoGenerateColumns="False">
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
+    <asp:DataGrid ID="gridToDoLists" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="20">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="ToDoID" Visible="False" />
+        <asp:BoundColumn DataField="EntryType" HeaderText="Type" SortExpression="EntryType" />
+        <asp:BoundColumn DataField="TaskNumber" HeaderText="#" SortExpression="TaskNumber" />
+        <asp:BoundColumn DataField="Subject" HeaderText="Subject" SortExpression="Subject" />
+        <asp:BoundColumn DataField="LinkedRecordID" HeaderText="Task Of" SortExpression="LinkedRecordID" />
+        <asp:BoundColumn DataField="Priority" HeaderText="Priority" SortExpression="Priority" />
+        <asp:BoundColumn DataField="AssignedTo" HeaderText="Assigned To" SortExpression="AssignedTo" />
+        <asp:BoundColumn DataField="EndDate" HeaderText="Due" SortExpression="EndDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Status" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="PnlNewTask" runat="server" />
@@ -64,7 +72,7 @@
     <asp:Label ID="lblCompleted" runat="server" />
     <asp:TextBox ID="dtpDateCompleted" runat="server" />
     <asp:Label ID="lblMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
     <div id="txtMsg" runat="server"></div>
     <div id="divTimeEntry" runat="server"></div>
     <div id="Div1" runat="server"></div>
