@@ -1,0 +1,44 @@
+<%@ Page Inherits="WebSuite.Dashboard" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <a id="lnkHelp" runat="server" href="#">lnkHelp</a>
+    <asp:CheckBox ID="chkCompany" runat="server" />
+    <asp:CheckBox ID="chkManagement" runat="server" />
+    <asp:CheckBox ID="chkBilling" runat="server" />
+    <asp:CheckBox ID="chkTE" runat="server" />
+    <div id="MaincontentDashBoard" runat="server"></div>
+    <div id="Label1" runat="server"></div>
+    <div id="Label6" runat="server"></div>
+    <div id="Label4" runat="server"></div>
+    <div id="Label7" runat="server"></div>
+    <asp:Label ID="lblddReportName" runat="server" />
+    <asp:DropDownList ID="ddReportName" runat="server" />
+    <asp:Label ID="lblYear" runat="server" />
+    <asp:DropDownList ID="ddYear" runat="server" />
+    <asp:Button ID="btnSaveFilters" runat="server" Text="btnSaveFilters" />
+    <asp:HiddenField ID="hdnDashboardState" runat="server" />
+    <asp:HiddenField ID="hdnFilters_Billing" runat="server" />
+    <asp:HiddenField ID="hdnFilters_Company" runat="server" />
+    <asp:HiddenField ID="hdnFilters_Management" runat="server" />
+    <asp:HiddenField ID="hdnFilters_TE" runat="server" />
+    <asp:HiddenField ID="hdn_charId" runat="server" />
+    <asp:HiddenField ID="hndGrdSortExp" runat="server" />
+    <asp:HiddenField ID="hndCurrentFilter" runat="server" />
+    <asp:HiddenField ID="hdnDashboardSecurity" runat="server" />
+    <asp:HiddenField ID="defaultReportNameCompany" runat="server" />
+    <asp:HiddenField ID="defaultReportNameBM" runat="server" />
+    <asp:HiddenField ID="defaultReportNameBilling" runat="server" />
+    <asp:HiddenField ID="defaultReportNameTE" runat="server" />
+    <asp:HiddenField ID="defaultYearCompany" runat="server" />
+    <asp:HiddenField ID="defaultYearBM" runat="server" />
+    <asp:HiddenField ID="defaultYearbilling" runat="server" />
+    <asp:HiddenField ID="defaultYearTE" runat="server" />
+  </form>
+</body>
+</html>

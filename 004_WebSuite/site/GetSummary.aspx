@@ -1,0 +1,1 @@
+<%@ Page Inherits="WebSuite.GetSummary" AutoEventWireup="false" %>
