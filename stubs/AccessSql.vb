@@ -1,6 +1,6 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
-' [names], "text" and 'text', #date# literals, {guid {...}} literals, & and text + joins, TOP n,
+' [names], "text" and 'text', #date# literals, {guid {...}} literals (a GUID kept as '{...}' text inside too), & and text + joins, TOP n,
 ' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
 ' UPDATE T SET T.x = ...,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
@@ -17,7 +17,7 @@ Friend Module AccessSql
     Friend ReadOnly US As CultureInfo = CultureInfo.GetCultureInfo("en-US")
     Friend Const DateForm As String = "yyyy-MM-dd HH:mm:ss"
     Private ReadOnly GuidText As New Regex("^\{?([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12})\}?$")
-    Private ReadOnly GuidLiteral As New Regex("^\{guid\s*\{([0-9a-fA-F-]{36})\}\s*\}", RegexOptions.IgnoreCase)
+    Private ReadOnly GuidLiteral As New Regex("^\{guid\s*\{\{?([0-9a-fA-F-]{36})\}?\}\s*\}", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
         "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
