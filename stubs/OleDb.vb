@@ -128,7 +128,10 @@ Public Class OleDbConnection
             If IsJet Then
                 Dim path As String = b.DataSource.Replace("\"c, "/"c)
                 If Not IO.File.Exists(path) Then Throw New IO.FileNotFoundException("Could not find file '" & b.DataSource & "'.")
-                Inner = New SqliteConnection("Data Source=" & path & ";FailIfMissing=True;Default Timeout=30")
+                ' Journal Mode=Wal: Access lets one connection write while another still reads (a
+                ' reader left open, then an UPDATE through the session's connection); SQLite does
+                ' so in WAL mode.
+                Inner = New SqliteConnection("Data Source=" & path & ";FailIfMissing=True;Default Timeout=30;Journal Mode=Wal")
             Else
                 b.Remove("Provider")
                 Inner = New SqlClient.SqlConnection(b.ConnectionString)
