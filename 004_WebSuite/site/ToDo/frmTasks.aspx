@@ -50,7 +50,7 @@
     <asp:Label ID="lblStatus" runat="server" />
     <asp:DropDownList ID="cmbStatus" runat="server" />
     <asp:Label ID="lblPriority" runat="server" />
-    <asp:DropDownList ID="cmbPriority" runat="server" />
+    <asp:DropDownList ID="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" />
     <asp:Label ID="lblViewTasksBy" runat="server" />
     <asp:DropDownList ID="ddViewTasksBy" runat="server" />
     <asp:Label ID="lblSelectExisting" runat="server" />
