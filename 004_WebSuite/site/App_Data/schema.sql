@@ -102,7 +102,7 @@ CREATE TABLE APCreditUsed (
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   ClassID TEXT,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
@@ -120,10 +120,10 @@ CREATE TABLE APTransactionDetails (
   TransactionDate DATETIME,
   TransactionMemo TEXT,
   TransactionType INTEGER,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE APTransactionTable (
-  APTransactionID TEXT PRIMARY KEY,
+  APTransactionID GUID PRIMARY KEY,
   CheckID TEXT,
   CreatedOn DATETIME,
   LastUpdated DATETIME,
@@ -182,7 +182,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -491,7 +491,7 @@ CREATE TABLE CustomLabel (
   UIType TEXT
 );
 CREATE TABLE Deposit (
-  APTransactionID TEXT,
+  APTransactionID GUID,
   CreatedOn DATETIME,
   DepositToAccountID TEXT,
   DepositTotal REAL,
@@ -729,7 +729,7 @@ CREATE TABLE ExpenseLog (
   ELID TEXT PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   calc_TotalExpBillAmt REAL,
   calc_TotNonReimbExpCost REAL,
@@ -782,9 +782,9 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE FeeSchedule (
@@ -873,7 +873,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID TEXT
+  TransactionID GUID
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -912,8 +912,8 @@ CREATE TABLE ol_client (
   ProductCode TEXT
 );
 CREATE TABLE Payment (
-  PayID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
+  PayID GUID PRIMARY KEY,
+  APTransactionID GUID,
   ClientID TEXT,
   IsLegacy BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
@@ -929,7 +929,7 @@ CREATE TABLE Payment (
   PayRetainer REAL
 );
 CREATE TABLE PaymentArchive (
-  PayID TEXT PRIMARY KEY,
+  PayID GUID PRIMARY KEY,
   ClientID TEXT,
   LastUpdated DATETIME,
   PayAmt REAL,
@@ -947,7 +947,7 @@ CREATE TABLE PaymentDisbursement (
   EntryType INTEGER,
   ID TEXT,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   TEELID TEXT
 );
 CREATE TABLE ProfileTable (
@@ -1161,7 +1161,7 @@ CREATE TABLE PTPayroll (
   LastUpdated DATETIME
 );
 CREATE TABLE PurchaseOrder (
-  POID TEXT PRIMARY KEY,
+  POID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   BILLEDAMT REAL,
@@ -1186,7 +1186,7 @@ CREATE TABLE PurchaseOrder (
   VendorID TEXT
 );
 CREATE TABLE PurchaseOrderDetail (
-  PODetailID TEXT PRIMARY KEY,
+  PODetailID GUID PRIMARY KEY,
   ClientID TEXT,
   CreatedOn DATETIME,
   Description TEXT,
@@ -1194,7 +1194,7 @@ CREATE TABLE PurchaseOrderDetail (
   ItemType INTEGER,
   LastUpdated DATETIME,
   PODMemo TEXT,
-  POID TEXT,
+  POID GUID,
   ProjectID TEXT,
   Rate REAL,
   Units REAL
@@ -1203,11 +1203,11 @@ CREATE TABLE PurchaseOrderReceived (
   POReceiveID TEXT PRIMARY KEY,
   DateReceived DATETIME,
   LastUpdated DATETIME,
-  PODetailID TEXT,
+  PODetailID GUID,
   POReceiveRef TEXT,
   PORMemo TEXT,
   UnitsReceived REAL,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE QBPayroll (
   EmployeeID TEXT,
@@ -1291,8 +1291,9 @@ CREATE TABLE Reconciliation (
   ServiceAccountID TEXT
 );
 CREATE TABLE RecurringSchedules (
-  RecurringID TEXT PRIMARY KEY,
+  RecurringID GUID PRIMARY KEY,
   AlertType INTEGER,
+  BQTableID INTEGER,
   CreatedBy TEXT,
   Description TEXT,
   EmployeeID TEXT,
@@ -1300,7 +1301,7 @@ CREATE TABLE RecurringSchedules (
   isInActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   NextInvNo TEXT,
-  ProcessAsDraft TEXT,
+  ProcessAsDraft BOOLEAN DEFAULT 0,
   ProcessCounter INTEGER,
   ProjectID TEXT,
   RecMemo TEXT,
@@ -1308,7 +1309,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1331,12 +1332,12 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   ProjectID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
@@ -1362,7 +1363,7 @@ CREATE TABLE TimeEntry (
   aHours TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   Calc_Total_AHours REAL,
   Calc_Total_BHours REAL,
@@ -1419,9 +1420,9 @@ CREATE TABLE TimeEntry (
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
   TEXtraWork BOOLEAN DEFAULT 0,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE ToDoTable (
@@ -1443,7 +1444,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1454,17 +1455,28 @@ CREATE TABLE TransactionArchive (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
+  calcTotRetAmtApplied REAL,
   ClassID TEXT,
   CliConID TEXT,
   ClientID TEXT,
@@ -1494,16 +1506,18 @@ CREATE TABLE TransactionArchive (
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1517,6 +1531,7 @@ CREATE TABLE TransactionArchive (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1536,7 +1551,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1547,17 +1562,28 @@ CREATE TABLE TransactionTable (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
+  calcTotRetAmtApplied REAL,
   ClassID TEXT,
   CliConID TEXT,
   ClientID TEXT,
@@ -1587,16 +1613,18 @@ CREATE TABLE TransactionTable (
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1610,6 +1638,7 @@ CREATE TABLE TransactionTable (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1638,7 +1667,7 @@ CREATE TABLE UserRegistry (
   LastUpdated DATETIME
 );
 CREATE TABLE VendorBill (
-  VendorBillID TEXT PRIMARY KEY,
+  VendorBillID GUID PRIMARY KEY,
   APAccountID TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
