@@ -30,7 +30,7 @@
     <asp:LinkButton ID="FilterClient" runat="server" Text="FilterClient" />
     <asp:LinkButton ID="FilterProjAddrs" runat="server" Text="FilterProjAddrs" />
     <asp:Image ID="ImgListItemForPoDet" runat="server" />
-    <asp:Panel ID="pnlGridPreviousPOs" runat="server" />
+    <asp:Panel ID="pnlGridPreviousPOs" runat="server" style="display:none" />
     <asp:Label ID="LblCreatedBy" runat="server" />
     <asp:HiddenField ID="hdnGetNewPONumber" runat="server" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />

@@ -1,0 +1,129 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.RetainerHistory" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Retainer History</title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <div id="toolbar" runat="server"></div>
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
+    <asp:LinkButton ID="LnkBtnCreatInv" runat="server" Text="BtnCreatInv" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <div id="toolbar2" runat="server"></div>
+    <asp:LinkButton ID="Linkhelp" runat="server" Text="Linkhelp" />
+    <asp:LinkButton ID="LinkBtnDeleteRetInv" runat="server" Text="LinkBtnDeleteRetInv" />
+    <asp:LinkButton ID="LinkBtnRetInvEmail" runat="server" Text="LinkBtnRetInvEmail" />
+    <asp:LinkButton ID="LinkBtnRetInvPdf" runat="server" Text="LinkBtnRetInvPdf" />
+    <asp:LinkButton ID="LinkBtnRetInvMemorize" runat="server" Text="LinkBtnRetInvMemorize" />
+    <asp:LinkButton ID="LinkBtnRetInvMemo" runat="server" Text="LinkBtnRetInvMemo" />
+    <asp:LinkButton ID="LnkBtnPayDetPrint" runat="server" Text="BtnPayDetPrint" />
+    <asp:LinkButton ID="LnkBtnReturnToMain" runat="server" Text="BtnReturnToMain" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" />
+    <asp:LinkButton ID="lnkPrintRH1" runat="server" Text="PrintRH1" />
+    <asp:LinkButton ID="lnkPrintRH2" runat="server" Text="PrintRH2" />
+    <asp:LinkButton ID="lnkPrintRH3" runat="server" Text="PrintRH3" />
+    <asp:LinkButton ID="lnkEmailRH1" runat="server" Text="EmailRH1" />
+    <asp:LinkButton ID="lnkEmailRH2" runat="server" Text="EmailRH2" />
+    <asp:LinkButton ID="lnkEmailRH3" runat="server" Text="EmailRH3" />
+    <asp:Panel ID="pnlFilters" runat="server" />
+    <asp:CheckBox ID="chkProject" runat="server" />
+    <asp:CheckBox ID="chkClient" runat="server" />
+    <asp:TextBox ID="txtProject" runat="server" />
+    <asp:Image ID="imgLstProject" runat="server" />
+    <asp:TextBox ID="txtClient" runat="server" />
+    <asp:Image ID="imgLstClient" runat="server" />
+    <asp:DataGrid ID="gridClientRH" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" /></ItemTemplate></asp:TemplateColumn>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" SortExpression="Client.ClientID" />
+        <asp:BoundColumn DataField="ClientCompany" HeaderText="Company" SortExpression="Client.ClientCompany" />
+        <asp:BoundColumn DataField="ClientFName" HeaderText="First Name" SortExpression="Client.ClientFName" />
+        <asp:BoundColumn DataField="ClientLName" HeaderText="Last Name" SortExpression="Client.ClientLName" />
+        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Client.Status" />
+        <asp:TemplateColumn><ItemTemplate>
+          <asp:DataGrid ID="GridProjAsChild" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" style="display:none" OnSelectedIndexChanged="GridProjAsChild_SelectedIndexChanged" OnPageIndexChanged="GridProjAsChild_PageIndexChanged" OnSortCommand="GridProjAsChild_SortCommand">
+            <Columns>
+              <asp:TemplateColumn />
+              <asp:ButtonColumn CommandName="Select" Text="Select" />
+              <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="Project.ProjectID" />
+              <asp:BoundColumn DataField="ProjectName" HeaderText="Name" SortExpression="Project.ProjectName" />
+              <asp:BoundColumn DataField="EmployeeID" HeaderText="Manager" SortExpression="Project.EmployeeID" />
+              <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" SortExpression="Project.ClientID" />
+            </Columns>
+          </asp:DataGrid>
+        </ItemTemplate></asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="pnlEditPanel" runat="server" />
+    <asp:Label ID="LabelClientDetail" runat="server" />
+    <asp:Label ID="LblDispClientID" runat="server" />
+    <asp:Label ID="LblDispProjID" runat="server" />
+    <asp:Label ID="lblCliRetPaid0" runat="server" />
+    <asp:TextBox ID="lblCliRetPaid" runat="server" />
+    <asp:Label ID="lblCliCompany0" runat="server" />
+    <asp:TextBox ID="lblCliCompany" runat="server" />
+    <asp:Label ID="LblCRetApp0" runat="server" />
+    <asp:TextBox ID="txtCRetApp" runat="server" />
+    <asp:Label ID="LblCliID0" runat="server" />
+    <asp:TextBox ID="LblCliID" runat="server" />
+    <asp:Label ID="lblClientRetAvail0" runat="server" />
+    <asp:TextBox ID="lblClientRetAvail" runat="server" />
+    <asp:Label ID="lblTotAvlbl" runat="server" />
+    <asp:Label ID="LblProjectDetail" runat="server" />
+    <asp:Label ID="lblProjectRetAvlbl" runat="server" />
+    <asp:Label ID="lblProjectRetAppld" runat="server" />
+    <asp:Label ID="LblProjectID0" runat="server" />
+    <asp:TextBox ID="lblProjRetPaid" runat="server" />
+    <asp:TextBox ID="lblPRetApp" runat="server" />
+    <asp:TextBox ID="LblProjectID" runat="server" />
+    <asp:TextBox ID="lblTotalRetainer" runat="server" />
+    <asp:Label ID="lblProjRetAvail0" runat="server" />
+    <asp:TextBox ID="lblProjRetAvail" runat="server" />
+    <asp:DataGrid ID="grdRetainerHistoryUsed" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" ShowFooter="True">
+      <Columns>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
+        <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" />
+        <asp:BoundColumn DataField="InvoiceDate" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:TemplateColumn HeaderText="Invoice Amount"><ItemTemplate><asp:Label ID="LblInvoiceAmntgrdRetUsed" runat="server" Text='<%# Eval("TransactionInvBillAmt") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblInvoiceAmntTotalgrdRetUsed" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Retainer Applied"><ItemTemplate><asp:Label ID="LblAppliedAmntgrdRetUsed" runat="server" Text='<%# Eval("InvRetainerAmtApplied") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblAppliedAmntTotalgrdRetUsed" runat="server" /></FooterTemplate></asp:TemplateColumn>
+      </Columns>
+    </asp:DataGrid>
+    <asp:DataGrid ID="GridRetHistReceived" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkselect" runat="server" Enabled="False" /></ItemTemplate></asp:TemplateColumn>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="PayDate" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:TemplateColumn HeaderText="Invoice Amount"><ItemTemplate><asp:Label ID="LblTrnsctnInvBillAmtgrdRetRecvd" runat="server" Text='<%# Eval("TransactionInvBillAmt") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblTrnsctnInvBillAmtTotlgrdRetRecvd" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Paid"><ItemTemplate><asp:Label ID="LblPaidAmtgrdRetRecvd" runat="server" Text='<%# Eval("TransactionPayAmtApplied") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblPaidAmtTotalgrdRetRecvd" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="TransactionID" Visible="False" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" />
+        <asp:BoundColumn DataField="TransactionMemo" HeaderText="Memo" />
+        <asp:BoundColumn DataField="PayID" Visible="False" />
+        <asp:BoundColumn HeaderText="Type" />
+        <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:Panel ID="PanelSumaryTabs" runat="server" />
+    <asp:LinkButton ID="btnRetainerHistUsed" runat="server" Text="RetainerHistUsed" />
+    <asp:LinkButton ID="btnRetHistPayment" runat="server" Text="RetHistPayment" />
+    <asp:Panel ID="pnlMemo" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
+    <asp:HiddenField ID="Hidden3" runat="server" />
+    <asp:HiddenField ID="hdnfChkgridChkBox" runat="server" />
+    <asp:HiddenField ID="hdnScrollPos" runat="server" />
+    <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <div id="divFullList"></div>
+    <div id="txtMsg" runat="server"></div>
+  </form>
+</body>
+</html>
