@@ -2,7 +2,7 @@
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} literals, & and text + joins, TOP n,
 ' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
-' UPDATE T SET T.x = ...,
+' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...),
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
@@ -176,16 +176,17 @@ Friend Module AccessSql
         Return "UPDATE " & target & " SET " & sets & " FROM " & other & " WHERE " & where
     End Function
 
-    Private ReadOnly UpdatePlain As New Regex("^(\s*UPDATE\s+" & Name & "\s+SET\s+)(.*?)(\s+WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly UpdatePlain As New Regex("^(\s*UPDATE\s+" & Name & "(?:\s+AS\s+(\w+))?\s+SET\s+)(.*?)(\s+WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
     ''' <summary>
-    ''' Access's UPDATE T SET T.x = ... names the columns it sets with their table; SQLite takes
-    ''' them bare.
+    ''' Access's UPDATE T SET T.x = ... (or UPDATE T AS A SET A.x = ...) names the columns it sets
+    ''' with their table; SQLite takes them bare.
     ''' </summary>
     Private Function UpdateSets(ByVal sql As String) As String
         Dim m = UpdatePlain.Match(sql)
         If Not m.Success Then Return sql
-        Return m.Groups(1).Value & Regex.Replace(m.Groups(3).Value, "(^|,)\s*" & Regex.Escape(m.Groups(2).Value) & "\.", "$1 ", RegexOptions.IgnoreCase) & m.Groups(4).Value
+        Dim names = Regex.Escape(m.Groups(2).Value) & If(m.Groups(3).Success, "|" & Regex.Escape(m.Groups(3).Value), "")
+        Return m.Groups(1).Value & Regex.Replace(m.Groups(4).Value, "(^|,)\s*(?:" & names & ")\.", "$1 ", RegexOptions.IgnoreCase) & m.Groups(5).Value
     End Function
 
     Private Const Amp As String = ChrW(1)
