@@ -148,10 +148,10 @@ Partial Public Class InvReview
         fp_FillInvNoGridColumn()
         fp_ApplyColorCode()
     End Sub
-    Private Sub gridIR_Init(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub gridIR_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles gridIR.Init
         gf_ApplyDecimalFormatterToGridColumn(New Object() {gridIR.Columns(7), gridIR.Columns(8), gridIR.Columns(9), gridIR.Columns(20), gridIR.Columns(21), gridIR.Columns(22)}, New Object() {"Amount", "Amount", "Amount", "Amount", "Amount", "Amount"})
     End Sub
-    Protected Sub gridIR_ItemCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
+    Protected Sub gridIR_ItemCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridIR.ItemCreated
         If e.Item.ItemType = ListItemType.Header Then
             e.Item.Cells(1).ToolTip = "click to select all"
             e.Item.Cells(2).ToolTip = "Invoice Number"
@@ -198,7 +198,7 @@ Partial Public Class InvReview
             objCustomUIIR.IsPagePostBack = Page.IsPostBack
         End If
     End Sub
-    Private Sub gridIR_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs)
+    Private Sub gridIR_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridIR.PageIndexChanged
         On Error Resume Next
         gridIR.CurrentPageIndex = e.NewPageIndex
         gridIR.SelectedIndex = -1

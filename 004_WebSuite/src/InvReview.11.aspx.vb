@@ -15,7 +15,7 @@ Imports Microsoft.Exchange.WebServices.Data
 Partial Public Class InvReview
   Inherits BasePage
 
-  Private Sub gridIR_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
+  Private Sub gridIR_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridIR.ItemDataBound
     'Check the item type and display the relevant validation method
     Select Case e.Item.ItemType
       Case ListItemType.Item, ListItemType.AlternatingItem, ListItemType.EditItem
@@ -126,7 +126,7 @@ Partial Public Class InvReview
   Private Sub lnkReverse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkReverse.Click
     fp_ReverseInvoice(False)
   End Sub
-  Private Sub gridIR_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+  Private Sub gridIR_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles gridIR.SelectedIndexChanged
     'Flood Session Variables
     fp_FloodSessionVariables()
     If Session("IsVoidInv") = True Then
@@ -148,7 +148,7 @@ Partial Public Class InvReview
       lnkMemorize.Visible = False
     End If
   End Sub
-  Private Sub chkDraftInv_CheckedChanged(sender As Object, e As EventArgs)
+  Private Sub chkDraftInv_CheckedChanged(sender As Object, e As EventArgs) Handles chkDraftInv.CheckedChanged
     ' Any failing statement is skipped and the rest of the handler still runs.
     On Error Resume Next
     txtInvNo.Text = ""
@@ -199,7 +199,7 @@ Partial Public Class InvReview
   Private Sub lnkMarkPrinted_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkMarkPrinted.Click
     fp_MarkPrinted()
   End Sub
-  Private Sub gridIR_SortCommand(source As Object, e As DataGridSortCommandEventArgs)
+  Private Sub gridIR_SortCommand(source As Object, e As DataGridSortCommandEventArgs) Handles gridIR.SortCommand
     'Sort the grid by the clicked column
     Dim ldv As DataView
     Dim lstrSortOder As String = String.Empty
@@ -267,7 +267,7 @@ Partial Public Class InvReview
     'Goto client filter page
     Response.Redirect("../Filters/FilterPageClient.aspx")
   End Sub
-  Private Sub lnkPMFilters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub lnkPMFilters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkPMFilters.Click
     'Sets breadcrumb URL
     Session("ReturnURL") = "/Billing/InvReview.aspx"
 
@@ -290,7 +290,7 @@ Partial Public Class InvReview
     Me.ViewState("ViewAs") = "PDF"
     fp_Print("PDF")
   End Sub
-  Private Sub lnkCalLateFee_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub lnkCalLateFee_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkCalLateFee.Click
     ' SelectedIndex is -1 when no row is selected.
     If gridIR.SelectedIndex < 0 Then
       Dim lstrScript As String

@@ -11,7 +11,7 @@ Imports BQTimeLock2015Netx64.CryptorEngine
 Partial Public Class InvReview
     Inherits BasePage
 
-    Protected Sub lnkAttachFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub lnkAttachFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkAttachFiles.Click
         Dim ID As String = ""
         Dim Type As String = ""
         Dim xInvNum As String
@@ -60,7 +60,7 @@ Partial Public Class InvReview
         Session.Item("SubmitFromIR") = True
         fp_Submit()
     End Sub
-    Protected Sub chkShowLateFeeInv_CheckedChanged(sender As Object, e As EventArgs)
+    Protected Sub chkShowLateFeeInv_CheckedChanged(sender As Object, e As EventArgs) Handles chkShowLateFeeInv.CheckedChanged
         chkShowLateFeeInv.Enabled = False
         ' Showing late-fee invoices clears and locks every other filter and the late fee button.
         If chkShowLateFeeInv.Checked = True Then
@@ -146,7 +146,7 @@ Partial Public Class InvReview
         End If
     End Sub
 
-    Protected Sub lnkSelectExisting_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub lnkSelectExisting_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSelectExisting.Click
         If gridIR.SelectedIndex = -1 Then
             Alert.Show("Please select a row from the grid.", "", False, "", Me.Page.Title)
             Exit Sub
@@ -161,6 +161,7 @@ Partial Public Class InvReview
             Alert.Show("Please select an Invoice to view its details.", "", False, "", Me.Page.Title)
             Exit Sub
         End If
+        ClientScript.RegisterClientScriptBlock(GetType(InvReview), "MyWin", "<script language=Javascript> var Wnd=window.open('../Billing/InvoiceDetails.aspx?InvoiceNo=" & Server.UrlEncode(Session("IR_InvNum") & "") & "','Invoice_Details','status=0,top=100,left=100,toolbar=0,height=600,scrollbars=1,resizable=0, width=880');Wnd.focus()</script>")
 
     End Sub
 

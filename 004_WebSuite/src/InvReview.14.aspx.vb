@@ -25,7 +25,7 @@ Partial Public Class InvReview
     Private Sub lnkSWPreview_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSWPreview.Click
         fp_EmailInvoices_OrCreatePDF(True, "No Preview", "EMAIL")
     End Sub
-    Private Sub lnkOther_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkOther_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkOther.Click
         fp_EmailInvoices_OrCreatePDF(True, "Other", "EMAIL")
     End Sub
     Private Sub fp_resetMultipleInvEmail()
@@ -311,7 +311,7 @@ Partial Public Class InvReview
     End Sub
 #End Region
 
-    Private Sub gridIR_PreRender(sender As Object, e As EventArgs)
+    Private Sub gridIR_PreRender(sender As Object, e As EventArgs) Handles gridIR.PreRender
         'Custom Fields coding starts here
         Dim i As Integer = 0
         For i = 0 To gridIR.Items.Count - 1

@@ -219,6 +219,7 @@ Partial Public Class InvReview
         If Not Page.IsPostBack Then
             fp_GetIRSettings()
             fp_FloodDropDownCombos()
+            fp_CreateGridTable()
             fp_RetrieveInvoices(False)
         End If
     End Sub

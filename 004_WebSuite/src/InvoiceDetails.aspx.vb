@@ -43,7 +43,7 @@ Partial Public Class Billing_InvoiceDetails
         Dim IR_SelectedRow() As DataRow = Nothing
         ' The InvoiceNo query value only decides whether the session row is used. The invoice
         ' number itself comes from the row.
-        If Request.QueryString("InvoiceNo").ToString <> "" Then
+        If Request.QueryString("InvoiceNo") & "" <> "" Then
             IR_SelectedRow = Session("IR_SelectedRow")
         End If
         Try

@@ -90,58 +90,53 @@
     <asp:ListBox ID="lbCG" runat="server" />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
-    <asp:DataGrid ID="gridIR" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridIR" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True" PageSize="25">
       <Columns>
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:TemplateColumn>
-          <ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" /><asp:TextBox ID="txtEditNetAmnt" runat="server" /><asp:TextBox ID="txtClassName" runat="server" /><asp:TextBox ID="txtARAccountName" runat="server" /><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:TextBox ID="txtOther1" runat="server" /><asp:TextBox ID="txtOther2" runat="server" /><asp:TextBox ID="txtOther3" runat="server" /><asp:TextBox ID="txtOther4" runat="server" /><asp:TextBox ID="txtOther5" runat="server" /></ItemTemplate>
-          <EditItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" /><asp:TextBox ID="txtEditNetAmnt" runat="server" /><asp:TextBox ID="txtClassName" runat="server" /><asp:TextBox ID="txtARAccountName" runat="server" /><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:TextBox ID="txtOther1" runat="server" /><asp:TextBox ID="txtOther2" runat="server" /><asp:TextBox ID="txtOther3" runat="server" /><asp:TextBox ID="txtOther4" runat="server" /><asp:TextBox ID="txtOther5" runat="server" /></EditItemTemplate>
-          <FooterTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" /><asp:TextBox ID="txtEditNetAmnt" runat="server" /><asp:TextBox ID="txtClassName" runat="server" /><asp:TextBox ID="txtARAccountName" runat="server" /><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:TextBox ID="txtOther1" runat="server" /><asp:TextBox ID="txtOther2" runat="server" /><asp:TextBox ID="txtOther3" runat="server" /><asp:TextBox ID="txtOther4" runat="server" /><asp:TextBox ID="txtOther5" runat="server" /></FooterTemplate>
-        </asp:TemplateColumn>
+        <asp:TemplateColumn />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" AutoPostBack="True" OnCheckedChanged="chkSelect_Clicked" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Inv #" SortExpression="Inv#"><ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" Text='<%# Eval("Inv#") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="Project ID" HeaderText="Project ID" SortExpression="Project ID" />
+        <asp:BoundColumn DataField="Project Name" HeaderText="Project Name" SortExpression="Project Name" />
+        <asp:TemplateColumn HeaderText="Net Amount" SortExpression="Net Amount"><ItemTemplate><asp:TextBox ID="txtEditNetAmnt" runat="server" Text='<%# Eval("Net Amount") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Paid" HeaderText="Paid" SortExpression="Paid" />
+        <asp:BoundColumn DataField="Balance" HeaderText="Balance" SortExpression="Balance" />
+        <asp:BoundColumn DataField="Late Fee" HeaderText="Late Fee" SortExpression="Late Fee" />
+        <asp:BoundColumn DataField="Client ID" HeaderText="Client ID" SortExpression="Client ID" />
+        <asp:BoundColumn DataField="Amount" HeaderText="Amount" SortExpression="Amount" />
+        <asp:BoundColumn DataField="MST" HeaderText="MST" SortExpression="MST" />
+        <asp:BoundColumn DataField="MET" HeaderText="MET" SortExpression="MET" />
+        <asp:BoundColumn DataField="Total Tax" HeaderText="Total Tax" SortExpression="Total Tax" />
+        <asp:BoundColumn DataField="Due Date" HeaderText="Due Date" SortExpression="Due Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="OverDue" HeaderText="Over Due" SortExpression="OverDue" />
+        <asp:TemplateColumn HeaderText="Void"><ItemTemplate><asp:CheckBox ID="chkIsVoid" runat="server" Enabled="False" Checked='<%# Convert.ToString(Eval("IsVoid")) == "True" %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Memo" HeaderText="Notes" SortExpression="Memo" />
+        <asp:BoundColumn DataField="ProjectManager" HeaderText="Manager" SortExpression="ProjectManager" />
+        <asp:BoundColumn DataField="RetainagePaid" HeaderText="Retainage Paid" SortExpression="RetainagePaid" />
+        <asp:BoundColumn DataField="Retainage" HeaderText="Retainage" SortExpression="Retainage" />
+        <asp:BoundColumn DataField="FixedFee" HeaderText="Fixed Fee" SortExpression="FixedFee" />
+        <asp:BoundColumn DataField="SubmittedBy" HeaderText="Submitted By" SortExpression="SubmittedBy" />
+        <asp:BoundColumn DataField="ApprovedBy" HeaderText="Approved By" SortExpression="ApprovedBy" />
+        <asp:BoundColumn DataField="ApprovalStatus" HeaderText="Status" SortExpression="ApprovalStatus" />
+        <asp:TemplateColumn HeaderText="Template"><ItemTemplate><asp:TextBox ID="txtInvoiceTemplate" runat="server" Text='<%# Eval("InvFile") %>' /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" AlternateText="..." /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Row" HeaderText="Row" SortExpression="Row" />
+        <asp:BoundColumn DataField="LastPrintedOn" HeaderText="Printed On" SortExpression="LastPrintedOn" />
+        <asp:BoundColumn DataField="LastEmailedOn" HeaderText="Emailed On" SortExpression="LastEmailedOn" />
+        <asp:BoundColumn DataField="ReferenceNum" HeaderText="Reference" SortExpression="ReferenceNum" />
+        <asp:BoundColumn DataField="RFNumber" HeaderText="RF Number" SortExpression="RFNumber" />
+        <asp:BoundColumn DataField="TransactionJointInv" HeaderText="Joint" SortExpression="TransactionJointInv" />
+        <asp:BoundColumn DataField="IsManualInv" HeaderText="Manual" SortExpression="IsManualInv" />
+        <asp:TemplateColumn HeaderText="PO Number"><ItemTemplate><asp:TextBox ID="txtProjectPONumber" runat="server" Text='<%# Eval("ProjectPO") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Other1"><ItemTemplate><asp:TextBox ID="txtOther1" runat="server" Text='<%# Eval("Other1") %>' style="top:0px;left:0px;width:80px" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Other2"><ItemTemplate><asp:TextBox ID="txtOther2" runat="server" Text='<%# Eval("Other2") %>' style="top:0px;left:0px;width:80px" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Other3"><ItemTemplate><asp:TextBox ID="txtOther3" runat="server" Text='<%# Eval("Other3") %>' style="top:0px;left:0px;width:80px" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Other4"><ItemTemplate><asp:TextBox ID="txtOther4" runat="server" Text='<%# Eval("Other4") %>' style="top:0px;left:0px;width:80px" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Other5"><ItemTemplate><asp:TextBox ID="txtOther5" runat="server" Text='<%# Eval("Other5") %>' style="top:0px;left:0px;width:80px" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="CustomInvoiceNumber" HeaderText="Custom #" SortExpression="CustomInvoiceNumber" />
+        <asp:TemplateColumn HeaderText="Class"><ItemTemplate><asp:TextBox ID="txtClassName" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="AR Account"><ItemTemplate><asp:TextBox ID="txtARAccountName" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ClassID" HeaderText="ClassID" SortExpression="ClassID" />
+        <asp:BoundColumn DataField="ARAccountID" HeaderText="ARAccountID" SortExpression="ARAccountID" />
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />
@@ -151,7 +146,7 @@
     <asp:HiddenField ID="Hdn_CheckTemplateChange" runat="server" />
     <asp:HiddenField ID="Hdn_PreviousInvTemplate" runat="server" />
     <asp:HiddenField ID="Hdn_ConvertToPdfFlag" runat="server" />
-    <asp:HiddenField ID="hdnMultipleSelected" runat="server" />
+    <asp:HiddenField ID="hdnMultipleSelected" runat="server" Value="0" />
     <asp:HiddenField ID="hdnAttachMultiple" runat="server" />
     <asp:HiddenField ID="hdnSelectedProjects" runat="server" />
     <asp:HiddenField ID="hdnSelectedInvoices" runat="server" />
