@@ -1,0 +1,21 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.IRMemo" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Invoice Memo</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblTop" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtMemo2" runat="server" TextMode="MultiLine" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:DropDownList ID="cmbProjectID" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="LnkClose" runat="server" Text="Close" />
+  </form>
+</body>
+</html>

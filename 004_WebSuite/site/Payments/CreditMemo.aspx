@@ -1,0 +1,91 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.BQWS_Payments.CreditMemo" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Credit Memo</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlTB" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkVoid" runat="server" Text="Void" />
+    <asp:LinkButton ID="lnkPayment" runat="server" Text="Payment" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Label ID="lblRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:Label ID="lblCreditMemo" runat="server" />
+    <asp:Label ID="lblReference" runat="server" />
+    <asp:Label ID="lblClient_Inv_ID" runat="server" />
+    <asp:Label ID="lblProjectID" runat="server" />
+    <asp:CheckBox ID="chkAutoApply" runat="server" />
+    <asp:TextBox ID="txtAmount" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtPaymentDate" runat="server" />
+    <asp:Label ID="lblAmount" runat="server" />
+    <asp:TextBox ID="txtReference" runat="server" />
+    <asp:Image ID="imgListaaaa" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    <asp:Image ID="imgbtnReference" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="lstproject" runat="server" />
+    <asp:TextBox ID="txtClientID" runat="server" />
+    <asp:Image ID="lstclient" runat="server" />
+    <asp:Label ID="lblReference0" runat="server" />
+    <asp:ListBox ID="lstbxmemo" runat="server" />
+    <asp:ListBox ID="lstbxReference" runat="server" />
+    <asp:TextBox ID="txtDescCM" runat="server" />
+    <asp:TextBox ID="txtShowCreditDate" runat="server" />
+    <img id="imgbtnCreditPaymenttgrid" runat="server" />
+    <asp:HiddenField ID="lblJsRtn" runat="server" />
+    <div id="divPreviousPayment" runat="server"></div>
+    <asp:DataGrid ID="gridCmbCreditMemo" runat="server" AutoGenerateColumns="False">
+      <Columns>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="PaymentID" HeaderText="#" />
+        <asp:BoundColumn DataField="PayID" HeaderText="PayID" Visible="False" />
+        <asp:BoundColumn DataField="PayDate" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="PayAmt" HeaderText="Amount" />
+        <asp:BoundColumn DataField="PayRef" HeaderText="Reference" />
+        <asp:BoundColumn DataField="PayMemo" HeaderText="Memo" />
+        <asp:BoundColumn DataField="isVoid" HeaderText="Void" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:DataGrid ID="grdAppliedTo" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
+      <Columns>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="InvNum" HeaderText="Invoice" SortExpression="InvNum" />
+        <asp:BoundColumn DataField="TransDate" HeaderText="Date" SortExpression="TransDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="AmtApplied" HeaderText="Applied" SortExpression="AmtApplied" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:DataGrid ID="gridP" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
+      <Columns>
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDetails" runat="server" AlternateText="Details" style="visibility:hidden" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="Inv #" HeaderText="Inv #" SortExpression="Inv #" />
+        <asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" />
+        <asp:BoundColumn DataField="BillAmt" HeaderText="Bill Amount" />
+        <asp:BoundColumn DataField="NetBill" HeaderText="Net Bill" />
+        <asp:BoundColumn DataField="Bal" HeaderText="Balance" />
+        <asp:TemplateColumn HeaderText="Apply"><ItemTemplate><asp:TextBox ID="txtAmntApp" runat="server" Text='<%# Eval("AmtApplied") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ApplyTo" HeaderText="ApplyTo" Visible="False" />
+        <asp:BoundColumn DataField="TransactionInvDiscount" HeaderText="Discount" />
+        <asp:BoundColumn DataField="InvRetainerAmtApplied" HeaderText="Retainer" />
+        <asp:BoundColumn DataField="Paid" HeaderText="Paid" />
+      </Columns>
+    </asp:DataGrid>
+    <asp:HiddenField ID="hdnConfirm" runat="server" />
+    <asp:HiddenField ID="hdnjson" runat="server" />
+    <asp:HiddenField ID="hdnAmountAvailable" runat="server" />
+    <asp:HiddenField ID="hdnSave" runat="server" />
+    <asp:HiddenField ID="currentDateString" runat="server" />
+  </form>
+</body>
+</html>

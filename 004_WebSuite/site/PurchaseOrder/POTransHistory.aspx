@@ -1,0 +1,47 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.PurchaseOrder_POTransHistory" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+  <title>Purchase Order History</title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlTB" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="LnlClose" runat="server" Text="LnlClose" />
+    <asp:Panel ID="pnlSchedule" runat="server" />
+    <asp:Label ID="lblVendorID" runat="server" />
+    <asp:Label ID="lblScheduleStatus" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Label ID="lblAddress" runat="server" />
+    <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
+    <asp:Image ID="ImgListPONOS" runat="server" />
+    <asp:TextBox ID="TxtVendor" runat="server" />
+    <asp:TextBox ID="txtVendorAddress" runat="server" />
+    <asp:TextBox ID="txtReciveDate" runat="server" />
+    <asp:Label ID="LblApprovalStatus" runat="server" />
+    <asp:Image ID="imgApprovalStatus" runat="server" />
+    <asp:Label ID="lblMemo" runat="server" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    <asp:CheckBox ID="ChkShowActive" runat="server" />
+    <asp:DataGrid ID="GridPOHistory" runat="server" AutoGenerateColumns="False" AllowSorting="True">
+      <Columns>
+        <asp:BoundColumn DataField="Type" HeaderText="Type" SortExpression="Type" />
+        <asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="ItemID" HeaderText="Item ID" SortExpression="ItemID" />
+        <asp:BoundColumn DataField="Units" HeaderText="Units" SortExpression="Units" />
+        <asp:TemplateColumn HeaderText="Memo"><ItemTemplate><asp:LinkButton ID="LnkMemo" runat="server" Text="Memo" ToolTip='<%# Eval("Memo") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="PONumber" HeaderText="PO Number" />
+        <asp:BoundColumn DataField="ID" HeaderText="ID" Visible="False" />
+      </Columns>
+    </asp:DataGrid>
+    <div id="txtMsg" runat="server"></div>
+    <asp:Panel ID="pnlMemo" runat="server" />
+    <asp:TextBox ID="txtliMemo" runat="server" TextMode="MultiLine" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+  </form>
+</body>
+</html>
