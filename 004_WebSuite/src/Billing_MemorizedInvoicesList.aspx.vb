@@ -1139,7 +1139,7 @@ L1:
         Dim ldBHours As Double = 0
         If CBool(IIf(IsDBNull(pbApprovingOn) OrElse pbApprovingOn Is Nothing, False, pbApprovingOn)) AndAlso Val(ldtTE.Rows(0)("ApprovalStatus") & "") <> 2 Then
             ldAHours = 0
-        ElseIf pbBilled AndAlso Val(ldtTE.Rows(0)("TEBill") & "") <> 0 Then
+        ElseIf pbBilled AndAlso Not IsDBNull(ldtTE.Rows(0)("TEBill")) AndAlso CBool(ldtTE.Rows(0)("TEBill")) Then
             ldBHours = ldAHours
         End If
 
