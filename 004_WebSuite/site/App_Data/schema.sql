@@ -59,7 +59,7 @@ CREATE TABLE Activity (
   ActivityCode TEXT,
   ActivityDescription TEXT,
   ActivitySub TEXT,
-  ClassID TEXT,
+  ClassID GUID,
   DefaultGroupID TEXT,
   ExpenseAccountID TEXT,
   IncomeAccountID TEXT,
@@ -98,12 +98,13 @@ CREATE TABLE ActivityGroupDetail (
   LastUpdated DATETIME
 );
 CREATE TABLE APCreditUsed (
+  Amount REAL,
   BillCreditTransactionID TEXT
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
   APTransactionID GUID,
-  ClassID TEXT,
+  ClassID GUID,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
   CreditAmount REAL,
@@ -140,7 +141,7 @@ CREATE TABLE APTransactionTable (
 CREATE TABLE ARTransactionDetails (
   TransactionDetailID TEXT PRIMARY KEY,
   CashRatio REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CreditAccountID TEXT,
   CreditAmount REAL,
   Debitaccountid TEXT,
@@ -306,7 +307,7 @@ CREATE TABLE CheckDetails (
   PrintStatus BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClassList (
-  ClassID TEXT PRIMARY KEY,
+  ClassID GUID PRIMARY KEY,
   ClassName TEXT,
   InActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME
@@ -339,7 +340,7 @@ CREATE TABLE Client (
   ClientStreet2 TEXT,
   ClientURL TEXT,
   ClientZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Email_Invoice BOOLEAN DEFAULT 0,
   EmployeeID TEXT,
@@ -359,7 +360,7 @@ CREATE TABLE Client (
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
@@ -422,7 +423,7 @@ CREATE TABLE Company (
   CoTaxID TEXT,
   CoURL TEXT,
   CoZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   LastUpdated DATETIME,
   MainExpenseTax REAL,
   MainServiceTax REAL,
@@ -440,14 +441,14 @@ CREATE TABLE CountryTable (
 CREATE TABLE CurrencyBank (
   Country TEXT,
   CountryCode TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencySymbol TEXT,
   CurrentMultiplier REAL,
   DecimalChar TEXT,
   SeparatorChar TEXT
 );
 CREATE TABLE CurrencyMultiplier (
-  CurrencyID TEXT PRIMARY KEY,
+  CurrencyID GUID PRIMARY KEY,
   Country TEXT,
   CountryCode TEXT,
   CurrencySymbol TEXT,
@@ -459,21 +460,21 @@ CREATE TABLE CurrencyMultiplier (
   MessageOnInvoice TEXT,
   Number INTEGER,
   SeparatorChar TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE CustomddList (
-  ListID TEXT PRIMARY KEY,
+  ListID GUID PRIMARY KEY,
   LastUpdated DATETIME,
   ListName TEXT
 );
 CREATE TABLE CustomddListDetail (
-  ListDetailID TEXT PRIMARY KEY,
+  ListDetailID GUID PRIMARY KEY,
   description TEXT,
   LastUpdated DATETIME,
-  ListID TEXT
+  ListID GUID
 );
 CREATE TABLE CustomLabel (
-  CustomLabelID TEXT PRIMARY KEY,
+  CustomLabelID GUID PRIMARY KEY,
   cFieldCaption TEXT,
   cFieldMask TEXT,
   cFieldName TEXT,
@@ -481,7 +482,7 @@ CREATE TABLE CustomLabel (
   cTableName TEXT,
   FieldSize TEXT,
   LastUpdated DATETIME,
-  ListID TEXT,
+  ListID GUID,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
@@ -517,7 +518,7 @@ CREATE TABLE Employee (
   BQUser INTEGER,
   CompTimeFreq TEXT,
   CompTimeHours REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   EmpAutoDeposit INTEGER,
   EmpBankAcct TEXT,
@@ -588,11 +589,11 @@ CREATE TABLE Employee (
   EPDeferred TEXT,
   EPFedAllow TEXT,
   EPFedExtra TEXT,
-  EPFedStatus INTEGER,
+  EPFedStatus TEXT,
   EPFedTax REAL,
   EPFuta TEXT,
   EPLocalAllow TEXT,
-  EPLocalStatus INTEGER,
+  EPLocalStatus TEXT,
   EPLocalW2ID TEXT,
   EPMCare TEXT,
   EPPayItemsStateDI TEXT,
@@ -606,12 +607,12 @@ CREATE TABLE Employee (
   EPStateDI TEXT,
   EPStateExtra TEXT,
   EPStateMisc TEXT,
-  EPStateStatus INTEGER,
+  EPStateStatus TEXT,
   EPStatesUI TEXT,
   EPStatesWH TEXT,
   EPStateW2ID TEXT,
   ExpType INTEGER,
-  IsSub BOOLEAN DEFAULT 0,
+  IsSub INTEGER DEFAULT 0,
   LastModifiedOn TEXT,
   LastUpdated DATETIME,
   LoginID TEXT,
@@ -628,7 +629,7 @@ CREATE TABLE Employee (
   StandardHours REAL,
   Status TEXT,
   SubmitTo TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorType INTEGER
 );
 CREATE TABLE EmployeeControl (
@@ -684,8 +685,8 @@ CREATE TABLE EmpSecurityTemplate (
 );
 CREATE TABLE Expense (
   ExpID TEXT PRIMARY KEY,
-  ClassID TEXT,
-  CurrencyID TEXT,
+  ClassID GUID,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Exp_Memo TEXT,
   ExpBillable BOOLEAN DEFAULT 0,
@@ -698,6 +699,7 @@ CREATE TABLE Expense (
   ExpType INTEGER,
   IncomeAccountID TEXT,
   IsInActive BOOLEAN DEFAULT 0,
+  IsProduct BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
@@ -714,10 +716,10 @@ CREATE TABLE Expense (
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
+  XGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   IsInActive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  XGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ExpenseGroupDetail (
   XGDetailID TEXT PRIMARY KEY,
@@ -726,7 +728,7 @@ CREATE TABLE ExpenseGroupDetail (
   XGID TEXT
 );
 CREATE TABLE ExpenseLog (
-  ELID TEXT PRIMARY KEY,
+  ELID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   APTransactionID GUID,
@@ -734,10 +736,10 @@ CREATE TABLE ExpenseLog (
   calc_TotalExpBillAmt REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencyMultiplier REAL,
   DatePaid DATETIME,
   ELBillable BOOLEAN DEFAULT 0,
@@ -856,7 +858,7 @@ CREATE TABLE LinkedFiles (
 );
 CREATE TABLE ManInvDetail (
   ManInvDetailID TEXT PRIMARY KEY,
-  ClassID TEXT,
+  ClassID GUID,
   ExpenseAccountID TEXT,
   ExpFlag BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
@@ -979,12 +981,12 @@ CREATE TABLE Project (
   calc_TotLaborCostWOExtra REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   ContractExpAmount REAL,
   ContractLaborAmount REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   Custom TEXT,
   DefaultGroupID TEXT,
   DelayFSTriggerType INTEGER,
@@ -1034,6 +1036,7 @@ CREATE TABLE Project (
   ProjectCode TEXT,
   ProjectConAmt REAL,
   ProjectconRetainer REAL,
+  ProjectRetainApply REAL,
   ProjectConSettlementPercent REAL,
   ProjectControlOff INTEGER,
   ProjectConType TEXT,
@@ -1086,10 +1089,10 @@ CREATE TABLE Project (
   StopatCtrlHrs REAL,
   StopatLimit REAL,
   TEMemoRequired INTEGER,
-  TermID TEXT,
+  TermID GUID,
   Use_ACfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_ECfromBudgetOnly BOOLEAN DEFAULT 0,
-  Use_EmpfromBudgetOnly BOOLEAN DEFAULT 0,
+  Use_EmpfromBudgetOnly INTEGER DEFAULT 0,
   UseBudgetComparison BOOLEAN DEFAULT 0,
   UseCustomInvNum BOOLEAN DEFAULT 0,
   UseProjectMemoOnInv BOOLEAN DEFAULT 0
@@ -1105,10 +1108,10 @@ CREATE TABLE ProjectControl (
 );
 CREATE TABLE ProjectGroup (
   PGID TEXT PRIMARY KEY,
+  PGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   isInactive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  PGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ProjectGroupDetail (
   PGDetailID TEXT PRIMARY KEY,
@@ -1141,7 +1144,7 @@ CREATE TABLE ProjectNodelevel (
   ProjectID TEXT
 );
 CREATE TABLE PTORequests (
-  PTOID TEXT PRIMARY KEY,
+  PTOID GUID PRIMARY KEY,
   AdminMemo TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
@@ -1149,6 +1152,7 @@ CREATE TABLE PTORequests (
   DateRequested DATETIME,
   EmployeeID TEXT,
   EndDate DATETIME,
+  HasLinkedFiles BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   PaidHours REAL,
   RequestMemo TEXT,
@@ -1180,7 +1184,7 @@ CREATE TABLE PurchaseOrder (
   ShipToAddress TEXT,
   ShipToType TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
   VendorID TEXT
@@ -1352,13 +1356,13 @@ CREATE TABLE SecurityTable (
   PRIMARY KEY (EmployeeID, ModuleID)
 );
 CREATE TABLE TermsTable (
-  TermID TEXT PRIMARY KEY,
+  TermID GUID PRIMARY KEY,
   GraceDays INTEGER,
   LastUpdated DATETIME,
   [Name] TEXT
 );
 CREATE TABLE TimeEntry (
-  TEID TEXT PRIMARY KEY,
+  TEID GUID PRIMARY KEY,
   ActivityID TEXT,
   aHours TEXT,
   ApprovalStatus INTEGER,
@@ -1370,7 +1374,7 @@ CREATE TABLE TimeEntry (
   calc_TotalExtraLaborBillAmt REAL,
   calc_TotalLaborBillAmtWOExtra REAL,
   calc_TotLaborCostExtra REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
   EmployeeID TEXT,
@@ -1399,7 +1403,7 @@ CREATE TABLE TimeEntry (
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL,
-  TEBill BOOLEAN DEFAULT 0,
+  TEBill INTEGER DEFAULT 0,
   TEBillRate REAL,
   TEBillStatus TEXT,
   TECompTime INTEGER,
@@ -1419,7 +1423,7 @@ CREATE TABLE TimeEntry (
   TETax2 REAL,
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
-  TEXtraWork BOOLEAN DEFAULT 0,
+  TEXtraWork INTEGER DEFAULT 0,
   TransactionID GUID,
   TransNumOld TEXT,
   VendorBillID GUID,
@@ -1477,7 +1481,7 @@ CREATE TABLE TransactionArchive (
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
   calcTotRetAmtApplied REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1585,7 +1589,7 @@ CREATE TABLE TransactionTable (
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
   calcTotRetAmtApplied REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1687,7 +1691,7 @@ CREATE TABLE VendorBill (
   QBLinkID TEXT,
   SBALinkID TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorID TEXT
 );
 CREATE TABLE WebUser (
@@ -1734,3 +1738,13 @@ INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('ACTIVITY_COMP', 'GEN:COMP'
 INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, LastUpdated) VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, '2026-01-01 00:00:00');
 INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings, LastUpdated) VALUES (0, 'SUPERVISOR', '1BCC10C9619C5E82AD5F83|0|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|', '2026-01-01 00:00:00');
 INSERT INTO WebUsers (EmployeeID, Misc1, Misc2, LastUpdated, ProductID) VALUES ('SUPERVISOR', 'WS2015E', '127.0.0.1', '2026-01-01 00:00:00', 'WS2015E');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0001-4000-8000-000000000001}', 1, 'Billing Review', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0002-4000-8000-000000000002}', 2, 'Invoice', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0003-4000-8000-000000000003}', 3, 'Payment', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0004-4000-8000-000000000004}', 4, 'Project', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0005-4000-8000-000000000005}', 5, 'Manual Invoice', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0006-4000-8000-000000000006}', 6, 'Refund', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0007-4000-8000-000000000007}', 7, 'Time Entry', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0008-4000-8000-000000000008}', 8, 'Expense Log', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0009-4000-8000-000000000009}', 9, 'Vendor Bill', 0, -1, '2026-01-01 00:00:00');
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType, LastUpdated) VALUES ('{6A0E1C01-0010-4000-8000-000000000010}', 10, 'Purchase Order', 0, -1, '2026-01-01 00:00:00');

@@ -14,9 +14,9 @@
     <asp:Label ID="Label9" runat="server" />
     <asp:TextBox ID="txtCliEmail" runat="server" />
     <asp:Label ID="lblClientOther1" runat="server" />
-    <asp:TextBox ID="txtOther1" runat="server" style="top:24px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther1" runat="server" style="top:24px;left:0px;width:150px;" />
     <asp:Label ID="lblClientOther2" runat="server" />
-    <asp:TextBox ID="txtOther2" runat="server" style="top:48px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther2" runat="server" style="top:48px;left:0px;width:150px;" />
     <asp:Label ID="lblMemo" runat="server" />
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:TextBox ID="txtCliMemo" runat="server" />
@@ -48,7 +48,7 @@
     <asp:Panel ID="ClientDetails" runat="server" />
     <asp:Label ID="Label35" runat="server" />
     <asp:Label ID="Label36" runat="server" />
-    <asp:DropDownList ID="ddClientSalute" runat="server" />
+    <asp:DropDownList ID="ddClientSalute" runat="server"><asp:ListItem></asp:ListItem><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label37" runat="server" />
     <asp:TextBox ID="txtFName" runat="server" />
     <asp:Label ID="Label38" runat="server" />
@@ -65,11 +65,11 @@
     <asp:TextBox ID="txtMobile" runat="server" />
     <asp:Label ID="Label44" runat="server" />
     <asp:Label ID="lblClientOther3" runat="server" />
-    <asp:TextBox ID="txtOther3" runat="server" style="top:72px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther3" runat="server" style="top:72px;left:0px;width:150px;" />
     <asp:Label ID="lblClientOther4" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px;" />
     <asp:Label ID="lblClientOther5" runat="server" />
-    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px;" />
     <asp:Label ID="lblAdditionalcontacts" runat="server" />
     <asp:GridView ID="gridAdditionalContacts" runat="server" />
     <asp:Label ID="lblNoAdditionalContacts" runat="server" />
@@ -167,7 +167,7 @@
     <asp:Label ID="Label6" runat="server" />
     <asp:TextBox ID="txtClientSince" runat="server" />
     <asp:Label ID="Label16" runat="server" />
-    <asp:DropDownList ID="cmbClientStatus" runat="server" />
+    <asp:DropDownList ID="cmbClientStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>InActive</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label94" runat="server" />
     <asp:TextBox ID="txtClientDefaultGroup" runat="server" />
     <asp:Image ID="imgLstDefaultGroup" runat="server" />
