@@ -103,7 +103,7 @@ CREATE TABLE APCreditUsed (
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   ClassID GUID,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
@@ -121,10 +121,10 @@ CREATE TABLE APTransactionDetails (
   TransactionDate DATETIME,
   TransactionMemo TEXT,
   TransactionType INTEGER,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE APTransactionTable (
-  APTransactionID TEXT PRIMARY KEY,
+  APTransactionID GUID PRIMARY KEY,
   CheckID TEXT,
   CreatedOn DATETIME,
   LastUpdated DATETIME,
@@ -183,7 +183,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -492,7 +492,7 @@ CREATE TABLE CustomLabel (
   UIType TEXT
 );
 CREATE TABLE Deposit (
-  APTransactionID TEXT,
+  APTransactionID GUID,
   CreatedOn DATETIME,
   DepositToAccountID TEXT,
   DepositTotal REAL,
@@ -731,7 +731,7 @@ CREATE TABLE ExpenseLog (
   ELID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   calc_TotalExpBillAmt REAL,
   calc_TotNonReimbExpCost REAL,
@@ -784,9 +784,9 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE FeeSchedule (
@@ -875,7 +875,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID TEXT
+  TransactionID GUID
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -914,8 +914,8 @@ CREATE TABLE ol_client (
   ProductCode TEXT
 );
 CREATE TABLE Payment (
-  PayID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
+  PayID GUID PRIMARY KEY,
+  APTransactionID GUID,
   ClientID TEXT,
   IsLegacy BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
@@ -931,7 +931,7 @@ CREATE TABLE Payment (
   PayRetainer REAL
 );
 CREATE TABLE PaymentArchive (
-  PayID TEXT PRIMARY KEY,
+  PayID GUID PRIMARY KEY,
   ClientID TEXT,
   LastUpdated DATETIME,
   PayAmt REAL,
@@ -949,7 +949,7 @@ CREATE TABLE PaymentDisbursement (
   EntryType INTEGER,
   ID TEXT,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   TEELID TEXT
 );
 CREATE TABLE ProfileTable (
@@ -1165,7 +1165,7 @@ CREATE TABLE PTPayroll (
   LastUpdated DATETIME
 );
 CREATE TABLE PurchaseOrder (
-  POID TEXT PRIMARY KEY,
+  POID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   BILLEDAMT REAL,
@@ -1190,7 +1190,7 @@ CREATE TABLE PurchaseOrder (
   VendorID TEXT
 );
 CREATE TABLE PurchaseOrderDetail (
-  PODetailID TEXT PRIMARY KEY,
+  PODetailID GUID PRIMARY KEY,
   ClientID TEXT,
   CreatedOn DATETIME,
   Description TEXT,
@@ -1198,7 +1198,7 @@ CREATE TABLE PurchaseOrderDetail (
   ItemType INTEGER,
   LastUpdated DATETIME,
   PODMemo TEXT,
-  POID TEXT,
+  POID GUID,
   ProjectID TEXT,
   Rate REAL,
   Units REAL
@@ -1207,11 +1207,11 @@ CREATE TABLE PurchaseOrderReceived (
   POReceiveID TEXT PRIMARY KEY,
   DateReceived DATETIME,
   LastUpdated DATETIME,
-  PODetailID TEXT,
+  PODetailID GUID,
   POReceiveRef TEXT,
   PORMemo TEXT,
   UnitsReceived REAL,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE QBPayroll (
   EmployeeID TEXT,
@@ -1295,8 +1295,9 @@ CREATE TABLE Reconciliation (
   ServiceAccountID TEXT
 );
 CREATE TABLE RecurringSchedules (
-  RecurringID TEXT PRIMARY KEY,
+  RecurringID GUID PRIMARY KEY,
   AlertType INTEGER,
+  BQTableID INTEGER,
   CreatedBy TEXT,
   Description TEXT,
   EmployeeID TEXT,
@@ -1304,7 +1305,7 @@ CREATE TABLE RecurringSchedules (
   isInActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   NextInvNo TEXT,
-  ProcessAsDraft TEXT,
+  ProcessAsDraft BOOLEAN DEFAULT 0,
   ProcessCounter INTEGER,
   ProjectID TEXT,
   RecMemo TEXT,
@@ -1312,7 +1313,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1335,12 +1336,12 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   ProjectID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
@@ -1366,7 +1367,7 @@ CREATE TABLE TimeEntry (
   aHours TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   Calc_Total_AHours REAL,
   Calc_Total_BHours REAL,
@@ -1423,9 +1424,9 @@ CREATE TABLE TimeEntry (
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
   TEXtraWork INTEGER DEFAULT 0,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE ToDoTable (
@@ -1447,7 +1448,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1458,17 +1459,28 @@ CREATE TABLE TransactionArchive (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
+  calcTotRetAmtApplied REAL,
   ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
@@ -1495,19 +1507,22 @@ CREATE TABLE TransactionArchive (
   LastEmailedOn TEXT,
   LastPrintedOn DATETIME,
   LastUpdated DATETIME,
+  LateFeeAmt REAL,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1521,6 +1536,7 @@ CREATE TABLE TransactionArchive (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1540,7 +1556,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1551,17 +1567,28 @@ CREATE TABLE TransactionTable (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
+  calcTotRetAmtApplied REAL,
   ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
@@ -1588,19 +1615,22 @@ CREATE TABLE TransactionTable (
   LastEmailedOn TEXT,
   LastPrintedOn DATETIME,
   LastUpdated DATETIME,
+  LateFeeAmt REAL,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1614,6 +1644,7 @@ CREATE TABLE TransactionTable (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1642,7 +1673,7 @@ CREATE TABLE UserRegistry (
   LastUpdated DATETIME
 );
 CREATE TABLE VendorBill (
-  VendorBillID TEXT PRIMARY KEY,
+  VendorBillID GUID PRIMARY KEY,
   APAccountID TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
