@@ -866,7 +866,8 @@ Partial Class frmComp
                 Alert.Show("Please select either .bmp or .jpg file.", "", False, "", Page.Title)
                 Exit Sub
             End If
-            Dim ImageObj As System.Drawing.Image = System.Drawing.Image.FromFile(sFilePath)
+            ' Opened through System.IO, which maps the path's backslashes (MONO_IOMAP); GDI+ would take them as they stand.
+            Dim ImageObj As System.Drawing.Image = System.Drawing.Image.FromStream(System.IO.File.OpenRead(sFilePath))
             NewImageHeight = ImageObj.Height
             NewImageWidth = ImageObj.Width
 
