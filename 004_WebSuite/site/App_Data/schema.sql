@@ -416,7 +416,7 @@ CREATE TABLE Company (
   CoFax TEXT,
   CoFYBeginDate DATETIME,
   CoFYEndDate DATETIME,
-  CompanyLogo TEXT,
+  CompanyLogo BLOB,
   CoPhone TEXT,
   CoState TEXT,
   CoTaxID TEXT,
