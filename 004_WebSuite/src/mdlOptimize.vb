@@ -661,9 +661,8 @@ PROC_EXIT:
                     End If
                 Next lNum
             Else
-                Dim lAccessView = New Guid("CD7791B9-43FD-42C5-AE42-8DD2811F0419")
-
-                Dim dbEngine As Microsoft.Office.Interop.Access.Dao.DBEngine = Activator.CreateInstance(Type.GetTypeFromCLSID(lAccessView))
+                ' DAO's engine (CLSID CD7791B9-..., DAO.DBEngine.120) made as its class: COM activation by CLSID ends the process under Mono.
+                Dim dbEngine As Microsoft.Office.Interop.Access.Dao.DBEngine = New Microsoft.Office.Interop.Access.Dao.DBEngine
 
                 Dim db As Microsoft.Office.Interop.Access.Dao.Database = Nothing
                 Dim qdf As Microsoft.Office.Interop.Access.Dao.QueryDef = Nothing
@@ -1421,8 +1420,8 @@ PROC_EXIT:
             lQSmartbase += " ) EPD ) EPD2 ) EPD3 ) EPD4 ) EPD5 ) AS EPD6;"
 
 
-            Dim lAccessView = New Guid("CD7791B9-43FD-42C5-AE42-8DD2811F0419")
-            Dim dbEngine As Microsoft.Office.Interop.Access.Dao.DBEngine = Activator.CreateInstance(Type.GetTypeFromCLSID(lAccessView))
+            ' DAO's engine (CLSID CD7791B9-..., DAO.DBEngine.120) made as its class: COM activation by CLSID ends the process under Mono.
+            Dim dbEngine As Microsoft.Office.Interop.Access.Dao.DBEngine = New Microsoft.Office.Interop.Access.Dao.DBEngine
             Dim db As Microsoft.Office.Interop.Access.Dao.Database
 
             Try
@@ -1632,8 +1631,8 @@ PROC_EXIT:
             lQSmartbase += " ) EPD 				 ) EPD2 		 ) EPD3 	 ) EPD4  ) EPD5  ) AS EPD6;"
 
 
-            Dim lAccessView = New Guid("CD7791B9-43FD-42C5-AE42-8DD2811F0419")
-            Dim dbEngine As Microsoft.Office.Interop.Access.Dao.DBEngine = Activator.CreateInstance(Type.GetTypeFromCLSID(lAccessView))
+            ' DAO's engine (CLSID CD7791B9-..., DAO.DBEngine.120) made as its class: COM activation by CLSID ends the process under Mono.
+            Dim dbEngine As Microsoft.Office.Interop.Access.Dao.DBEngine = New Microsoft.Office.Interop.Access.Dao.DBEngine
             Dim db As Microsoft.Office.Interop.Access.Dao.Database
             Try
                 If Not HttpContext.Current.Session("DBName") Is Nothing AndAlso HttpContext.Current.Session("DBName") <> "" Then
