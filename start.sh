@@ -56,18 +56,22 @@ database() {
 
 # The settings file at the path gp_InitializeSettingsFilePath builds, with what the start-up
 # options page writes for a JET company file (frmStartupOptions), and the LogEvents flag that the
-# new-database page writes beside them (GlobalSettings reads it): the product code is kept
-# encrypted by the program's own mdlEncryption.DoEncrypt.
+# new-database page writes beside them (GlobalSettings reads it): the product code and the
+# database password are kept encrypted by the program's own mdlEncryption.DoEncrypt. The password
+# is the one frmNewdatabase gives a JET company file (admin): mdlOptimize opens the file through
+# DAO to rebuild its saved queries only when it has the password.
 settings() {
   [ -f "$INI" ] && return
   mkdir -p "$(dirname "$INI")" "$WS/App_Data/FileAttachment"
   local prodcode
   prodcode=$(cd "$WS/bin" && csharp -r:./WebSuite.dll -e 'print(WebSuite.mdlEncryption.DoEncrypt("WS2015E"));')
+  local password
+  password=$(cd "$WS/bin" && csharp -r:./WebSuite.dll -e 'print(WebSuite.mdlEncryption.DoEncrypt("admin"));')
   cat >"$INI" <<EOF
 [APPSETTINGS]
 DataProvider=JET
 DBName=$DB
-Password=
+Password=$password
 ProdCode=$prodcode
 BQAPPMODE=Exists
 FileAttachmentPath=$WS/App_Data/FileAttachment/
