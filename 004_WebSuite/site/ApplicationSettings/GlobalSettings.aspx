@@ -174,10 +174,10 @@
     <asp:Image ID="cmdBrowseRecurrHourly" runat="server" />
     <asp:Panel ID="pnlOptions" runat="server" />
     <asp:Label ID="Label9" runat="server" />
-    <asp:DropDownList ID="ddDecNo" runat="server" />
-    <asp:DropDownList ID="ddDecNoUnits" runat="server" />
-    <asp:DropDownList ID="ddDecNoRate" runat="server" />
-    <asp:DropDownList ID="ddCulture" runat="server" />
+    <asp:DropDownList ID="ddDecNo" runat="server"><asp:ListItem>0</asp:ListItem><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="ddDecNoUnits" runat="server"><asp:ListItem>0</asp:ListItem><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="ddDecNoRate" runat="server"><asp:ListItem>0</asp:ListItem><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="ddCulture" runat="server"><asp:ListItem>en-US</asp:ListItem><asp:ListItem>en-GB</asp:ListItem><asp:ListItem>en-CA</asp:ListItem><asp:ListItem>en-AU</asp:ListItem><asp:ListItem>en-IN</asp:ListItem><asp:ListItem>en-NZ</asp:ListItem><asp:ListItem>en-ZA</asp:ListItem><asp:ListItem>fr-FR</asp:ListItem><asp:ListItem>fr-CA</asp:ListItem><asp:ListItem>de-DE</asp:ListItem><asp:ListItem>es-ES</asp:ListItem><asp:ListItem>es-MX</asp:ListItem><asp:ListItem>it-IT</asp:ListItem><asp:ListItem>nl-NL</asp:ListItem><asp:ListItem>pt-BR</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label44" runat="server" />
     <asp:DropDownList ID="ddDaysofWeek" runat="server">
       <asp:ListItem Value="SUNDAY">Sunday</asp:ListItem>
@@ -261,7 +261,7 @@
     <asp:Label ID="Label76" runat="server" />
     <asp:TextBox ID="txtCurrencyExRatesURL" runat="server" />
     <asp:Label ID="Label66" runat="server" />
-    <asp:DropDownList ID="ddCalculationMethod" runat="server" />
+    <asp:DropDownList ID="ddCalculationMethod" runat="server"><asp:ListItem>137 Method</asp:ListItem><asp:ListItem>RF Creditor Reference</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label67" runat="server" />
     <asp:CheckBox ID="chkShowReferenceNoOnInvoices" runat="server" />
     <asp:CheckBox ID="chkRevWrtUpWrtDwnWenInvRev" runat="server" />
@@ -409,7 +409,7 @@
     <asp:Label ID="lblEWSURL" runat="server" />
     <asp:TextBox ID="txtEWSURL" runat="server" />
     <asp:Label ID="lblEWSVersion" runat="server" />
-    <asp:DropDownList ID="ddEWSVersion" runat="server" />
+    <asp:DropDownList ID="ddEWSVersion" runat="server"><asp:ListItem>Exchange2007_SP1</asp:ListItem><asp:ListItem>Exchange2010</asp:ListItem><asp:ListItem>Exchange2010_SP1</asp:ListItem><asp:ListItem>Exchange2010_SP2</asp:ListItem><asp:ListItem>Exchange2013</asp:ListItem><asp:ListItem>Exchange2013_SP1</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblDomainName" runat="server" />
     <asp:TextBox ID="txtDomainName" runat="server" />
     <asp:Label ID="lblEWSHeading2" runat="server" />
