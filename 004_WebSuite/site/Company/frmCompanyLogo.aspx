@@ -1,0 +1,12 @@
+<%@ Page Inherits="WebSuite.frmCompanyLogo" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title></title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Image ID="Image1" runat="server" />
+  </form>
+</body>
+</html>
