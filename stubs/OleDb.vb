@@ -128,7 +128,10 @@ Public Class OleDbConnection
             If IsJet Then
                 Dim path As String = b.DataSource.Replace("\"c, "/"c)
                 If Not IO.File.Exists(path) Then Throw New IO.FileNotFoundException("Could not find file '" & b.DataSource & "'.")
-                Inner = New SqliteConnection("Data Source=" & path & ";FailIfMissing=True;Default Timeout=30")
+                ' Write-ahead log: a reader still open on one connection (gf_ExecuteReader opens its own)
+                ' does not hold back an update on another, as under JET. Mono.Data.Sqlite sets the
+                ' journal mode at each Open (Delete unless the string names one).
+                Inner = New SqliteConnection("Data Source=" & path & ";FailIfMissing=True;Default Timeout=30;Journal Mode=Wal")
             Else
                 b.Remove("Provider")
                 Inner = New SqlClient.SqlConnection(b.ConnectionString)
