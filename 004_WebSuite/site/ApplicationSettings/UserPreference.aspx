@@ -33,9 +33,9 @@
     <asp:DropDownList ID="ddStartTime" runat="server" />
     <asp:CheckBox ID="chkDefaultStopTime" runat="server" />
     <asp:DropDownList ID="ddStopTime" runat="server" />
-    <asp:DropDownList ID="ddAutoFillSimpleTECount" runat="server" />
+    <asp:DropDownList ID="ddAutoFillSimpleTECount" runat="server"><asp:ListItem>5</asp:ListItem><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>30</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblDefaultAppointmentView" runat="server" />
-    <asp:DropDownList ID="ddCalendarViews" runat="server" />
+    <asp:DropDownList ID="ddCalendarViews" runat="server"><asp:ListItem Value="0">Week</asp:ListItem><asp:ListItem Value="1">Month</asp:ListItem><asp:ListItem Value="2">Week list</asp:ListItem><asp:ListItem Value="3">Day list</asp:ListItem><asp:ListItem Value="4">Work week</asp:ListItem><asp:ListItem Value="5">Day</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblProject" runat="server" />
     <asp:Label ID="lblExpenseEntry0" runat="server" />
     <asp:Label ID="lblExpenseEntry" runat="server" />
@@ -74,12 +74,12 @@
     <asp:CheckBox ID="chkSendWSMessages" runat="server" />
     <asp:CheckBox ID="chkShowProjectAssignTab" runat="server" />
     <asp:Label ID="lblEmail" runat="server" />
-    <asp:RadioButton ID="rInvoices" runat="server" />
-    <asp:RadioButton ID="rStatements" runat="server" />
-    <asp:RadioButton ID="rReports" runat="server" />
-    <asp:TextBox ID="txtEmailBdyReports" runat="server" />
-    <asp:TextBox ID="txtEmailBdyStatements" runat="server" />
-    <asp:TextBox ID="txtEmailBdyInvoices" runat="server" />
+    <asp:RadioButton ID="rInvoices" runat="server" GroupName="EmailBody" AutoPostBack="True" Checked="True" Text="Invoices" />
+    <asp:RadioButton ID="rStatements" runat="server" GroupName="EmailBody" AutoPostBack="True" Text="Statements" />
+    <asp:RadioButton ID="rReports" runat="server" GroupName="EmailBody" AutoPostBack="True" Text="Reports" />
+    <asp:TextBox ID="txtEmailBdyReports" runat="server" TextMode="MultiLine" Visible="false" />
+    <asp:TextBox ID="txtEmailBdyStatements" runat="server" TextMode="MultiLine" Visible="false" />
+    <asp:TextBox ID="txtEmailBdyInvoices" runat="server" TextMode="MultiLine" />
     <asp:Label ID="lblTimeEntry0" runat="server" />
     <asp:CheckBox ID="chkRememberMyLastVisitedPage" runat="server" />
     <asp:CheckBox ID="chkAutoCompleteOff" runat="server" />
@@ -90,7 +90,7 @@
     <asp:DropDownList ID="ddMessageDuration" runat="server" />
     <asp:Label ID="lblSecs" runat="server" />
     <asp:Label ID="lblShowAccounts" runat="server" />
-    <asp:RadioButtonList ID="radAccountDisplay" runat="server" />
+    <asp:RadioButtonList ID="radAccountDisplay" runat="server"><asp:ListItem Value="AccountNameOnly">Account name only</asp:ListItem><asp:ListItem Value="AccountNumberAndName">Account number and name</asp:ListItem></asp:RadioButtonList>
     <asp:Panel ID="pnlFilterMiddle" runat="server" />
     <asp:LinkButton ID="lnkClientFilter" runat="server" Text="lnkClientFilter" />
     <asp:LinkButton ID="lnkProjectFilter" runat="server" Text="lnkProjectFilter" />
@@ -114,7 +114,7 @@
     <asp:Label ID="lblURL" runat="server" />
     <asp:TextBox ID="txtURL" runat="server" />
     <asp:Label ID="lblEWSVersion" runat="server" />
-    <asp:DropDownList ID="ddEWSVersion" runat="server" />
+    <asp:DropDownList ID="ddEWSVersion" runat="server"><asp:ListItem>Exchange2007_SP1</asp:ListItem><asp:ListItem>Exchange2010</asp:ListItem><asp:ListItem>Exchange2010_SP1</asp:ListItem><asp:ListItem>Exchange2010_SP2</asp:ListItem><asp:ListItem>Exchange2013</asp:ListItem><asp:ListItem>Exchange2013_SP1</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblTimeZone" runat="server" />
     <asp:DropDownList ID="ddTimeZones" runat="server" />
     <asp:Button ID="btnTestConnection" runat="server" Text="btnTestConnection" />
