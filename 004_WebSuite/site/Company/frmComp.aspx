@@ -95,7 +95,7 @@
     <asp:TextBox ID="txtClosingDatePassword" runat="server" />
     <asp:Button ID="btnClosingDateOk" runat="server" Text="OK" />
     <asp:Button ID="btnClose" runat="server" Text="Close" />
-    <asp:HiddenField ID="hdnSaveClosingDate" runat="server" />
+    <asp:HiddenField ID="hdnSaveClosingDate" runat="server" Value="True" />
   </form>
 </body>
 </html>
