@@ -373,6 +373,10 @@ Partial Public Class Security
         ' This test is case-sensitive, while the supervisor branch below compares in upper case.
         If txtEmployee.Text <> "SUPERVISOR" Then
             chkSecurity.Style.Add("display", "none")
+            ' The grids that the supervisor's view locks (below) open again for another employee.
+            GrdModule.Enabled = True
+            grdAccessName.Enabled = True
+            chkSelect.Enabled = True
         End If
 
         If txtEmployee.Text.ToUpper() = "SUPERVISOR" Then

@@ -432,6 +432,22 @@ Partial Class Security
             lnkReset.Enabled = CBool(Session("AllowUpdate_Sec"))
         End If
 
+        fp_ReadShownSettings(True)
+
+        If Not f_DV Is Nothing Then
+            GrdModule.DataSource = f_DV
+            GrdModule.DataBind()
+            GrdModule.SelectedIndex = 0
+        End If
+
+        ' Reloads the grids for the name just placed in txtEmployee.
+        txtEmployee_TextChanged(Nothing, Nothing)
+    End Sub
+
+    ' The shown name's settings that the handlers read (fs_Pwd, fs_Settings, fs_SecurityBitPattern and
+    ' the module view f_DV): page fields, so made again on each postback (Page_Load) as the list's
+    ' load makes them; the security box keeps what the user ticked then.
+    Private Sub fp_ReadShownSettings(ByVal pSetSecurityBox As Boolean)
         If ddShowList.SelectedValue = "Security Profiles" Then
             fs_Settings = gf_GetSecuritySettings(0, txtEmployee.Text.Trim, Session("cnGlobal"), False, True)
         Else
@@ -449,7 +465,7 @@ Partial Class Security
         ' example, "abc|1|0|1|" gives "1|0|1|" and the box is ticked.
         If Me.txtEmployee.Text.ToUpper <> "SUPERVISOR" Then
             fs_Settings = fs_Settings.Remove(0, fs_Settings.IndexOf("|") + 1)
-            If Val(HiddenField1.Value) <> 1 Then
+            If pSetSecurityBox AndAlso Val(HiddenField1.Value) <> 1 Then
                 ' The box is cleared only when the security field starts with "0". When
                 ' HiddenField1 is 1, the current tick is kept.
                 Me.chkSecurity.Checked = (fs_Settings.IndexOf("0") <> 0)
@@ -468,15 +484,6 @@ Partial Class Security
         End If
 
         Call fp_CreateleftGrid(GS_SEC_MODULE_IDS, GS_SEC_MODULE_NAMES, fs_Settings)
-
-        If Not f_DV Is Nothing Then
-            GrdModule.DataSource = f_DV
-            GrdModule.DataBind()
-            GrdModule.SelectedIndex = 0
-        End If
-
-        ' Reloads the grids for the name just placed in txtEmployee.
-        txtEmployee_TextChanged(Nothing, Nothing)
     End Sub
 
     Protected Sub btnYes_Click(sender As Object, e As EventArgs) Handles btnYes.Click

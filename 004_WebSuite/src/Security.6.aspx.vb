@@ -28,13 +28,21 @@ Partial Class Security
         End If
 
         fp_GetSecurity(Session("gs_UserID"))
+        If Page.IsPostBack Then fp_ReadShownSettings(False)
 
         If Not Page.IsPostBack Then
             AddControlAttributes()
             ApplyToolTips()
             Dim lsEmployeeID As String = Request.QueryString("EmployeeID") & ""
-            Session("FromEmployeeSecurityLink") = (Request.QueryString("FromEmployee") & "" <> "" AndAlso lsEmployeeID <> "")
             ddShowList_SelectedIndexChanged(Nothing, Nothing)
+            ' The employee form's link opens the employee's security, as a user does: the list shows
+            ' employees, then the employee is typed. The flag is set after the list's loads, whose
+            ' access grid clears it.
+            If Request.QueryString("FromEmployee") & "" <> "" AndAlso lsEmployeeID <> "" Then
+                ddShowList.SelectedValue = "Employee"
+                ddShowList_SelectedIndexChanged(Nothing, Nothing)
+            End If
+            Session("FromEmployeeSecurityLink") = (Request.QueryString("FromEmployee") & "" <> "" AndAlso lsEmployeeID <> "")
             If Session("FromEmployeeSecurityLink") = True Then
                 txtEmployee.Text = lsEmployeeID
                 txtEmployee_TextChanged(Nothing, Nothing)
