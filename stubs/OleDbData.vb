@@ -1,6 +1,7 @@
 ' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
-' (kept as '{...}' text) come back as Guid, as they do from Access.
+' (kept as '{...}' text) come back as Guid, as they do from Access, and a date column that holds a
+' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -8,20 +9,28 @@ Public Class OleDbDataReader
 
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
+    Private ReadOnly _date As Boolean()
 
     Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
         _inner = inner
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
+        ReDim _date(_guid.Length - 1)
         If jet Then
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
+                _date(i) = t.Contains("DATE") OrElse t.Contains("TIME")
             Next
         End If
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-        Dim v As Object = _inner.GetValue(ordinal)
+        Dim v As Object
+        Try
+            v = _inner.GetValue(ordinal)
+        Catch ex As FormatException When _date(ordinal)
+            Return Date.FromOADate(_inner.GetDouble(ordinal))
+        End Try
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
