@@ -6,6 +6,8 @@
 ' given here, in the order and names their fillers use (MODID, MODNAME, Rights as in the saves;
 ' the access table's caption between), the module lists GS_SEC_MODULE_IDS/NAMES that no code
 ' fills are made (fp_SetModuleLists), and the sort order the module grid reads starts ascending.
+Imports System.Data.OleDb
+
 Partial Class Security
     Inherits System.Web.UI.Page
 
@@ -29,6 +31,10 @@ Partial Class Security
 
         fp_GetSecurity(Session("gs_UserID"))
         If Page.IsPostBack Then fp_ReadShownSettings(False)
+        ' The users' module-0 rows (password first) that the password change reads as table "Security",
+        ' through the adapter that Page_Init makes.
+        f_daSecurity.SelectCommand = New OleDbCommand("SELECT * FROM SecurityTable WHERE ModuleID=0;", CType(Session("cnGlobal"), OleDbConnection))
+        f_daSecurity.Fill(f_dsSecurity, "Security")
 
         If Not Page.IsPostBack Then
             AddControlAttributes()
