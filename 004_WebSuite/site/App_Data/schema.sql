@@ -676,10 +676,10 @@ CREATE TABLE EmployeeProjectData (
   Units REAL
 );
 CREATE TABLE EmpSecurityTemplate (
-  LastUpdated DATETIME,
   ModuleID INTEGER,
   SettingName TEXT,
   Settings TEXT,
+  LastUpdated DATETIME,
   PRIMARY KEY (SettingName, ModuleID)
 );
 CREATE TABLE Expense (
