@@ -1,7 +1,7 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and text + joins, TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM (or a field list), UPDATE ... INNER JOIN,
 ' UPDATE T SET T.x = ...,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
@@ -17,6 +17,7 @@ Friend Module AccessSql
     Friend ReadOnly US As CultureInfo = CultureInfo.GetCultureInfo("en-US")
     Friend Const DateForm As String = "yyyy-MM-dd HH:mm:ss"
     Private ReadOnly GuidText As New Regex("^\{?([0-9a-fA-F]{8}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{4}-[0-9a-fA-F]{12})\}?$")
+    Private ReadOnly DeleteList As New Regex("^[\w\[\]\.\*]+(?:\s*,\s*[\w\[\]\.\*]+)*\s*(?=FROM\b)", RegexOptions.IgnoreCase)
     Private ReadOnly GuidLiteral As New Regex("^\{(?:guid\s*\{([0-9a-fA-F-]{36})\}\s*|([0-9a-fA-F-]{36}))\}", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
@@ -101,8 +102,10 @@ Friend Module AccessSql
                         i = e : Continue While
                     End If
                 End If
-                If up = "DELETE" AndAlso k < n AndAlso sql(k) = "*"c Then
-                    sb.Append(word) : i = k + 1 : lastWord = up : Continue While
+                If up = "DELETE" Then
+                    ' DELETE * FROM, DELETE t.* FROM, DELETE t.Field FROM: what Access names before FROM goes.
+                    Dim m = DeleteList.Match(sql.Substring(k))
+                    If m.Success Then sb.Append(word).Append(" ") : i = k + m.Length : lastWord = up : Continue While
                 End If
                 If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso Functions.Contains(up) Then
                     ' Name(args) becomes acc('NAME', args); Name() becomes acc('NAME').
