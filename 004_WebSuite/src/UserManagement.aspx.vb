@@ -6,6 +6,10 @@ Imports BQTimeLock2015Netx64
 Partial Public Class UserManagement
     Inherits System.Web.UI.Page
 
+    ' The control slot (ctlNN) of the grid's first row: the pager is ctl00 and the header ctl01 as
+    ' this server's DataGrid numbers its items (one less than where ASP.NET's child table puts them).
+    Private Const fi_FirstRowSlot As Short = 2
+
 #Region " WebForm Designer Generated Code "
 
     Private Sub igridWebUsers_ItemDataBound(sender As Object, e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles igridWebUsers.ItemDataBound
@@ -14,7 +18,7 @@ Partial Public Class UserManagement
             If (Not e.Item.FindControl("chkSelectHeader") Is Nothing) Then
                 ' The final 3 is the same control slot offset passed to fp_AddCheckboxControl and
                 ' fp_BindGridCheckBox for the first data row.
-                CType(e.Item.FindControl("chkSelectHeader"), CheckBox).Attributes.Add("onclick", "javascript:selectAllChk('" & CType(e.Item.FindControl("chkSelectHeader"), CheckBox).ClientID & "','ichkWebUsers','igridWebUsers',3);")
+                CType(e.Item.FindControl("chkSelectHeader"), CheckBox).Attributes.Add("onclick", "javascript:selectAllChk('" & CType(e.Item.FindControl("chkSelectHeader"), CheckBox).ClientID & "','ichkWebUsers','igridWebUsers'," & fi_FirstRowSlot & ");")
             End If
 
 
@@ -28,10 +32,10 @@ Partial Public Class UserManagement
             igridWebUsers.DataSource = CType(Session("EmpDT"), DataTable)
             igridWebUsers.DataBind()
             igridWebUsers.SelectedIndex = -1
-            fp_AddCheckboxControl(3)
+            fp_AddCheckboxControl(fi_FirstRowSlot)
             ' The table offset is page index times page size, so page index 2 with 10 rows starts
             ' at table row 20. intRowNo is Short, so offsets above 32767 overflow at this call.
-            fp_BindGridCheckBox(CType(Session("EmpDT"), DataTable), igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Me.Page, 3, -1)
+            fp_BindGridCheckBox(CType(Session("EmpDT"), DataTable), igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Me.Page, fi_FirstRowSlot, -1)
             ' Counts assigned rows across the whole session table, not just the visible page.
             itxtNoOfAssignedUsers.Text = CStr(CType(Session("EmpDT"), DataTable).Select("IsWebSuiteUser=-1").Length)
 
@@ -56,9 +60,9 @@ Partial Public Class UserManagement
         igridWebUsers.DataSource = dt
         igridWebUsers.DataBind()
         igridWebUsers.SelectedIndex = -1
-        fp_AddCheckboxControl(3)
+        fp_AddCheckboxControl(fi_FirstRowSlot)
         ' The offset is 0 because the page index was just reset.
-        fp_BindGridCheckBox(dt, igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Me.Page, 3, -1)
+        fp_BindGridCheckBox(dt, igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Me.Page, fi_FirstRowSlot, -1)
         itxtNoOfAssignedUsers.Text = CStr(dt.Select("IsWebSuiteUser=-1").Length)
 
     End Sub
@@ -172,8 +176,8 @@ Partial Public Class UserManagement
         ' again.
         If Not Page.IsPostBack Then
             fp_FillWebUserGrid()
-            fp_AddCheckboxControl(3)
-            fp_BindGridCheckBox(CType(Session("EmpDT"), DataTable), igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", 0, Me.Page, 3, -1)
+            fp_AddCheckboxControl(fi_FirstRowSlot)
+            fp_BindGridCheckBox(CType(Session("EmpDT"), DataTable), igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", 0, Me.Page, fi_FirstRowSlot, -1)
             itxtnoOfLicense.Text = IIf(Session("gvi_NumOfPaidWebUsers") Is Nothing, 0, Session("gvi_NumOfPaidWebUsers"))
             itxtNoOfAssignedUsers.Text = IIf(Session("IntAssignedUsers") Is Nothing, 0, Session("IntAssignedUsers"))
             ' Missing session values count as 0. For example, 10 licences and 4 assigned show 6
@@ -616,8 +620,8 @@ Partial Public Class UserManagement
         igridWebUsers.DataSource = dt
         igridWebUsers.DataBind()
         igridWebUsers.SelectedIndex = -1
-        fp_AddCheckboxControl(3)
-        fp_BindGridCheckBox(dt, igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Me.Page, 3, -1)
+        fp_AddCheckboxControl(fi_FirstRowSlot)
+        fp_BindGridCheckBox(dt, igridWebUsers, "ichkWebUsers", "IsWebSuiteUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Me.Page, fi_FirstRowSlot, -1)
         itxtNoOfAssignedUsers.Text = CStr(dt.Select("IsWebSuiteUser=-1").Length)
         itxtnoOfLicense.Text = Session("gvi_NumOfPaidWebUsers")
         ' Available uses Session("IntAssignedUsers") rather than the count just shown, so under a
