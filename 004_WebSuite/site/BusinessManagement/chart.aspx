@@ -1,0 +1,17 @@
+<%@ Page Inherits="WebSuite.BusinessManagement_chart" AutoEventWireup="false" %>
+<%@ Register Assembly="Stubs" Namespace="System.Web.UI.DataVisualization.Charting" TagPrefix="asp" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Business Management</title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Chart ID="cht_BusinessManagement" runat="server">
+      <ChartAreas>
+        <asp:ChartArea Name="ChartArea1" />
+      </ChartAreas>
+    </asp:Chart>
+  </form>
+</body>
+</html>

@@ -1,0 +1,11 @@
+<%@ Page Inherits="WebSuite.HelpSearch" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Help Search</title>
+</head>
+<body>
+  <form id="form1" runat="server">
+  </form>
+</body>
+</html>
