@@ -1,6 +1,7 @@
 ' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
-' (kept as '{...}' text) come back as Guid, as they do from Access.
+' (kept as '{...}' text) come back as Guid, as they do from Access, and a date column that holds a
+' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
