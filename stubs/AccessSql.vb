@@ -449,6 +449,11 @@ Friend Module AccessSql
     End Function
 End Module
 
+' An error is handed back as the function's value, which Mono.Data.Sqlite passes to
+' sqlite3_result_error, so the statement fails as Access's does: an exception thrown from here
+' would unwind through sqlite3_step's native frames and leave the connection's SQLite mutex locked,
+' and the finalizer thread, finalizing one of its statements under Mono.Data.Sqlite's global lock,
+' would then wait forever and every later statement with it.
 ''' <summary>The one SQLite function behind every Access function: acc('NAME', args...).</summary>
 <SqliteFunction(Name:="acc", Arguments:=-1, FuncType:=FunctionType.Scalar)>
 Friend Class AccessFunction
@@ -456,6 +461,12 @@ Friend Class AccessFunction
     Public Overrides Function Invoke(ByVal args As Object()) As Object
         Dim rest(args.Length - 2) As Object
         Array.Copy(args, 1, rest, 0, rest.Length)
-        Return AccessSql.Invoke(CStr(args(0)), rest)
+        Try
+            Return AccessSql.Invoke(CStr(args(0)), rest)
+        Catch ex As IndexOutOfRangeException
+            Return New ArgumentException("Wrong number of arguments used with function in query expression '" & CStr(args(0)) & "'.")
+        Catch ex As Exception
+            Return ex
+        End Try
     End Function
 End Class
