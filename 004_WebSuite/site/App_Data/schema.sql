@@ -354,7 +354,7 @@ CREATE TABLE Client (
   MobileNumber TEXT,
   MSTNoItemTax REAL,
   MYOBLinkID TEXT,
-  NoTax REAL,
+  NoTax BOOLEAN DEFAULT 0,
   PTLinkID TEXT,
   QBLinkID TEXT,
   SBALinkID TEXT,
