@@ -298,7 +298,7 @@ Cleanup:
         End Try
     End Sub
 
-    Protected Sub lnkSave_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkSave_Click(sender As Object, e As EventArgs) Handles lnkSave.Click
         ' This branch is an existing project opened in Edit mode. Anything else is saved as a new
         ' record by fp_SaveRecord.
         If Request.Params("ProjectID") <> Nothing And Request.Params("ProjectID") <> "''" And Session("ProjectMode") = "Edit" Then
@@ -338,7 +338,7 @@ Cleanup:
         'Adding Project Status warning into consideration when making new edits
         txtBufferState.Value = "0"
     End Sub
-    Protected Sub txtClientAjax_TextChanged(sender As Object, e As EventArgs)
+    Protected Sub txtClientAjax_TextChanged(sender As Object, e As EventArgs) Handles txtClientAjax.TextChanged
         'in AutoPostBack mode for client search textbox. Fires on client select
         Dim lsSQL As String = ""
 

@@ -209,7 +209,7 @@ Partial Public Class Project_ProjectEdit
         End Try
     End Sub
 
-    Protected Sub cmbStatus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub cmbStatus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbStatus.TextChanged
         Validate_cmbStatus()
     End Sub
 
@@ -273,7 +273,7 @@ Partial Public Class Project_ProjectEdit
         End Try
     End Function
 
-    Protected Sub lnkAssign_Click(sender As Object, e As System.EventArgs)
+    Protected Sub lnkAssign_Click(sender As Object, e As System.EventArgs) Handles lnkAssign.Click
         Session("ViewBYAssign") = Session("gs_Project_CusLabels_0")
     End Sub
 
@@ -434,7 +434,7 @@ Partial Public Class Project_ProjectEdit
     ''' All four Recurring types disable the billing schedule. This first chain compares
     ''' case-sensitively, while the second compares in upper case.
     ''' </summary>
-    Protected Sub cmbContractType_SelectedIndexChanged(sender As Object, e As System.EventArgs)
+    Protected Sub cmbContractType_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles cmbContractType.SelectedIndexChanged
         'Specify billing schedule is enabled or not
         'when user select the oher than hourly project billing schedule will be disabled and vice-verca  
         If cmbContractType.SelectedValue = "Recurring" Then
@@ -487,7 +487,7 @@ Partial Public Class Project_ProjectEdit
 
     End Sub
 
-    Protected Sub lnkPrevious_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPrevious_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrevious.Click
 
         lnkNext.Enabled = True
         lnkNew.Enabled = True
@@ -516,7 +516,7 @@ Partial Public Class Project_ProjectEdit
 
     End Sub
 
-    Protected Sub lnkNext_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkNext_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkNext.Click
 
         lnkPrevious.Enabled = True
         lnkNew.Enabled = True
@@ -553,7 +553,7 @@ Partial Public Class Project_ProjectEdit
 
     End Sub
 
-    Protected Sub txtMangr_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub txtMangr_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMangr.TextChanged
         cmbContractType.Focus()
     End Sub
 

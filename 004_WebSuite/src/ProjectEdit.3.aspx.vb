@@ -194,7 +194,7 @@ Partial Public Class Project_ProjectEdit
         End If
     End Sub
 
-    Private Sub lnkClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkClose.Click
         Session("ProjectID") = ""
         Session("ProjectName") = ""
         Session("ViewBYAssign") = "" 'reset view by assignment  session.
@@ -287,7 +287,7 @@ Partial Public Class Project_ProjectEdit
     End Sub
 
 
-    Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNew.Click
         ' The mode is held in session because the redirect that follows starts a fresh request
         ' with no query string.
         Session("ProjectMode") = "New"

@@ -73,7 +73,7 @@ Partial Public Class Project_ProjectEdit
     ''' Clearing ProjectMode means neither the New nor the Edit focus branch in Page_PreRender
     ''' applies to the next render.
     ''' </summary>
-    Private Sub lnkHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkHelp.Click
         Session("ProjectMode") = ""
     End Sub
 

@@ -247,7 +247,7 @@ Partial Public Class Project_ProjectEdit
         End Try
         Return ls_result
     End Function
-    Protected Sub lnkViewTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkViewTasks_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkViewTasks.Click
         fp_RedirecttoToDo()
     End Sub
 
@@ -330,7 +330,7 @@ Partial Public Class Project_ProjectEdit
     End Function
 
 
-    Protected Sub chkFilters_CheckedChanged(sender As Object, e As EventArgs)
+    Protected Sub chkFilters_CheckedChanged(sender As Object, e As EventArgs) Handles chkFilters.CheckedChanged
 
         ' Stored per user (flag True with the user ID) before the table is rebuilt, so the rebuild
         ' reads the new setting.
@@ -345,7 +345,7 @@ Partial Public Class Project_ProjectEdit
 
     End Sub
 
-    Private Sub lnkAttachFiles_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkAttachFiles_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkAttachFiles.Click
         fp_AttachFiles()
     End Sub
 
@@ -378,46 +378,46 @@ Partial Public Class Project_ProjectEdit
 
 #Region "Print Report Button"
 
-    Private Sub lnkPrintProjectDetailList_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectDetailList_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectDetailList.Click
         fp_PrintReport("\Project\Project Master File(detail).rpt")
 
     End Sub
-    Private Sub lnkPrintProjectAcctTranDetails_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectAcctTranDetails_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectAcctTranDetails.Click
         fp_PrintReport("\Billing\Account Transaction.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectTEAcct_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectTEAcct_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectTEAcct.Click
         fp_PrintReport("\Project\Project Account Details.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectExpenseByExp_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectExpenseByExp_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectExpenseByExp.Click
         fp_PrintReport("\Project\\Project Expense By Expense Code.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectGrps_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectGrps_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectGrps.Click
         fp_PrintReport("\Project\Project Groups.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectMgrBillngAnalys_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectMgrBillngAnalys_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectMgrBillngAnalys.Click
         fp_PrintReport("\Project\Project Manager Billing Analysis.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectTE_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectTE_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectTE.Click
         fp_PrintReport("\Project\Project Time & Expense.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectTimeRecords_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectTimeRecords_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectTimeRecords.Click
         fp_PrintReport("\Project\Project Time Records.rpt")
 
     End Sub
 
-    Private Sub lnkPrintProjectDueDate_Click(sender As Object, e As System.EventArgs)
+    Private Sub lnkPrintProjectDueDate_Click(sender As Object, e As System.EventArgs) Handles lnkPrintProjectDueDate.Click
         fp_PrintReport("\Project\Project Due Date.rpt")
 
     End Sub

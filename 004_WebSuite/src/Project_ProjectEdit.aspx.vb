@@ -53,10 +53,9 @@ Partial Public Class Project_ProjectEdit
     ''' </summary>
     Dim fs_MaxRecords As Integer
     ''' <summary>
-    ''' The DataTable starts as Nothing on each request, so check it for Nothing before reading Rows
-    ''' or Columns.
+    ''' A new, empty DataTable on each request; fp_PopulateProjectDataTable fills it.
     ''' </summary>
-    Dim f_dtProject As DataTable
+    Dim f_dtProject As New DataTable
     ''' <summary>
     ''' The adapter lasts only for the current request, like the other fields. A later postback gets
     ''' a new, unassigned field, so it cannot carry pending changes between requests.
@@ -70,9 +69,9 @@ Partial Public Class Project_ProjectEdit
     Dim fs_HierarchyData As String
     ''' <summary>
     ''' ArrayList stores Object, so items must be cast when read, and a wrong cast fails only at run
-    ''' time. The field is Nothing until it is created.
+    ''' time.
     ''' </summary>
-    Dim FSChildNodes As ArrayList
+    Dim FSChildNodes As New ArrayList
     ''' <summary>
     ''' This field is shared by every method of the instance, so text one method leaves here is
     ''' still visible to the next method called in the same request.

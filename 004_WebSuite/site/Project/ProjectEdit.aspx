@@ -36,10 +36,10 @@
     <asp:Label ID="lblFixedFee" runat="server" />
     <asp:Label ID="lblPercent" runat="server" />
     <asp:Label ID="Label20" runat="server" />
-    <asp:HiddenField ID="hdnSetFocus" runat="server" />
+    <asp:HiddenField ID="hdnSetFocus" runat="server" Value="1" />
     <asp:HiddenField ID="hdnPrjPhasesStatusChange" runat="server" />
     <asp:HiddenField ID="hdnContractAmountChanged" runat="server" />
-    <asp:HiddenField ID="hdnPrjPhasesCustomInvoicenoChange" runat="server" />
+    <asp:HiddenField ID="hdnPrjPhasesCustomInvoicenoChange" runat="server" Value="False" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnPrevContractAmtValue" runat="server" />
     <asp:HiddenField ID="hdnContAmtChangeForPhases" runat="server" />
@@ -74,8 +74,8 @@
     <asp:TextBox ID="txtStreet2" runat="server" />
     <asp:TextBox ID="txtCode" runat="server" />
     <asp:TextBox ID="txtPhase" runat="server" />
-    <asp:DropDownList ID="cmbContractType" runat="server" />
-    <asp:DropDownList ID="cmbStatus" runat="server" />
+    <asp:DropDownList ID="cmbContractType" runat="server"><asp:ListItem>Hourly</asp:ListItem><asp:ListItem>Fixed</asp:ListItem><asp:ListItem>Percentage</asp:ListItem><asp:ListItem>Hourly Not to Exceed</asp:ListItem><asp:ListItem>Recurring</asp:ListItem><asp:ListItem>Recurring With Cap</asp:ListItem><asp:ListItem>Recurring + Expense</asp:ListItem><asp:ListItem>Recurring + Hourly</asp:ListItem><asp:ListItem>Cost + Fixed Fee</asp:ListItem><asp:ListItem>Cost + Percentage</asp:ListItem><asp:ListItem>Marketing</asp:ListItem><asp:ListItem>Overhead</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="cmbStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem><asp:ListItem>Main</asp:ListItem><asp:ListItem>Completed</asp:ListItem><asp:ListItem>Hold</asp:ListItem><asp:ListItem>Canceled</asp:ListItem><asp:ListItem>Archived</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtContractAmt" runat="server" />
     <asp:TextBox ID="lblID" runat="server" />
     <asp:TextBox ID="txtName" runat="server" />
@@ -96,9 +96,9 @@
     <asp:Label ID="lblProjOther7" runat="server" />
     <asp:Label ID="lblProjOther6" runat="server" />
     <asp:Label ID="lblProjOther5" runat="server" />
-    <asp:TextBox ID="txtOther5" runat="server" />
-    <asp:TextBox ID="txtOther6" runat="server" />
-    <asp:TextBox ID="txtOther7" runat="server" />
+    <asp:TextBox ID="txtOther5" runat="server" style="top:0px;left:0px;width:150px;" />
+    <asp:TextBox ID="txtOther6" runat="server" style="top:24px;left:0px;width:150px;" />
+    <asp:TextBox ID="txtOther7" runat="server" style="top:48px;left:0px;width:150px;" />
     <asp:Panel ID="pnlGrouping" runat="server" />
     <asp:Label ID="Label125" runat="server" />
     <asp:TextBox ID="txtDefaultGroup" runat="server" />
@@ -167,7 +167,7 @@
     <asp:CheckBox ID="ChkPCOff" runat="server" />
     <asp:Panel ID="pnlHistory" runat="server" />
     <div id="ifProjectHistory" runat="server"></div>
-    <asp:HiddenField ID="hdnParentOnly" runat="server" />
+    <asp:HiddenField ID="hdnParentOnly" runat="server" Value="True" />
     <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="hiddenProPercentComp" runat="server" />
@@ -321,10 +321,10 @@
     <asp:Label ID="lblProjOther2" runat="server" />
     <asp:Label ID="lblProjOther3" runat="server" />
     <asp:Label ID="lblProjOther4" runat="server" />
-    <asp:TextBox ID="txtOther1" runat="server" />
-    <asp:TextBox ID="txtOther2" runat="server" />
-    <asp:TextBox ID="txtOther3" runat="server" />
-    <asp:TextBox ID="txtOther4" runat="server" />
+    <asp:TextBox ID="txtOther1" runat="server" style="top:0px;left:0px;width:150px;" />
+    <asp:TextBox ID="txtOther2" runat="server" style="top:24px;left:0px;width:150px;" />
+    <asp:TextBox ID="txtOther3" runat="server" style="top:48px;left:0px;width:150px;" />
+    <asp:TextBox ID="txtOther4" runat="server" style="top:72px;left:0px;width:150px;" />
     <asp:Panel ID="pnlBillingTab" runat="server" />
     <asp:Label ID="Label35" runat="server" />
     <asp:Label ID="Label38" runat="server" />
@@ -337,20 +337,20 @@
     <asp:TextBox ID="txtRetainageMaxAmt" runat="server" />
     <asp:Label ID="lblMinRetainer" runat="server" />
     <asp:TextBox ID="txtMinRetainer" runat="server" />
-    <asp:DropDownList ID="cmbFreq" runat="server" />
+    <asp:DropDownList ID="cmbFreq" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Weekly</asp:ListItem><asp:ListItem>Biweekly</asp:ListItem><asp:ListItem>Semimonthly</asp:ListItem><asp:ListItem>Monthly</asp:ListItem><asp:ListItem>Bimonthly</asp:ListItem><asp:ListItem>Quarterly</asp:ListItem><asp:ListItem>Semi-Annually</asp:ListItem><asp:ListItem>Annually</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label45" runat="server" />
     <asp:TextBox ID="mskRetainerAmt" runat="server" />
     <asp:ImageButton ID="cmdRetainerPrint" runat="server" />
     <asp:Label ID="Label36" runat="server" />
     <asp:Label ID="lblSFS" runat="server" />
     <asp:Label ID="lblExpFS" runat="server" />
-    <asp:DropDownList ID="cmbFS2" runat="server" />
-    <asp:DropDownList ID="cmbFSExp2" runat="server" />
+    <asp:DropDownList ID="cmbFS2" runat="server" DataValueField="FSID" DataTextField="myText" />
+    <asp:DropDownList ID="cmbFSExp2" runat="server" DataValueField="FSExpID" DataTextField="myText" />
     <asp:HyperLink ID="lnkEstimate" runat="server" />
-    <asp:DropDownList ID="ddlEstimate" runat="server" />
+    <asp:DropDownList ID="ddlEstimate" runat="server" DataValueField="BudgetID" DataTextField="myText" />
     <asp:HyperLink ID="lnkViewCumulativeEstimate" runat="server" />
     <asp:HyperLink ID="lnkBudget" runat="server" />
-    <asp:DropDownList ID="cmbBudget" runat="server" />
+    <asp:DropDownList ID="cmbBudget" runat="server" DataValueField="BudgetID" DataTextField="myText" />
     <asp:HyperLink ID="lnkViewCumulativeBudget" runat="server" />
     <asp:Label ID="Label9" runat="server" />
     <asp:Label ID="Label25" runat="server" />
@@ -359,16 +359,16 @@
     <asp:DropDownList ID="ddProjectCurrency" runat="server" />
     <asp:Label ID="lblTrigType" runat="server" />
     <asp:Label ID="Label46" runat="server" />
-    <asp:DropDownList ID="cmbDFS2" runat="server" />
+    <asp:DropDownList ID="cmbDFS2" runat="server" DataValueField="FSID" DataTextField="myText" />
     <asp:Label ID="lblTriggerType" runat="server" />
     <asp:Label ID="lblTriggerValue" runat="server" />
-    <asp:DropDownList ID="ddlTriggerType" runat="server" />
+    <asp:DropDownList ID="ddlTriggerType" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Retainer Used</asp:ListItem><asp:ListItem>Recurring Amount</asp:ListItem><asp:ListItem>Hours</asp:ListItem><asp:ListItem>Amount</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtTriggerValue" runat="server" />
     <asp:Label ID="Label37" runat="server" />
     <asp:Label ID="Label43" runat="server" />
     <asp:TextBox ID="txtProfileCode" runat="server" />
     <asp:Label ID="Label44" runat="server" />
-    <asp:DropDownList ID="cmbContact2" runat="server" />
+    <asp:DropDownList ID="cmbContact2" runat="server" DataValueField="CliConID" DataTextField="CliConID" />
     <asp:ImageButton ID="imgClientContact" runat="server" />
     <asp:CheckBox ID="SendInvoiceToContacts" runat="server" />
     <asp:Label ID="Label90" runat="server" />
