@@ -190,8 +190,10 @@ LoopBackIp:
 
                 If Not vFields Is Nothing AndAlso vFields.Length > 0 Then
                     For Each vField In vFields
-                        ' Names are trimmed and must exist in pDT, and if none do the result is
-                        ' "". The column's own ColumnName is written, not the caller's spelling.
+                        ' Names are trimmed, lose a table prefix (Project.ProjectID) and must
+                        ' exist in pDT, and if none do the result is "". The column's own
+                        ' ColumnName is written, not the caller's spelling.
+                        vField = vField.Trim.Substring(vField.Trim.LastIndexOf(".") + 1)
                         If Not pDT.Columns.Contains(vField.Trim) Then Continue For
                         If vSB.Length > 0 Then vSB.Append(" OR ")
                         vSB.Append(pDT.Columns(vField.Trim).ColumnName & " LIKE '%" & pSearchString.Replace("'", "''") & "%'")
