@@ -1,0 +1,29 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ProjectClone" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Project Clone</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlClone" runat="server" />
+    <asp:TextBox ID="txtProjClone" runat="server" />
+    <asp:Image ID="imgList" runat="server" />
+    <asp:TextBox ID="txtCloneID" runat="server" />
+    <asp:TextBox ID="txtCloneCode" runat="server" />
+    <asp:TextBox ID="txtClonePhase" runat="server" />
+    <asp:TextBox ID="txtCloneDescrpt" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Label ID="lblSetting" runat="server" />
+    <asp:CheckBoxList ID="chklistProjectCloneSetting" runat="server"><asp:ListItem>Project Data and Phases</asp:ListItem><asp:ListItem>Group Associations</asp:ListItem><asp:ListItem>Time and Expense Defaults</asp:ListItem><asp:ListItem>To-Do Items</asp:ListItem><asp:ListItem>Project Control</asp:ListItem><asp:ListItem>Resource Allocations</asp:ListItem><asp:ListItem>Project Memo</asp:ListItem><asp:ListItem>Invoice and Statement File Paths</asp:ListItem><asp:ListItem>Accounts</asp:ListItem><asp:ListItem>Class</asp:ListItem></asp:CheckBoxList>
+    <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+  </form>
+</body>
+</html>
