@@ -1139,10 +1139,6 @@ CREATE TABLE ProjectJournaltype (
   JType INTEGER,
   LastUpdated DATETIME
 );
-CREATE TABLE ProjectNodelevel (
-  NodeLevel INTEGER,
-  ProjectID TEXT
-);
 CREATE TABLE PTORequests (
   PTOID TEXT PRIMARY KEY,
   AdminMemo TEXT,
@@ -1685,6 +1681,12 @@ CREATE TABLE WorkFlow (
   WorkFlowAction INTEGER,
   WorkFlowType TEXT
 );
+CREATE VIEW ProjectNodelevel AS
+WITH RECURSIVE lv(NodeLevel, ProjectID, ParentProjectID) AS (
+  SELECT 0, ProjectID, ParentProjectID FROM Project WHERE ParentProjectID IS NULL OR ParentProjectID = ''
+  UNION ALL
+  SELECT lv.NodeLevel + 1, Project.ProjectID, Project.ParentProjectID FROM Project INNER JOIN lv ON Project.ParentProjectID = lv.ProjectID WHERE lv.NodeLevel < 3)
+SELECT NodeLevel, ProjectID, ParentProjectID FROM lv;
 CREATE VIEW TimeExpense AS
 SELECT 'TE' AS DataTbl, TEID AS ID, ProjectID, EmployeeID, TransactionID, VendorBillID, ApprovalStatus, CreatedOn, isSub AS IsSub,
   TEDate, TEHours, aHours, TEBillRate, TECostRate, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
