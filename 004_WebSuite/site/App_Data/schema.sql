@@ -794,7 +794,7 @@ CREATE TABLE FeeSchedule (
   Status TEXT
 );
 CREATE TABLE FeeScheduleDetail (
-  FSCounter TEXT PRIMARY KEY,
+  FSCounter GUID PRIMARY KEY,
   ActivityID TEXT,
   AGID TEXT,
   Classification TEXT,
