@@ -6,7 +6,7 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:DataGrid ID="SFSGrid" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="SFSGrid" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
         <asp:ButtonColumn CommandName="Select" Text="Select" />
         <asp:BoundColumn DataField="EmployeeID" HeaderText="EmployeeID" />
@@ -21,7 +21,7 @@
         <asp:BoundColumn DataField="FSMinHours" HeaderText="FSMinHours" />
         <asp:BoundColumn DataField="FSMemo" HeaderText="FSMemo" />
         <asp:BoundColumn DataField="FSCounter" HeaderText="FSCounter" />
-        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="lnkNew" runat="server" CommandArgument="AddSFSDetailRow" Text="New" /></FooterTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="Classification" HeaderText="Classification" />
         <asp:BoundColumn DataField="PriorityNumber" HeaderText="PriorityNumber" />
         <asp:TemplateColumn />
@@ -90,14 +90,14 @@
     <asp:LinkButton ID="lnkActivityFilters" runat="server" Text="lnkActivityFilters" />
     <asp:LinkButton ID="LnkAssign" runat="server" Text="LnkAssign" />
     <asp:CheckBox ID="chkFilters" runat="server" />
-    <asp:CheckBox ID="chkActiveSfs" runat="server" />
+    <asp:CheckBox ID="chkActiveSfs" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlSchedule" runat="server" />
     <asp:Label ID="lblScheduleID" runat="server" />
-    <asp:DropDownList ID="FSID" runat="server" />
+    <asp:DropDownList ID="FSID" runat="server" AutoPostBack="True" DataTextField="FSID" />
     <asp:Label ID="lblScheduleDesc" runat="server" />
     <asp:TextBox ID="TxtSFSName" runat="server" />
     <asp:Label ID="lblScheduleStatus" runat="server" />
-    <asp:DropDownList ID="SFSStatus" runat="server" />
+    <asp:DropDownList ID="SFSStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkNext" runat="server" Text="lnkNext" />
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="lnkPrevious" />
     <div id="DivMoreFilters" runat="server"></div>
