@@ -826,7 +826,7 @@ CREATE TABLE FeeScheduleDetailExp (
   FSExpMarkup REAL,
   LastUpdated DATETIME,
   PriorityNumber INTEGER,
-  Reimbursable BOOLEAN DEFAULT 0,
+  Reimbursable INTEGER DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL,
