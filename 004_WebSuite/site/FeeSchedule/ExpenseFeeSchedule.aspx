@@ -25,11 +25,11 @@
     <asp:CheckBox ID="chkFilters" runat="server" />
     <asp:Panel ID="pnlSchedule" runat="server" />
     <asp:Label ID="lblShID" runat="server" />
-    <asp:DropDownList ID="ddScheduleID" runat="server" />
+    <asp:DropDownList ID="ddScheduleID" runat="server" AutoPostBack="True" DataTextField="FSExpID" />
     <asp:Label ID="lblDesc" runat="server" />
     <asp:TextBox ID="txtDescription" runat="server" />
     <asp:Label ID="lblstatus" runat="server" />
-    <asp:DropDownList ID="ddStatus" runat="server" />
+    <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <div id="DivMoreFilters" runat="server"></div>
     <asp:Panel ID="pnlMore" runat="server" />
     <asp:CheckBox ID="chkEmployee" runat="server" />
@@ -44,26 +44,27 @@
     <asp:CheckBox ID="chkFExpenseGrp" runat="server" />
     <asp:TextBox ID="txtFExpenseGrp" runat="server" />
     <asp:Image ID="lnklistFExpenseGrp" runat="server" />
-    <asp:DataGrid ID="grdExpenseFeeSchedule" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="grdExpenseFeeSchedule" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="lnkSelect" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Select" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="Employee" />
+        <asp:BoundColumn DataField="EGID" SortExpression="EGID" HeaderText="Employee Group" />
+        <asp:BoundColumn DataField="ExpID" SortExpression="ExpID" HeaderText="Expense" />
+        <asp:BoundColumn DataField="XGID" SortExpression="XGID" HeaderText="Expense Group" />
+        <asp:BoundColumn DataField="FSExpMarkup" SortExpression="FSExpMarkup" HeaderText="Markup" />
+        <asp:BoundColumn DataField="ExpCost" SortExpression="ExpCost" HeaderText="Cost" />
+        <asp:BoundColumn DataField="Reimbursable" SortExpression="Reimbursable" HeaderText="Reimbursable" />
+        <asp:BoundColumn DataField="Classification" SortExpression="Classification" HeaderText="Classification" />
+        <asp:BoundColumn DataField="Amount" SortExpression="Amount" HeaderText="Amount" />
+        <asp:BoundColumn DataField="Tax1_Rate" HeaderText="Tax 1" />
+        <asp:BoundColumn DataField="Tax2_Rate" HeaderText="Tax 2" />
+        <asp:BoundColumn DataField="FSCounter" HeaderText="Counter" />
         <asp:TemplateColumn>
-          <ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnkNew" runat="server" /></ItemTemplate>
-          <EditItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnkNew" runat="server" /></EditItemTemplate>
-          <FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="lnkNew" runat="server" /></FooterTemplate>
+          <ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /></ItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkNew" runat="server" CommandArgument="AddEFSDetailRow" Text="New" /></FooterTemplate>
         </asp:TemplateColumn>
+        <asp:BoundColumn DataField="PriorityNumber" SortExpression="PriorityNumber" HeaderText="Priority" />
+        <asp:BoundColumn DataField="Tax3_Rate" HeaderText="Tax 3" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="Panel1" runat="server" />
