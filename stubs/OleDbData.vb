@@ -1,6 +1,7 @@
 ' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
-' (kept as '{...}' text) come back as Guid, as they do from Access.
+' (kept as '{...}' text) come back as Guid, as they do from Access; columns declared REAL, which
+' Mono.Data.Sqlite reads as Single, come back as the Double that SQLite stores.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -8,19 +9,23 @@ Public Class OleDbDataReader
 
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
+    Private ReadOnly _single As Boolean()
 
     Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
         _inner = inner
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
+        ReDim _single(Math.Max(inner.FieldCount, 1) - 1)
         If jet Then
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
+                _single(i) = inner.GetFieldType(i) Is GetType(Single)
             Next
         End If
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
+        If _single(ordinal) AndAlso Not _inner.IsDBNull(ordinal) Then Return _inner.GetDouble(ordinal)
         Dim v As Object = _inner.GetValue(ordinal)
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
@@ -37,6 +42,7 @@ Public Class OleDbDataReader
 
     Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
         If _guid(ordinal) Then Return GetType(Guid)
+        If _single(ordinal) Then Return GetType(Double)
         Return _inner.GetFieldType(ordinal)
     End Function
 
@@ -46,6 +52,7 @@ Public Class OleDbDataReader
             For Each row As DataRow In t.Rows
                 Dim i = CInt(row("ColumnOrdinal"))
                 If _guid(i) Then row("DataType") = GetType(Guid)
+                If _single(i) Then row("DataType") = GetType(Double)
             Next
         End If
         Return t
