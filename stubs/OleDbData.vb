@@ -1,7 +1,9 @@
 ' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
 ' (kept as '{...}' text) come back as Guid, as they do from Access; columns declared REAL, which
-' Mono.Data.Sqlite reads as Single, come back as the Double that SQLite stores.
+' Mono.Data.Sqlite reads as Single, come back as the Double that SQLite stores. On SQLite the rows are
+' read at once and the statement ends: an open Access reader lets other connections write, while an
+' open SQLite statement makes a writer on another connection wait for it and fail (database locked).
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -10,6 +12,10 @@ Public Class OleDbDataReader
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
     Private ReadOnly _single As Boolean()
+    Private ReadOnly _schema As DataTable
+    Private ReadOnly _names, _typeNames As String()
+    Private ReadOnly _types As Type()
+    Private ReadOnly _affected As Integer
 
     Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
         _inner = inner
@@ -21,6 +27,26 @@ Public Class OleDbDataReader
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
                 _single(i) = inner.GetFieldType(i) Is GetType(Single)
             Next
+            _schema = GetSchemaTable()
+            Dim n = inner.FieldCount
+            Dim names(Math.Max(n, 1) - 1), typeNames(Math.Max(n, 1) - 1) As String, types(Math.Max(n, 1) - 1) As Type
+            Dim rows As New DataTable
+            For i = 0 To n - 1
+                names(i) = inner.GetName(i)
+                typeNames(i) = inner.GetDataTypeName(i)
+                types(i) = GetFieldType(i)
+                rows.Columns.Add("c" & i, GetType(Object))
+            Next
+            Dim values(n - 1) As Object
+            While inner.Read()
+                GetValues(values)
+                rows.Rows.Add(values)
+            End While
+            _affected = inner.RecordsAffected
+            inner.Close()
+            ReDim _guid(_guid.Length - 1), _single(_single.Length - 1)
+            _names = names : _typeNames = typeNames : _types = types
+            _inner = rows.CreateDataReader()
         End If
     End Sub
 
@@ -41,12 +67,14 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
+        If _types IsNot Nothing Then Return _types(ordinal)
         If _guid(ordinal) Then Return GetType(Guid)
         If _single(ordinal) Then Return GetType(Double)
         Return _inner.GetFieldType(ordinal)
     End Function
 
     Public Overrides Function GetSchemaTable() As DataTable
+        If _schema IsNot Nothing Then Return _schema
         Dim t = _inner.GetSchemaTable()
         If t IsNot Nothing Then
             For Each row As DataRow In t.Rows
@@ -100,7 +128,7 @@ Public Class OleDbDataReader
 
     Public Overrides ReadOnly Property RecordsAffected As Integer
         Get
-            Return _inner.RecordsAffected
+            Return If(_names Is Nothing, _inner.RecordsAffected, _affected)
         End Get
     End Property
 
@@ -113,6 +141,7 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function NextResult() As Boolean
+        If _names IsNot Nothing Then Return False
         Return _inner.NextResult()
     End Function
 
@@ -137,6 +166,7 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetDataTypeName(ByVal ordinal As Integer) As String
+        If _typeNames IsNot Nothing Then Return _typeNames(ordinal)
         Return _inner.GetDataTypeName(ordinal)
     End Function
 
@@ -169,10 +199,17 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetName(ByVal ordinal As Integer) As String
+        If _names IsNot Nothing Then Return _names(ordinal)
         Return _inner.GetName(ordinal)
     End Function
 
     Public Overrides Function GetOrdinal(ByVal name As String) As Integer
+        If _names IsNot Nothing Then
+            For i = 0 To _names.Length - 1
+                If String.Equals(_names(i), name, StringComparison.OrdinalIgnoreCase) Then Return i
+            Next
+            Throw New IndexOutOfRangeException(name)
+        End If
         Return _inner.GetOrdinal(name)
     End Function
 
