@@ -221,7 +221,7 @@ CREATE TABLE Budget (
   SubmittedBy TEXT
 );
 CREATE TABLE BudgetActivity (
-  BAID TEXT PRIMARY KEY,
+  BAID GUID PRIMARY KEY,
   ActivityID TEXT,
   AGID TEXT,
   BACostRate REAL,
@@ -257,7 +257,7 @@ CREATE TABLE BudgetComparisonByExpense (
   SpentAmount REAL
 );
 CREATE TABLE BudgetExpense (
-  BEID TEXT PRIMARY KEY,
+  BEID GUID PRIMARY KEY,
   BEAmt REAL,
   BEDescription TEXT,
   BEMarkup REAL,
