@@ -375,17 +375,11 @@ Partial Public Class Budget
     Private Sub fp_SetTemplateCellValue(ByVal gridname As String, ByVal rowID As Integer, ByVal controlName As String, ByVal value As Double)
         Dim temptextbox As TextBox
 
-        ' Grid rows are looked up by their generated client name. Row 0 is "ctl03", because the
-        ' first three child controls come before the item rows, so rowID + 3 is added before
-        ' concatenating. Rows 0–6 need the leading zero (ctl03..ctl09), and from row 7 on no
-        ' padding is used: rowID 7 gives "gridService$ctl10$txtAmt".
-        If rowID < 7 Then
-            temptextbox = Me.FindControl(gridname & "$ctl0" & rowID + 3 & "$" & controlName)
-        Else
-            temptextbox = Me.FindControl(gridname & "$ctl" & rowID + 3 & "$" & controlName)
-        End If
+        ' The row's control is looked up in the grid's item; the generated names (row 0 is
+        ' "ctl03" on .NET) are one lower on Mono, which names no child table.
+        temptextbox = CType(Me.FindControl(gridname), DataGrid).Items(rowID).FindControl(controlName)
 
-        ' If the name pattern does not match the rendered grid, the textbox is not found and the
+        ' If the grid item has no such control, the textbox is not found and the
         ' amount is silently not shown.
         If temptextbox IsNot Nothing Then
             temptextbox.Text = FormatCurrency(value, Session("No_Decimals"))

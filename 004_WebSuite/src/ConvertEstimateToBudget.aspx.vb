@@ -159,7 +159,7 @@ Public Class Estimate_ConvertEstimateToBudget
 
             ' 1=2 returns no rows, but it fills the schema so NewRow has the columns and the
             ' command builder can build the INSERT.
-            da = New OleDbDataAdapter("SELECT * FROM Activity WHERE 1=2;", CStr(Session("cnGlobal")))
+            da = New OleDbDataAdapter("SELECT * FROM Activity WHERE 1=2;", CStr(Session("gs_ConnectString")))
             cb = New OleDbCommandBuilder(da)
             da.Fill(dt)
             dr = dt.NewRow
@@ -203,7 +203,7 @@ Public Class Estimate_ConvertEstimateToBudget
         Try
             ' The estimate's lines are stored under its ID in the same table. Apostrophes are
             ' doubled so the ID stays inside the SQL literal.
-            da = New OleDbDataAdapter("Select * from BudgetActivity where BudgetID='" & Replace(Request.QueryString("Estimateid"), "'", "''") & "'", CStr(Session("cnGlobal")))
+            da = New OleDbDataAdapter("Select * from BudgetActivity where BudgetID='" & Replace(Request.QueryString("Estimateid"), "'", "''") & "'", CStr(Session("gs_ConnectString")))
             cb = New OleDbCommandBuilder(da)
             da.Fill(dt)
 
@@ -237,7 +237,7 @@ Public Class Estimate_ConvertEstimateToBudget
 
         Try
             ' Same copy pattern as the services: new BEID, new BudgetID, UTC stamp, group ALL.
-            da = New OleDbDataAdapter("Select * from BudgetExpense where BudgetID='" & Replace(Request.QueryString("Estimateid"), "'", "''") & "'", CStr(Session("cnGlobal")))
+            da = New OleDbDataAdapter("Select * from BudgetExpense where BudgetID='" & Replace(Request.QueryString("Estimateid"), "'", "''") & "'", CStr(Session("gs_ConnectString")))
             cb = New OleDbCommandBuilder(da)
             da.Fill(dt)
 
@@ -268,7 +268,7 @@ Public Class Estimate_ConvertEstimateToBudget
 
             ' The row read is the estimate itself. If Estimateid matches no row, Rows(0) throws
             ' and the save reports an error.
-            da = New OleDbDataAdapter("Select * from Budget where BudgetID='" & Replace(Request.QueryString("Estimateid"), "'", "''") & "'", CStr(Session("cnGlobal")))
+            da = New OleDbDataAdapter("Select * from Budget where BudgetID='" & Replace(Request.QueryString("Estimateid"), "'", "''") & "'", CStr(Session("gs_ConnectString")))
             cb = New OleDbCommandBuilder(da)
             da.Fill(dt)
             ' Only the columns set below are given values; the others keep the table's defaults.

@@ -264,15 +264,10 @@ Partial Public Class Estimate
     Private Sub fp_SetTemplateCellValue(ByVal gridname As String, ByVal rowID As Integer, ByVal controlName As String, ByVal value As Double)
 
         Dim rowControl As TextBox
-        If rowID < 7 Then
-            ' DataGrid rows are addressed by generated IDs offset by 3 and zero-padded below ten.
-            ' For example, row 0 becomes gridService$ctl03$txtAmtSer and row 7 becomes
-            ' gridService$ctl10$txtAmtSer. A row with no matching control is left unchanged.
-            rowControl = CType(FindControl(gridname & "$ctl0" & rowID + 3 & "$" & controlName), System.Web.UI.WebControls.TextBox)
-        Else
-
-            rowControl = CType(FindControl(gridname & "$ctl" & rowID + 3 & "$" & controlName), System.Web.UI.WebControls.TextBox)
-        End If
+        ' The row's control is looked up in the grid's item (the generated row names, row 0 as
+        ' gridService$ctl03$txtAmtSer on .NET, are one lower on Mono). A row with no matching
+        ' control is left unchanged.
+        rowControl = CType(CType(FindControl(gridname), DataGrid).Items(rowID).FindControl(controlName), System.Web.UI.WebControls.TextBox)
         If Not rowControl Is Nothing Then
             rowControl.Text = FormatCurrency(value, Session("No_Decimals"))
         End If

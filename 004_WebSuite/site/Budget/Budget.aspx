@@ -25,33 +25,52 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:LinkButton ID="btnService" runat="server" Text="Service" />
     <asp:LinkButton ID="btnExpense" runat="server" Text="Expense" />
-    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="10">
+      <PagerStyle Mode="NumericPages" Position="TopAndBottom" />
       <Columns>
-        <asp:BoundColumn DataField="BAID" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="ActivityID" />
-        <asp:BoundColumn DataField="AGID" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="BARate" />
-        <asp:BoundColumn DataField="BACostRate" />
-        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" /><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgEditSrvc" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="BAID" SortExpression="BAID" HeaderText="BAID" />
+        <asp:BoundColumn DataField="Employee" SortExpression="Employee" HeaderText="Employee" />
+        <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="EmployeeID" />
+        <asp:BoundColumn DataField="EGID" SortExpression="EGID" HeaderText="EGID" />
+        <asp:BoundColumn DataField="ActivityID" SortExpression="ActivityID" HeaderText="ActivityID" />
+        <asp:BoundColumn DataField="AGID" SortExpression="AGID" HeaderText="AGID" />
+        <asp:BoundColumn DataField="BADescription" SortExpression="BADescription" HeaderText="BADescription" />
+        <asp:BoundColumn DataField="BAHours" SortExpression="BAHours" HeaderText="BAHours" />
+        <asp:BoundColumn DataField="BARate" SortExpression="BARate" HeaderText="BARate" />
+        <asp:BoundColumn DataField="BACostRate" SortExpression="BACostRate" HeaderText="BACostRate" />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:TextBox ID="txtAmt" runat="server" ReadOnly="True" /><asp:LinkButton ID="imgEditSrvc" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" /><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /><asp:LinkButton ID="lnkAddNewAct" runat="server" Visible="False" /></ItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" CommandArgument="AddActivity" Text="Add" /></FooterTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="PercentComplete" SortExpression="PercentComplete" HeaderText="PercentComplete" />
+        <asp:BoundColumn DataField="ChargeAmount" SortExpression="ChargeAmount" HeaderText="ChargeAmount" />
+        <asp:BoundColumn DataField="CostAmount" SortExpression="CostAmount" HeaderText="CostAmount" />
+        <asp:BoundColumn DataField="ActualHours" SortExpression="ActualHours" HeaderText="ActualHours" />
+        <asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="ProjectID" />
       </Columns>
     </asp:DataGrid>
-    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="10">
+      <PagerStyle Mode="NumericPages" Position="TopAndBottom" />
       <Columns>
-        <asp:BoundColumn DataField="BEID" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="ExpID" />
-        <asp:BoundColumn DataField="XGID" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="BEUnits" />
-        <asp:BoundColumn DataField="BEAmt" />
-        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" /><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgEditExpense" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="BEID" SortExpression="BEID" HeaderText="BEID" />
+        <asp:BoundColumn DataField="Employee" SortExpression="Employee" HeaderText="Employee" />
+        <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="EmployeeID" />
+        <asp:BoundColumn DataField="EGID" SortExpression="EGID" HeaderText="EGID" />
+        <asp:BoundColumn DataField="ExpID" SortExpression="ExpID" HeaderText="ExpID" />
+        <asp:BoundColumn DataField="XGID" SortExpression="XGID" HeaderText="XGID" />
+        <asp:BoundColumn DataField="BEDescription" SortExpression="BEDescription" HeaderText="BEDescription" />
+        <asp:BoundColumn DataField="BEUnits" SortExpression="BEUnits" HeaderText="BEUnits" />
+        <asp:BoundColumn DataField="BEAmt" SortExpression="BEAmt" HeaderText="BEAmt" />
+        <asp:BoundColumn DataField="BEMarkup" SortExpression="BEMarkup" HeaderText="BEMarkup" />
+        <asp:TemplateColumn>
+          <ItemTemplate><asp:TextBox ID="txtAmountExp" runat="server" ReadOnly="True" /><asp:LinkButton ID="imgEditExpense" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" /><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /><asp:LinkButton ID="lnkAddNewExp" runat="server" Visible="False" /></ItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" CommandArgument="AddExpense" Text="Add" /></FooterTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="PercentComplete" SortExpression="PercentComplete" HeaderText="PercentComplete" />
+        <asp:BoundColumn DataField="ELChargeAmount" SortExpression="ELChargeAmount" HeaderText="ELChargeAmount" />
+        <asp:BoundColumn DataField="ELCostAmount" SortExpression="ELCostAmount" HeaderText="ELCostAmount" />
+        <asp:BoundColumn DataField="ActualUnits" SortExpression="ActualUnits" HeaderText="ActualUnits" />
+        <asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="ProjectID" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlToolBarNewEdit" runat="server" />
@@ -95,13 +114,13 @@
     <asp:Label ID="Label5" runat="server" />
     <asp:Panel ID="PanelCustomFields22" runat="server" />
     <asp:Label ID="Lbl1Other1" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px" />
+    <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px;" />
     <asp:Image ID="imgCustom1" runat="server" />
     <asp:Label ID="Lbl1Other2" runat="server" />
-    <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px" />
+    <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px;" />
     <asp:Image ID="imgCustom2" runat="server" />
     <asp:Label ID="Lbl1Other3" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px" />
+    <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px;" />
     <asp:Image ID="imgCustom3" runat="server" />
     <asp:Label ID="lblTax1" runat="server" />
     <asp:TextBox ID="txtTax1" runat="server" />
@@ -129,9 +148,9 @@
     <asp:LinkButton ID="lnkAddExpenseCumulative" runat="server" Text="AddExpenseCumulative" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblBudgetID" runat="server" />
-    <asp:DropDownList ID="ddBudgetId" runat="server" />
+    <asp:DropDownList ID="ddBudgetId" runat="server" AutoPostBack="True" />
     <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddStatus" runat="server" />
+    <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label8" runat="server" />
     <asp:TextBox ID="txtCreatedby" runat="server" />
     <asp:Image ID="lstEmp" runat="server" />
@@ -149,7 +168,7 @@
     <asp:TextBox ID="txtBudget_ItemMemo" runat="server" />
     <asp:LinkButton ID="lnkCancel0" runat="server" Text="Cancel0" />
     <asp:LinkButton ID="lnkShowCustomFields" runat="server" Text="ShowCustomFields" />
-    <asp:Image ID="imgBudget" runat="server" />
+    <asp:Image ID="imgBudget" runat="server" Visible="False" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />

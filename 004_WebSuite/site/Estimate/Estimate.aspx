@@ -22,14 +22,14 @@
     <asp:LinkButton ID="lnkWorkflow" runat="server" Text="Workflow" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblEstimateID" runat="server" />
-    <asp:DropDownList ID="ddEstimateId" runat="server" />
+    <asp:DropDownList ID="ddEstimateId" runat="server" AutoPostBack="True" />
     <asp:Label ID="Label10" runat="server" />
     <asp:TextBox ID="txEstimateDesc" runat="server" />
     <asp:Label ID="Label8" runat="server" />
     <asp:TextBox ID="txtcreatedby" runat="server" />
     <asp:Image ID="lstEmp" runat="server" />
     <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddStatus" runat="server" />
+    <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkApprove" runat="server" />
     <asp:LinkButton ID="lnkbtnshowbudget" runat="server" Text="btnshowbudget" />
     <asp:Panel ID="Panel1" runat="server" />
@@ -47,47 +47,47 @@
     <asp:LinkButton ID="lnkservices" runat="server" Text="services" />
     <asp:Panel ID="Panel4" runat="server" />
     <asp:LinkButton ID="lnkExpenses" runat="server" Text="Expenses" />
-    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="10">
+      <PagerStyle Mode="NumericPages" Position="TopAndBottom" />
       <Columns>
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
+        <asp:BoundColumn DataField="BAID" SortExpression="BAID" HeaderText="BAID" />
+        <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="EmployeeID" />
+        <asp:BoundColumn DataField="Activity" SortExpression="Activity" HeaderText="Activity" />
+        <asp:BoundColumn DataField="BADescription" SortExpression="BADescription" HeaderText="BADescription" />
+        <asp:BoundColumn DataField="BAHours" SortExpression="BAHours" HeaderText="BAHours" />
+        <asp:BoundColumn DataField="BARate" SortExpression="BARate" HeaderText="BARate" />
+        <asp:BoundColumn DataField="EGID" SortExpression="EGID" HeaderText="EGID" />
+        <asp:BoundColumn DataField="PercentComplete" SortExpression="PercentComplete" HeaderText="PercentComplete" />
+        <asp:BoundColumn DataField="ChargeAmount" SortExpression="ChargeAmount" HeaderText="ChargeAmount" Visible="False" />
+        <asp:BoundColumn DataField="CostAmount" SortExpression="CostAmount" HeaderText="CostAmount" Visible="False" />
+        <asp:BoundColumn DataField="ActualHours" SortExpression="ActualHours" HeaderText="ActualHours" Visible="False" />
         <asp:TemplateColumn>
-          <ItemTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" /><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" Text="Delete" /></ItemTemplate>
-          <EditItemTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" /></EditItemTemplate>
-          <FooterTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" /></FooterTemplate>
+          <ItemTemplate><asp:TextBox ID="txtAmtSer" runat="server" ReadOnly="True" /><asp:LinkButton ID="imgEditSrvc" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" /><asp:LinkButton ID="imgDeleteButtonSrvc" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /><asp:LinkButton ID="lnkAddNewAct" runat="server" Visible="False" /></ItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkAddNewAct" runat="server" CommandArgument="AddActivity" Text="Add" /></FooterTemplate>
         </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="10">
+      <PagerStyle Mode="NumericPages" Position="TopAndBottom" />
       <Columns>
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
+        <asp:BoundColumn DataField="BEID" SortExpression="BEID" HeaderText="BEID" />
+        <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="EmployeeID" />
+        <asp:BoundColumn DataField="Expense" SortExpression="Expense" HeaderText="Expense" />
+        <asp:BoundColumn DataField="BEDescription" SortExpression="BEDescription" HeaderText="BEDescription" />
+        <asp:BoundColumn DataField="BEUnits" SortExpression="BEUnits" HeaderText="BEUnits" />
+        <asp:BoundColumn DataField="BEAmt" SortExpression="BEAmt" HeaderText="BEAmt" />
+        <asp:BoundColumn DataField="BEMarkup" SortExpression="BEMarkup" HeaderText="BEMarkup" />
+        <asp:BoundColumn DataField="BETax1_Rate" SortExpression="BETax1_Rate" HeaderText="BETax1_Rate" />
+        <asp:BoundColumn DataField="BETax2_Rate" SortExpression="BETax2_Rate" HeaderText="BETax2_Rate" />
+        <asp:BoundColumn DataField="BETax3_Rate" SortExpression="BETax3_Rate" HeaderText="BETax3_Rate" />
+        <asp:BoundColumn DataField="PercentComplete" SortExpression="PercentComplete" HeaderText="PercentComplete" />
+        <asp:BoundColumn DataField="XGID" SortExpression="XGID" HeaderText="XGID" />
+        <asp:BoundColumn DataField="ELChargeAmount" SortExpression="ELChargeAmount" HeaderText="ELChargeAmount" Visible="False" />
+        <asp:BoundColumn DataField="ELCostAmount" SortExpression="ELCostAmount" HeaderText="ELCostAmount" Visible="False" />
+        <asp:BoundColumn DataField="ActualUnits" SortExpression="ActualUnits" HeaderText="ActualUnits" Visible="False" />
         <asp:TemplateColumn>
-          <ItemTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" /><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" Text="Delete" /></ItemTemplate>
-          <EditItemTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" /></EditItemTemplate>
-          <FooterTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" /></FooterTemplate>
+          <ItemTemplate><asp:TextBox ID="txtAmtExp" runat="server" ReadOnly="True" /><asp:LinkButton ID="imgEditExpense" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" /><asp:LinkButton ID="imgDeleteButtonExpense" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /><asp:LinkButton ID="lnkAddNewExp" runat="server" Visible="False" /></ItemTemplate>
+          <FooterTemplate><asp:LinkButton ID="lnkAddNewExp" runat="server" CommandArgument="AddExpense" Text="Add" /></FooterTemplate>
         </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
@@ -137,10 +137,10 @@
     <asp:Panel ID="PanelCustomFields22" runat="server" />
     <asp:Label ID="Lbl1Other1" runat="server" />
     <asp:Label ID="Lbl1Other2" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px" />
-    <asp:TextBox ID="TxtOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px;" />
+    <asp:TextBox ID="TxtOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px;" />
     <asp:Label ID="Lbl1Other3" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px" />
+    <asp:TextBox ID="TxtOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" />
     <asp:Image ID="imgCustom1" runat="server" />
     <asp:Image ID="imgCustom2" runat="server" />
     <asp:Image ID="imgCustom3" runat="server" />

@@ -1,0 +1,20 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Estimate_ConvertEstimateToBudget" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+  <title>Convert Estimate to Budget</title>
+</head>
+<body>
+  <form id="form1" runat="server">
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkNewOk" runat="server" Text="NewOk" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:TextBox ID="txtBudgetDesc" runat="server" />
+    <asp:TextBox ID="txtBudgetID" runat="server" />
+    <asp:Label ID="lblEstimateDesc" runat="server" />
+    <asp:Label ID="lblEstimateID" runat="server" />
+  </form>
+</body>
+</html>
