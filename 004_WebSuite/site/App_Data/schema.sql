@@ -1132,10 +1132,10 @@ CREATE TABLE ProjectJournal (
   Status INTEGER
 );
 CREATE TABLE ProjectJournaltype (
-  JTypeID TEXT PRIMARY KEY,
+  JTypeID GUID PRIMARY KEY,
   Description TEXT,
-  isInActive BOOLEAN DEFAULT 0,
-  IsSystemType BOOLEAN DEFAULT 0,
+  isInActive INTEGER DEFAULT 0,
+  IsSystemType INTEGER DEFAULT 0,
   JType INTEGER,
   LastUpdated DATETIME
 );
