@@ -1,0 +1,21 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.Project_frmProjEmpCopyToDialog" %>
+<!DOCTYPE html>
+<html>
+<head runat="server" id="Head1">
+  <title>Copy To</title>
+</head>
+<body>
+  <form id="Form1" runat="server">
+    <asp:Panel ID="pnlCtrls" runat="server" />
+    <asp:Label ID="lblGroupName" runat="server" />
+    <asp:CheckBox ID="chkGroup" runat="server" />
+    <asp:CheckBox ID="chkBasedOn" runat="server" />
+    <asp:DropDownList ID="ddProjectGroup" runat="server" />
+    <asp:Panel ID="Panel1" runat="server" />
+    <asp:Label ID="lblTitle" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:LinkButton ID="lnkOk" runat="server" Text="Ok" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+  </form>
+</body>
+</html>
