@@ -70,7 +70,7 @@
     <asp:Panel ID="btnAccount" runat="server" />
     <asp:Panel ID="pnlGeneralTab" runat="server" />
     <asp:TextBox ID="txtMangr" runat="server" />
-    <asp:TextBox ID="txtClientAjax" runat="server" />
+    <asp:TextBox ID="txtClientAjax" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtStreet2" runat="server" />
     <asp:TextBox ID="txtCode" runat="server" />
     <asp:TextBox ID="txtPhase" runat="server" />
