@@ -1,9 +1,8 @@
 ' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
-' (kept as '{...}' text) come back as Guid, as they do from Access; columns declared REAL, which
-' Mono.Data.Sqlite reads as Single, come back as the Double that SQLite stores. On SQLite the rows are
-' read at once and the statement ends: an open Access reader lets other connections write, while an
-' open SQLite statement makes a writer on another connection wait for it and fail (database locked).
+' (kept as '{...}' text) come back as Guid, as they do from Access, and a date column that holds a
+' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date;
+' columns declared REAL, which Mono.Data.Sqlite reads as Single, come back as the Double SQLite stores.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -12,13 +11,12 @@ Public Class OleDbDataReader
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
     Private ReadOnly _single As Boolean()
-    Private ReadOnly _schema As DataTable
-    Private ReadOnly _names, _typeNames As String()
-    Private ReadOnly _types As Type()
-    Private ReadOnly _affected As Integer
+    ' The connection that Close closes (CommandBehavior.CloseConnection), through OleDbConnection.Close.
+    Private ReadOnly _closes As OleDbConnection
 
-    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
+    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing)
         _inner = inner
+        _closes = closes
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
         ReDim _single(Math.Max(inner.FieldCount, 1) - 1)
         If jet Then
@@ -27,32 +25,24 @@ Public Class OleDbDataReader
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
                 _single(i) = inner.GetFieldType(i) Is GetType(Single)
             Next
-            _schema = GetSchemaTable()
-            Dim n = inner.FieldCount
-            Dim names(Math.Max(n, 1) - 1), typeNames(Math.Max(n, 1) - 1) As String, types(Math.Max(n, 1) - 1) As Type
-            Dim rows As New DataTable
-            For i = 0 To n - 1
-                names(i) = inner.GetName(i)
-                typeNames(i) = inner.GetDataTypeName(i)
-                types(i) = GetFieldType(i)
-                rows.Columns.Add("c" & i, GetType(Object))
-            Next
-            Dim values(n - 1) As Object
-            While inner.Read()
-                GetValues(values)
-                rows.Rows.Add(values)
-            End While
-            _affected = inner.RecordsAffected
-            inner.Close()
-            ReDim _guid(_guid.Length - 1), _single(_single.Length - 1)
-            _names = names : _typeNames = typeNames : _types = types
-            _inner = rows.CreateDataReader()
         End If
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
         If _single(ordinal) AndAlso Not _inner.IsDBNull(ordinal) Then Return _inner.GetDouble(ordinal)
-        Dim v As Object = _inner.GetValue(ordinal)
+        Dim v As Object
+        Try
+            v = _inner.GetValue(ordinal)
+        Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
+            ' A date column holding text the provider can't read, such as '12/14/2026' that an
+            ' UPDATE wrote between quotes (MakeUSDATE), or a number (gf_GetDecimalDate's
+            ' ToOADate), is read as Access reads it.
+            Try
+                v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
+            Catch exNumber As InvalidCastException
+                v = Date.FromOADate(_inner.GetDouble(ordinal))
+            End Try
+        End Try
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
@@ -67,14 +57,12 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
-        If _types IsNot Nothing Then Return _types(ordinal)
         If _guid(ordinal) Then Return GetType(Guid)
         If _single(ordinal) Then Return GetType(Double)
         Return _inner.GetFieldType(ordinal)
     End Function
 
     Public Overrides Function GetSchemaTable() As DataTable
-        If _schema IsNot Nothing Then Return _schema
         Dim t = _inner.GetSchemaTable()
         If t IsNot Nothing Then
             For Each row As DataRow In t.Rows
@@ -128,12 +116,13 @@ Public Class OleDbDataReader
 
     Public Overrides ReadOnly Property RecordsAffected As Integer
         Get
-            Return If(_names Is Nothing, _inner.RecordsAffected, _affected)
+            Return _inner.RecordsAffected
         End Get
     End Property
 
     Public Overrides Sub Close()
         _inner.Close()
+        If _closes IsNot Nothing Then _closes.Close()
     End Sub
 
     Public Overrides Function Read() As Boolean
@@ -141,7 +130,6 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function NextResult() As Boolean
-        If _names IsNot Nothing Then Return False
         Return _inner.NextResult()
     End Function
 
@@ -166,7 +154,6 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetDataTypeName(ByVal ordinal As Integer) As String
-        If _typeNames IsNot Nothing Then Return _typeNames(ordinal)
         Return _inner.GetDataTypeName(ordinal)
     End Function
 
@@ -199,17 +186,10 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetName(ByVal ordinal As Integer) As String
-        If _names IsNot Nothing Then Return _names(ordinal)
         Return _inner.GetName(ordinal)
     End Function
 
     Public Overrides Function GetOrdinal(ByVal name As String) As Integer
-        If _names IsNot Nothing Then
-            For i = 0 To _names.Length - 1
-                If String.Equals(_names(i), name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Throw New IndexOutOfRangeException(name)
-        End If
         Return _inner.GetOrdinal(name)
     End Function
 
