@@ -1065,7 +1065,6 @@ CREATE TABLE Project (
   ProjectPhase TEXT,
   ProjectPONum TEXT,
   ProjectRecurrExpFlag INTEGER,
-  ProjectRetainApply REAL,
   ProjectServAmt REAL,
   ProjectStartDate DATETIME,
   ProjectState TEXT,
