@@ -16,14 +16,22 @@
     <asp:LinkButton ID="lnkReject" runat="server" Text="Reject" />
     <asp:LinkButton ID="lnkForward" runat="server" Text="Forward" />
     <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblMemo" runat="server" />
     <asp:Label ID="lblTo" runat="server" />
     <asp:Label ID="lblFrom" runat="server" />
     <asp:Label ID="lblPeriod" runat="server" />
     <asp:Label ID="lblActionBy" runat="server" />
-    <asp:DropDownList ID="cmbTimeFrame" runat="server" />
+    <asp:DropDownList ID="cmbTimeFrame" runat="server">
+      <asp:ListItem>All</asp:ListItem>
+      <asp:ListItem>Day</asp:ListItem>
+      <asp:ListItem>Week</asp:ListItem>
+      <asp:ListItem>Bi-Weekly</asp:ListItem>
+      <asp:ListItem>Month</asp:ListItem>
+      <asp:ListItem>Year</asp:ListItem>
+      <asp:ListItem>Custom</asp:ListItem>
+    </asp:DropDownList>
     <asp:DropDownList ID="cmbModuleId" runat="server" />
     <asp:Label ID="lblMuduleID" runat="server" />
     <asp:DropDownList ID="cmbActionType" runat="server" />
@@ -32,32 +40,47 @@
     <asp:TextBox ID="dateTo" runat="server" />
     <asp:TextBox ID="txtActionBy" runat="server" />
     <asp:Image ID="imgList" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" />
-    <asp:DataGrid ID="gridWorkFlow" runat="server" AutoGenerateColumns="False">
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    <asp:DataGrid ID="gridWorkFlow" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="EventDate" HeaderText="Date" SortExpression="EventDate" />
+        <asp:BoundColumn DataField="RecordDate" HeaderText="Entry Date" SortExpression="RecordDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="EntryType" HeaderText="Type" SortExpression="EntryType" />
+        <asp:BoundColumn DataField="ActionBy" HeaderText="Action By" SortExpression="ActionBy" />
+        <asp:BoundColumn DataField="EmpID" HeaderText="Employee" SortExpression="EmpID" />
+        <asp:BoundColumn DataField="WorkFlowAction" HeaderText="Action" SortExpression="WorkFlowAction" />
+        <asp:BoundColumn DataField="WorkFlowType" HeaderText="Workflow" SortExpression="WorkFlowType" />
+        <asp:BoundColumn DataField="LinkedRecordID" Visible="False" />
+        <asp:BoundColumn DataField="SentTo" HeaderText="Sent To" SortExpression="SentTo" />
+        <asp:BoundColumn DataField="Notes" HeaderText="Notes" />
+        <asp:BoundColumn DataField="WorkFlowId" Visible="False" />
+        <asp:BoundColumn Visible="False" />
+        <asp:BoundColumn Visible="False" />
+        <asp:BoundColumn Visible="False" />
+        <asp:BoundColumn Visible="False" />
+        <asp:BoundColumn Visible="False" />
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:ImageButton ID="ImageP" runat="server" />
-            <asp:DataGrid ID="WorkflowGridChild1" runat="server" />
+            <asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" Enabled="False" ImageUrl="~/Theme/CustomImages/tblank.gif" AlternateText="+" />
+            <asp:DataGrid ID="WorkflowGridChild1" runat="server" AutoGenerateColumns="False" OnSelectedIndexChanged="WrkFlowGridChild_SelectedIndexChanged">
+              <Columns>
+                <asp:ButtonColumn CommandName="Select" Text="Select" />
+                <asp:BoundColumn DataField="EventDate" HeaderText="Date" />
+                <asp:BoundColumn DataField="EntryType" HeaderText="Type" />
+                <asp:BoundColumn DataField="ActionBy" HeaderText="Action By" />
+                <asp:BoundColumn DataField="SentTo" HeaderText="Sent To" />
+                <asp:BoundColumn DataField="WorkFlowAction" HeaderText="Action" />
+                <asp:BoundColumn DataField="WorkFlowType" HeaderText="Workflow" />
+                <asp:BoundColumn DataField="LinkedRecordID" Visible="False" />
+                <asp:BoundColumn DataField="LastUpdated" Visible="False" />
+                <asp:BoundColumn DataField="Notes" HeaderText="Notes" />
+                <asp:BoundColumn DataField="WorkFlowId" Visible="False" />
+              </Columns>
+            </asp:DataGrid>
           </ItemTemplate>
         </asp:TemplateColumn>
+        <asp:ButtonColumn CommandName="Delete" Text="Delete" />
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />
