@@ -98,7 +98,7 @@ Public Class LoginSite
         For Each lsField As String In psFields
             ldFields(lsField.Substring(0, lsField.IndexOf("="c))) = lsField.Substring(lsField.IndexOf("="c) + 1)
         Next
-        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) Uri.EscapeDataString(f.Key) & "=" & Uri.EscapeDataString(f.Value))), pcCookies)
+        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), pcCookies)
     End Function
 
     Private Shared Function fs_Attribute(ByVal psTag As String, ByVal psName As String) As String
@@ -106,9 +106,9 @@ Public Class LoginSite
         Return If(lmValue.Success, WebUtility.HtmlDecode(lmValue.Groups(1).Value), Nothing)
     End Function
 
-    ' A value of the running site's company database.
+    ' A value of the running site's company database (in WAL mode, as the OleDb stand-in keeps it).
     Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -122,7 +122,7 @@ Public Class LoginSite
 
     ' A row in the running site's company database.
     Public Sub Execute(ByVal psSQL As String, ParamArray psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
