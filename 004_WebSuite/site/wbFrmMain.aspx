@@ -18,9 +18,9 @@
     <div id="blueDotMenu" runat="server"></div>
     <asp:Label ID="lblUser" runat="server" />
     <asp:LinkButton ID="lnkLogOut" runat="server" Text="lnkLogOut" />
-    <a id="btnhome" runat="server" href="#">btnhome</a>
-    <a id="tab_newDashboard" runat="server" href="#">tab_newDashboard</a>
-    <a id="tab_message" runat="server" href="#">tab_message</a>
+    <a id="btnhome" runat="server" href="javascript:pageLoad('Home.aspx','ts_home','Home','btnhome')">Home</a>
+    <a id="tab_newDashboard" runat="server" href="javascript:pageLoadfromTabs('Dashboard.aspx','ts_home','Dashboard','tab_newDashboard')">Dashboard</a>
+    <a id="tab_message" runat="server" href="javascript:pageLoadfromTabs('Message/MessageList.aspx','ts_home','Message','tab_message')">Message</a>
     <a id="tab_find" runat="server" href="#">tab_find</a>
     <a id="tab_help" runat="server" href="#">tab_help</a>
     <a id="tab_QBOnline" runat="server" href="#">tab_QBOnline</a>
@@ -31,7 +31,7 @@
     <a id="tab_reviewer" runat="server" href="#">tab_reviewer</a>
     <a id="tab_ptorequest" runat="server" href="#">tab_ptorequest</a>
     <a id="tab_ptoreview" runat="server" href="#">tab_ptoreview</a>
-    <a id="tab_calendarview" runat="server" href="#">tab_calendarview</a>
+    <a id="tab_calendarview" runat="server" href="javascript:pageLoadfromTabs('CalendarMainView.aspx','ts_time','Calendar','tab_calendarview')">Calendar</a>
     <a id="btnexpense" runat="server" href="#">btnexpense</a>
     <a id="tab_simpleel" runat="server" href="#">tab_simpleel</a>
     <a id="tab_expenselog" runat="server" href="#">tab_expenselog</a>
@@ -47,8 +47,8 @@
     <a id="tab_expense" runat="server" href="#">tab_expense</a>
     <a id="tab_term" runat="server" href="#">tab_term</a>
     <a id="tab_linkedDocuments" runat="server" href="#">tab_linkedDocuments</a>
-    <a id="tab_Workflow" runat="server" href="#">tab_Workflow</a>
-    <a id="tab_todo" runat="server" href="#">tab_todo</a>
+    <a id="tab_Workflow" runat="server" href="javascript:pageLoadfromTabs('Workflow/frmWorkflow.aspx','ts_list','Workflow','tab_Workflow')">Workflow</a>
+    <a id="tab_todo" runat="server" href="javascript:pageLoadfromTabs('ToDo/frmTasks.aspx','ts_list','To-Do Tasks','tab_todo')">To-Do Tasks</a>
     <a id="btnbilling" runat="server" href="#">btnbilling</a>
     <a id="tab_billingreview" runat="server" href="#">tab_billingreview</a>
     <a id="tab_invoicereview" runat="server" href="#">tab_invoicereview</a>

@@ -495,7 +495,7 @@ Partial Public Class wbFrmMain
                 strHBtn = "btnmanagement"
                 strHTabStrip = "tab_estimate"
             Case Else
-                strPage = "home.aspx"
+                strPage = "Home.aspx"
                 strTabStrip = "ts_home"
                 strHPage = "Home"
                 strHBtn = "btnhome"
