@@ -1,0 +1,152 @@
+' Project Center, to-dos, workflow, messages and the main menu through the running site (issue 15):
+' each test opens a page where the program links to it, behind the login, and posts it back as a
+' browser does. Rows of this file use IDs that start with PC15.
+<Collection("Site")>
+Public Class ProjectCenterSiteTests
+
+    Private ReadOnly LoginSite As LoginSite
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+    End Sub
+
+    ' A session behind the login, on a company database that holds this file's client and two
+    ' projects.
+    Private Function fc_LoggedIn() As System.Net.CookieContainer
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES ('PC15TCLI', 'Center Test Works', 'Lane', 'Ada', 'Active')")
+        For Each lsID As String In {"PC15TP1", "PC15TP2"}
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, LastUpdated) " &
+                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
+        Next
+        Return lcSession
+    End Function
+
+    ' The details view of a project (as the list's row links it) opens, and leaves the project in
+    ' the session for its tabs.
+    Private Function fc_DetailsOf(ByVal psProjectID As String) As System.Net.CookieContainer
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Dim lsPage As String = LoginSite.GetPage("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=" & psProjectID & "&pRowindex=0&RowIndexForSelection=1&CurrentPageNo=0", lcSession)
+        Assert.Contains("Name:Center " & psProjectID, lsPage)
+        Return lcSession
+    End Function
+
+    <Fact>
+    Public Sub TheListLinksEachProjectToItsDetailsAndStoresPercentComplete()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Const lsList As String = "ProjectCenter/frmProjectCenterListView.aspx"
+        Dim lsPage As String = LoginSite.GetPage(lsList, lcSession)
+        Assert.Contains("frmProjectCenterDetailsView.aspx?ProjectID=PC15TP2&amp;pRowindex=", lsPage)
+        Dim lsRow As String = Regex.Match(lsPage, ">PC15TP1<.*?name=""gridProject\$ctl(\d+)\$txtPercentComplete""", RegexOptions.Singleline).Groups(1).Value
+        LoginSite.PostBack(lsList, lsPage, "gridProject$ctl" & lsRow & "$lnkUpdateCP", lcSession, "gridProject$ctl" & lsRow & "$txtPercentComplete=45")
+        Assert.Equal(45.0, CDbl(LoginSite.Scalar("SELECT PercentComplete FROM Project WHERE ProjectID = 'PC15TP1'")))
+    End Sub
+
+    ' Find searches the fields it names with their table (Project.ProjectName): a shared helper
+    ' once dropped them all and the query ended in WHERE ().
+    <Fact>
+    Public Sub FindShowsTheMatchingProjectOnly()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Const lsList As String = "ProjectCenter/frmProjectCenterListView.aspx"
+        Dim lsPage As String = LoginSite.PostBack(lsList, LoginSite.GetPage(lsList, lcSession), "", lcSession, "txtFind=Center PC15TP2", "cmdFind.x=1", "cmdFind.y=1")
+        Assert.DoesNotContain("SQLite error", lsPage)
+        Assert.Contains(">PC15TP2<", lsPage)
+        Assert.DoesNotContain(">PC15TP1<", lsPage)
+    End Sub
+
+    <Fact>
+    Public Sub TheJournalSavesListsUpdatesAndDeletesANote()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP1")
+        Const lsJournal As String = "ProjectCenter/frmProjCenterJournal.aspx?projID=PC15TP1"
+        LoginSite.Execute("DELETE FROM ProjectJournal WHERE ProjectID = 'PC15TP1'")
+        Dim lsPage As String = LoginSite.PostBack(lsJournal, LoginSite.GetPage(lsJournal, lcSession), "lnkNew", lcSession)
+        lsPage = LoginSite.PostBack(lsJournal, lsPage, "lnkNewJournalSave", lcSession, "txtNewJournalNote=")
+        Assert.Contains("Note is required field", lsPage)
+        lsPage = LoginSite.PostBack(lsJournal, lsPage, "lnkNewJournalSave", lcSession, "txtNewJournalNote=Survey booked")
+        Assert.Equal("4", LoginSite.Scalar("SELECT jTYPE FROM ProjectJournal WHERE ProjectID = 'PC15TP1' AND Notes = 'Survey booked'"))
+        lsPage = LoginSite.PostBack(lsJournal, lsPage, "lnkNewJournalClose", lcSession)
+        Assert.Contains("Survey booked", lsPage)
+        lsPage = LoginSite.PostBack(lsJournal, lsPage, "grdProjectJournal$ctl02$ctl00", lcSession)
+        lsPage = LoginSite.PostBack(lsJournal, lsPage, "lnkSave", lcSession, "txtJournalNotes=Survey moved")
+        Assert.Equal("Survey moved", LoginSite.Scalar("SELECT Notes FROM ProjectJournal WHERE ProjectID = 'PC15TP1'"))
+        lsPage = LoginSite.PostBack(lsJournal, lsPage, "grdProjectJournal$ctl02$ctl00", lcSession)
+        LoginSite.PostBack(lsJournal, lsPage, "lnkDelete", lcSession)
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID = 'PC15TP1'"))
+    End Sub
+
+    ' The journal's type list is read by row index: the schema's ten system types must be there.
+    <Fact>
+    Public Sub TheJournalCategoriesAddAUserTypeAfterTheSystemTypesAndRefuseADuplicate()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Const lsCategories As String = "ProjectCenter/frmProjCenterProjectJournalCategory.aspx"
+        LoginSite.Execute("DELETE FROM ProjectJournaltype WHERE Description = 'PC15 Site visit'")
+        Dim lsPage As String = LoginSite.PostBack(lsCategories, LoginSite.GetPage(lsCategories, lcSession), "lnkNew", lcSession)
+        Dim lsFooter As String = Regex.Match(lsPage, "name=""(gridJournalCategory\$ctl\d+)\$txtNewDescription""").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsCategories, lsPage, lsFooter & "$lnkInsert", lcSession, lsFooter & "$txtNewDescription=PC15 Site visit")
+        Assert.True(CInt(LoginSite.Scalar("SELECT JType FROM ProjectJournaltype WHERE Description = 'PC15 Site visit'")) > 10)
+        lsPage = LoginSite.PostBack(lsCategories, lsPage, "lnkNew", lcSession)
+        lsFooter = Regex.Match(lsPage, "name=""(gridJournalCategory\$ctl\d+)\$txtNewDescription""").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsCategories, lsPage, lsFooter & "$lnkInsert", lcSession, lsFooter & "$txtNewDescription=PC15 Site visit")
+        Assert.Contains("PC15 Site visit already exists.", lsPage)
+    End Sub
+
+    <Fact>
+    Public Sub TheProjectCenterTabsOpenForTheProject()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP2")
+        For Each lsTab As String In {"frmProjCenterTimeExpense.aspx?projID=PC15TP2", "frmProjCenterHistory.aspx", "frmprojcenterdocs_files.aspx?projID=PC15TP2",
+                                     "frmProjCenterAllocateHrsUnits.aspx?projID=PC15TP2", "frmProjCenterProjectControl.aspx?projID=PC15TP2",
+                                     "frmprojectcenterTasks.aspx?pParticularLinkedRecordID=PC15TP2&EntryType=3"}
+            Dim lsPage As String = LoginSite.GetPage("ProjectCenter/" & lsTab, lcSession)
+            Assert.DoesNotContain("Exception", lsPage)
+            Assert.Contains("<form", lsPage)
+        Next
+    End Sub
+
+    ' A message opened from the inbox is marked read (the view's reader stays open while it updates
+    ' the row); deleting it there hides it from the inbox.
+    <Fact>
+    Public Sub AMessageOpenedFromTheInboxIsReadAndItsDeleteHidesIt()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        LoginSite.Execute("INSERT OR REPLACE INTO MessageTable (MessageID, MessageDate, MessageFrom, MessageTo, Message, MessageReaded, HasLinkedFiles, DeleteStatus) " &
+                          "VALUES ('{15AA0000-0000-4000-8000-0000000000F1}', '2026-12-01 10:00:00', 'PC15EMP', 'SUPERVISOR', 'PC15 hello', 0, 0, 0)")
+        Dim lsList As String = LoginSite.GetPage("Message/MessageList.aspx", lcSession)
+        Dim lsLink As String = WebUtility.HtmlDecode(Regex.Match(lsList, "href=""(MessageView\.aspx\?MessageID=\{15AA0000-0000-4000-8000-0000000000F1\}[^""]*)""").Groups(1).Value)
+        Assert.NotEqual("", lsLink)
+        Dim lsView As String = LoginSite.GetPage("Message/" & lsLink, lcSession)
+        Assert.Contains("PC15 hello", lsView)
+        Assert.Equal("-1", LoginSite.Scalar("SELECT MessageReaded FROM MessageTable WHERE Message = 'PC15 hello'"))
+        LoginSite.PostBack("Message/" & lsLink, lsView, "lnkDelete", lcSession)
+        Assert.Equal("2", LoginSite.Scalar("SELECT DeleteStatus FROM MessageTable WHERE Message = 'PC15 hello'"))
+        Assert.DoesNotContain("PC15 hello", LoginSite.GetPage("Message/MessageList.aspx", lcSession))
+    End Sub
+
+    <Fact>
+    Public Sub AToDoTaskNeedsASubjectAndIsSavedForTheProjectItIsOf()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Const lsTasks As String = "ToDo/frmTasks.aspx"
+        LoginSite.Execute("DELETE FROM ToDoTable WHERE LinkedRecordID = 'PC15TP2'")
+        Dim lsPage As String = LoginSite.PostBack(lsTasks, LoginSite.GetPage(lsTasks, lcSession), "ddViewBy", lcSession, "ddViewBy=3")
+        lsPage = LoginSite.PostBack(lsTasks, lsPage, "lnkNew", lcSession)
+        Assert.Contains("Description is a required field", LoginSite.PostBack(lsTasks, lsPage, "lnkUpdate", lcSession, "txtSubject=", "txtAssignedTo=SUPERVISOR"))
+        LoginSite.PostBack(lsTasks, lsPage, "lnkUpdate", lcSession, "txtSubject=PC15 review drawings", "txtAssignedTo=SUPERVISOR", "txtTaskOf=PC15TP2")
+        Assert.Equal("3", LoginSite.Scalar("SELECT EntryType FROM ToDoTable WHERE LinkedRecordID = 'PC15TP2' AND Subject = 'PC15 review drawings'"))
+        ' The project's task shows in the Project Center's to-do list, its priority as a name.
+        Assert.Matches("PC15 review drawings.*?PC15TP2.*?Medium", LoginSite.GetPage("ProjectCenter/frmProjectCenterListView.aspx", lcSession))
+    End Sub
+
+    ' Each menu entry of the main frame whose page this issue owns opens (the calendar, hidden from
+    ' the supervisor, answers the supervisor with its own message).
+    <Fact>
+    Public Sub TheMainMenusOwnEntriesOpen()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Dim lsMain As String = WebUtility.HtmlDecode(LoginSite.GetPage("wbFrmMain.aspx", lcSession))
+        For Each lsEntry As String In {"Home.aspx", "Message/MessageList.aspx", "ToDo/frmTasks.aspx", "Workflow/frmWorkflow.aspx", "Dashboard.aspx",
+                                       "ProjectCenter/frmProjectCenterListView.aspx"}
+            Assert.Contains("('" & lsEntry & "'", lsMain)
+            Dim lsPage As String = LoginSite.GetPage(lsEntry, lcSession)
+            Assert.DoesNotContain("Exception", lsPage)
+            Assert.Contains("<form", lsPage)
+        Next
+    End Sub
+
+End Class
