@@ -155,8 +155,10 @@ Public Class LoginSite
         Dim lrRequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(psUrl)
         lrRequest.CookieContainer = pcCookies
         lrRequest.Timeout = 180000
+        lrRequest.UserAgent = "Mozilla/5.0"
         If psForm IsNot Nothing Then
             lrRequest.Method = "POST"
+            lrRequest.Referer = psUrl
             lrRequest.ContentType = "application/x-www-form-urlencoded"
             Dim lbBody As Byte() = System.Text.Encoding.UTF8.GetBytes(psForm)
             Using lsBody As System.IO.Stream = lrRequest.GetRequestStream()
