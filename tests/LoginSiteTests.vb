@@ -106,7 +106,7 @@ Public Class LoginSite
         Return If(lmValue.Success, WebUtility.HtmlDecode(lmValue.Groups(1).Value), Nothing)
     End Function
 
-    ' A value of the running site's company database.
+    ' A value of the running site's company database (in WAL mode, as the OleDb stand-in keeps it).
     Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
         Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
