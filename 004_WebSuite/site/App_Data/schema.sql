@@ -511,7 +511,7 @@ CREATE TABLE DepositDetails (
 CREATE TABLE Employee (
   EmployeeID TEXT PRIMARY KEY,
   APAccountID TEXT,
-  AutoApproveExpense BOOLEAN DEFAULT 0,
+  AutoApproveExpense INTEGER DEFAULT 0,
   AutoApproveTime BOOLEAN DEFAULT 0,
   AutoOTCheck BOOLEAN DEFAULT 0,
   BQUser INTEGER,
@@ -958,7 +958,7 @@ CREATE TABLE Project (
   ACRateSwitch REAL,
   AlwaysInBR BOOLEAN DEFAULT 0,
   ARAccountID TEXT,
-  AutoApproveEL BOOLEAN DEFAULT 0,
+  AutoApproveEL INTEGER DEFAULT 0,
   AutoApproveTE BOOLEAN DEFAULT 0,
   BillSchedID TEXT,
   BudgetID TEXT,
