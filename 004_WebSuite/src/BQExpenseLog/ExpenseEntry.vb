@@ -356,9 +356,11 @@ Namespace BQExpenseLog
         ''' <summary>
         ''' The column values in the order of the INSERT and UPDATE above; the charge amount is
         ''' worked out here as the billing review does: cost x units, less the purchase tax it
-        ''' includes, plus markup, plus the three taxes.
+        ''' includes, plus markup, plus the three taxes. A posted entry is approved (status 2), as
+        ''' the time entry twin stores it.
         ''' </summary>
         Private Function ff_RowValues(ByVal pNew As Boolean) As List(Of Object)
+            If ELPosted Then ApprovalStatus = 2
             Dim lo_Command As New OleDbCommand("SELECT IsSub FROM Employee WHERE EmployeeID = ?", _Connection)
             lo_Command.Parameters.AddWithValue("?", _EmployeeID)
             If _Connection.State = ConnectionState.Closed Then _Connection.Open()
