@@ -306,7 +306,7 @@ Partial Public Class EL1
 
 #End Region
 
-    Protected Sub lnkAttachFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub lnkAttachFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkAttachFiles.Click
         fp_AttachFiles()
     End Sub
 

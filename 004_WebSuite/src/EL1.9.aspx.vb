@@ -258,7 +258,7 @@ Partial Public Class EL1
     End Sub
 
 
-    Private Sub lnkSubmit_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub lnkSubmit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkSubmit.Click
         fp_SubmitAll()
     End Sub
 

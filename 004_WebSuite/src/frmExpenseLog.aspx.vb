@@ -19,7 +19,7 @@ Partial Public Class EL1
     ''' and flags. The order below matters: later steps override the visibility and enabled state
     ''' set by earlier ones.
     ''' </summary>
-    Protected Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.PreRender
         If cmbViewBy.SelectedIndex = 1 AndAlso txtEmpProj.Text <> "" Then
             Session("UseProjectCtrl") = gf_IsProjectControlON(txtEmpProj.Text.Trim, CType(Session("cnGlobal"), OleDbConnection))
         End If

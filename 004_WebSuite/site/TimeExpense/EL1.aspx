@@ -6,7 +6,7 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:DropDownList ID="cmbPeriod" runat="server" />
+    <asp:DropDownList ID="cmbPeriod" runat="server"><asp:ListItem>Day</asp:ListItem><asp:ListItem>Week</asp:ListItem><asp:ListItem>Bi-Weekly</asp:ListItem><asp:ListItem>Month</asp:ListItem><asp:ListItem>Bi-Monthly</asp:ListItem><asp:ListItem>Semi-Monthly</asp:ListItem><asp:ListItem>Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>This Fiscal Quarter</asp:ListItem><asp:ListItem>Last Fiscal Year</asp:ListItem><asp:ListItem>Last Fiscal Quarter</asp:ListItem><asp:ListItem>All</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtDateFromEL" runat="server" />
     <asp:TextBox ID="txtDateToEL" runat="server" />
     <asp:Label ID="lblEmpProj" runat="server" />
@@ -59,39 +59,34 @@
     <asp:Label ID="LblExpnsOthr5" runat="server" />
     <asp:Label ID="LblExpnsOthr6" runat="server" />
     <asp:HiddenField ID="hdn_gi_ELShowCostAmount" runat="server" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkMatchByName" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" />
+    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Project</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtEmpProj" runat="server" />
-    <asp:DataGrid ID="gridEL" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridEL" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:BoundColumn />
-        <asp:TemplateColumn>
-          <ItemTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:CheckBox ID="chkSelected" runat="server" /><asp:LinkButton ID="imgAttachments" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:LinkButton ID="btnDel" runat="server" /></ItemTemplate>
-          <EditItemTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:CheckBox ID="chkSelected" runat="server" /><asp:LinkButton ID="imgAttachments" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:LinkButton ID="btnDel" runat="server" /></EditItemTemplate>
-          <FooterTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:CheckBox ID="chkSelected" runat="server" /><asp:LinkButton ID="imgAttachments" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:LinkButton ID="btnDel" runat="server" /></FooterTemplate>
-        </asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="btnDel" runat="server" CommandName="Select" Text="Edit" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate> <asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ELID" HeaderText="ELID" SortExpression="ELID" />
+        <asp:BoundColumn DataField="ELDate" HeaderText="Date" SortExpression="ELDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="ExpID" HeaderText="Expense" SortExpression="ExpID" />
+        <asp:BoundColumn DataField="ELDescription" HeaderText="Description" SortExpression="ELDescription" />
+        <asp:BoundColumn DataField="ELUnits" HeaderText="Units" SortExpression="ELUnits" />
+        <asp:BoundColumn DataField="ELCostForeign" HeaderText="Cost" SortExpression="ELCostForeign" />
+        <asp:BoundColumn DataField="ELChgAmt" HeaderText="Amount" SortExpression="ELChgAmt" />
+        <asp:BoundColumn DataField="ELBillable" HeaderText="Bill" SortExpression="ELBillable" />
+        <asp:BoundColumn DataField="ELPosted" HeaderText="Posted" SortExpression="ELPosted" />
+        <asp:BoundColumn DataField="ELBilled" HeaderText="Status" SortExpression="ELBilled" />
+        <asp:BoundColumn DataField="ELMemoFlag" HeaderText="Memo" SortExpression="ELMemoFlag" />
+        <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgVendorBill" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" Value='<%# Eval("TransactionID") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="CreatedOn" HeaderText="Created" SortExpression="CreatedOn" />
+        <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" SortExpression="TransactionInvNum" />
+        <asp:BoundColumn DataField="ForeignAmount" HeaderText="Foreign Amount" SortExpression="ForeignAmount" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="CostAmt" HeaderText="Cost Amount" SortExpression="CostAmt" />
+        <asp:TemplateColumn Visible="False"><ItemTemplate><asp:LinkButton ID="imgAttachments" runat="server" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:TextBox ID="txtEmpProj2" runat="server" />
@@ -106,7 +101,7 @@
     <asp:Label ID="lblELTax3" runat="server" />
     <asp:TextBox ID="txtELTax3" runat="server" />
     <asp:CheckBox ID="chkApproved" runat="server" />
-    <asp:HiddenField ID="hdnFromHome" runat="server" />
+    <asp:HiddenField ID="hdnFromHome" runat="server" Value="Clear" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
     <asp:LinkButton ID="lnkFind" runat="server" Text="Find" />
@@ -123,7 +118,7 @@
     <asp:CheckBox ID="chkShowTotals" runat="server" />
     <asp:CheckBox ID="chkShowControlUnits" runat="server" />
     <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkClear" runat="server" Text="Clear" />
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" />
