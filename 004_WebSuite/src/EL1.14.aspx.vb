@@ -41,10 +41,14 @@ Partial Public Class EL1
             gp_FillTimeExpenseMoreFiltersOptions(ddApplyFilters, "EL")
             fp_FillCurrencyDD()
             fp_GetLastUserInfo()
-            ' An invoice's expense details list the invoice's project.
-            If Request.QueryString("ShowExpenseEntryDetails") IsNot Nothing AndAlso Request.QueryString("ShowExpenseEntryDetails") <> "" Then
-                cmbViewBy.SelectedIndex = 1
-                Session("CalledFromInvoiceDetails") = True
+            ' An invoice's expense details (InvoiceDetails' link) list the invoice's project.
+            Session("CalledFromInvoiceDetails") = Request.QueryString("ShowExpenseEntryDetails") IsNot Nothing AndAlso Request.QueryString("ShowExpenseEntryDetails") <> ""
+            If Session("CalledFromInvoiceDetails") = True Then cmbViewBy.SelectedIndex = 1
+            ' The view the printed expense logs title and list by, as the view-by change sets it.
+            If cmbViewBy.SelectedIndex = 1 Then
+                Session("ViewBy") = Session("gs_Project_CusLabels_0")
+            Else
+                Session("ViewBy") = Session("gs_Employee_CusLabels_0")
             End If
             fp_PopulateClassification()
             fp_ControlAttributes()

@@ -189,7 +189,7 @@ Partial Public Class EL1
 
         Session("EL_LastSortField") = sSortExp
         gridEL.SelectedIndex = -1
-        gf_WriteSettings(Session("cnGlobal"), "ELGRID_SORTFLD", sSort, True, Session("gs_UserID").ToUpper)
+        gf_WriteSettings(Session("cnGlobal"), "EL_GRID_SORTFLD", sSort, True, "EL" & Session("gs_UserID").ToUpper)
     End Sub
 
     Private Sub gridEL_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridEL.PageIndexChanged
