@@ -21,14 +21,14 @@
     <asp:LinkButton ID="LnkBtnMarkBilled" runat="server" Text="LnkBtnMarkBilled" />
     <asp:LinkButton ID="LnkBtnMarkUnBilled" runat="server" Text="LnkBtnMarkUnBilled" />
     <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:HiddenField ID="hdnTEOtherCustomLabels" runat="server" />
     <asp:HiddenField ID="hdnELOtherCustomLabels" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:Panel ID="pnlSelectionPanel" runat="server" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" />
+    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblFrom" runat="server" />
     <asp:TextBox ID="txtFrom" runat="server" />
     <asp:Image ID="imgListFrom" runat="server" />
@@ -39,7 +39,7 @@
     <asp:DropDownList ID="cmbTo" runat="server" />
     <asp:LinkButton ID="lnkShowFilters" runat="server" Text="ShowFilters" />
     <asp:Label ID="lblPeriod" runat="server" />
-    <asp:DropDownList ID="cmbPeriod" runat="server" />
+    <asp:DropDownList ID="cmbPeriod" runat="server" AutoPostBack="True" />
     <asp:Label ID="Label3" runat="server" />
     <asp:TextBox ID="txtDateFrom" runat="server" />
     <asp:Label ID="lblToday" runat="server" />
@@ -62,48 +62,48 @@
     <asp:HiddenField ID="HiddenFieldProjectID" runat="server" />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
-    <asp:DataGrid ID="grdReviewer" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="grdReviewer" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="EmployeeID" />
-        <asp:BoundColumn DataField="ProjectID" />
-        <asp:BoundColumn DataField="ProjectName" />
-        <asp:BoundColumn DataField="ItemID" />
-        <asp:BoundColumn DataField="InvNum" />
-        <asp:BoundColumn DataField="ApprovalStatus" />
-        <asp:BoundColumn DataField="ID" />
-        <asp:BoundColumn DataField="dDate" />
-        <asp:BoundColumn DataField="BillStatus" />
-        <asp:BoundColumn DataField="Description" />
-        <asp:BoundColumn DataField="ApprovedBy" />
-        <asp:BoundColumn DataField="Other1" />
-        <asp:BoundColumn DataField="Other2" />
-        <asp:BoundColumn DataField="Other3" />
-        <asp:BoundColumn DataField="Classification" />
-        <asp:BoundColumn DataField="aHours" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate> <asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="dDate" HeaderText="Date" SortExpression="dDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee ID" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="ProjectName" HeaderText="Project Name" SortExpression="ProjectName" />
+        <asp:BoundColumn DataField="ItemID" HeaderText="Item" SortExpression="ItemID" />
+        <asp:BoundColumn DataField="Description" HeaderText="Description" SortExpression="Description" />
+        <asp:TemplateColumn HeaderText="Hrs/Units" SortExpression="Units"><ItemTemplate><asp:Label ID="lblHrs" runat="server" Text='<%# Eval("Units") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="lblTotHrs" runat="server" /><asp:Label ID="LblTotUnits" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Bill Rate" SortExpression="BRate"><ItemTemplate><asp:Label ID="LblBillRate" runat="server" Text='<%# Eval("BRate") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblTotBillRate" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Cost Rate" SortExpression="CRate"><ItemTemplate><asp:Label ID="LblCostRate" runat="server" Text='<%# Eval("CRate") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblTotCostRate" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="InvNum" HeaderText="Invoice" SortExpression="InvNum" />
+        <asp:TemplateColumn HeaderText="Amount" SortExpression="ChgAmount"><ItemTemplate><asp:Label ID="LblChrgAmount" runat="server" Text='<%# Eval("ChgAmount") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblTotChrgAmount" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Cost Amount" SortExpression="CAmount"><ItemTemplate><asp:Label ID="lblCostAmount" runat="server" Text='<%# Eval("CAmount") %>' /></ItemTemplate><FooterTemplate><asp:Label ID="LblTotCostAmount" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Type" SortExpression="TYPE"><ItemTemplate><asp:Image ID="imgType" runat="server" /><asp:Label ID="LBLType" runat="server" Text='<%# Eval("TYPE") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ApprovalStatus" HeaderText="Approval" SortExpression="ApprovalStatus" />
+        <asp:BoundColumn DataField="BillStatus" HeaderText="Billed" SortExpression="BillStatus" />
+        <asp:BoundColumn DataField="ID" HeaderText="ID" SortExpression="ID" />
+        <asp:BoundColumn DataField="ApprovedBy" HeaderText="Approved By" SortExpression="ApprovedBy" />
+        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="lnkSortApproved" runat="server" CommandName="Sort" CommandArgument="SortApproved" Text="Approved" /><asp:CheckBox ID="chkSelectHeaderApprove" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkApproved" runat="server" /><asp:HiddenField ID="HdnApprovalSatusValue" runat="server" Value='<%# Eval("ApprovalStatus") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ShowMemoOnInvoice" HeaderText="Memo On Invoice" SortExpression="ShowMemoOnInvoice" />
+        <asp:TemplateColumn HeaderText="Memo"><ItemTemplate><asp:LinkButton ID="LnkMemo" runat="server" Text="Memo" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Vendor Bill"><ItemTemplate><asp:Image ID="imgVendorBill" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="TEELAmount" HeaderText="Amount Before Markup" SortExpression="TEELAmount" />
+        <asp:TemplateColumn HeaderText="Attachments"><ItemTemplate><asp:Image ID="imgBtnAddLinkFile" runat="server" /><asp:TextBox ID="TeEl_ID" runat="server" style="display:none;" Text='<%# Eval("ID") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Submitted"><ItemTemplate><asp:Image ID="imgSubmit" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Other1" HeaderText="Other 1" SortExpression="Other1" />
+        <asp:BoundColumn DataField="Other2" HeaderText="Other 2" SortExpression="Other2" />
+        <asp:BoundColumn DataField="Other3" HeaderText="Other 3" SortExpression="Other3" />
+        <asp:TemplateColumn HeaderText="MU/WUD" SortExpression="MU"><ItemTemplate><asp:Label ID="Lblwud" runat="server" Text='<%# Eval("MU") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Xtra" HeaderText="Xtra" SortExpression="Xtra" />
+        <asp:TemplateColumn HeaderText="Billed"><ItemTemplate><asp:CheckBox ID="chkBilled" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="CT" HeaderText="CT" SortExpression="CT" />
+        <asp:BoundColumn DataField="OT" HeaderText="OT" SortExpression="OT" />
+        <asp:BoundColumn DataField="Flag1" HeaderText="Flag 1" SortExpression="Flag1" />
+        <asp:BoundColumn DataField="Flag2" HeaderText="Flag 2" SortExpression="Flag2" />
+        <asp:BoundColumn DataField="CreatedOn" HeaderText="Created On" SortExpression="CreatedOn" />
+        <asp:BoundColumn DataField="Classification" HeaderText="Classification" SortExpression="Classification" />
+        <asp:BoundColumn DataField="aHours" HeaderText="A-Hrs" SortExpression="aHours" />
+        <asp:BoundColumn DataField="Flag3" HeaderText="Flag 3" SortExpression="Flag3" />
+        <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgDetails" runat="server" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlMemo" runat="server" />
