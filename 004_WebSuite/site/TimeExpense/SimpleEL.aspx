@@ -6,8 +6,8 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:RadioButton ID="optUnits" runat="server" />
-    <asp:RadioButton ID="optAmount" runat="server" />
+    <asp:RadioButton ID="optUnits" runat="server" GroupName="grpUnitsAmount" Checked="True" />
+    <asp:RadioButton ID="optAmount" runat="server" GroupName="grpUnitsAmount" />
     <asp:GridView ID="gridELSimple" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
         <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtProjectID" runat="server" Text='<%# Eval("ProjectID") %>' /></ItemTemplate></asp:TemplateField>
@@ -80,7 +80,7 @@
     <asp:CheckBox ID="chkCostIncludesPurchaseTax" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="txtHiddenIsDirty" runat="server" />
-    <asp:HiddenField ID="txtShowAmount" runat="server" />
+    <asp:HiddenField ID="txtShowAmount" runat="server" Value="0" />
     <asp:HiddenField ID="txtBufferState" runat="server" />
     <asp:HiddenField ID="HiddenF1" runat="server" />
     <asp:Panel ID="pnlSummary" runat="server" />
@@ -102,7 +102,7 @@
     <asp:Label ID="lblTotalNonBillableAmt" runat="server" />
     <asp:HiddenField ID="CallFromFrmList" runat="server" />
     <asp:HiddenField ID="hdnSELOPtionalPanelSecurity" runat="server" />
-    <asp:HiddenField ID="hdnCostIncludesPurchaseTax" runat="server" />
+    <asp:HiddenField ID="hdnCostIncludesPurchaseTax" runat="server" Value="False" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:TextBox ID="txtSimpleELDate" runat="server" />
   </form>
