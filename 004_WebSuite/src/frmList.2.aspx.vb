@@ -76,7 +76,7 @@ Partial Public Class frmList
         tmpView.Sort = SortExp
 
         'data source it to the datagrid
-        gridlist.DataSource = tmpView.Table
+        gridlist.DataSource = tmpView
         gridlist.DataBind()
         gridlist.SelectedIndex = -1
         gridlist.PagerStyle.Visible = (gridlist.PageCount >= 2)
