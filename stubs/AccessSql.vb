@@ -1,8 +1,8 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM, UPDATE ... INNER JOIN,
-' UPDATE T SET T.x = ...,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER JOIN,
+' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...),
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
@@ -20,6 +20,8 @@ Friend Module AccessSql
     ' A GUID that a column without a GUID type hands back as its '{...}' text keeps its braces when
     ' the code puts it in a {guid {...}} literal (Access hands back a Guid, written without them).
     Private ReadOnly GuidLiteral As New Regex("^\{(?:guid\s*\{\{?([0-9a-fA-F-]{36})\}?\}\s*|([0-9a-fA-F-]{36}))\}", RegexOptions.IgnoreCase)
+    Private ReadOnly DeleteNoFrom As New Regex("^(\w+|\[[^\]]+\])\s*(WHERE\b|;|$)", RegexOptions.IgnoreCase)
+    Private ReadOnly DeleteList As New Regex("^[\w\[\]\.\*]+(?:\s*,\s*[\w\[\]\.\*]+)*\s*(?=FROM\b)", RegexOptions.IgnoreCase)
     Private ReadOnly Functions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
         "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
@@ -103,8 +105,13 @@ Friend Module AccessSql
                         i = e : Continue While
                     End If
                 End If
-                If up = "DELETE" AndAlso k < n AndAlso sql(k) = "*"c Then
-                    sb.Append(word) : i = k + 1 : lastWord = up : Continue While
+                If up = "DELETE" Then
+                    ' DELETE * FROM, DELETE t.* FROM, DELETE t.Field FROM: what Access names before FROM goes.
+                    Dim m = DeleteList.Match(sql.Substring(k))
+                    If m.Success Then sb.Append(word).Append(" ") : i = k + m.Length : lastWord = up : Continue While
+                End If
+                If up = "DELETE" AndAlso DeleteNoFrom.IsMatch(sql.Substring(k)) Then
+                    sb.Append(word).Append(" FROM") : i = j : lastWord = "FROM" : Continue While
                 End If
                 If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso Functions.Contains(up) Then
                     ' Name(args) becomes acc('NAME', args); Name() becomes acc('NAME').
@@ -157,7 +164,7 @@ Friend Module AccessSql
 
     Private Function UnionMembers(ByVal sql As String) As String
         If sql.IndexOf("UNION", StringComparison.OrdinalIgnoreCase) < 0 Then Return sql
-        Return UnionMember.Replace(sql, "$1SELECT * FROM (")
+        Return UnionMember.Replace(sql, "$1 SELECT * FROM (")
     End Function
 
     Private Const Name As String = "(\w+|""[^""]+"")"
@@ -178,16 +185,17 @@ Friend Module AccessSql
         Return "UPDATE " & target & " SET " & sets & " FROM " & other & " WHERE " & where
     End Function
 
-    Private ReadOnly UpdatePlain As New Regex("^(\s*UPDATE\s+" & Name & "\s+SET\s+)(.*?)(\s+WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly UpdatePlain As New Regex("^(\s*UPDATE\s+" & Name & "(?:\s+AS\s+(\w+))?\s+SET\s+)(.*?)(\s+WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
     ''' <summary>
-    ''' Access's UPDATE T SET T.x = ... names the columns it sets with their table; SQLite takes
-    ''' them bare.
+    ''' Access's UPDATE T SET T.x = ... (or UPDATE T AS A SET A.x = ...) names the columns it sets
+    ''' with their table; SQLite takes them bare.
     ''' </summary>
     Private Function UpdateSets(ByVal sql As String) As String
         Dim m = UpdatePlain.Match(sql)
         If Not m.Success Then Return sql
-        Return m.Groups(1).Value & Regex.Replace(m.Groups(3).Value, "(^|,)\s*" & Regex.Escape(m.Groups(2).Value) & "\.", "$1 ", RegexOptions.IgnoreCase) & m.Groups(4).Value
+        Dim names = Regex.Escape(m.Groups(2).Value) & If(m.Groups(3).Success, "|" & Regex.Escape(m.Groups(3).Value), "")
+        Return m.Groups(1).Value & Regex.Replace(m.Groups(4).Value, "(^|,)\s*(?:" & names & ")\.", "$1 ", RegexOptions.IgnoreCase) & m.Groups(5).Value
     End Function
 
     Private Const Amp As String = ChrW(1)

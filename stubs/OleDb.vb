@@ -135,7 +135,10 @@ Public Class OleDbConnection
                 SyncLock _idle
                     If _idle.ContainsKey(_path) AndAlso _idle(_path).Count > 0 Then Inner = _idle(_path).Pop() : Return
                 End SyncLock
-                Inner = New SqliteConnection("Data Source=" & _path & ";FailIfMissing=True;Default Timeout=30")
+                ' Journal Mode=Wal: Access lets one connection write while another still reads (a
+                ' reader left open, then an UPDATE through the session's connection); SQLite does
+                ' so in WAL mode.
+                Inner = New SqliteConnection("Data Source=" & _path & ";FailIfMissing=True;Default Timeout=30;Journal Mode=Wal")
             Else
                 b.Remove("Provider")
                 Inner = New SqlClient.SqlConnection(b.ConnectionString)

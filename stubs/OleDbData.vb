@@ -1,6 +1,7 @@
 ' Stand-in for System.Data.OleDb's data reader, data adapter and command builder (see OleDb.vb).
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
-' (kept as '{...}' text) come back as Guid, as they do from Access.
+' (kept as '{...}' text) come back as Guid, as they do from Access, and a date column that holds a
+' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -24,7 +25,19 @@ Public Class OleDbDataReader
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-        Dim v As Object = _inner.GetValue(ordinal)
+        Dim v As Object
+        Try
+            v = _inner.GetValue(ordinal)
+        Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
+            ' A date column holding text the provider can't read, such as '12/14/2026' that an
+            ' UPDATE wrote between quotes (MakeUSDATE), or a number (gf_GetDecimalDate's
+            ' ToOADate), is read as Access reads it.
+            Try
+                v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
+            Catch exNumber As InvalidCastException
+                v = Date.FromOADate(_inner.GetDouble(ordinal))
+            End Try
+        End Try
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))

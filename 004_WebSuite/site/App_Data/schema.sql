@@ -59,7 +59,7 @@ CREATE TABLE Activity (
   ActivityCode TEXT,
   ActivityDescription TEXT,
   ActivitySub TEXT,
-  ClassID TEXT,
+  ClassID GUID,
   DefaultGroupID TEXT,
   ExpenseAccountID TEXT,
   IncomeAccountID TEXT,
@@ -98,12 +98,13 @@ CREATE TABLE ActivityGroupDetail (
   LastUpdated DATETIME
 );
 CREATE TABLE APCreditUsed (
+  Amount REAL,
   BillCreditTransactionID TEXT
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
-  ClassID TEXT,
+  APTransactionID GUID,
+  ClassID GUID,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
   CreditAmount REAL,
@@ -120,10 +121,10 @@ CREATE TABLE APTransactionDetails (
   TransactionDate DATETIME,
   TransactionMemo TEXT,
   TransactionType INTEGER,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE APTransactionTable (
-  APTransactionID TEXT PRIMARY KEY,
+  APTransactionID GUID PRIMARY KEY,
   CheckID TEXT,
   CreatedOn DATETIME,
   LastUpdated DATETIME,
@@ -140,7 +141,7 @@ CREATE TABLE APTransactionTable (
 CREATE TABLE ARTransactionDetails (
   TransactionDetailID TEXT PRIMARY KEY,
   CashRatio REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CreditAccountID TEXT,
   CreditAmount REAL,
   Debitaccountid TEXT,
@@ -182,7 +183,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -306,7 +307,7 @@ CREATE TABLE CheckDetails (
   PrintStatus BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClassList (
-  ClassID TEXT PRIMARY KEY,
+  ClassID GUID PRIMARY KEY,
   ClassName TEXT,
   InActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME
@@ -339,7 +340,7 @@ CREATE TABLE Client (
   ClientStreet2 TEXT,
   ClientURL TEXT,
   ClientZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Email_Invoice BOOLEAN DEFAULT 0,
   EmployeeID TEXT,
@@ -359,7 +360,7 @@ CREATE TABLE Client (
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
@@ -416,13 +417,13 @@ CREATE TABLE Company (
   CoFax TEXT,
   CoFYBeginDate DATETIME,
   CoFYEndDate DATETIME,
-  CompanyLogo TEXT,
+  CompanyLogo BLOB,
   CoPhone TEXT,
   CoState TEXT,
   CoTaxID TEXT,
   CoURL TEXT,
   CoZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   LastUpdated DATETIME,
   MainExpenseTax REAL,
   MainServiceTax REAL,
@@ -440,14 +441,14 @@ CREATE TABLE CountryTable (
 CREATE TABLE CurrencyBank (
   Country TEXT,
   CountryCode TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencySymbol TEXT,
   CurrentMultiplier REAL,
   DecimalChar TEXT,
   SeparatorChar TEXT
 );
 CREATE TABLE CurrencyMultiplier (
-  CurrencyID TEXT PRIMARY KEY,
+  CurrencyID GUID PRIMARY KEY,
   Country TEXT,
   CountryCode TEXT,
   CurrencySymbol TEXT,
@@ -459,21 +460,21 @@ CREATE TABLE CurrencyMultiplier (
   MessageOnInvoice TEXT,
   Number INTEGER,
   SeparatorChar TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE CustomddList (
-  ListID TEXT PRIMARY KEY,
+  ListID GUID PRIMARY KEY,
   LastUpdated DATETIME,
   ListName TEXT
 );
 CREATE TABLE CustomddListDetail (
-  ListDetailID TEXT PRIMARY KEY,
+  ListDetailID GUID PRIMARY KEY,
   description TEXT,
   LastUpdated DATETIME,
-  ListID TEXT
+  ListID GUID
 );
 CREATE TABLE CustomLabel (
-  CustomLabelID TEXT PRIMARY KEY,
+  CustomLabelID GUID PRIMARY KEY,
   cFieldCaption TEXT,
   cFieldMask TEXT,
   cFieldName TEXT,
@@ -481,7 +482,7 @@ CREATE TABLE CustomLabel (
   cTableName TEXT,
   FieldSize TEXT,
   LastUpdated DATETIME,
-  ListID TEXT,
+  ListID GUID,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
@@ -491,7 +492,7 @@ CREATE TABLE CustomLabel (
   UIType TEXT
 );
 CREATE TABLE Deposit (
-  APTransactionID TEXT,
+  APTransactionID GUID,
   CreatedOn DATETIME,
   DepositToAccountID TEXT,
   DepositTotal REAL,
@@ -517,7 +518,7 @@ CREATE TABLE Employee (
   BQUser INTEGER,
   CompTimeFreq TEXT,
   CompTimeHours REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   EmpAutoDeposit INTEGER,
   EmpBankAcct TEXT,
@@ -588,11 +589,11 @@ CREATE TABLE Employee (
   EPDeferred TEXT,
   EPFedAllow TEXT,
   EPFedExtra TEXT,
-  EPFedStatus INTEGER,
+  EPFedStatus TEXT,
   EPFedTax REAL,
   EPFuta TEXT,
   EPLocalAllow TEXT,
-  EPLocalStatus INTEGER,
+  EPLocalStatus TEXT,
   EPLocalW2ID TEXT,
   EPMCare TEXT,
   EPPayItemsStateDI TEXT,
@@ -606,7 +607,7 @@ CREATE TABLE Employee (
   EPStateDI TEXT,
   EPStateExtra TEXT,
   EPStateMisc TEXT,
-  EPStateStatus INTEGER,
+  EPStateStatus TEXT,
   EPStatesUI TEXT,
   EPStatesWH TEXT,
   EPStateW2ID TEXT,
@@ -628,7 +629,7 @@ CREATE TABLE Employee (
   StandardHours REAL,
   Status TEXT,
   SubmitTo TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorType INTEGER
 );
 CREATE TABLE EmployeeControl (
@@ -676,16 +677,16 @@ CREATE TABLE EmployeeProjectData (
   Units REAL
 );
 CREATE TABLE EmpSecurityTemplate (
-  LastUpdated DATETIME,
   ModuleID INTEGER,
   SettingName TEXT,
   Settings TEXT,
+  LastUpdated DATETIME,
   PRIMARY KEY (SettingName, ModuleID)
 );
 CREATE TABLE Expense (
   ExpID TEXT PRIMARY KEY,
-  ClassID TEXT,
-  CurrencyID TEXT,
+  ClassID GUID,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Exp_Memo TEXT,
   ExpBillable BOOLEAN DEFAULT 0,
@@ -698,6 +699,7 @@ CREATE TABLE Expense (
   ExpType INTEGER,
   IncomeAccountID TEXT,
   IsInActive BOOLEAN DEFAULT 0,
+  IsProduct BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
@@ -714,10 +716,10 @@ CREATE TABLE Expense (
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
+  XGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   IsInActive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  XGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ExpenseGroupDetail (
   XGDetailID TEXT PRIMARY KEY,
@@ -729,15 +731,15 @@ CREATE TABLE ExpenseLog (
   ELID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   calc_TotalExpBillAmt REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencyMultiplier REAL,
   DatePaid DATETIME,
   ELBillable BOOLEAN DEFAULT 0,
@@ -782,9 +784,9 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE FeeSchedule (
@@ -856,7 +858,7 @@ CREATE TABLE LinkedFiles (
 );
 CREATE TABLE ManInvDetail (
   ManInvDetailID TEXT PRIMARY KEY,
-  ClassID TEXT,
+  ClassID GUID,
   ExpenseAccountID TEXT,
   ExpFlag BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
@@ -873,7 +875,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID TEXT
+  TransactionID GUID
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -912,8 +914,8 @@ CREATE TABLE ol_client (
   ProductCode TEXT
 );
 CREATE TABLE Payment (
-  PayID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
+  PayID GUID PRIMARY KEY,
+  APTransactionID GUID,
   ClientID TEXT,
   IsLegacy BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
@@ -929,7 +931,7 @@ CREATE TABLE Payment (
   PayRetainer REAL
 );
 CREATE TABLE PaymentArchive (
-  PayID TEXT PRIMARY KEY,
+  PayID GUID PRIMARY KEY,
   ClientID TEXT,
   LastUpdated DATETIME,
   PayAmt REAL,
@@ -947,7 +949,7 @@ CREATE TABLE PaymentDisbursement (
   EntryType INTEGER,
   ID TEXT,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   TEELID TEXT
 );
 CREATE TABLE ProfileTable (
@@ -979,12 +981,12 @@ CREATE TABLE Project (
   calc_TotLaborCostWOExtra REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   ContractExpAmount REAL,
   ContractLaborAmount REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   Custom TEXT,
   DefaultGroupID TEXT,
   DelayFSTriggerType INTEGER,
@@ -1087,7 +1089,7 @@ CREATE TABLE Project (
   StopatCtrlHrs REAL,
   StopatLimit REAL,
   TEMemoRequired INTEGER,
-  TermID TEXT,
+  TermID GUID,
   Use_ACfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_ECfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_EmpfromBudgetOnly INTEGER DEFAULT 0,
@@ -1106,10 +1108,10 @@ CREATE TABLE ProjectControl (
 );
 CREATE TABLE ProjectGroup (
   PGID TEXT PRIMARY KEY,
+  PGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   isInactive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  PGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ProjectGroupDetail (
   PGDetailID TEXT PRIMARY KEY,
@@ -1163,7 +1165,7 @@ CREATE TABLE PTPayroll (
   LastUpdated DATETIME
 );
 CREATE TABLE PurchaseOrder (
-  POID TEXT PRIMARY KEY,
+  POID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   BILLEDAMT REAL,
@@ -1182,13 +1184,13 @@ CREATE TABLE PurchaseOrder (
   ShipToAddress TEXT,
   ShipToType TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
   VendorID TEXT
 );
 CREATE TABLE PurchaseOrderDetail (
-  PODetailID TEXT PRIMARY KEY,
+  PODetailID GUID PRIMARY KEY,
   ClientID TEXT,
   CreatedOn DATETIME,
   Description TEXT,
@@ -1196,7 +1198,7 @@ CREATE TABLE PurchaseOrderDetail (
   ItemType INTEGER,
   LastUpdated DATETIME,
   PODMemo TEXT,
-  POID TEXT,
+  POID GUID,
   ProjectID TEXT,
   Rate REAL,
   Units REAL
@@ -1205,11 +1207,11 @@ CREATE TABLE PurchaseOrderReceived (
   POReceiveID TEXT PRIMARY KEY,
   DateReceived DATETIME,
   LastUpdated DATETIME,
-  PODetailID TEXT,
+  PODetailID GUID,
   POReceiveRef TEXT,
   PORMemo TEXT,
   UnitsReceived REAL,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE QBPayroll (
   EmployeeID TEXT,
@@ -1293,8 +1295,9 @@ CREATE TABLE Reconciliation (
   ServiceAccountID TEXT
 );
 CREATE TABLE RecurringSchedules (
-  RecurringID TEXT PRIMARY KEY,
+  RecurringID GUID PRIMARY KEY,
   AlertType INTEGER,
+  BQTableID INTEGER,
   CreatedBy TEXT,
   Description TEXT,
   EmployeeID TEXT,
@@ -1302,7 +1305,7 @@ CREATE TABLE RecurringSchedules (
   isInActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   NextInvNo TEXT,
-  ProcessAsDraft TEXT,
+  ProcessAsDraft BOOLEAN DEFAULT 0,
   ProcessCounter INTEGER,
   ProjectID TEXT,
   RecMemo TEXT,
@@ -1310,7 +1313,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1333,12 +1336,12 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   ProjectID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
@@ -1353,7 +1356,7 @@ CREATE TABLE SecurityTable (
   PRIMARY KEY (EmployeeID, ModuleID)
 );
 CREATE TABLE TermsTable (
-  TermID TEXT PRIMARY KEY,
+  TermID GUID PRIMARY KEY,
   GraceDays INTEGER,
   LastUpdated DATETIME,
   [Name] TEXT
@@ -1364,14 +1367,14 @@ CREATE TABLE TimeEntry (
   aHours TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   Calc_Total_AHours REAL,
   Calc_Total_BHours REAL,
   calc_TotalExtraLaborBillAmt REAL,
   calc_TotalLaborBillAmtWOExtra REAL,
   calc_TotLaborCostExtra REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
   EmployeeID TEXT,
@@ -1421,9 +1424,9 @@ CREATE TABLE TimeEntry (
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
   TEXtraWork INTEGER DEFAULT 0,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE ToDoTable (
@@ -1445,7 +1448,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1456,18 +1459,29 @@ CREATE TABLE TransactionArchive (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
-  ClassID TEXT,
+  calcTotRetAmtApplied REAL,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1493,19 +1507,22 @@ CREATE TABLE TransactionArchive (
   LastEmailedOn TEXT,
   LastPrintedOn DATETIME,
   LastUpdated DATETIME,
+  LateFeeAmt REAL,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1519,6 +1536,7 @@ CREATE TABLE TransactionArchive (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1538,7 +1556,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1549,18 +1567,29 @@ CREATE TABLE TransactionTable (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
-  ClassID TEXT,
+  calcTotRetAmtApplied REAL,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1586,19 +1615,22 @@ CREATE TABLE TransactionTable (
   LastEmailedOn TEXT,
   LastPrintedOn DATETIME,
   LastUpdated DATETIME,
+  LateFeeAmt REAL,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1612,6 +1644,7 @@ CREATE TABLE TransactionTable (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1640,7 +1673,7 @@ CREATE TABLE UserRegistry (
   LastUpdated DATETIME
 );
 CREATE TABLE VendorBill (
-  VendorBillID TEXT PRIMARY KEY,
+  VendorBillID GUID PRIMARY KEY,
   APAccountID TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
@@ -1658,7 +1691,7 @@ CREATE TABLE VendorBill (
   QBLinkID TEXT,
   SBALinkID TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorID TEXT
 );
 CREATE TABLE WebUser (
@@ -1694,6 +1727,9 @@ SELECT 'EL', ELID, ProjectID, EmployeeID, TransactionID, VendorBillID, ApprovalS
   ELDate, ELUnits, ELUnits, NULL, ELCost, ELBillable, ELBilled, ELPosted, ELXtra, 0, ELFlag1, ELFlag2, ELFlag3,
   1, ELMarkup, ELChgAmt, ExpID, ELMemo, ELMemoFlag, BRID
 FROM ExpenseLog;
+-- The saved queries of a working week of Monday to Friday, as mdlOptimize.gp_RebuildEPDViews writes them (GlobalSettings' Save drops and writes them again).
+CREATE VIEW EPDWeekDetails AS SELECT EPD6.*,  (Units - HoursWeek1 - HoursWeek2) AS HoursWeek3  FROM ( SELECT EPD5.*,  acc('IIF',  Week1EndDate=EndDate , Units , ROUND(DAYSWeek1*HoursPerDay,0) ) AS HoursWeek1,  acc('IIF',  Week2StartDate=Week1EndDate+1 , ROUND((DaysWeek2*HoursPerDay)/WeeksWeek2,0)*WeeksWeek2 , 0 ) As HoursWeek2  FROM  ( SELECT EPD4.*,  ((acc('DATEDIFF', 'd',Week1StartDate-1,Week1EndDate))  -(acc('DATEDIFF', 'ww',Week1StartDate-1,Week1EndDate,1))  -(acc('DATEDIFF', 'ww',Week1StartDate-1,Week1EndDate,7))  ) AS DaysWeek1,  acc('IIF', EndDate-Week1EndDate>7, ((acc('DATEDIFF', 'd',Week2StartDate-1,Week2EndDate))  -(acc('DATEDIFF', 'ww',Week2StartDate-1,Week2EndDate,1))  -(acc('DATEDIFF', 'ww',Week2StartDate-1,Week2EndDate,7))  ),0) AS DaysWeek2,  acc('IIF', EndDate-Week1EndDate>7 , acc('DATEDIFF', 'd',Week2StartDate-1, Week2EndDate)/7 , 0 ) AS WeeksWeek2,  acc('IIF', Week1EndDate<EndDate, ((acc('DATEDIFF', 'd',Week3StartDate-1,Week3EndDate))  -(acc('DATEDIFF', 'ww',Week3StartDate-1,Week3EndDate,1))  -(acc('DATEDIFF', 'ww',Week3StartDate-1,Week3EndDate,7))  ),0) AS DaysWeek3  FROM( SELECT EPD3.*,  acc('IIF', EndDate-Week1EndDate>7,Week1EndDate+1,NULL) AS Week2StartDate,  acc('IIF', EndDate-Week1EndDate>7 , Week3StartDate-1 , NULL ) AS Week2EndDate  FROM(  SELECT EPD2.*,  acc('IIF', Week1EndDate<EndDate,EndDate - acc('DATEPART', 'w',EndDate,1)+1,NULL) as Week3StartDate,  acc('IIF', Week1EndDate<EndDate,EndDate,NULL) AS Week3EndDate  FROM(  SELECT EPD.*, StartDate as Week1StartDate,  (acc('IIF', StartDate + (7-acc('DATEPART', 'w',StartDate,1))>EndDate,EndDate,StartDate + (7-acc('DATEPART', 'w',StartDate,1)))) AS Week1EndDate  FROM( SELECT EmployeeProjectData.*,  ((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  ) AS WorkDays,  (Units/((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  )) as HoursPerDay   FROM EmployeeProjectData  WHERE (StartDate IS NOT NULL) AND (EndDate IS NOT NULL)   ) EPD ) EPD2 ) EPD3 ) EPD4 ) EPD5 ) AS EPD6;
+CREATE VIEW EPDMonthDetails AS SELECT EPD6.*,  (Units - HoursMonth1 - HoursMonth2) AS HoursMonth3  FROM ( SELECT EPD5.*,  (acc('IIF',  Month1EndDate=EndDate OR Units<ROUND(DAYSMonth1*HoursPerDay,0) , Units , ROUND(DAYSMonth1*HoursPerDay,0) )) AS HoursMonth1,  (acc('IIF',  Month2StartDate=Month1EndDate+1 , ROUND((DaysMonth2*HoursPerDay)/MonthsMonth2,0)*MonthsMonth2 , 0 )) As HoursMonth2      FROM  ( SELECT EPD4.*,   ((acc('DATEDIFF', 'd',Month1StartDate-1,Month1EndDate))  -(acc('DATEDIFF', 'ww',Month1StartDate-1,Month1EndDate,1))  -(acc('DATEDIFF', 'ww',Month1StartDate-1,Month1EndDate,7))  ) AS DaysMonth1,     acc('IIF', acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1,  ((acc('DATEDIFF', 'd',Month2StartDate-1,Month2EndDate))  -(acc('DATEDIFF', 'ww',Month2StartDate-1,Month2EndDate,1))  -(acc('DATEDIFF', 'ww',Month2StartDate-1,Month2EndDate,7))  ),0) AS DaysMonth2,      acc('IIF', acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1 , acc('DATEDIFF', 'm',Month2StartDate, Month2EndDate)+1 , 0 ) AS MonthsMonth2,   acc('IIF', Month1EndDate<EndDate,  ((acc('DATEDIFF', 'd',Month3StartDate-1,Month3EndDate))  -(acc('DATEDIFF', 'ww',Month3StartDate-1,Month3EndDate,1))  -(acc('DATEDIFF', 'ww',Month3StartDate-1,Month3EndDate,7))  ),0) AS DaysMonth3   	   FROM ( 	 SELECT EPD3.*, 	  acc('IIF',  acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1 , Month1EndDate+1 , NULL ) As Month2StartDate,  acc('IIF',  acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1 , Month3StartDate-1 , NULL )  As Month2EndDate 	  FROM ( 		 SELECT EPD2.*, 		  (acc('IIF',  Month1EndDate<EndDate , EndDate - acc('DATEPART', 'd',EndDate,1)+1 , NULL )) As Month3StartDate, 	 (acc('IIF',  Month1EndDate<EndDate , EndDate , NULL )) AS Month3EndDate  	 FROM ( 	 SELECT EPD.*, StartDate as Month1StartDate,  (acc('IIF',  acc('DATEADD', 'm',1,StartDate) - acc('DATEPART', 'd',acc('DATEADD', 'm',1,StartDate),1)>EndDate , EndDate ,  acc('DATEADD', 'm',1,StartDate) - acc('DATEPART', 'd',acc('DATEADD', 'm',1,StartDate),1) )) as Month1EndDate  FROM (  SELECT EmployeeProjectData.*,    ((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  ) AS WorkDays,   (Units/((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  ) ) as HoursPerDay    FROM EmployeeProjectData  WHERE (StartDate IS NOT NULL) AND (EndDate IS NOT NULL) 	 ) EPD 				 ) EPD2 		 ) EPD3 	 ) EPD4  ) EPD5  ) AS EPD6;
 INSERT INTO Miscellaneous (VersionNum) VALUES ('16.00');
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('CHANGE_TRANSACTIONTABLE', 'TRUE');
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('GENERAL_MPCS', '0');
