@@ -108,7 +108,7 @@ Public Class LoginSite
 
     ' A value of the running site's company database.
     Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -122,7 +122,7 @@ Public Class LoginSite
 
     ' A row in the running site's company database.
     Public Sub Execute(ByVal psSQL As String, ParamArray psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
