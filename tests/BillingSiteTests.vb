@@ -10,6 +10,7 @@ Public Class BillingSiteTests
         LoginSite = pSite
         ' The site starts at the first request; its company database is there from then on.
         LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionInvNum LIKE 'BST-%'")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('BST-C1', 'Bst Alder', 'Active')")
         LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus) VALUES ('BST-P1', 'Bst Build', 'BST-C1', 'Hourly', 0, 'Active')")
     End Sub

@@ -374,13 +374,9 @@ Partial Public Class InvReview
 
   Private Sub fp_SetTemplateCellValue(ByVal rowID As Integer, ByVal controlName As String, ByVal value As Object)
     Dim invoiceNumberTextBox As TextBox
-    If rowID < 7 Then
-      ' Control IDs are zero-padded to two digits and offset by 3 from the item index, so row 0
-      ' maps to gridIR$ctl03, row 6 to gridIR$ctl09 and row 7 to gridIR$ctl10.
-      invoiceNumberTextBox = FindControl("gridIR$ctl0" & rowID + 3 & "$" & controlName)
-    Else
-      invoiceNumberTextBox = FindControl("gridIR$ctl" & rowID + 3 & "$" & controlName)
-    End If
+    ' The row's own control: the generated row names (gridIR$ctl03 for row 0 on .NET) start one
+    ' lower on Mono, which names no table control before the rows.
+    invoiceNumberTextBox = gridIR.Items(rowID).FindControl(controlName)
 
     If Not IsNothing(invoiceNumberTextBox) Then
       invoiceNumberTextBox.Text = value

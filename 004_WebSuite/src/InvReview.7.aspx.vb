@@ -274,11 +274,8 @@ Partial Public Class InvReview
 
         Dim ctl As TextBox
 
-        If rowID < 7 Then
-            ctl = FindControl("gridIR$ctl0" & CStr(rowID + 3) & "$" & controlName)
-        Else
-            ctl = FindControl("gridIR$ctl" & CStr(rowID + 3) & "$" & controlName)
-        End If
+        ' The row's own control, whatever the generated row names (see fp_SetTemplateCellValue).
+        ctl = gridIR.Items(rowID).FindControl(controlName)
 
         If ctl IsNot Nothing Then
             Return ctl.Text.Trim
