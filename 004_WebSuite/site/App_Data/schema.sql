@@ -183,7 +183,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -784,7 +784,7 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransNumOld TEXT,
   VendorBillID GUID,
   WUD REAL
@@ -875,7 +875,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID GUID
+  TransactionID TEXT
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -1313,7 +1313,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1336,7 +1336,7 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID GUID PRIMARY KEY,
+  TransactionID TEXT PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
@@ -1424,7 +1424,7 @@ CREATE TABLE TimeEntry (
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
   TEXtraWork INTEGER DEFAULT 0,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransNumOld TEXT,
   VendorBillID GUID,
   WUD REAL
@@ -1448,7 +1448,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID GUID PRIMARY KEY,
+  TransactionID TEXT PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1556,7 +1556,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID GUID PRIMARY KEY,
+  TransactionID TEXT PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
