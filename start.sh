@@ -160,6 +160,14 @@ start() {
   ln -sfn "$INI" "$RC/Setting/BQWEBIS2015.ini"
   nginx_conf
   rm -f "$SOCK"
+  # Where the system has no en_US.UTF-8 locale, Mono's Encoding.Default is ASCII, which cannot hold
+  # the "ö" that the event log (WriteToEventLogFile, the Log Viewer) separates its fields with: the
+  # locale is compiled into run/locale and named by LOCPATH.
+  if [ "$(locale -a 2>/dev/null | grep -ci '^en_US\.utf-\?8$')" = 0 ]; then
+    mkdir -p "$RUN/locale"
+    [ -d "$RUN/locale/en_US.UTF-8" ] || localedef -i en_US -f UTF-8 "$RUN/locale/en_US.UTF-8" 2>/dev/null || true
+    export LOCPATH="$RUN/locale"
+  fi
   # The native stand-ins (stubs/) sit next to the assemblies.
   export LD_LIBRARY_PATH="$WS/bin:$RC/bin:$AD/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
   setsid fastcgi-mono-server4 --applications="/:$WS,/ReportCenter:$RC,/Admin:$AD" \
