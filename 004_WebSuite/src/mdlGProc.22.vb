@@ -74,7 +74,7 @@ Partial Public Module mdlGProc
                 Else
                     strLogFile = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "InitialCatalog", HttpContext.Current.Session("gs_SettingPath"))
                 End If
-                strLogFile = strLogFile & "_Log_WS2014_" & Month(Today) & Year(Today) & ".txt"
+                strLogFile = strLogFile & "_Log_WS2015_" & Month(Today) & Year(Today) & ".txt"
             End If
             Dim fc_LogFile As StreamWriter
 
