@@ -76,7 +76,8 @@ CREATE TABLE Activity (
   QBLinkID TEXT,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
-  Tax3_Rate REAL
+  Tax3_Rate REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ActivityBank (
   ActivityDescription TEXT,
@@ -359,7 +360,8 @@ CREATE TABLE Client (
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID TEXT
+  TermID TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
@@ -389,7 +391,8 @@ CREATE TABLE ClientContact (
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
-  Other3 TEXT
+  Other3 TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientGroup (
   CGID TEXT PRIMARY KEY,
@@ -629,7 +632,8 @@ CREATE TABLE Employee (
   Status TEXT,
   SubmitTo TEXT,
   TermID TEXT,
-  VendorType INTEGER
+  VendorType INTEGER,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE EmployeeControl (
   EmployeeControlID TEXT PRIMARY KEY,
@@ -710,7 +714,8 @@ CREATE TABLE Expense (
   Reimbursable BOOLEAN DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
-  Tax3_Rate REAL
+  Tax3_Rate REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
@@ -791,7 +796,8 @@ CREATE TABLE FeeSchedule (
   FSID TEXT PRIMARY KEY,
   FSName TEXT,
   LastUpdated DATETIME,
-  Status TEXT
+  Status TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE FeeScheduleDetail (
   FSCounter TEXT PRIMARY KEY,
@@ -836,7 +842,8 @@ CREATE TABLE FeeScheduleExp (
   FSExpID TEXT PRIMARY KEY,
   FSName TEXT,
   LastUpdated DATETIME,
-  Status TEXT
+  Status TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE FeeScheduleRates (
   calcActivityID REAL,
@@ -846,7 +853,7 @@ CREATE TABLE FeeScheduleRates (
   ProjectID TEXT
 );
 CREATE TABLE LinkedFiles (
-  LinkedFileID TEXT PRIMARY KEY,
+  LinkedFileID GUID PRIMARY KEY,
   LinkedRecordID TEXT,
   EntryType INTEGER,
   FileURL TEXT,
@@ -926,7 +933,8 @@ CREATE TABLE Payment (
   PayModifiedBy TEXT,
   PayNotes TEXT,
   PayRef TEXT,
-  PayRetainer REAL
+  PayRetainer REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PaymentArchive (
   PayID TEXT PRIMARY KEY,
@@ -1093,7 +1101,8 @@ CREATE TABLE Project (
   Use_EmpfromBudgetOnly INTEGER DEFAULT 0,
   UseBudgetComparison BOOLEAN DEFAULT 0,
   UseCustomInvNum BOOLEAN DEFAULT 0,
-  UseProjectMemoOnInv BOOLEAN DEFAULT 0
+  UseProjectMemoOnInv BOOLEAN DEFAULT 0,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ProjectControl (
   ProjectControlID TEXT PRIMARY KEY,
@@ -1155,7 +1164,8 @@ CREATE TABLE PTORequests (
   RequestMemo TEXT,
   StartDate DATETIME,
   TotalHours REAL,
-  UnPaidHours REAL
+  UnPaidHours REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PTPayroll (
   EmployeeID TEXT,
@@ -1184,7 +1194,8 @@ CREATE TABLE PurchaseOrder (
   TermID TEXT,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
-  VendorID TEXT
+  VendorID TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PurchaseOrderDetail (
   PODetailID TEXT PRIMARY KEY,
