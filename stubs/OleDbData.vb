@@ -9,17 +9,17 @@ Public Class OleDbDataReader
 
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
-    Private ReadOnly _date As Boolean()
+    ' The connection that Close closes (CommandBehavior.CloseConnection), through OleDbConnection.Close.
+    Private ReadOnly _closes As OleDbConnection
 
-    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean)
+    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing)
         _inner = inner
+        _closes = closes
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
-        ReDim _date(_guid.Length - 1)
         If jet Then
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
-                _date(i) = t.Contains("DATE") OrElse t.Contains("TIME")
             Next
         End If
     End Sub
@@ -28,8 +28,15 @@ Public Class OleDbDataReader
         Dim v As Object
         Try
             v = _inner.GetValue(ordinal)
-        Catch ex As FormatException When _date(ordinal)
-            Return Date.FromOADate(_inner.GetDouble(ordinal))
+        Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
+            ' A date column holding text the provider can't read, such as '12/14/2026' that an
+            ' UPDATE wrote between quotes (MakeUSDATE), or a number (gf_GetDecimalDate's
+            ' ToOADate), is read as Access reads it.
+            Try
+                v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
+            Catch exNumber As InvalidCastException
+                v = Date.FromOADate(_inner.GetDouble(ordinal))
+            End Try
         End Try
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
@@ -108,6 +115,7 @@ Public Class OleDbDataReader
 
     Public Overrides Sub Close()
         _inner.Close()
+        If _closes IsNot Nothing Then _closes.Close()
     End Sub
 
     Public Overrides Function Read() As Boolean

@@ -59,7 +59,7 @@ CREATE TABLE Activity (
   ActivityCode TEXT,
   ActivityDescription TEXT,
   ActivitySub TEXT,
-  ClassID TEXT,
+  ClassID GUID,
   DefaultGroupID TEXT,
   ExpenseAccountID TEXT,
   IncomeAccountID TEXT,
@@ -99,12 +99,13 @@ CREATE TABLE ActivityGroupDetail (
   LastUpdated DATETIME
 );
 CREATE TABLE APCreditUsed (
+  Amount REAL,
   BillCreditTransactionID TEXT
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
-  ClassID TEXT,
+  APTransactionID GUID,
+  ClassID GUID,
   CreatedOn DATETIME,
   CreditAccountID TEXT,
   CreditAmount REAL,
@@ -121,10 +122,10 @@ CREATE TABLE APTransactionDetails (
   TransactionDate DATETIME,
   TransactionMemo TEXT,
   TransactionType INTEGER,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE APTransactionTable (
-  APTransactionID TEXT PRIMARY KEY,
+  APTransactionID GUID PRIMARY KEY,
   CheckID TEXT,
   CreatedOn DATETIME,
   LastUpdated DATETIME,
@@ -141,7 +142,7 @@ CREATE TABLE APTransactionTable (
 CREATE TABLE ARTransactionDetails (
   TransactionDetailID TEXT PRIMARY KEY,
   CashRatio REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CreditAccountID TEXT,
   CreditAmount REAL,
   Debitaccountid TEXT,
@@ -183,7 +184,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -307,7 +308,7 @@ CREATE TABLE CheckDetails (
   PrintStatus BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClassList (
-  ClassID TEXT PRIMARY KEY,
+  ClassID GUID PRIMARY KEY,
   ClassName TEXT,
   InActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME
@@ -340,7 +341,7 @@ CREATE TABLE Client (
   ClientStreet2 TEXT,
   ClientURL TEXT,
   ClientZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Email_Invoice BOOLEAN DEFAULT 0,
   EmployeeID TEXT,
@@ -360,7 +361,7 @@ CREATE TABLE Client (
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID TEXT,
+  TermID GUID,
   HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientContact (
@@ -425,7 +426,7 @@ CREATE TABLE Company (
   CoTaxID TEXT,
   CoURL TEXT,
   CoZip TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   LastUpdated DATETIME,
   MainExpenseTax REAL,
   MainServiceTax REAL,
@@ -443,14 +444,14 @@ CREATE TABLE CountryTable (
 CREATE TABLE CurrencyBank (
   Country TEXT,
   CountryCode TEXT,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencySymbol TEXT,
   CurrentMultiplier REAL,
   DecimalChar TEXT,
   SeparatorChar TEXT
 );
 CREATE TABLE CurrencyMultiplier (
-  CurrencyID TEXT PRIMARY KEY,
+  CurrencyID GUID PRIMARY KEY,
   Country TEXT,
   CountryCode TEXT,
   CurrencySymbol TEXT,
@@ -462,21 +463,21 @@ CREATE TABLE CurrencyMultiplier (
   MessageOnInvoice TEXT,
   Number INTEGER,
   SeparatorChar TEXT,
-  TermID TEXT
+  TermID GUID
 );
 CREATE TABLE CustomddList (
-  ListID TEXT PRIMARY KEY,
+  ListID GUID PRIMARY KEY,
   LastUpdated DATETIME,
   ListName TEXT
 );
 CREATE TABLE CustomddListDetail (
-  ListDetailID TEXT PRIMARY KEY,
+  ListDetailID GUID PRIMARY KEY,
   description TEXT,
   LastUpdated DATETIME,
-  ListID TEXT
+  ListID GUID
 );
 CREATE TABLE CustomLabel (
-  CustomLabelID TEXT PRIMARY KEY,
+  CustomLabelID GUID PRIMARY KEY,
   cFieldCaption TEXT,
   cFieldMask TEXT,
   cFieldName TEXT,
@@ -484,7 +485,7 @@ CREATE TABLE CustomLabel (
   cTableName TEXT,
   FieldSize TEXT,
   LastUpdated DATETIME,
-  ListID TEXT,
+  ListID GUID,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
@@ -494,7 +495,7 @@ CREATE TABLE CustomLabel (
   UIType TEXT
 );
 CREATE TABLE Deposit (
-  APTransactionID TEXT,
+  APTransactionID GUID,
   CreatedOn DATETIME,
   DepositToAccountID TEXT,
   DepositTotal REAL,
@@ -520,7 +521,7 @@ CREATE TABLE Employee (
   BQUser INTEGER,
   CompTimeFreq TEXT,
   CompTimeHours REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   EmpAutoDeposit INTEGER,
   EmpBankAcct TEXT,
@@ -591,11 +592,11 @@ CREATE TABLE Employee (
   EPDeferred TEXT,
   EPFedAllow TEXT,
   EPFedExtra TEXT,
-  EPFedStatus INTEGER,
+  EPFedStatus TEXT,
   EPFedTax REAL,
   EPFuta TEXT,
   EPLocalAllow TEXT,
-  EPLocalStatus INTEGER,
+  EPLocalStatus TEXT,
   EPLocalW2ID TEXT,
   EPMCare TEXT,
   EPPayItemsStateDI TEXT,
@@ -609,7 +610,7 @@ CREATE TABLE Employee (
   EPStateDI TEXT,
   EPStateExtra TEXT,
   EPStateMisc TEXT,
-  EPStateStatus INTEGER,
+  EPStateStatus TEXT,
   EPStatesUI TEXT,
   EPStatesWH TEXT,
   EPStateW2ID TEXT,
@@ -631,7 +632,7 @@ CREATE TABLE Employee (
   StandardHours REAL,
   Status TEXT,
   SubmitTo TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorType INTEGER,
   HasLinkedFiles BOOLEAN DEFAULT 0
 );
@@ -688,8 +689,8 @@ CREATE TABLE EmpSecurityTemplate (
 );
 CREATE TABLE Expense (
   ExpID TEXT PRIMARY KEY,
-  ClassID TEXT,
-  CurrencyID TEXT,
+  ClassID GUID,
+  CurrencyID GUID,
   DefaultGroupID TEXT,
   Exp_Memo TEXT,
   ExpBillable BOOLEAN DEFAULT 0,
@@ -702,6 +703,7 @@ CREATE TABLE Expense (
   ExpType INTEGER,
   IncomeAccountID TEXT,
   IsInActive BOOLEAN DEFAULT 0,
+  IsProduct BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
@@ -719,10 +721,10 @@ CREATE TABLE Expense (
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
+  XGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   IsInActive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  XGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ExpenseGroupDetail (
   XGDetailID TEXT PRIMARY KEY,
@@ -734,15 +736,15 @@ CREATE TABLE ExpenseLog (
   ELID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   calc_TotalExpBillAmt REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   CurrencyMultiplier REAL,
   DatePaid DATETIME,
   ELBillable BOOLEAN DEFAULT 0,
@@ -787,9 +789,9 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE FeeSchedule (
@@ -863,7 +865,7 @@ CREATE TABLE LinkedFiles (
 );
 CREATE TABLE ManInvDetail (
   ManInvDetailID TEXT PRIMARY KEY,
-  ClassID TEXT,
+  ClassID GUID,
   ExpenseAccountID TEXT,
   ExpFlag BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
@@ -880,7 +882,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID TEXT
+  TransactionID GUID
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -919,8 +921,8 @@ CREATE TABLE ol_client (
   ProductCode TEXT
 );
 CREATE TABLE Payment (
-  PayID TEXT PRIMARY KEY,
-  APTransactionID TEXT,
+  PayID GUID PRIMARY KEY,
+  APTransactionID GUID,
   ClientID TEXT,
   IsLegacy BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
@@ -937,7 +939,7 @@ CREATE TABLE Payment (
   HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PaymentArchive (
-  PayID TEXT PRIMARY KEY,
+  PayID GUID PRIMARY KEY,
   ClientID TEXT,
   LastUpdated DATETIME,
   PayAmt REAL,
@@ -955,7 +957,7 @@ CREATE TABLE PaymentDisbursement (
   EntryType INTEGER,
   ID TEXT,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   TEELID TEXT
 );
 CREATE TABLE ProfileTable (
@@ -987,12 +989,12 @@ CREATE TABLE Project (
   calc_TotLaborCostWOExtra REAL,
   calc_TotNonReimbExpCost REAL,
   calc_TotReimbExpCost REAL,
-  ClassID TEXT,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   ContractExpAmount REAL,
   ContractLaborAmount REAL,
-  CurrencyID TEXT,
+  CurrencyID GUID,
   Custom TEXT,
   DefaultGroupID TEXT,
   DelayFSTriggerType INTEGER,
@@ -1095,7 +1097,7 @@ CREATE TABLE Project (
   StopatCtrlHrs REAL,
   StopatLimit REAL,
   TEMemoRequired INTEGER,
-  TermID TEXT,
+  TermID GUID,
   Use_ACfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_ECfromBudgetOnly BOOLEAN DEFAULT 0,
   Use_EmpfromBudgetOnly INTEGER DEFAULT 0,
@@ -1115,10 +1117,10 @@ CREATE TABLE ProjectControl (
 );
 CREATE TABLE ProjectGroup (
   PGID TEXT PRIMARY KEY,
+  PGName TEXT,
   IncludesAll BOOLEAN DEFAULT 0,
   isInactive BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  PGName TEXT
+  LastUpdated DATETIME
 );
 CREATE TABLE ProjectGroupDetail (
   PGDetailID TEXT PRIMARY KEY,
@@ -1151,7 +1153,7 @@ CREATE TABLE ProjectNodelevel (
   ProjectID TEXT
 );
 CREATE TABLE PTORequests (
-  PTOID TEXT PRIMARY KEY,
+  PTOID GUID PRIMARY KEY,
   AdminMemo TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
@@ -1159,6 +1161,7 @@ CREATE TABLE PTORequests (
   DateRequested DATETIME,
   EmployeeID TEXT,
   EndDate DATETIME,
+  HasLinkedFiles BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   PaidHours REAL,
   RequestMemo TEXT,
@@ -1172,7 +1175,7 @@ CREATE TABLE PTPayroll (
   LastUpdated DATETIME
 );
 CREATE TABLE PurchaseOrder (
-  POID TEXT PRIMARY KEY,
+  POID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   BILLEDAMT REAL,
@@ -1191,14 +1194,14 @@ CREATE TABLE PurchaseOrder (
   ShipToAddress TEXT,
   ShipToType TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
   VendorID TEXT,
   HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PurchaseOrderDetail (
-  PODetailID TEXT PRIMARY KEY,
+  PODetailID GUID PRIMARY KEY,
   ClientID TEXT,
   CreatedOn DATETIME,
   Description TEXT,
@@ -1206,7 +1209,7 @@ CREATE TABLE PurchaseOrderDetail (
   ItemType INTEGER,
   LastUpdated DATETIME,
   PODMemo TEXT,
-  POID TEXT,
+  POID GUID,
   ProjectID TEXT,
   Rate REAL,
   Units REAL
@@ -1215,11 +1218,11 @@ CREATE TABLE PurchaseOrderReceived (
   POReceiveID TEXT PRIMARY KEY,
   DateReceived DATETIME,
   LastUpdated DATETIME,
-  PODetailID TEXT,
+  PODetailID GUID,
   POReceiveRef TEXT,
   PORMemo TEXT,
   UnitsReceived REAL,
-  VendorBillID TEXT
+  VendorBillID GUID
 );
 CREATE TABLE QBPayroll (
   EmployeeID TEXT,
@@ -1303,8 +1306,9 @@ CREATE TABLE Reconciliation (
   ServiceAccountID TEXT
 );
 CREATE TABLE RecurringSchedules (
-  RecurringID TEXT PRIMARY KEY,
+  RecurringID GUID PRIMARY KEY,
   AlertType INTEGER,
+  BQTableID INTEGER,
   CreatedBy TEXT,
   Description TEXT,
   EmployeeID TEXT,
@@ -1312,7 +1316,7 @@ CREATE TABLE RecurringSchedules (
   isInActive BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   NextInvNo TEXT,
-  ProcessAsDraft TEXT,
+  ProcessAsDraft BOOLEAN DEFAULT 0,
   ProcessCounter INTEGER,
   ProjectID TEXT,
   RecMemo TEXT,
@@ -1320,7 +1324,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1343,12 +1347,12 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
   LastUpdated DATETIME,
-  PayID TEXT,
+  PayID GUID,
   ProjectID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
@@ -1363,7 +1367,7 @@ CREATE TABLE SecurityTable (
   PRIMARY KEY (EmployeeID, ModuleID)
 );
 CREATE TABLE TermsTable (
-  TermID TEXT PRIMARY KEY,
+  TermID GUID PRIMARY KEY,
   GraceDays INTEGER,
   LastUpdated DATETIME,
   [Name] TEXT
@@ -1374,14 +1378,14 @@ CREATE TABLE TimeEntry (
   aHours TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
-  APTransactionID TEXT,
+  APTransactionID GUID,
   BRID TEXT,
   Calc_Total_AHours REAL,
   Calc_Total_BHours REAL,
   calc_TotalExtraLaborBillAmt REAL,
   calc_TotalLaborBillAmtWOExtra REAL,
   calc_TotLaborCostExtra REAL,
-  ClassID TEXT,
+  ClassID GUID,
   Classification TEXT,
   CreatedOn DATETIME,
   EmployeeID TEXT,
@@ -1410,7 +1414,7 @@ CREATE TABLE TimeEntry (
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL,
-  TEBill BOOLEAN DEFAULT 0,
+  TEBill INTEGER DEFAULT 0,
   TEBillRate REAL,
   TEBillStatus TEXT,
   TECompTime INTEGER,
@@ -1430,10 +1434,10 @@ CREATE TABLE TimeEntry (
   TETax2 REAL,
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
-  TEXtraWork BOOLEAN DEFAULT 0,
-  TransactionID TEXT,
+  TEXtraWork INTEGER DEFAULT 0,
+  TransactionID GUID,
   TransNumOld TEXT,
-  VendorBillID TEXT,
+  VendorBillID GUID,
   WUD REAL
 );
 CREATE TABLE ToDoTable (
@@ -1455,7 +1459,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1466,18 +1470,29 @@ CREATE TABLE TransactionArchive (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
-  ClassID TEXT,
+  calcTotRetAmtApplied REAL,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1503,19 +1518,22 @@ CREATE TABLE TransactionArchive (
   LastEmailedOn TEXT,
   LastPrintedOn DATETIME,
   LastUpdated DATETIME,
+  LateFeeAmt REAL,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1529,6 +1547,7 @@ CREATE TABLE TransactionArchive (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1548,7 +1567,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1559,18 +1578,29 @@ CREATE TABLE TransactionTable (
   calc_TotalLaborBillAmt REAL,
   calc_TotalLaborCostAmt REAL,
   calcAmtBilledtoDate REAL,
+  calcAmtCreditedtoDate REAL,
+  calcAmtOwedToDate REAL,
   calcAmtPaidtoDate REAL,
+  calcAmtWriteOfftoDate REAL,
   calcExpAmtBilledtoDate REAL,
   calcExpTaxAmtBilledtoDate REAL,
   calcExtraAmountBilledToDate REAL,
   calcExtraExpAmountBilledToDate REAL,
   calcExtraExpTaxAmtBilledToDate REAL,
   calcExtraTaxAmtBilledToDate REAL,
+  calcHoursWorked REAL,
+  calcLastBillAmt REAL,
+  calcLastBillDate DATETIME,
+  calcLastBillInvNum TEXT,
+  calcLastBillPayAmt REAL,
   calcMETBilledToDate REAL,
   calcMSTBilledToDate REAL,
+  CalcRetainageAmtToDate REAL,
+  CalcRetainagePayAmtToDate REAL,
   calcServiceAmtBilledtoDate REAL,
   calcServiceTaxAmtBilledtoDate REAL,
-  ClassID TEXT,
+  calcTotRetAmtApplied REAL,
+  ClassID GUID,
   CliConID TEXT,
   ClientID TEXT,
   CRA INTEGER,
@@ -1596,19 +1626,22 @@ CREATE TABLE TransactionTable (
   LastEmailedOn TEXT,
   LastPrintedOn DATETIME,
   LastUpdated DATETIME,
+  LateFeeAmt REAL,
   linkedTransactionID TEXT,
   MainExpenseTaxAmt REAL,
   MainServiceTaxAmt REAL,
+  MessageOnInvoice TEXT,
   MYOBLinkID TEXT,
   Other1 TEXT,
   Other2 TEXT,
   Other3 TEXT,
   Other4 TEXT,
   Other5 TEXT,
-  PayID TEXT,
+  PayID GUID,
   PaymentDate DATETIME,
   PaymentMethod TEXT,
   PRA TEXT,
+  ProjectConAmt REAL,
   ProjectCost REAL,
   ProjectID TEXT,
   ProjectPO TEXT,
@@ -1622,6 +1655,7 @@ CREATE TABLE TransactionTable (
   ServiceAmt REAL,
   ServiceTaxAmt REAL,
   SubmittedBy TEXT,
+  TermID TEXT,
   TransactionDate DATETIME,
   TransactionInvBillAmt REAL,
   TransactionInvDateFrom DATETIME,
@@ -1650,7 +1684,7 @@ CREATE TABLE UserRegistry (
   LastUpdated DATETIME
 );
 CREATE TABLE VendorBill (
-  VendorBillID TEXT PRIMARY KEY,
+  VendorBillID GUID PRIMARY KEY,
   APAccountID TEXT,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
@@ -1668,7 +1702,7 @@ CREATE TABLE VendorBill (
   QBLinkID TEXT,
   SBALinkID TEXT,
   SubmittedBy TEXT,
-  TermID TEXT,
+  TermID GUID,
   VendorID TEXT
 );
 CREATE TABLE WebUser (
