@@ -1167,8 +1167,7 @@ CREATE TABLE PTORequests (
   RequestMemo TEXT,
   StartDate DATETIME,
   TotalHours REAL,
-  UnPaidHours REAL,
-  HasLinkedFiles BOOLEAN DEFAULT 0
+  UnPaidHours REAL
 );
 CREATE TABLE PTPayroll (
   EmployeeID TEXT,
