@@ -66,6 +66,13 @@ Public Class LoginSite
         Return lcCookies
     End Function
 
+    ' The site's address, for a request that GetPage and PostBack do not make (a file upload).
+    Public ReadOnly Property BaseUrl As String
+        Get
+            Return msBaseUrl.Value
+        End Get
+    End Property
+
     Public Function GetPage(ByVal psPath As String, ByVal pcCookies As System.Net.CookieContainer) As String
         Return fs_Request(msBaseUrl.Value & psPath, Nothing, pcCookies)
     End Function
