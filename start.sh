@@ -50,6 +50,8 @@ database() {
   [ -f "$SCHEMA" ] || { echo "no schema at $SCHEMA: cannot create the company database"; exit 1; }
   rm -f "$DB.new"
   sqlite3 -bail "$DB.new" <"$SCHEMA"
+  # A write-ahead log left by an earlier file of that name would be taken for this one's.
+  rm -f "$DB-wal" "$DB-shm"
   mv "$DB.new" "$DB"
   echo "created the company database $DB"
 }
