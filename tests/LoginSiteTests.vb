@@ -113,9 +113,11 @@ Public Class LoginSite
         Return If(lmValue.Success, WebUtility.HtmlDecode(lmValue.Groups(1).Value), Nothing)
     End Function
 
-    ' A value of the running site's company database.
+    ' A value of the running site's company database. Its connections name the write-ahead log that the
+    ' site's own (the OleDb stand-in) keep: Mono.Data.Sqlite would otherwise switch the file back at
+    ' each open, which the site's open connections lock out.
     Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -129,7 +131,7 @@ Public Class LoginSite
 
     ' A row in the running site's company database.
     Public Sub Execute(ByVal psSQL As String, ParamArray psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL

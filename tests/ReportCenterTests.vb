@@ -269,7 +269,7 @@ Public Class ReportCenterSite
     End Sub
 
     Public Sub Execute(ByVal psSQL As String, ByVal psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msRoot, "004_WebSuite", "site", "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msRoot, "004_WebSuite", "site", "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
