@@ -76,7 +76,8 @@ CREATE TABLE Activity (
   QBLinkID TEXT,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
-  Tax3_Rate REAL
+  Tax3_Rate REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ActivityBank (
   ActivityDescription TEXT,
@@ -360,7 +361,8 @@ CREATE TABLE Client (
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID GUID
+  TermID GUID,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
@@ -390,7 +392,8 @@ CREATE TABLE ClientContact (
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
-  Other3 TEXT
+  Other3 TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientGroup (
   CGID TEXT PRIMARY KEY,
@@ -630,7 +633,8 @@ CREATE TABLE Employee (
   Status TEXT,
   SubmitTo TEXT,
   TermID GUID,
-  VendorType INTEGER
+  VendorType INTEGER,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE EmployeeControl (
   EmployeeControlID TEXT PRIMARY KEY,
@@ -712,7 +716,8 @@ CREATE TABLE Expense (
   Reimbursable BOOLEAN DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
-  Tax3_Rate REAL
+  Tax3_Rate REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
@@ -793,7 +798,8 @@ CREATE TABLE FeeSchedule (
   FSID TEXT PRIMARY KEY,
   FSName TEXT,
   LastUpdated DATETIME,
-  Status TEXT
+  Status TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE FeeScheduleDetail (
   FSCounter GUID PRIMARY KEY,
@@ -838,7 +844,8 @@ CREATE TABLE FeeScheduleExp (
   FSExpID TEXT PRIMARY KEY,
   FSName TEXT,
   LastUpdated DATETIME,
-  Status TEXT
+  Status TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE FeeScheduleRates (
   calcActivityID REAL,
@@ -848,7 +855,7 @@ CREATE TABLE FeeScheduleRates (
   ProjectID TEXT
 );
 CREATE TABLE LinkedFiles (
-  LinkedFileID TEXT PRIMARY KEY,
+  LinkedFileID GUID PRIMARY KEY,
   LinkedRecordID TEXT,
   EntryType INTEGER,
   FileURL TEXT,
@@ -928,7 +935,8 @@ CREATE TABLE Payment (
   PayModifiedBy TEXT,
   PayNotes TEXT,
   PayRef TEXT,
-  PayRetainer REAL
+  PayRetainer REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PaymentArchive (
   PayID GUID PRIMARY KEY,
@@ -1185,7 +1193,8 @@ CREATE TABLE PurchaseOrder (
   TermID GUID,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
-  VendorID TEXT
+  VendorID TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PurchaseOrderDetail (
   PODetailID GUID PRIMARY KEY,
