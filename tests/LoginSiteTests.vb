@@ -66,6 +66,13 @@ Public Class LoginSite
         Return lcCookies
     End Function
 
+    ' The site's address, for a request that GetPage and PostBack do not make (a file upload).
+    Public ReadOnly Property BaseUrl As String
+        Get
+            Return msBaseUrl.Value
+        End Get
+    End Property
+
     Public Function GetPage(ByVal psPath As String, ByVal pcCookies As System.Net.CookieContainer) As String
         Return fs_Request(msBaseUrl.Value & psPath, Nothing, pcCookies)
     End Function
@@ -106,9 +113,9 @@ Public Class LoginSite
         Return If(lmValue.Success, WebUtility.HtmlDecode(lmValue.Groups(1).Value), Nothing)
     End Function
 
-    ' A value of the running site's company database.
+    ' A value of the running site's company database (in WAL mode, as the OleDb stand-in keeps it).
     Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -122,7 +129,7 @@ Public Class LoginSite
 
     ' A row in the running site's company database.
     Public Sub Execute(ByVal psSQL As String, ParamArray psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb"))
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL

@@ -76,7 +76,8 @@ CREATE TABLE Activity (
   QBLinkID TEXT,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
-  Tax3_Rate REAL
+  Tax3_Rate REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ActivityBank (
   ActivityDescription TEXT,
@@ -183,7 +184,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -222,7 +223,7 @@ CREATE TABLE Budget (
   SubmittedBy TEXT
 );
 CREATE TABLE BudgetActivity (
-  BAID TEXT PRIMARY KEY,
+  BAID GUID PRIMARY KEY,
   ActivityID TEXT,
   AGID TEXT,
   BACostRate REAL,
@@ -258,7 +259,7 @@ CREATE TABLE BudgetComparisonByExpense (
   SpentAmount REAL
 );
 CREATE TABLE BudgetExpense (
-  BEID TEXT PRIMARY KEY,
+  BEID GUID PRIMARY KEY,
   BEAmt REAL,
   BEDescription TEXT,
   BEMarkup REAL,
@@ -355,12 +356,13 @@ CREATE TABLE Client (
   MobileNumber TEXT,
   MSTNoItemTax REAL,
   MYOBLinkID TEXT,
-  NoTax REAL,
+  NoTax BOOLEAN DEFAULT 0,
   PTLinkID TEXT,
   QBLinkID TEXT,
   SBALinkID TEXT,
   Status TEXT,
-  TermID GUID
+  TermID GUID,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientContact (
   CliConID TEXT PRIMARY KEY,
@@ -390,7 +392,8 @@ CREATE TABLE ClientContact (
   LastUpdated DATETIME,
   Other1 TEXT,
   Other2 TEXT,
-  Other3 TEXT
+  Other3 TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ClientGroup (
   CGID TEXT PRIMARY KEY,
@@ -512,7 +515,7 @@ CREATE TABLE DepositDetails (
 CREATE TABLE Employee (
   EmployeeID TEXT PRIMARY KEY,
   APAccountID TEXT,
-  AutoApproveExpense BOOLEAN DEFAULT 0,
+  AutoApproveExpense INTEGER DEFAULT 0,
   AutoApproveTime BOOLEAN DEFAULT 0,
   AutoOTCheck BOOLEAN DEFAULT 0,
   BQUser INTEGER,
@@ -630,7 +633,8 @@ CREATE TABLE Employee (
   Status TEXT,
   SubmitTo TEXT,
   TermID GUID,
-  VendorType INTEGER
+  VendorType INTEGER,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE EmployeeControl (
   EmployeeControlID TEXT PRIMARY KEY,
@@ -712,7 +716,8 @@ CREATE TABLE Expense (
   Reimbursable BOOLEAN DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
-  Tax3_Rate REAL
+  Tax3_Rate REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE ExpenseGroup (
   XGID TEXT PRIMARY KEY,
@@ -784,7 +789,7 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransNumOld TEXT,
   VendorBillID GUID,
   WUD REAL
@@ -793,10 +798,11 @@ CREATE TABLE FeeSchedule (
   FSID TEXT PRIMARY KEY,
   FSName TEXT,
   LastUpdated DATETIME,
-  Status TEXT
+  Status TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE FeeScheduleDetail (
-  FSCounter TEXT PRIMARY KEY,
+  FSCounter GUID PRIMARY KEY,
   ActivityID TEXT,
   AGID TEXT,
   Classification TEXT,
@@ -828,7 +834,7 @@ CREATE TABLE FeeScheduleDetailExp (
   FSExpMarkup REAL,
   LastUpdated DATETIME,
   PriorityNumber INTEGER,
-  Reimbursable BOOLEAN DEFAULT 0,
+  Reimbursable INTEGER DEFAULT 0,
   Tax1_Rate REAL,
   Tax2_Rate REAL,
   Tax3_Rate REAL,
@@ -838,7 +844,8 @@ CREATE TABLE FeeScheduleExp (
   FSExpID TEXT PRIMARY KEY,
   FSName TEXT,
   LastUpdated DATETIME,
-  Status TEXT
+  Status TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE FeeScheduleRates (
   calcActivityID REAL,
@@ -848,7 +855,7 @@ CREATE TABLE FeeScheduleRates (
   ProjectID TEXT
 );
 CREATE TABLE LinkedFiles (
-  LinkedFileID TEXT PRIMARY KEY,
+  LinkedFileID GUID PRIMARY KEY,
   LinkedRecordID TEXT,
   EntryType INTEGER,
   FileURL TEXT,
@@ -875,7 +882,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID GUID
+  TransactionID TEXT
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -928,7 +935,8 @@ CREATE TABLE Payment (
   PayModifiedBy TEXT,
   PayNotes TEXT,
   PayRef TEXT,
-  PayRetainer REAL
+  PayRetainer REAL,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PaymentArchive (
   PayID GUID PRIMARY KEY,
@@ -960,7 +968,7 @@ CREATE TABLE Project (
   ACRateSwitch REAL,
   AlwaysInBR BOOLEAN DEFAULT 0,
   ARAccountID TEXT,
-  AutoApproveEL BOOLEAN DEFAULT 0,
+  AutoApproveEL INTEGER DEFAULT 0,
   AutoApproveTE BOOLEAN DEFAULT 0,
   BillSchedID TEXT,
   BudgetID TEXT,
@@ -1003,6 +1011,7 @@ CREATE TABLE Project (
   FSExpID TEXT,
   FSID TEXT,
   FSID2 TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0,
   IncomeAccountID TEXT,
   InvNum TEXT,
   InvPostFix TEXT,
@@ -1063,6 +1072,7 @@ CREATE TABLE Project (
   ProjectOther7 TEXT,
   ProjectPhase TEXT,
   ProjectPONum TEXT,
+  ProjectRecurrExpFlag INTEGER,
   ProjectServAmt REAL,
   ProjectStartDate DATETIME,
   ProjectState TEXT,
@@ -1132,16 +1142,12 @@ CREATE TABLE ProjectJournal (
   Status INTEGER
 );
 CREATE TABLE ProjectJournaltype (
-  JTypeID TEXT PRIMARY KEY,
+  JTypeID GUID PRIMARY KEY,
   Description TEXT,
-  isInActive BOOLEAN DEFAULT 0,
-  IsSystemType BOOLEAN DEFAULT 0,
+  isInActive INTEGER DEFAULT 0,
+  IsSystemType INTEGER DEFAULT 0,
   JType INTEGER,
   LastUpdated DATETIME
-);
-CREATE TABLE ProjectNodelevel (
-  NodeLevel INTEGER,
-  ProjectID TEXT
 );
 CREATE TABLE PTORequests (
   PTOID GUID PRIMARY KEY,
@@ -1187,7 +1193,8 @@ CREATE TABLE PurchaseOrder (
   TermID GUID,
   UNBILLEDAMT REAL,
   UNBILLEDCOST REAL,
-  VendorID TEXT
+  VendorID TEXT,
+  HasLinkedFiles BOOLEAN DEFAULT 0
 );
 CREATE TABLE PurchaseOrderDetail (
   PODetailID GUID PRIMARY KEY,
@@ -1313,7 +1320,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1336,7 +1343,7 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID GUID PRIMARY KEY,
+  TransactionID TEXT PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
@@ -1424,7 +1431,7 @@ CREATE TABLE TimeEntry (
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
   TEXtraWork INTEGER DEFAULT 0,
-  TransactionID GUID,
+  TransactionID TEXT,
   TransNumOld TEXT,
   VendorBillID GUID,
   WUD REAL
@@ -1448,7 +1455,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID GUID PRIMARY KEY,
+  TransactionID TEXT PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1556,7 +1563,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID GUID PRIMARY KEY,
+  TransactionID TEXT PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1717,6 +1724,12 @@ CREATE TABLE WorkFlow (
   WorkFlowAction INTEGER,
   WorkFlowType TEXT
 );
+CREATE VIEW ProjectNodelevel AS
+WITH RECURSIVE lv(NodeLevel, ProjectID, ParentProjectID) AS (
+  SELECT 0, ProjectID, ParentProjectID FROM Project WHERE ParentProjectID IS NULL OR ParentProjectID = ''
+  UNION ALL
+  SELECT lv.NodeLevel + 1, Project.ProjectID, Project.ParentProjectID FROM Project INNER JOIN lv ON Project.ParentProjectID = lv.ProjectID WHERE lv.NodeLevel < 3)
+SELECT NodeLevel, ProjectID, ParentProjectID FROM lv;
 CREATE VIEW TimeExpense AS
 SELECT 'TE' AS DataTbl, TEID AS ID, ProjectID, EmployeeID, TransactionID, VendorBillID, ApprovalStatus, CreatedOn, isSub AS IsSub,
   TEDate, TEHours, aHours, TEBillRate, TECostRate, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
