@@ -29,10 +29,18 @@ Public Class OleDbDataReader
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-        If _single(ordinal) AndAlso Not _inner.IsDBNull(ordinal) Then Return _inner.GetDouble(ordinal)
         Dim v As Object
         Try
             v = _inner.GetValue(ordinal)
+            If _single(ordinal) AndAlso TypeOf v Is Single Then
+                Try
+                    Return _inner.GetDouble(ordinal)
+                Catch ex As InvalidCastException
+                    ' A value that a UNION's later part or an expression puts in the column as an
+                    ' integer or a text, which GetDouble refuses: the number it reads as.
+                    Return Double.Parse(CSng(v).ToString("R", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
+                End Try
+            End If
         Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
             ' A date column holding text the provider can't read, such as '12/14/2026' that an
             ' UPDATE wrote between quotes (MakeUSDATE), or a number (gf_GetDecimalDate's
