@@ -184,7 +184,7 @@ CREATE TABLE BillingScheduleDetail (
   LastUpdated DATETIME,
   ProjectID TEXT,
   ProjID TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT
 );
 CREATE TABLE BQLicense (
@@ -789,7 +789,7 @@ CREATE TABLE ExpenseLog (
   Reimbursable BOOLEAN DEFAULT 0,
   ShowMemoOnInvoice TEXT,
   ShowMemoOnJournal TEXT,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
   VendorBillID GUID,
   WUD REAL
@@ -882,7 +882,7 @@ CREATE TABLE ManInvDetail (
   ManInvItemType INTEGER,
   ManInvLineNum INTEGER,
   PercentComplete REAL,
-  TransactionID TEXT
+  TransactionID GUID
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
@@ -1320,7 +1320,7 @@ CREATE TABLE RecurringSchedules (
   RecurringName TEXT,
   RecurValue REAL,
   StartDate DATETIME,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransactionOption TEXT,
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
@@ -1343,7 +1343,7 @@ CREATE TABLE ReportList (
   ReportName TEXT
 );
 CREATE TABLE RetainerHistory (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ClientID TEXT,
   EmployeeID TEXT,
   InvoiceDate DATETIME,
@@ -1431,7 +1431,7 @@ CREATE TABLE TimeEntry (
   TETax3 REAL,
   TETaxFlag BOOLEAN DEFAULT 0,
   TEXtraWork INTEGER DEFAULT 0,
-  TransactionID TEXT,
+  TransactionID GUID,
   TransNumOld TEXT,
   VendorBillID GUID,
   WUD REAL
@@ -1455,7 +1455,7 @@ CREATE TABLE ToDoTable (
   TaskNumber INTEGER
 );
 CREATE TABLE TransactionArchive (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
@@ -1563,7 +1563,7 @@ CREATE TABLE TransactionArchive (
   UsedWUD BOOLEAN DEFAULT 0
 );
 CREATE TABLE TransactionTable (
-  TransactionID TEXT PRIMARY KEY,
+  TransactionID GUID PRIMARY KEY,
   ApprovalStatus INTEGER,
   ApprovedBy TEXT,
   ARAccountID TEXT,
