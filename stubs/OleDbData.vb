@@ -29,7 +29,14 @@ Public Class OleDbDataReader
     End Sub
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-        If _single(ordinal) AndAlso Not _inner.IsDBNull(ordinal) Then Return _inner.GetDouble(ordinal)
+        ' A text value under a REAL column (a union's later SELECT: the reviewer's ELUnits under
+        ' TEHours) is handed on as it is, as before.
+        If _single(ordinal) AndAlso Not _inner.IsDBNull(ordinal) Then
+            Try
+                Return _inner.GetDouble(ordinal)
+            Catch ex As InvalidCastException
+            End Try
+        End If
         Dim v As Object
         Try
             v = _inner.GetValue(ordinal)
