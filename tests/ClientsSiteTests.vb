@@ -254,7 +254,7 @@ Public Class ClientsSiteTests
     End Sub
 
     ''' <summary>Groups: the list's Group window takes a new group from Groups.aspx (one based on
-    ''' another copies its members; an ID in use ends in the message), GroupingMain adds the
+    ''' another copies its members; an ID in use ends in the message), GroupingMain finds and adds the
     ''' checked clients to a group and removes one, and Delete removes the group.</summary>
     <Fact>
     Public Sub ClientGroups()
@@ -269,7 +269,8 @@ Public Class ClientsSiteTests
         Post(NewGroup, Open(NewGroup), "lnkOk", "txtGrpID=C13G1", "txtGrpName=First")
         Assert.Equal("First", Value("SELECT CGName FROM ClientGroup WHERE CGID = 'C13G1'"))
 
-        Dim lsPage As String = Post(Main, Open(Main), "txtGrpID", "txtGrpID=C13G1")
+        ' The available list pages by ten in the database's order: Find narrows it to this test's clients.
+        Dim lsPage As String = Post(Main, Post(Main, Open(Main), "txtGrpID", "txtGrpID=C13G1"), "-", "txtFind=C13GC", "cmdFind.x=1", "cmdFind.y=1")
         lsPage = Post(Main, lsPage, "!cmdAdd", RowControl(lsPage, "C13GC1", "chkSelIttem") & "=on", RowControl(lsPage, "C13GC2", "chkSelIttem") & "=on")
         lsPage = Post(Main, lsPage, "lnkSave")
         Assert.Equal("C13GC1,C13GC2", Value("SELECT group_concat(ClientID) FROM (SELECT ClientID FROM ClientGroupDetail WHERE CGID = 'C13G1' ORDER BY ClientID)"))
