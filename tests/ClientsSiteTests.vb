@@ -166,12 +166,12 @@ Public Class ClientsSiteTests
         Post(lsBatch, Open(lsBatch), "lnkSave", "chkEmpCity=on", "txtEmpCity=Turku", "chkEmpStatus=on", "ddEmpStatus=Inactive")
         Assert.Equal("Turku|Inactive,Turku|Inactive", Value("SELECT group_concat(EmpCity || '|' || Status) FROM Employee WHERE EmployeeID IN ('C13V2', 'C13V3')"))
 
-        LoginSite.Execute("DELETE FROM VendorBill WHERE VendorBillID = 'C13VB1'")
-        LoginSite.Execute("DELETE FROM PurchaseOrder WHERE POID = 'C13PO1'")
-        LoginSite.Execute("DELETE FROM PurchaseOrderDetail WHERE PODetailID = 'C13POD1'")
-        LoginSite.Execute("INSERT INTO VendorBill (VendorBillID, BillNumber, BillDate, VendorID, BillDueDate) VALUES ('C13VB1', 'C13B-1', '2026-01-01 00:00:00', 'C13V1', '2026-02-01 00:00:00')")
-        LoginSite.Execute("INSERT INTO PurchaseOrder (POID, PONumber, PODate, VendorID) VALUES ('C13PO1', 'C13PO-1', '2026-01-02 00:00:00', 'C13V1')")
-        LoginSite.Execute("INSERT INTO PurchaseOrderDetail (PODetailID, POID, Units, Rate) VALUES ('C13POD1', 'C13PO1', 2, 50)")
+        LoginSite.Execute("DELETE FROM VendorBill WHERE VendorID = 'C13V1'")
+        LoginSite.Execute("DELETE FROM PurchaseOrder WHERE VendorID = 'C13V1'")
+        LoginSite.Execute("DELETE FROM PurchaseOrderDetail WHERE PODetailID = '{C1300D01-0000-0000-0000-000000000000}'")
+        LoginSite.Execute("INSERT INTO VendorBill (VendorBillID, BillNumber, BillDate, VendorID, BillDueDate) VALUES ('{C1300B01-0000-0000-0000-000000000000}', 'C13B-1', '2026-01-01 00:00:00', 'C13V1', '2026-02-01 00:00:00')")
+        LoginSite.Execute("INSERT INTO PurchaseOrder (POID, PONumber, PODate, VendorID) VALUES ('{C1300F01-0000-0000-0000-000000000000}', 'C13PO-1', '2026-01-02 00:00:00', 'C13V1')")
+        LoginSite.Execute("INSERT INTO PurchaseOrderDetail (PODetailID, POID, Units, Rate) VALUES ('{C1300D01-0000-0000-0000-000000000000}', '{C1300F01-0000-0000-0000-000000000000}', 2, 50)")
         lsPage = Open("Vendor/frmVendorHistory.aspx")
         Assert.Contains(">C13B-1<", lsPage)
         Assert.Contains(">C13PO-1<", lsPage)
@@ -254,7 +254,7 @@ Public Class ClientsSiteTests
     End Sub
 
     ''' <summary>Groups: the list's Group window takes a new group from Groups.aspx (one based on
-    ''' another copies its members; an ID in use ends in the message), GroupingMain adds the
+    ''' another copies its members; an ID in use ends in the message), GroupingMain finds and adds the
     ''' checked clients to a group and removes one, and Delete removes the group.</summary>
     <Fact>
     Public Sub ClientGroups()
@@ -269,7 +269,8 @@ Public Class ClientsSiteTests
         Post(NewGroup, Open(NewGroup), "lnkOk", "txtGrpID=C13G1", "txtGrpName=First")
         Assert.Equal("First", Value("SELECT CGName FROM ClientGroup WHERE CGID = 'C13G1'"))
 
-        Dim lsPage As String = Post(Main, Open(Main), "txtGrpID", "txtGrpID=C13G1")
+        ' The available list pages by ten in the database's order: Find narrows it to this test's clients.
+        Dim lsPage As String = Post(Main, Post(Main, Open(Main), "txtGrpID", "txtGrpID=C13G1"), "-", "txtFind=C13GC", "cmdFind.x=1", "cmdFind.y=1")
         lsPage = Post(Main, lsPage, "!cmdAdd", RowControl(lsPage, "C13GC1", "chkSelIttem") & "=on", RowControl(lsPage, "C13GC2", "chkSelIttem") & "=on")
         lsPage = Post(Main, lsPage, "lnkSave")
         Assert.Equal("C13GC1,C13GC2", Value("SELECT group_concat(ClientID) FROM (SELECT ClientID FROM ClientGroupDetail WHERE CGID = 'C13G1' ORDER BY ClientID)"))
