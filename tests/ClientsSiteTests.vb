@@ -115,14 +115,16 @@ Public Class ClientsSiteTests
         Post("Client/ChangeClientAddress.aspx?ClientID=C13CL4", lsPage, "lnkSave", "txtCliSt1=1 Main St", "txtCliCity=Madrid")
         Assert.Equal("1 Main St|Madrid", Value("SELECT ClientStreet || '|' || ClientCity FROM Client WHERE ClientID = 'C13CL4'"))
 
-        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionID LIKE 'C13T%'")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionInvNum LIKE 'C13INV%'")
         LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, ClientID, ProjectID, InvoiceDate, TransactionInvNum, TransactionInvBillAmt) VALUES " &
-                          "('C13T1', 'C13CL4', 'C13P1', '2026-01-05 00:00:00', 'C13INV1', 250), ('C13T2', 'C13CL4', 'C13P1', '2026-01-20 00:00:00', 'C13INV2', 120)")
+                          "('{00000000-0000-0000-0000-000000001301}', 'C13CL4', 'C13P1', '2026-01-05 00:00:00', 'C13INV1', 250), ('{00000000-0000-0000-0000-000000001302}', 'C13CL4', 'C13P1', '2026-01-20 00:00:00', 'C13INV2', 120)")
         lsPage = Open("Client/ClientHistory.aspx")
         Assert.Contains(">C13INV1<", lsPage)
         Assert.Contains(">C13INV2<", lsPage)
         Assert.Matches("Total: \D*370\.00", lsPage)
 
+        ' The merge page lists the active clients to merge into (none after the batch change on a new company).
+        LoginSite.Execute("UPDATE Client SET Status = 'Active' WHERE ClientID = 'C13CL4'")
         LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ClientID, ProjectName) VALUES ('C13P1', 'C13CL5', 'Merged job')")
         lsPage = Open("Client/ClientMerge.aspx")
         Post("Client/ClientMerge.aspx", lsPage, "lnkOK", RowControl(lsPage, "C13CL5", "chkselectRow") & "=on", "txtMergeWith=C13CL4")
@@ -130,7 +132,7 @@ Public Class ClientsSiteTests
         Assert.Equal("C13CL4", Value("SELECT ClientID FROM Project WHERE ProjectID = 'C13P1'"))
 
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'C13P1'")
-        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionID LIKE 'C13T%'")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionInvNum LIKE 'C13INV%'")
         lsPage = Post("Client/Client.aspx", Open("Client/Client.aspx"), "-", "txtFind=C13CL4", "cmdFind.x=1", "cmdFind.y=1")
         Post("Client/Client.aspx", lsPage, RowControl(lsPage, "C13CL4", "imgDeleteButton"))
         Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientID = 'C13CL4'"))

@@ -94,7 +94,8 @@ Public Class ProjectsSiteTests
         NewProject("PST7", "Phased")
         LoginSite.GetPage("Project/ProjectEdit.aspx?ProjectID=PST7%3a01&ProjectLevel=1", mcSession)
         Dim lsPage As String = LoginSite.GetPage("Project/frmProjectPhase.aspx", mcSession)
-        Assert.Contains("value=""PST7:01""", lsPage)
+        ' A phase of a project that is not itself a phase shows the project's code; the new ID is "PST7:A".
+        Assert.Contains("value=""PST7""", lsPage)
         Assert.Contains("Data Saved Sucessfully", LoginSite.PostBack("Project/frmProjectPhase.aspx", lsPage, "lnkSave", mcSession, "txtProjPhase=A", "txtContractAmt=500"))
         Assert.Contains("already in use", LoginSite.PostBack("Project/frmProjectPhase.aspx", lsPage, "lnkSave", mcSession, "txtProjPhase=A"))
         Assert.Contains("cannot be blank", LoginSite.PostBack("Project/frmProjectPhase.aspx", lsPage, "lnkSave", mcSession, "txtProjPhase="))
