@@ -156,8 +156,13 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString()))))
+        Return BracedGuid.Replace(UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString())))), "('{' || trim($1, '{}') || '}')")
     End Function
+
+    ' '{' + LinkedRecordID + '}' compares a text column that holds a GUID with a GUID column: Access
+    ' keeps the text as the code wrote it (a Guid's ToString, without braces), the stand-in keeps
+    ' every GUID as '{...}', so the braces the code adds go round the column's text without its own.
+    Private ReadOnly BracedGuid As New Regex("'\{'\s*\|\|\s*([A-Za-z_][\w.""]*)\s*\|\|\s*'\}'")
 
     ' Access takes (SELECT ...) UNION (SELECT ...); SQLite takes a bracketed member only as a table.
     Private ReadOnly UnionMember As New Regex("(^\s*|\bUNION(?:\s+ALL)?\s*)\(\s*(?=SELECT\b)", RegexOptions.IgnoreCase)
