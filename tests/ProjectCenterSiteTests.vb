@@ -15,7 +15,7 @@ Public Class ProjectCenterSiteTests
     Private Function fc_LoggedIn() As System.Net.CookieContainer
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES ('PC15TCLI', 'Center Test Works', 'Lane', 'Ada', 'Active')")
-        For Each lsID As String In {"PC15TP1", "PC15TP2"}
+        For Each lsID As String In {"PC15TP1", "PC15TP2", "PC15TP3"}
             LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, LastUpdated) " &
                               "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
         Next
@@ -147,6 +147,95 @@ Public Class ProjectCenterSiteTests
             Assert.DoesNotContain("Exception", lsPage)
             Assert.Contains("<form", lsPage)
         Next
+    End Sub
+
+    ' Time entries (and an expense) of an employee on a project, as the time card and expense log
+    ' store them (WUD 1, no tax), each GUID "{15AB0000-0000-4000-8000-<psKey>n}"; no workflow rows.
+    Private Sub fp_Entries(ByVal psEmployee As String, ByVal psProject As String, ByVal psKey As String, ByVal psMonth As String, ByVal pbExpense As Boolean)
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES (@p0, 'Ann', @p0, 'Active', 100, 50, 0, 0)", psEmployee)
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES ('PC15APR', 'Ann', 'PC15APR', 'Active', 100, 50, 0, 0)")
+        LoginSite.Execute("DELETE FROM WorkFlow WHERE LinkedRecordID LIKE @p0", "{15AB0000-0000-4000-8000-" & psKey & "%")
+        For i As Integer = 1 To 2
+            LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, ApprovalStatus, TEPosted, TEBill, TEDescription) " &
+                              "VALUES (@p0, @p1, @p2, 'PC15ACT', @p3, @p4, @p4, 100, 50, 1, 0, 0, 0, 0, 0, -1, @p5)",
+                              "{15AB0000-0000-4000-8000-" & psKey & i & "}", psEmployee, psProject, "2026-" & psMonth & "-0" & i & " 00:00:00", CStr(i + 1), "PC15 time " & i)
+        Next
+        LoginSite.Execute("DELETE FROM ExpenseLog WHERE ELID = @p0", "{15AB0000-0000-4000-8000-" & psKey & "3}")
+        If pbExpense Then
+            LoginSite.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELChgAmt, ELMarkup, ELBillable, ApprovalStatus, ELPosted, ELDescription) " &
+                              "VALUES (@p0, @p1, @p2, 'PC15EXP', @p3, '2', 10, 20, 0, -1, 0, 0, 'PC15 taxi')",
+                              "{15AB0000-0000-4000-8000-" & psKey & "3}", psEmployee, psProject, "2026-" & psMonth & "-03 00:00:00")
+        End If
+    End Sub
+
+    ' The Project Center's time and expense tab, its list refreshed for the month of the entries.
+    Private Function fp_TimeExpenseTab(ByVal psProject As String, ByVal psMonth As String, ByVal pcSession As System.Net.CookieContainer) As String
+        Dim lsTab As String = "ProjectCenter/frmProjCenterTimeExpense.aspx?projID=" & psProject
+        Return LoginSite.PostBack(lsTab, LoginSite.GetPage(lsTab, pcSession), "lnkRefresh", pcSession, "txtDateFrom=" & psMonth & "/01/2026", "txtDateTo=" & psMonth & "/28/2026")
+    End Function
+
+    Private Function fs_Status(ByVal psTable As String, ByVal psID As String) As String
+        Dim lsKey As String = If(psTable = "TimeEntry", "TEID", "ELID")
+        Dim lsPosted As String = If(psTable = "TimeEntry", "TEPosted", "ELPosted")
+        Return LoginSite.Scalar("SELECT ApprovalStatus || '|' || " & lsPosted & " || '|' || IFNULL(ApprovedBy, '') FROM " & psTable & " WHERE " & lsKey & " = @p0", "{15AB0000-0000-4000-8000-" & psID & "}")
+    End Function
+
+    Private Function fs_Actions(ByVal psID As String) As String
+        Return LoginSite.Scalar("SELECT GROUP_CONCAT(WorkFlowAction, ',') FROM (SELECT WorkFlowAction FROM WorkFlow WHERE LinkedRecordID = @p0 ORDER BY LastUpdated)", "{15AB0000-0000-4000-8000-" & psID & "}")
+    End Function
+
+    ' The tab lists the project's time and expense entries (newest first); its Approve approves the
+    ' checked ones and un-approves an approved one that is unchecked, with their workflow rows.
+    <Fact>
+    Public Sub TheTimeExpenseTabApprovesAndUnapprovesTheEntries()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        fp_Entries("PC15TEE", "PC15TP3", "00000000010", "11", True)
+        Const lsTab As String = "ProjectCenter/frmProjCenterTimeExpense.aspx?projID=PC15TP3"
+        Dim lsPage As String = fp_TimeExpenseTab("PC15TP3", "11", lcSession)
+        Assert.Matches(New Regex("PC15 taxi.*?PC15 time 2.*?PC15 time 1", RegexOptions.Singleline), lsPage)
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=on")
+        Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))
+        Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000102"))
+        Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000101"))
+        Assert.Equal("2", fs_Actions("000000000102"))
+        LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=")
+        Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000102"))
+        Assert.Equal("2,5", fs_Actions("000000000102"))
+        Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))
+    End Sub
+
+    ' The workflow's rows come from the tab's Submit (through the submit form); a row expanded to
+    ' its steps, a step selected, Approve approves the time entry and Reject rejects it; Delete
+    ' removes a row's latest step.
+    <Fact>
+    Public Sub TheWorkflowApprovesRejectsAndDeletesSubmittedTimeEntries()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP2")
+        fp_Entries("PC15WFE", "PC15TP2", "00000000020", "10", False)
+        Dim lsPage As String = fp_TimeExpenseTab("PC15TP2", "10", lcSession)
+        lsPage = LoginSite.PostBack("ProjectCenter/frmProjCenterTimeExpense.aspx?projID=PC15TP2", lsPage, "lnkSubmit", lcSession, "grdReviewer$ctl02$chkSelected=on", "grdReviewer$ctl03$chkSelected=on")
+        LoginSite.PostBack("TimeExpense/SubmitForm.aspx?PSubmit=FrmReveiwer", lsPage, "lnkOK", lcSession, "grpSubmit=rbSubmitTo", "cmbEmp=PC15APR |. Ann PC15APR |. EMP")
+        Assert.Equal("1|0|PC15APR", fs_Status("TimeEntry", "000000000201"))
+        Assert.Equal("1", fs_Actions("000000000202"))
+
+        Const lsWorkflow As String = "Workflow/frmWorkflow.aspx"
+        Dim lfList = Function() LoginSite.PostBack(lsWorkflow, LoginSite.GetPage(lsWorkflow, lcSession), "lnkRefresh", lcSession, "txtActionBy=PC15WFE", "cmbModuleId=8", "cmbActionType=-1", "cmbTimeFrame=All")
+        ' The row of the entry of that day, expanded, its first step selected.
+        Dim lfStep = Function(psPage As String, psDay As String)
+                         Dim lsRow As String = Regex.Match(psPage, "2026-10-0" & psDay & " 00:00:00.*?name=""gridWorkFlow\$(ctl\d+)\$ImageP""", RegexOptions.Singleline).Groups(1).Value
+                         Dim lsOpen As String = LoginSite.PostBack(lsWorkflow, psPage, "", lcSession, "gridWorkFlow$" & lsRow & "$ImageP.x=1", "gridWorkFlow$" & lsRow & "$ImageP.y=1")
+                         Return LoginSite.PostBack(lsWorkflow, lsOpen, "gridWorkFlow$" & lsRow & "$WorkflowGridChild1$ctl01$ctl00", lcSession)
+                     End Function
+        LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "1"), "lnkApprove", lcSession)
+        Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000201"))
+        Assert.Equal("1,2", fs_Actions("000000000201"))
+        LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "2"), "lnkReject", lcSession)
+        Assert.Equal("4|0|PC15APR", fs_Status("TimeEntry", "000000000202"))
+        Assert.Equal("1,4", fs_Actions("000000000202"))
+
+        lsPage = lfList()
+        Dim lsDelete As String = Regex.Match(lsPage, "2026-10-02 00:00:00.*?__doPostBack\(&#39;(gridWorkFlow\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Delete<", RegexOptions.Singleline).Groups(1).Value
+        LoginSite.PostBack(lsWorkflow, lsPage, lsDelete, lcSession)
+        Assert.Equal("1", fs_Actions("000000000202"))
     End Sub
 
 End Class

@@ -34,7 +34,8 @@
     <asp:HiddenField ID="HiddenFieldProjectID" runat="server" />
     <asp:DataGrid ID="grdReviewer" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" ShowFooter="True">
       <Columns>
-        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" /><asp:TextBox ID="TeEl_ID" runat="server" Visible="False" Text='<%# Eval("ID") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate>
+          <asp:CheckBox ID="chkSelected" runat="server" /><asp:TextBox ID="TeEl_ID" runat="server" Visible="False" Text='<%# Eval("ID") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="dDate" HeaderText="Date" SortExpression="dDate" DataFormatString="{0:d}" />
         <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee ID" SortExpression="EmployeeID" />
         <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
