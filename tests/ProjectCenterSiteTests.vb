@@ -238,4 +238,49 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("1", fs_Actions("000000000202"))
     End Sub
 
+    ' A page method as the page's script calls it (JSON posted to Page.aspx/Method).
+    Private Function fs_PageMethod(ByVal psPath As String, ByVal psJson As String, ByVal pcSession As System.Net.CookieContainer) As String
+        Dim lrRequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(LoginSite.BaseUrl & psPath)
+        lrRequest.CookieContainer = pcSession
+        lrRequest.Method = "POST"
+        lrRequest.ContentType = "application/json; charset=utf-8"
+        Dim lbBody As Byte() = System.Text.Encoding.UTF8.GetBytes(psJson)
+        Using lsBody As System.IO.Stream = lrRequest.GetRequestStream()
+            lsBody.Write(lbBody, 0, lbBody.Length)
+        End Using
+        Using lrReader As New System.IO.StreamReader(lrRequest.GetResponse().GetResponseStream())
+            Return lrReader.ReadToEnd()
+        End Using
+    End Function
+
+    ' The project's Tasks window (TasksNew, as the project page opens it) saves a task for the
+    ' project and names a missing description; the Project Center's tasks tab lists the project's
+    ' tasks, its selected task is updated and completed; the to-do list's Delete removes it.
+    <Fact>
+    Public Sub AProjectsTaskIsSavedListedUpdatedCompletedAndDeleted()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        LoginSite.Execute("DELETE FROM ToDoTable WHERE LinkedRecordID = 'PC15TP3'")
+        Const lsNew As String = "ToDo/TasksNew.aspx?EntryType=3&pLinkedrecordID=PC15TP3&pCalledFrom=Project"
+        Dim lsPage As String = LoginSite.GetPage(lsNew, lcSession)
+        Assert.Contains("Description is a required field", LoginSite.PostBack(lsNew, lsPage, "lnkSave", lcSession, "txtSubject=", "txtAssignedTo=SUPERVISOR"))
+        LoginSite.PostBack(lsNew, lsPage, "lnkSave", lcSession, "txtSubject=PC15 order survey", "txtAssignedTo=SUPERVISOR", "cmbPriority=2")
+        LoginSite.PostBack(lsNew, LoginSite.GetPage(lsNew, lcSession), "lnkSave", lcSession, "txtSubject=PC15 book crane", "txtAssignedTo=PC15APR", "cmbPriority=0")
+        Assert.Equal("3|2|Active|SUPERVISOR", LoginSite.Scalar("SELECT EntryType || '|' || Priority || '|' || Status || '|' || AssignedTo FROM ToDoTable WHERE LinkedRecordID = 'PC15TP3' AND Subject = 'PC15 order survey'"))
+
+        Const lsTab As String = "ProjectCenter/frmprojectcenterTasks.aspx?pParticularLinkedRecordID=PC15TP3&EntryType=3"
+        lsPage = LoginSite.GetPage(lsTab, lcSession)
+        Assert.Matches(">PC15 order survey</td><td>PC15TP3</td><td>Low</td><td>SUPERVISOR<", lsPage)
+        Assert.Matches(">PC15 book crane</td><td>PC15TP3</td><td>High</td><td>PC15APR<", lsPage)
+        Dim lsRow As String = Regex.Match(lsPage, "gridToDoLists\$(ctl\d+)\$ctl00&#39;,&#39;&#39;\)"">Select</a></td><td>[^\n]*?>PC15 order survey<").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "gridToDoLists$" & lsRow & "$ctl00", lcSession)
+        Assert.Contains("value=""PC15 order survey""", lsPage)
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "lnkUpdate", lcSession, "txtSubject=PC15 order the survey", "cmbStatus=Complete", "txtCompletePercent=100", "dtpDateCompleted=12/10/2026")
+        Assert.Contains("Entry updated successfully.", lsPage)
+        Assert.Equal("Complete|100.0|2026-12-10 00:00:00|PC15TP3", LoginSite.Scalar("SELECT Status || '|' || PercentComplete || '|' || DateCompleted || '|' || LinkedRecordID FROM ToDoTable WHERE Subject = 'PC15 order the survey'"))
+
+        Dim lsID As String = LoginSite.Scalar("SELECT ToDoID FROM ToDoTable WHERE Subject = 'PC15 order the survey'")
+        fs_PageMethod("ToDo/frmTasks.aspx/fp_DeleteTask", "{""args"":""" & lsID & """}", lcSession)
+        Assert.Equal("PC15 book crane", LoginSite.Scalar("SELECT GROUP_CONCAT(Subject) FROM ToDoTable WHERE LinkedRecordID = 'PC15TP3'"))
+    End Sub
+
 End Class
