@@ -283,4 +283,27 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("PC15 book crane", LoginSite.Scalar("SELECT GROUP_CONCAT(Subject) FROM ToDoTable WHERE LinkedRecordID = 'PC15TP3'"))
     End Sub
 
+    ' The documents tab lists the files attached to the project and to its time entries (this
+    ' month's), filters them by kind, saves a row's description with its Update and deletes a row.
+    <Fact>
+    Public Sub TheDocumentsTabListsFiltersUpdatesAndDeletesTheProjectsFiles()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        LoginSite.Execute("DELETE FROM LinkedFiles WHERE Description LIKE 'PC15%'")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15TEE', 'PC15TP3', 'PC15ACT', '2026-11-02 00:00:00', 1)")
+        LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES " &
+                          "('{15AD0000-0000-4000-8000-000000000001}', 'PC15TP3', 3, 'Files/site plan.pdf', 'PC15 site plan', 'SUPERVISOR', datetime('now')), " &
+                          "('{15AD0000-0000-4000-8000-000000000002}', '{15AB0000-0000-4000-8000-000000000301}', 2, 'Files/receipt.png', 'PC15 receipt', 'SUPERVISOR', datetime('now'))")
+        Const lsTab As String = "ProjectCenter/frmprojcenterdocs_files.aspx?projID=PC15TP3"
+        Dim lsPage As String = LoginSite.PostBack(lsTab, LoginSite.GetPage(lsTab, lcSession), "ddPeriod", lcSession, "ddPeriod=This Month")
+        Assert.Contains(">site plan.pdf<", lsPage)
+        Assert.Contains(">receipt.png<", lsPage)
+        Assert.DoesNotContain(">receipt.png<", LoginSite.PostBack(lsTab, lsPage, "ddViewBy", lcSession, "ddViewBy=Project"))
+        Dim lfRow = Function(psPage As String, psDescription As String) Regex.Match(psPage, "value=""" & psDescription & """ name=""gridLinkedDocuments\$(ctl\d+)\$txtDescription""").Groups(1).Value
+        Dim lsRow As String = lfRow(lsPage, "PC15 site plan")
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "gridLinkedDocuments$" & lsRow & "$ctl00", lcSession, "gridLinkedDocuments$" & lsRow & "$txtDescription=PC15 site plan rev B")
+        Assert.Equal("PC15 site plan rev B", LoginSite.Scalar("SELECT Description FROM LinkedFiles WHERE LinkedFileID = '{15AD0000-0000-4000-8000-000000000001}'"))
+        LoginSite.PostBack(lsTab, lsPage, "gridLinkedDocuments$" & lfRow(lsPage, "PC15 receipt") & "$ctl01", lcSession)
+        Assert.Equal("PC15 site plan rev B", LoginSite.Scalar("SELECT GROUP_CONCAT(Description) FROM LinkedFiles WHERE Description LIKE 'PC15%'"))
+    End Sub
+
 End Class

@@ -11,9 +11,15 @@
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblPeriod" runat="server" />
-    <asp:DropDownList ID="ddPeriod" runat="server" />
+    <asp:DropDownList ID="ddPeriod" runat="server" AutoPostBack="True">
+      <asp:ListItem>All</asp:ListItem>
+      <asp:ListItem>This Month</asp:ListItem>
+      <asp:ListItem>Last Month</asp:ListItem>
+      <asp:ListItem>As Of Last Month</asp:ListItem>
+      <asp:ListItem>Custom</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="Label4" runat="server" />
     <asp:Panel ID="pnlDateFrom" runat="server" />
     <asp:TextBox ID="txtDateFrom" runat="server" />
@@ -27,26 +33,20 @@
     <asp:TextBox ID="txtTo" runat="server" />
     <asp:Image ID="lstToID" runat="server" />
     <asp:Label ID="lblToday0" runat="server" />
-    <asp:DataGrid ID="gridLinkedDocuments" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridLinkedDocuments" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="15">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:TemplateColumn>
-          <ItemTemplate>
-            <asp:TextBox ID="txtDescription" runat="server" />
-            <asp:HyperLink ID="FileLink" runat="server" />
-          </ItemTemplate>
-        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="LinkedFileID" Visible="False" />
+        <asp:BoundColumn DataField="LRID" Visible="False" />
+        <asp:BoundColumn DataField="EntryType" Visible="False" />
+        <asp:BoundColumn DataField="LastUpdated" HeaderText="Date" SortExpression="LastUpdated" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="LRID" HeaderText="Item ID" SortExpression="LRID" />
+        <asp:BoundColumn HeaderText="Type" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="EmployeeID" />
+        <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("Description") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="File"><ItemTemplate><asp:HyperLink ID="FileLink" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="FileURLName" Visible="False" />
+        <asp:ButtonColumn CommandName="Select" Text="Update" />
+        <asp:ButtonColumn CommandName="Delete" Text="Delete" />
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />
