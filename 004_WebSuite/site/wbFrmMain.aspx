@@ -24,18 +24,18 @@
     <a id="tab_find" runat="server" href="#">tab_find</a>
     <a id="tab_help" runat="server" href="#">tab_help</a>
     <a id="tab_QBOnline" runat="server" href="#">tab_QBOnline</a>
-    <a id="btntime" runat="server" href="#">btntime</a>
+    <a id="btntime" runat="server" href="javascript:pageLoad('TimeExpense/SimpleTE.aspx','ts_time','Simple Time Card','btntime')">Simple Time Card</a>
     <a id="tab_simpletc" runat="server" href="#">tab_simpletc</a>
     <a id="tab_sheetview" runat="server" href="#">tab_sheetview</a>
-    <a id="tab_timer" runat="server" href="#">tab_timer</a>
-    <a id="tab_reviewer" runat="server" href="#">tab_reviewer</a>
-    <a id="tab_ptorequest" runat="server" href="#">tab_ptorequest</a>
-    <a id="tab_ptoreview" runat="server" href="#">tab_ptoreview</a>
+    <a id="tab_timer" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/WbfrmTimer.aspx','ts_time','Timer','tab_timer')">Timer</a>
+    <a id="tab_reviewer" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/Reviewer.aspx','ts_time','Reviewer','tab_reviewer')">Reviewer</a>
+    <a id="tab_ptorequest" runat="server" href="javascript:pageLoadfromTabs('PTO/PTORequest.aspx','ts_time','PTO Request','tab_ptorequest')">PTO Request</a>
+    <a id="tab_ptoreview" runat="server" href="javascript:pageLoadfromTabs('PTO/PTOReview.aspx','ts_time','PTO Review','tab_ptoreview')">PTO Review</a>
     <a id="tab_calendarview" runat="server" href="javascript:pageLoadfromTabs('CalendarMainView.aspx','ts_time','Calendar','tab_calendarview')">Calendar</a>
-    <a id="btnexpense" runat="server" href="#">btnexpense</a>
+    <a id="btnexpense" runat="server" href="javascript:pageLoad('TimeExpense/EL1.aspx','ts_time','Expense Log','btnexpense')">Expense Log</a>
     <a id="tab_simpleel" runat="server" href="#">tab_simpleel</a>
     <a id="tab_expenselog" runat="server" href="#">tab_expenselog</a>
-    <a id="tab_reviewer2" runat="server" href="#">tab_reviewer2</a>
+    <a id="tab_reviewer2" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/Reviewer.aspx','ts_time','Reviewer','tab_reviewer2')">Reviewer</a>
     <a id="btnlist" runat="server" href="#">btnlist</a>
     <a id="tab_employee" runat="server" href="#">tab_employee</a>
     <a id="tab_vendor" runat="server" href="#">tab_vendor</a>
@@ -45,53 +45,53 @@
     <a id="tab_projectcenter" runat="server" href="#">tab_projectcenter</a>
     <a id="tab_activity" runat="server" href="#">tab_activity</a>
     <a id="tab_expense" runat="server" href="#">tab_expense</a>
-    <a id="tab_term" runat="server" href="#">tab_term</a>
-    <a id="tab_linkedDocuments" runat="server" href="#">tab_linkedDocuments</a>
+    <a id="tab_term" runat="server" href="javascript:pageLoadfromTabs('Terms.aspx','ts_list','Terms','tab_term')">Terms</a>
+    <a id="tab_linkedDocuments" runat="server" href="javascript:pageLoadfromTabs('FileAttach/LinkedDocuments.aspx','ts_list','Linked Documents','tab_linkedDocuments')">Linked Documents</a>
     <a id="tab_Workflow" runat="server" href="javascript:pageLoadfromTabs('Workflow/frmWorkflow.aspx','ts_list','Workflow','tab_Workflow')">Workflow</a>
     <a id="tab_todo" runat="server" href="javascript:pageLoadfromTabs('ToDo/frmTasks.aspx','ts_list','To-Do Tasks','tab_todo')">To-Do Tasks</a>
-    <a id="btnbilling" runat="server" href="#">btnbilling</a>
-    <a id="tab_billingreview" runat="server" href="#">tab_billingreview</a>
-    <a id="tab_invoicereview" runat="server" href="#">tab_invoicereview</a>
-    <a id="tab_payment" runat="server" href="#">tab_payment</a>
-    <a id="tab_manualinvoice" runat="server" href="#">tab_manualinvoice</a>
-    <a id="tab_billingschedule" runat="server" href="#">tab_billingschedule</a>
-    <a id="tab_memorizedinvoices" runat="server" href="#">tab_memorizedinvoices</a>
-    <a id="tab_Statements" runat="server" href="#">tab_Statements</a>
-    <a id="tab_retainerhistory" runat="server" href="#">tab_retainerhistory</a>
-    <a id="tab_creditmemo" runat="server" href="#">tab_creditmemo</a>
-    <a id="tab_collection" runat="server" href="#">tab_collection</a>
+    <a id="btnbilling" runat="server" href="javascript:pageLoad('Billing/BR.aspx','ts_billing','Billing Review','btnbilling')">Billing Review</a>
+    <a id="tab_billingreview" runat="server" href="javascript:pageLoadfromTabs('Billing/BR.aspx','ts_billing','Billing Review','tab_billingreview')">Billing Review</a>
+    <a id="tab_invoicereview" runat="server" href="javascript:pageLoadfromTabs('Billing/InvReview.aspx','ts_billing','Invoice Review','tab_invoicereview')">Invoice Review</a>
+    <a id="tab_payment" runat="server" href="javascript:pageLoadfromTabs('Payments/Payment.aspx','ts_billing','Payments','tab_payment')">Payments</a>
+    <a id="tab_manualinvoice" runat="server" href="javascript:pageLoadfromTabs('Billing/ManualInvoice.aspx','ts_billing','Manual Invoice','tab_manualinvoice')">Manual Invoice</a>
+    <a id="tab_billingschedule" runat="server" href="javascript:pageLoadfromTabs('Billing/BillingSchedule.aspx','ts_billing','Billing Schedule','tab_billingschedule')">Billing Schedule</a>
+    <a id="tab_memorizedinvoices" runat="server" href="javascript:pageLoadfromTabs('Billing/MemorizedInvoicesList.aspx','ts_billing','Memorized Invoices','tab_memorizedinvoices')">Memorized Invoices</a>
+    <a id="tab_Statements" runat="server" href="javascript:pageLoadfromTabs('ReportCenter/ReportCenter/Statements.aspx','ts_billing','Statements','tab_Statements')">Statements</a>
+    <a id="tab_retainerhistory" runat="server" href="javascript:pageLoadfromTabs('Billing/RetainerHistory.aspx','ts_billing','Retainer History','tab_retainerhistory')">Retainer History</a>
+    <a id="tab_creditmemo" runat="server" href="javascript:pageLoadfromTabs('Payments/CreditMemo.aspx','ts_billing','Credit Memo','tab_creditmemo')">Credit Memo</a>
+    <a id="tab_collection" runat="server" href="javascript:pageLoadfromTabs('Collection/CollectionInvoices.aspx','ts_billing','Collection','tab_collection')">Collection</a>
     <a id="btnmanagement" runat="server" href="#">btnmanagement</a>
     <a id="tab_budget" runat="server" href="#">tab_budget</a>
     <a id="tab_estimate" runat="server" href="#">tab_estimate</a>
-    <a id="tab_sfs" runat="server" href="#">tab_sfs</a>
-    <a id="tab_efs" runat="server" href="#">tab_efs</a>
-    <a id="tab_assign" runat="server" href="#">tab_assign</a>
+    <a id="tab_sfs" runat="server" href="javascript:pageLoadfromTabs('FeeSchedule/ServiceFeeSchedule.aspx','ts_management','Service Fee Schedule','tab_sfs')">Service Fee Schedule</a>
+    <a id="tab_efs" runat="server" href="javascript:pageLoadfromTabs('FeeSchedule/ExpenseFeeSchedule.aspx','ts_management','Expense Fee Schedule','tab_efs')">Expense Fee Schedule</a>
+    <a id="tab_assign" runat="server" href="javascript:pageLoadfromTabs('Project/Assign.aspx','ts_management','Assign','tab_assign')">Assign</a>
     <a id="tab_projectcontrol" runat="server" href="#">tab_projectcontrol</a>
     <a id="tab_employeecontrol" runat="server" href="#">tab_employeecontrol</a>
-    <a id="tab_allocate" runat="server" href="#">tab_allocate</a>
+    <a id="tab_allocate" runat="server" href="javascript:pageLoadfromTabs('Project/AllocateHrsUnits.aspx','ts_management','Allocate Hours and Units','tab_allocate')">Allocate Hours and Units</a>
     <a id="tab_projectjournal" runat="server" href="#">tab_projectjournal</a>
-    <a id="tab_currencymanager" runat="server" href="#">tab_currencymanager</a>
-    <a id="btnaccounting" runat="server" href="#">btnaccounting</a>
-    <a id="tab_chartofaccount" runat="server" href="#">tab_chartofaccount</a>
-    <a id="tab_Class" runat="server" href="#">tab_Class</a>
+    <a id="tab_currencymanager" runat="server" href="javascript:pageLoadfromTabs('CurrencyMultiplier.aspx','ts_management','Currency Manager','tab_currencymanager')">Currency Manager</a>
+    <a id="btnaccounting" runat="server" href="javascript:pageLoad('PurchaseOrder/PurchaseOrder.aspx','ts_accounting','Purchase Orders','btnaccounting')">Purchase Orders</a>
+    <a id="tab_chartofaccount" runat="server" href="javascript:pageLoadfromTabs('ChartOfAccounts/ChartOfAccounts.aspx','ts_accounting','Chart of Accounts','tab_chartofaccount')">Chart of Accounts</a>
+    <a id="tab_Class" runat="server" href="javascript:pageLoadfromTabs('Company/ClassList.aspx','ts_accounting','Class','tab_Class')">Class</a>
     <a id="tab_purchaseorder" runat="server" href="#">tab_purchaseorder</a>
     <a id="tab_receiveitem" runat="server" href="#">tab_receiveitem</a>
     <a id="tab_receiveitemandcreatebill" runat="server" href="#">tab_receiveitemandcreatebill</a>
     <a id="tab_vendorbill" runat="server" href="#">tab_vendorbill</a>
-    <a id="btnreport" runat="server" href="#">btnreport</a>
-    <a id="tab_rptaging" runat="server" href="#">tab_rptaging</a>
-    <a id="btnsetting" runat="server" href="#">btnsetting</a>
-    <a id="tab_userpreference" runat="server" href="#">tab_userpreference</a>
-    <a id="tab_globalsetting" runat="server" href="#">tab_globalsetting</a>
+    <a id="btnreport" runat="server" href="javascript:pageLoad('ReportCenter/MoreReports.aspx','ts_report','Report Center','btnreport')">Report Center</a>
+    <a id="tab_rptaging" runat="server" href="javascript:pageLoadfromTabs('ReportCenter/MoreReports.aspx','ts_report','Report Center','tab_rptaging')">Report Center</a>
+    <a id="btnsetting" runat="server" href="javascript:pageLoad('ApplicationSettings/UserPreference.aspx','ts_setting','Preferences','btnsetting')">Preferences</a>
+    <a id="tab_userpreference" runat="server" href="javascript:pageLoadfromTabs('ApplicationSettings/UserPreference.aspx','ts_setting','Preferences','tab_userpreference')">Preferences</a>
+    <a id="tab_globalsetting" runat="server" href="javascript:pageLoadfromTabs('ApplicationSettings/GlobalSettings.aspx','ts_setting','Global Settings','tab_globalsetting')">Global Settings</a>
     <a id="tab_company" runat="server" href="#">tab_company</a>
-    <a id="tab_security" runat="server" href="#">tab_security</a>
-    <a id="tab_managewebuser" runat="server" href="#">tab_managewebuser</a>
-    <a id="tab_customlabel" runat="server" href="#">tab_customlabel</a>
-    <a id="tab_logviewer" runat="server" href="#">tab_logviewer</a>
-    <a id="tab_password" runat="server" href="#">tab_password</a>
-    <a id="tab_changeidfeature" runat="server" href="#">tab_changeidfeature</a>
-    <a id="tab_reassignemployee" runat="server" href="#">tab_reassignemployee</a>
-    <a id="tab_autocomplete" runat="server" href="#">tab_autocomplete</a>
+    <a id="tab_security" runat="server" href="javascript:pageLoadfromTabs('Security/FrmSecurity.aspx','ts_setting','Security','tab_security')">Security</a>
+    <a id="tab_managewebuser" runat="server" href="javascript:pageLoadfromTabs('UserManagement.aspx','ts_setting','Manage Web Users','tab_managewebuser')">Manage Web Users</a>
+    <a id="tab_customlabel" runat="server" href="javascript:pageLoadfromTabs('CustomLabel/CustomLabel.aspx','ts_setting','Custom Labels','tab_customlabel')">Custom Labels</a>
+    <a id="tab_logviewer" runat="server" href="javascript:pageLoadfromTabs('Logviewer.aspx','ts_setting','Log Viewer','tab_logviewer')">Log Viewer</a>
+    <a id="tab_password" runat="server" href="javascript:pageLoadfromTabs('ApplicationSettings/changePwd.aspx','ts_setting','Change Password','tab_password')">Change Password</a>
+    <a id="tab_changeidfeature" runat="server" href="javascript:pageLoadfromTabs('ChangeID.aspx','ts_setting','Change ID','tab_changeidfeature')">Change ID</a>
+    <a id="tab_reassignemployee" runat="server" href="javascript:pageLoadfromTabs('Project/Re_AssignEmployee.aspx','ts_setting','Re-Assign Employee','tab_reassignemployee')">Re-Assign Employee</a>
+    <a id="tab_autocomplete" runat="server" href="javascript:pageLoadfromTabs('AutoComplete.aspx','ts_setting','Auto Complete','tab_autocomplete')">Auto Complete</a>
     <asp:LinkButton ID="lnkMessages" runat="server" Text="lnkMessages" />
     <div id="info" runat="server"></div>
     <asp:Label ID="lblMainMessage" runat="server" />
