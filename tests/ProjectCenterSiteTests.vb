@@ -204,7 +204,8 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))
     End Sub
 
-    ' The workflow's rows come from the tab's Submit (through the submit form); a row expanded to
+    ' The workflow's rows come from the tab's Submit (through the submit form), and the home page
+    ' lists the submitted time; in the workflow, a row expanded to
     ' its steps, a step selected, Approve approves the time entry and Reject rejects it; Delete
     ' removes a row's latest step.
     <Fact>
@@ -216,6 +217,10 @@ Public Class ProjectCenterSiteTests
         LoginSite.PostBack("TimeExpense/SubmitForm.aspx?PSubmit=FrmReveiwer", lsPage, "lnkOK", lcSession, "grpSubmit=rbSubmitTo", "cmbEmp=PC15APR |. Ann PC15APR |. EMP")
         Assert.Equal("1|0|PC15APR", fs_Status("TimeEntry", "000000000201"))
         Assert.Equal("1", fs_Actions("000000000202"))
+        ' The home page lists the submitted time under its employee, with the hours.
+        Dim lsHome As String = LoginSite.GetPage("Home.aspx", lcSession)
+        Dim lsNode As String = Regex.Match(lsHome, "id=""(TN1_0_\d+)_txt""[^>]*>Ann PC15WFE<").Groups(1).Value
+        Assert.Matches("id=""" & lsNode & "_0_txt""[^>]*>[^<]*\(5\)<", lsHome)
 
         Const lsWorkflow As String = "Workflow/frmWorkflow.aspx"
         Dim lfList = Function() LoginSite.PostBack(lsWorkflow, LoginSite.GetPage(lsWorkflow, lcSession), "lnkRefresh", lcSession, "txtActionBy=PC15WFE", "cmbModuleId=8", "cmbActionType=-1", "cmbTimeFrame=All")
