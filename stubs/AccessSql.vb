@@ -220,6 +220,10 @@ Friend Module AccessSql
             Dim left = String.Concat(t.GetRange(a, k - a)).Trim(), right = String.Concat(t.GetRange(k + 1, b - k)).Trim()
             t.RemoveRange(a, b - a + 1)
             t.Insert(a, " " & Wrap(left) & " || " & Wrap(right) & " ")
+            ' An & inside either operand (a function's argument) becomes its own token again.
+            Dim joined = String.Concat(t)
+            t.Clear()
+            For Each m As Match In Token.Matches(joined) : t.Add(m.Value) : Next
             k = t.IndexOf(Amp)
         End While
         Return String.Concat(t)
