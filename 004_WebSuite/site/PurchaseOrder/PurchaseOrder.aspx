@@ -12,11 +12,19 @@
     <asp:Panel ID="pnlSchedule" runat="server" />
     <asp:Label ID="LblDetails" runat="server" />
     <div id="hrDetails" runat="server"></div>
-    <asp:DataGrid ID="gridPreviousPO" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridPreviousPO" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="CreatedOn" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="POID" HeaderText="POID" />
+        <asp:BoundColumn DataField="PONumber" HeaderText="PO Number" SortExpression="PONumber" />
+        <asp:BoundColumn DataField="POAmount" HeaderText="Amount" SortExpression="POAmount" />
+        <asp:BoundColumn DataField="VendorID" HeaderText="Vendor" SortExpression="VendorID" />
+        <asp:BoundColumn DataField="CreatedOn" HeaderText="Created On" SortExpression="CreatedOn" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:Image ID="imgSubmit" runat="server" />
+            <asp:HiddenField ID="HdnApprovalSatusValue" runat="server" Value='<%# DataBinder.Eval(Container.DataItem, "ApprovalStatus") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="PanelAlert" runat="server" />
@@ -47,7 +55,7 @@
     <asp:DropDownList ID="cmbPaymentTerm" runat="server" />
     <asp:TextBox ID="TxtPONOAjx" runat="server" />
     <asp:LinkButton ID="LnkBtnViewPO" runat="server" Text="View Previous POs" />
-    <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
+    <asp:TextBox ID="TxtBxAjxListPON" runat="server" Visible="False" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:Label ID="lblTotAmt" runat="server" />
     <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
@@ -55,22 +63,30 @@
     <asp:CheckBox ID="chkdServiceOrExp" runat="server" />
     <asp:LinkButton ID="FilterAct" runat="server" Text="FilterAct" />
     <asp:LinkButton ID="FilterExp" runat="server" Text="FilterExp" />
-    <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="POID" HeaderText="POID" />
+        <asp:BoundColumn DataField="PODetailID" HeaderText="Detail ID" />
+        <asp:BoundColumn DataField="PODMemo" HeaderText="Memo" />
+        <asp:BoundColumn DataField="CreatedOn" HeaderText="Created On" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID:" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" SortExpression="ClientID" />
+        <asp:BoundColumn DataField="ItemID" HeaderText="Item ID" SortExpression="ItemID" />
+        <asp:BoundColumn DataField="Description" HeaderText="Description" SortExpression="Description" />
+        <asp:BoundColumn DataField="Units" HeaderText="Unit" SortExpression="Units" />
+        <asp:BoundColumn DataField="Rate" HeaderText="Rate" SortExpression="Rate" />
+        <asp:BoundColumn DataField="Amount" HeaderText="Amount" />
+        <asp:BoundColumn DataField="ItemType" HeaderText="Service" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:ImageButton ID="imgEditButton" runat="server" CommandName="Select" CommandArgument="SelectRow" AlternateText="Edit" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />
