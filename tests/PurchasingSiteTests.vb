@@ -1,0 +1,78 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+' Purchase orders, receiving, vendor bills, payments, disbursements and credit memos (issue 16),
+' through the running site behind the login (LoginSite). The rows these tests put into the site's
+' company database carry IDs that start with PST.
+<Collection("Site")>
+Public Class PurchasingSiteTests
+
+    Private ReadOnly LoginSite As LoginSite
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+        LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('PST-V1', 'Pst', 'Vendor', -1, 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('PST-C1', 'Pst Alder', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus) VALUES ('PST-P1', 'Pst Build', 'PST-C1', 'Hourly', 0, 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Expense (ExpID, ExpDescription) VALUES ('PST-E1', 'Pst lumber')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription) VALUES ('PST-A1', 'Pst design')")
+    End Sub
+
+    ' A new purchase order as the user enters it: vendor and ship-to (each posts back), a line's
+    ' project and item (posts back for the rate), then Save; Add Line Item and Save add a second.
+    Private Function NewOrder(ByVal psPONumber As String, ByVal pcSession As System.Net.CookieContainer) As String
+        Const Url As String = "PurchaseOrder/PurchaseOrder.aspx"
+        LoginSite.Execute("DELETE FROM PurchaseOrderDetail WHERE POID IN (SELECT POID FROM PurchaseOrder WHERE PONumber = @p0)", psPONumber)
+        LoginSite.Execute("DELETE FROM PurchaseOrder WHERE PONumber = @p0", psPONumber)
+        Dim lsPage As String = LoginSite.GetPage(Url, pcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "TxtAjxVendor", pcSession, "TxtAjxVendor=PST-V1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtShipToAjx", pcSession, "cmbShipTo=0", "txtShipToAjx=PST-C1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtItemIDajxForPoDet", pcSession, "TxtPONOAjx=" & psPONumber, "txtProjectIDajxForPoDet=PST-P1", "txtItemIDajxForPoDet=PST-E1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "LnkSave", pcSession, "txtUnits=3", "txtrate=12.5", "TxtDescription=Pst boards")
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkAddLineItem", pcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtItemIDajxForPoDet", pcSession, "txtProjectIDajxForPoDet=PST-P1", "txtItemIDajxForPoDet=PST-A1", "chkdServiceOrExp=on")
+        Return LoginSite.PostBack(Url, lsPage, "LnkSave", pcSession, "txtUnits=2", "txtrate=40", "TxtDescription=Pst drafting")
+    End Function
+
+    ' The name of the detail grid's button (imgEditButton, imgDeleteButton) on the line of psItemID.
+    Private Shared Function LineButton(ByVal psPage As String, ByVal psItemID As String, ByVal psButton As String) As String
+        Return Regex.Match(psPage, ">" & Regex.Escape(psItemID) & "<.*?name=""(GridPODetail\$ctl\d+\$" & psButton & ")""", RegexOptions.Singleline).Groups(1).Value
+    End Function
+
+    ' A new order is saved with its two lines and shown in the grid; a line is edited and updated,
+    ' and a line is deleted after the confirmation.
+    <Fact>
+    Public Sub APurchaseOrderIsSavedWithItsLinesUpdatedAndALineDeleted()
+        Const Url As String = "PurchaseOrder/PurchaseOrder.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsPage As String = NewOrder("PST-100", lcSession)
+        Assert.Contains("$117.50", lsPage)
+        Assert.Equal("PST-V1|PST-C1", LoginSite.Scalar("SELECT VendorID || '|' || ClientID FROM PurchaseOrder WHERE PONumber = 'PST-100'"))
+        Const OfOrder As String = "(SELECT POID FROM PurchaseOrder WHERE PONumber = 'PST-100')"
+        Assert.Equal("PST-A1|1|2.0|40.0;PST-E1|0|3.0|12.5", LoginSite.Scalar("SELECT group_concat(ItemID || '|' || ItemType || '|' || Units || '|' || Rate, ';') FROM (SELECT * FROM PurchaseOrderDetail WHERE POID = " & OfOrder & " ORDER BY ItemID)"))
+        Dim lsEdit As String = LineButton(lsPage, "PST-A1", "imgEditButton")
+        lsPage = LoginSite.PostBack(Url, lsPage, "-", lcSession, lsEdit & ".x=1", lsEdit & ".y=1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkUpdate", lcSession, "txtUnits=5", "TxtDescription=Pst drafting 2")
+        Assert.Equal("5.0|Pst drafting 2", LoginSite.Scalar("SELECT Units || '|' || Description FROM PurchaseOrderDetail WHERE POID = " & OfOrder & " AND ItemID = 'PST-A1'"))
+        Dim lsDelete As String = LineButton(lsPage, "PST-E1", "imgDeleteButton")
+        lsPage = LoginSite.PostBack(Url, lsPage, "-", lcSession, lsDelete & ".x=1", lsDelete & ".y=1")
+        Assert.Contains("Are you sure you want to delete this Item?", lsPage)
+        LoginSite.PostBack(Url, lsPage, "!cmdPnlAlertOk", lcSession)
+        Assert.Equal("PST-A1", LoginSite.Scalar("SELECT group_concat(ItemID) FROM PurchaseOrderDetail WHERE POID = " & OfOrder))
+    End Sub
+
+    ' Saving with an empty line item ends in the page's own message, and nothing is saved.
+    <Fact>
+    Public Sub APurchaseOrderWithoutAnItemIsRefused()
+        Const Url As String = "PurchaseOrder/PurchaseOrder.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM PurchaseOrder WHERE PONumber = 'PST-101'")
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "TxtAjxVendor", lcSession, "TxtAjxVendor=PST-V1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "LnkSave", lcSession, "TxtPONOAjx=PST-101")
+        Assert.Contains("are required fields and cannot be left blank.", lsPage)
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM PurchaseOrder WHERE PONumber = 'PST-101'"))
+    End Sub
+
+End Class
