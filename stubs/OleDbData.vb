@@ -41,10 +41,12 @@ Public Class OleDbDataReader
                     Return Double.Parse(CSng(v).ToString("R", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
                 End Try
             End If
-        Catch ex As FormatException When _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE")
+        Catch ex As FormatException
             ' A date column holding text the provider can't read, such as '12/14/2026' that an
             ' UPDATE wrote between quotes (MakeUSDATE), or a number (gf_GetDecimalDate's
-            ' ToOADate), is read as Access reads it.
+            ' ToOADate), is read as Access reads it. (No exception filter: Mono, running one that
+            ' calls into SQLite while the exception unwinds, crashed the process now and then.)
+            If Not _inner.GetDataTypeName(ordinal).ToUpperInvariant().StartsWith("DATE") Then Throw
             Try
                 v = Date.Parse(_inner.GetString(ordinal), AccessSql.US)
             Catch exNumber As InvalidCastException

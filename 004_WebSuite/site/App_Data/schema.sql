@@ -165,7 +165,7 @@ CREATE TABLE AutoComplete (
   LastUpdated DATETIME
 );
 CREATE TABLE BillingScheduleDetail (
-  BSDCounter TEXT PRIMARY KEY,
+  BSDCounter GUID PRIMARY KEY,
   BSDAmount REAL,
   BSDBillNum INTEGER,
   BSDBillSchedAmtPerc REAL,
