@@ -57,31 +57,30 @@
     <asp:Panel ID="pnlGrid" runat="server" />
     <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgEdit" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" />
         <asp:BoundColumn DataField="BSDBillNum" />
         <asp:BoundColumn DataField="BSDAmount" />
         <asp:BoundColumn DataField="BSDRetainerAppliedAmt" />
         <asp:BoundColumn DataField="calc_BSDNetBill" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="BSDBillSchedAmtPerc" />
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="ChkBSDInclExp" runat="server" Enabled="false" Checked='<%# Eval("BSDInclExp").ToString() == "-1" %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="ChkBSDInclExt" runat="server" Enabled="false" Checked='<%# Eval("BSDInclExtra").ToString() == "-1" %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="BSDPercent" />
         <asp:BoundColumn DataField="BSDRetainerAppliedPerc" />
-        <asp:BoundColumn DataField="BSDDate" />
+        <asp:BoundColumn DataField="BSDDate" DataFormatString="{0:d}" />
         <asp:BoundColumn DataField="BSDNotes" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="ChkShwNotOnInv" runat="server" Enabled="false" Checked='<%# Eval("BSShowNotesonInv").ToString() == "-1" %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="TransactionInvNum" />
         <asp:BoundColumn DataField="BSDCounter" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:TemplateColumn><HeaderTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></HeaderTemplate><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" /><asp:LinkButton ID="imgEdit" runat="server" /><asp:CheckBox ID="ChkBSDInclExp" runat="server" /><asp:CheckBox ID="ChkBSDInclExt" runat="server" /><asp:CheckBox ID="ChkShwNotOnInv" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="TransactionInvBillAmt" />
+        <asp:BoundColumn DataField="BSDStatus" />
+        <asp:BoundColumn DataField="TransactionID" Visible="false" />
+        <asp:BoundColumn DataField="TransNumOld" Visible="false" />
+        <asp:BoundColumn DataField="LastUpdated" Visible="false" />
+        <asp:BoundColumn DataField="BSDInclExp" Visible="false" />
+        <asp:BoundColumn DataField="BSDInclExtra" Visible="false" />
+        <asp:BoundColumn DataField="BSShowNotesonInv" Visible="false" />
+        <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlBillSummary" runat="server" />
