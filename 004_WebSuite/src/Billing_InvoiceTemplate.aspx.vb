@@ -107,15 +107,15 @@ Partial Class Billing_InvoiceTemplate
 
                 Dim lo_DirNode As New TreeNode
                 lo_DirNode.SelectAction = TreeNodeSelectAction.SelectExpand
-                lo_DirNode.Text = lo_InvoiceDirs.Substring(lo_InvoiceDirs.LastIndexOf("\") + 1, lo_InvoiceDirs.Length - (lo_InvoiceDirs.LastIndexOf("\") + 1))
-                lo_DirNode.Value = lo_InvoiceDirs.Substring(lo_InvoiceDirs.LastIndexOf("\") + 1, lo_InvoiceDirs.Length - (lo_InvoiceDirs.LastIndexOf("\") + 1))
+                lo_DirNode.Text = Path.GetFileName(lo_InvoiceDirs)
+                lo_DirNode.Value = Path.GetFileName(lo_InvoiceDirs)
                 lo_DirNode.Expanded = False
                 lo_DirNode.PopulateOnDemand = True
                 lo_RootNode.ChildNodes.Add(lo_DirNode)
 
                 ' The node is already in the tree, so setting Selected here makes tv.SelectedNode
                 ' return it. fp_CustomTreeNodePopulate depends on that.
-                If ViewState("FolderName") = lo_InvoiceDirs.Substring(lo_InvoiceDirs.LastIndexOf("\") + 1, lo_InvoiceDirs.Length - (lo_InvoiceDirs.LastIndexOf("\") + 1)) Then
+                If ViewState("FolderName") = Path.GetFileName(lo_InvoiceDirs) Then
                     lo_DirNode.Selected = True
                     fp_CustomTreeNodePopulate()
                     lo_DirNode.Expanded = True
