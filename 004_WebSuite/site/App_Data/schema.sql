@@ -936,7 +936,8 @@ CREATE TABLE Payment (
   PayNotes TEXT,
   PayRef TEXT,
   PayRetainer REAL,
-  HasLinkedFiles BOOLEAN DEFAULT 0
+  HasLinkedFiles BOOLEAN DEFAULT 0,
+  IsBBF BOOLEAN DEFAULT 0
 );
 CREATE TABLE PaymentArchive (
   PayID GUID PRIMARY KEY,
@@ -1507,7 +1508,7 @@ CREATE TABLE TransactionArchive (
   IncomeAccountID TEXT,
   InvoiceDate DATETIME,
   InvRetainerAmtApplied REAL,
-  InvSendStatementFlag BOOLEAN DEFAULT 0,
+  InvSendStatementFlag TEXT,
   IsBBF BOOLEAN DEFAULT 0,
   IsDraft BOOLEAN DEFAULT 0,
   IsLateFeeInvoice BOOLEAN DEFAULT 0,
@@ -1615,7 +1616,7 @@ CREATE TABLE TransactionTable (
   IncomeAccountID TEXT,
   InvoiceDate DATETIME,
   InvRetainerAmtApplied REAL,
-  InvSendStatementFlag BOOLEAN DEFAULT 0,
+  InvSendStatementFlag TEXT,
   IsBBF BOOLEAN DEFAULT 0,
   IsDraft BOOLEAN DEFAULT 0,
   IsLateFeeInvoice BOOLEAN DEFAULT 0,
