@@ -13,7 +13,7 @@
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:LinkButton ID="lnkProcess" runat="server" Text="Process" />
     <asp:LinkButton ID="ProcessAndPreview" runat="server" Text="ProcessAndPreview" />
-    <asp:Panel ID="pnlOpeningBalance" runat="server" />
+    <asp:Panel ID="pnlOpeningBalance" runat="server">
     <asp:Label ID="Label11" runat="server" />
     <asp:Label ID="lblDateAsof" runat="server" />
     <asp:TextBox ID="txtDateAsof" runat="server" />
@@ -42,6 +42,7 @@
     <asp:TextBox ID="txtretainerapplied" runat="server" />
     <asp:Label ID="lblBBF" runat="server" />
     <asp:TextBox ID="txtBBF" runat="server" />
+    </asp:Panel>
     <asp:HiddenField ID="currentDateString" runat="server" />
   </form>
 </body>
