@@ -34,35 +34,20 @@
     <asp:TextBox ID="txtExemptItemTax" runat="server" />
     <asp:LinkButton ID="lnkProjFilters" runat="server" Text="ProjFilters" />
     <div id="dvGrdMI" runat="server"></div>
-    <asp:DataGrid ID="grdManualInv" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="grdManualInv" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:TemplateColumn>
-          <ItemTemplate>
-            <asp:DropDownList ID="DDIncAccntID" runat="server" />
-            <asp:TextBox ID="txtNewItemID" runat="server" />
-            <asp:DropDownList ID="ddExpAccntID" runat="server" />
-            <asp:TextBox ID="txtNewDescription" runat="server" />
-            <asp:TextBox ID="txtNewRate" runat="server" />
-            <asp:TextBox ID="txtNewUnits" runat="server" />
-            <asp:TextBox ID="txtNewAmount" runat="server" />
-            <asp:TextBox ID="txtNewPercentComplete" runat="server" />
-            <asp:TextBox ID="txtNewTaxPerc" runat="server" />
-            <asp:TextBox ID="txtNewTotalAmt" runat="server" />
-            <asp:DropDownList ID="ddClassID_MI" runat="server" />
-            <asp:CheckBox ID="chkNewIsExpense" runat="server" />
-          </ItemTemplate>
-        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Item"><ItemTemplate><asp:LinkButton ID="btnDel" runat="server" CommandName="Delete" Text="Delete" /><asp:TextBox ID="txtNewItemID" runat="server" Text='<%# Eval("ManInvItemID") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtNewDescription" runat="server" Text='<%# Eval("Description") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Units"><ItemTemplate><asp:TextBox ID="txtNewUnits" runat="server" Text='<%# Eval("ItemUnits") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Rate"><ItemTemplate><asp:TextBox ID="txtNewRate" runat="server" Text='<%# Eval("ItemRate") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Amount"><ItemTemplate><asp:TextBox ID="txtNewAmount" runat="server" Text='<%# Eval("Amount") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="% Complete"><ItemTemplate><asp:TextBox ID="txtNewPercentComplete" runat="server" Text='<%# Eval("PercentComplete") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Tax %"><ItemTemplate><asp:TextBox ID="txtNewTaxPerc" runat="server" Text='<%# Eval("Taxpercent") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Total"><ItemTemplate><asp:TextBox ID="txtNewTotalAmt" runat="server" Text='<%# Eval("TotalAmt") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Income Account"><ItemTemplate><asp:DropDownList ID="DDIncAccntID" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Expense Account"><ItemTemplate><asp:DropDownList ID="ddExpAccntID" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Expense"><ItemTemplate><asp:CheckBox ID="chkNewIsExpense" runat="server" Checked='<%# Eval("ExpFlag") is bool && (bool)Eval("ExpFlag") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Class"><ItemTemplate><asp:DropDownList ID="ddClassID_MI" runat="server" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:LinkButton ID="lnkAddItem" runat="server" Text="AddItem" />
@@ -136,7 +121,7 @@
     <asp:LinkButton ID="lnkMemorize" runat="server" Text="Memorize" />
     <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
     <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkFilters" runat="server" />
     <asp:LinkButton ID="lnkTD" runat="server" Text="TD" />
     <asp:LinkButton ID="lnkExpDetails" runat="server" Text="ExpDetails" />
