@@ -134,4 +134,78 @@ Public Class BillingSiteTests
         Assert.Contains("Account Type, Account Number and Account Name are required fields.", LoginSite.PostBack("ChartOfAccounts/ChartOfAccounts.aspx", lsPage, "lnkSave", lcSession, "txtaccno=BST1"))
     End Sub
 
+    ' A project made through the project screens (its client through the project's new-client
+    ' window), as the opening balance needs: saving it is what puts its ID in the session.
+    Private Function NewProjectThroughThePages(ByVal psCode As String, ByVal pcSession As System.Net.CookieContainer) As String
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = @p0", psCode & ":01")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", psCode & ":01")
+        If LoginSite.Scalar("SELECT COUNT(*) FROM Client WHERE ClientID = 'BSTMC'") = "0" Then
+            Dim lsClient As String = LoginSite.GetPage("Project/ProjectAddNewClient.aspx", pcSession)
+            LoginSite.PostBack("Project/ProjectAddNewClient.aspx", lsClient, "lnkOk", pcSession, "txtCliID=BSTMC", "txtCliCom=Bst Opening")
+        End If
+        Dim lsPage As String = LoginSite.GetPage("Project/ProjectEdit.aspx", pcSession)
+        lsPage = LoginSite.PostBack("Project/ProjectEdit.aspx", lsPage, "txtClientAjax", pcSession, "txtClientAjax=BSTMC", "txtCode=" & psCode, "txtPhase=01")
+        LoginSite.PostBack("Project/ProjectEdit.aspx", lsPage, "lnkSave", pcSession, "txtName=Bst " & psCode, "txtMangr=SUPERVISOR")
+        Return psCode & ":01"
+    End Function
+
+    ' The billing schedule opened from a project: an amount of 0 is refused, two rows are saved,
+    ' the second updated, the first deleted and the rest numbered again from 1.
+    <Fact>
+    Public Sub BillingScheduleRowsAreSavedUpdatedAndDeleted()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus) VALUES ('BST-P2', 'Bst Fixed', 'BST-C1', 'Fixed Fee', 1000, 'Active')")
+        LoginSite.Execute("DELETE FROM BillingScheduleDetail WHERE ProjectID = 'BST-P2'")
+        Dim lsUrl As String = "Billing/BillingSchedule.aspx?FromProjects=true&ProjectID=BST-P2"
+        Dim lsPage As String = LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, lcSession), "lnkNew", lcSession)
+        Assert.Contains("Please enter amount first", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", lcSession, "txtAmtEdtble=0"))
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", lcSession, "txtAmtEdtble=250", "txtRemainderDate=6/1/2026", "txtBSNotesEdtble=Bst first", "chkExp=on")
+        lsPage = LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "lnkNew", lcSession), "lnkSave", lcSession, "txtAmtEdtble=400", "txtRemainderDate=7/1/2026")
+        Assert.Equal("1|250.0|25.0|-1;2|400.0|40.0|0", LoginSite.Scalar("SELECT group_concat(BSDBillNum || '|' || BSDAmount || '|' || BSDPercent || '|' || BSDInclExp, ';') FROM (SELECT * FROM BillingScheduleDetail WHERE ProjectID = 'BST-P2' ORDER BY BSDBillNum)"))
+        Assert.Contains("value=""650"" name=""txtSumryBillAmount""", lsPage)
+        Dim lsSecond As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+)\$imgEdit&#39;[^<]*</a></td><td>BST-P2</td><td>2<").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, lsSecond & "$imgEdit", lcSession)
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkUpdate", lcSession, "txtAmtEdtble=500", "txtBSNotesEdtble=Bst second")
+        Dim lsFirst As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+)\$imgEdit&#39;[^<]*</a></td><td>BST-P2</td><td>1<").Groups(1).Value
+        LoginSite.PostBack(lsUrl, lsPage, lsFirst & "$imgDeleteButton", lcSession)
+        Assert.Equal("1|500.0|50.0|Bst second", LoginSite.Scalar("SELECT group_concat(BSDBillNum || '|' || BSDAmount || '|' || BSDPercent || '|' || BSDNotes, ';') FROM BillingScheduleDetail WHERE ProjectID = 'BST-P2'"))
+    End Sub
+
+    ' A project's opening balance (the project history's link) is stored as a BBF invoice with its
+    ' service and expense lines and its payment; a second one, without payment, is then edited.
+    <Fact>
+    Public Sub AnOpeningBalanceIsStoredAndEdited()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM1", lcSession)
+        Dim lsPage As String = LoginSite.GetPage("Billing/CreateManualInvoice.aspx?fBBFInvNum=", lcSession)
+        Assert.Contains("requires a non zero Service or Expense amount", LoginSite.PostBack("Billing/CreateManualInvoice.aspx?fBBFInvNum=", lsPage, "lnkProcess", lcSession, "txtDateAsof=3/31/2026"))
+        LoginSite.PostBack("Billing/CreateManualInvoice.aspx?fBBFInvNum=", lsPage, "lnkProcess", lcSession, "txtDateAsof=3/31/2026", "txtservicebilled=1200", "txtexpensebilled=300", "txtpaid=500")
+        Assert.Equal("1500.0|1200.0|300.0|-1", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || ServiceAmt || '|' || ExpAmt || '|' || IsBBF FROM TransactionTable WHERE ProjectID = @p0 AND PayID IS NULL", lsProject))
+        Assert.Equal("500.0|-1", LoginSite.Scalar("SELECT PayAmt || '|' || Payment.IsBBF FROM Payment JOIN TransactionTable t ON t.PayID = Payment.PayID WHERE t.ProjectID = @p0", lsProject))
+        Assert.Equal("2", LoginSite.Scalar("SELECT COUNT(*) FROM ManInvDetail m JOIN TransactionTable t ON m.TransactionID = t.TransactionID WHERE t.ProjectID = @p0", lsProject))
+        lsProject = NewProjectThroughThePages("BSTM2", lcSession)
+        LoginSite.PostBack("Billing/CreateManualInvoice.aspx?fBBFInvNum=", LoginSite.GetPage("Billing/CreateManualInvoice.aspx?fBBFInvNum=", lcSession), "lnkProcess", lcSession, "txtDateAsof=3/31/2026", "txtservicebilled=800")
+        Dim lsUrl As String = "Billing/CreateManualInvoice.aspx?fBBFInvNum=" & LoginSite.Scalar("SELECT TransactionInvNum FROM TransactionTable WHERE ProjectID = @p0", lsProject)
+        Dim lsEdit As String = LoginSite.GetPage(lsUrl, lcSession)
+        Assert.Contains("value=""$800.00"" name=""txtservicebilled""", lsEdit)
+        LoginSite.PostBack(lsUrl, lsEdit, "lnkProcess", lcSession, "txtservicebilled=900", "txtexpensebilled=50")
+        Assert.Equal("950.0|900.0|50.0", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || ServiceAmt || '|' || ExpAmt FROM TransactionTable WHERE ProjectID = @p0", lsProject))
+    End Sub
+
+    ' A manual invoice with a service line and an expense line is processed and stored.
+    <Fact>
+    Public Sub AManualInvoiceIsProcessedWithItsLines()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM3", lcSession)
+        Dim lsPage As String = LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession,
+            "grdManualInv$ctl02$txtNewDescription=Bst design", "grdManualInv$ctl02$txtNewUnits=4", "grdManualInv$ctl02$txtNewRate=100", "grdManualInv$ctl02$txtNewAmount=400",
+            "grdManualInv$ctl03$txtNewDescription=Bst travel", "grdManualInv$ctl03$txtNewAmount=60", "grdManualInv$ctl03$chkNewIsExpense=on")
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession, "txtDateFrom=4/1/2026", "txtDateTo=4/30/2026")
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "!btnNo", lcSession)
+        Assert.Equal("460.0|400.0|60.0|-1", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || ServiceAmt || '|' || ExpAmt || '|' || TransactionManInv FROM TransactionTable WHERE ProjectID = @p0", lsProject))
+        Assert.Equal("Bst design|1|400.0;Bst travel|0|60.0", LoginSite.Scalar("SELECT group_concat(ManInvDetailDesc || '|' || ManInvItemType || '|' || ManInvDetailAmt, ';') FROM (SELECT m.* FROM ManInvDetail m JOIN TransactionTable t ON m.TransactionID = t.TransactionID WHERE t.ProjectID = @p0 ORDER BY ManInvItemType DESC)", lsProject))
+    End Sub
+
 End Class
