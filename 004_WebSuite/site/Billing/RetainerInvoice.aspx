@@ -39,14 +39,15 @@
     <asp:DropDownList ID="ddRetainerInvoiceFor" runat="server" />
     <asp:DataGrid ID="gridRI" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="TransactionID" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="Client" />
+        <asp:BoundColumn DataField="TransactionMemo" HeaderText="Description" />
+        <asp:BoundColumn DataField="PayDate" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="TransactionInvBillAmt" HeaderText="Invoiced" />
+        <asp:BoundColumn DataField="TransactionPayAmtApplied" HeaderText="Received" />
+        <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice No." />
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgEdit" runat="server" CommandName="Select" ToolTip="Edit" /><asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Delete" ToolTip="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />
