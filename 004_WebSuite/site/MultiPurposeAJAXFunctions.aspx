@@ -1,0 +1,1 @@
+<%@ Page Inherits="WebSuite.MultiPurposeAJAXFunctions" AutoEventWireup="false" %>

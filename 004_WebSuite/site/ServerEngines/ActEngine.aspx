@@ -1,0 +1,1 @@
+<%@ Page Inherits="WebSuite.ServerEngines_ActEngine" AutoEventWireup="false" %>
