@@ -1328,12 +1328,12 @@ CREATE TABLE ReportControl (
   ReportControlID TEXT,
   EmployeeID TEXT,
   LastUpdated DATETIME,
-  ReportID TEXT,
+  ReportID GUID,
   SettingName TEXT,
   PRIMARY KEY (EmployeeID, ReportID)
 );
 CREATE TABLE ReportList (
-  ReportID TEXT PRIMARY KEY,
+  ReportID GUID PRIMARY KEY,
   Description TEXT,
   Industry TEXT,
   isSystemReport BOOLEAN DEFAULT 0,
