@@ -323,7 +323,7 @@ Public Class ReportList
         'ESTABLISHING CONNECTION TO REPORT LIST TABLE
         sSQL = "SELECT * FROM ReportList WHERE 1 = 2 ;"
 
-        ds = New OleDbDataAdapter(sSQL, CStr(Session("CnGlobal")))
+        ds = New OleDbDataAdapter(sSQL, CType(Session("CnGlobal"), OleDbConnection))
         dt = New DataTable
         cb = New OleDbCommandBuilder(ds)
         Try
@@ -398,7 +398,7 @@ Public Class ReportList
             QueryString = QueryString & "ReportGroup = ? ,"
             QueryString = QueryString & "LastUpdated= '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             QueryString = QueryString & " WHERE ReportID = " & " {guid {" & gridReportList.SelectedItem.Cells(1).Text & "}};"
-            Using cn As New OleDbConnection(CStr(HttpContext.Current.Session("cnGlobal")))
+            Using cn As New OleDbConnection(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).ConnectionString)
                 Using cmd As New OleDbCommand(QueryString, cn)
                     cmd.Parameters.AddWithValue("@ReportName", gf_CleanString(txtReportName.Text))
                     cmd.Parameters.AddWithValue("@ReportFileName", gf_CleanString(IIf(Textbox1.Text = "", txtReportFile.Text, Textbox1.Text.Trim)))
