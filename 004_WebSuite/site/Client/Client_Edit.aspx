@@ -29,9 +29,9 @@
     <asp:DropDownList ID="ddClientCurrency" runat="server" />
     <asp:Label ID="Label1" runat="server" />
     <asp:Label ID="Label15" runat="server" />
-    <asp:DropDownList ID="cmbsFS" runat="server" />
+    <asp:DropDownList ID="cmbsFS" runat="server" DataValueField="FSID" DataTextField="myText" />
     <asp:Label ID="Label47" runat="server" />
-    <asp:DropDownList ID="cmbFSExp" runat="server" />
+    <asp:DropDownList ID="cmbFSExp" runat="server" DataValueField="FSExpID" DataTextField="myText" />
     <asp:Label ID="Label43" runat="server" />
     <asp:Label ID="lblClientMST" runat="server" />
     <asp:TextBox ID="MainServiceTax" runat="server" />
