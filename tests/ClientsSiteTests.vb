@@ -66,6 +66,38 @@ Public Class ClientsSiteTests
         Assert.Equal("Lyon|South", Value("SELECT ClientCity || '|' || ClientOther1 FROM Client WHERE ClientID = 'C13CL1'"))
     End Sub
 
+    ''' <summary>Save with Auto Add New Project stores the client with the chosen fee schedule and
+    ''' a project under the client's code managed by the client manager; without a manager it ends
+    ''' in the page's message and stores nothing.</summary>
+    <Fact>
+    Public Sub ClientSaveAutoAddsItsProject()
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13AA1'")
+        LoginSite.Execute("DELETE FROM Project WHERE ClientID = 'C13AA1'")
+        LoginSite.Execute("INSERT OR REPLACE INTO FeeSchedule (FSID, FSName, Status) VALUES ('C13FS', 'Standard', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('C13AM', 'Manager', 'Active', 0)")
+        Dim lsPage As String = Post("Client/Client_Edit.aspx", Post("Client/Client.aspx", Open("Client/Client.aspx"), "lnkNew"), "chkAutoAdd", "txtCliID=C13AA1", "chkAutoAdd=on")
+        Assert.Contains("value=""C13AA1"" name=""txtProjCode""", lsPage)
+        Assert.Contains("without specifying the Client Manager", Post("Client/Client_Edit.aspx", lsPage, "lnkSave", "txtCliCo=No manager", "chkAutoAdd=on"))
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientID = 'C13AA1'"))
+        Post("Client/Client_Edit.aspx", lsPage, "lnkSave", "txtCliCo=Autoco", "chkAutoAdd=on", "txtcClientManager=C13AM", "cmbsFS=C13FS")
+        Assert.Equal("C13FS|C13AM", Value("SELECT FSID || '|' || EmployeeID FROM Client WHERE ClientID = 'C13AA1'"))
+        Assert.Equal("C13AA1:|Autoco|C13AM", Value("SELECT ProjectID || '|' || ProjectName || '|' || EmployeeID FROM Project WHERE ClientID = 'C13AA1'"))
+        LoginSite.Execute("DELETE FROM Project WHERE ClientID = 'C13AA1'")
+    End Sub
+
+    ''' <summary>CopyTo gives an employee another's module rights and security template; copying
+    ''' an employee to itself ends in the page's message.</summary>
+    <Fact>
+    Public Sub CopyToCopiesSecurity()
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID IN ('C13K1', 'C13K2')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpLName, Status, IsSub, EmpNSS) VALUES ('C13K1', 'From', 'Active', 0, 'Managers'), ('C13K2', 'To', 'Active', 0, 'Default')")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (3, 'C13K1', '1|0|0|'), (4, 'C13K1', '0|1|'), (3, 'C13K2', '1|1|1|')")
+        Dim lsPage As String = Post("Security/CopyTo.aspx", Open("Security/CopyTo.aspx"), "lnkSave", "txtCopyFrom=C13K1", "txtCopyTo=C13K2")
+        Assert.Equal("3|1|0|0|,4|0|1|", Value("SELECT group_concat(ModuleID || '|' || Settings, ',') FROM (SELECT * FROM SecurityTable WHERE EmployeeID = 'C13K2' ORDER BY ModuleID)"))
+        Assert.Equal("Managers", Value("SELECT EmpNSS FROM Employee WHERE EmployeeID = 'C13K2'"))
+        Assert.Contains("Security cannot be copied to itself.", Post("Security/CopyTo.aspx", lsPage, "lnkSave", "txtCopyFrom=C13K1", "txtCopyTo=C13K1"))
+    End Sub
+
     ''' <summary>Terms: the grid's footer adds two terms, Edit/Update renames one, Delete removes
     ''' the other; a name in use and days out of range end in the page's messages. The client's
     ''' Update then stores the chosen term.</summary>

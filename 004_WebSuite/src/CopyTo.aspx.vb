@@ -167,12 +167,12 @@ Partial Public Class CopyTo
 
             'None of the members will be able to clone Account Specific Paramaters back
 
-            ''Copy report Security settings 
+            ''Copy report Security settings (the target takes the source's security template, EmpNSS)
             Dim sqlMoveEmpNSS As String
             sqlMoveEmpNSS = "SELECT EmpNSS FROM Employee WHERE EmployeeID='" & txtCopyFrom.Text.ToUpper.Replace("'", "''") & "';"
 
             Dim cnSecuritysettings As String = gf_ExecuteQueryScalar(sqlMoveEmpNSS, Session("cnGlobal"))
-            sqlMoveEmpNSS = "UPDATE Employee SET EmpNSS= '" & lsSecSetings & "' WHERE EmployeeID='" & txtCopyTo.Text.ToUpper.Replace("'", "''") & "';"
+            sqlMoveEmpNSS = "UPDATE Employee SET EmpNSS= '" & Replace(cnSecuritysettings, "'", "''") & "' WHERE EmployeeID='" & txtCopyTo.Text.ToUpper.Replace("'", "''") & "';"
 
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sqlMoveEmpNSS)
 
