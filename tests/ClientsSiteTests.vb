@@ -382,6 +382,19 @@ Public Class ClientsSiteTests
         Assert.Equal("C13 Westside", Value("SELECT group_concat(Description) FROM CustomddListDetail WHERE Description LIKE 'C13%'"))
     End Sub
 
+    ''' <summary>The project filter page, at the path the time card's and the lists' filter links
+    ''' open, stores the checked projects as the user's project filter.</summary>
+    <Fact>
+    Public Sub ProjectFilterFromTheTimeCard()
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('C13PF1', 'Filtered one', 'Active'), ('C13PF2', 'Filtered two', 'Active')")
+        Dim lsPage As String = Post("TimeExpense/TC1_AJAX.aspx", Post("TimeExpense/TC1_AJAX.aspx", Open("TimeExpense/TC1_AJAX.aspx"), "cmbViewBy", "cmbViewBy=Employee"), "lnkEmpProj2Filters")
+        Assert.Contains(">C13PF2<", lsPage)
+        lsPage = Post("Filters/FilterPageProjectBI.aspx", lsPage, "lnkSaveProjFilters", RowControl(lsPage, "C13PF1", "chkProj") & "=on", RowControl(lsPage, "C13PF2", "chkProj") & "=on")
+        Assert.Contains("Changes Applied Successfully", lsPage)
+        Assert.Contains("'C13PF1','C13PF2'", Value("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PROJ_FILTERS'"))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID IN ('C13PF1', 'C13PF2')")
+    End Sub
+
     ''' <summary>ChangeID renames an activity code and a client wherever they are used; the
     ''' filter pages store the checked clients and employees as the user's filter settings.</summary>
     <Fact>
