@@ -628,7 +628,7 @@ Partial Public Class ProjectControl : Inherits BasePage
                 If Not e.Item.FindControl("chkSelectAllProjCtrl") Is Nothing Then
                     ' The 'chkProjCtrl' fragment and the 'GridProjectControl' grid ID must match
                     ' the control IDs in the markup for select-all to find the row check boxes.
-                    CType(e.Item.FindControl("chkSelectAllProjCtrl"), CheckBox).Attributes.Add("onclick", "javascript:selectAllChk('" & CType(e.Item.FindControl("chkSelectAllProjCtrl"), CheckBox).ClientID & "','chkProjCtrl','GridProjectControl',3); selectAllControlBillable(); AssignAll();")
+                    CType(e.Item.FindControl("chkSelectAllProjCtrl"), CheckBox).Attributes.Add("onclick", "javascript:selectAllChk('" & CType(e.Item.FindControl("chkSelectAllProjCtrl"), CheckBox).ClientID & "','chkProjCtrl','GridProjectControl',2); selectAllControlBillable(); AssignAll();")
                 End If
             Case ListItemType.Footer
             Case ListItemType.SelectedItem
@@ -1089,7 +1089,9 @@ Partial Public Class ProjectControl : Inherits BasePage
         Dim userManage As New UserManagement
         ' The offset is the first row index of the current page. Example: page index 2 with 25
         ' rows per page gives 50.
-        userManage.fp_BindGridCheckBox(ProjCtrl_Dt, GridProjectControl, "chkProjCtrl", "IsAssigned", GridProjectControl.CurrentPageIndex * GridProjectControl.PageSize, Me.Page, 3, -1)
+        ' The first row's control slot is ctl02: the pager is ctl00 and the header ctl01 as this
+        ' server's DataGrid numbers its items (one less than where ASP.NET's child table puts them).
+        userManage.fp_BindGridCheckBox(ProjCtrl_Dt, GridProjectControl, "chkProjCtrl", "IsAssigned", GridProjectControl.CurrentPageIndex * GridProjectControl.PageSize, Me.Page, 2, -1)
         If Not objProjectctrlInfo Is Nothing Then
             objProjectctrlInfo = Nothing
         End If
