@@ -638,7 +638,7 @@ CREATE TABLE Employee (
 );
 CREATE TABLE EmployeeControl (
   EmployeeControlID TEXT PRIMARY KEY,
-  Billable BOOLEAN DEFAULT 0,
+  Billable INTEGER DEFAULT 0,
   ControlID TEXT,
   ControlType INTEGER,
   EmployeeID TEXT,
@@ -1109,7 +1109,7 @@ CREATE TABLE Project (
 );
 CREATE TABLE ProjectControl (
   ProjectControlID TEXT PRIMARY KEY,
-  Billable BOOLEAN DEFAULT 0,
+  Billable INTEGER DEFAULT 0,
   Classification TEXT,
   ControlID TEXT,
   ControlType INTEGER,
