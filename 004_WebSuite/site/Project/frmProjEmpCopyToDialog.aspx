@@ -8,7 +8,7 @@
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlCtrls" runat="server" />
     <asp:Label ID="lblGroupName" runat="server" />
-    <asp:CheckBox ID="chkGroup" runat="server" />
+    <asp:CheckBox ID="chkGroup" runat="server" Checked="True" AutoPostBack="True" />
     <asp:CheckBox ID="chkBasedOn" runat="server" />
     <asp:DropDownList ID="ddProjectGroup" runat="server" />
     <asp:Panel ID="Panel1" runat="server" />
