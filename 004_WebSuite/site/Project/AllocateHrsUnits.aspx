@@ -80,7 +80,7 @@
         <asp:BoundColumn DataField="ProjectID" />
         <asp:BoundColumn DataField="ID" />
         <asp:BoundColumn DataField="Units" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="IsExpense" />
       </Columns>
     </asp:DataGrid>
     <div id="DivCalendarView" runat="server"></div>

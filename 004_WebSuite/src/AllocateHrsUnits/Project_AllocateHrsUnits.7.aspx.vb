@@ -35,7 +35,9 @@ Partial Public Class Project_AllocateHrsUnits
             End If
         End If
 
-        Obj_ProjCtrl2.LineID = lineid.Value
+        ' The data object finds the row by LineID as the provider keeps it (braced text on JET);
+        ' lineid holds the bare ID that the grid's selection writes.
+        Obj_ProjCtrl2.LineID = ff_GuidValue(lineid.Value)
         If txtControlUnits.Text <> "" Then Obj_ProjCtrl2.ControlHours = CDbl(txtControlUnits.Text)
         If txtControlUnits.Text <> "" Then Obj_ProjCtrl2.ControlUnits = CDbl(txtControlUnits.Text)
 
@@ -115,7 +117,9 @@ Partial Public Class Project_AllocateHrsUnits
             Return
         End If
 
-        Obj_ProjCtrl2.LineID = lineid.Value
+        ' The data object finds the row by LineID as the provider keeps it (braced text on JET);
+        ' lineid holds the bare ID that the grid's selection writes.
+        Obj_ProjCtrl2.LineID = ff_GuidValue(lineid.Value)
         If Obj_ProjCtrl2.DeleteRecord Then
             Page.ClientScript.RegisterClientScriptBlock(Page.GetType(), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data deleted successfully','MID'); </script>")
 
