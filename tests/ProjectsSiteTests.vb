@@ -12,7 +12,9 @@ Public Class ProjectsSiteTests
         mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
         For Each lsTable As String In {"Project:ProjectID", "Client:ClientID", "FeeSchedule:FSID", "FeeScheduleDetail:FSID", "FeeScheduleExp:FSExpID",
                                        "FeeScheduleDetailExp:FSExpID", "Budget:BudgetID", "BudgetActivity:BudgetID", "TimeEntry:ProjectID",
-                                       "TransactionTable:ProjectID", "Activity:ActivityID", "Expense:ExpID", "ProjectJournaltype:Description"}
+                                       "TransactionTable:ProjectID", "Activity:ActivityID", "Expense:ExpID", "ProjectJournaltype:Description",
+                                       "Employee:EmployeeID", "ProjectControl:ProjectID", "EmployeeControl:EmployeeID", "EmployeeProjectData:ProjectID",
+                                       "SecurityTable:EmployeeID", "ProjectGroupDetail:PGID", "ProjectGroup:PGID"}
             LoginSite.Execute("DELETE FROM " & lsTable.Split(":"c)(0) & " WHERE " & lsTable.Split(":"c)(1) & " LIKE 'PST%'")
         Next
         ' The client comes from the project screen's New Client window.
@@ -20,6 +22,7 @@ Public Class ProjectsSiteTests
         LoginSite.PostBack("Project/ProjectAddNewClient.aspx", lsPage, "lnkOk", mcSession, "txtCliID=PSTC1", "txtCliCom=PST Works")
         LoginSite.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('PSTDES', 'Design', -1, 0)")
         LoginSite.Execute("INSERT INTO Expense (ExpID, ExpDescription, IsInActive, Reimbursable) VALUES ('PSTMIL', 'Mileage', 0, 0)")
+        LoginSite.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpSalt) VALUES ('PSTE1', 'Ann', 'One', 'Active', 0, ''), ('PSTE2', 'Bob', 'Two', 'Active', 0, '')")
     End Sub
 
     ' A project made through the project screen (New): code and phase give its ID.
@@ -283,6 +286,143 @@ Public Class ProjectsSiteTests
         lsRow = Regex.Match(lsPage, "<tr[^>]*>(?:(?!</tr>).)*>PST site meeting<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
         LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsRow, "gridJournalCategory\$ctl\d+\$imgDeleteButton").Value, mcSession)
         Assert.Equal("0", Row("SELECT COUNT(*) FROM ProjectJournaltype WHERE Description LIKE 'PST site%'"))
+    End Sub
+
+    ' The check box named psBox in the row of psGrid that shows psItem.
+    Private Shared Function RowBox(ByVal psPage As String, ByVal psGrid As String, ByVal psItem As String, ByVal psBox As String) As String
+        Dim lsRow As String = Regex.Match(psPage, "<tr[^>]*>(?:(?!</tr>).)*>" & Regex.Escape(psItem) & "<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        Return Regex.Match(lsRow, psGrid & "\$ctl\d+\$" & psBox).Value
+    End Function
+
+    ' The page as the browser holds it once the user unticks the box psName.
+    Private Shared Function Untick(ByVal psPage As String, ByVal psName As String) As String
+        Return Regex.Replace(psPage, "(name=""" & Regex.Escape(psName) & """[^>]*?) checked=""checked""", "$1")
+    End Function
+
+    ' The project control opened from the project screen, listing 500 rows.
+    Private Function ProjectControl(ByVal psProjectID As String) As String
+        LoginSite.GetPage("Project/ProjectEdit.aspx?ProjectID=" & Uri.EscapeDataString(psProjectID) & "&ProjectLevel=1", mcSession)
+        Dim lsPage As String = LoginSite.GetPage(PCUrl, mcSession)
+        Return LoginSite.PostBack(PCUrl, lsPage, "ddRows", mcSession, "ddRows=500")
+    End Function
+    Private Const PCUrl As String = "Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject"
+    Private Const ECUrl As String = "Project/ProjectControl.aspx?pSViewBY=pEC"
+
+    <Fact>
+    Public Sub TheProjectControlAssignsEmployeesAndActivitiesToAProject()
+        NewProject("PSTK", "Controlled")
+        ' The page ended in an SQL error "near WHERE" (no list chosen, the group lookup had no SELECT).
+        Dim lsPage As String = ProjectControl("PSTK:01")
+        Assert.DoesNotContain("SQLite error", lsPage)
+        Assert.Contains("value=""PSTK:01""", lsPage)
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "lnkSave", mcSession, RowBox(lsPage, "GridProjectControl", "PSTE1", "chkProjCtrl") & "=on",
+                                    RowBox(lsPage, "GridProjectControl", "PSTE2", "chkProjCtrl") & "=on", RowBox(lsPage, "GridProjectControl", "PSTE2", "txtPCClassification") & "=Drafter")
+        Assert.Contains("Data saved successfully", lsPage)
+        Assert.Equal("PSTE1|1|;PSTE2|1|Drafter", Row("SELECT group_concat(ControlID||'|'||ControlType||'|'||IFNULL(Classification,''), ';') FROM (SELECT * FROM ProjectControl WHERE ProjectID='PSTK:01' ORDER BY ControlID)"))
+        ' The first employee's box is unticked: that employee is taken off.
+        LoginSite.PostBack(PCUrl, Untick(lsPage, RowBox(lsPage, "GridProjectControl", "PSTE1", "chkProjCtrl")), "lnkSave", mcSession)
+        Assert.Equal("PSTE2", Row("SELECT group_concat(ControlID) FROM ProjectControl WHERE ProjectID='PSTK:01'"))
+        ' The activities: the one assigned with control billable keeps Billable -1.
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "rbActivity", mcSession, "ShowWhat=rbActivity")
+        LoginSite.PostBack(PCUrl, lsPage, "lnkSave", mcSession, RowBox(lsPage, "GridProjectControl", "PSTDES", "chkProjCtrl") & "=on", RowBox(lsPage, "GridProjectControl", "PSTDES", "chkCtrlBillable") & "=on")
+        Assert.Equal("2|-1", Row("SELECT ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTK:01' AND ControlID='PSTDES'"))
+    End Sub
+
+    <Fact>
+    Public Sub TheProjectControlWithoutAProjectAsksForOne()
+        Dim lsPage As String = LoginSite.GetPage(PCUrl, mcSession)
+        Assert.Contains("Please select Project ID to save the data.", LoginSite.PostBack(PCUrl, lsPage, "lnkSave", mcSession, "txtProject="))
+    End Sub
+
+    <Fact>
+    Public Sub TheEmployeeControlAssignsProjectsToAnEmployeeAndIsCopiedToAnother()
+        NewProject("PSTL", "For Ann")
+        Dim lsPage As String = LoginSite.GetPage(ECUrl, mcSession)
+        lsPage = LoginSite.PostBack(ECUrl, lsPage, "txtProject", mcSession, "txtProject=PSTE1")
+        lsPage = LoginSite.PostBack(ECUrl, lsPage, "ddRows", mcSession, "ddRows=500")
+        ' hddnECMesage starts at 0: the save compared an empty value with 1 (FormatException).
+        Assert.Contains("Data saved successfully", LoginSite.PostBack(ECUrl, lsPage, "lnkSave", mcSession, RowBox(lsPage, "GridProjectControl", "PSTL:01", "chkProjCtrl") & "=on"))
+        Assert.Equal("PSTL:01|1", Row("SELECT ControlID||'|'||ControlType FROM EmployeeControl WHERE EmployeeID='PSTE1'"))
+        ' Copy (the clone link's window): to one employee, the group box unticked.
+        Const lsCopy As String = "Project/frmProjEmpCopyToDialog.aspx"
+        lsPage = LoginSite.GetPage(lsCopy, mcSession)
+        lsPage = LoginSite.PostBack(lsCopy, Untick(lsPage, "chkGroup"), "chkGroup", mcSession)
+        Assert.Contains("value=""PSTE2""", lsPage)
+        LoginSite.PostBack(lsCopy, lsPage, "lnkOk", mcSession, "ddProjectGroup=PSTE2")
+        Assert.Equal("PSTL:01|1", Row("SELECT ControlID||'|'||ControlType FROM EmployeeControl WHERE EmployeeID='PSTE2'"))
+    End Sub
+
+    <Fact>
+    Public Sub AProjectsControlIsCopiedToAProjectGroup()
+        NewProject("PSTM", "Source")
+        NewProject("PSTN", "Target")
+        LoginSite.Execute("INSERT INTO ProjectGroup (PGID, PGName) VALUES ('PSTG', 'Targets')")
+        LoginSite.Execute("INSERT INTO ProjectGroupDetail (PGID, ProjectID) VALUES ('PSTG', 'PSTN:01')")
+        ' The source project is typed in the box (its change names the project the copy starts from).
+        Dim lsPage As String = ProjectControl("PSTN:01")
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "txtProject", mcSession, "txtProject=PSTM:01")
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "rbActivity", mcSession, "ShowWhat=rbActivity")
+        LoginSite.PostBack(PCUrl, lsPage, "lnkSave", mcSession, RowBox(lsPage, "GridProjectControl", "PSTDES", "chkProjCtrl") & "=on", RowBox(lsPage, "GridProjectControl", "PSTDES", "chkCtrlBillable") & "=on")
+        Const lsCopy As String = "Project/frmProjEmpCopyToDialog.aspx"
+        lsPage = LoginSite.GetPage(lsCopy, mcSession)
+        Assert.Contains("Please select Project/Group ID.", LoginSite.PostBack(lsCopy, lsPage, "lnkOk", mcSession, "ddProjectGroup="))
+        LoginSite.PostBack(lsCopy, lsPage, "lnkOk", mcSession, "ddProjectGroup=PSTG |. Targets")
+        ' Billable was read back as True (a BOOLEAN column) and the copy ended in a conversion error.
+        Assert.Equal("PSTDES|2|-1", Row("SELECT ControlID||'|'||ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTN:01'"))
+    End Sub
+
+    <Fact>
+    Public Sub TheScreensThatSkipAnEmployeesControlAreSaved()
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'PSTE1', '" & String.Concat(Enumerable.Repeat("1|", 24)) & "'), (16, 'PSTE1', '" & String.Concat(Enumerable.Repeat("1|", 16)) & "')")
+        Dim lsPage As String = LoginSite.GetPage(ECUrl, mcSession)
+        LoginSite.PostBack(ECUrl, lsPage, "txtProject", mcSession, "txtProject=PSTE1")
+        Const lsUrl As String = "Project/frmSkipEmployeeControlFor.aspx"
+        lsPage = LoginSite.GetPage(lsUrl, mcSession)
+        Assert.Contains("Data saved successfully.", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "chkTimeEntryScreen=on", "chkProjectScreen=on"))
+        ' The ticked screen's "Disable Employee Control" item (time entry 22, project 14) holds 0.
+        Assert.Equal("0|0", Row("SELECT group_concat(substr(Settings, CASE ModuleID WHEN 8 THEN 45 ELSE 29 END, 1), '|') FROM (SELECT * FROM SecurityTable WHERE EmployeeID='PSTE1' ORDER BY ModuleID)"))
+        lsPage = LoginSite.GetPage(lsUrl, mcSession)
+        Assert.Matches("name=""chkProjectScreen"" checked", lsPage)
+        LoginSite.PostBack(lsUrl, Untick(lsPage, "chkProjectScreen"), "lnkSave", mcSession)
+        Assert.Equal("1", Row("SELECT substr(Settings, 29, 1) FROM SecurityTable WHERE EmployeeID='PSTE1' AND ModuleID=16"))
+    End Sub
+
+    <Fact>
+    Public Sub HoursAreAllocatedToEmployeesThenUpdatedAndDeleted()
+        NewProject("PSTP", "Allocated")
+        Const lsUrl As String = "Project/AllocateHrsUnits.aspx"
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, mcSession)
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "txtProject", mcSession, "txtProject=PSTP:01")
+        Assert.Contains("cannot be after End Date", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE1", "txtActivity=PSTDES", "txtControlUnits=10", "txtStartDate=12/05/2026", "txtEndDate=12/01/2026"))
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE1", "txtActivity=PSTDES", "txtControlUnits=10", "txtStartDate=12/01/2026", "txtEndDate=12/10/2026")
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE2", "txtActivity=PSTDES", "txtControlUnits=4", "txtStartDate=12/02/2026", "txtEndDate=12/03/2026")
+        Assert.Equal("PSTE1|10.0|2026-12-01 00:00:00;PSTE2|4.0|2026-12-02 00:00:00", Row("SELECT group_concat(EmployeeID||'|'||Units||'|'||StartDate, ';') FROM (SELECT * FROM EmployeeProjectData WHERE ProjectID='PSTP:01' ORDER BY EmployeeID)"))
+        ' The row's Select opens it; Update changed nothing (the row was looked up by the bare LineID).
+        Dim lsRow As String = Regex.Match(lsPage, "<tr[^>]*>(?:(?!</tr>).)*>PSTE1<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsRow, "gridEmpControlData\$ctl\d+\$ctl00").Value, mcSession)
+        Assert.Contains("value=""10""", lsPage)
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkUpdate", mcSession, "txtControlUnits=12")
+        Assert.Equal("12.0", Row("SELECT ''||Units FROM EmployeeProjectData WHERE ProjectID='PSTP:01' AND EmployeeID='PSTE1'"))
+        lsRow = Regex.Match(lsPage, "<tr[^>]*>(?:(?!</tr>).)*>PSTE2<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsRow, "gridEmpControlData\$ctl\d+\$ctl00").Value, mcSession)
+        LoginSite.PostBack(lsUrl, lsPage, "lnkDelete", mcSession)
+        Assert.Equal("PSTE1", Row("SELECT group_concat(EmployeeID) FROM EmployeeProjectData WHERE ProjectID='PSTP:01'"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmployeesControlAndAllocationsAreReassignedToAnother()
+        NewProject("PSTR", "Reassigned")
+        LoginSite.Execute("INSERT INTO EmployeeControl (EmployeeControlID, EmployeeID, ControlType, ControlID, Billable) VALUES ('{00000000-0000-0000-0000-0000000014C1}', 'PSTE1', 1, 'PSTR:01', 0)")
+        LoginSite.Execute("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID, Billable) VALUES ('{00000000-0000-0000-0000-0000000014C2}', 'PSTR:01', 1, 'PSTE1', 0)")
+        LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsEmployeeGroup, Units) VALUES ('{00000000-0000-0000-0000-0000000014C3}', 'PSTE1', 'PSTR:01', 'PSTDES', 0, 3)")
+        ' The project control's Re-Assign button redirects to Project/Re-AssignEmployee.aspx.
+        Dim lsPage As String = LoginSite.GetPage(ECUrl, mcSession)
+        lsPage = LoginSite.PostBack(ECUrl, lsPage, "EmployeeReAssign", mcSession)
+        Const lsUrl As String = "Project/Re-AssignEmployee.aspx?pectrl=True"
+        Assert.Contains("name=""cmbReassignWith""", lsPage)
+        Assert.Contains("cannot be same", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "cmbEmpToReassign=PSTE1", "cmbReassignWith=PSTE1"))
+        Assert.Contains("Re-Assigned Successfully", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "cmbEmpToReassign=PSTE1", "cmbReassignWith=PSTE2"))
+        Assert.Equal("PSTE2|PSTE2|PSTE2", Row("SELECT (SELECT EmployeeID FROM EmployeeControl WHERE ControlID='PSTR:01')||'|'||(SELECT ControlID FROM ProjectControl WHERE ProjectID='PSTR:01')||'|'||(SELECT EmployeeID FROM EmployeeProjectData WHERE ProjectID='PSTR:01')"))
     End Sub
 
 End Class
