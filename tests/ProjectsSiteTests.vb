@@ -329,6 +329,21 @@ Public Class ProjectsSiteTests
     End Sub
 
     <Fact>
+    Public Sub TheProjectControlTakesTheEmployeesAndActivitiesOfTheProjectsBudget()
+        NewProject("PSTQ", "Budgeted")
+        LoginSite.Execute("INSERT INTO Budget (BudgetID, IsEstimate) VALUES ('PSTB9', 0)")
+        LoginSite.Execute("INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, ActivityID, BAHours) VALUES ('{00000000-0000-0000-0000-0000000014B9}', 'PSTB9', 'PSTE1', 'PSTDES', 5)")
+        LoginSite.Execute("UPDATE Project SET BudgetID='PSTB9' WHERE ProjectID='PSTQ:01'")
+        Dim lsPage As String = ProjectControl("PSTQ:01")
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "lnkFromBudget", mcSession)
+        Assert.Equal("PSTE1|1|0", Row("SELECT ControlID||'|'||ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTQ:01'"))
+        ' The activity's billable flag (a Yes/No field, read as "True") ended in a conversion error.
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "rbActivity", mcSession, "ShowWhat=rbActivity")
+        LoginSite.PostBack(PCUrl, lsPage, "lnkFromBudget", mcSession)
+        Assert.Equal("PSTDES|2|-1", Row("SELECT ControlID||'|'||ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTQ:01' AND ControlType=2"))
+    End Sub
+
+    <Fact>
     Public Sub TheProjectControlWithoutAProjectAsksForOne()
         Dim lsPage As String = LoginSite.GetPage(PCUrl, mcSession)
         Assert.Contains("Please select Project ID to save the data.", LoginSite.PostBack(PCUrl, lsPage, "lnkSave", mcSession, "txtProject="))

@@ -318,9 +318,9 @@ Namespace BQWebSuite_ProjectControl
                         _ProjectID = _ProjectID
                         _ControlType = 2
                         _ControlID = lActivityList(lItemCount, 0)
-                        ' The billable value comes back as a string and is converted here to a
-                        ' Short for the insert.
-                        _Billable = CShort(lActivityList(lItemCount, 1))
+                        ' The billable value comes back as the text of a Yes/No field ("True" or
+                        ' "False"), so it goes through CBool to the -1 or 0 stored for the insert.
+                        _Billable = CShort(CBool(lActivityList(lItemCount, 1)))
                         InsertPCItem("")
                     Next
                 End If
@@ -354,7 +354,7 @@ Namespace BQWebSuite_ProjectControl
                         _ProjectID = _ProjectID
                         _ControlType = 3
                         _ControlID = lExpenseList(lItemCount, 0)
-                        _Billable = CShort(lExpenseList(lItemCount, 1))
+                        _Billable = CShort(CBool(lExpenseList(lItemCount, 1)))
                         InsertPCItem("")
                     Next
                 End If
