@@ -294,7 +294,7 @@ Public Class ProjectCenterSiteTests
     Public Sub TheDocumentsTabListsFiltersUpdatesAndDeletesTheProjectsFiles()
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
         LoginSite.Execute("DELETE FROM LinkedFiles WHERE Description LIKE 'PC15%'")
-        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15TEE', 'PC15TP3', 'PC15ACT', '2026-11-02 00:00:00', 1)")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15TEE', 'PC15TP3', 'PC15ACT', '2026-09-02 00:00:00', 1)")
         LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES " &
                           "('{15AD0000-0000-4000-8000-000000000001}', 'PC15TP3', 3, 'Files/site plan.pdf', 'PC15 site plan', 'SUPERVISOR', datetime('now')), " &
                           "('{15AD0000-0000-4000-8000-000000000002}', '{15AB0000-0000-4000-8000-000000000301}', 2, 'Files/receipt.png', 'PC15 receipt', 'SUPERVISOR', datetime('now'))")
