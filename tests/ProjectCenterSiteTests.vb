@@ -153,7 +153,9 @@ Public Class ProjectCenterSiteTests
     ' store them (WUD 1, no tax), each GUID "{15AB0000-0000-4000-8000-<psKey>n}"; no workflow rows.
     Private Sub fp_Entries(ByVal psEmployee As String, ByVal psProject As String, ByVal psKey As String, ByVal psMonth As String, ByVal pbExpense As Boolean)
         LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES (@p0, 'Ann', @p0, 'Active', 100, 50, 0, 0)", psEmployee)
-        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES ('PC15APR', 'Ann', 'PC15APR', 'Active', 100, 50, 0, 0)")
+        For Each lsApprover As String In {"PC15APR", "PC15AP2"}
+            LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES (@p0, 'Ann', @p0, 'Active', 100, 50, 0, 0)", lsApprover)
+        Next
         LoginSite.Execute("DELETE FROM WorkFlow WHERE LinkedRecordID LIKE @p0", "{15AB0000-0000-4000-8000-" & psKey & "%")
         For i As Integer = 1 To 2
             LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, ApprovalStatus, TEPosted, TEBill, TEDescription) " &
@@ -206,8 +208,8 @@ Public Class ProjectCenterSiteTests
 
     ' The workflow's rows come from the tab's Submit (through the submit form), and the home page
     ' lists the submitted time; in the workflow, a row expanded to
-    ' its steps, a step selected, Approve approves the time entry and Reject rejects it; Delete
-    ' removes a row's latest step.
+    ' its steps, a step selected, Approve approves the time entry, Forward sends it on and Reject
+    ' rejects it; Delete removes a row's latest step.
     <Fact>
     Public Sub TheWorkflowApprovesRejectsAndDeletesSubmittedTimeEntries()
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP2")
@@ -233,14 +235,20 @@ Public Class ProjectCenterSiteTests
         LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "1"), "lnkApprove", lcSession)
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000201"))
         Assert.Equal("1,2", fs_Actions("000000000201"))
+        ' Forward opens the submit form for the step, which sends it on to another employee.
+        lsPage = LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "2"), "lnkForward", lcSession)
+        LoginSite.PostBack("TimeExpense/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "<form[^>]*action=""([^""]*)""").Groups(1).Value), lsPage, "lnkOK", lcSession,
+                           "grpSubmit=rbSubmitTo", "cmbEmp=PC15AP2 |. Ann PC15AP2 |. EMP", "txtMemo=Please check")
+        Assert.Equal("1,3", fs_Actions("000000000202"))
+        Assert.Equal("PC15AP2|Please check", LoginSite.Scalar("SELECT SentTo || '|' || Notes FROM WorkFlow WHERE LinkedRecordID = '{15AB0000-0000-4000-8000-000000000202}' AND WorkFlowAction = 3"))
         LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "2"), "lnkReject", lcSession)
-        Assert.Equal("4|0|PC15APR", fs_Status("TimeEntry", "000000000202"))
-        Assert.Equal("1,4", fs_Actions("000000000202"))
+        Assert.Equal("4|0|PC15AP2", fs_Status("TimeEntry", "000000000202"))
+        Assert.Equal("1,3,4", fs_Actions("000000000202"))
 
         lsPage = lfList()
         Dim lsDelete As String = Regex.Match(lsPage, "2026-10-02 00:00:00.*?__doPostBack\(&#39;(gridWorkFlow\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Delete<", RegexOptions.Singleline).Groups(1).Value
         LoginSite.PostBack(lsWorkflow, lsPage, lsDelete, lcSession)
-        Assert.Equal("1", fs_Actions("000000000202"))
+        Assert.Equal("1,3", fs_Actions("000000000202"))
     End Sub
 
     ' A page method as the page's script calls it (JSON posted to Page.aspx/Method).
