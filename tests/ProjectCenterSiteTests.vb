@@ -157,6 +157,7 @@ Public Class ProjectCenterSiteTests
             LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES (@p0, 'Ann', @p0, 'Active', 100, 50, 0, 0)", lsApprover)
         Next
         LoginSite.Execute("DELETE FROM WorkFlow WHERE LinkedRecordID LIKE @p0", "{15AB0000-0000-4000-8000-" & psKey & "%")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", psEmployee)
         For i As Integer = 1 To 2
             LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, ApprovalStatus, TEPosted, TEBill, TEDescription) " &
                               "VALUES (@p0, @p1, @p2, 'PC15ACT', @p3, @p4, @p4, 100, 50, 1, 0, 0, 0, 0, 0, -1, @p5)",
@@ -200,6 +201,11 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000101"))
         Assert.Equal("2", fs_Actions("000000000102"))
+        ' Mark Billed bills the checked approved entry and names the unapproved one it skips;
+        ' Submit with no entry checked says so.
+        Assert.Contains("Some entries were skipped", LoginSite.PostBack(lsTab, lsPage, "LnkBtnMarkBilled", lcSession, "grdReviewer$ctl03$chkSelected=on", "grdReviewer$ctl04$chkSelected=on"))
+        Assert.Equal("P|", LoginSite.Scalar("SELECT GROUP_CONCAT(IFNULL(TEBillStatus, ''), '|') FROM (SELECT TEBillStatus FROM TimeEntry WHERE EmployeeID = 'PC15TEE' AND TEDescription LIKE 'PC15 time %' ORDER BY TEDescription DESC)"))
+        Assert.Contains("None of the time or expense records have been selected.", LoginSite.PostBack(lsTab, lsPage, "lnkSubmit", lcSession))
         LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=")
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("2,5", fs_Actions("000000000102"))
@@ -302,7 +308,7 @@ Public Class ProjectCenterSiteTests
     Public Sub TheDocumentsTabListsFiltersUpdatesAndDeletesTheProjectsFiles()
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
         LoginSite.Execute("DELETE FROM LinkedFiles WHERE Description LIKE 'PC15%'")
-        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15TEE', 'PC15TP3', 'PC15ACT', '2026-09-02 00:00:00', 1)")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15DOC', 'PC15TP3', 'PC15ACT', '2026-09-02 00:00:00', 1)")
         LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES " &
                           "('{15AD0000-0000-4000-8000-000000000001}', 'PC15TP3', 3, 'Files/site plan.pdf', 'PC15 site plan', 'SUPERVISOR', datetime('now')), " &
                           "('{15AD0000-0000-4000-8000-000000000002}', '{15AB0000-0000-4000-8000-000000000301}', 2, 'Files/receipt.png', 'PC15 receipt', 'SUPERVISOR', datetime('now'))")
