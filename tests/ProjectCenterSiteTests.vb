@@ -339,4 +339,26 @@ Public Class ProjectCenterSiteTests
         Assert.Contains("Total: $300.00", lsPage)
     End Sub
 
+    ' The assignment tab assigns the checked employees to the project, shows them checked when it
+    ' opens again, and takes off one that is unchecked.
+    <Fact>
+    Public Sub TheAssignmentTabAssignsAndTakesOffEmployees()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        fp_Entries("PC15TEE", "PC15TP3", "00000000010", "11", False)
+        LoginSite.Execute("DELETE FROM ProjectControl WHERE ProjectID = 'PC15TP3'")
+        Const lsTab As String = "ProjectCenter/frmProjCenterProjectControl.aspx?projID=PC15TP3"
+        Dim lfOpen = Function() LoginSite.PostBack(lsTab, LoginSite.GetPage(lsTab, lcSession), "ddRows", lcSession, "ddRows=400")
+        Dim lfBox = Function(psPage As String, psEmployee As String) Regex.Match(psPage, "<td>" & psEmployee & "</td>.*?name=""(GridProjectControl\$ctl\d+\$chkProjCtrl)""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsPage As String = lfOpen()
+        LoginSite.PostBack(lsTab, lsPage, "lnkSave", lcSession, lfBox(lsPage, "PC15APR") & "=on", lfBox(lsPage, "PC15AP2") & "=on")
+        Assert.Equal("PC15AP2|PC15APR", LoginSite.Scalar("SELECT GROUP_CONCAT(ControlID, '|') FROM (SELECT ControlID FROM ProjectControl WHERE ProjectID = 'PC15TP3' AND ControlType = 1 ORDER BY ControlID)"))
+        lsPage = lfOpen()
+        For Each lsEmployee As String In {"PC15AP2", "PC15APR"}
+            Assert.Matches("name=""" & Regex.Escape(lfBox(lsPage, lsEmployee)) & """ checked=""checked""", lsPage)
+        Next
+        Assert.DoesNotMatch("name=""" & Regex.Escape(lfBox(lsPage, "PC15TEE")) & """ checked=""checked""", lsPage)
+        LoginSite.PostBack(lsTab, lsPage, "lnkSave", lcSession, lfBox(lsPage, "PC15AP2") & "=")
+        Assert.Equal("PC15APR", LoginSite.Scalar("SELECT GROUP_CONCAT(ControlID, '|') FROM ProjectControl WHERE ProjectID = 'PC15TP3' AND ControlType = 1"))
+    End Sub
+
 End Class

@@ -823,8 +823,9 @@ Partial Class ProjectCenter_frmProjCenterProjectControl
         '-1 is for checkbox field for ProjectControl
         Dim objUserMgmt As New UserManagement
         ' The offset is the first row of the current page, e.g. page index 2 with 25 rows gives
-        ' 50.
-        objUserMgmt.fp_BindGridCheckBox(ProjCtrl_Dt, Me.GridProjectControl, "chkProjCtrl", "IsAssigned", Me.GridProjectControl.CurrentPageIndex * Me.GridProjectControl.PageSize, Me.Page, 3, -1)
+        ' 50. The 2 is the control slot (ctl02) this server's DataGrid gives the first row (the
+        ' pager is ctl00 and the header ctl01), as in UserManagement.
+        objUserMgmt.fp_BindGridCheckBox(ProjCtrl_Dt, Me.GridProjectControl, "chkProjCtrl", "IsAssigned", Me.GridProjectControl.CurrentPageIndex * Me.GridProjectControl.PageSize, Me.Page, 2, -1)
 
         If ProjCtrl IsNot Nothing Then
             ProjCtrl = Nothing
