@@ -361,4 +361,26 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("PC15APR", LoginSite.Scalar("SELECT GROUP_CONCAT(ControlID, '|') FROM ProjectControl WHERE ProjectID = 'PC15TP3' AND ControlType = 1"))
     End Sub
 
+    ' The allocation tab saves an employee's hours on an activity of the project, lists them, and
+    ' updates and deletes the selected one.
+    <Fact>
+    Public Sub TheAllocationTabSavesListsUpdatesAndDeletesAllocations()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        fp_Entries("PC15TEE", "PC15TP3", "00000000010", "11", False)
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('PC15ACT', 'PC15 survey work', -1, 0)")
+        LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'PC15TP3'")
+        Const lsTab As String = "ProjectCenter/frmProjCenterAllocateHrsUnits.aspx?projID=PC15TP3"
+        Dim lsPage As String = LoginSite.GetPage(lsTab, lcSession)
+        For Each lsEmployee As String In {"PC15APR", "PC15AP2"}
+            lsPage = LoginSite.PostBack(lsTab, LoginSite.PostBack(lsTab, lsPage, "lnkNew", lcSession), "lnkSave", lcSession, "txtEmployee=" & lsEmployee, "txtActivity=PC15ACT", "txtControlHours=12", "TxtStartDate=12/01/2026", "TxtEndDate=12/31/2026")
+            Assert.Contains("Data saved successfully.", lsPage)
+        Next
+        Dim lfRow = Function(psPage As String, psEmployee As String) Regex.Match(psPage, "(gridEmpControlData\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Select</a></td><td>" & psEmployee & "</td><td>PC15TP3</td><td>PC15ACT</td><td>12</td>").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsTab, lsPage, lfRow(lsPage, "PC15APR"), lcSession)
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "lnkUpdate", lcSession, "txtControlHours=20")
+        Assert.Contains("Data Updated successfully.", lsPage)
+        lsPage = LoginSite.PostBack(lsTab, LoginSite.PostBack(lsTab, lsPage, lfRow(lsPage, "PC15AP2"), lcSession), "lnkDelete", lcSession)
+        Assert.Equal("PC15APR|PC15ACT|20.0|2026-12-01 00:00:00", LoginSite.Scalar("SELECT GROUP_CONCAT(EmployeeID || '|' || ID || '|' || Units || '|' || StartDate) FROM EmployeeProjectData WHERE ProjectID = 'PC15TP3'"))
+    End Sub
+
 End Class

@@ -30,19 +30,19 @@
     <asp:TextBox ID="TxtStartDate" runat="server" />
     <asp:TextBox ID="TxtEndDate" runat="server" />
     <asp:Label ID="l" runat="server" />
-    <asp:DataGrid ID="gridEmpControlData" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridEmpControlData" runat="server" AutoGenerateColumns="False" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="LineID" Visible="False" />
+        <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" />
+        <asp:BoundColumn DataField="ID" SortExpression="ID" />
+        <asp:BoundColumn DataField="Units" SortExpression="Units" />
+        <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkIsExpense" runat="server" Enabled="False" Checked='<%# !(Eval("IsExpense") is System.DBNull) && Convert.ToBoolean(Eval("IsExpense")) %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="IsEmployeeGroup" Visible="False" />
+        <asp:BoundColumn DataField="IsItemGroup" Visible="False" />
+        <asp:BoundColumn DataField="StartDate" HeaderText="Start Date" SortExpression="StartDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="EndDate" HeaderText="End Date" SortExpression="EndDate" DataFormatString="{0:d}" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="panelmain" runat="server" />
@@ -53,8 +53,8 @@
     <asp:Image ID="imgList" runat="server" />
     <asp:Image ID="imglstEmp" runat="server" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
-    <asp:CheckBox ID="chk_Vendor" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chk_Vendor" runat="server" AutoPostBack="True" />
     <asp:HiddenField ID="lineid" runat="server" />
     <asp:HiddenField ID="hdnMore" runat="server" />
     <asp:HiddenField ID="hdnAllocateGrid" runat="server" />
