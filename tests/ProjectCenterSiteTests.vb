@@ -383,4 +383,27 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("PC15APR|PC15ACT|20.0|2026-12-01 00:00:00", LoginSite.Scalar("SELECT GROUP_CONCAT(EmployeeID || '|' || ID || '|' || Units || '|' || StartDate) FROM EmployeeProjectData WHERE ProjectID = 'PC15TP3'"))
     End Sub
 
+    ' The inbox's Delete hides the checked messages from it, deletes outright one that its sender
+    ' has already deleted, and asks for a message when none is checked.
+    <Fact>
+    Public Sub TheInboxDeletesTheCheckedMessages()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        For Each lsMessage As String() In {New String() {"{15AA0000-0000-4000-8000-0000000000F2}", "PC15 second", "0"}, New String() {"{15AA0000-0000-4000-8000-0000000000F3}", "PC15 third", "1"}}
+            LoginSite.Execute("INSERT OR REPLACE INTO MessageTable (MessageID, MessageDate, MessageFrom, MessageTo, Message, MessageReaded, HasLinkedFiles, DeleteStatus) " &
+                              "VALUES (@p0, '2027-01-01 10:00:00', 'PC15EMP', 'SUPERVISOR', @p1, 0, 0, @p2)", lsMessage)
+        Next
+        Const lsList As String = "Message/MessageList.aspx"
+        Dim lsPage As String = LoginSite.GetPage(lsList, lcSession)
+        ' Each row's box posted as the user leaves it (PostBack takes the "checked" in its onclick
+        ' script for the attribute), the two messages' boxes checked.
+        Dim lfBoxes = Function(psChecked As String())
+                          Dim lsMine As String() = psChecked.Select(Function(t) Regex.Match(lsPage, "name=""(gridMessage\$ctl\d+\$chkSelect)""(?:(?!</tr>).)*?>" & t & "<", RegexOptions.Singleline).Groups(1).Value).ToArray()
+                          Return Regex.Matches(lsPage, "name=""(gridMessage\$ctl\d+\$chkSelect)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value & If(lsMine.Contains(m.Groups(1).Value), "=on", "=")).ToArray()
+                      End Function
+        Assert.Contains("Please select message(s)", LoginSite.PostBack(lsList, lsPage, "lnkDelete", lcSession, lfBoxes({})))
+        Assert.Contains("2 Message(s) deleted successfully.", LoginSite.PostBack(lsList, lsPage, "lnkDelete", lcSession, lfBoxes({"PC15 second", "PC15 third"})))
+        Assert.Equal("2", LoginSite.Scalar("SELECT DeleteStatus FROM MessageTable WHERE Message = 'PC15 second'"))
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM MessageTable WHERE Message = 'PC15 third'"))
+    End Sub
+
 End Class
