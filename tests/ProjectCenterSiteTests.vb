@@ -16,8 +16,8 @@ Public Class ProjectCenterSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES ('PC15TCLI', 'Center Test Works', 'Lane', 'Ada', 'Active')")
         For Each lsID As String In {"PC15TP1", "PC15TP2", "PC15TP3"}
-            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, LastUpdated) " &
-                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, ProjectConType, ProjectConAmt, LastUpdated) " &
+                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
         Next
         Return lcSession
     End Function
@@ -267,7 +267,13 @@ Public Class ProjectCenterSiteTests
         Using lsBody As System.IO.Stream = lrRequest.GetRequestStream()
             lsBody.Write(lbBody, 0, lbBody.Length)
         End Using
-        Using lrReader As New System.IO.StreamReader(lrRequest.GetResponse().GetResponseStream())
+        Dim lrResponse As System.Net.WebResponse
+        Try
+            lrResponse = lrRequest.GetResponse()
+        Catch ex As System.Net.WebException When ex.Response IsNot Nothing
+            lrResponse = ex.Response
+        End Try
+        Using lrReader As New System.IO.StreamReader(lrResponse.GetResponseStream())
             Return lrReader.ReadToEnd()
         End Using
     End Function
@@ -404,6 +410,26 @@ Public Class ProjectCenterSiteTests
         Assert.Contains("2 Message(s) deleted successfully.", LoginSite.PostBack(lsList, lsPage, "lnkDelete", lcSession, lfBoxes({"PC15 second", "PC15 third"})))
         Assert.Equal("2", LoginSite.Scalar("SELECT DeleteStatus FROM MessageTable WHERE Message = 'PC15 second'"))
         Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM MessageTable WHERE Message = 'PC15 third'"))
+    End Sub
+
+    ' The calendar (a feature of employees, not of the supervisor) sends an event to the company
+    ' database as the employee's time entry, through its page method, and answers success with the
+    ' entry's ID.
+    <Fact>
+    Public Sub TheCalendarSendsAnEventAsATimeEntry()
+        fc_LoggedIn()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PC15CAL', 'PC15CAL', 'Cal', 'PC15CAL', 'Active', 0, 100, 50)")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'PC15CAL'")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'PC15CAL', @p0)", WebSuite.mdlEncryption.DoEncrypt("cal15") & "|1|")
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('PC15ACT', 'PC15 survey work', -1, 0)")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'PC15CAL'")
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("PC15CAL", "cal15")
+        Dim lsPage As String = LoginSite.GetPage("CalendarMainView.aspx", lcSession)
+        Assert.Contains("<form", lsPage)
+        Dim lsAnswer As String = fs_PageMethod("CalendarMainView.aspx/SendToBillQuickDatabase", "{""improperEvent"":{""id"":""PC15EV1"",""teid"":"""",""title"":""Site survey"",""description"":""PC15 calendar survey"",""startDate"":""12/10/2026"",""endDate"":""12/10/2026"",""duration"":2,""project_id"":""PC15TP3"",""employee_id"":""PC15CAL"",""activity_id"":""PC15ACT"",""tedate"":""\/Date(1796860800000)\/"",""startTime"":""9:00 AM"",""endTime"":""11:00 AM"",""billable"":true,""approved"":false,""notes"":"""",""chkMatchByName"":false}}", lcSession)
+        Dim lsTEID As String = LoginSite.Scalar("SELECT TEID FROM TimeEntry WHERE EmployeeID = 'PC15CAL'")
+        Assert.Equal("{""d"":""TimeEntrySuccess:Insert:" & lsTEID.Trim("{"c, "}"c).ToLower() & """}", lsAnswer)
+        Assert.Equal("PC15TP3|PC15ACT|2.0|2026-12-10 00:00:00|PC15 calendar survey", LoginSite.Scalar("SELECT ProjectID || '|' || ActivityID || '|' || TEHours || '|' || TEDate || '|' || TEDescription FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
     End Sub
 
 End Class

@@ -327,7 +327,9 @@ Public Class CalendarMainView
                 Alert.Show(exError.Message, "", False, "", "")
             End Try
 
-            If voObject1.ReturnMessage.Trim.ToUpper = "DATA UPDATED SUCCESSFULLY." Then
+            ' A new entry's save answers "Data saved successfully." (an update's "Data updated
+            ' successfully."); any other message, such as a contract warning, goes back as a failure.
+            If voObject1.ReturnMessage.Trim.ToUpper = "DATA SAVED SUCCESSFULLY." Then
                 Return "TimeEntrySuccess:Insert:" & voObject1.TEID.ToString
             Else
                 Return "TimeEntryFail:Insert:" & voObject1.ReturnMessage.Trim
