@@ -414,7 +414,7 @@ Public Class ProjectCenterSiteTests
 
     ' The calendar (a feature of employees, not of the supervisor) sends an event to the company
     ' database as the employee's time entry, through its page method, and answers success with the
-    ' entry's ID.
+    ' entry's ID; the event sent again updates the entry.
     <Fact>
     Public Sub TheCalendarSendsAnEventAsATimeEntry()
         fc_LoggedIn()
@@ -430,6 +430,10 @@ Public Class ProjectCenterSiteTests
         Dim lsTEID As String = LoginSite.Scalar("SELECT TEID FROM TimeEntry WHERE EmployeeID = 'PC15CAL'")
         Assert.Equal("{""d"":""TimeEntrySuccess:Insert:" & lsTEID.Trim("{"c, "}"c).ToLower() & """}", lsAnswer)
         Assert.Equal("PC15TP3|PC15ACT|2.0|2026-12-10 00:00:00|PC15 calendar survey", LoginSite.Scalar("SELECT ProjectID || '|' || ActivityID || '|' || TEHours || '|' || TEDate || '|' || TEDescription FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
+        ' Sent again with the entry's ID, the longer event updates the entry.
+        lsAnswer = fs_PageMethod("CalendarMainView.aspx/SendToBillQuickDatabase", "{""improperEvent"":{""id"":""PC15EV1"",""teid"":""" & lsTEID.Trim("{"c, "}"c) & """,""title"":""Site survey"",""description"":""PC15 calendar survey"",""startDate"":""12/10/2026"",""endDate"":""12/10/2026"",""duration"":3,""project_id"":""PC15TP3"",""employee_id"":""PC15CAL"",""activity_id"":""PC15ACT"",""tedate"":""\/Date(1796860800000)\/"",""startTime"":""9:00 AM"",""endTime"":""12:00 PM"",""billable"":true,""approved"":false,""notes"":"""",""chkMatchByName"":false}}", lcSession)
+        Assert.StartsWith("{""d"":""TimeEntrySuccess:Update:", lsAnswer)
+        Assert.Equal("1|3.0", LoginSite.Scalar("SELECT COUNT(*) || '|' || MAX(TEHours) FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
     End Sub
 
 End Class
