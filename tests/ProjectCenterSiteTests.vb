@@ -16,8 +16,8 @@ Public Class ProjectCenterSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES ('PC15TCLI', 'Center Test Works', 'Lane', 'Ada', 'Active')")
         For Each lsID As String In {"PC15TP1", "PC15TP2", "PC15TP3"}
-            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, LastUpdated) " &
-                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, ProjectConType, ProjectConAmt, LastUpdated) " &
+                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
         Next
         Return lcSession
     End Function
@@ -153,8 +153,11 @@ Public Class ProjectCenterSiteTests
     ' store them (WUD 1, no tax), each GUID "{15AB0000-0000-4000-8000-<psKey>n}"; no workflow rows.
     Private Sub fp_Entries(ByVal psEmployee As String, ByVal psProject As String, ByVal psKey As String, ByVal psMonth As String, ByVal pbExpense As Boolean)
         LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES (@p0, 'Ann', @p0, 'Active', 100, 50, 0, 0)", psEmployee)
-        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES ('PC15APR', 'Ann', 'PC15APR', 'Active', 100, 50, 0, 0)")
+        For Each lsApprover As String In {"PC15APR", "PC15AP2"}
+            LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, EmpBillRate, EmpCostRate, IsSub, AutoApproveTime) VALUES (@p0, 'Ann', @p0, 'Active', 100, 50, 0, 0)", lsApprover)
+        Next
         LoginSite.Execute("DELETE FROM WorkFlow WHERE LinkedRecordID LIKE @p0", "{15AB0000-0000-4000-8000-" & psKey & "%")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", psEmployee)
         For i As Integer = 1 To 2
             LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, ApprovalStatus, TEPosted, TEBill, TEDescription) " &
                               "VALUES (@p0, @p1, @p2, 'PC15ACT', @p3, @p4, @p4, 100, 50, 1, 0, 0, 0, 0, 0, -1, @p5)",
@@ -198,6 +201,11 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000101"))
         Assert.Equal("2", fs_Actions("000000000102"))
+        ' Mark Billed bills the checked approved entry and names the unapproved one it skips;
+        ' Submit with no entry checked says so.
+        Assert.Contains("Some entries were skipped", LoginSite.PostBack(lsTab, lsPage, "LnkBtnMarkBilled", lcSession, "grdReviewer$ctl03$chkSelected=on", "grdReviewer$ctl04$chkSelected=on"))
+        Assert.Equal("P|", LoginSite.Scalar("SELECT GROUP_CONCAT(IFNULL(TEBillStatus, ''), '|') FROM (SELECT TEBillStatus FROM TimeEntry WHERE EmployeeID = 'PC15TEE' AND TEDescription LIKE 'PC15 time %' ORDER BY TEDescription DESC)"))
+        Assert.Contains("None of the time or expense records have been selected.", LoginSite.PostBack(lsTab, lsPage, "lnkSubmit", lcSession))
         LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=")
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("2,5", fs_Actions("000000000102"))
@@ -206,8 +214,8 @@ Public Class ProjectCenterSiteTests
 
     ' The workflow's rows come from the tab's Submit (through the submit form), and the home page
     ' lists the submitted time; in the workflow, a row expanded to
-    ' its steps, a step selected, Approve approves the time entry and Reject rejects it; Delete
-    ' removes a row's latest step.
+    ' its steps, a step selected, Approve approves the time entry, Forward sends it on and Reject
+    ' rejects it; Delete removes a row's latest step.
     <Fact>
     Public Sub TheWorkflowApprovesRejectsAndDeletesSubmittedTimeEntries()
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP2")
@@ -233,14 +241,20 @@ Public Class ProjectCenterSiteTests
         LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "1"), "lnkApprove", lcSession)
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000201"))
         Assert.Equal("1,2", fs_Actions("000000000201"))
+        ' Forward opens the submit form for the step, which sends it on to another employee.
+        lsPage = LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "2"), "lnkForward", lcSession)
+        LoginSite.PostBack("TimeExpense/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "<form[^>]*action=""([^""]*)""").Groups(1).Value), lsPage, "lnkOK", lcSession,
+                           "grpSubmit=rbSubmitTo", "cmbEmp=PC15AP2 |. Ann PC15AP2 |. EMP", "txtMemo=Please check")
+        Assert.Equal("1,3", fs_Actions("000000000202"))
+        Assert.Equal("PC15AP2|Please check", LoginSite.Scalar("SELECT SentTo || '|' || Notes FROM WorkFlow WHERE LinkedRecordID = '{15AB0000-0000-4000-8000-000000000202}' AND WorkFlowAction = 3"))
         LoginSite.PostBack(lsWorkflow, lfStep(lfList(), "2"), "lnkReject", lcSession)
-        Assert.Equal("4|0|PC15APR", fs_Status("TimeEntry", "000000000202"))
-        Assert.Equal("1,4", fs_Actions("000000000202"))
+        Assert.Equal("4|0|PC15AP2", fs_Status("TimeEntry", "000000000202"))
+        Assert.Equal("1,3,4", fs_Actions("000000000202"))
 
         lsPage = lfList()
         Dim lsDelete As String = Regex.Match(lsPage, "2026-10-02 00:00:00.*?__doPostBack\(&#39;(gridWorkFlow\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Delete<", RegexOptions.Singleline).Groups(1).Value
         LoginSite.PostBack(lsWorkflow, lsPage, lsDelete, lcSession)
-        Assert.Equal("1", fs_Actions("000000000202"))
+        Assert.Equal("1,3", fs_Actions("000000000202"))
     End Sub
 
     ' A page method as the page's script calls it (JSON posted to Page.aspx/Method).
@@ -253,7 +267,13 @@ Public Class ProjectCenterSiteTests
         Using lsBody As System.IO.Stream = lrRequest.GetRequestStream()
             lsBody.Write(lbBody, 0, lbBody.Length)
         End Using
-        Using lrReader As New System.IO.StreamReader(lrRequest.GetResponse().GetResponseStream())
+        Dim lrResponse As System.Net.WebResponse
+        Try
+            lrResponse = lrRequest.GetResponse()
+        Catch ex As System.Net.WebException When ex.Response IsNot Nothing
+            lrResponse = ex.Response
+        End Try
+        Using lrReader As New System.IO.StreamReader(lrResponse.GetResponseStream())
             Return lrReader.ReadToEnd()
         End Using
     End Function
@@ -294,7 +314,7 @@ Public Class ProjectCenterSiteTests
     Public Sub TheDocumentsTabListsFiltersUpdatesAndDeletesTheProjectsFiles()
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
         LoginSite.Execute("DELETE FROM LinkedFiles WHERE Description LIKE 'PC15%'")
-        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15TEE', 'PC15TP3', 'PC15ACT', '2026-11-02 00:00:00', 1)")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours) VALUES ('{15AB0000-0000-4000-8000-000000000301}', 'PC15DOC', 'PC15TP3', 'PC15ACT', '2026-09-02 00:00:00', 1)")
         LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES " &
                           "('{15AD0000-0000-4000-8000-000000000001}', 'PC15TP3', 3, 'Files/site plan.pdf', 'PC15 site plan', 'SUPERVISOR', datetime('now')), " &
                           "('{15AD0000-0000-4000-8000-000000000002}', '{15AB0000-0000-4000-8000-000000000301}', 2, 'Files/receipt.png', 'PC15 receipt', 'SUPERVISOR', datetime('now'))")
@@ -309,6 +329,111 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("PC15 site plan rev B", LoginSite.Scalar("SELECT Description FROM LinkedFiles WHERE LinkedFileID = '{15AD0000-0000-4000-8000-000000000001}'"))
         LoginSite.PostBack(lsTab, lsPage, "gridLinkedDocuments$" & lfRow(lsPage, "PC15 receipt") & "$ctl01", lcSession)
         Assert.Equal("PC15 site plan rev B", LoginSite.Scalar("SELECT GROUP_CONCAT(Description) FROM LinkedFiles WHERE Description LIKE 'PC15%'"))
+    End Sub
+
+    ' The history tab lists the project's invoices with their payments, and the balance.
+    <Fact>
+    Public Sub TheHistoryTabListsTheProjectsInvoicesAndPayments()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'PC15TP3'")
+        LoginSite.Execute("INSERT OR REPLACE INTO Payment (PayID, PayDate, PayMethod) VALUES ('{15AE0000-0000-4000-8000-000000000001}', '2026-11-20 00:00:00', '1')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TransactionTable (TransactionID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, PayID, TransactionPayAmtApplied, ProjectID, ClientID) VALUES " &
+                          "('{15AF0000-0000-4000-8000-000000000001}', 'PC15-1', '2026-11-05 00:00:00', 500, NULL, NULL, 'PC15TP3', 'PC15TCLI'), " &
+                          "('{15AF0000-0000-4000-8000-000000000002}', 'PC15-1', NULL, NULL, '{15AE0000-0000-4000-8000-000000000001}', 200, 'PC15TP3', 'PC15TCLI')")
+        Dim lsPage As String = Regex.Replace(LoginSite.GetPage("ProjectCenter/frmProjCenterHistory.aspx", lcSession), "<[^>]*>", " ")
+        Assert.Matches("Invoice\s+11/5/2026\s+PC15-1\s+500\s.*?Payment\s+11/20/2026\s+PC15-1\s+-200\s", Regex.Replace(lsPage, "\s+", " "))
+        Assert.Contains("Total: $300.00", lsPage)
+    End Sub
+
+    ' The assignment tab assigns the checked employees to the project, shows them checked when it
+    ' opens again, and takes off one that is unchecked.
+    <Fact>
+    Public Sub TheAssignmentTabAssignsAndTakesOffEmployees()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        fp_Entries("PC15TEE", "PC15TP3", "00000000010", "11", False)
+        LoginSite.Execute("DELETE FROM ProjectControl WHERE ProjectID = 'PC15TP3'")
+        Const lsTab As String = "ProjectCenter/frmProjCenterProjectControl.aspx?projID=PC15TP3"
+        Dim lfOpen = Function() LoginSite.PostBack(lsTab, LoginSite.GetPage(lsTab, lcSession), "ddRows", lcSession, "ddRows=400")
+        Dim lfBox = Function(psPage As String, psEmployee As String) Regex.Match(psPage, "<td>" & psEmployee & "</td>.*?name=""(GridProjectControl\$ctl\d+\$chkProjCtrl)""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsPage As String = lfOpen()
+        LoginSite.PostBack(lsTab, lsPage, "lnkSave", lcSession, lfBox(lsPage, "PC15APR") & "=on", lfBox(lsPage, "PC15AP2") & "=on")
+        Assert.Equal("PC15AP2|PC15APR", LoginSite.Scalar("SELECT GROUP_CONCAT(ControlID, '|') FROM (SELECT ControlID FROM ProjectControl WHERE ProjectID = 'PC15TP3' AND ControlType = 1 ORDER BY ControlID)"))
+        lsPage = lfOpen()
+        For Each lsEmployee As String In {"PC15AP2", "PC15APR"}
+            Assert.Matches("name=""" & Regex.Escape(lfBox(lsPage, lsEmployee)) & """ checked=""checked""", lsPage)
+        Next
+        Assert.DoesNotMatch("name=""" & Regex.Escape(lfBox(lsPage, "PC15TEE")) & """ checked=""checked""", lsPage)
+        LoginSite.PostBack(lsTab, lsPage, "lnkSave", lcSession, lfBox(lsPage, "PC15AP2") & "=")
+        Assert.Equal("PC15APR", LoginSite.Scalar("SELECT GROUP_CONCAT(ControlID, '|') FROM ProjectControl WHERE ProjectID = 'PC15TP3' AND ControlType = 1"))
+    End Sub
+
+    ' The allocation tab saves an employee's hours on an activity of the project, lists them, and
+    ' updates and deletes the selected one.
+    <Fact>
+    Public Sub TheAllocationTabSavesListsUpdatesAndDeletesAllocations()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
+        fp_Entries("PC15TEE", "PC15TP3", "00000000010", "11", False)
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('PC15ACT', 'PC15 survey work', -1, 0)")
+        LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'PC15TP3'")
+        Const lsTab As String = "ProjectCenter/frmProjCenterAllocateHrsUnits.aspx?projID=PC15TP3"
+        Dim lsPage As String = LoginSite.GetPage(lsTab, lcSession)
+        For Each lsEmployee As String In {"PC15APR", "PC15AP2"}
+            lsPage = LoginSite.PostBack(lsTab, LoginSite.PostBack(lsTab, lsPage, "lnkNew", lcSession), "lnkSave", lcSession, "txtEmployee=" & lsEmployee, "txtActivity=PC15ACT", "txtControlHours=12", "TxtStartDate=12/01/2026", "TxtEndDate=12/31/2026")
+            Assert.Contains("Data saved successfully.", lsPage)
+        Next
+        Dim lfRow = Function(psPage As String, psEmployee As String) Regex.Match(psPage, "(gridEmpControlData\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Select</a></td><td>" & psEmployee & "</td><td>PC15TP3</td><td>PC15ACT</td><td>12</td>").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsTab, lsPage, lfRow(lsPage, "PC15APR"), lcSession)
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "lnkUpdate", lcSession, "txtControlHours=20")
+        Assert.Contains("Data Updated successfully.", lsPage)
+        lsPage = LoginSite.PostBack(lsTab, LoginSite.PostBack(lsTab, lsPage, lfRow(lsPage, "PC15AP2"), lcSession), "lnkDelete", lcSession)
+        Assert.Equal("PC15APR|PC15ACT|20.0|2026-12-01 00:00:00", LoginSite.Scalar("SELECT GROUP_CONCAT(EmployeeID || '|' || ID || '|' || Units || '|' || StartDate) FROM EmployeeProjectData WHERE ProjectID = 'PC15TP3'"))
+    End Sub
+
+    ' The inbox's Delete hides the checked messages from it, deletes outright one that its sender
+    ' has already deleted, and asks for a message when none is checked.
+    <Fact>
+    Public Sub TheInboxDeletesTheCheckedMessages()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        For Each lsMessage As String() In {New String() {"{15AA0000-0000-4000-8000-0000000000F2}", "PC15 second", "0"}, New String() {"{15AA0000-0000-4000-8000-0000000000F3}", "PC15 third", "1"}}
+            LoginSite.Execute("INSERT OR REPLACE INTO MessageTable (MessageID, MessageDate, MessageFrom, MessageTo, Message, MessageReaded, HasLinkedFiles, DeleteStatus) " &
+                              "VALUES (@p0, '2027-01-01 10:00:00', 'PC15EMP', 'SUPERVISOR', @p1, 0, 0, @p2)", lsMessage)
+        Next
+        Const lsList As String = "Message/MessageList.aspx"
+        Dim lsPage As String = LoginSite.GetPage(lsList, lcSession)
+        ' Each row's box posted as the user leaves it (PostBack takes the "checked" in its onclick
+        ' script for the attribute), the two messages' boxes checked.
+        Dim lfBoxes = Function(psChecked As String())
+                          Dim lsMine As String() = psChecked.Select(Function(t) Regex.Match(lsPage, "name=""(gridMessage\$ctl\d+\$chkSelect)""(?:(?!</tr>).)*?>" & t & "<", RegexOptions.Singleline).Groups(1).Value).ToArray()
+                          Return Regex.Matches(lsPage, "name=""(gridMessage\$ctl\d+\$chkSelect)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value & If(lsMine.Contains(m.Groups(1).Value), "=on", "=")).ToArray()
+                      End Function
+        Assert.Contains("Please select message(s)", LoginSite.PostBack(lsList, lsPage, "lnkDelete", lcSession, lfBoxes({})))
+        Assert.Contains("2 Message(s) deleted successfully.", LoginSite.PostBack(lsList, lsPage, "lnkDelete", lcSession, lfBoxes({"PC15 second", "PC15 third"})))
+        Assert.Equal("2", LoginSite.Scalar("SELECT DeleteStatus FROM MessageTable WHERE Message = 'PC15 second'"))
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM MessageTable WHERE Message = 'PC15 third'"))
+    End Sub
+
+    ' The calendar (a feature of employees, not of the supervisor) sends an event to the company
+    ' database as the employee's time entry, through its page method, and answers success with the
+    ' entry's ID; the event sent again updates the entry.
+    <Fact>
+    Public Sub TheCalendarSendsAnEventAsATimeEntry()
+        fc_LoggedIn()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PC15CAL', 'PC15CAL', 'Cal', 'PC15CAL', 'Active', 0, 100, 50)")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'PC15CAL'")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'PC15CAL', @p0)", WebSuite.mdlEncryption.DoEncrypt("cal15") & "|1|")
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('PC15ACT', 'PC15 survey work', -1, 0)")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'PC15CAL'")
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("PC15CAL", "cal15")
+        Dim lsPage As String = LoginSite.GetPage("CalendarMainView.aspx", lcSession)
+        Assert.Contains("<form", lsPage)
+        Dim lsAnswer As String = fs_PageMethod("CalendarMainView.aspx/SendToBillQuickDatabase", "{""improperEvent"":{""id"":""PC15EV1"",""teid"":"""",""title"":""Site survey"",""description"":""PC15 calendar survey"",""startDate"":""12/10/2026"",""endDate"":""12/10/2026"",""duration"":2,""project_id"":""PC15TP3"",""employee_id"":""PC15CAL"",""activity_id"":""PC15ACT"",""tedate"":""\/Date(1796860800000)\/"",""startTime"":""9:00 AM"",""endTime"":""11:00 AM"",""billable"":true,""approved"":false,""notes"":"""",""chkMatchByName"":false}}", lcSession)
+        Dim lsTEID As String = LoginSite.Scalar("SELECT TEID FROM TimeEntry WHERE EmployeeID = 'PC15CAL'")
+        Assert.Equal("{""d"":""TimeEntrySuccess:Insert:" & lsTEID.Trim("{"c, "}"c).ToLower() & """}", lsAnswer)
+        Assert.Equal("PC15TP3|PC15ACT|2.0|2026-12-10 00:00:00|PC15 calendar survey", LoginSite.Scalar("SELECT ProjectID || '|' || ActivityID || '|' || TEHours || '|' || TEDate || '|' || TEDescription FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
+        ' Sent again with the entry's ID, the longer event updates the entry.
+        lsAnswer = fs_PageMethod("CalendarMainView.aspx/SendToBillQuickDatabase", "{""improperEvent"":{""id"":""PC15EV1"",""teid"":""" & lsTEID.Trim("{"c, "}"c) & """,""title"":""Site survey"",""description"":""PC15 calendar survey"",""startDate"":""12/10/2026"",""endDate"":""12/10/2026"",""duration"":3,""project_id"":""PC15TP3"",""employee_id"":""PC15CAL"",""activity_id"":""PC15ACT"",""tedate"":""\/Date(1796860800000)\/"",""startTime"":""9:00 AM"",""endTime"":""12:00 PM"",""billable"":true,""approved"":false,""notes"":"""",""chkMatchByName"":false}}", lcSession)
+        Assert.StartsWith("{""d"":""TimeEntrySuccess:Update:", lsAnswer)
+        Assert.Equal("1|3.0", LoginSite.Scalar("SELECT COUNT(*) || '|' || MAX(TEHours) FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
     End Sub
 
 End Class
