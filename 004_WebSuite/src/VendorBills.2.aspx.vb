@@ -269,7 +269,9 @@ Partial Public Class frmVendorBills
             dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 1, 10, Session("MaximumRecords"), True)
 
             strExpression = ""
-            strExpression = "Units*Cost"
+            ' ELUnits and aHours are text columns in the company database, so Units reads as text:
+            ' Convert makes the product a number.
+            strExpression = "Convert(Units, 'System.Double')*Cost"
             ' Amount is computed per row as Units*Cost. For a time entry that is hours times cost
             ' rate: 7.5 hours at 40 gives 300.
             expCol = New Data.DataColumn("Amount", Type.GetType("System.Double"), strExpression)

@@ -207,7 +207,9 @@ Partial Public Class frmVendorBills
         If Not dt Is Nothing Then
 
             sSortExpr = ""
-            sSortExpr = "Units*Cost"
+            ' ELUnits and aHours are text columns in the company database, so Units reads as text:
+            ' Convert makes the product a number.
+            sSortExpr = "Convert(Units, 'System.Double')*Cost"
             ' The DataTable computes Amount from each row itself. For example, Units 2.5 and Cost
             ' 40 give 100.
             dcolAmount = New DataColumn("Amount", Type.GetType("System.Double"), sSortExpr)  'need compute...
