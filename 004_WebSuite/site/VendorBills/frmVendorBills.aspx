@@ -13,6 +13,7 @@
     <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
     <asp:LinkButton ID="lnkUpdateVB" runat="server" Text="UpdateVB" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="btnAdd" runat="server" Text="Add Line Item" OnClick="btnAdd_Click" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
@@ -165,40 +166,58 @@
     <asp:RadioButton ID="RadExpenseOnly" runat="server" />
     <asp:RadioButton ID="RadServicesOnly" runat="server" />
     <asp:RadioButton ID="RadBoth" runat="server" />
-    <asp:DataGrid ID="gridVendorBillsItems" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridVendorBillsItems" runat="server" AutoGenerateColumns="False" AllowPaging="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:BoundColumn DataField="Type" HeaderText="Type" />
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:LinkButton ID="btnDel2" runat="server" />
-            <asp:CheckBox ID="chkService" runat="server" />
-            <asp:ImageButton ID="btnDel" runat="server" OnClick="btnDel_Click" />
+            <asp:LinkButton ID="lnkSelect" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:LinkButton ID="btnDel2" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
+        <asp:BoundColumn DataField="ItemID" HeaderText="Item ID" />
+        <asp:BoundColumn DataField="Description" HeaderText="Description" />
+        <asp:BoundColumn DataField="Units" HeaderText="Units" />
+        <asp:BoundColumn DataField="Cost" HeaderText="Cost" />
+        <asp:BoundColumn DataField="MarkUp" HeaderText="MarkUp" />
+        <asp:BoundColumn DataField="Amount" HeaderText="Amount" />
+        <asp:BoundColumn DataField="bMemo" HeaderText="Memo" />
+        <asp:BoundColumn DataField="gID" HeaderText="gID" />
+        <asp:BoundColumn DataField="VendorBillID" HeaderText="VendorBillID" />
+        <asp:TemplateColumn HeaderText="Service">
+          <ItemTemplate>
+            <asp:CheckBox ID="chkService" runat="server" Enabled="False" Checked='<%# Eval("IsService").ToString() == "1" %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Xtra">
+          <ItemTemplate>
+            <asp:CheckBox ID="chkXtrag" runat="server" Enabled="False" Checked='<%# Convert.ToBoolean(Eval("Xtra") is DBNull ? 0 : Eval("Xtra")) %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Billable">
+          <ItemTemplate>
+            <asp:CheckBox ID="chkBillable" runat="server" Enabled="False" Checked='<%# Convert.ToBoolean(Eval("Billable") is DBNull ? 0 : Eval("Billable")) %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="Approved" HeaderText="Approved" />
+        <asp:BoundColumn DataField="ApprovalStatus" HeaderText="ApprovalStatus" />
+        <asp:BoundColumn DataField="dDate" HeaderText="Date" />
+        <asp:BoundColumn DataField="BillStatus" HeaderText="BillStatus" />
+        <asp:BoundColumn DataField="Classification" HeaderText="Classification" />
+        <asp:BoundColumn DataField="ApprovedBy" HeaderText="ApprovedBy" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="EmployeeID" />
+        <asp:BoundColumn DataField="IncomeAccountID" HeaderText="IncomeAccountID" />
+        <asp:BoundColumn DataField="ExpenseAccountID" HeaderText="ExpenseAccountID" />
+        <asp:BoundColumn DataField="PurchaseTaxRate" HeaderText="PurchaseTaxRate" />
+        <asp:BoundColumn DataField="ClassID" HeaderText="ClassID" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:ImageButton ID="btnDel" runat="server" OnClick="btnDel_Click" AlternateText="Delete" />
           </ItemTemplate>
         </asp:TemplateColumn>
       </Columns>
