@@ -14,7 +14,7 @@ Public Class PurchasingSiteTests
         LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('PST-V1', 'Pst', 'Vendor', -1, 'Active')")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('PST-C1', 'Pst Alder', 'Active')")
-        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus) VALUES ('PST-P1', 'Pst Build', 'PST-C1', 'Hourly', 0, 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus, NoTax) VALUES ('PST-P1', 'Pst Build', 'PST-C1', 'Hourly', 0, 'Active', 0)")
         LoginSite.Execute("INSERT OR REPLACE INTO Expense (ExpID, ExpDescription) VALUES ('PST-E1', 'Pst lumber')")
         LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription) VALUES ('PST-A1', 'Pst design')")
     End Sub
@@ -73,6 +73,56 @@ Public Class PurchasingSiteTests
         lsPage = LoginSite.PostBack(Url, lsPage, "LnkSave", lcSession, "TxtPONOAjx=PST-101")
         Assert.Contains("are required fields and cannot be left blank.", lsPage)
         Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM PurchaseOrder WHERE PONumber = 'PST-101'"))
+    End Sub
+
+    ' A vendor bill as the user enters it: vendor, Save (the bill), then each line's project and
+    ' item (each posts back) and Save; Add Line Item opens the second line.
+    Private Function NewBill(ByVal psBillNo As String, ByVal pcSession As System.Net.CookieContainer) As String
+        Const Url As String = "VendorBills/frmVendorBills.aspx"
+        Dim lsPage As String = LoginSite.GetPage(Url, pcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtVendorID", pcSession, "txtVendorID=PST-V1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkSave", pcSession, "txtBillNo=" & psBillNo)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtProj", pcSession, "txtProj=PST-P1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtActivity", pcSession, "txtActivity=PST-E1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkSave", pcSession, "txtUnits=2", "txtrate=30", "TxtDescription=Pst nails")
+        lsPage = LoginSite.PostBack(Url, lsPage, "btnAdd", pcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtProj", pcSession, "txtProj=PST-P1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtActivity", pcSession, "txtActivity=PST-A1", "chkdServiceOrExp=on")
+        Return LoginSite.PostBack(Url, lsPage, "lnkSave", pcSession, "txtUnits=3", "txtrate=50", "TxtDescription=Pst labor")
+    End Function
+
+    ' A bill with an expense and a service line is saved, shown with its total (no EvaluateException
+    ' after the payables rows), and its payables rows are written; deleting a line after the
+    ' confirmation takes it from the bill and from the payables.
+    <Fact>
+    Public Sub AVendorBillIsSavedWithItsPayablesAndALineDeleted()
+        Const Url As String = "VendorBills/frmVendorBills.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsBillNo As String = "PST-" & DateTime.Now.Ticks.ToString().Substring(10)
+        Dim lsPage As String = NewBill(lsBillNo, lcSession)
+        Assert.Contains("Total Amount: $210.00", lsPage)
+        Dim lsOfBill As String = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber = '" & lsBillNo & "' AND VendorID = 'PST-V1')"
+        Assert.Equal("PST-E1|2|30.0", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("PST-A1|3|50.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("210.0|210.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
+        Dim lsDelete As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridVendorBillsItems\$ctl\d+\$btnDel2)(?:(?!btnDel2).)*?PST-E1 \|\. Expense", RegexOptions.Singleline).Groups(1).Value
+        lsPage = LoginSite.PostBack(Url, lsPage, lsDelete, lcSession)
+        Assert.Contains("Are you sure you want to delete the existing Vendor Bill Line Item?", lsPage)
+        LoginSite.PostBack(Url, lsPage, "!cmdAlertOk", lcSession)
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("150.0|150.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
+    End Sub
+
+    ' A bill saved without its number ends in the page's own message, and no bill is stored.
+    <Fact>
+    Public Sub AVendorBillWithoutANumberIsRefused()
+        Const Url As String = "VendorBills/frmVendorBills.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsBefore As String = LoginSite.Scalar("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'PST-V1'")
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtVendorID", lcSession, "txtVendorID=PST-V1")
+        Assert.Contains("Please Enter Vendor Id and Bill No", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtBillNo="))
+        Assert.Equal(lsBefore, LoginSite.Scalar("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'PST-V1'"))
     End Sub
 
 End Class
