@@ -2,7 +2,8 @@
 ' The reader hands on the provider's reader; on SQLite, columns declared GUID or UNIQUEIDENTIFIER
 ' (kept as '{...}' text) come back as Guid, as they do from Access, and a date column that holds a
 ' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date;
-' columns declared REAL, which Mono.Data.Sqlite reads as Single, come back as the Double SQLite stores.
+' columns declared REAL, which Mono.Data.Sqlite reads as Single, come back as the Double SQLite stores;
+' an expression column whose first value is a date in the stored text form comes back as dates.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -11,6 +12,9 @@ Public Class OleDbDataReader
     Private ReadOnly _inner As DbDataReader
     Private ReadOnly _guid As Boolean()
     Private ReadOnly _single As Boolean()
+    ' Expression columns (no declared type) whose first value is a date in the stored text form,
+    ' such as Access's date + days (StartDate + ProcessCounter): Access hands them back as dates.
+    Private ReadOnly _date As Boolean()
     ' The connection that Close closes (CommandBehavior.CloseConnection), through OleDbConnection.Close.
     Private ReadOnly _closes As OleDbConnection
 
@@ -19,14 +23,27 @@ Public Class OleDbDataReader
         _closes = closes
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
         ReDim _single(Math.Max(inner.FieldCount, 1) - 1)
+        ReDim _date(Math.Max(inner.FieldCount, 1) - 1)
         If jet Then
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
                 _single(i) = inner.GetFieldType(i) Is GetType(Single)
+                _date(i) = t = "" AndAlso StoredDate(inner, i)
             Next
         End If
     End Sub
+
+    ' The provider reads the first row before Read, so its value can be looked at here.
+    Private Shared Function StoredDate(ByVal inner As DbDataReader, ByVal i As Integer) As Boolean
+        Try
+            Dim v As Object = If(inner.HasRows, inner.GetValue(i), Nothing)
+            Dim d As Date
+            Return TypeOf v Is String AndAlso Date.TryParseExact(CStr(v), AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
         Dim v As Object
@@ -53,6 +70,10 @@ Public Class OleDbDataReader
                 v = Date.FromOADate(_inner.GetDouble(ordinal))
             End Try
         End Try
+        If _date(ordinal) AndAlso TypeOf v Is String Then
+            Dim d As Date
+            If Date.TryParseExact(CStr(v), AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
+        End If
         If _guid(ordinal) Then
             If TypeOf v Is String Then Return New Guid(CStr(v))
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
@@ -69,6 +90,7 @@ Public Class OleDbDataReader
     Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
         If _guid(ordinal) Then Return GetType(Guid)
         If _single(ordinal) Then Return GetType(Double)
+        If _date(ordinal) Then Return GetType(Date)
         Return _inner.GetFieldType(ordinal)
     End Function
 
@@ -79,6 +101,7 @@ Public Class OleDbDataReader
                 Dim i = CInt(row("ColumnOrdinal"))
                 If _guid(i) Then row("DataType") = GetType(Guid)
                 If _single(i) Then row("DataType") = GetType(Double)
+                If _date(i) Then row("DataType") = GetType(Date)
             Next
         End If
         Return t
