@@ -3,7 +3,8 @@
 ' (kept as '{...}' text) come back as Guid, as they do from Access, and a date column that holds a
 ' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date;
 ' columns declared REAL, which Mono.Data.Sqlite reads as Single, come back as the Double SQLite stores;
-' an expression column whose first value is a date in the stored text form comes back as dates.
+' an expression column whose first value is a date or a GUID in the stored text form comes back as
+' dates or Guids.
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -27,7 +28,7 @@ Public Class OleDbDataReader
         If jet Then
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
-                _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER")
+                _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER") OrElse (t = "" AndAlso StoredGuid(inner, i))
                 _single(i) = inner.GetFieldType(i) Is GetType(Single)
                 _date(i) = t = "" AndAlso StoredDate(inner, i)
             Next
@@ -40,6 +41,17 @@ Public Class OleDbDataReader
             Dim v As Object = If(inner.HasRows, inner.GetValue(i), Nothing)
             Dim d As Date
             Return TypeOf v Is String AndAlso Date.TryParseExact(CStr(v), AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ' Likewise an expression column whose first value is a GUID in its stored '{...}' text form,
+    ' such as IIf(a.TransactionID IS NULL, b.TransactionID, a.TransactionID): Access hands back a Guid.
+    Private Shared Function StoredGuid(ByVal inner As DbDataReader, ByVal i As Integer) As Boolean
+        Try
+            Dim v As Object = If(inner.HasRows, inner.GetValue(i), Nothing)
+            Return TypeOf v Is String AndAlso Text.RegularExpressions.Regex.IsMatch(CStr(v), "^\{[0-9A-F]{8}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{12}\}$")
         Catch ex As Exception
             Return False
         End Try
@@ -75,7 +87,8 @@ Public Class OleDbDataReader
             If Date.TryParseExact(CStr(v), AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
         End If
         If _guid(ordinal) Then
-            If TypeOf v Is String Then Return New Guid(CStr(v))
+            Dim g As Guid
+            If TypeOf v Is String AndAlso Guid.TryParse(CStr(v), g) Then Return g
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
         End If
         Return v
