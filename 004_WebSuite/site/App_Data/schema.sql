@@ -9,18 +9,18 @@ CREATE TABLE AccountDetail (
 );
 CREATE TABLE AccountList (
   AccountID TEXT PRIMARY KEY,
-  AccountDesc TEXT,
-  AccountLevel INTEGER,
-  AccountName TEXT,
   AccountTypeID INTEGER,
+  AccountName TEXT,
+  ParentAccountID TEXT,
+  AccountDesc TEXT,
+  OpenBalance REAL,
+  OpenBalanceDate DATETIME,
+  AccountLevel INTEGER,
   DisplayOrder INTEGER,
   ExcludeFromBalanceSheet BOOLEAN DEFAULT 0,
   IsInactive BOOLEAN DEFAULT 0,
-  IsSystemType BOOLEAN DEFAULT 0,
-  LastUpdated DATETIME,
-  OpenBalance REAL,
-  OpenBalanceDate DATETIME,
-  ParentAccountID TEXT
+  IsSystemType INTEGER DEFAULT 0,
+  LastUpdated DATETIME
 );
 CREATE TABLE AccountMapping (
   AccountID TEXT,
@@ -1745,6 +1745,22 @@ FROM ExpenseLog;
 CREATE VIEW EPDWeekDetails AS SELECT EPD6.*,  (Units - HoursWeek1 - HoursWeek2) AS HoursWeek3  FROM ( SELECT EPD5.*,  acc('IIF',  Week1EndDate=EndDate , Units , ROUND(DAYSWeek1*HoursPerDay,0) ) AS HoursWeek1,  acc('IIF',  Week2StartDate=Week1EndDate+1 , ROUND((DaysWeek2*HoursPerDay)/WeeksWeek2,0)*WeeksWeek2 , 0 ) As HoursWeek2  FROM  ( SELECT EPD4.*,  ((acc('DATEDIFF', 'd',Week1StartDate-1,Week1EndDate))  -(acc('DATEDIFF', 'ww',Week1StartDate-1,Week1EndDate,1))  -(acc('DATEDIFF', 'ww',Week1StartDate-1,Week1EndDate,7))  ) AS DaysWeek1,  acc('IIF', EndDate-Week1EndDate>7, ((acc('DATEDIFF', 'd',Week2StartDate-1,Week2EndDate))  -(acc('DATEDIFF', 'ww',Week2StartDate-1,Week2EndDate,1))  -(acc('DATEDIFF', 'ww',Week2StartDate-1,Week2EndDate,7))  ),0) AS DaysWeek2,  acc('IIF', EndDate-Week1EndDate>7 , acc('DATEDIFF', 'd',Week2StartDate-1, Week2EndDate)/7 , 0 ) AS WeeksWeek2,  acc('IIF', Week1EndDate<EndDate, ((acc('DATEDIFF', 'd',Week3StartDate-1,Week3EndDate))  -(acc('DATEDIFF', 'ww',Week3StartDate-1,Week3EndDate,1))  -(acc('DATEDIFF', 'ww',Week3StartDate-1,Week3EndDate,7))  ),0) AS DaysWeek3  FROM( SELECT EPD3.*,  acc('IIF', EndDate-Week1EndDate>7,Week1EndDate+1,NULL) AS Week2StartDate,  acc('IIF', EndDate-Week1EndDate>7 , Week3StartDate-1 , NULL ) AS Week2EndDate  FROM(  SELECT EPD2.*,  acc('IIF', Week1EndDate<EndDate,EndDate - acc('DATEPART', 'w',EndDate,1)+1,NULL) as Week3StartDate,  acc('IIF', Week1EndDate<EndDate,EndDate,NULL) AS Week3EndDate  FROM(  SELECT EPD.*, StartDate as Week1StartDate,  (acc('IIF', StartDate + (7-acc('DATEPART', 'w',StartDate,1))>EndDate,EndDate,StartDate + (7-acc('DATEPART', 'w',StartDate,1)))) AS Week1EndDate  FROM( SELECT EmployeeProjectData.*,  ((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  ) AS WorkDays,  (Units/((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  )) as HoursPerDay   FROM EmployeeProjectData  WHERE (StartDate IS NOT NULL) AND (EndDate IS NOT NULL)   ) EPD ) EPD2 ) EPD3 ) EPD4 ) EPD5 ) AS EPD6;
 CREATE VIEW EPDMonthDetails AS SELECT EPD6.*,  (Units - HoursMonth1 - HoursMonth2) AS HoursMonth3  FROM ( SELECT EPD5.*,  (acc('IIF',  Month1EndDate=EndDate OR Units<ROUND(DAYSMonth1*HoursPerDay,0) , Units , ROUND(DAYSMonth1*HoursPerDay,0) )) AS HoursMonth1,  (acc('IIF',  Month2StartDate=Month1EndDate+1 , ROUND((DaysMonth2*HoursPerDay)/MonthsMonth2,0)*MonthsMonth2 , 0 )) As HoursMonth2      FROM  ( SELECT EPD4.*,   ((acc('DATEDIFF', 'd',Month1StartDate-1,Month1EndDate))  -(acc('DATEDIFF', 'ww',Month1StartDate-1,Month1EndDate,1))  -(acc('DATEDIFF', 'ww',Month1StartDate-1,Month1EndDate,7))  ) AS DaysMonth1,     acc('IIF', acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1,  ((acc('DATEDIFF', 'd',Month2StartDate-1,Month2EndDate))  -(acc('DATEDIFF', 'ww',Month2StartDate-1,Month2EndDate,1))  -(acc('DATEDIFF', 'ww',Month2StartDate-1,Month2EndDate,7))  ),0) AS DaysMonth2,      acc('IIF', acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1 , acc('DATEDIFF', 'm',Month2StartDate, Month2EndDate)+1 , 0 ) AS MonthsMonth2,   acc('IIF', Month1EndDate<EndDate,  ((acc('DATEDIFF', 'd',Month3StartDate-1,Month3EndDate))  -(acc('DATEDIFF', 'ww',Month3StartDate-1,Month3EndDate,1))  -(acc('DATEDIFF', 'ww',Month3StartDate-1,Month3EndDate,7))  ),0) AS DaysMonth3   	   FROM ( 	 SELECT EPD3.*, 	  acc('IIF',  acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1 , Month1EndDate+1 , NULL ) As Month2StartDate,  acc('IIF',  acc('DATEDIFF', 'm',Month1EndDate,Month3StartDate) > 1 , Month3StartDate-1 , NULL )  As Month2EndDate 	  FROM ( 		 SELECT EPD2.*, 		  (acc('IIF',  Month1EndDate<EndDate , EndDate - acc('DATEPART', 'd',EndDate,1)+1 , NULL )) As Month3StartDate, 	 (acc('IIF',  Month1EndDate<EndDate , EndDate , NULL )) AS Month3EndDate  	 FROM ( 	 SELECT EPD.*, StartDate as Month1StartDate,  (acc('IIF',  acc('DATEADD', 'm',1,StartDate) - acc('DATEPART', 'd',acc('DATEADD', 'm',1,StartDate),1)>EndDate , EndDate ,  acc('DATEADD', 'm',1,StartDate) - acc('DATEPART', 'd',acc('DATEADD', 'm',1,StartDate),1) )) as Month1EndDate  FROM (  SELECT EmployeeProjectData.*,    ((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  ) AS WorkDays,   (Units/((acc('DATEDIFF', 'd',StartDate-1,EndDate))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,1))  -(acc('DATEDIFF', 'ww',StartDate-1,EndDate,7))  ) ) as HoursPerDay    FROM EmployeeProjectData  WHERE (StartDate IS NOT NULL) AND (EndDate IS NOT NULL) 	 ) EPD 				 ) EPD2 		 ) EPD3 	 ) EPD4  ) EPD5  ) AS EPD6;
 INSERT INTO Miscellaneous (VersionNum) VALUES ('16.00');
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('2', 'Bank', 0, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('1', 'Accounts Receivable', 10, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('11', 'Other Current Asset', 30, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('12', 'Fixed Asset', 40, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('7', 'Other Asset', 20, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('0', 'Accounts Payable', 100, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('4', 'Credit Card', 110, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('13', 'Other Current Liability', 120, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('9', 'Long Term Liability', 130, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('5', 'Equity', 300, 0);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('8', 'Income', 500, -1);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('15', 'Other Income', 510, -1);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('3', 'Cost of Goods Sold', 520, -1);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('6', 'Expense', 600, -1);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('14', 'Other Expense', 700, -1);
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, DisplayOrder, ExcludeFromBalanceSheet) VALUES ('10', 'Non-Posting', 1000, -1);
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('CHANGE_TRANSACTIONTABLE', 'TRUE');
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('GENERAL_MPCS', '0');
 INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('MISC_DECIMAL_PLACES', '2');
