@@ -16,13 +16,13 @@
     <asp:Panel ID="pnlAccountEdit" runat="server" />
     <asp:Label ID="Label10" runat="server" />
     <asp:Label ID="Label1" runat="server" />
-    <asp:DropDownList ID="DDAcctype" runat="server" />
+    <asp:DropDownList ID="DDAcctype" runat="server" AutoPostBack="True" DataTextField="AccountTypeName" DataValueField="AccountTypeID" />
     <asp:Label ID="Label2" runat="server" />
     <asp:TextBox ID="txtaccname" runat="server" />
     <asp:Label ID="lblNewGroupID" runat="server" />
     <asp:TextBox ID="txtaccno" runat="server" />
     <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="DDSubAcctOf" runat="server" />
+    <asp:DropDownList ID="DDSubAcctOf" runat="server" DataTextField="Name" DataValueField="AccountID" />
     <asp:Label ID="Label6" runat="server" />
     <asp:CheckBox ID="chkinactive" runat="server" />
     <asp:Label ID="Label7" runat="server" />
