@@ -208,4 +208,67 @@ Public Class BillingSiteTests
         Assert.Equal("Bst design|1|400.0;Bst travel|0|60.0", LoginSite.Scalar("SELECT group_concat(ManInvDetailDesc || '|' || ManInvItemType || '|' || ManInvDetailAmt, ';') FROM (SELECT m.* FROM ManInvDetail m JOIN TransactionTable t ON m.TransactionID = t.TransactionID WHERE t.ProjectID = @p0 ORDER BY ManInvItemType DESC)", lsProject))
     End Sub
 
+    ' Retainer invoices of a project, opened from the retainer history: an amount of 0 and a used
+    ' number are refused, one is saved, edited from its row and deleted.
+    <Fact>
+    Public Sub RetainerInvoicesAreSavedEditedAndDeleted()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM RetainerHistory WHERE TransactionInvNum LIKE 'BSTR%'")
+        Dim lsUrl As String = "Billing/RetainerInvoice.aspx?pClientID=BST-C1&pProjectID=BST-P1"
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Assert.Contains("Retainer amount can not be less or equal to zero.", LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=0"))
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=300", "txtDescription=Bst retainer", "txtInvoiceNo=BSTR1", "HiddenFieldClientID=BST-C1")
+        Assert.Contains("This Retainer Invoice No. has been already used.", LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=200", "txtInvoiceNo=BSTR1"))
+        Assert.Equal("BST-P1|BST-C1|300.0|Bst retainer", LoginSite.Scalar("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt || '|' || TransactionMemo FROM RetainerHistory WHERE TransactionInvNum = 'BSTR1'"))
+        Dim lsRow As String = Regex.Match(lsPage, "<td>BSTR1</td><td><input type=""image"" name=""(gridRI\$ctl\d+)\$imgEdit""").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "-", lcSession, lsRow & "$imgEdit.x=1", lsRow & "$imgEdit.y=1")
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=350", "txtDescription=Bst changed")
+        Assert.Equal("350.0|Bst changed", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || TransactionMemo FROM RetainerHistory WHERE TransactionInvNum = 'BSTR1'"))
+        LoginSite.PostBack(lsUrl, lsPage, "-", lcSession, lsRow & "$imgDeleteButton.x=1", lsRow & "$imgDeleteButton.y=1")
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionInvNum = 'BSTR1'"))
+    End Sub
+
+    ' A memorized manual invoice lists its due dates in date order with its invoice, project and
+    ' client; processing a later date after skipping one asks first, then makes the invoice.
+    <Fact>
+    Public Sub AMemorizedInvoiceIsListedAndProcessed()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsID As String = NewInvoice("BST-904", "275")
+        LoginSite.Execute("DELETE FROM RecurringSchedules WHERE EmployeeID = 'SUPERVISOR'")
+        LoginSite.Execute("INSERT INTO RecurringSchedules (RecurringID, RecurringName, TransactionID, EmployeeID, Frequency, StartDate, ProcessCounter, RecurOption, RecurValue, isInActive, AlertType, BQTableID, TransactionOption, ProcessAsDraft, UseMemoOnInvoice) " &
+                          "VALUES ('{B5700000-0000-0000-0000-0000000000A1}', 'Bst monthly', @p0, 'SUPERVISOR', 'Monthly', '2026-01-01 00:00:00', 0, 1, 0, 0, 1, 0, '1', 0, 0)", lsID)
+        Dim lsMain As String = LoginSite.GetPage("Billing/MemorizedInvoicesMain.aspx", lcSession)
+        Assert.Contains("<td>BST-904</td><td>BST-P1</td><td>BST-C1</td><td>Bst monthly</td>", lsMain)
+        Dim lsPage As String = LoginSite.GetPage("Billing/MemorizedInvoicesList.aspx", lcSession)
+        Dim lmDates As MatchCollection = Regex.Matches(lsPage, "Monthly</td><td>([^<]*)</td>")
+        Assert.Equal("1/1/2026|2/1/2026|3/1/2026", String.Join("|", lmDates.Cast(Of Match)().Take(3).Select(Function(m) m.Groups(1).Value)))
+        lsPage = LoginSite.PostBack("Billing/MemorizedInvoicesList.aspx", lsPage, "lnkProcess", lcSession, "gridMI$ctl02$chkB=on")
+        Assert.Contains("You have skipped one or more invoices", lsPage)
+        LoginSite.PostBack("Billing/MemorizedInvoicesList.aspx", lsPage, "!btnYesConfirm", lcSession)
+        Assert.Equal("BST-P1|275.0", LoginSite.Scalar("SELECT ProjectID || '|' || TransactionInvBillAmt FROM TransactionTable WHERE InvoiceDate = '2026-02-01 00:00:00' AND ProjectID = 'BST-P1'"))
+        Assert.Equal("59", LoginSite.Scalar("SELECT ProcessCounter FROM RecurringSchedules WHERE RecurringName = 'Bst monthly'"))
+    End Sub
+
+    ' The chart of accounts lists the account types; an account and its sub-account are saved, the
+    ' sub-account updated, the parent's delete refused while it has one, the sub-account deleted.
+    <Fact>
+    Public Sub AccountsAreSavedUpdatedAndDeleted()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM AccountList WHERE AccountID LIKE 'BST%'")
+        Const lsUrl As String = "ChartOfAccounts/ChartOfAccounts.aspx"
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Assert.Contains("<option value=""6"">Expense</option>", lsPage)
+        lsPage = LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=6"), "lnkSave", lcSession, "txtaccno=BST6000", "txtaccname=Bst Travel", "txtaccDescrpsn=Bst trips")
+        lsPage = LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=6"), "lnkSave", lcSession, "txtaccno=BST6010", "txtaccname=Bst Meals", "DDSubAcctOf=BST6000")
+        Assert.Equal("6|Bst trips|600|;6||600|BST6000", LoginSite.Scalar("SELECT group_concat(AccountTypeID || '|' || IFNULL(AccountDesc, '') || '|' || DisplayOrder || '|' || IFNULL(ParentAccountID, ''), ';') FROM (SELECT * FROM AccountList WHERE AccountID LIKE 'BST%' ORDER BY AccountID)"))
+        Dim lsParent As String = Regex.Match(lsPage, "&#39;TreeView1&#39;,&#39;(sel\|[\d_]+)&#39;\)"">BST6000 ").Groups(1).Value
+        Dim lsChild As String = Regex.Match(lsPage, "&#39;TreeView1&#39;,&#39;(sel\|[\d_]+)&#39;\)"">BST6010 ").Groups(1).Value
+        Dim lsSelected As String = LoginSite.PostBack(lsUrl, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsChild)
+        LoginSite.PostBack(lsUrl, lsSelected, "lnkUpdate", lcSession, "txtaccname=Bst Meals Out")
+        Assert.Equal("Bst Meals Out", LoginSite.Scalar("SELECT AccountName FROM AccountList WHERE AccountID = 'BST6010'"))
+        Assert.Contains("Cannot delete account because of assocaited sub-accounts.", LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsParent), "lnkDelete", lcSession))
+        LoginSite.PostBack(lsUrl, lsSelected, "lnkDelete", lcSession)
+        Assert.Equal("BST6000", LoginSite.Scalar("SELECT group_concat(AccountID) FROM AccountList WHERE AccountID LIKE 'BST%'"))
+    End Sub
+
 End Class
