@@ -129,6 +129,10 @@ Public Class BillingSiteTests
             Assert.DoesNotContain("Exception", lsOpened)
             Assert.Contains("__VIEWSTATE", lsOpened)
         Next
+        ' Collections are for the Enterprise edition: without a licence key the invoices page says
+        ' so and the journal ends its answer empty.
+        Assert.Contains("This feature is not available in", LoginSite.GetPage("Collection/CollectionInvoices.aspx", lcSession))
+        Assert.Equal("", LoginSite.GetPage("Collection/Collection_Journal.aspx", lcSession).Trim())
         Assert.Contains("Paid amount must be less than invoice amount", LoginSite.GetPage("Billing/frmPaymentDetail.aspx?pPaidToday=500&pTotal=440", lcSession))
         Dim lsPage As String = LoginSite.GetPage("ChartOfAccounts/ChartOfAccounts.aspx", lcSession)
         Assert.Contains("Account Type, Account Number and Account Name are required fields.", LoginSite.PostBack("ChartOfAccounts/ChartOfAccounts.aspx", lsPage, "lnkSave", lcSession, "txtaccno=BST1"))
@@ -269,6 +273,30 @@ Public Class BillingSiteTests
         Assert.Contains("Cannot delete account because of assocaited sub-accounts.", LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsParent), "lnkDelete", lcSession))
         LoginSite.PostBack(lsUrl, lsSelected, "lnkDelete", lcSession)
         Assert.Equal("BST6000", LoginSite.Scalar("SELECT group_concat(AccountID) FROM AccountList WHERE AccountID LIKE 'BST%'"))
+    End Sub
+
+    ' The template window, opened from the invoice review's row with its folder and file, lists the
+    ' folder's templates with the file chosen, and Ok hands "Folder\File" to the opener's box.
+    <Fact>
+    Public Sub TheTemplateWindowListsAFoldersTemplatesAndHandsOneBack()
+        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until System.IO.File.Exists(System.IO.Path.Combine(lsRoot, "start.sh"))
+            lsRoot = System.IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
+        Loop
+        Dim lsFolder As String = System.IO.Path.Combine(lsRoot, "004_WebSuite", "site", "Invoices", "BstStandard")
+        System.IO.Directory.CreateDirectory(lsFolder)
+        Try
+            System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, "BstA.rpc"), "")
+            System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, "BstB.rpc"), "")
+            Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+            Const lsUrl As String = "Billing/InvoiceTemplate.aspx?pInvoiceFolder=BstStandard&pInvoiceFile=BstB.rpc&pTextBox=txtT1&pHdn_ChkTemplateCahnge=hdnT1"
+            Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+            Assert.Contains(">BstA.rpc</a>", lsPage)
+            Assert.Contains("value=""../Invoices/BstStandard/BstB.jpg""", lsPage)
+            Assert.Contains("callingObject.value = 'BstStandard\\BstB.rpc'", LoginSite.PostBack(lsUrl, lsPage, "lnkOk", lcSession))
+        Finally
+            System.IO.Directory.Delete(lsFolder, True)
+        End Try
     End Sub
 
 End Class
