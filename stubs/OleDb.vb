@@ -450,7 +450,7 @@ Public Class OleDbCommand
             Dim r As DbDataReader = Build().ExecuteReader(behavior And Not CommandBehavior.CloseConnection)
             _connection.Readers.RemoveAll(Function(o) o.IsClosed)
             _connection.Readers.Add(r)
-            Return New OleDbDataReader(r, True, If(behavior.HasFlag(CommandBehavior.CloseConnection), _connection, Nothing))
+            Return New OleDbDataReader(r, True, If(behavior.HasFlag(CommandBehavior.CloseConnection), _connection, Nothing), behavior.HasFlag(CommandBehavior.KeyInfo))
         Catch ex As Exception When Fail(ex) IsNot ex
             Throw Fail(ex)
         End Try

@@ -19,9 +19,14 @@ Public Class OleDbDataReader
     ' The connection that Close closes (CommandBehavior.CloseConnection), through OleDbConnection.Close.
     Private ReadOnly _closes As OleDbConnection
 
-    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing)
+    ' Whether the reader was asked for key information (CommandBehavior.KeyInfo, as the command
+    ' builder asks): without it OleDb names no key columns, so DataTable.Load sets no primary key.
+    Private ReadOnly _keyInfo As Boolean
+
+    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing, Optional ByVal keyInfo As Boolean = True)
         _inner = inner
         _closes = closes
+        _keyInfo = keyInfo
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
         ReDim _single(Math.Max(inner.FieldCount, 1) - 1)
         ReDim _date(Math.Max(inner.FieldCount, 1) - 1)
@@ -115,6 +120,12 @@ Public Class OleDbDataReader
                 If _guid(i) Then row("DataType") = GetType(Guid)
                 If _single(i) Then row("DataType") = GetType(Double)
                 If _date(i) Then row("DataType") = GetType(Date)
+                If Not _keyInfo Then
+                    ' A join's rows that share the first table's key were merged into one (the
+                    ' manual invoice's lines, loaded with DataTable.Load, kept only the last).
+                    If t.Columns.Contains("IsKey") Then row("IsKey") = False
+                    If t.Columns.Contains("IsUnique") Then row("IsUnique") = False
+                End If
             Next
         End If
         Return t
