@@ -202,6 +202,7 @@ Public Class BillingSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         Dim lsProject As String = NewProjectThroughThePages("BSTM3", lcSession)
         Dim lsPage As String = LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession)
+        Assert.Contains("and other details before Processing", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession))
         lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "txtProjectID", lcSession, "txtProjectID=" & lsProject)
         lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession,
             "grdManualInv$ctl02$txtNewDescription=Bst design", "grdManualInv$ctl02$txtNewUnits=4", "grdManualInv$ctl02$txtNewRate=100", "grdManualInv$ctl02$txtNewAmount=400",
@@ -210,6 +211,11 @@ Public Class BillingSiteTests
         LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "!btnNo", lcSession)
         Assert.Equal("460.0|400.0|60.0|-1", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || ServiceAmt || '|' || ExpAmt || '|' || TransactionManInv FROM TransactionTable WHERE ProjectID = @p0", lsProject))
         Assert.Equal("Bst design|1|400.0;Bst travel|0|60.0", LoginSite.Scalar("SELECT group_concat(ManInvDetailDesc || '|' || ManInvItemType || '|' || ManInvDetailAmt, ';') FROM (SELECT m.* FROM ManInvDetail m JOIN TransactionTable t ON m.TransactionID = t.TransactionID WHERE t.ProjectID = @p0 ORDER BY ManInvItemType DESC)", lsProject))
+        ' Picked from the invoice list, the invoice comes back with its lines.
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "ddInvNum", lcSession, "ddInvNum=" & LoginSite.Scalar("SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0", lsProject).Trim("{"c, "}"c).ToLower())
+        Assert.Contains("value=""Bst travel"" name=""grdManualInv$ctl03$txtNewDescription""", lsPage)
+        Assert.Contains("value=""$460.00"" name=""lblBalDue""", lsPage)
     End Sub
 
     ' Retainer invoices of a project, opened from the retainer history: an amount of 0 and a used

@@ -23,7 +23,7 @@
     <asp:CheckBox ID="chkNonBilllableItems" runat="server" />
     <asp:CheckBox ID="chkShowDates" runat="server" />
     <asp:CheckBox ID="chkGroupbyItem" runat="server" />
-    <asp:DropDownList ID="ddInvNum" runat="server" />
+    <asp:DropDownList ID="ddInvNum" runat="server" AutoPostBack="True" />
     <asp:Label ID="Label7" runat="server" />
     <asp:Label ID="lblDateFrom" runat="server" />
     <asp:TextBox ID="txtDateFrom" runat="server" />
