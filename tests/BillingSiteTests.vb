@@ -305,4 +305,15 @@ Public Class BillingSiteTests
         End Try
     End Sub
 
+    ' Opened after the invoice review (whose rights it reads), the change window offers its boxes
+    ' and Ok closes it for the review to apply the changes.
+    <Fact>
+    Public Sub TheInvoiceChangeWindowOffersItsBoxesAfterTheReview()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.GetPage("Billing/InvReview.aspx", lcSession)
+        Dim lsPage As String = LoginSite.GetPage("Billing/InvoiceChange.aspx", lcSession)
+        Assert.DoesNotContain("disabled", lsPage)
+        Assert.Contains("window.close(); try{window.opener.RefreshOpener()}", LoginSite.PostBack("Billing/InvoiceChange.aspx", lsPage, "lnkOk", lcSession, "chkChangMemo=on", "txtChangeMemoTo=Bst memo"))
+    End Sub
+
 End Class
