@@ -7,13 +7,13 @@
 <body>
   <form id="Form2" runat="server">
     <asp:Panel ID="pnlLoadFrom" runat="server" />
-    <asp:DropDownList ID="ddBudget" runat="server" />
-    <asp:DropDownList ID="ddPrevInvoice" runat="server" />
+    <asp:DropDownList ID="ddBudget" runat="server" AutoPostBack="True" />
+    <asp:DropDownList ID="ddPrevInvoice" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblEstimate" runat="server" />
-    <asp:DropDownList ID="ddEstimate" runat="server" />
+    <asp:DropDownList ID="ddEstimate" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblBudget" runat="server" />
     <asp:Label ID="lblPrevInvoiceNo" runat="server" />
-    <asp:DropDownList ID="ddBillingSchedule" runat="server" />
+    <asp:DropDownList ID="ddBillingSchedule" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblBillingSchedule" runat="server" />
     <asp:Panel ID="pnlLoadFromTE" runat="server" />
     <asp:Label ID="lblPeriodFrom" runat="server" />
