@@ -510,7 +510,12 @@ CREATE TABLE DepositDetails (
   DepositorID TEXT,
   DepositorType INTEGER,
   DepositTransactionID TEXT,
-  LastUpdated DATETIME
+  LastUpdated DATETIME,
+  TransactionDate DATETIME,
+  Amount REAL,
+  CreatedOn DATETIME,
+  LastUpdatedBy TEXT,
+  APTransDetailID GUID
 );
 CREATE TABLE Employee (
   EmployeeID TEXT PRIMARY KEY,
