@@ -957,7 +957,8 @@ Partial Class ChartOfAccounts_ChartOfAccounts
 
 
                 myCon = HttpContext.Current.Session("cnGlobal")
-                myCon.Open()
+                ' The save's own queries (gf_IsBalanceSheetAccount) leave the session's connection open.
+                If myCon.State = ConnectionState.Closed Then myCon.Open()
                 myTrans = myCon.BeginTransaction(IsolationLevel.ReadCommitted)
                 Try
                     StrMax = ""
