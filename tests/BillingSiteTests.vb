@@ -265,6 +265,7 @@ Public Class BillingSiteTests
     Public Sub AccountsAreSavedUpdatedAndDeleted()
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("DELETE FROM AccountList WHERE AccountID LIKE 'BST%'")
+        LoginSite.Execute("DELETE FROM Deposit WHERE DepositToAccountID = 'BSTB100'")
         Const lsUrl As String = "ChartOfAccounts/ChartOfAccounts.aspx"
         Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
         Assert.Contains("<option value=""6"">Expense</option>", lsPage)
@@ -279,6 +280,9 @@ Public Class BillingSiteTests
         Assert.Contains("Cannot delete account because of assocaited sub-accounts.", LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsParent), "lnkDelete", lcSession))
         LoginSite.PostBack(lsUrl, lsSelected, "lnkDelete", lcSession)
         Assert.Equal("BST6000", LoginSite.Scalar("SELECT group_concat(AccountID) FROM AccountList WHERE AccountID LIKE 'BST%'"))
+        ' A bank account's opening balance is deposited from Opening Balance Equity.
+        LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=2"), "lnkSave", lcSession, "txtaccno=BSTB100", "txtaccname=Bst Bank", "txtaccBlnc=1000", "txtBalanceDate=1/1/2026")
+        Assert.Equal("1000.0|Opening Balance Equity", LoginSite.Scalar("SELECT d.DepositTotal || '|' || a.AccountName FROM Deposit d JOIN DepositDetails dd ON dd.DepositTransactionID = d.DepositTransactionID JOIN AccountList a ON a.AccountID = dd.DepositFromAccountID WHERE d.DepositToAccountID = 'BSTB100'"))
     End Sub
 
     ' The template window, opened from the invoice review's row with its folder and file, lists the
