@@ -286,7 +286,8 @@ Public Class BillingSiteTests
     End Sub
 
     ' The template window, opened from the invoice review's row with its folder and file, lists the
-    ' folder's templates with the file chosen, and Ok hands "Folder\File" to the opener's box.
+    ' folder's templates with the file chosen, and Ok hands "Folder\File" (or the one picked in the
+    ' tree) to the opener's box.
     <Fact>
     Public Sub TheTemplateWindowListsAFoldersTemplatesAndHandsOneBack()
         Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
@@ -304,6 +305,10 @@ Public Class BillingSiteTests
             Assert.Contains(">BstA.rpc</a>", lsPage)
             Assert.Contains("value=""../Invoices/BstStandard/BstB.jpg""", lsPage)
             Assert.Contains("callingObject.value = 'BstStandard\\BstB.rpc'", LoginSite.PostBack(lsUrl, lsPage, "lnkOk", lcSession))
+            ' Another template picked in the tree is the one handed back.
+            Dim lsOther As String = Regex.Match(lsPage, "&#39;tv&#39;,&#39;(sel\|[\d_]+)&#39;\)"">BstA.rpc<").Groups(1).Value
+            lsPage = LoginSite.PostBack(lsUrl, lsPage, "tv", lcSession, "__EVENTARGUMENT=" & lsOther)
+            Assert.Contains("callingObject.value = 'BstStandard\\BstA.rpc'", LoginSite.PostBack(lsUrl, lsPage, "lnkOk", lcSession))
         Finally
             System.IO.Directory.Delete(lsFolder, True)
         End Try
