@@ -55,20 +55,20 @@
     <asp:TextBox ID="txtBSNotesEdtble" runat="server" />
     <asp:HiddenField ID="HiddenField1" runat="server" />
     <asp:Panel ID="pnlGrid" runat="server" />
-    <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridBS" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgEdit" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Edit" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="ProjectID" />
-        <asp:BoundColumn DataField="BSDBillNum" />
-        <asp:BoundColumn DataField="BSDAmount" />
-        <asp:BoundColumn DataField="BSDRetainerAppliedAmt" />
-        <asp:BoundColumn DataField="calc_BSDNetBill" />
+        <asp:BoundColumn DataField="BSDBillNum" HeaderText="Bill #" SortExpression="BSDBillNum" />
+        <asp:BoundColumn DataField="BSDAmount" HeaderText="Amount" SortExpression="BSDAmount" />
+        <asp:BoundColumn DataField="BSDRetainerAppliedAmt" HeaderText="Retainer" SortExpression="BSDRetainerAppliedAmt" />
+        <asp:BoundColumn DataField="calc_BSDNetBill" HeaderText="Net Bill" SortExpression="calc_BSDNetBill" />
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="ChkBSDInclExp" runat="server" Enabled="false" Checked='<%# Eval("BSDInclExp").ToString() == "-1" %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="ChkBSDInclExt" runat="server" Enabled="false" Checked='<%# Eval("BSDInclExtra").ToString() == "-1" %>' /></ItemTemplate></asp:TemplateColumn>
-        <asp:BoundColumn DataField="BSDPercent" />
-        <asp:BoundColumn DataField="BSDRetainerAppliedPerc" />
-        <asp:BoundColumn DataField="BSDDate" DataFormatString="{0:d}" />
-        <asp:BoundColumn DataField="BSDNotes" />
+        <asp:BoundColumn DataField="BSDPercent" HeaderText="Amount %" SortExpression="BSDPercent" />
+        <asp:BoundColumn DataField="BSDRetainerAppliedPerc" HeaderText="Retainer %" SortExpression="BSDRetainerAppliedPerc" />
+        <asp:BoundColumn DataField="BSDDate" HeaderText="Date" SortExpression="BSDDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="BSDNotes" HeaderText="Notes" SortExpression="BSDNotes" />
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="ChkShwNotOnInv" runat="server" Enabled="false" Checked='<%# Eval("BSShowNotesonInv").ToString() == "-1" %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="TransactionInvNum" />
         <asp:BoundColumn DataField="BSDCounter" />
