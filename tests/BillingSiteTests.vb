@@ -129,6 +129,10 @@ Public Class BillingSiteTests
             Assert.DoesNotContain("Exception", lsOpened)
             Assert.Contains("__VIEWSTATE", lsOpened)
         Next
+        ' Collections are for the Enterprise edition: without a licence key the invoices page says
+        ' so and the journal ends its answer empty.
+        Assert.Contains("This feature is not available in", LoginSite.GetPage("Collection/CollectionInvoices.aspx", lcSession))
+        Assert.Equal("", LoginSite.GetPage("Collection/Collection_Journal.aspx", lcSession).Trim())
         Assert.Contains("Paid amount must be less than invoice amount", LoginSite.GetPage("Billing/frmPaymentDetail.aspx?pPaidToday=500&pTotal=440", lcSession))
         Dim lsPage As String = LoginSite.GetPage("ChartOfAccounts/ChartOfAccounts.aspx", lcSession)
         Assert.Contains("Account Type, Account Number and Account Name are required fields.", LoginSite.PostBack("ChartOfAccounts/ChartOfAccounts.aspx", lsPage, "lnkSave", lcSession, "txtaccno=BST1"))
@@ -166,6 +170,11 @@ Public Class BillingSiteTests
         Dim lsSecond As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+)\$imgEdit&#39;[^<]*</a></td><td>BST-P2</td><td>2<").Groups(1).Value
         lsPage = LoginSite.PostBack(lsUrl, lsPage, lsSecond & "$imgEdit", lcSession)
         lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkUpdate", lcSession, "txtAmtEdtble=500", "txtBSNotesEdtble=Bst second")
+        ' The amount's header sorts (ascending twice, as the code keeps the order, then descending).
+        For i As Integer = 1 To 3
+            lsPage = LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Amount<").Groups(1).Value, lcSession)
+        Next
+        Assert.Matches("(?s)<td>BST-P2</td><td>2</td><td>500</td>.*<td>BST-P2</td><td>1</td><td>250</td>", lsPage)
         Dim lsFirst As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+)\$imgEdit&#39;[^<]*</a></td><td>BST-P2</td><td>1<").Groups(1).Value
         LoginSite.PostBack(lsUrl, lsPage, lsFirst & "$imgDeleteButton", lcSession)
         Assert.Equal("1|500.0|50.0|Bst second", LoginSite.Scalar("SELECT group_concat(BSDBillNum || '|' || BSDAmount || '|' || BSDPercent || '|' || BSDNotes, ';') FROM BillingScheduleDetail WHERE ProjectID = 'BST-P2'"))
@@ -198,6 +207,7 @@ Public Class BillingSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         Dim lsProject As String = NewProjectThroughThePages("BSTM3", lcSession)
         Dim lsPage As String = LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession)
+        Assert.Contains("and other details before Processing", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession))
         lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "txtProjectID", lcSession, "txtProjectID=" & lsProject)
         lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession,
             "grdManualInv$ctl02$txtNewDescription=Bst design", "grdManualInv$ctl02$txtNewUnits=4", "grdManualInv$ctl02$txtNewRate=100", "grdManualInv$ctl02$txtNewAmount=400",
@@ -206,6 +216,118 @@ Public Class BillingSiteTests
         LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "!btnNo", lcSession)
         Assert.Equal("460.0|400.0|60.0|-1", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || ServiceAmt || '|' || ExpAmt || '|' || TransactionManInv FROM TransactionTable WHERE ProjectID = @p0", lsProject))
         Assert.Equal("Bst design|1|400.0;Bst travel|0|60.0", LoginSite.Scalar("SELECT group_concat(ManInvDetailDesc || '|' || ManInvItemType || '|' || ManInvDetailAmt, ';') FROM (SELECT m.* FROM ManInvDetail m JOIN TransactionTable t ON m.TransactionID = t.TransactionID WHERE t.ProjectID = @p0 ORDER BY ManInvItemType DESC)", lsProject))
+        ' Picked from the invoice list, the invoice comes back with its lines.
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "ddInvNum", lcSession, "ddInvNum=" & LoginSite.Scalar("SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0", lsProject).Trim("{"c, "}"c).ToLower())
+        Assert.Contains("value=""Bst travel"" name=""grdManualInv$ctl03$txtNewDescription""", lsPage)
+        Assert.Contains("value=""$460.00"" name=""lblBalDue""", lsPage)
+    End Sub
+
+    ' Retainer invoices of a project, opened from the retainer history: an amount of 0 and a used
+    ' number are refused, one is saved, edited from its row and deleted.
+    <Fact>
+    Public Sub RetainerInvoicesAreSavedEditedAndDeleted()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM RetainerHistory WHERE TransactionInvNum LIKE 'BSTR%'")
+        Dim lsUrl As String = "Billing/RetainerInvoice.aspx?pClientID=BST-C1&pProjectID=BST-P1"
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Assert.Contains("Retainer amount can not be less or equal to zero.", LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=0"))
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=300", "txtDescription=Bst retainer", "txtInvoiceNo=BSTR1", "HiddenFieldClientID=BST-C1")
+        Assert.Contains("This Retainer Invoice No. has been already used.", LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=200", "txtInvoiceNo=BSTR1"))
+        Assert.Equal("BST-P1|BST-C1|300.0|Bst retainer", LoginSite.Scalar("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt || '|' || TransactionMemo FROM RetainerHistory WHERE TransactionInvNum = 'BSTR1'"))
+        Dim lsRow As String = Regex.Match(lsPage, "<td>BSTR1</td><td><input type=""image"" name=""(gridRI\$ctl\d+)\$imgEdit""").Groups(1).Value
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "-", lcSession, lsRow & "$imgEdit.x=1", lsRow & "$imgEdit.y=1")
+        lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkProcess", lcSession, "txtRetainerAmount=350", "txtDescription=Bst changed")
+        Assert.Equal("350.0|Bst changed", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || TransactionMemo FROM RetainerHistory WHERE TransactionInvNum = 'BSTR1'"))
+        LoginSite.PostBack(lsUrl, lsPage, "-", lcSession, lsRow & "$imgDeleteButton.x=1", lsRow & "$imgDeleteButton.y=1")
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionInvNum = 'BSTR1'"))
+    End Sub
+
+    ' A memorized manual invoice lists its due dates in date order with its invoice, project and
+    ' client; processing a later date after skipping one asks first, then makes the invoice.
+    <Fact>
+    Public Sub AMemorizedInvoiceIsListedAndProcessed()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsID As String = NewInvoice("BST-904", "275")
+        LoginSite.Execute("DELETE FROM RecurringSchedules WHERE EmployeeID = 'SUPERVISOR'")
+        LoginSite.Execute("INSERT INTO RecurringSchedules (RecurringID, RecurringName, TransactionID, EmployeeID, Frequency, StartDate, ProcessCounter, RecurOption, RecurValue, isInActive, AlertType, BQTableID, TransactionOption, ProcessAsDraft, UseMemoOnInvoice) " &
+                          "VALUES ('{B5700000-0000-0000-0000-0000000000A1}', 'Bst monthly', @p0, 'SUPERVISOR', 'Monthly', '2026-01-01 00:00:00', 0, 1, 0, 0, 1, 0, '1', 0, 0)", lsID)
+        Dim lsMain As String = LoginSite.GetPage("Billing/MemorizedInvoicesMain.aspx", lcSession)
+        Assert.Contains("<td>BST-904</td><td>BST-P1</td><td>BST-C1</td><td>Bst monthly</td>", lsMain)
+        Dim lsPage As String = LoginSite.GetPage("Billing/MemorizedInvoicesList.aspx", lcSession)
+        Dim lmDates As MatchCollection = Regex.Matches(lsPage, "Monthly</td><td>([^<]*)</td>")
+        Assert.Equal("1/1/2026|2/1/2026|3/1/2026", String.Join("|", lmDates.Cast(Of Match)().Take(3).Select(Function(m) m.Groups(1).Value)))
+        lsPage = LoginSite.PostBack("Billing/MemorizedInvoicesList.aspx", lsPage, "lnkProcess", lcSession, "gridMI$ctl02$chkB=on")
+        Assert.Contains("You have skipped one or more invoices", lsPage)
+        LoginSite.PostBack("Billing/MemorizedInvoicesList.aspx", lsPage, "!btnYesConfirm", lcSession)
+        Assert.Equal("BST-P1|275.0", LoginSite.Scalar("SELECT ProjectID || '|' || TransactionInvBillAmt FROM TransactionTable WHERE InvoiceDate = '2026-02-01 00:00:00' AND ProjectID = 'BST-P1'"))
+        Assert.Equal("59", LoginSite.Scalar("SELECT ProcessCounter FROM RecurringSchedules WHERE RecurringName = 'Bst monthly'"))
+    End Sub
+
+    ' The chart of accounts lists the account types; an account and its sub-account are saved, the
+    ' sub-account updated, the parent's delete refused while it has one, the sub-account deleted.
+    <Fact>
+    Public Sub AccountsAreSavedUpdatedAndDeleted()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM AccountList WHERE AccountID LIKE 'BST%'")
+        LoginSite.Execute("DELETE FROM Deposit WHERE DepositToAccountID = 'BSTB100'")
+        Const lsUrl As String = "ChartOfAccounts/ChartOfAccounts.aspx"
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Assert.Contains("<option value=""6"">Expense</option>", lsPage)
+        lsPage = LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=6"), "lnkSave", lcSession, "txtaccno=BST6000", "txtaccname=Bst Travel", "txtaccDescrpsn=Bst trips")
+        lsPage = LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=6"), "lnkSave", lcSession, "txtaccno=BST6010", "txtaccname=Bst Meals", "DDSubAcctOf=BST6000")
+        Assert.Equal("6|Bst trips|600|;6||600|BST6000", LoginSite.Scalar("SELECT group_concat(AccountTypeID || '|' || IFNULL(AccountDesc, '') || '|' || DisplayOrder || '|' || IFNULL(ParentAccountID, ''), ';') FROM (SELECT * FROM AccountList WHERE AccountID LIKE 'BST%' ORDER BY AccountID)"))
+        Dim lsParent As String = Regex.Match(lsPage, "&#39;TreeView1&#39;,&#39;(sel\|[\d_]+)&#39;\)"">BST6000 ").Groups(1).Value
+        Dim lsChild As String = Regex.Match(lsPage, "&#39;TreeView1&#39;,&#39;(sel\|[\d_]+)&#39;\)"">BST6010 ").Groups(1).Value
+        Dim lsSelected As String = LoginSite.PostBack(lsUrl, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsChild)
+        LoginSite.PostBack(lsUrl, lsSelected, "lnkUpdate", lcSession, "txtaccname=Bst Meals Out")
+        Assert.Equal("Bst Meals Out", LoginSite.Scalar("SELECT AccountName FROM AccountList WHERE AccountID = 'BST6010'"))
+        Assert.Contains("Cannot delete account because of assocaited sub-accounts.", LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsParent), "lnkDelete", lcSession))
+        LoginSite.PostBack(lsUrl, lsSelected, "lnkDelete", lcSession)
+        Assert.Equal("BST6000", LoginSite.Scalar("SELECT group_concat(AccountID) FROM AccountList WHERE AccountID LIKE 'BST%'"))
+        ' A bank account's opening balance is deposited from Opening Balance Equity.
+        LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=2"), "lnkSave", lcSession, "txtaccno=BSTB100", "txtaccname=Bst Bank", "txtaccBlnc=1000", "txtBalanceDate=1/1/2026")
+        Assert.Equal("1000.0|Opening Balance Equity", LoginSite.Scalar("SELECT d.DepositTotal || '|' || a.AccountName FROM Deposit d JOIN DepositDetails dd ON dd.DepositTransactionID = d.DepositTransactionID JOIN AccountList a ON a.AccountID = dd.DepositFromAccountID WHERE d.DepositToAccountID = 'BSTB100'"))
+    End Sub
+
+    ' The template window, opened from the invoice review's row with its folder and file, lists the
+    ' folder's templates with the file chosen, and Ok hands "Folder\File" (or the one picked in the
+    ' tree) to the opener's box.
+    <Fact>
+    Public Sub TheTemplateWindowListsAFoldersTemplatesAndHandsOneBack()
+        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until System.IO.File.Exists(System.IO.Path.Combine(lsRoot, "start.sh"))
+            lsRoot = System.IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
+        Loop
+        Dim lsFolder As String = System.IO.Path.Combine(lsRoot, "004_WebSuite", "site", "Invoices", "BstStandard")
+        System.IO.Directory.CreateDirectory(lsFolder)
+        Try
+            System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, "BstA.rpc"), "")
+            System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, "BstB.rpc"), "")
+            Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+            Const lsUrl As String = "Billing/InvoiceTemplate.aspx?pInvoiceFolder=BstStandard&pInvoiceFile=BstB.rpc&pTextBox=txtT1&pHdn_ChkTemplateCahnge=hdnT1"
+            Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+            Assert.Contains(">BstA.rpc</a>", lsPage)
+            Assert.Contains("value=""../Invoices/BstStandard/BstB.jpg""", lsPage)
+            Assert.Contains("callingObject.value = 'BstStandard\\BstB.rpc'", LoginSite.PostBack(lsUrl, lsPage, "lnkOk", lcSession))
+            ' Another template picked in the tree is the one handed back.
+            Dim lsOther As String = Regex.Match(lsPage, "&#39;tv&#39;,&#39;(sel\|[\d_]+)&#39;\)"">BstA.rpc<").Groups(1).Value
+            lsPage = LoginSite.PostBack(lsUrl, lsPage, "tv", lcSession, "__EVENTARGUMENT=" & lsOther)
+            Assert.Contains("callingObject.value = 'BstStandard\\BstA.rpc'", LoginSite.PostBack(lsUrl, lsPage, "lnkOk", lcSession))
+        Finally
+            System.IO.Directory.Delete(lsFolder, True)
+        End Try
+    End Sub
+
+    ' Opened after the invoice review (whose rights it reads), the change window offers its boxes
+    ' and Ok closes it for the review to apply the changes.
+    <Fact>
+    Public Sub TheInvoiceChangeWindowOffersItsBoxesAfterTheReview()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.GetPage("Billing/InvReview.aspx", lcSession)
+        Dim lsPage As String = LoginSite.GetPage("Billing/InvoiceChange.aspx", lcSession)
+        Assert.DoesNotContain("disabled", lsPage)
+        Assert.Contains("window.close(); try{window.opener.RefreshOpener()}", LoginSite.PostBack("Billing/InvoiceChange.aspx", lsPage, "lnkOk", lcSession, "chkChangMemo=on", "txtChangeMemoTo=Bst memo"))
     End Sub
 
 End Class
