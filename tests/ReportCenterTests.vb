@@ -258,14 +258,16 @@ Public Class ReportCenterSite
         End Get
     End Property
 
-    ' A report of the list (a ReportList row) and a placeholder for its file in the Report Center's
+    ' A report of the list (a ReportList row, its GUID ReportID made from the group and file, so
+    ' that the same report replaces its row) and a placeholder for its file in the Report Center's
     ' Reports folder (the report stand-in reads no layout).
     Public Sub AddReport(ByVal psGroup As String, ByVal psFile As String)
         Dim lsFolder As String = System.IO.Path.Combine(msRoot, "005_GaltaRo", "site", "Reports", psGroup)
         System.IO.Directory.CreateDirectory(lsFolder)
         System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, psFile), "")
         Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportGroup, ReportFileName, isSystemReport) VALUES (@p0, @p1, @p2, @p3, 1)",
-                {psGroup & "\" & psFile, System.IO.Path.GetFileNameWithoutExtension(psFile), psGroup, psFile})
+                {"{" & New Guid(System.Security.Cryptography.MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(psGroup & "\" & psFile))).ToString().ToUpper() & "}",
+                 System.IO.Path.GetFileNameWithoutExtension(psFile), psGroup, psFile})
     End Sub
 
     Public Sub Execute(ByVal psSQL As String, ByVal psValues As String())
