@@ -60,6 +60,18 @@ Public Class EnginesSiteTests
         Assert.Equal("E18 Plain.rpt", LoginSite.Scalar("SELECT ProjectInvoiceFile FROM Project WHERE ProjectID = 'E18P1'"))
     End Sub
 
+    ' The project's group list comes back as check boxes, the project's own group ticked.
+    <Fact>
+    Public Sub AjaxFunctionsListTheProjectGroupsWithTheProjectsTicked()
+        LoginSite.Execute("INSERT OR REPLACE INTO ProjectGroup (PGID, PGName, isInactive) VALUES ('E18PGA', 'A', 0), ('E18PGB', 'B', 0)")
+        LoginSite.Execute("DELETE FROM ProjectGroupDetail WHERE ProjectID = 'E18P1'")
+        LoginSite.Execute("INSERT INTO ProjectGroupDetail (PGDetailID, PGID, ProjectID) VALUES ('{E1800000-0000-4000-8000-000000000C01}', 'E18PGB', 'E18P1')")
+        Dim lsList As String = LoginSite.GetPage("MultiPurposeAJAXFunctions.aspx?operation=GETPROJECTGROUPDATA&ProjectGroupID=E18&ProjectID=E18P1", mcSession)
+        Assert.Matches("type=""checkbox""[^>]*value=""E18PGA""", lsList)
+        Assert.Matches("checked=""checked"" value=""E18PGB""", lsList)
+        Assert.DoesNotMatch("checked=""checked"" value=""E18PGA""", lsList)
+    End Sub
+
     ' Find: choosing a table lists its fields; a search over all fields without a keyword gets the
     ' page's message; a search goes on to the result page, which no file of the program holds.
     <Fact>
@@ -137,14 +149,14 @@ Public Class EnginesSiteTests
     Public Sub SelectExistingLinksAProjectFileToTheInvoice()
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('E18C2', 'E two', 'Active')")
         LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus) VALUES ('E18LP', 'E18 Linked', 'E18C2', 'Hourly', 0, 'Active')")
-        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionInvNum = 'E18-INV1'")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionID = '{E1800000-0000-4000-8000-0000000000F1}'")
         LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv) " &
-                          "VALUES ('{E1800000-0000-4000-8000-0000000000F1}', 'E18-INV1', 'E18LP', 'E18C2', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 100, 100, 0, 0, 0, 0, 0, 0)")
-        LoginSite.Execute("DELETE FROM LinkedFiles WHERE LinkedRecordID IN ('E18LP', 'E18-INV1')")
+                          "VALUES ('{E1800000-0000-4000-8000-0000000000F1}', 'e18-inv1', 'E18LP', 'E18C2', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 100, 100, 0, 0, 0, 0, 0, 0)")
+        LoginSite.Execute("DELETE FROM LinkedFiles WHERE LinkedRecordID IN ('E18LP', 'e18-inv1')")
         LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES " &
                           "('{E1800000-0000-4000-8000-0000000000E1}', 'E18LP', 3, 'webdocs/e18plan.txt', 'E18 plan', 'SUPERVISOR', '2026-05-01 00:00:00'), ('{E1800000-0000-4000-8000-0000000000E2}', 'E18LP', 3, 'webdocs/e18spec.txt', 'E18 spec', 'SUPERVISOR', '2026-05-01 00:00:00')")
         Dim lsPage As String = LoginSite.GetPage("Billing/InvReview.aspx", mcSession)
-        Dim lsRow As String = Regex.Match(lsPage, "value=""E18-INV1"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+        Dim lsRow As String = Regex.Match(lsPage, "value=""e18-inv1"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
         lsPage = LoginSite.PostBack("Billing/InvReview.aspx", lsPage, lsRow & "$chkSelected", mcSession, lsRow & "$chkSelected=on")
         Assert.Contains("window.open('../FileAttach/SelectedlinkedDocuments.aspx'", LoginSite.PostBack("Billing/InvReview.aspx", lsPage, "lnkSelectExisting", mcSession))
         Const lsUrl As String = "FileAttach/SelectedlinkedDocuments.aspx"
@@ -152,7 +164,7 @@ Public Class EnginesSiteTests
         Assert.Contains("e18plan.txt", lsPage)
         Dim lsBox As String = Regex.Match(lsPage, "name=""(TreeView1_cs_\d+_\d+)"" type=""checkbox"" />(?:(?!<input).)*?e18spec\.txt", RegexOptions.Singleline).Groups(1).Value
         lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, lsBox & "=on")
-        Assert.Equal("9|webdocs/e18spec.txt|E18 spec", LoginSite.Scalar("SELECT EntryType || '|' || FileURL || '|' || Description FROM LinkedFiles WHERE LinkedRecordID = 'E18-INV1'"))
+        Assert.Equal("9|webdocs/e18spec.txt|E18 spec", LoginSite.Scalar("SELECT EntryType || '|' || FileURL || '|' || Description FROM LinkedFiles WHERE LinkedRecordID = 'e18-inv1'"))
         Assert.Contains("e18plan.txt", lsPage)
         Assert.DoesNotContain("e18spec.txt", lsPage)
     End Sub

@@ -317,7 +317,8 @@ Partial Public Class MultiPurposeAJAXFunctions
             gp_GetLstGroup(Request.Params("ProjectID").ToString.Trim(), "Project", lcbxLstGroup)
 
 
-            Response.Write(lcbxLstGroup)
+            ' The list goes back as its HTML (Response.Write of the control wrote its type name).
+            lcbxLstGroup.RenderControl(New HtmlTextWriter(Response.Output))
 
         Catch ex As Exception
             Response.Write("")
