@@ -72,6 +72,22 @@ Public Class EnginesSiteTests
         Assert.DoesNotMatch("checked=""checked"" value=""E18PGA""", lsList)
     End Sub
 
+    ' The list window pages the activity list that ListHandler built: page 2 goes on after page 1's
+    ' thirty rows.
+    <Fact>
+    Public Sub JayListPagesTheListTheHandlerBuilt()
+        For liActivity As Integer = 1 To 35
+            LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES (@p0, 'Paged', -1, 0)", "E18A" & liActivity.ToString("00"))
+        Next
+        Dim lsFirst As String() = Regex.Matches(LoginSite.GetPage("ListHandler.ashx?txtBx=3&ReqObj=0&flts=True&reqtextbxName=txtActivity", mcSession), """ID"":""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+        Dim lsPage2 As String = LoginSite.GetPage("JAY_List.ashx?PageNumber=2", mcSession)
+        Dim lsSecond As String() = Regex.Matches(lsPage2, """ID"":""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+        Assert.Equal(30, lsFirst.Length)
+        Assert.Contains("""PageData"":""", lsPage2)
+        Assert.NotEmpty(lsSecond)
+        Assert.True(String.CompareOrdinal(lsFirst.Last(), lsSecond.First()) < 0, lsFirst.Last() & " / " & lsSecond.First())
+    End Sub
+
     ' Find: choosing a table lists its fields; a search over all fields without a keyword gets the
     ' page's message; a search goes on to the result page, which no file of the program holds.
     <Fact>
