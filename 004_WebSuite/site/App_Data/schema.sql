@@ -1325,12 +1325,11 @@ CREATE TABLE RecurringSchedules (
   UseMemoOnInvoice BOOLEAN DEFAULT 0
 );
 CREATE TABLE ReportControl (
-  ReportControlID TEXT,
+  ReportControlID TEXT PRIMARY KEY,
   EmployeeID TEXT,
   LastUpdated DATETIME,
   ReportID GUID,
-  SettingName TEXT,
-  PRIMARY KEY (EmployeeID, ReportID)
+  SettingName TEXT
 );
 CREATE TABLE ReportList (
   ReportID GUID PRIMARY KEY,
