@@ -134,6 +134,22 @@ Public Class EnginesSiteTests
         Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM ReportControl WHERE EmployeeID = 'E18SEC'"))
     End Sub
 
+    ' Opened for security profiles (the security page's list shows profiles), the denied report is
+    ' saved under each profile's name, two profiles denying the same report.
+    <Fact>
+    Public Sub ReportSecuritySavesAProfilesDeniedReports()
+        LoginSite.Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('{E1800000-0000-4000-8000-0000000000B3}', 'E18 Report C', 'e18c.rpt', 'E18G', 0)")
+        LoginSite.Execute("DELETE FROM ReportControl WHERE SettingName LIKE 'E18%'")
+        LoginSite.GetPage("Security/FrmSecurity.aspx", mcSession)
+        For Each lsProfile As String In {"E18 One", "E18 Two"}
+            Dim lsUrl As String = "ReportList/ReportSecurity.aspx?VWBY=" & Uri.EscapeDataString(lsProfile) & "&Label=Security%20Profiles"
+            Dim lsPage As String = LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, mcSession), "ddRows", mcSession, "ddRows=500")
+            Dim lsBox As String = Regex.Match(lsPage, ">E18 Report C<(?:(?!<tr).)*?name=""([^""]*ChkAsn)""", RegexOptions.Singleline).Groups(1).Value
+            LoginSite.PostBack(lsUrl, lsPage.Replace("name=""" & lsBox & """", "name=""unticked"""), "lnkSave", mcSession)
+        Next
+        Assert.Equal("E18 One|,E18 Two|", LoginSite.Scalar("SELECT group_concat(SettingName || '|' || EmployeeID) FROM (SELECT * FROM ReportControl WHERE ReportID = '{E1800000-0000-4000-8000-0000000000B3}' ORDER BY SettingName)"))
+    End Sub
+
     ' Linked documents, viewed by client for one client ID: a description is saved, and deleting
     ' the client's last file clears its attachment mark.
     <Fact>
