@@ -72,6 +72,24 @@ Public Class EnginesSiteTests
         Assert.DoesNotMatch("checked=""checked"" value=""E18PGA""", lsList)
     End Sub
 
+    ' A security profile saved over an existing one (the profile window, opened from an employee's
+    ' security) is given, through the AJAX call its script makes, to the employees who have it;
+    ' answered No, those employees get custom security instead.
+    <Fact>
+    Public Sub AProfileSavedOverIsGivenToItsEmployees()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, EmpNSS) VALUES ('E18SRC', 'E18SRC', 'S', 'Src', 'Active', 0, 'Custom'), ('E18TGT', 'E18TGT', 'T', 'Tgt', 'Active', 0, 'E18 Prof')")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID IN ('E18SRC', 'E18TGT')")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'E18SRC', 'pw1|1|'), (3, 'E18SRC', '1|0|1|0|'), (0, 'E18TGT', 'pw2|1|'), (3, 'E18TGT', '1|1|1|1|')")
+        LoginSite.GetPage("Security/FrmSecurity.aspx?FromEmployee=True&EmployeeID=E18SRC", mcSession)
+        Dim lsPage As String = LoginSite.PostBack("NSS.aspx", LoginSite.GetPage("NSS.aspx", mcSession), "lnkSave", mcSession, "txtTemplate=E18 Prof", "hddOverwriteTemplate=1")
+        Assert.Contains("UpdateEmployeeSecurity('SAVE_TEMPLATE','E18 Prof')", lsPage)
+        LoginSite.PostBack("MultiPurposeAJAXFunctions.aspx?operation=UPDATEEMPLOYEESECURITY", "", "", mcSession, "pOperation=SAVE_TEMPLATE", "yesNo=YES")
+        Assert.Equal("pw2|1|,1|0|1|0|", LoginSite.Scalar("SELECT group_concat(Settings) FROM (SELECT Settings FROM SecurityTable WHERE EmployeeID = 'E18TGT' ORDER BY ModuleID)"))
+        LoginSite.PostBack("NSS.aspx", LoginSite.GetPage("NSS.aspx", mcSession), "lnkSave", mcSession, "txtTemplate=E18 Prof", "hddOverwriteTemplate=1")
+        LoginSite.PostBack("MultiPurposeAJAXFunctions.aspx?operation=UPDATEEMPLOYEESECURITY", "", "", mcSession, "pOperation=SAVE_TEMPLATE", "yesNo=NO")
+        Assert.Equal("Custom", LoginSite.Scalar("SELECT EmpNSS FROM Employee WHERE EmployeeID = 'E18TGT'"))
+    End Sub
+
     ' The list window pages the activity list that ListHandler built: page 2 goes on after page 1's
     ' thirty rows.
     <Fact>
