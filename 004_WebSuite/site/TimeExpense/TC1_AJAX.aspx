@@ -19,9 +19,9 @@
         <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate> <asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="TEID" HeaderText="TEID" SortExpression="TEID" />
         <asp:BoundColumn DataField="TEDate" HeaderText="Date" SortExpression="TEDate" />
-        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="EmployeeID" />
-        <asp:BoundColumn DataField="ProjectID" HeaderText="Project" SortExpression="ProjectID" />
-        <asp:BoundColumn DataField="ProjectName" HeaderText="Project Name" SortExpression="ProjectName" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="TimeEntry.EmployeeID" />
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project" SortExpression="TimeEntry.ProjectID" />
+        <asp:BoundColumn DataField="ProjectName" HeaderText="Project Name" SortExpression="TimeEntry.ProjectName" />
         <asp:BoundColumn DataField="ActivityID" HeaderText="Activity" SortExpression="ActivityID" />
         <asp:BoundColumn DataField="TEDescription" HeaderText="Description" SortExpression="TEDescription" />
         <asp:BoundColumn DataField="aHours" HeaderText="A-Hrs" SortExpression="aHours" />
