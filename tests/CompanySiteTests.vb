@@ -287,7 +287,8 @@ Public Class CompanySiteTests
                           "('{A1800000-0000-4000-8000-000000000001}', 'T18CHT', 'T18P', '2025-03-10 00:00:00', 5, 5, -1), ('{A1800000-0000-4000-8000-000000000002}', 'T18CHT', 'T18P', '2025-04-12 00:00:00', 3, 3, -1)")
         Dim lsPage As String = LoginSite.GetPage("TE/chart.aspx?ReportName=Billable%20Hours&Year=2025&ID=T18CHT", mcSession)
         Assert.Contains("Billable Hours - 2025", lsPage)
-        Assert.Matches("2025-03[^<]*</th><td>5</td>(?s:.*)2025-04[^<]*</th><td>3</td>", lsPage)
+        ' DateValue's month reads as a date, which the chart names by its month.
+        Assert.Matches("Mar</th><td>5</td>(?s:.*)Apr</th><td>3</td>", lsPage)
     End Sub
 
     ' The list engine that the list windows' scripts call: a client list as JSON, its sort turned

@@ -234,7 +234,7 @@ Public Class ProjectCenterSiteTests
         Dim lfList = Function() LoginSite.PostBack(lsWorkflow, LoginSite.GetPage(lsWorkflow, lcSession), "lnkRefresh", lcSession, "txtActionBy=PC15WFE", "cmbModuleId=8", "cmbActionType=-1", "cmbTimeFrame=All")
         ' The row of the entry of that day, expanded, its first step selected.
         Dim lfStep = Function(psPage As String, psDay As String)
-                         Dim lsRow As String = Regex.Match(psPage, "2026-10-0" & psDay & " 00:00:00.*?name=""gridWorkFlow\$(ctl\d+)\$ImageP""", RegexOptions.Singleline).Groups(1).Value
+                         Dim lsRow As String = Regex.Match(psPage, "10/" & psDay & "/2026<.*?name=""gridWorkFlow\$(ctl\d+)\$ImageP""", RegexOptions.Singleline).Groups(1).Value
                          Dim lsOpen As String = LoginSite.PostBack(lsWorkflow, psPage, "", lcSession, "gridWorkFlow$" & lsRow & "$ImageP.x=1", "gridWorkFlow$" & lsRow & "$ImageP.y=1")
                          Return LoginSite.PostBack(lsWorkflow, lsOpen, "gridWorkFlow$" & lsRow & "$WorkflowGridChild1$ctl01$ctl00", lcSession)
                      End Function
@@ -252,7 +252,7 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("1,3,4", fs_Actions("000000000202"))
 
         lsPage = lfList()
-        Dim lsDelete As String = Regex.Match(lsPage, "2026-10-02 00:00:00.*?__doPostBack\(&#39;(gridWorkFlow\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Delete<", RegexOptions.Singleline).Groups(1).Value
+        Dim lsDelete As String = Regex.Match(lsPage, "10/2/2026<.*?__doPostBack\(&#39;(gridWorkFlow\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Delete<", RegexOptions.Singleline).Groups(1).Value
         LoginSite.PostBack(lsWorkflow, lsPage, lsDelete, lcSession)
         Assert.Equal("1,3", fs_Actions("000000000202"))
     End Sub
