@@ -436,4 +436,21 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("1|3.0", LoginSite.Scalar("SELECT COUNT(*) || '|' || MAX(TEHours) FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
     End Sub
 
+    ' The security profile window (NSS), for the employee the security page shows, saves that
+    ' employee's settings of each module under the profile's name and lists the profile.
+    <Fact>
+    Public Sub TheSecurityProfileWindowSavesTheEmployeesSettingsAsAProfile()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub) VALUES ('PC15SEC', 'PC15SEC', 'Sec', 'PC15SEC', 'Active', 0)")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'PC15SEC'")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'PC15SEC', '|1|0|1|')")
+        LoginSite.Execute("DELETE FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF'")
+        Const lsSecurity As String = "Security/FrmSecurity.aspx"
+        LoginSite.PostBack(lsSecurity, LoginSite.GetPage(lsSecurity, lcSession), "txtEmployee", lcSession, "txtEmployee=PC15SEC")
+        Dim lsPage As String = LoginSite.PostBack("NSS.aspx", LoginSite.GetPage("NSS.aspx", lcSession), "lnkSave", lcSession, "txtTemplate=PC15PROF")
+        Assert.Matches("<option selected=""selected"" value=""PC15PROF"">", lsPage)
+        Assert.Equal("|1|0|1|", LoginSite.Scalar("SELECT Settings FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF' AND ModuleID = 8"))
+        Assert.True(CInt(LoginSite.Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF'")) > 1)
+    End Sub
+
 End Class
