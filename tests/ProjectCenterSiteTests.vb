@@ -229,6 +229,9 @@ Public Class ProjectCenterSiteTests
         Dim lsHome As String = LoginSite.GetPage("Home.aspx", lcSession)
         Dim lsNode As String = Regex.Match(lsHome, "id=""(TN1_0_\d+)_txt""[^>]*>Ann PC15WFE<").Groups(1).Value
         Assert.Matches("id=""" & lsNode & "_0_txt""[^>]*>[^<]*\(5\)<", lsHome)
+        ' The employee's node opens the time card on the submitted entries.
+        Assert.Contains("parent.location.href='wbFrmMain.aspx?pageName=sheetview'", LoginSite.PostBack("Home.aspx", lsHome, "TN1", lcSession, "__EVENTARGUMENT=sel|" & lsNode.Substring(4) & "_0"))
+        Assert.Contains("pageLoadfromTabs('TimeExpense/TC1_AJAX.aspx'", LoginSite.GetPage("wbFrmMain.aspx?pageName=sheetview", lcSession))
 
         Const lsWorkflow As String = "Workflow/frmWorkflow.aspx"
         Dim lfList = Function() LoginSite.PostBack(lsWorkflow, LoginSite.GetPage(lsWorkflow, lcSession), "lnkRefresh", lcSession, "txtActionBy=PC15WFE", "cmbModuleId=8", "cmbActionType=-1", "cmbTimeFrame=All")
