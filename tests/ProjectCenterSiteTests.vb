@@ -456,4 +456,17 @@ Public Class ProjectCenterSiteTests
         Assert.True(CInt(LoginSite.Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF'")) > 1)
     End Sub
 
+    ' The quick summary (GetSummary, for the employee its caller names) adds up the employee's
+    ' billed and unbilled hours of the month.
+    <Fact>
+    Public Sub TheQuickSummaryAddsUpTheMonthsHours()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Dim lsFirst As String = New Date(Date.Today.Year, Date.Today.Month, 1).ToString("yyyy-MM-dd 00:00:00")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'PC15SUM'")
+        LoginSite.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillStatus) VALUES " &
+                          "('{15AB0000-0000-4000-8000-000000000401}', 'PC15SUM', 'PC15TP3', 'PC15ACT', @p0, 4, '4', 'N'), ('{15AB0000-0000-4000-8000-000000000402}', 'PC15SUM', 'PC15TP3', 'PC15ACT', @p0, 1.5, '1.5', 'P')", lsFirst)
+        Dim lsPage As String = LoginSite.GetPage("GetSummary.aspx?path=PC15SUM", lcSession)
+        Assert.Matches("<td>Month</td><td class='Billed' align='center'>1.50</td><td class='UnBilled' align='center'>4.00</td>", lsPage)
+    End Sub
+
 End Class
