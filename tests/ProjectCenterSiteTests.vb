@@ -16,8 +16,8 @@ Public Class ProjectCenterSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES ('PC15TCLI', 'Center Test Works', 'Lane', 'Ada', 'Active')")
         For Each lsID As String In {"PC15TP1", "PC15TP2", "PC15TP3"}
-            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, ProjectConType, ProjectConAmt, LastUpdated) " &
-                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, TEMemoRequired, ELMemoRequired, ProjectConType, ProjectConAmt, LastUpdated) " &
+                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, 0, 0, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
         Next
         Return lcSession
     End Function
@@ -210,6 +210,14 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("2,5", fs_Actions("000000000102"))
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))
+        ' A row's memo (the script puts the row's ID and type in the hidden fields) is saved; a
+        ' project that requires memos refuses an empty one.
+        Dim lfMemo = Function(psMemo As String) LoginSite.PostBack(lsTab, lsPage, "lnkSaveMemo", lcSession, "hdnType=Time", "hdnTEELID={15AB0000-0000-4000-8000-000000000101}", "HiddenFieldProjectID=PC15TP3", "txtMemo=" & psMemo)
+        lfMemo("Bring the drawings")
+        Assert.Equal("-1|Bring the drawings", LoginSite.Scalar("SELECT TEMemoExists || '|' || TEMemo FROM TimeEntry WHERE TEID = '{15AB0000-0000-4000-8000-000000000101}'"))
+        LoginSite.Execute("UPDATE Project SET TEMemoRequired = -1 WHERE ProjectID = 'PC15TP3'")
+        Assert.Contains("Memo cannot be left blank for this Entry.", lfMemo(""))
+        Assert.Equal("Bring the drawings", LoginSite.Scalar("SELECT TEMemo FROM TimeEntry WHERE TEID = '{15AB0000-0000-4000-8000-000000000101}'"))
     End Sub
 
     ' The workflow's rows come from the tab's Submit (through the submit form), and the home page
