@@ -158,12 +158,12 @@ Public Class ProjectCenterSiteTests
         Next
         LoginSite.Execute("DELETE FROM WorkFlow WHERE LinkedRecordID LIKE @p0", "{15AB0000-0000-4000-8000-" & psKey & "%")
         LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", psEmployee)
+        LoginSite.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = @p0", psEmployee)
         For i As Integer = 1 To 2
             LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, ApprovalStatus, TEPosted, TEBill, TEDescription) " &
                               "VALUES (@p0, @p1, @p2, 'PC15ACT', @p3, @p4, @p4, 100, 50, 1, 0, 0, 0, 0, 0, -1, @p5)",
                               "{15AB0000-0000-4000-8000-" & psKey & i & "}", psEmployee, psProject, "2026-" & psMonth & "-0" & i & " 00:00:00", CStr(i + 1), "PC15 time " & i)
         Next
-        LoginSite.Execute("DELETE FROM ExpenseLog WHERE ELID = @p0", "{15AB0000-0000-4000-8000-" & psKey & "3}")
         If pbExpense Then
             LoginSite.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELChgAmt, ELMarkup, ELBillable, ApprovalStatus, ELPosted, ELDescription) " &
                               "VALUES (@p0, @p1, @p2, 'PC15EXP', @p3, '2', 10, 20, 0, -1, 0, 0, 'PC15 taxi')",
