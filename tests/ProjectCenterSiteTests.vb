@@ -16,8 +16,8 @@ Public Class ProjectCenterSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, ClientFName, Status) VALUES ('PC15TCLI', 'Center Test Works', 'Lane', 'Ada', 'Active')")
         For Each lsID As String In {"PC15TP1", "PC15TP2", "PC15TP3"}
-            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, ProjectConType, ProjectConAmt, LastUpdated) " &
-                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, TEMemoRequired, ELMemoRequired, ProjectConType, ProjectConAmt, LastUpdated) " &
+                              "VALUES (@p0, @p1, 'PC15TCLI', 'SUPERVISOR', 'Active', '', 0, 10, 0, 0, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')", lsID, "Center " & lsID)
         Next
         Return lcSession
     End Function
@@ -158,12 +158,12 @@ Public Class ProjectCenterSiteTests
         Next
         LoginSite.Execute("DELETE FROM WorkFlow WHERE LinkedRecordID LIKE @p0", "{15AB0000-0000-4000-8000-" & psKey & "%")
         LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = @p0", psEmployee)
+        LoginSite.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = @p0", psEmployee)
         For i As Integer = 1 To 2
             LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, ApprovalStatus, TEPosted, TEBill, TEDescription) " &
                               "VALUES (@p0, @p1, @p2, 'PC15ACT', @p3, @p4, @p4, 100, 50, 1, 0, 0, 0, 0, 0, -1, @p5)",
                               "{15AB0000-0000-4000-8000-" & psKey & i & "}", psEmployee, psProject, "2026-" & psMonth & "-0" & i & " 00:00:00", CStr(i + 1), "PC15 time " & i)
         Next
-        LoginSite.Execute("DELETE FROM ExpenseLog WHERE ELID = @p0", "{15AB0000-0000-4000-8000-" & psKey & "3}")
         If pbExpense Then
             LoginSite.Execute("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELChgAmt, ELMarkup, ELBillable, ApprovalStatus, ELPosted, ELDescription) " &
                               "VALUES (@p0, @p1, @p2, 'PC15EXP', @p3, '2', 10, 20, 0, -1, 0, 0, 'PC15 taxi')",
@@ -210,6 +210,14 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("2,5", fs_Actions("000000000102"))
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))
+        ' A row's memo (the script puts the row's ID and type in the hidden fields) is saved; a
+        ' project that requires memos refuses an empty one.
+        Dim lfMemo = Function(psMemo As String) LoginSite.PostBack(lsTab, lsPage, "lnkSaveMemo", lcSession, "hdnType=Time", "hdnTEELID={15AB0000-0000-4000-8000-000000000101}", "HiddenFieldProjectID=PC15TP3", "txtMemo=" & psMemo)
+        lfMemo("Bring the drawings")
+        Assert.Equal("-1|Bring the drawings", LoginSite.Scalar("SELECT TEMemoExists || '|' || TEMemo FROM TimeEntry WHERE TEID = '{15AB0000-0000-4000-8000-000000000101}'"))
+        LoginSite.Execute("UPDATE Project SET TEMemoRequired = -1 WHERE ProjectID = 'PC15TP3'")
+        Assert.Contains("Memo cannot be left blank for this Entry.", lfMemo(""))
+        Assert.Equal("Bring the drawings", LoginSite.Scalar("SELECT TEMemo FROM TimeEntry WHERE TEID = '{15AB0000-0000-4000-8000-000000000101}'"))
     End Sub
 
     ' The workflow's rows come from the tab's Submit (through the submit form), and the home page
@@ -229,6 +237,9 @@ Public Class ProjectCenterSiteTests
         Dim lsHome As String = LoginSite.GetPage("Home.aspx", lcSession)
         Dim lsNode As String = Regex.Match(lsHome, "id=""(TN1_0_\d+)_txt""[^>]*>Ann PC15WFE<").Groups(1).Value
         Assert.Matches("id=""" & lsNode & "_0_txt""[^>]*>[^<]*\(5\)<", lsHome)
+        ' The employee's node opens the time card on the submitted entries.
+        Assert.Contains("parent.location.href='wbFrmMain.aspx?pageName=sheetview'", LoginSite.PostBack("Home.aspx", lsHome, "TN1", lcSession, "__EVENTARGUMENT=sel|" & lsNode.Substring(4) & "_0"))
+        Assert.Contains("pageLoadfromTabs('TimeExpense/TC1_AJAX.aspx'", LoginSite.GetPage("wbFrmMain.aspx?pageName=sheetview", lcSession))
 
         Const lsWorkflow As String = "Workflow/frmWorkflow.aspx"
         Dim lfList = Function() LoginSite.PostBack(lsWorkflow, LoginSite.GetPage(lsWorkflow, lcSession), "lnkRefresh", lcSession, "txtActionBy=PC15WFE", "cmbModuleId=8", "cmbActionType=-1", "cmbTimeFrame=All")
@@ -434,6 +445,36 @@ Public Class ProjectCenterSiteTests
         lsAnswer = fs_PageMethod("CalendarMainView.aspx/SendToBillQuickDatabase", "{""improperEvent"":{""id"":""PC15EV1"",""teid"":""" & lsTEID.Trim("{"c, "}"c) & """,""title"":""Site survey"",""description"":""PC15 calendar survey"",""startDate"":""12/10/2026"",""endDate"":""12/10/2026"",""duration"":3,""project_id"":""PC15TP3"",""employee_id"":""PC15CAL"",""activity_id"":""PC15ACT"",""tedate"":""\/Date(1796860800000)\/"",""startTime"":""9:00 AM"",""endTime"":""12:00 PM"",""billable"":true,""approved"":false,""notes"":"""",""chkMatchByName"":false}}", lcSession)
         Assert.StartsWith("{""d"":""TimeEntrySuccess:Update:", lsAnswer)
         Assert.Equal("1|3.0", LoginSite.Scalar("SELECT COUNT(*) || '|' || MAX(TEHours) FROM TimeEntry WHERE EmployeeID = 'PC15CAL'"))
+    End Sub
+
+    ' The security profile window (NSS), for the employee the security page shows, saves that
+    ' employee's settings of each module under the profile's name and lists the profile.
+    <Fact>
+    Public Sub TheSecurityProfileWindowSavesTheEmployeesSettingsAsAProfile()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub) VALUES ('PC15SEC', 'PC15SEC', 'Sec', 'PC15SEC', 'Active', 0)")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'PC15SEC'")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'PC15SEC', '|1|0|1|')")
+        LoginSite.Execute("DELETE FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF'")
+        Const lsSecurity As String = "Security/FrmSecurity.aspx"
+        LoginSite.PostBack(lsSecurity, LoginSite.GetPage(lsSecurity, lcSession), "txtEmployee", lcSession, "txtEmployee=PC15SEC")
+        Dim lsPage As String = LoginSite.PostBack("NSS.aspx", LoginSite.GetPage("NSS.aspx", lcSession), "lnkSave", lcSession, "txtTemplate=PC15PROF")
+        Assert.Matches("<option selected=""selected"" value=""PC15PROF"">", lsPage)
+        Assert.Equal("|1|0|1|", LoginSite.Scalar("SELECT Settings FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF' AND ModuleID = 8"))
+        Assert.True(CInt(LoginSite.Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'PC15PROF'")) > 1)
+    End Sub
+
+    ' The quick summary (GetSummary, for the employee its caller names) adds up the employee's
+    ' billed and unbilled hours of the month.
+    <Fact>
+    Public Sub TheQuickSummaryAddsUpTheMonthsHours()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Dim lsFirst As String = New Date(Date.Today.Year, Date.Today.Month, 1).ToString("yyyy-MM-dd 00:00:00")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'PC15SUM'")
+        LoginSite.Execute("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillStatus) VALUES " &
+                          "('{15AB0000-0000-4000-8000-000000000401}', 'PC15SUM', 'PC15TP3', 'PC15ACT', @p0, 4, '4', 'N'), ('{15AB0000-0000-4000-8000-000000000402}', 'PC15SUM', 'PC15TP3', 'PC15ACT', @p0, 1.5, '1.5', 'P')", lsFirst)
+        Dim lsPage As String = LoginSite.GetPage("GetSummary.aspx?path=PC15SUM", lcSession)
+        Assert.Matches("<td>Month</td><td class='Billed' align='center'>1.50</td><td class='UnBilled' align='center'>4.00</td>", lsPage)
     End Sub
 
 End Class
