@@ -83,21 +83,34 @@
     <div id="Divgrid" runat="server"></div>
     <asp:DataGrid ID="grdApplyPayments" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:CheckBox ID="chkSelInv" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Amount Applied">
+          <ItemTemplate>
+            <asp:TextBox ID="txtAmntApp" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" />
+            <asp:LinkButton ID="lstProjJournal" runat="server" Text="Journal" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
+        <asp:BoundColumn DataField="ProjectName" HeaderText="Project Name" />
+        <asp:BoundColumn DataField="InvNum" HeaderText="Invoice" />
+        <asp:BoundColumn DataField="InvDate" HeaderText="Date" />
+        <asp:BoundColumn DataField="NetBill" HeaderText="Net Bill" />
+        <asp:BoundColumn DataField="Paid" HeaderText="Paid" />
+        <asp:BoundColumn DataField="Bal" HeaderText="Balance" />
+        <asp:BoundColumn DataField="IsLateFeeInvoice" HeaderText="Late Fee" />
+        <asp:BoundColumn DataField="Foreign" HeaderText="Foreign" />
+        <asp:BoundColumn DataField="cTransactionInvDiscount" HeaderText="Discount" />
+        <asp:BoundColumn DataField="RetainageAmount" HeaderText="Retainage" />
+        <asp:BoundColumn DataField="IsLateFeeInvoice" HeaderText="Late Fee" />
       </Columns>
     </asp:DataGrid>
     <asp:TextBox ID="lblJsRtn" runat="server" />

@@ -445,16 +445,14 @@ Partial Public Class Payment
                 str_ItemNo = CStr(int_GridRow + 3)
             End If
 
-            ' Rebuilds the checkbox UniqueID from the row position. Grid rows start at ctl03 and
-            ' use two digits: row 0 gives grdApplyPayments$ctl03$chkSelInv, and row 7 gives ctl10.
-            ' If the grid layout changes, FindControl returns Nothing and the row is silently
-            ' skipped.
             strInv_checkBox = "grdApplyPayments$ctl" & str_ItemNo & "$chkSelInv"
 
             '************************************************
             ' Check If Invoices selected for applying payment
             '************************************************
-            chk_FinvToPay = Me.Page.FindControl(strInv_checkBox)
+            ' The row's own check box: the ctlNN name built above depends on how the grid numbers
+            ' its rows (Mono's start one lower), so the page found no box and applied nothing.
+            chk_FinvToPay = grdApplyPayments.Items(int_GridRow).FindControl("chkSelInv")
 
             If Not chk_FinvToPay Is Nothing Then
                 If chk_FinvToPay.Checked = True Then
@@ -579,7 +577,7 @@ Partial Public Class Payment
             '************************************************
             'Check If Invoices selected for applying payment
             '************************************************
-            chk_FinvToPay = Me.Page.FindControl(strInv_checkBox)
+            chk_FinvToPay = grdApplyPayments.Items(int_GridRow).FindControl("chkSelInv")
 
             If Not chk_FinvToPay Is Nothing Then
                 If chk_FinvToPay.Checked = True Then
