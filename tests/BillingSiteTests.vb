@@ -57,7 +57,7 @@ Public Class BillingSiteTests
     End Sub
 
     ' The review's Memorize link opens the schedule form; an empty name is refused with the page's
-    ' message, a named schedule is saved for the invoice, then renamed from the schedule list.
+    ' message, a named schedule is saved for the invoice, then renamed and deleted from the schedule list.
     <Fact>
     Public Sub AnInvoiceIsMemorizedAndItsScheduleUpdated()
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
@@ -73,6 +73,10 @@ Public Class BillingSiteTests
         lsPage = LoginSite.PostBack("Billing/MemorizedInvoicesMain.aspx", lsPage, lsEdit, lcSession)
         LoginSite.PostBack("Billing/MemorizedInvoicesMain.aspx", lsPage, "lnkUpdate", lcSession, "txtName=Bst quarterly", "ddFrequency=Quarterly")
         Assert.Equal("Quarterly", LoginSite.Scalar("SELECT Frequency FROM RecurringSchedules WHERE RecurringName = 'Bst quarterly'"))
+        lsPage = LoginSite.GetPage("Billing/MemorizedInvoicesMain.aspx", lcSession)
+        Dim lsDelete As String = Regex.Match(lsPage, ">Bst quarterly<.*?__doPostBack\(&#39;(gridMI\$ctl\d+\$imgDeleteButton)", RegexOptions.Singleline).Groups(1).Value
+        LoginSite.PostBack("Billing/MemorizedInvoicesMain.aspx", lsPage, lsDelete, lcSession)
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Bst quarterly'"))
     End Sub
 
     ' Retainer History lists the clients; a client's row shows the invoices that used its retainer.
