@@ -60,6 +60,20 @@ Public Class EnginesSiteTests
         Assert.Equal("E18 Plain.rpt", LoginSite.Scalar("SELECT ProjectInvoiceFile FROM Project WHERE ProjectID = 'E18P1'"))
     End Sub
 
+    ' A to-do's time is saved as a time entry through FP_SAVETODO_TE; a project that forbids entries
+    ' answers with the rule's message and nothing is saved.
+    <Fact>
+    Public Sub AToDosTimeIsSavedAsATimeEntry()
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('E18DES', 'Design', -1, 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('E18TD', 'Tod', 'Do', 'Active', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, NoTax, ProjectConType, AutoApproveTE, ACRateSwitch, PreventTEEL) VALUES ('E18TP1', 'Open', 'Active', 0, 'Hourly', 0, 0, 0), ('E18TP2', 'Locked', 'Active', 0, 'Hourly', 0, 0, -1)")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'E18TD'")
+        Const lsCall As String = "MultiPurposeAJAXFunctions.aspx?operation=FP_SAVETODO_TE&pTEdate=12/10/2026&pEmployeeID=E18TD&pActivityID=E18DES&paHours=2.5&pDescription=E18%20todo&pMemo=m&pProjectID="
+        Assert.Contains("Prevent Time Entry/Expense Entry rule has been set for this project", LoginSite.GetPage(lsCall & "E18TP2", mcSession))
+        Assert.Equal("true", LoginSite.GetPage(lsCall & "E18TP1", mcSession))
+        Assert.Equal("E18TP1|E18DES|2.5|ToDo : E18 todo|2026-12-10", LoginSite.Scalar("SELECT group_concat(ProjectID || '|' || ActivityID || '|' || TEHours || '|' || TEDescription || '|' || substr(TEDate, 1, 10)) FROM TimeEntry WHERE EmployeeID = 'E18TD'"))
+    End Sub
+
     ' The project's group list comes back as check boxes, the project's own group ticked.
     <Fact>
     Public Sub AjaxFunctionsListTheProjectGroupsWithTheProjectsTicked()
