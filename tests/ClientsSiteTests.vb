@@ -392,6 +392,8 @@ Public Class ClientsSiteTests
         lsPage = Post("Filters/FilterPageProjectBI.aspx", lsPage, "lnkSaveProjFilters", RowControl(lsPage, "C13PF1", "chkProj") & "=on", RowControl(lsPage, "C13PF2", "chkProj") & "=on")
         Assert.Contains("Changes Applied Successfully", lsPage)
         Assert.Contains("'C13PF1','C13PF2'", Value("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PROJ_FILTERS'"))
+        ' The filter holds for every later list of the user's: the other tests' lists go on without it.
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PROJ_FILTERS'")
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID IN ('C13PF1', 'C13PF2')")
     End Sub
 
@@ -422,6 +424,7 @@ Public Class ClientsSiteTests
         lsPage = Open("Filters/FilterPageEmployee.aspx")
         Post("Filters/FilterPageEmployee.aspx", lsPage, "lnkSaveProjFilters", RowControl(lsPage, "C13EF", "chkEmp") & "=on")
         Assert.Contains("'C13EF'", Value("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_EMP_FILTERS'"))
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName IN ('BQWS2015_SUPERVISOR_CLIENT_FILTERS', 'BQWS2015_SUPERVISOR_EMP_FILTERS')")
     End Sub
 
 End Class

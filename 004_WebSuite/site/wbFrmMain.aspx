@@ -90,7 +90,7 @@
     <a id="tab_logviewer" runat="server" href="javascript:pageLoadfromTabs('Logviewer.aspx','ts_setting','Log Viewer','tab_logviewer')">Log Viewer</a>
     <a id="tab_password" runat="server" href="javascript:pageLoadfromTabs('ApplicationSettings/changePwd.aspx','ts_setting','Change Password','tab_password')">Change Password</a>
     <a id="tab_changeidfeature" runat="server" href="javascript:pageLoadfromTabs('ChangeID.aspx','ts_setting','Change ID','tab_changeidfeature')">Change ID</a>
-    <a id="tab_reassignemployee" runat="server" href="javascript:pageLoadfromTabs('Project/Re_AssignEmployee.aspx','ts_setting','Re-Assign Employee','tab_reassignemployee')">Re-Assign Employee</a>
+    <a id="tab_reassignemployee" runat="server" href="javascript:pageLoadfromTabs('Project/Re-AssignEmployee.aspx','ts_setting','Re-Assign Employee','tab_reassignemployee')">Re-Assign Employee</a>
     <a id="tab_autocomplete" runat="server" href="javascript:pageLoadfromTabs('AutoComplete.aspx','ts_setting','Auto Complete','tab_autocomplete')">Auto Complete</a>
     <asp:LinkButton ID="lnkMessages" runat="server" Text="lnkMessages" />
     <div id="info" runat="server"></div>
