@@ -125,4 +125,30 @@ Public Class PurchasingSiteTests
         Assert.Equal(lsBefore, LoginSite.Scalar("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'PST-V1'"))
     End Sub
 
+    ' A client's open invoices are listed when the client is chosen; a check paying one whole and
+    ' the other in part is saved, and a payment row is written for each checked invoice.
+    <Fact>
+    Public Sub APaymentIsSavedAndAppliedToTheCheckedInvoices()
+        Const Url As String = "Payments/Payment.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ClientID = 'PST-C1'")
+        LoginSite.Execute("DELETE FROM Payment WHERE ClientID = 'PST-C1'")
+        ' The page opens on the client the user last paid for; another client's grid there ends the
+        ' change of client in an event validation error (see the report), so the view starts empty.
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PAYMENT_DISPLAYSETTINGS'")
+        For Each lsInvoice In {"PST-INV1|300", "PST-INV2|200"}
+            LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                              "VALUES (@p0, @p1, 'PST-P1', 'PST-C1', '2026-05-04 00:00:00', '2026-05-04 00:00:00', @p2, @p2, 0, 0, 0, 0, 0, 0, 1, '$|,|.')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsInvoice.Split("|"c)(0), lsInvoice.Split("|"c)(1))
+        Next
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtInv_ClientID", lcSession, "ddViewBy=Client", "txtInv_ClientID=PST-C1")
+        Dim lsRow1 As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*PST-INV1").Groups(1).Value
+        Dim lsRow2 As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*PST-INV2").Groups(1).Value
+        Assert.NotEqual("", lsRow1)
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtAmount=350", "ddPayMethod=Check", "txtReference=PST-CHK",
+                           lsRow1 & "$chkSelInv=on", lsRow1 & "$txtAmntApp=300", lsRow2 & "$chkSelInv=on", lsRow2 & "$txtAmntApp=50")
+        Assert.Equal("350.0|PST-CHK", LoginSite.Scalar("SELECT PayAmt || '|' || PayRef FROM Payment WHERE ClientID = 'PST-C1'"))
+        Assert.Equal("PST-INV1|300.0;PST-INV2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ClientID = 'PST-C1' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
+    End Sub
+
 End Class
