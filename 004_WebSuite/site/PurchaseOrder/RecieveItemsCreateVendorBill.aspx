@@ -39,29 +39,74 @@
     <asp:CheckBox ID="ChkBxCreateVndrBill" runat="server" />
     <asp:CheckBox ID="CheckBox1" runat="server" />
     <asp:Label ID="lblAmount" runat="server" />
-    <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn HeaderText="Apply">
+          <ItemTemplate>
+            <asp:CheckBox ID="ChckApply" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Detail ID">
+          <ItemTemplate>
+            <asp:Label ID="PODetailID" runat="server" Text='<%# Eval("PODetailID") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="POID" HeaderText="POID" />
+        <asp:BoundColumn DataField="PODMemo" HeaderText="PO Memo" />
+        <asp:TemplateColumn HeaderText="Project ID">
+          <ItemTemplate>
+            <asp:Label ID="ProjectID" runat="server" Text='<%# Eval("ProjectID") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" />
+        <asp:TemplateColumn HeaderText="Item ID">
+          <ItemTemplate>
+            <asp:Label ID="ItemID" runat="server" Text='<%# Eval("ItemID") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Description">
+          <ItemTemplate>
+            <asp:Label ID="Description" runat="server" Text='<%# Eval("Description") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="Units" HeaderText="Unit" />
+        <asp:TemplateColumn HeaderText="In Hand">
+          <ItemTemplate>
+            <asp:Label ID="OnHand" runat="server" Text='<%# Eval("ReceivedUnits") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Receive">
+          <ItemTemplate>
+            <asp:TextBox ID="TxtBxunitsRcvd" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Rate">
+          <ItemTemplate>
+            <asp:Label ID="Rate" runat="server" Text='<%# Eval("Rate") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Amount">
+          <ItemTemplate>
+            <asp:Label ID="Amount" runat="server" Text='<%# Eval("Amount") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Service">
+          <ItemTemplate>
+            <asp:CheckBox ID="ChckBxSrvcExp" runat="server" Enabled="False" Checked='<%# Convert.ToString(Eval("ItemType")) == "1" %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Memo">
+          <ItemTemplate>
+            <asp:LinkButton ID="LnkMemo" runat="server" Text="+" />
+            <asp:TextBox ID="TextMemo" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlMemo" runat="server" />
     <asp:TextBox ID="txtMemo" runat="server" />
     <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
-    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
   </form>
 </body>
 </html>
