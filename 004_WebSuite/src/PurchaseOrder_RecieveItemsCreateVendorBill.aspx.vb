@@ -1037,7 +1037,9 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 End If
             End If
 
-            drCurRow("TEBill") = fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Activity", CType(gRow.FindControl("ProjectID"), Label).Text)
+            ' The status comes back as text ("-1", "0", "False"), which a yes/no column does not take
+            ' as text (the line was dropped): CBool reads it.
+            drCurRow("TEBill") = CBool(fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Activity", CType(gRow.FindControl("ProjectID"), Label).Text))
 
             drCurRow("CreatedOn") = Now()
             drCurRow("Other1") = fp_getELMarkup("Other1", "Activity", "ActivityID", drCurRow("ActivityID"))
@@ -1142,7 +1144,6 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         Catch ex As Exception
 
         End Try
-
     End Sub
 
     Private Sub fp_AddNew2EL(ByVal gRow As DataGridItem, Optional ByVal sID As String = "")
@@ -1172,7 +1173,9 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
             drCurRow("ELCost") = gf_ConvertUSNumToGlobalDecimal(gf_ConvertNumToUSDecimal(CType(gRow.FindControl("Rate"), Label).Text))
 
-            drCurRow("ELBillable") = fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Expense", CType(gRow.FindControl("ProjectID"), Label).Text)
+            ' The status comes back as text ("-1", "0", "False"), which a yes/no column does not take
+            ' as text (the line was dropped): CBool reads it.
+            drCurRow("ELBillable") = CBool(fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Expense", CType(gRow.FindControl("ProjectID"), Label).Text))
 
             drCurRow("ELDate") = CDate(ff_ReceiveDate())
             drCurRow("ELUnits") = CType(gRow.FindControl("TxtBxunitsRcvd"), TextBox).Text

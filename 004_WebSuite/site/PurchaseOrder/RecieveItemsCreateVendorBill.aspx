@@ -92,7 +92,7 @@
         </asp:TemplateColumn>
         <asp:TemplateColumn HeaderText="Service">
           <ItemTemplate>
-            <asp:CheckBox ID="ChckBxSrvcExp" runat="server" Enabled="False" Checked='<%# Convert.ToString(Eval("ItemType")) == "1" %>' />
+            <asp:CheckBox ID="ChckBxSrvcExp" runat="server" Checked='<%# Convert.ToString(Eval("ItemType")) == "1" %>' />
           </ItemTemplate>
         </asp:TemplateColumn>
         <asp:TemplateColumn HeaderText="Memo">
