@@ -151,4 +151,27 @@ Public Class PurchasingSiteTests
         Assert.Equal("PST-INV1|300.0;PST-INV2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ClientID = 'PST-C1' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
     End Sub
 
+    ' Receive Items opens on the order its link names (as the order page's Receive Items link writes
+    ' it); receiving both lines with Create Vendor Bill stores the received units, a bill of the
+    ' vendor with an expense line and a time entry, and their payables.
+    <Fact>
+    Public Sub ReceivingItemsCreatesTheVendorBill()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        NewOrder("PST-300", lcSession)
+        Dim lsPOID As String = LoginSite.Scalar("SELECT POID || '' FROM PurchaseOrder WHERE PONumber = 'PST-300'")
+        Dim lsUrl As String = "PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=PST-300%20&ParamchkShowAll=True&TermID=&POID=" & lsPOID
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Dim lsRowE As String = Regex.Match(lsPage, ">PST-E1<.*?name=""(GridPODetail\$ctl\d+)\$TxtBxunitsRcvd""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsRowA As String = Regex.Match(lsPage, ">PST-A1<.*?name=""(GridPODetail\$ctl\d+)\$TxtBxunitsRcvd""", RegexOptions.Singleline).Groups(1).Value
+        Assert.NotEqual("", lsRowE)
+        LoginSite.PostBack(lsUrl, lsPage, "lnkSave", lcSession, "ChkBxCreateVndrBill=on", lsRowE & "$ChckApply=on", lsRowE & "$TxtBxunitsRcvd=2", lsRowA & "$ChckApply=on", lsRowA & "$TxtBxunitsRcvd=1")
+        Const OfLines As String = "(SELECT PODetailID FROM PurchaseOrderDetail WHERE POID = (SELECT POID FROM PurchaseOrder WHERE PONumber = 'PST-300'))"
+        Assert.Equal("3", LoginSite.Scalar("SELECT SUM(UnitsReceived) FROM PurchaseOrderReceived WHERE PODetailID IN " & OfLines))
+        Dim lsOfBill As String = "(SELECT MAX(VendorBillID) FROM PurchaseOrderReceived WHERE PODetailID IN " & OfLines & ")"
+        Assert.Equal("PST-V1", LoginSite.Scalar("SELECT VendorID FROM VendorBill WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("PST-E1|2|12.5", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("PST-A1|1|40.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("65.0|65.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
+    End Sub
+
 End Class
