@@ -33,7 +33,7 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
     <asp:HiddenField ID="currentDateString" runat="server" />
   </form>
 </body>

@@ -41,7 +41,7 @@
     <div id="txtMsg" runat="server"></div>
     <asp:Panel ID="pnlMemo" runat="server" />
     <asp:TextBox ID="txtliMemo" runat="server" TextMode="MultiLine" />
-    <asp:HiddenField ID="HiddenFieldPOID" runat="server" />
+    <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
   </form>
 </body>
 </html>
