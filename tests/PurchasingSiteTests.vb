@@ -172,6 +172,26 @@ Public Class PurchasingSiteTests
         Assert.Equal("PST-E1|2|12.5", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("PST-A1|1|40.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("65.0|65.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
+        ' The order's history (its link from the order page) lists the lines ordered and received.
+        Dim lsHistory As String = LoginSite.GetPage("PurchaseOrder/POTransHistory.aspx?ParamPOID=" & lsPOID & "&TermID=%20&ParamchkShowAll=True", lcSession)
+        Assert.Equal(2, Regex.Matches(lsHistory, "Item Received</td>").Count)
+        Assert.Equal(2, Regex.Matches(lsHistory, "Item Ordered</td>").Count)
+    End Sub
+
+    ' Clone, opened as the order page's Clone link opens it, saves a copy of the order with its
+    ' lines under the next number.
+    <Fact>
+    Public Sub AnOrderIsCloned()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        NewOrder("PST-400", lcSession)
+        Dim lsPOID As String = LoginSite.Scalar("SELECT POID || '' FROM PurchaseOrder WHERE PONumber = 'PST-400'")
+        Dim lsUrl As String = "PurchaseOrder/POClone.aspx?PONumberToBeCloned=PST-400&POID=" & Uri.EscapeDataString(lsPOID)
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Dim lsNumber As String = Regex.Match(lsPage, "value=""([^""]*)"" name=""TxtPONO""").Groups(1).Value
+        Assert.NotEqual("", lsNumber)
+        LoginSite.PostBack(lsUrl, lsPage, "lnkSave", lcSession)
+        Assert.Equal("PST-V1|PST-C1", LoginSite.Scalar("SELECT VendorID || '|' || ClientID FROM PurchaseOrder WHERE PONumber = @p0", lsNumber))
+        Assert.Equal("PST-A1,PST-E1", LoginSite.Scalar("SELECT group_concat(ItemID) FROM (SELECT ItemID FROM PurchaseOrderDetail WHERE POID = (SELECT POID FROM PurchaseOrder WHERE PONumber = @p0) ORDER BY ItemID)", lsNumber))
     End Sub
 
 End Class
