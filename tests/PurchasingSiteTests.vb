@@ -194,4 +194,26 @@ Public Class PurchasingSiteTests
         Assert.Equal("PST-A1,PST-E1", LoginSite.Scalar("SELECT group_concat(ItemID) FROM (SELECT ItemID FROM PurchaseOrderDetail WHERE POID = (SELECT POID FROM PurchaseOrder WHERE PONumber = @p0) ORDER BY ItemID)", lsNumber))
     End Sub
 
+    ' A credit memo for the client's project is applied to its two open invoices; saving one
+    ' without a client ends in the page's own message.
+    <Fact>
+    Public Sub ACreditMemoIsAppliedToInvoices()
+        Const Url As String = "Payments/CreditMemo.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%'")
+        For Each lsInvoice In {"PST-CM1|300", "PST-CM2|200"}
+            LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                              "VALUES (@p0, @p1, 'PST-P1', 'PST-C1', '2026-05-04 00:00:00', '2026-05-04 00:00:00', @p2, @p2, 0, 0, 0, 0, 0, 0, 1, '$|,|.')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsInvoice.Split("|"c)(0), lsInvoice.Split("|"c)(1))
+        Next
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        Assert.Contains("Cannot Save! Either ClientID or ProjectID left blank.", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtClientID=", "txtProjectID=", "txtAmount=10"))
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtClientID", lcSession, "txtClientID=PST-C1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtProjectID", lcSession, "txtProjectID=PST-P1")
+        Dim lsRow1 As String = Regex.Match(lsPage, ">PST-CM1<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsRow2 As String = Regex.Match(lsPage, ">PST-CM2<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        Assert.NotEqual("", lsRow1)
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "hdnSave=True", "txtAmount=150", lsRow1 & "$chkSel=on", lsRow1 & "$txtAmntApp=100", lsRow2 & "$chkSel=on", lsRow2 & "$txtAmntApp=50")
+        Assert.Equal("PST-CM1|100.0;PST-CM2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
+    End Sub
+
 End Class
