@@ -216,4 +216,16 @@ Public Class PurchasingSiteTests
         Assert.Equal("PST-CM1|100.0;PST-CM2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
     End Sub
 
+    ' The manual invoice's payment detail window, opened as its Paid Today link opens it, offers the
+    ' references of earlier payments and closes itself on Save.
+    <Fact>
+    Public Sub PaymentDetailOffersEarlierReferencesAndSaves()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Payment (PayID, ClientID, PayAmt, PayRef) VALUES ('{B5A00000-0000-0000-0000-000000000001}', 'PST-C1', 10, 'PST-REF9')")
+        Const Url As String = "Billing/frmPaymentDetail.aspx?pPaidToday=120&pTotal=440"
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        Assert.Contains(">PST-REF9</option>", lsPage)
+        Assert.Contains("<script language=Javascript>window.close();</script>", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtRef=PST-R1"))
+    End Sub
+
 End Class
