@@ -92,8 +92,8 @@ Public Class PurchasingSiteTests
     End Function
 
     ' A bill with an expense and a service line is saved, shown with its total (no EvaluateException
-    ' after the payables rows), and its payables rows are written; deleting a line after the
-    ' confirmation takes it from the bill and from the payables.
+    ' after the payables rows), and its payables rows are written; its memo and reference are
+    ' updated; deleting a line after the confirmation takes it from the bill and from the payables.
     <Fact>
     Public Sub AVendorBillIsSavedWithItsPayablesAndALineDeleted()
         Const Url As String = "VendorBills/frmVendorBills.aspx"
@@ -102,6 +102,8 @@ Public Class PurchasingSiteTests
         Dim lsPage As String = NewBill(lsBillNo, lcSession)
         Assert.Contains("Total Amount: $210.00", lsPage)
         Dim lsOfBill As String = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber = '" & lsBillNo & "' AND VendorID = 'PST-V1')"
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkUpdateVB", lcSession, "txtMemo=Pst memo", "txtReference=PST-REF")
+        Assert.Equal("Pst memo|PST-REF", LoginSite.Scalar("SELECT BillMemo || '|' || BillRef FROM VendorBill WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("PST-E1|2|30.0", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("PST-A1|3|50.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("210.0|210.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
