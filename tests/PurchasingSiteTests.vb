@@ -92,8 +92,8 @@ Public Class PurchasingSiteTests
     End Function
 
     ' A bill with an expense and a service line is saved, shown with its total (no EvaluateException
-    ' after the payables rows), and its payables rows are written; deleting a line after the
-    ' confirmation takes it from the bill and from the payables.
+    ' after the payables rows), and its payables rows are written; its memo and reference are
+    ' updated; deleting a line after the confirmation takes it from the bill and from the payables.
     <Fact>
     Public Sub AVendorBillIsSavedWithItsPayablesAndALineDeleted()
         Const Url As String = "VendorBills/frmVendorBills.aspx"
@@ -102,6 +102,8 @@ Public Class PurchasingSiteTests
         Dim lsPage As String = NewBill(lsBillNo, lcSession)
         Assert.Contains("Total Amount: $210.00", lsPage)
         Dim lsOfBill As String = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber = '" & lsBillNo & "' AND VendorID = 'PST-V1')"
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkUpdateVB", lcSession, "txtMemo=Pst memo", "txtReference=PST-REF")
+        Assert.Equal("Pst memo|PST-REF", LoginSite.Scalar("SELECT BillMemo || '|' || BillRef FROM VendorBill WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("PST-E1|2|30.0", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("PST-A1|3|50.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
         Assert.Equal("210.0|210.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
@@ -123,6 +125,109 @@ Public Class PurchasingSiteTests
         lsPage = LoginSite.PostBack(Url, lsPage, "txtVendorID", lcSession, "txtVendorID=PST-V1")
         Assert.Contains("Please Enter Vendor Id and Bill No", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtBillNo="))
         Assert.Equal(lsBefore, LoginSite.Scalar("SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'PST-V1'"))
+    End Sub
+
+    ' A client's open invoices are listed when the client is chosen; a check paying one whole and
+    ' the other in part is saved, and a payment row is written for each checked invoice.
+    <Fact>
+    Public Sub APaymentIsSavedAndAppliedToTheCheckedInvoices()
+        Const Url As String = "Payments/Payment.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ClientID = 'PST-C1'")
+        LoginSite.Execute("DELETE FROM Payment WHERE ClientID = 'PST-C1'")
+        ' The page opens on the client the user last paid for; another client's grid there ends the
+        ' change of client in an event validation error (see the report), so the view starts empty.
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PAYMENT_DISPLAYSETTINGS'")
+        For Each lsInvoice In {"PST-INV1|300", "PST-INV2|200"}
+            LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                              "VALUES (@p0, @p1, 'PST-P1', 'PST-C1', '2026-05-04 00:00:00', '2026-05-04 00:00:00', @p2, @p2, 0, 0, 0, 0, 0, 0, 1, '$|,|.')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsInvoice.Split("|"c)(0), lsInvoice.Split("|"c)(1))
+        Next
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtInv_ClientID", lcSession, "ddViewBy=Client", "txtInv_ClientID=PST-C1")
+        Dim lsRow1 As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*PST-INV1").Groups(1).Value
+        Dim lsRow2 As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*PST-INV2").Groups(1).Value
+        Assert.NotEqual("", lsRow1)
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtAmount=350", "ddPayMethod=Check", "txtReference=PST-CHK",
+                           lsRow1 & "$chkSelInv=on", lsRow1 & "$txtAmntApp=300", lsRow2 & "$chkSelInv=on", lsRow2 & "$txtAmntApp=50")
+        Assert.Equal("350.0|PST-CHK", LoginSite.Scalar("SELECT PayAmt || '|' || PayRef FROM Payment WHERE ClientID = 'PST-C1'"))
+        Assert.Equal("PST-INV1|300.0;PST-INV2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ClientID = 'PST-C1' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
+    End Sub
+
+    ' Receive Items opens on the order its link names (as the order page's Receive Items link writes
+    ' it); receiving both lines with Create Vendor Bill stores the received units, a bill of the
+    ' vendor with an expense line and a time entry, and their payables.
+    <Fact>
+    Public Sub ReceivingItemsCreatesTheVendorBill()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        NewOrder("PST-300", lcSession)
+        Dim lsPOID As String = LoginSite.Scalar("SELECT POID || '' FROM PurchaseOrder WHERE PONumber = 'PST-300'")
+        Dim lsUrl As String = "PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=PST-300%20&ParamchkShowAll=True&TermID=&POID=" & lsPOID
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Dim lsRowE As String = Regex.Match(lsPage, ">PST-E1<.*?name=""(GridPODetail\$ctl\d+)\$TxtBxunitsRcvd""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsRowA As String = Regex.Match(lsPage, ">PST-A1<.*?name=""(GridPODetail\$ctl\d+)\$TxtBxunitsRcvd""", RegexOptions.Singleline).Groups(1).Value
+        Assert.NotEqual("", lsRowE)
+        LoginSite.PostBack(lsUrl, lsPage, "lnkSave", lcSession, "ChkBxCreateVndrBill=on", lsRowE & "$ChckApply=on", lsRowE & "$TxtBxunitsRcvd=2", lsRowA & "$ChckApply=on", lsRowA & "$TxtBxunitsRcvd=1")
+        Const OfLines As String = "(SELECT PODetailID FROM PurchaseOrderDetail WHERE POID = (SELECT POID FROM PurchaseOrder WHERE PONumber = 'PST-300'))"
+        Assert.Equal("3", LoginSite.Scalar("SELECT SUM(UnitsReceived) FROM PurchaseOrderReceived WHERE PODetailID IN " & OfLines))
+        Dim lsOfBill As String = "(SELECT MAX(VendorBillID) FROM PurchaseOrderReceived WHERE PODetailID IN " & OfLines & ")"
+        Assert.Equal("PST-V1", LoginSite.Scalar("SELECT VendorID FROM VendorBill WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("PST-E1|2|12.5", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("PST-A1|1|40.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("65.0|65.0", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
+        ' The order's history (its link from the order page) lists the lines ordered and received.
+        Dim lsHistory As String = LoginSite.GetPage("PurchaseOrder/POTransHistory.aspx?ParamPOID=" & lsPOID & "&TermID=%20&ParamchkShowAll=True", lcSession)
+        Assert.Equal(2, Regex.Matches(lsHistory, "Item Received</td>").Count)
+        Assert.Equal(2, Regex.Matches(lsHistory, "Item Ordered</td>").Count)
+    End Sub
+
+    ' Clone, opened as the order page's Clone link opens it, saves a copy of the order with its
+    ' lines under the next number.
+    <Fact>
+    Public Sub AnOrderIsCloned()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        NewOrder("PST-400", lcSession)
+        Dim lsPOID As String = LoginSite.Scalar("SELECT POID || '' FROM PurchaseOrder WHERE PONumber = 'PST-400'")
+        Dim lsUrl As String = "PurchaseOrder/POClone.aspx?PONumberToBeCloned=PST-400&POID=" & Uri.EscapeDataString(lsPOID)
+        Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
+        Dim lsNumber As String = Regex.Match(lsPage, "value=""([^""]*)"" name=""TxtPONO""").Groups(1).Value
+        Assert.NotEqual("", lsNumber)
+        LoginSite.PostBack(lsUrl, lsPage, "lnkSave", lcSession)
+        Assert.Equal("PST-V1|PST-C1", LoginSite.Scalar("SELECT VendorID || '|' || ClientID FROM PurchaseOrder WHERE PONumber = @p0", lsNumber))
+        Assert.Equal("PST-A1,PST-E1", LoginSite.Scalar("SELECT group_concat(ItemID) FROM (SELECT ItemID FROM PurchaseOrderDetail WHERE POID = (SELECT POID FROM PurchaseOrder WHERE PONumber = @p0) ORDER BY ItemID)", lsNumber))
+    End Sub
+
+    ' A credit memo for the client's project is applied to its two open invoices; saving one
+    ' without a client ends in the page's own message.
+    <Fact>
+    Public Sub ACreditMemoIsAppliedToInvoices()
+        Const Url As String = "Payments/CreditMemo.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%'")
+        For Each lsInvoice In {"PST-CM1|300", "PST-CM2|200"}
+            LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                              "VALUES (@p0, @p1, 'PST-P1', 'PST-C1', '2026-05-04 00:00:00', '2026-05-04 00:00:00', @p2, @p2, 0, 0, 0, 0, 0, 0, 1, '$|,|.')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsInvoice.Split("|"c)(0), lsInvoice.Split("|"c)(1))
+        Next
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        Assert.Contains("Cannot Save! Either ClientID or ProjectID left blank.", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtClientID=", "txtProjectID=", "txtAmount=10"))
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtClientID", lcSession, "txtClientID=PST-C1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtProjectID", lcSession, "txtProjectID=PST-P1")
+        Dim lsRow1 As String = Regex.Match(lsPage, ">PST-CM1<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsRow2 As String = Regex.Match(lsPage, ">PST-CM2<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        Assert.NotEqual("", lsRow1)
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "hdnSave=True", "txtAmount=150", lsRow1 & "$chkSel=on", lsRow1 & "$txtAmntApp=100", lsRow2 & "$chkSel=on", lsRow2 & "$txtAmntApp=50")
+        Assert.Equal("PST-CM1|100.0;PST-CM2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
+    End Sub
+
+    ' The manual invoice's payment detail window, opened as its Paid Today link opens it, offers the
+    ' references of earlier payments and closes itself on Save.
+    <Fact>
+    Public Sub PaymentDetailOffersEarlierReferencesAndSaves()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Payment (PayID, ClientID, PayAmt, PayRef) VALUES ('{B5A00000-0000-0000-0000-000000000001}', 'PST-C1', 10, 'PST-REF9')")
+        Const Url As String = "Billing/frmPaymentDetail.aspx?pPaidToday=120&pTotal=440"
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        Assert.Contains(">PST-REF9</option>", lsPage)
+        Assert.Contains("<script language=Javascript>window.close();</script>", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtRef=PST-R1"))
     End Sub
 
 End Class
