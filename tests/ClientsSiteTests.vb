@@ -395,6 +395,17 @@ Public Class ClientsSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID IN ('C13PF1', 'C13PF2')")
     End Sub
 
+    ''' <summary>The expense filter page, opened from the expense log's filter link, stores the
+    ''' checked expense codes as the user's expense filter.</summary>
+    <Fact>
+    Public Sub ExpenseFilterFromTheExpenseLog()
+        LoginSite.Execute("INSERT OR REPLACE INTO Expense (ExpID, ExpDescription, IsInActive) VALUES ('C13XF1', 'Filtered one', 0), ('C13XF2', 'Filtered two', 0)")
+        Dim lsPage As String = Post("TimeExpense/EL1.aspx", Post("TimeExpense/EL1.aspx", Open("TimeExpense/EL1.aspx"), "cmbViewBy", "cmbViewBy=Employee"), "lnkExpenseFilters")
+        lsPage = Post("Filters/FilterPageExpense.aspx", lsPage, "lnkSaveProjFilters", RowControl(lsPage, "C13XF1", "chkSel") & "=on", RowControl(lsPage, "C13XF2", "chkSel") & "=on")
+        Assert.Contains("'C13XF1','C13XF2'", Value("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_EXPENSE_FILTERS'"))
+        LoginSite.Execute("DELETE FROM Expense WHERE ExpID IN ('C13XF1', 'C13XF2')")
+    End Sub
+
     ''' <summary>ChangeID renames an activity code and a client wherever they are used; the
     ''' filter pages store the checked clients and employees as the user's filter settings.</summary>
     <Fact>
