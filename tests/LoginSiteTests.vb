@@ -87,7 +87,7 @@ Public Class LoginSite
             Dim lsName As String = fs_Attribute(lmInput.Value, "name")
             Dim lsType As String = If(fs_Attribute(lmInput.Value, "type"), "text").ToLower()
             If lsName Is Nothing OrElse {"submit", "button", "image", "file"}.Contains(lsType) OrElse Regex.IsMatch(lmInput.Value, "\sdisabled") Then Continue For
-            If (lsType = "checkbox" OrElse lsType = "radio") AndAlso Not lmInput.Value.Contains("checked") Then Continue For
+            If (lsType = "checkbox" OrElse lsType = "radio") AndAlso Not Regex.IsMatch(Regex.Replace(lmInput.Value, """[^""]*""", """"""), "\schecked\b") Then Continue For
             ldFields(lsName) = If(fs_Attribute(lmInput.Value, "value"), If(lsType = "checkbox", "on", ""))
         Next
         For Each lmSelect As Match In Regex.Matches(psPage, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
