@@ -95,7 +95,7 @@
         </asp:TemplateColumn>
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" />
+            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" PostBackUrl='<%# GetPostBackUrl(Eval("InvNum").ToString(), Eval("ProjectID").ToString()).ToString() %>' />
             <asp:LinkButton ID="lstProjJournal" runat="server" Text="Journal" />
           </ItemTemplate>
         </asp:TemplateColumn>
@@ -111,6 +111,9 @@
         <asp:BoundColumn DataField="cTransactionInvDiscount" HeaderText="Discount" />
         <asp:BoundColumn DataField="RetainageAmount" HeaderText="Retainage" />
         <asp:BoundColumn DataField="IsLateFeeInvoice" HeaderText="Late Fee" />
+        <asp:BoundColumn DataField="InvNum" Visible="False" />
+        <asp:BoundColumn DataField="cInvRetainerAmtApplied" HeaderText="Retainer Applied" />
+        <asp:BoundColumn DataField="cTransactionInvDiscount" HeaderText="Discount" />
       </Columns>
     </asp:DataGrid>
     <asp:TextBox ID="lblJsRtn" runat="server" />

@@ -29,21 +29,57 @@
     <asp:TextBox ID="txtApplyToExpenses" runat="server" />
     <asp:Button ID="btnApplyServices" runat="server" />
     <asp:Button ID="btnApplyExpenses" runat="server" />
-    <asp:DataGrid ID="gridDetails" runat="server" AutoGenerateColumns="False">
+    <asp:DataGrid ID="gridDetails" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:TemplateColumn>
+          <ItemTemplate>
+            <asp:Image ID="imgType" runat="server" />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee ID" />
+        <asp:BoundColumn DataField="Date" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="ActExpID" HeaderText="Activity/Expense" />
+        <asp:BoundColumn DataField="Description" HeaderText="Description" />
+        <asp:TemplateColumn HeaderText="Amount">
+          <ItemTemplate>
+            <asp:Label ID="lblAmount" runat="server" />
+          </ItemTemplate>
+          <FooterTemplate>
+            <asp:Label ID="lblAmountFooter" runat="server" />
+          </FooterTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Paid">
+          <ItemTemplate>
+            <asp:Label ID="lblPaid" runat="server" />
+          </ItemTemplate>
+          <FooterTemplate>
+            <asp:Label ID="lblPaidFooter" runat="server" />
+          </FooterTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Balance">
+          <ItemTemplate>
+            <asp:Label ID="lblBalance" runat="server" />
+          </ItemTemplate>
+          <FooterTemplate>
+            <asp:Label ID="lblBalanceFooter" runat="server" />
+          </FooterTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Apply">
+          <ItemTemplate>
+            <asp:CheckBox ID="chkApply" runat="server" Checked='<%# Convert.ToDouble(Eval("Apply")) != 0 %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Amount Applied">
+          <ItemTemplate>
+            <asp:TextBox ID="AmountApplied" runat="server" Text='<%# Eval("AmountApplied") %>' />
+          </ItemTemplate>
+          <FooterTemplate>
+            <asp:Label ID="lblAmountAppliedFooter" runat="server" />
+          </FooterTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="Inv #" HeaderText="Invoice" />
+        <asp:BoundColumn DataField="Type" Visible="False" />
       </Columns>
     </asp:DataGrid>
     <input type="hidden" id="hdnPaymentMethod" runat="server" />
