@@ -82,6 +82,13 @@ Public Class LoginSite
     ' checked boxes, selected options, text areas), then psFields ("name=value") that the user typed.
     Public Function PostBack(ByVal psPath As String, ByVal psPage As String, ByVal psTarget As String,
                              ByVal pcCookies As System.Net.CookieContainer, ParamArray psFields As String()) As String
+        Return PostBackTo(psPath, psPath, psPage, psTarget, pcCookies, psFields)
+    End Function
+
+    ' The same post sent to psPath from the page at psFromPath (a button's PostBackUrl, a
+    ' cross-page post): the browser names psFromPath as the referrer.
+    Public Function PostBackTo(ByVal psPath As String, ByVal psFromPath As String, ByVal psPage As String, ByVal psTarget As String,
+                               ByVal pcCookies As System.Net.CookieContainer, ParamArray psFields As String()) As String
         Dim ldFields As New Dictionary(Of String, String)
         For Each lmInput As Match In Regex.Matches(psPage, "<input[^>]*>")
             Dim lsName As String = fs_Attribute(lmInput.Value, "name")
@@ -105,7 +112,7 @@ Public Class LoginSite
         For Each lsField As String In psFields
             ldFields(lsField.Substring(0, lsField.IndexOf("="c))) = lsField.Substring(lsField.IndexOf("="c) + 1)
         Next
-        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), pcCookies)
+        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), pcCookies, msBaseUrl.Value & psFromPath)
     End Function
 
     Private Shared Function fs_Attribute(ByVal psTag As String, ByVal psName As String) As String
@@ -158,14 +165,14 @@ Public Class LoginSite
     End Function
 
     ' Returns the body of the response, an error page's too, so that a failed assertion shows it.
-    Private Function fs_Request(ByVal psUrl As String, ByVal psForm As String, ByVal pcCookies As System.Net.CookieContainer) As String
+    Private Function fs_Request(ByVal psUrl As String, ByVal psForm As String, ByVal pcCookies As System.Net.CookieContainer, Optional ByVal psReferer As String = Nothing) As String
         Dim lrRequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(psUrl)
         lrRequest.CookieContainer = pcCookies
         lrRequest.Timeout = 180000
         lrRequest.UserAgent = "Mozilla/5.0"
         If psForm IsNot Nothing Then
             lrRequest.Method = "POST"
-            lrRequest.Referer = psUrl
+            lrRequest.Referer = If(psReferer, psUrl)
             lrRequest.ContentType = "application/x-www-form-urlencoded"
             Dim lbBody As Byte() = System.Text.Encoding.UTF8.GetBytes(psForm)
             Using lsBody As System.IO.Stream = lrRequest.GetRequestStream()
