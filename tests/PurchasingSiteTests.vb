@@ -153,6 +153,43 @@ Public Class PurchasingSiteTests
         Assert.Equal("PST-INV1|300.0;PST-INV2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ClientID = 'PST-C1' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
     End Sub
 
+    ' The details button of a checked invoice opens the disbursement window (a cross-page post) on
+    ' the invoice's billed time and expense entries with the amount applied spread over them; its
+    ' Save keeps the spread and the payment's Save stores it for each entry.
+    <Fact>
+    Public Sub APaymentIsSpreadOverTheInvoicesTimeAndExpenseEntries()
+        Const Url As String = "Payments/Payment.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM PaymentDisbursement WHERE TEELID IN ('{00000000-0000-0000-0000-0000000000D1}', '{00000000-0000-0000-0000-0000000000D2}')")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ClientID = 'PST-C1'")
+        LoginSite.Execute("DELETE FROM Payment WHERE ClientID = 'PST-C1'")
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PAYMENT_DISPLAYSETTINGS'")
+        LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                          "VALUES ('{00000000-0000-0000-0000-0000000000D0}', 'PST-INV3', 'PST-P1', 'PST-C1', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 150, 100, 50, 0, 0, 0, 0, 0, 1, '$|,|.')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, TEDate, EmployeeID, ProjectID, ActivityID, TEDescription, TEHours, TEBillRate, WUD, TETax1, TETax2, TETax3, TEBill, TransactionID) " &
+                          "VALUES ('{00000000-0000-0000-0000-0000000000D1}', '2026-05-01 00:00:00', 'PST-V1', 'PST-P1', 'PST-A1', 'Pst drafting', 2, 50, 1, 0, 0, 0, -1, '{00000000-0000-0000-0000-0000000000D0}')")
+        LoginSite.Execute("INSERT OR REPLACE INTO ExpenseLog (ELID, ELDate, EmployeeID, ProjectID, ExpID, ELDescription, ELChgAmt, ELBillable, TransactionID) " &
+                          "VALUES ('{00000000-0000-0000-0000-0000000000D2}', '2026-05-01 00:00:00', 'PST-V1', 'PST-P1', 'PST-E1', 'Pst boards', 50, -1, '{00000000-0000-0000-0000-0000000000D0}')")
+        Dim lsPage As String = LoginSite.GetPage(Url, lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtInv_ClientID", lcSession, "ddViewBy=Client", "txtInv_ClientID=PST-C1")
+        Dim lsRow As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*PST-INV3").Groups(1).Value
+        Assert.NotEqual("", lsRow)
+        Dim lsFields As String() = {"txtAmount=90", "ddPayMethod=Check", "txtReference=PST-CHK3", lsRow & "$chkSelInv=on", lsRow & "$txtAmntApp=90"}
+        Const Disbursement As String = "Payments/PaymentDisbursement.aspx?pInvNum=PST-INV3&pProjectId=PST-P1"
+        Dim lsDetails As String = LoginSite.PostBackTo(Disbursement, Url, lsPage, "!" & lsRow & "$imgDetails.x", lcSession,
+                                                       lsFields.Concat({lsRow & "$imgDetails.x=3", lsRow & "$imgDetails.y=3"}).ToArray())
+        Assert.Matches("Pst drafting.*Pst boards", Regex.Replace(lsDetails, "\s+", " "))
+        ' The amount is split by the unpaid services (100) and expenses (50); the user applies the
+        ' split to the entries (as the page's apply buttons do in the browser) and saves.
+        Assert.Contains("value=""$60.00"" name=""txtApplyToServices""", lsDetails)
+        Assert.Contains("value=""$30.00"" name=""txtApplyToExpenses""", lsDetails)
+        Dim lsSaved As String = LoginSite.PostBack(Disbursement, lsDetails, "lnkSave", lcSession, "gridDetails$ctl02$chkApply=on", "gridDetails$ctl02$AmountApplied=60",
+                                                   "gridDetails$ctl03$chkApply=on", "gridDetails$ctl03$AmountApplied=30")
+        Assert.Contains("window.close()", lsSaved)
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, lsFields)
+        Assert.Equal("0|30.0;1|60.0", LoginSite.Scalar("SELECT group_concat(EntryType || '|' || Amount, ';') FROM (SELECT * FROM PaymentDisbursement WHERE PayID = (SELECT PayID FROM Payment WHERE PayRef = 'PST-CHK3') ORDER BY EntryType)"))
+    End Sub
+
     ' Receive Items opens on the order its link names (as the order page's Receive Items link writes
     ' it); receiving both lines with Create Vendor Bill stores the received units, a bill of the
     ' vendor with an expense line and a time entry, and their payables.
