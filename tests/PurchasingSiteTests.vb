@@ -135,8 +135,7 @@ Public Class PurchasingSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("DELETE FROM TransactionTable WHERE ClientID = 'PST-C1'")
         LoginSite.Execute("DELETE FROM Payment WHERE ClientID = 'PST-C1'")
-        ' The page opens on the client the user last paid for; another client's grid there ends the
-        ' change of client in an event validation error (see the report), so the view starts empty.
+        ' The page opens on the client the user last paid for; the view starts empty here.
         LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PAYMENT_DISPLAYSETTINGS'")
         For Each lsInvoice In {"PST-INV1|300", "PST-INV2|200"}
             LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
@@ -151,6 +150,14 @@ Public Class PurchasingSiteTests
                            lsRow1 & "$chkSelInv=on", lsRow1 & "$txtAmntApp=300", lsRow2 & "$chkSelInv=on", lsRow2 & "$txtAmntApp=50")
         Assert.Equal("350.0|PST-CHK", LoginSite.Scalar("SELECT PayAmt || '|' || PayRef FROM Payment WHERE ClientID = 'PST-C1'"))
         Assert.Equal("PST-INV1|300.0;PST-INV2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ClientID = 'PST-C1' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
+        ' The page reopens on that client; an invoice checked there and a switch to another client
+        ' lists the other client's invoices.
+        lsPage = LoginSite.GetPage(Url, lcSession)
+        Assert.Contains("value=""PST-C1"" name=""txtInv_ClientID""", lsPage)
+        lsRow1 = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*PST-INV1").Groups(1).Value
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtInv_ClientID", lcSession, "txtInv_ClientID=PST-C2", lsRow1 & "$chkSelInv=on")
+        Assert.Contains("value=""PST-C2"" name=""txtInv_ClientID""", lsPage)
+        Assert.DoesNotContain("PST-INV1", lsPage)
     End Sub
 
     ' The details button of a checked invoice opens the disbursement window (a cross-page post) on

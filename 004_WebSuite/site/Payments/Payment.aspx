@@ -54,10 +54,6 @@
     <asp:TextBox ID="txtPaymentDate" runat="server" />
     <asp:TextBox ID="txtrem" runat="server" />
     <asp:Label ID="lblprojname" runat="server" />
-    <asp:TextBox ID="txtInv_ClientID" runat="server" />
-    <asp:Image ID="lstclient" runat="server" />
-    <asp:TextBox ID="txtProjectID" runat="server" />
-    <asp:Image ID="lstproject" runat="server" />
     <div id="divPreviousPayment" runat="server"></div>
     <asp:DataGrid ID="gridPreviousPayments" runat="server" AutoGenerateColumns="False">
       <Columns>
@@ -116,6 +112,10 @@
         <asp:BoundColumn DataField="cTransactionInvDiscount" HeaderText="Discount" />
       </Columns>
     </asp:DataGrid>
+    <asp:TextBox ID="txtInv_ClientID" runat="server" />
+    <asp:Image ID="lstclient" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="lstproject" runat="server" />
     <asp:TextBox ID="lblJsRtn" runat="server" />
     <asp:HiddenField ID="hdnConfirm" runat="server" />
     <asp:HiddenField ID="hdnjson" runat="server" />
