@@ -54,10 +54,6 @@
     <asp:TextBox ID="txtPaymentDate" runat="server" />
     <asp:TextBox ID="txtrem" runat="server" />
     <asp:Label ID="lblprojname" runat="server" />
-    <asp:TextBox ID="txtInv_ClientID" runat="server" />
-    <asp:Image ID="lstclient" runat="server" />
-    <asp:TextBox ID="txtProjectID" runat="server" />
-    <asp:Image ID="lstproject" runat="server" />
     <div id="divPreviousPayment" runat="server"></div>
     <asp:DataGrid ID="gridPreviousPayments" runat="server" AutoGenerateColumns="False">
       <Columns>
@@ -95,7 +91,7 @@
         </asp:TemplateColumn>
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" />
+            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" PostBackUrl='<%# GetPostBackUrl(Eval("InvNum").ToString(), Eval("ProjectID").ToString()).ToString() %>' />
             <asp:LinkButton ID="lstProjJournal" runat="server" Text="Journal" />
           </ItemTemplate>
         </asp:TemplateColumn>
@@ -111,8 +107,15 @@
         <asp:BoundColumn DataField="cTransactionInvDiscount" HeaderText="Discount" />
         <asp:BoundColumn DataField="RetainageAmount" HeaderText="Retainage" />
         <asp:BoundColumn DataField="IsLateFeeInvoice" HeaderText="Late Fee" />
+        <asp:BoundColumn DataField="InvNum" Visible="False" />
+        <asp:BoundColumn DataField="cInvRetainerAmtApplied" HeaderText="Retainer Applied" />
+        <asp:BoundColumn DataField="cTransactionInvDiscount" HeaderText="Discount" />
       </Columns>
     </asp:DataGrid>
+    <asp:TextBox ID="txtInv_ClientID" runat="server" />
+    <asp:Image ID="lstclient" runat="server" />
+    <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:Image ID="lstproject" runat="server" />
     <asp:TextBox ID="lblJsRtn" runat="server" />
     <asp:HiddenField ID="hdnConfirm" runat="server" />
     <asp:HiddenField ID="hdnjson" runat="server" />
