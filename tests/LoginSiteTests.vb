@@ -94,7 +94,11 @@ Public Class LoginSite
             Dim lsName As String = fs_Attribute(lmInput.Value, "name")
             Dim lsType As String = If(fs_Attribute(lmInput.Value, "type"), "text").ToLower()
             If lsName Is Nothing OrElse {"submit", "button", "image", "file"}.Contains(lsType) OrElse Regex.IsMatch(lmInput.Value, "\sdisabled") Then Continue For
-            If (lsType = "checkbox" OrElse lsType = "radio") AndAlso Not Regex.IsMatch(Regex.Replace(lmInput.Value, """[^""]*""", """"""), "\schecked\b") Then Continue For
+            If (lsType = "checkbox" OrElse lsType = "radio") AndAlso Not Regex.IsMatch(Regex.Replace(lmInput.Value, """[^""]*""", """"""), "\schecked\b") Then
+                ' Kept in its place (no value) for a box the user ticks: the browser posts in page order.
+                If Not ldFields.ContainsKey(lsName) Then ldFields(lsName) = Nothing
+                Continue For
+            End If
             ldFields(lsName) = If(fs_Attribute(lmInput.Value, "value"), If(lsType = "checkbox", "on", ""))
         Next
         For Each lmSelect As Match In Regex.Matches(psPage, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
@@ -112,7 +116,7 @@ Public Class LoginSite
         For Each lsField As String In psFields
             ldFields(lsField.Substring(0, lsField.IndexOf("="c))) = lsField.Substring(lsField.IndexOf("="c) + 1)
         Next
-        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), pcCookies, msBaseUrl.Value & psFromPath)
+        Return fs_Request(msBaseUrl.Value & psPath, String.Join("&", ldFields.Where(Function(f) f.Value IsNot Nothing).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), pcCookies, msBaseUrl.Value & psFromPath)
     End Function
 
     Private Shared Function fs_Attribute(ByVal psTag As String, ByVal psName As String) As String
