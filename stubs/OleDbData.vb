@@ -33,33 +33,31 @@ Public Class OleDbDataReader
         If jet Then
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
-                _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER") OrElse (t = "" AndAlso StoredGuid(inner, i))
+                ' An expression column (no declared type) whose first value is a GUID in its stored
+                ' '{...}' text form, such as IIf(a.TransactionID IS NULL, b.TransactionID,
+                ' a.TransactionID), or a date in the stored text form: Access hands back a Guid or a date.
+                Dim first As String = If(t = "", FirstText(inner, i), Nothing)
+                Dim d As Date
+                _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER") OrElse (first IsNot Nothing AndAlso Text.RegularExpressions.Regex.IsMatch(first, "^\{[0-9A-F]{8}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{12}\}$"))
                 _single(i) = inner.GetFieldType(i) Is GetType(Single)
-                _date(i) = t = "" AndAlso StoredDate(inner, i)
+                _date(i) = StoredDate(first, d)
             Next
         End If
     End Sub
 
-    ' The provider reads the first row before Read, so its value can be looked at here.
-    Private Shared Function StoredDate(ByVal inner As DbDataReader, ByVal i As Integer) As Boolean
+    ' The provider reads the first row before Read, so its value can be looked at here: the text it
+    ' holds, or Nothing (no row, or not text).
+    Private Shared Function FirstText(ByVal inner As DbDataReader, ByVal i As Integer) As String
         Try
-            Dim v As Object = If(inner.HasRows, inner.GetValue(i), Nothing)
-            Dim d As Date
-            Return TypeOf v Is String AndAlso Date.TryParseExact(CStr(v), AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d)
+            Return If(inner.HasRows, TryCast(inner.GetValue(i), String), Nothing)
         Catch ex As Exception
-            Return False
+            Return Nothing
         End Try
     End Function
 
-    ' Likewise an expression column whose first value is a GUID in its stored '{...}' text form,
-    ' such as IIf(a.TransactionID IS NULL, b.TransactionID, a.TransactionID): Access hands back a Guid.
-    Private Shared Function StoredGuid(ByVal inner As DbDataReader, ByVal i As Integer) As Boolean
-        Try
-            Dim v As Object = If(inner.HasRows, inner.GetValue(i), Nothing)
-            Return TypeOf v Is String AndAlso Text.RegularExpressions.Regex.IsMatch(CStr(v), "^\{[0-9A-F]{8}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{12}\}$")
-        Catch ex As Exception
-            Return False
-        End Try
+    ' Whether s is a date in the stored text form (AccessSql.DateForm), and that date.
+    Private Shared Function StoredDate(ByVal s As String, ByRef d As Date) As Boolean
+        Return s IsNot Nothing AndAlso Date.TryParseExact(s, AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d)
     End Function
 
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
@@ -87,10 +85,8 @@ Public Class OleDbDataReader
                 v = Date.FromOADate(_inner.GetDouble(ordinal))
             End Try
         End Try
-        If _date(ordinal) AndAlso TypeOf v Is String Then
-            Dim d As Date
-            If Date.TryParseExact(CStr(v), AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
-        End If
+        Dim d As Date
+        If _date(ordinal) AndAlso StoredDate(TryCast(v, String), d) Then Return d
         If _guid(ordinal) Then
             Dim g As Guid
             If TypeOf v Is String AndAlso Guid.TryParse(CStr(v), g) Then Return g
