@@ -4,6 +4,7 @@
 <html>
 <head id="Head1" runat="server">
   <title></title>
+  <script type="text/javascript" src="_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="frmCalViewMain" runat="server">

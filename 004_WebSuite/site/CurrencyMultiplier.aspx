@@ -3,6 +3,7 @@
 <html>
 <head runat="server" id="Head1">
   <title id="title1" runat="server">Currency</title>
+  <script type="text/javascript" src="_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="form1" runat="server">

@@ -6,6 +6,7 @@
   <script type="text/javascript">
     function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) { w.focus(); } }
   </script>
+  <script type="text/javascript" src="_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <asp:Label ID="lblVersion" runat="server" />

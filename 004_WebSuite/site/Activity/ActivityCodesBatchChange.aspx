@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
   <title></title>
+  <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="form1" runat="server">

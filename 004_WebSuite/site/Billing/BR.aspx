@@ -4,6 +4,7 @@
 <head runat="server">
   <title>Billing Review</title>
   <style type="text/css">.hdn { display: none; }</style>
+  <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="BR" runat="server">

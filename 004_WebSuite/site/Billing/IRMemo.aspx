@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
   <title>Invoice Memo</title>
+  <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="Form1" runat="server">

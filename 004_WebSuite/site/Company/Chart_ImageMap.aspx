@@ -4,6 +4,7 @@
 <html>
 <head runat="server">
   <title>Company</title>
+  <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="form1" runat="server">

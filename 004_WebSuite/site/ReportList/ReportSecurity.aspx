@@ -3,6 +3,7 @@
 <html>
 <head id="Head1" runat="server">
   <title>Report Security</title>
+  <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="Form1" runat="server">

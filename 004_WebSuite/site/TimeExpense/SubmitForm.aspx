@@ -3,6 +3,7 @@
 <html>
 <head runat="server" id="Head1">
   <title></title>
+  <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
   <form id="Form1" runat="server">
