@@ -891,7 +891,7 @@ CREATE TABLE ManInvDetail (
 );
 CREATE TABLE MessageTable (
   MessageID TEXT PRIMARY KEY,
-  DeleteStatus INTEGER,
+  DeleteStatus INTEGER DEFAULT 0,
   HasLinkedFiles BOOLEAN DEFAULT 0,
   LastUpdated DATETIME,
   Message TEXT,
@@ -1187,7 +1187,7 @@ CREATE TABLE PurchaseOrder (
   CreatedBy TEXT,
   CreatedOn DATETIME,
   DueDate DATETIME,
-  IsInActive BOOLEAN DEFAULT 0,
+  IsInActive INTEGER DEFAULT 0,
   LastUpdated DATETIME,
   PODate DATETIME,
   POMemo TEXT,
