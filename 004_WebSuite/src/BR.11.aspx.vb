@@ -181,7 +181,7 @@ Partial Public Class br
         lGUID = ""
 
         Session("BR_TEDProjectID") = gp_GetCellText(gridBR.Rows(rowno), "ProjectID")
-        lGUID = Session("BR_SessionGUID")
+        lGUID = Session("BR_SessionGUID").ToString
         Session("BR_WUDDateFrom") = txtDateFrom.Text
         Session("BR_WUDDateTo") = txtDateTo.Text
         lDateFrom = FormatDateTime(Session("BR_WUDDateFrom"), DateFormat.GeneralDate)
