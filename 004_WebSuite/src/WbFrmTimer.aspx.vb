@@ -661,13 +661,13 @@ Partial Public Class WebiTimer
                 lnkNew.Attributes.Remove("onclick")
             Else
                 lnkNew.Enabled = True
-                lnkNew.Attributes.Add("onclick", "javascript:var Nwnd = window.open('../WbfrmMain.aspx?pageLink=TimeExpense/WbfrmTimer.aspx&currentTabStrip=ts_time&pagetitle=Timer&currentBtn=btntime&currentTabButton=tab_timer','','status=0,top=20,left=70,toolbar=0,width=1000,height=800,scrollbars=1,resizable=1');Nwnd.focus(); return false;")
+                lnkNew.Attributes.Add("onclick", "javascript:var Nwnd = window.open('../wbFrmMain.aspx?pageLink=TimeExpense/WbfrmTimer.aspx&currentTabStrip=ts_time&pagetitle=Timer&currentBtn=btntime&currentTabButton=tab_timer','','status=0,top=20,left=70,toolbar=0,width=1000,height=800,scrollbars=1,resizable=1');Nwnd.focus(); return false;")
             End If
         End If
 
         If Session("gs_UserID").ToUpper() = "SUPERVISOR" Then ''Session variable set by Login Screen. Note also caps
             lnkNew.Enabled = True
-            lnkNew.Attributes.Add("onclick", "javascript:var Nwnd = window.open('../WbfrmMain.aspx?pageLink=TimeExpense/WbfrmTimer.aspx&currentTabStrip=ts_time&pagetitle=Timer&currentBtn=btntime&currentTabButton=tab_timer','','status=0,top=20,left=70,toolbar=0,width=1000,height=800,scrollbars=1,resizable=1');Nwnd.focus(); return false;")
+            lnkNew.Attributes.Add("onclick", "javascript:var Nwnd = window.open('../wbFrmMain.aspx?pageLink=TimeExpense/WbfrmTimer.aspx&currentTabStrip=ts_time&pagetitle=Timer&currentBtn=btntime&currentTabButton=tab_timer','','status=0,top=20,left=70,toolbar=0,width=1000,height=800,scrollbars=1,resizable=1');Nwnd.focus(); return false;")
         End If
 
     End Sub
