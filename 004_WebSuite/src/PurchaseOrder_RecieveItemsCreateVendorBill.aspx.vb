@@ -1660,7 +1660,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         End If
         If Session("FROM_RecieveItems") = True Then
             Session("FROM_RecieveItems") = Nothing
-            Response.Redirect("../PurchaseOrder/ShowReceiveItems.aspx")
+            Response.Redirect("../PurchaseOrder/RecieveItemsCreateVendorBill.aspx")
         End If
     End Sub
     Private Sub fp_GetCostRateBillRateFromActEmp(ByVal sProjectID As String, ByVal sEmployeeID As String, ByVal ActivityId As String, ByRef pRate As Double, ByVal pIsBillRate As Boolean)

@@ -560,8 +560,8 @@ Partial Public Class wbFrmMain
         'Accouting
         tab_vendorbill.Attributes.Add("href", "javascript:pageLoadfromTabs('VendorBills/frmVendorBills.aspx','ts_accounting','" & Session("VNDRCustonLabel") & " Bills','tab_vendorbill')")
         tab_purchaseorder.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/PurchaseOrder.aspx','ts_accounting','" & Session("PurchaseOrder_CustomLabel") & "','tab_purchaseorder')")
-        tab_receiveitem.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/ShowReceiveItems.aspx','ts_accounting','Receive Items','tab_receiveitem')")
-        tab_receiveitemandcreatebill.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/ShowReceiveItems.aspx?CreateBill=True','ts_accounting','Receive Items and Create Bill','tab_receiveitemandcreatebill')")
+        tab_receiveitem.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/RecieveItemsCreateVendorBill.aspx','ts_accounting','Receive Items','tab_receiveitem')")
+        tab_receiveitemandcreatebill.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/RecieveItemsCreateVendorBill.aspx?CreateBill=True','ts_accounting','Receive Items and Create Bill','tab_receiveitemandcreatebill')")
         tab_projectcenter.Attributes.Add("href", "javascript:pageLoadfromTabs('ProjectCenter/frmProjectCenterListView.aspx','ts_list','" & Session("gs_Project_CusLabels_0") & " Center','tab_projectcenter')")
 
         'Settings
