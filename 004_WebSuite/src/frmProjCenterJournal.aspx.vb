@@ -85,10 +85,12 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                 pnlNewProjJoornal.Visible = True
                 pnlNewProjJoornal.Style("left") = pnlProjJournal1.Style("left")
                 pnlNewProjJoornal.Style("top") = pnlProjJournal1.Style("top")
-                fp_fillControls(Server.HtmlDecode(Request.QueryString("ProjID") & ""), Session("gs_UserID").ToString() & "", Request.QueryString("jLinkID") & "", Request.QueryString("JType") & "")
+                fp_fillControls(Server.HtmlDecode(Request.QueryString("jProjectID") & ""), Session("gs_UserID").ToString() & "", Request.QueryString("jLinkID") & "", Request.QueryString("JType") & "")
             Else
                 If Not Request.QueryString("ViewBy") Is Nothing Then
                     ddViewBy.SelectedIndex = CInt(Request.QueryString("ViewBy"))
+                    ' The record the link names: a project, client, employee or vendor, as ViewBy says.
+                    txtProjectID.Text = Request.QueryString("jProjectID") & Request.QueryString("jClientID") & Request.QueryString("jEmployeeID") & Request.QueryString("jVendorID")
                     fp_FillProjectID()
                     fp_PopulateProjectJournalGrid(grdProjectJournal.CurrentPageIndex)
                     If ddViewBy.SelectedIndex <> 8 Then
@@ -1216,7 +1218,8 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
         txtProjID.Attributes.Add("onkeyup", "javascript:if(this.value.indexOf('[')>=0)this.value='';GetItems(this,event,'NewProjectJournalTableAjax',true)")
         txtProjID.Attributes.Add("autocomplete", "off")
         txtProjID.Attributes.Add("onblur", "javascript:hideListbox('lstMatch','txtProjID')")
-        lnkAddJournalCategory.Attributes.Add("href", "Javascript:window.location='frmProjCenterProjectJournalCategory.aspx';")
+        ' Project/ProjectJournal.aspx is this page too: its categories are Project/ProjectJournalCategory.aspx.
+        lnkAddJournalCategory.Attributes.Add("href", "Javascript:window.location='" & If(Request.Path.ToLower().Contains("/project/"), "ProjectJournalCategory.aspx", "frmProjCenterProjectJournalCategory.aspx") & "';")
         lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/project_center_journal_tab.htm',false)")
         lnkNewJournalHelp.Attributes.Add("href", "javascript:DisplayHelp('/new_project_journal.htm',false)")
         txtJournalNotes.Attributes.Add("onblur", "javascript:CleanStringMemoNotes(this)")
