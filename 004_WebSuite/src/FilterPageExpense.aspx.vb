@@ -44,7 +44,7 @@ Public Class FilterPageExpense
             Label1.Text = Session("EC_CustomLabel") & " Filters"
 
             'Get the security setting for Expense
-            fp_GetExpenseSecurity(Session("gs_UserID").ToString)
+            gp_GetExpenseSecurity(Session("gs_UserID").ToString, Me)
 
             Dim dtGridData As New DataTable
             Dim sSQLQuery As String = "SELECT ExpID, ExpDescription, ExpBillable "
@@ -279,114 +279,5 @@ Public Class FilterPageExpense
                     headerCheckBox.Attributes.Add("onclick", "javascript: selectAllChk('" + headerCheckBox.ClientID + "','chkSel','gridExpense',2);")
                 End If
         End Select
-    End Sub
-
-    Private Sub fp_GetExpenseSecurity(ByVal UID As String)
-        'Code Analysis - 02-Dec-2010
-
-        'Initialize the global expense security variables
-        Session("AllowToUse_Exp") = True
-        Session("AllowUpdate_Exp") = True
-        Session("AllowDelete_Exp") = True
-        Session("AllowAddNew_Exp") = True
-        Session("AllowPrint_Exp") = True
-        Session("AllowGroupToUse_Exp") = True
-        Session("AllowGroupUpdate_Exp") = True
-        Session("AllowGroupDelete_Exp") = True
-        Session("AllowGroupAddNew_Exp") = True
-        Session("AllowAccessToCostRateMarkup_Exp") = True
-        ' Set to False only by flag 11 in editions other than BAS or LITE, which makes the grid
-        ' query filter by assigned codes.
-        Session("giEC_SkipEmployeeControl") = True
-
-        Dim sAccessRights As String
-        Dim iCount As Short
-        Dim bSecurityList(12) As Byte
-        Dim iPos As Short
-
-        ''Initialize The Security Array Value
-        For iPos = 0 To 12
-            bSecurityList(iPos) = CType("1", Byte)
-        Next iPos
-
-        If Session("gb_SecurityOn") = True Then
-
-            ''Get The Security List For The Current User
-            sAccessRights = gf_GetSecuritySettings(21, UID, CType(Session("cnGlobal"), OleDbConnection), True, False)
-            ' One Replace pass cannot fill back-to-back empty fields, because each match uses up
-            ' the shared "|". For example "|0|||1|" becomes "|0|1||1|" after one pass and
-            ' "|0|1|1|1|" after two. An empty field ends up meaning allowed (1).
-            sAccessRights = sAccessRights.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
-
-            ''Remove Leading | In bSecurityList
-            If Left(sAccessRights, 1) = "|" Then
-                ' Drops both the first and the last character, so "|0|1|" becomes "0|1".
-                sAccessRights = Mid$(sAccessRights, 2, sAccessRights.Length - 2)
-            End If
-
-            ''Load Current States Into Array
-            For iPos = 0 To Len(Trim(sAccessRights)) - 1 Step 2
-                Try
-                    bSecurityList(iCount) = CType("1", Byte)
-                Catch
-
-                End Try
-                Try
-                    bSecurityList(iCount) = CType(sAccessRights.Substring(iPos, 1), Byte)
-                Catch
-
-                End Try
-                iCount = iCount + 1
-            Next iPos
-
-            ''Set The Access Variables
-            If bSecurityList(0) = 0 Then
-                Session("AllowToUse_Exp") = False
-            End If
-
-            ' Without the use right the page ends here, before any grid data is loaded.
-            If Session("AllowToUse_Exp") = False Then
-                Me.MaintainScrollPositionOnPostBack = False
-                Response.Write(gs_SecurityPermissionMessageRoot)
-                Response.End()
-            End If
-
-            If bSecurityList(1) = 0 Then
-                Session("AllowUpdate_Exp") = False
-            End If
-            If bSecurityList(2) = 0 Then
-                Session("AllowDelete_Exp") = False
-            End If
-            If bSecurityList(3) = 0 Then
-                Session("AllowAddNew_Exp") = False
-            End If
-            If bSecurityList(4) = 0 Then
-                Session("AllowPrint_Exp") = False
-            End If
-            If bSecurityList(5) = 0 Then
-                Session("AllowGroupToUse_Exp") = False
-            End If
-            If bSecurityList(6) = 0 Then
-                Session("AllowGroupUpdate_Exp") = False
-            End If
-            If bSecurityList(7) = 0 Then
-                Session("AllowGroupDelete_Exp") = False
-            End If
-            If bSecurityList(8) = 0 Then
-                Session("AllowGroupAddNew_Exp") = False
-            End If
-            If bSecurityList(10) = 0 Then
-                Session("AllowAccessToCostRateMarkup_Exp") = False
-            End If
-
-            'Check If All Expneses Available
-            If TimeLockRegLic.gs_ProdFlavor = "BAS" OrElse TimeLockRegLic.gs_ProdFlavor = "LITE" Then
-                Session("giEC_SkipEmployeeControl") = True
-            Else
-                If bSecurityList(11) = 0 Then
-                    Session("giEC_SkipEmployeeControl") = False
-                End If
-            End If
-        End If
     End Sub
 End Class

@@ -131,6 +131,117 @@ Partial Public Module mdlGProc
         End Try
         Exit Sub
     End Sub
+
+    ' The expense rights of the user (security module 21), as the expense filter and the expense
+    ' codes page set them in the session (the batch change reads them).
+    Public Sub gp_GetExpenseSecurity(ByVal UID As String, ByVal objPage As System.Web.UI.Page)
+        'Code Analysis - 02-Dec-2010
+
+        'Initialize the global expense security variables
+        HttpContext.Current.Session("AllowToUse_Exp") = True
+        HttpContext.Current.Session("AllowUpdate_Exp") = True
+        HttpContext.Current.Session("AllowDelete_Exp") = True
+        HttpContext.Current.Session("AllowAddNew_Exp") = True
+        HttpContext.Current.Session("AllowPrint_Exp") = True
+        HttpContext.Current.Session("AllowGroupToUse_Exp") = True
+        HttpContext.Current.Session("AllowGroupUpdate_Exp") = True
+        HttpContext.Current.Session("AllowGroupDelete_Exp") = True
+        HttpContext.Current.Session("AllowGroupAddNew_Exp") = True
+        HttpContext.Current.Session("AllowAccessToCostRateMarkup_Exp") = True
+        ' Set to False only by flag 11 in editions other than BAS or LITE, which makes the grid
+        ' query filter by assigned codes.
+        HttpContext.Current.Session("giEC_SkipEmployeeControl") = True
+
+        Dim sAccessRights As String
+        Dim iCount As Short
+        Dim bSecurityList(12) As Byte
+        Dim iPos As Short
+
+        ''Initialize The Security Array Value
+        For iPos = 0 To 12
+            bSecurityList(iPos) = CType("1", Byte)
+        Next iPos
+
+        If HttpContext.Current.Session("gb_SecurityOn") = True Then
+
+            ''Get The Security List For The Current User
+            sAccessRights = gf_GetSecuritySettings(21, UID, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), True, False)
+            ' One Replace pass cannot fill back-to-back empty fields, because each match uses up
+            ' the shared "|". For example "|0|||1|" becomes "|0|1||1|" after one pass and
+            ' "|0|1|1|1|" after two. An empty field ends up meaning allowed (1).
+            sAccessRights = sAccessRights.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+
+            ''Remove Leading | In bSecurityList
+            If Left(sAccessRights, 1) = "|" Then
+                ' Drops both the first and the last character, so "|0|1|" becomes "0|1".
+                sAccessRights = Mid$(sAccessRights, 2, sAccessRights.Length - 2)
+            End If
+
+            ''Load Current States Into Array
+            For iPos = 0 To Len(Trim(sAccessRights)) - 1 Step 2
+                Try
+                    bSecurityList(iCount) = CType("1", Byte)
+                Catch
+
+                End Try
+                Try
+                    bSecurityList(iCount) = CType(sAccessRights.Substring(iPos, 1), Byte)
+                Catch
+
+                End Try
+                iCount = iCount + 1
+            Next iPos
+
+            ''Set The Access Variables
+            If bSecurityList(0) = 0 Then
+                HttpContext.Current.Session("AllowToUse_Exp") = False
+            End If
+
+            ' Without the use right the page ends here, before any grid data is loaded.
+            If HttpContext.Current.Session("AllowToUse_Exp") = False Then
+                objPage.MaintainScrollPositionOnPostBack = False
+                HttpContext.Current.Response.Write(gs_SecurityPermissionMessageRoot)
+                HttpContext.Current.Response.End()
+            End If
+
+            If bSecurityList(1) = 0 Then
+                HttpContext.Current.Session("AllowUpdate_Exp") = False
+            End If
+            If bSecurityList(2) = 0 Then
+                HttpContext.Current.Session("AllowDelete_Exp") = False
+            End If
+            If bSecurityList(3) = 0 Then
+                HttpContext.Current.Session("AllowAddNew_Exp") = False
+            End If
+            If bSecurityList(4) = 0 Then
+                HttpContext.Current.Session("AllowPrint_Exp") = False
+            End If
+            If bSecurityList(5) = 0 Then
+                HttpContext.Current.Session("AllowGroupToUse_Exp") = False
+            End If
+            If bSecurityList(6) = 0 Then
+                HttpContext.Current.Session("AllowGroupUpdate_Exp") = False
+            End If
+            If bSecurityList(7) = 0 Then
+                HttpContext.Current.Session("AllowGroupDelete_Exp") = False
+            End If
+            If bSecurityList(8) = 0 Then
+                HttpContext.Current.Session("AllowGroupAddNew_Exp") = False
+            End If
+            If bSecurityList(10) = 0 Then
+                HttpContext.Current.Session("AllowAccessToCostRateMarkup_Exp") = False
+            End If
+
+            'Check If All Expneses Available
+            If TimeLockRegLic.gs_ProdFlavor = "BAS" OrElse TimeLockRegLic.gs_ProdFlavor = "LITE" Then
+                HttpContext.Current.Session("giEC_SkipEmployeeControl") = True
+            Else
+                If bSecurityList(11) = 0 Then
+                    HttpContext.Current.Session("giEC_SkipEmployeeControl") = False
+                End If
+            End If
+        End If
+    End Sub
 #End Region
 
     '+++VID071

@@ -423,7 +423,7 @@ Partial Public Class wbFrmMain
                 strHBtn = "btnlist"
                 strHTabStrip = "tab_activity"
             Case "expensecode"
-                strPage = "ExpenseCode/Expensecode.aspx"
+                strPage = "ExpenseCode/ExpenseCode.aspx"
                 strTabStrip = "ts_list"
                 strHPage = "Expense Codes"
                 strHBtn = "btnlist"
@@ -546,7 +546,7 @@ Partial Public Class wbFrmMain
         tab_clientcontact.Attributes.Add("href", "javascript:pageLoadfromTabs('Client/ClientContact.aspx','ts_list','" & Session("ClientCon_CustomLabel") & "','tab_clientcontact')")
         tab_project.Attributes.Add("href", "javascript:pageLoadfromTabs('Project/Project.aspx','ts_list','" & Session("gs_Project_CusLabels_0") & "','tab_project')")
         tab_activity.Attributes.Add("href", "javascript:pageLoadfromTabs('Activity/ActivityCodes.aspx','ts_list','" & Session("Activity_CustomLabel") & "','tab_activity')")
-        tab_expense.Attributes.Add("href", "javascript:pageLoadfromTabs('ExpenseCode/Expensecode.aspx','ts_list','" & Session("EC_CustomLabel") & "','tab_expense')")
+        tab_expense.Attributes.Add("href", "javascript:pageLoadfromTabs('ExpenseCode/ExpenseCode.aspx','ts_list','" & Session("EC_CustomLabel") & "','tab_expense')")
 
 
         'Management
