@@ -423,7 +423,7 @@ Partial Public Class wbFrmMain
                 strHBtn = "btnlist"
                 strHTabStrip = "tab_activity"
             Case "expensecode"
-                strPage = "ExpenseCode/Expensecode.aspx"
+                strPage = "ExpenseCode/ExpenseCode.aspx"
                 strTabStrip = "ts_list"
                 strHPage = "Expense Codes"
                 strHBtn = "btnlist"
@@ -546,7 +546,7 @@ Partial Public Class wbFrmMain
         tab_clientcontact.Attributes.Add("href", "javascript:pageLoadfromTabs('Client/ClientContact.aspx','ts_list','" & Session("ClientCon_CustomLabel") & "','tab_clientcontact')")
         tab_project.Attributes.Add("href", "javascript:pageLoadfromTabs('Project/Project.aspx','ts_list','" & Session("gs_Project_CusLabels_0") & "','tab_project')")
         tab_activity.Attributes.Add("href", "javascript:pageLoadfromTabs('Activity/ActivityCodes.aspx','ts_list','" & Session("Activity_CustomLabel") & "','tab_activity')")
-        tab_expense.Attributes.Add("href", "javascript:pageLoadfromTabs('ExpenseCode/Expensecode.aspx','ts_list','" & Session("EC_CustomLabel") & "','tab_expense')")
+        tab_expense.Attributes.Add("href", "javascript:pageLoadfromTabs('ExpenseCode/ExpenseCode.aspx','ts_list','" & Session("EC_CustomLabel") & "','tab_expense')")
 
 
         'Management
@@ -560,8 +560,8 @@ Partial Public Class wbFrmMain
         'Accouting
         tab_vendorbill.Attributes.Add("href", "javascript:pageLoadfromTabs('VendorBills/frmVendorBills.aspx','ts_accounting','" & Session("VNDRCustonLabel") & " Bills','tab_vendorbill')")
         tab_purchaseorder.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/PurchaseOrder.aspx','ts_accounting','" & Session("PurchaseOrder_CustomLabel") & "','tab_purchaseorder')")
-        tab_receiveitem.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/ShowReceiveItems.aspx','ts_accounting','Receive Items','tab_receiveitem')")
-        tab_receiveitemandcreatebill.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/ShowReceiveItems.aspx?CreateBill=True','ts_accounting','Receive Items and Create Bill','tab_receiveitemandcreatebill')")
+        tab_receiveitem.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/RecieveItemsCreateVendorBill.aspx','ts_accounting','Receive Items','tab_receiveitem')")
+        tab_receiveitemandcreatebill.Attributes.Add("href", "javascript:pageLoadfromTabs('PurchaseOrder/RecieveItemsCreateVendorBill.aspx?CreateBill=True','ts_accounting','Receive Items and Create Bill','tab_receiveitemandcreatebill')")
         tab_projectcenter.Attributes.Add("href", "javascript:pageLoadfromTabs('ProjectCenter/frmProjectCenterListView.aspx','ts_list','" & Session("gs_Project_CusLabels_0") & " Center','tab_projectcenter')")
 
         'Settings
