@@ -12,7 +12,7 @@
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:DataGrid ID="gridJournalCategory" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="15" OnItemCommand="doInsert">
+    <asp:DataGrid ID="gridJournalCategory" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="15">
       <PagerStyle Mode="NumericPages" />
       <Columns>
         <asp:TemplateColumn HeaderText="Type" SortExpression="JType"><ItemTemplate><asp:Label ID="JType" runat="server" Text='<%# Eval("JType") %>' /></ItemTemplate><EditItemTemplate><asp:Label ID="JType" runat="server" Text='<%# Eval("JType") %>' /></EditItemTemplate></asp:TemplateColumn>
