@@ -248,7 +248,7 @@ Partial Public Class ServiceFeeSchedule
             ' uses the FSID that Assignvals saved in Session from the item text.
             If UpdateAll And FieldName = "" Then
 
-                sSQL = sSQL & "FSName='" & Replace(TxtSFSName.Text.Trim, "'", "''") & "',Status='" & Replace(SFSStatus.SelectedItem.Text.Trim, "'", "''") & "',LastUpdated=" & fs_LastUpdated & " WHERE FSID=  '" & Replace(FSID.SelectedValue, "'", "''") & " '; "
+                sSQL = sSQL & "FSName='" & Replace(TxtSFSName.Text.Trim, "'", "''") & "',Status='" & Replace(SFSStatus.SelectedItem.Text.Trim, "'", "''") & "',LastUpdated=" & fs_LastUpdated & " WHERE FSID=  '" & Replace(FSID.SelectedValue, "'", "''") & "'; "
             Else
 
                 If FieldName = "Desc" Then
@@ -258,7 +258,7 @@ Partial Public Class ServiceFeeSchedule
                 End If
 
                 sSQL = sSQL & ",LastUpdated=" & fs_LastUpdated & ""
-                sSQL = sSQL & " WHERE FSID=  '" & Replace(lsFSID, "'", "''") & " ';"
+                sSQL = sSQL & " WHERE FSID=  '" & Replace(lsFSID, "'", "''") & "';"
 
             End If
 
