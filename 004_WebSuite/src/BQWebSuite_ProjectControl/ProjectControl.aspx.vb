@@ -100,6 +100,7 @@ Partial Public Class ProjectControl : Inherits BasePage
             If txtProject.Text = "" Then
                 txtProject.Text = Session("ProjectID")
                 txtProjectName.Text = Session("ProjectName")
+                Session("ProjIdSelecte") = Session("ProjectID")
             End If
         ElseIf Session("ViewBYAssign") & "" = Session("gs_Employee_CusLabels_0") Then
             Session("ViewBYAssign") = Session("gs_Employee_CusLabels_0")
