@@ -11,7 +11,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 	Inherits BasePage
 
 	Private dt As DataTable
-	Private FSChildNodes As ArrayList
+	Private FSChildNodes As New ArrayList
 
 	Protected WithEvents lbl_id As Label
 	Protected WithEvents lbl_name As Label
@@ -211,6 +211,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
 		' Runs even when navigation failed, because errors above are caught and ignored.
 		fp_RefreshProjectTotals()
+		fp_ControlAttributes()
 
 		fp_OverviewComparionChart(False)
 		Dim bHasChlidrenProjects As Boolean
@@ -251,6 +252,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 		End Try
 
 		fp_RefreshProjectTotals()
+		fp_ControlAttributes()
 
 		fp_OverviewComparionChart(False)
 		Dim bHasChlidrenProjects As Boolean
