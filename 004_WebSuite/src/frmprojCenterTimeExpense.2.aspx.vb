@@ -88,6 +88,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
             txtFrom.Text = Session("ProjectID_projcenter")
             ' Using the same project in both boxes limits the grid to the current project.
             txtTo.Text = Session("ProjectID_projcenter")
+            HiddenFieldProjectID.Value = Session("ProjectID_projcenter")
             'Populate grid
             fp_PopulateTEReviewerGrid(grdReviewer.CurrentPageIndex, False)
 
