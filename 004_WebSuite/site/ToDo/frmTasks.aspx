@@ -1,4 +1,4 @@
-<%@ Page Inherits="WebSuite.ToDo_frmTasks" AutoEventWireup="false" %>
+<%@ Page Inherits="WebSuite.ToDo_frmTasks" AutoEventWireup="false" EnableEventValidation="false" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
