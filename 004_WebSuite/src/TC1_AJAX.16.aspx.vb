@@ -51,6 +51,7 @@ Partial Public Class TC1_AJAX
             fp_GetLastUserInfo()
             fp_ControlStylesforMAC()
             fp_PopulateClassification()
+            fp_SetStartTimeCombo(False)
             Session("ReturnURL") = "TimeExpense/TC1_AJAX.aspx"
             Session("SessionEditKey") = Guid.NewGuid.ToString()
             ViewState.Add("SessionEditKey", Session("SessionEditKey"))
