@@ -292,7 +292,7 @@ Partial Public Class TC1_AJAX
 
         f_dt = Nothing
         f_dt = gf_GetDataTable(Session("cnGlobal"), Session("TCSV_sSQL"), PageNumber, CShort(ddRows.SelectedValue), Session("MaximumRecords"), True)
-        BindGrid(gridTE, f_dt, True)
+        BindGrid(gridTE, f_dt, PageNumber = 0)
         gp_BindSubmitImages(f_dt, gridTE, False)
         fp_Bind_VendorBillImage()
 
