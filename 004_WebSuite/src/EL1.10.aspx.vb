@@ -201,7 +201,7 @@ Partial Public Class EL1
 
     End Sub
 
-    Private Sub Page_LoadComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LoadComplete
+    Private Sub Page_LoadComplete(ByVal sender As Object, ByVal e As System.EventArgs)
         ff_CheckELRequiredFields()
     End Sub
 
