@@ -449,7 +449,7 @@ Partial Public Class TC1_AJAX
             End If
             LnkPasteSpecial.Enabled = True
             If LnkPaste.Text = "Paste" Then
-                fbCopyAsIs = True
+                fbCopyAsIs = (Session("pastespecial_okdetails") & "" = "")
                 fp_PasteTEntries(Nothing)
                 LnkPasteSpecial.Enabled = False
                 LnkPaste.Text = "Copy"
