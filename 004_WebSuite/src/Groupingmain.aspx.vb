@@ -1209,6 +1209,10 @@ Public Class GroupingMain
         Call fp_GetDetails()
 
         Call fp_SetGroupStatus()
+        ' The chosen group's name, from the list the ID is picked from (ID |. name |. in-active).
+        For Each lo_Row As DataRow In CType(Session("ProjGroupData"), DataTable).Rows
+            If Split(lo_Row("ID") & "", " |. ")(0) = txtGrpID.Text.Trim() Then Session("CGID") = txtGrpID.Text.Trim() : Session("CGNAME") = lo_Row("NAME") & "" : fp_fillControls()
+        Next
 
         If Session("Groups_AllowDelete") = False And UCase(Session("gs_UserID")) <> "SUPERVISOR" Then
             lnkDelete.Enabled = False
