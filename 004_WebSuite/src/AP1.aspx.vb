@@ -219,7 +219,7 @@ Partial Public Class EL1
                 ' to CDate below, which throws InvalidCastException on text it cannot parse.
                 If txtDateFromEL.Text = "" OrElse txtDateToEL.Text = "" Then
                     ldFrom = gf_ConvertDateToString("1", "1", "1970")
-                    ldTo = gf_ConvertDateToString("1", "1", "2020")
+                    ldTo = gf_ConvertDateToString("1", "1", "2099")
 
                 Else
                     ldFrom = txtDateFromEL.Text.Trim

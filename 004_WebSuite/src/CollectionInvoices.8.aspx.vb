@@ -114,7 +114,7 @@ Partial Class CollectionInvoices
         lsPTOPeriod = ddPTOPeriod.SelectedValue.ToString.ToUpper
         If lsPTOPeriod = "ALL" Then
             txtDateFrom1.Text = gf_ConvertDateToString("1", "1", "1970")
-            txtDateTo1.Text = gf_ConvertDateToString("1", "1", "2020")
+            txtDateTo1.Text = gf_ConvertDateToString("1", "1", "2099")
 
         ElseIf lsPTOPeriod = "AS OF" Then
             ldTempFromDate = CDate(gf_ConvertDateToString("1", "1", "1970"))

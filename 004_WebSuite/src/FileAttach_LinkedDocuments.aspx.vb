@@ -271,7 +271,7 @@ Public Class FileAttach_LinkedDocuments
         lsSelectedValue = ddPeriod.SelectedValue.ToString.ToUpper
         If lsSelectedValue = "ALL" Then
             txtDateFrom.Text = gf_ConvertDateToString("1", "1", "1970")
-            txtDateTo.Text = gf_ConvertDateToString("1", "1", "2020")
+            txtDateTo.Text = gf_ConvertDateToString("1", "1", "2099")
         ElseIf lsSelectedValue = "THIS MONTH" Then
             'load start dates
             ldTempDate1 = Now.ToString

@@ -39,7 +39,7 @@ Partial Public Class MultiPurposeAJAXFunctions
                 ld_ToDate = Date.Now().ToShortDateString()
             End Try
         Else
-            ld_ToDate = gf_ConvertDateToString("1", "1", "2020")
+            ld_ToDate = gf_ConvertDateToString("1", "1", "2099")
         End If
 
 
@@ -79,7 +79,7 @@ Partial Public Class MultiPurposeAJAXFunctions
         Select Case Trim(UCase(ls_DateValue))
             Case "ALL"
                 ld_FromDate = Session("gd_FromDate")
-                ld_ToDate = gf_ConvertDateToString("1", "1", "2020")
+                ld_ToDate = gf_ConvertDateToString("1", "1", "2099")
             Case "AS OF"
                 ld_FromDate = HttpContext.Current.Session.Item("gd_FromDate")
                 If (Not Request.QueryString("dateTo") Is Nothing AndAlso Request.QueryString("dateTo") <> "") Then
@@ -321,7 +321,7 @@ Partial Public Class MultiPurposeAJAXFunctions
 
             Case Else
                 ld_FromDate = HttpContext.Current.Session.Item("gd_FromDate")
-                ld_ToDate = gf_ConvertDateToString("31", "12", "2020")
+                ld_ToDate = gf_ConvertDateToString("31", "12", "2099")
         End Select
 
 

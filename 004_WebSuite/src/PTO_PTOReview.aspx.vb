@@ -109,7 +109,7 @@ Public Class PTO_PTOReview
         Select Case ddPTOPeriod.SelectedValue.ToString.ToUpper
             Case "ALL"
                 txtDateFrom.Text = CDate("1/1/1970").Date
-                txtDateTo.Text = CDate("1/1/2020").Date
+                txtDateTo.Text = CDate("1/1/2099").Date
             Case "THIS MONTH"
                 ld_From = CDate(Now.ToString)
                 ld_To = CDate(Now.ToString)

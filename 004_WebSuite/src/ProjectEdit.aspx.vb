@@ -106,7 +106,7 @@ Partial Public Class Project_ProjectEdit
             ' These are only fallback dates. fp_GetProjectSettings runs next and overwrites them
             ' from the saved filter, unless it fails first.
             Me.txtFromDate.Text = gf_ConvertDateToString("1", "1", "1970")
-            Me.txtToDate.Text = gf_ConvertDateToString("1", "1", "2020")
+            Me.txtToDate.Text = gf_ConvertDateToString("1", "1", "2099")
             fp_GetProjectSettings()
             fp_GetProjectSecurity(Session("gs_UserID").ToString)
             fp_GetClientSecurity(Session("gs_UserID").ToString)

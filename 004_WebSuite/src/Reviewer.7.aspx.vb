@@ -217,12 +217,12 @@ Partial Public Class Reviewer
         If IsDate(txtDateFrom.Text) = False Then
             cmbPeriod.SelectedIndex = 0
             txtDateFrom.Text = CStr(CDate(HttpContext.Current.Session("gd_FromDate")))
-            txtDateTo.Text = mdlGProc.gf_ConvertDateToString("31", "12", "2020")
+            txtDateTo.Text = mdlGProc.gf_ConvertDateToString("31", "12", "2099")
         End If
         If IsDate(txtDateTo.Text) = False Then
             cmbPeriod.SelectedIndex = 0
             txtDateFrom.Text = CStr(CDate(HttpContext.Current.Session("gd_FromDate")))
-            txtDateTo.Text = mdlGProc.gf_ConvertDateToString("31", "12", "2020")
+            txtDateTo.Text = mdlGProc.gf_ConvertDateToString("31", "12", "2099")
         End If
         ls_TempSql = String.Empty
         ' Checking both boxes or neither gives the union of time and expense rows. The search form

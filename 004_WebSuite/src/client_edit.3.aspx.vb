@@ -83,7 +83,7 @@ Partial Public Class Client_Edit
 
             ' Both branches of fp_GetClientSettings below replace these two values.
             txtDateFrom.Text = "01/01/1970"
-            txtDateTo.Text = "01/01/2020"
+            txtDateTo.Text = "01/01/2099"
 
             fp_GetClientSettings()
             fp_PopulateCombos()

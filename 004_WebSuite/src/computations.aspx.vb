@@ -15,7 +15,7 @@ Partial Public Class br
         Select Case cmbPeriod.SelectedValue.ToString.ToUpper
             Case "ALL"
                 txtDateFrom.Text = Session("gd_FromDate")
-                txtDateTo.Text = gf_ConvertDateToString("1", "1", "2020")
+                txtDateTo.Text = gf_ConvertDateToString("1", "1", "2099")
             Case "AS OF"
                 ls_Date1 = Session("gd_FromDate")
                 ' An empty To box defaults to today.

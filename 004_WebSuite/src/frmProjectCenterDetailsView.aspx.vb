@@ -110,7 +110,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             ' These defaults must be set before fp_GetProjectCenterSettings. They stay in effect
             ' whenever that method fails, because it swallows every exception.
             txtFromDate.Text = gf_ConvertDateToString("1", "1", "1970")
-            txtToDate.Text = gf_ConvertDateToString("1", "1", "2020")
+            txtToDate.Text = gf_ConvertDateToString("1", "1", "2099")
             txtDecPlaces.Value = CStr(Session("No_Decimals"))
             ' Hidden with CSS visibility rather than Visible=False, so these boxes are still
             ' rendered and their values post back to the server.

@@ -350,7 +350,7 @@ Public Class ProjectCenter_frmprojcenterdocs_files
         ' Define the dates
         If viewBy = "ALL" Then
             txtDateFrom.Text = gf_ConvertDateToString("1", "1", "1970")
-            txtDateTo.Text = gf_ConvertDateToString("1", "1", "2020")
+            txtDateTo.Text = gf_ConvertDateToString("1", "1", "2099")
         ElseIf viewBy = "THIS MONTH" Then    ' From the first until today
             vFirstDate = CType(Now.Date.ToString, Date)
             vSecondDate = CType(Now.Date.ToString, Date)

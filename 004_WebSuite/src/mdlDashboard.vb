@@ -866,12 +866,11 @@ Module mdlDashboard
     End Sub
 
     ''' <summary>
-    ''' Returns the fixed year list when pGetOnlyList is True. Otherwise it fills the control,
+    ''' Returns the years from this one back to 1995 when pGetOnlyList is True. Otherwise it fills the control,
     ''' preselects the current year and returns Nothing.
     ''' </summary>
     Public Function gf_FillYearDropdown(ByVal pyearDD As System.Web.UI.WebControls.DropDownList, Optional ByVal pGetOnlyList As Boolean = False) As String()
-        Dim rtnlist() As String = {"2022", "2021", "2020", "2019", "2018", "2017", "2016", "2015", "2014", "2013", "2012",
-           "2011", "2010", "2009", "2008", "2007", "2006", "2005", "2004", "2003", "2002", "2001", "2000", "1999", "1998", "1997", "1996", "1995"}
+        Dim rtnlist() As String = Enumerable.Range(1995, Today.Year - 1994).Reverse().Select(Function(y) CStr(y)).ToArray()
 
         Try
 

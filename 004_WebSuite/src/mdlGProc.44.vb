@@ -18,7 +18,7 @@ Partial Public Module mdlGProc
     ''' <summary>
     ''' Fills the Time and Expense Reviewer's period list with the ranges gp_selStaticDate turns into
     ''' dates. The reviewer relies on two positions: 0, "All Dates", which gp_selStaticDate answers
-    ''' with the session's start date through 12/31/2020 (the page's own fallback), and 4, "This
+    ''' with the session's start date through 12/31/2099 (the page's own fallback), and 4, "This
     ''' Week", its first-load choice. The selection is left to the page.
     ''' </summary>
     Public Sub gp_FillDateRangeOptionsReviewer(ByVal pDateRangeDD As DropDownList)

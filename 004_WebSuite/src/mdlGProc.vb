@@ -321,7 +321,7 @@ Proc_1:
                 ' Any unrecognised option lands here, with the start taken from the session value
                 ' gd_FromDate.
                 ld_StaticStartDate = CDate(HttpContext.Current.Session("gd_FromDate"))
-                ld_StaticEndDate = gf_ConvertDateToString("31", "12", "2020")
+                ld_StaticEndDate = gf_ConvertDateToString("31", "12", "2099")
 
         End Select
     End Sub

@@ -535,7 +535,7 @@ Public Module mdlWebUI
         If Not pDateRequired Then pDayDD.Items.Add("DD")
         pDayDD.DataBind()
         objListItem = Nothing
-        For idxY = 1970 To 2020
+        For idxY = 1970 To 2099
             objListItem = New ListItem
             objListItem.Text = idxY
             objListItem.Value = idxY

@@ -75,7 +75,7 @@ Partial Public Class PTO_PTORequest
         Select Case Me.ddPTOPeriod.SelectedValue.ToString.ToUpper
             Case "ALL"
                 Me.txtPnlDateFrom.Text = CDate("1/1/1970").Date
-                Me.txtPnlDateTo.Text = CDate("1/1/2020").Date
+                Me.txtPnlDateTo.Text = CDate("1/1/2099").Date
             Case "THIS MONTH"
                 StartDate = Today
                 EndDate = Today
