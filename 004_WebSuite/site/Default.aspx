@@ -3,9 +3,6 @@
 <html>
 <head runat="server">
   <title>Web Suite - Login</title>
-  <script type="text/javascript">
-    function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) { w.focus(); } }
-  </script>
   <script type="text/javascript" src="_JSScript/WebSuite.js"></script>
 </head>
 <body>

@@ -96,13 +96,17 @@
     <asp:LinkButton ID="lnkMessages" runat="server" Text="lnkMessages" />
     <div id="info" runat="server"></div>
     <asp:Label ID="lblMainMessage" runat="server" />
-    <asp:Panel ID="pnliFrame" runat="server" />
-    <div id="f1" runat="server"></div>
+    <asp:Panel ID="pnliFrame" runat="server">
+      <iframe id="f1" name="f1" runat="server" src="about:blank" frameborder="0" style="width:100%;height:100%;border:0"></iframe>
+    </asp:Panel>
     <asp:Panel ID="pnlEvalAlert" runat="server" />
     <asp:Label ID="lblEvalMsg" runat="server" />
     <asp:LinkButton ID="lnkReadyToBuy" runat="server" Text="lnkReadyToBuy" />
     <asp:LinkButton ID="lnkLicense" runat="server" Text="lnkLicense" />
     <asp:HiddenField ID="Hidden1" runat="server" />
+    <div id="divOverlay" style="display:none;position:fixed;left:0;top:0;width:100%;height:100%;background:rgba(0,0,0,0.4);z-index:900">
+      <iframe id="ifrmOverlay" name="ifrmOverlay" src="about:blank" frameborder="0" style="position:absolute;left:10%;top:5%;width:80%;height:85%;background:#fff;border:0"></iframe>
+    </div>
     <asp:HiddenField ID="hdnFrmMainScroll" runat="server" />
     <asp:Label ID="labelCompany" runat="server" />
     <asp:Label ID="lblVersion" runat="server" />

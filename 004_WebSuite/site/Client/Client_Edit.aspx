@@ -226,7 +226,7 @@
     <asp:TextBox ID="lbl_TotalSpents" runat="server" />
     <asp:TextBox ID="lblTotAmtBilled" runat="server" />
     <asp:Panel ID="ClientHistory" runat="server" />
-    <div id="ifClientHistory" runat="server"></div>
+    <iframe id="ifClientHistory" runat="server" src="about:blank" frameborder="0" style="display:none;width:100%;height:400px;border:0"></iframe>
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="hdnClientViewFocus" runat="server" />
     <asp:HiddenField ID="txtBufferState" runat="server" />

@@ -167,7 +167,7 @@
     <asp:CheckBox ID="ChkShowAccountSummaryOnInvoices" runat="server" />
     <asp:CheckBox ID="ChkPCOff" runat="server" />
     <asp:Panel ID="pnlHistory" runat="server" />
-    <div id="ifProjectHistory" runat="server"></div>
+    <iframe id="ifProjectHistory" runat="server" src="about:blank" frameborder="0" style="display:none;width:100%;height:400px;border:0"></iframe>
     <asp:HiddenField ID="hdnParentOnly" runat="server" Value="True" />
     <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />

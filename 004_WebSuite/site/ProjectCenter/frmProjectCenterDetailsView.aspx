@@ -18,6 +18,7 @@
     <asp:LinkButton ID="lnkAllocate" runat="server" Text="Allocate" />
     <asp:Panel ID="btnAccount" runat="server" />
     <asp:LinkButton ID="lnkProjHistory" runat="server" Text="ProjHistory" />
+    <iframe id="ifrmProjectCenter" name="ifrmProjectCenter" src="about:blank" frameborder="0" style="width:100%;height:600px;border:0"></iframe>
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" OnClick="lnkPrevious_Click" />
     <asp:LinkButton ID="lnkNext" runat="server" Text="Next" OnClick="lnkNext_Click" />
     <asp:LinkButton ID="Lnkclose" runat="server" Text="Close" OnClick="Lnkclose_Click" />

@@ -231,7 +231,7 @@
     <asp:Label ID="Label7" runat="server" />
     <asp:TextBox ID="lblTotalSpent" runat="server" />
     <asp:Panel ID="VendorHistory" runat="server" />
-    <div id="ifVendorHistory" runat="server"></div>
+    <iframe id="ifVendorHistory" runat="server" src="about:blank" frameborder="0" style="display:none;width:100%;height:400px;border:0"></iframe>
     <asp:HiddenField ID="hdnVenEditFocus" runat="server" Value="0" />
     <asp:HiddenField ID="txtBufferState" runat="server" />
     <asp:HiddenField ID="HiddenField1" runat="server" />
