@@ -1,4 +1,4 @@
-Imports System.Data
+﻿Imports System.Data
 Imports System.Data.OleDB
 Imports System.Threading
 Public Class GroupingMain
@@ -1209,10 +1209,12 @@ Public Class GroupingMain
         Call fp_GetDetails()
 
         Call fp_SetGroupStatus()
-        ' The chosen group's name, from the list the ID is picked from (ID |. name |. in-active).
-        For Each lo_Row As DataRow In CType(Session("ProjGroupData"), DataTable).Rows
-            If Split(lo_Row("ID") & "", " |. ")(0) = txtGrpID.Text.Trim() Then Session("CGID") = txtGrpID.Text.Trim() : Session("CGNAME") = lo_Row("NAME") & "" : fp_fillControls()
-        Next
+        ' The group the user chose: its name, from the list the ID is picked from (ID |. name |. in-active).
+        If sender IsNot Nothing Then
+            For Each lo_Row As DataRow In CType(Session("ProjGroupData"), DataTable).Rows
+                If Split(lo_Row("ID") & "", " |. ")(0) = txtGrpID.Text.Trim() Then Session("CGID") = txtGrpID.Text.Trim() : Session("CGNAME") = lo_Row("NAME") & "" : fp_fillControls()
+            Next
+        End If
 
         If Session("Groups_AllowDelete") = False And UCase(Session("gs_UserID")) <> "SUPERVISOR" Then
             lnkDelete.Enabled = False
