@@ -61,7 +61,8 @@ database() {
 # new-database page writes beside them (GlobalSettings reads it): the product code and the
 # database password are kept encrypted by the program's own mdlEncryption.DoEncrypt. The password
 # is the one frmNewdatabase gives a JET company file (admin): mdlOptimize opens the file through
-# DAO to rebuild its saved queries only when it has the password.
+# DAO to rebuild its saved queries only when it has the password. The report and invoice layout
+# folders are the ones WebSuite's start-up names (gp_LoadApplicationSettings), under its site.
 settings() {
   [ -f "$INI" ] && return
   mkdir -p "$(dirname "$INI")" "$WS/App_Data/FileAttachment"
@@ -79,6 +80,8 @@ BQAPPMODE=Exists
 FileAttachmentPath=$WS/App_Data/FileAttachment/
 ShowErrors=-1
 LogEvents=False
+ReportsPath=$WS\Reports
+InvoicesPath=$WS\Invoices
 EOF
   echo "wrote the settings file $INI"
 }
@@ -155,10 +158,15 @@ start() {
   build
   database
   settings
-  # The Report Center's report and invoice folders, where its ReportsPath falls back to and where
-  # gf_GetCorrectPath looks for a report, and its settings file (gs_SettingPath,
-  # mdlReportCenterConnector), which names the same company as WebSuite's.
-  mkdir -p "$RC/Reports" "$RC/Invoices" "$RC/Setting"
+  # The report layouts that both applications read (ReportsPath, InvoicesPath): a blank
+  # placeholder for each layout the code names, listed in Reports/README, made when missing.
+  tail -n +2 "$WS/Reports/README" | while IFS= read -r f; do
+    [ -e "$WS/$f" ] || { mkdir -p "$WS/${f%/*}"; : >"$WS/$f"; }
+  done
+  # The Report Center's invoice folder, where gf_GetCorrectPath looks for a report after the
+  # reports folder, and its settings file (gs_SettingPath, mdlReportCenterConnector), which names
+  # the same company and folders as WebSuite's.
+  mkdir -p "$RC/Invoices" "$RC/Setting"
   ln -sfn "$INI" "$RC/Setting/BQWEBIS2015.ini"
   nginx_conf
   rm -f "$SOCK"

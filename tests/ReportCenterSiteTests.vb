@@ -23,7 +23,7 @@ Public Class ReportCenterSiteTests
             LoginSite.Execute(lsSQL)
         Next
         For Each lsFile As String In {"Billing/Statement(by client).rpt", "Billing/Statement(by project).rpt", "Billing/Statement(detail).rpt", "RcsGroup/Rcs Projects.rpt"}
-            Dim lsPath As String = IO.Path.Combine(Root, "005_GaltaRo", "site", "Reports", lsFile)
+            Dim lsPath As String = IO.Path.Combine(Root, "004_WebSuite", "site", "Reports", lsFile)
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsPath))
             If Not IO.File.Exists(lsPath) Then IO.File.WriteAllText(lsPath, "")
         Next

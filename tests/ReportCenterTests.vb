@@ -259,10 +259,10 @@ Public Class ReportCenterSite
     End Property
 
     ' A report of the list (a ReportList row, its GUID ReportID made from the group and file, so
-    ' that the same report replaces its row) and a placeholder for its file in the Report Center's
-    ' Reports folder (the report stand-in reads no layout).
+    ' that the same report replaces its row) and a placeholder for its file in the reports folder that
+    ' the settings name (the report stand-in reads no layout).
     Public Sub AddReport(ByVal psGroup As String, ByVal psFile As String)
-        Dim lsFolder As String = System.IO.Path.Combine(msRoot, "005_GaltaRo", "site", "Reports", psGroup)
+        Dim lsFolder As String = System.IO.Path.Combine(msRoot, "004_WebSuite", "site", "Reports", psGroup)
         System.IO.Directory.CreateDirectory(lsFolder)
         System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, psFile), "")
         Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportGroup, ReportFileName, isSystemReport) VALUES (@p0, @p1, @p2, @p3, 1)",

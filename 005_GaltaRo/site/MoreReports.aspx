@@ -149,7 +149,7 @@
     <asp:LinkButton ID="lnkFavorite" runat="server" />
     <asp:LinkButton ID="lnkClear" runat="server" />
     <asp:LinkButton ID="lnkClearAll" runat="server" />
-    <asp:CheckBox ID="chkLegacyView" runat="server" />
+    <asp:CheckBox ID="chkLegacyView" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkPrivateMEMReport" runat="server" />
     <asp:LinkButton ID="lnkAddreports" runat="server" />
     <asp:LinkButton ID="lnkExportPDF" runat="server" />

@@ -222,8 +222,9 @@ Partial Public Class MoreReports
                 ' groups.
                 If Not (strDirectory.ToUpper.EndsWith("INVOICES")) Then
                     node.SelectAction = TreeNodeSelectAction.Expand
-                    node.Text = strDirectory.Substring(strDirectory.LastIndexOf("\") + 1, strDirectory.Length - (strDirectory.LastIndexOf("\") + 1))
-                    node.Value = strDirectory.Substring(strDirectory.LastIndexOf("\") + 1, strDirectory.Length - (strDirectory.LastIndexOf("\") + 1))
+                    ' The folder's own name (GetDirectories joins it on with the system's separator).
+                    node.Text = System.IO.Path.GetFileName(strDirectory)
+                    node.Value = System.IO.Path.GetFileName(strDirectory)
                     node.Expanded = False
                     node.PopulateOnDemand = True
                     parentNode.ChildNodes.Add(node)

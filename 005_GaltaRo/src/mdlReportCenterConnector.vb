@@ -46,14 +46,6 @@ Friend Module mdlReportCenterConnector
             System.Web.HttpContext.Current.Session("gs_MyProductName") = "Web Suite"
         End If
 
-        If (System.Web.HttpContext.Current.Session("ReportsPath") Is Nothing) Then
-            System.Web.HttpContext.Current.Session("ReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Session("gs_SettingPath") & "")
-        End If
-
-        If System.Web.HttpContext.Current.Session("ReportsPath") = "" Then
-            System.Web.HttpContext.Current.Session("ReportsPath") = System.Web.HttpRuntime.AppDomainAppPath() & "Reports"
-        End If
-
 
         If lc_Request.QueryString.Count > 0 AndAlso lc_Request.QueryString("ReportCenterConfigInfo") IsNot Nothing Then
 
@@ -185,6 +177,14 @@ Friend Module mdlReportCenterConnector
 
             Dim ls_SettingPath As String = System.Web.HttpContext.Current.Server.MapPath(".") & "\Setting\BQWEBIS2015.ini"
             System.Web.HttpContext.Current.Session("gs_SettingPath") = ls_SettingPath
+            ' The reports folder that the settings name, read once the settings path is known.
+            If (System.Web.HttpContext.Current.Session("ReportsPath") Is Nothing) Then
+                System.Web.HttpContext.Current.Session("ReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Session("gs_SettingPath") & "")
+            End If
+
+            If System.Web.HttpContext.Current.Session("ReportsPath") = "" Then
+                System.Web.HttpContext.Current.Session("ReportsPath") = System.Web.HttpRuntime.AppDomainAppPath() & "Reports"
+            End If
         Else
             lc_Response.Write("Report Center Application needs calling parameter")
             lc_Response.End()
