@@ -165,4 +165,11 @@ Partial Public Class InvReview
 
     End Sub
 
+    ' The change window (Billing/InvoiceChange.aspx), for the checked invoices: its Ok stores what to
+    ' change in Session("InvChangeParameters") and posts this page back, whose Load applies it.
+    Protected Sub LnkBtnChangeInvoice_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LnkBtnChangeInvoice.Click
+        Session("InvChangeParameters") = ""
+        ClientScript.RegisterClientScriptBlock(GetType(InvReview), "MyWin", "<script language=Javascript> var Wnd=window.open('../Billing/InvoiceChange.aspx','Invoice_Change','status=0,top=100,left=100,toolbar=0,height=450,scrollbars=1,resizable=0, width=600');Wnd.focus()</script>")
+    End Sub
+
 End Class

@@ -623,9 +623,9 @@ Partial Public Class InvReview
         End If
 
         ' This is a substring test. A filter already contained in the accumulated text is not
-        ' added again. The accumulated value must already exist in ViewState, because ToString on
-        ' a missing entry throws. After two calls it reads "F1 or F2 or ", with a trailing " or ".
-        If Not ViewState("IR_SelectionFormulaMultipeInv").ToString.Contains(filterstring) Then
+        ' added again; before the page's first print the accumulated text is empty. After two
+        ' calls it reads "F1 or F2 or ", with a trailing " or ".
+        If Not (ViewState("IR_SelectionFormulaMultipeInv") & "").Contains(filterstring) Then
             ViewState("IR_SelectionFormulaMultipeInv") += filterstring
             ViewState("IR_SelectionFormulaMultipeInv") += " or "
         End If

@@ -206,7 +206,8 @@ Partial Public Class InvReview
     ''' The page's Load, written from what its pieces leave to it: an expired session gets only the
     ''' expiry message (as the other pages), fp_GetIRSecurity refuses a user without invoice review
     ''' rights and sets the page's rights; the first load sets the rows per page from the user's
-    ''' settings, fills the filter lists and retrieves the invoices.
+    ''' settings, fills the filter lists and retrieves the invoices; the postback that the change
+    ''' window causes applies its changes (fp_change).
     ''' </summary>
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Session("ID") <> Session.SessionID Then
@@ -221,6 +222,12 @@ Partial Public Class InvReview
             fp_FloodDropDownCombos()
             fp_CreateGridTable()
             fp_RetrieveInvoices(False)
+        ElseIf Session("InvChangeParameters") & "" <> "" Then
+            ' The change window's Ok stored what to change and posted this page back: the checked
+            ' invoices take it, and the list shows the result.
+            fp_change()
+            Session("InvChangeParameters") = ""
+            fp_Refresh()
         End If
     End Sub
 End Class

@@ -96,7 +96,7 @@
         <asp:TemplateColumn />
         <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" AutoPostBack="True" OnCheckedChanged="chkSelect_Clicked" /></ItemTemplate></asp:TemplateColumn>
         <asp:TemplateColumn HeaderText="Inv #" SortExpression="Inv#"><ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" Text='<%# Eval("Inv#") %>' /></ItemTemplate></asp:TemplateColumn>
-        <asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" DataFormatString="{0:d}" />
+        <asp:TemplateColumn HeaderText="Date" SortExpression="Date"><ItemTemplate><asp:TextBox ID="txtInvoiceDate" runat="server" Text='<%# Eval("Date", "{0:d}") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="Project ID" HeaderText="Project ID" SortExpression="Project ID" />
         <asp:BoundColumn DataField="Project Name" HeaderText="Project Name" SortExpression="Project Name" />
         <asp:TemplateColumn HeaderText="Net Amount" SortExpression="Net Amount"><ItemTemplate><asp:TextBox ID="txtEditNetAmnt" runat="server" Text='<%# Eval("Net Amount") %>' /></ItemTemplate></asp:TemplateColumn>
