@@ -49,6 +49,9 @@ Partial Public Class TC1_AJAX
             fp_GetCustomLabelAndTypes_CustomFields()
             gp_FillTimeExpenseMoreFiltersOptions(ddApplyFilters, "TE")
             fp_GetLastUserInfo()
+            ' An invoice's time details (InvoiceDetails' link) list the invoice's project, as EL1 does.
+            Session("CalledFromInvoiceDetails") = Request.QueryString("ShowTimeEntryDetails") IsNot Nothing AndAlso Request.QueryString("ShowTimeEntryDetails") <> ""
+            If Session("CalledFromInvoiceDetails") = True Then cmbViewBy.SelectedIndex = 1
             fp_ControlStylesforMAC()
             fp_PopulateClassification()
             Session("ReturnURL") = "TimeExpense/TC1_AJAX.aspx"
