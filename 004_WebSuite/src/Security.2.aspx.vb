@@ -378,6 +378,12 @@ Partial Public Class Security
             grdAccessName.Enabled = True
             chkSelect.Enabled = True
         End If
+        ' The module grid shows the chosen name's module rights, as the list's load binds them.
+        fp_ReadShownSettings(True)
+        If Not f_DV Is Nothing Then
+            GrdModule.DataSource = f_DV
+            GrdModule.DataBind()
+        End If
 
         If txtEmployee.Text.ToUpper() = "SUPERVISOR" Then
             GrdModule.Enabled = False

@@ -140,9 +140,9 @@ Partial Public Class Security
                     ' separator.
                     sAccCaption += ";18. Allow Access to " & Session("Client_CustomLabel") & " Notes"
                     If txtEmployee.Text.Trim.ToUpper = "SUPERVISOR" Then
-                        pSettingValue = "1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|"
-                    ElseIf pSettingValue.Length < 34 Then
-                        Do Until pSettingValue.Length >= 34 : pSettingValue += "1|" : Loop
+                        pSettingValue = "1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|"
+                    ElseIf pSettingValue.Length < 36 Then
+                        Do Until pSettingValue.Length >= 36 : pSettingValue += "1|" : Loop
                     End If
                 ' Two captions, 2 flags, 4 characters.
                 Case Session("CompanyCustomLabel").ToString.Trim

@@ -461,8 +461,9 @@ Partial Class Security
         End If
 
         ' The first field of module 0 is the password. For users other than SUPERVISOR the next
-        ' field is the security switch, and the flags that follow get "1|" added in front. For
-        ' example, "abc|1|0|1|" gives "1|0|1|" and the box is ticked.
+        ' field is the security switch, kept for the save, and the module flags follow from module
+        ' 1 on, as the module grid lists them. For example, "abc|1|0|1|" gives "1" and "0|1|" and
+        ' the box is ticked.
         If Me.txtEmployee.Text.ToUpper <> "SUPERVISOR" Then
             fs_Settings = fs_Settings.Remove(0, fs_Settings.IndexOf("|") + 1)
             If pSetSecurityBox AndAlso Val(HiddenField1.Value) <> 1 Then
@@ -470,9 +471,8 @@ Partial Class Security
                 ' HiddenField1 is 1, the current tick is kept.
                 Me.chkSecurity.Checked = (fs_Settings.IndexOf("0") <> 0)
             End If
+            fs_SecurityBitPattern = fs_Settings.Substring(0, fs_Settings.IndexOf("|"))
             fs_Settings = fs_Settings.Remove(0, fs_Settings.IndexOf("|") + 1)
-            'VS 2015 (SP1) Change
-            fs_Settings = fs_Settings.Insert(0, "1|")
         Else
             'VS 2015 (SP1) Change
             fs_SecurityBitPattern = fs_Settings.Substring(0, fs_Settings.IndexOf("|") + 2)
