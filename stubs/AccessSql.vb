@@ -1,7 +1,7 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER JOIN,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER JOIN,
 ' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...),
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
@@ -112,6 +112,11 @@ Friend Module AccessSql
                 End If
                 If up = "DELETE" AndAlso DeleteNoFrom.IsMatch(sql.Substring(k)) Then
                     sb.Append(word).Append(" FROM") : i = j : lastWord = "FROM" : Continue While
+                End If
+                If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso up = "SUM" Then
+                    ' Access sums numbers as a Double: SQLite's SUM of whole numbers is an integer,
+                    ' which typed the column and rounded the later sums (2, then 1.5 read as 2).
+                    sb.Append(word).Append("(0.0 + ") : depth += 1 : i = k + 1 : lastWord = "" : Continue While
                 End If
                 If Not afterDot AndAlso k < n AndAlso sql(k) = "("c AndAlso Functions.Contains(up) Then
                     ' Name(args) becomes acc('NAME', args); Name() becomes acc('NAME').
