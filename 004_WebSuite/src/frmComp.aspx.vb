@@ -868,6 +868,8 @@ Partial Class frmComp
             End If
             ' Opened through System.IO, which maps the path's backslashes (MONO_IOMAP); GDI+ would take them as they stand.
             Dim ImageObj As System.Drawing.Image = System.Drawing.Image.FromStream(System.IO.File.OpenRead(sFilePath))
+            ' A picture that names no resolution reads 0 dpi here, where Windows reads the screen's 96.
+            If ImageObj.HorizontalResolution = 0 Then CType(ImageObj, Bitmap).SetResolution(96, 96)
             NewImageHeight = ImageObj.Height
             NewImageWidth = ImageObj.Width
 
