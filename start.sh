@@ -184,7 +184,7 @@ start() {
   echo "$PORT" >"$RUN/port"
   echo "WebSuite:      http://127.0.0.1:$PORT/"
   echo "Report Center: http://127.0.0.1:$PORT/ReportCenter/Default.aspx"
-  echo "Admin:         http://127.0.0.1:$PORT/Admin/frmStartupOptions.aspx"
+  echo "Admin:         http://127.0.0.1:$PORT/Admin/frmStartupOptions.aspx?ReturnURL=http://127.0.0.1:$PORT/default.aspx&ReturnPath=$WS"
   echo "logs in $RUN/ ; stop with: $0 stop"
 }
 

@@ -86,8 +86,9 @@ Public Class frmStartupOptions
 
                     If Environment.Is64BitProcess Then
                         radCompanyFileOptions.Items(0).Selected = True
-                        radSQL.Checked = True
-                        radStandard.Checked = False
+                        ' The company's own provider: a company file (JET) opens here in a 64-bit process too.
+                        radSQL.Checked = ff_GetSettings("APPSETTINGS", "DataProvider", Session("gs_SettingPath")) <> "JET"
+                        radStandard.Checked = Not radSQL.Checked
                         cmdOK_Click(Nothing, Nothing)
                     Else
 
