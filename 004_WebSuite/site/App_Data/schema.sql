@@ -907,8 +907,7 @@ CREATE TABLE Miscellaneous (
 );
 CREATE TABLE MyReports (
   EmployeeID TEXT,
-  ReportID TEXT,
-  PRIMARY KEY (EmployeeID, ReportID)
+  ReportID TEXT
 );
 CREATE TABLE NotificationMembers (
   NotificationID TEXT PRIMARY KEY,
