@@ -152,7 +152,16 @@ Partial Public Class br
 
             ' When validation fails, the function returns here, so no billing queries run.
             If lb_GenerateBill = False Then
+                Alert.Show(ls_ErrorText, "", False, "", Me.Page.Title)
                 Return
+            End If
+
+            ' A named period gives the dates it stands for; As Of and Custom take the typed ones.
+            If cmbPeriod.Text <> "As Of" AndAlso cmbPeriod.Text <> "Custom" Then
+                Dim ldFrom, ldTo As Date
+                gp_selStaticDate(cmbPeriod.Text, ldFrom, ldTo)
+                txtDateFrom.Text = ldFrom
+                txtDateTo.Text = ldTo
             End If
 
             'RetrieveBills() appends new data to the dataset (f_dtBillingReview).
