@@ -414,8 +414,9 @@ Public Class OleDbCommand
     End Function
 
     ''' <summary>Access stores a number written to a Date/Time column (gf_GetDecimalDate's
-    ''' ToOADate) as that date: after an INSERT or UPDATE, the table's date columns that hold a
-    ''' number take the date's text form.</summary>
+    ''' ToOADate), or a date's text written between quotes (MakeUSDATE's 1/15/2027), as that date:
+    ''' after an INSERT or UPDATE, the table's date columns that hold either take the date's text
+    ''' form.</summary>
     Private Shared Sub StoreNumbersAsDates(ByVal cmd As DbCommand)
         Dim m = RegularExpressions.Regex.Match(cmd.CommandText, "^\s*(?:INSERT\s+INTO|UPDATE)\s+""?(\w+)", RegularExpressions.RegexOptions.IgnoreCase)
         If Not m.Success Then Return
@@ -427,8 +428,8 @@ Public Class OleDbCommand
             End Using
             If cols.Count = 0 Then Return
             q.CommandText = "UPDATE """ & m.Groups(1).Value & """ SET " &
-                String.Join(", ", cols.Select(Function(c) c & " = CASE WHEN typeof(" & c & ") IN ('real', 'integer') THEN strftime('%Y-%m-%d %H:%M:%S', " & c & " + 2415018.5) ELSE " & c & " END")) &
-                " WHERE " & String.Join(" OR ", cols.Select(Function(c) "typeof(" & c & ") IN ('real', 'integer')"))
+                String.Join(", ", cols.Select(Function(c) c & " = CASE WHEN typeof(" & c & ") IN ('real', 'integer') THEN strftime('%Y-%m-%d %H:%M:%S', " & c & " + 2415018.5) WHEN " & c & " GLOB '[0-9]*/[0-9]*/[0-9]*' THEN acc('CDATE', " & c & ") ELSE " & c & " END")) &
+                " WHERE " & String.Join(" OR ", cols.Select(Function(c) "typeof(" & c & ") IN ('real', 'integer') OR " & c & " GLOB '[0-9]*/[0-9]*/[0-9]*'"))
             q.ExecuteNonQuery()
         End Using
     End Sub

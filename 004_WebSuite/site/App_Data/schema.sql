@@ -1186,7 +1186,7 @@ CREATE TABLE PurchaseOrder (
   CreatedBy TEXT,
   CreatedOn DATETIME,
   DueDate DATETIME,
-  IsInActive BOOLEAN DEFAULT 0,
+  IsInActive INTEGER DEFAULT 0,
   LastUpdated DATETIME,
   PODate DATETIME,
   POMemo TEXT,
