@@ -77,7 +77,20 @@
     <asp:TextBox ID="txtDateTo1" runat="server" />
     <asp:Label ID="lblDateFrom" runat="server" />
     <asp:Label ID="lblDateTo" runat="server" />
-    <asp:DropDownList ID="ddPTOPeriod" runat="server" />
+    <asp:DropDownList ID="ddPTOPeriod" runat="server" AutoPostBack="True">
+      <asp:ListItem>All</asp:ListItem>
+      <asp:ListItem>As Of</asp:ListItem>
+      <asp:ListItem>This Month</asp:ListItem>
+      <asp:ListItem>Last Month</asp:ListItem>
+      <asp:ListItem>As Of Last Month</asp:ListItem>
+      <asp:ListItem>This Year To Date</asp:ListItem>
+      <asp:ListItem>This Year</asp:ListItem>
+      <asp:ListItem>This Fiscal Year To Date</asp:ListItem>
+      <asp:ListItem>This Fiscal Year</asp:ListItem>
+      <asp:ListItem>Last 2 Months</asp:ListItem>
+      <asp:ListItem>Last 3 Months</asp:ListItem>
+      <asp:ListItem>Custom</asp:ListItem>
+    </asp:DropDownList>
     <asp:Label ID="lblPeriod" runat="server" />
     <asp:Panel ID="pnlMore" runat="server" />
     <asp:Label ID="Label3" runat="server" />
@@ -101,55 +114,54 @@
     <asp:Image ID="lstemp" runat="server" />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
-    <asp:DataGrid ID="gridIRCC" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="gridIRCC" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:TemplateColumn><HeaderTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:LinkButton ID="lstProjJournal" runat="server" /><asp:CheckBox ID="chkIsVoid" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /></HeaderTemplate><ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:LinkButton ID="lstProjJournal" runat="server" /><asp:CheckBox ID="chkIsVoid" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" /><asp:LinkButton ID="lstProjJournal" runat="server" /><asp:CheckBox ID="chkIsVoid" runat="server" /><asp:HiddenField ID="hdnTransactionID" runat="server" /><asp:TextBox ID="txtInvoiceTemplate" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn />
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="chkSelect" runat="server" AlternateText="Select" OnClick="chkSelect_Clicked" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Inv #" SortExpression="Inv#"><ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" Text='<%# Eval("Inv#") %>' /><asp:HiddenField ID="hdnTransactionID" runat="server" Value='<%# Eval("TransactionID") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="Project ID" HeaderText="Project ID" SortExpression="Project ID" />
+        <asp:BoundColumn DataField="Project Name" HeaderText="Project Name" SortExpression="Project Name" />
+        <asp:BoundColumn DataField="Amount" HeaderText="Net Amount" SortExpression="Amount" />
+        <asp:BoundColumn DataField="Paid" HeaderText="Paid" SortExpression="Paid" />
+        <asp:BoundColumn DataField="Balance" HeaderText="Balance" SortExpression="Balance" />
+        <asp:BoundColumn HeaderText="Late Fee" />
+        <asp:BoundColumn DataField="Client ID" HeaderText="Client ID" SortExpression="Client ID" />
+        <asp:BoundColumn DataField="TotalAmount" HeaderText="Amount" SortExpression="TotalAmount" />
+        <asp:BoundColumn DataField="MainServiceTaxAmt" HeaderText="MST" SortExpression="MainServiceTaxAmt" />
+        <asp:BoundColumn DataField="MainExpenseTaxAmt" HeaderText="MET" SortExpression="MainExpenseTaxAmt" />
+        <asp:BoundColumn DataField="TotalTaxAmt" HeaderText="Total Tax" SortExpression="TotalTaxAmt" />
+        <asp:BoundColumn DataField="Due Date" HeaderText="Due Date" SortExpression="Due Date" />
+        <asp:BoundColumn DataField="Days Past Due" HeaderText="Over Due" SortExpression="Days Past Due" />
+        <asp:TemplateColumn HeaderText="Void"><ItemTemplate><asp:CheckBox ID="chkIsVoid" runat="server" Enabled="False" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Notes"><ItemTemplate><asp:LinkButton ID="lstProjJournal" runat="server" Text="Notes" /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectManager" HeaderText="Manager" SortExpression="ProjectManager" />
+        <asp:BoundColumn DataField="RetainagePayAmt" HeaderText="Retainage Paid" SortExpression="RetainagePayAmt" />
+        <asp:BoundColumn DataField="RetainageAmount" HeaderText="Retainage" SortExpression="RetainageAmount" />
+        <asp:BoundColumn DataField="FixedFee" HeaderText="Fixed Fee" SortExpression="FixedFee" />
+        <asp:BoundColumn DataField="SubmittedBy" HeaderText="Submitted By" SortExpression="SubmittedBy" />
+        <asp:BoundColumn DataField="ApprovedBy" HeaderText="Approved By" SortExpression="ApprovedBy" />
+        <asp:BoundColumn DataField="ApprovalStatus" HeaderText="Status" SortExpression="ApprovalStatus" />
+        <asp:TemplateColumn HeaderText="Template"><ItemTemplate><asp:TextBox ID="txtInvoiceTemplate" runat="server" Text='<%# Eval("InvFile") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn HeaderText="Row" />
+        <asp:BoundColumn DataField="LastPrintedOn" HeaderText="Printed On" SortExpression="LastPrintedOn" />
+        <asp:BoundColumn DataField="LastEmailedOn" HeaderText="Emailed On" SortExpression="LastEmailedOn" />
+        <asp:BoundColumn DataField="ReferenceNum" HeaderText="Reference" SortExpression="ReferenceNum" />
+        <asp:BoundColumn DataField="RFNumber" HeaderText="RF Number" SortExpression="RFNumber" />
+        <asp:BoundColumn DataField="TransactionJointInv" HeaderText="Joint" SortExpression="TransactionJointInv" />
+        <asp:BoundColumn DataField="ManInv" HeaderText="Manual" SortExpression="ManInv" />
+        <asp:BoundColumn DataField="ProjectPO" HeaderText="PO Number" SortExpression="ProjectPO" />
+        <asp:BoundColumn HeaderText="Payments" />
+        <asp:BoundColumn DataField="JointProjectID" HeaderText="Projects" SortExpression="JointProjectID" />
+        <asp:BoundColumn DataField="TransactionInvSendBill" HeaderText="Sent" SortExpression="TransactionInvSendBill" />
+        <asp:BoundColumn DataField="TermID" HeaderText="Term" SortExpression="TermID" />
+        <asp:BoundColumn DataField="IsLateFeeInvoice" HeaderText="Late Fee Invoice" SortExpression="IsLateFeeInvoice" />
+        <asp:BoundColumn DataField="ProjectConType" HeaderText="Contract Type" SortExpression="ProjectConType" />
+        <asp:BoundColumn DataField="InvType" HeaderText="Invoice Type" SortExpression="InvType" />
+        <asp:BoundColumn DataField="ServiceAmt" HeaderText="Service" SortExpression="ServiceAmt" />
+        <asp:BoundColumn DataField="ExpAmt" HeaderText="Expense" SortExpression="ExpAmt" />
+        <asp:BoundColumn DataField="TransactionInvDiscount" HeaderText="Discount" SortExpression="TransactionInvDiscount" />
+        <asp:BoundColumn DataField="InvRetainerAmtApplied" HeaderText="Retainer Applied" SortExpression="InvRetainerAmtApplied" />
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />

@@ -25,15 +25,15 @@
     <asp:TextBox ID="txtJournalNotes" runat="server" />
     <asp:Label ID="lblJournalNotes" runat="server" />
     <asp:CheckBox ID="chkEditJournalActive" runat="server" />
-    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False" ShowFooter="True">
+    <asp:DataGrid ID="grdProjectJournal" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:BoundColumn DataField="" />
-        <asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkActive" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" /></ItemTemplate><FooterTemplate><asp:CheckBox ID="chkActive" runat="server" /></FooterTemplate></asp:TemplateColumn>
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="JournalID" Visible="False" />
+        <asp:BoundColumn DataField="Notes" HeaderText="Notes" SortExpression="Notes" />
+        <asp:BoundColumn DataField="jDate" HeaderText="Date" SortExpression="jDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee ID:" SortExpression="EmployeeID" />
+        <asp:BoundColumn HeaderText="Type" />
+        <asp:TemplateColumn HeaderText="Active"><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Enabled="False" Checked='<%# Convert.ToInt32(Eval("Status")) != 0 %>' /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlNewProjJoornal" runat="server" />
