@@ -126,8 +126,8 @@ Public Class Faults2SiteTests
         End Try
     End Sub
 
-    ''' <summary>MoreReports: marking as favourite, in a new Report Center session, a report that
-    ''' already is one stores it again without an error.</summary>
+    ''' <summary>MoreReports: marking as favourite a report that another Report Center session has
+    ''' marked since it was found stores it again without an error.</summary>
     <Fact>
     Public Sub AFavouriteReportIsMarkedAgain()
         Const ReportID As String = "{5C500000-0000-0000-0000-0000000000C2}"
@@ -137,11 +137,14 @@ Public Class Faults2SiteTests
         Do Until IO.File.Exists(IO.Path.Combine(lsRoot, "start.sh"))
             lsRoot = IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
         Loop
-        Dim lsFile As String = IO.Path.Combine(lsRoot, "005_GaltaRo", "site", "Reports", "K2Group", "K2 Favourite.rpt")
+        Dim lsFile As String = IO.Path.Combine(lsRoot, "004_WebSuite", "site", "Reports", "K2Group", "K2 Favourite.rpt")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsFile))
         If Not IO.File.Exists(lsFile) Then IO.File.WriteAllText(lsFile, "")
         Const Reports As String = "ReportCenter/ReportCenter/MoreReports.aspx"
-        For i As Integer = 1 To 2
+        ' Two Report Center sessions find the report before either marks it.
+        Dim lcSessions(1) As CookieContainer
+        Dim lsPages(1) As String
+        For i As Integer = 0 To 1
             ' WebSuite's link hands the company over to a Report Center session of its own.
             Dim lrRequest As HttpWebRequest = WebRequest.Create(LoginSite.BaseUrl & "Default.aspx?LoadApp=ReportCenter")
             lrRequest.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
@@ -150,10 +153,12 @@ Public Class Faults2SiteTests
             Using lrResponse As WebResponse = lrRequest.GetResponse()
                 lsLocation = lrResponse.Headers("Location")
             End Using
-            Dim lcReportCenter As New CookieContainer()
-            Dim lsPage As String = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcReportCenter)
-            lsPage = LoginSite.PostBack(Reports, lsPage, "", lcReportCenter, "txtFind=K2 Favourite.rpt", "HiddenFind=K2 Favourite")
-            Assert.DoesNotContain("constraint", LoginSite.PostBack(Reports, lsPage, "lnkFavorite", lcReportCenter))
+            lcSessions(i) = New CookieContainer()
+            lsPages(i) = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcSessions(i))
+            lsPages(i) = LoginSite.PostBack(Reports, lsPages(i), "", lcSessions(i), "txtFind=K2 Favourite.rpt", "HiddenFind=K2 Favourite")
+        Next
+        For i As Integer = 0 To 1
+            Assert.DoesNotContain("constraint", LoginSite.PostBack(Reports, lsPages(i), "lnkFavorite", lcSessions(i)))
         Next
         Assert.Equal("2", Value("SELECT COUNT(*) FROM MyReports WHERE ReportID = @p0", ReportID))
         LoginSite.Execute("DELETE FROM MyReports WHERE ReportID = @p0", ReportID)
