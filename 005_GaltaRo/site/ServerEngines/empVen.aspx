@@ -1,1 +1,1 @@
-<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEngines_empVen" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ServerEngines_empVen" %>

@@ -1,1 +1,1 @@
-<%@ Page AutoEventWireup="false" Inherits="GaltaRo.ServerEngines_getProjects" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ServerEngines_getProjects" %>

@@ -1,8 +1,8 @@
 Imports System.Data.OleDb
 Imports Jayrock.Json
 Imports Jayrock.Json.Conversion
-Imports GaltaRo.mdlGProc
-Imports GaltaRo.mdlGDataAccess
+Imports WebSuite.mdlGProc
+Imports WebSuite.mdlGDataAccess
 
 Public Class ServerEngines_getProjects
     Inherits System.Web.UI.Page

@@ -1,8 +1,8 @@
 Imports System.Data.OleDb
 Imports Jayrock.Json
 Imports Jayrock.Json.Conversion
-Imports GaltaRo.mdlGProc
-Imports GaltaRo.mdlGDataAccess
+Imports WebSuite.mdlGProc
+Imports WebSuite.mdlGDataAccess
 Imports System.Data.SqlClient
 Public Class ServerEngines_empVen
     Inherits System.Web.UI.Page

@@ -1,0 +1,1 @@
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ServerEngines_empVen" %>
