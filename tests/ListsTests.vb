@@ -74,7 +74,7 @@ Public Class ListsTests
         Run("INSERT INTO ClassList (ClassID, ClassName, InActive) VALUES ('{6B000000-0000-0000-0000-000000000001}', 'Field', 0), ('{6B000000-0000-0000-0000-000000000002}', 'Old', -1)")
         Dim rows = Newtonsoft.Json.Linq.JArray.Parse(Ask("frm=tc1&txtBx=TEELClass&ReqObj=0&flts=false"))
         Assert.Equal(2, rows.Count)
-        Assert.Equal("Field", CStr(rows(1)("Name")))
+        Assert.Equal("Field", CStr(rows(1)("ID")))
     End Sub
 
 End Class

@@ -286,6 +286,42 @@ Partial Public Class MultiPurposeAJAXFunctions
         Response.Write(resultString)
     End Sub
 
+    ''' <summary>
+    ''' Writes "bill|cost": the rates that a time entry's own lookup (RatesForTimeEntry, as the time
+    ''' card and the Timer save with it) gives for the employee, project and activity, overtime when
+    ''' OT is "true"; nothing while one of the three is unknown. The time card's and the Timer's
+    ''' script fill their rate boxes with them.
+    ''' </summary>
+    Protected Sub getTimeEntryRates()
+        Dim lo_Rates As New RatesForTimeEntry(Session("cnGlobal"))
+        lo_Rates.EmployeeTable = ff_RowsOf("SELECT * FROM Employee WHERE EmployeeID = ?", Request.QueryString("EmployeeID"))
+        lo_Rates.ProjectTable = ff_RowsOf("SELECT * FROM Project WHERE ProjectID = ?", Request.QueryString("ProjectID"))
+        lo_Rates.ActivityTable = ff_RowsOf("SELECT * FROM Activity WHERE ActivityID = ?", Request.QueryString("ActivityID"))
+        If lo_Rates.EmployeeTable Is Nothing OrElse lo_Rates.ProjectTable Is Nothing OrElse lo_Rates.ActivityTable Is Nothing Then Exit Sub
+        lo_Rates.IsOverTime = (Request.QueryString("OT") = "true")
+        lo_Rates.GetRates()
+        Response.Write(CStr(lo_Rates.BillRate) & "|" & CStr(lo_Rates.CostRate))
+    End Sub
+
+    ''' <summary>
+    ''' Writes the expense code's cost (Expense.ExpCost), which the expense log's script puts in its
+    ''' cost box; nothing for an unknown code.
+    ''' </summary>
+    Protected Sub getExpenseCost()
+        Dim ldt_Expense As DataTable = ff_RowsOf("SELECT ExpCost FROM Expense WHERE ExpID = ?", Request.QueryString("ExpID"))
+        If ldt_Expense IsNot Nothing Then Response.Write(CStr(If(IsDBNull(ldt_Expense.Rows(0)("ExpCost")), 0, ldt_Expense.Rows(0)("ExpCost"))))
+    End Sub
+
+    ' The rows that a query with one value gives, or Nothing when it gives none.
+    Private Function ff_RowsOf(ByVal pSQL As String, ByVal pValue As String) As DataTable
+        Dim ldt As New DataTable
+        Using lo_Adapter As New OleDbDataAdapter(pSQL, CType(Session("cnGlobal"), OleDbConnection))
+            lo_Adapter.SelectCommand.Parameters.AddWithValue("?", pValue & "")
+            lo_Adapter.Fill(ldt)
+        End Using
+        Return If(ldt.Rows.Count > 0, ldt, Nothing)
+    End Function
+
 #End Region
 
 End Class 'MultiPurposeAJAXFunctions

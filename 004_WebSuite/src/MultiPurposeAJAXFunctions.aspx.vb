@@ -23,6 +23,10 @@ Partial Public Class MultiPurposeAJAXFunctions
             getPTOHours()
         ElseIf Request.QueryString("operation").ToUpper() = "GETFEESCHEDULEDETAIL" Then
             getFeeScheduleDetail()
+        ElseIf Request.QueryString("operation").ToUpper() = "GETTIMEENTRYRATES" Then
+            getTimeEntryRates()
+        ElseIf Request.QueryString("operation").ToUpper() = "GETEXPENSECOST" Then
+            getExpenseCost()
         ElseIf Request.QueryString("operation").ToUpper() = "GETELMOREOPTIONSISTTIME" Then
             getELMoreOptionsIstTime()
         ElseIf Request.QueryString("operation").ToUpper() = "GETTEMOREOPTIONSISTTIME" Then

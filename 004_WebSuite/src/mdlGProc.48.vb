@@ -158,10 +158,13 @@ Partial Public Module mdlGProc
             Case "SecurityProfiles"
                 ls_ID = "DISTINCT ProfileId" : ls_Name = "ProfileId" : ls_From = "ProfileTable"
             Case "TEELClass"
-                ls_ID = "ClassID" : ls_Name = "ClassName" : ls_From = "ClassList"
+                ' The picker puts the ID column in its box (the class's name, as the entry shows it) and
+                ' the second column in the hidden field that the entry stores (hdnClassID).
+                ls_ID = "ClassName" : ls_Name = "ClassID" : ls_From = "ClassList"
                 If status Then ls_Where.Add("(InActive IS NULL OR InActive = 0)")
             Case "PONumbersWithID"
-                ls_ID = "POID" : ls_Name = "PONumber" : ls_From = "PurchaseOrder" : ls_Order = "Name"
+                ' As with the classes: the PO number for the box, the POID for HiddenFieldPOID.
+                ls_ID = "PONumber" : ls_Name = "POID" : ls_From = "PurchaseOrder"
             Case "PROJECTINVOICES"
                 ls_ID = "DISTINCT TransactionInvNum" : ls_Name = "TransactionInvNum" : ls_From = "TransactionTable"
                 ls_Where.Add("TransactionInvNum IS NOT NULL") : ls_Where.Add("(isDraft IS NULL OR isDraft = 0)")

@@ -7,3 +7,530 @@
 // ---- B. Messages and confirms ----
 
 // ---- C. Data that the server reads back ----
+
+// The site's root (where this file's folder sits), for the handlers that the code names from there.
+var gsC_Root = (function () {
+    var lo_Scripts = document.getElementsByTagName('script');
+    for (var i = lo_Scripts.length - 1; i >= 0; i--) {
+        if (/_JSScript\/WebSuite\.js/i.test(lo_Scripts[i].src)) return lo_Scripts[i].src.replace(/_JSScript\/WebSuite\.js.*$/i, '');
+    }
+    return '/';
+})();
+
+function fC_El(psID) { return document.getElementById(psID); }
+
+// Asks the server: with pfDone the answer's text goes to pfDone later, without it the call waits and
+// returns the text ('' when the request fails). psPost, when given, is posted as a form.
+function fC_Ask(psUrl, psPost, pfDone) {
+    var lo = new XMLHttpRequest();
+    lo.open(psPost == null ? 'GET' : 'POST', psUrl, pfDone != null);
+    if (psPost != null) lo.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    if (pfDone) lo.onload = function () { pfDone(lo.status == 200 ? lo.responseText : ''); };
+    try { lo.send(psPost); } catch (e) { return ''; }
+    if (!pfDone) return lo.status == 200 ? lo.responseText : '';
+}
+
+// Posts the page back as the control psTarget with the argument psArg, as ASP.NET's own links do.
+function fC_PostBack(psTarget, psArg) {
+    if (typeof __doPostBack == 'function') { __doPostBack(psTarget, psArg || ''); return; }
+    var lo_Form = document.forms[0];
+    fC_Field('__EVENTTARGET').value = psTarget;
+    fC_Field('__EVENTARGUMENT').value = psArg || '';
+    lo_Form.submit();
+}
+
+// The form's field of that name, made as a hidden field when the page has none (the server reads
+// some of them from the posted form only).
+function fC_Field(psName) {
+    var lo = document.getElementsByName(psName)[0];
+    if (!lo) {
+        lo = document.createElement('input');
+        lo.type = 'hidden'; lo.name = psName; lo.id = psName;
+        document.forms[0].appendChild(lo);
+    }
+    return lo;
+}
+
+function fC_Changed(po) {
+    po.dispatchEvent(new Event('change', { bubbles: true }));
+}
+
+// A list box under poBox (the named div, made when the page has none), emptied.
+function fC_ListBox(psDiv, poBox) {
+    var lo = fC_El(psDiv);
+    if (!lo) {
+        lo = document.createElement('div');
+        lo.id = psDiv;
+        document.body.appendChild(lo);
+    }
+    lo.style.cssText = 'position:absolute;z-index:1000;background:#fff;border:1px solid #888;max-height:320px;overflow:auto;font-size:12px;' +
+        'left:' + lo.style.left + ';top:' + lo.style.top;
+    if (poBox) {
+        var lr = poBox.getBoundingClientRect();
+        lo.style.left = (lr.left + window.pageXOffset) + 'px';
+        lo.style.top = (lr.bottom + window.pageYOffset) + 'px';
+    }
+    lo.innerHTML = '';
+    return lo;
+}
+
+function fC_Row(poTable, pa_Cells, psTag) {
+    var lo_Row = poTable.insertRow(-1);
+    for (var i = 0; i < pa_Cells.length; i++) {
+        var lo_Cell = document.createElement(psTag || 'td');
+        lo_Cell.textContent = pa_Cells[i];
+        lo_Cell.style.padding = '1px 6px';
+        lo_Row.appendChild(lo_Cell);
+    }
+    return lo_Row;
+}
+
+// Puts a picked value in its box; then posts the page back (pbPost) or tells the box's own
+// handlers that it changed.
+function fC_Picked(poBox, psValue, pbPost) {
+    poBox.value = psValue;
+    if (pbPost === true || pbPost === 'true') fC_PostBack(poBox.name, '');
+    else fC_Changed(poBox);
+}
+
+// ---- Rows ticked in a list for its batch change (hidSelectedRow: each ID after a Chr(254)) ----
+function SaveSelectedIds(psControl, psID, e, pbHover) {
+    e = e || window.event;
+    if (pbHover && !(e && e.ctrlKey)) return;
+    var lo_Hidden = fC_El('hidSelectedRow');
+    if (!lo_Hidden) return;
+    var lo = fC_El(psControl), lo_Row = lo;
+    while (lo_Row && lo_Row.tagName != 'TR') lo_Row = lo_Row.parentNode;
+    var la_IDs = lo_Hidden.value == '' ? [] : lo_Hidden.value.substring(1).split('\u00fe');
+    var li = la_IDs.indexOf(psID);
+    var lbBox = lo && lo.type == 'checkbox';
+    var lbOn = lbBox ? lo.checked : (pbHover || li < 0);
+    if (lbOn && li < 0) la_IDs.push(psID);
+    if (!lbOn && li >= 0) la_IDs.splice(li, 1);
+    lo_Hidden.value = la_IDs.length ? '\u00fe' + la_IDs.join('\u00fe') : '';
+    if (lo_Row && !lbBox) lo_Row.style.backgroundColor = lbOn ? '#c8dcf5' : '';
+}
+
+// The one match list serves the control that asks for it last: it opens beside that control. (A
+// class D helper in the list of calls; ten full-list pickers call it before GetFullList.)
+var goC_ListOwner = null;
+function SwapListMatch(poControl) {
+    goC_ListOwner = poControl;
+}
+
+// ---- The full list (ListHandler.ashx): a pick goes into the box, column piColumn of the row into
+// the hidden field psHidden ----
+function GetFullList(psQuery, psDiv, psBox, pbPost, psHidden, piColumn) {
+    goC_ListOwner = goC_ListOwner || fC_El(psBox);
+    fC_ListPage(gsC_Root + 'ListHandler.ashx?' + psQuery, psDiv, psBox, pbPost, psHidden, piColumn);
+}
+
+function fC_ListPage(psUrl, psDiv, psBox, pbPost, psHidden, piColumn) {
+    var la;
+    try { la = JSON.parse(fC_Ask(psUrl)); } catch (e) { la = []; }
+    var lo_Box = fC_El(psBox), lo_Div = fC_ListBox(psDiv, goC_ListOwner);
+    goC_ListOwner = null;
+    var lo_Close = document.createElement('a');
+    lo_Close.href = '#'; lo_Close.textContent = 'Close';
+    lo_Close.onclick = function () { lo_Div.style.display = 'none'; return false; };
+    lo_Div.appendChild(lo_Close);
+    if (la.length < 2) { lo_Div.appendChild(document.createTextNode(' No items')); return; }
+    var lo_Table = document.createElement('table');
+    lo_Div.appendChild(lo_Table);
+    var la_Keys = Object.keys(la[1]);
+    fC_Row(lo_Table, la_Keys, 'th');
+    for (var i = 1; i < la.length; i++) {
+        var la_Values = la_Keys.map(function (k) { return la[i][k]; });
+        var lo_Row = fC_Row(lo_Table, la_Values);
+        lo_Row.style.cursor = 'pointer';
+        lo_Row.onclick = (function (pa) {
+            return function () {
+                lo_Div.style.display = 'none';
+                if (psHidden && fC_El(psHidden)) fC_El(psHidden).value = pa[piColumn] == null ? '' : pa[piColumn];
+                if (lo_Box) fC_Picked(lo_Box, pa[0], pbPost);
+            };
+        })(la_Values);
+    }
+    // PageData: "pages,current"; the handler hands out the other pages of the same list.
+    var la_Pages = String(la[0].PageData || '1,1').split(',');
+    for (var p = 1; p <= Number(la_Pages[0]) && la_Pages[0] > 1; p++) {
+        var lo_Page = document.createElement('a');
+        lo_Page.href = '#'; lo_Page.textContent = ' ' + p;
+        if (p == la_Pages[1]) lo_Page.style.fontWeight = 'bold';
+        lo_Page.onclick = (function (pi) {
+            return function () { fC_ListPage(gsC_Root + 'ListHandler.ashx?PageNumber=' + pi, psDiv, psBox, pbPost, psHidden, piColumn); return false; };
+        })(p);
+        lo_Div.appendChild(lo_Page);
+    }
+}
+
+// ---- Type-ahead on the engines (TimeExpense/Script/*_Engine.aspx): the matches of the session's list
+// psSnName; a pick puts the ID in the box and part piPart of the item ("ID |. Name |. ...") in psHidden ----
+function GetItemsGeneral(poBox, e, psEngine, psSnName, pbPost, p6, p7, psHidden, piPart) {
+    e = e || window.event;
+    var lo_Div = fC_El('divTypeAhead');
+    if (e && (e.keyCode == 9 || e.keyCode == 13 || e.keyCode == 27 || poBox.value.trim() == '')) {
+        if (lo_Div) lo_Div.style.display = 'none';
+        return;
+    }
+    fC_Ask(psEngine + 'ids=' + encodeURIComponent(poBox.value) + '&SnName=' + encodeURIComponent(psSnName), null, function (psText) {
+        var la;
+        try { la = JSON.parse(psText); } catch (x) { la = []; }
+        lo_Div = fC_ListBox('divTypeAhead', poBox);
+        if (la.length == 0) { lo_Div.style.display = 'none'; return; }
+        var lo_Table = document.createElement('table');
+        lo_Div.appendChild(lo_Table);
+        la.forEach(function (po_Item) {
+            var lo_Row = fC_Row(lo_Table, [po_Item.ID]);
+            lo_Row.style.cursor = 'pointer';
+            lo_Row.onmousedown = function () {
+                var la_Parts = String(po_Item.ID).split(' |. ');
+                lo_Div.style.display = 'none';
+                if (psHidden && fC_El(psHidden)) fC_El(psHidden).value = la_Parts[piPart] == null ? '' : la_Parts[piPart].trim();
+                fC_Picked(poBox, la_Parts[0].trim(), pbPost);
+            };
+        });
+    });
+}
+
+// ---- Pop-ups and the pages that opened them ----
+// The opener posts itself back so that it shows what the pop-up changed.
+function RefreshOpener() {
+    fC_PostBack('cmdRefresh_Click', '');
+}
+
+// The invoice template pop-up wrote the box: the template is asked about on the box's focus.
+function GetCallingObject(psBox) {
+    var lo = fC_El('Hdn_CheckTemplateChange');
+    if (lo) lo.value = 'true';
+}
+
+function js_CheckTemplateChange(poBox, psProjectID, psType) {
+    fC_El('Hdn_CheckTemplateChange').value = 'false';
+    if (!confirm('Would you like to use the template ' + poBox.value + ' for the ' + psType + ' of ' + psProjectID + ' from now on?')) return;
+    fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=UPDATEINVOICETEMPLATE&pIsInvStandardJointOrManual=' + encodeURIComponent(psType) +
+        '&pNewInvTemplate=' + encodeURIComponent(poBox.value) + '&pProjectID=' + encodeURIComponent(psProjectID));
+}
+
+// The list and folder pop-ups: the picked value into the opener's box (psBox, or psRequestBox
+// where the list names it), the cell piIndex of the picked row into the opener's psHidden, and
+// the opener posted back when pbSubmit.
+function updateWin(psValue, psBox, psViewBy, psRequestBox, poLink, pUnused, pbSubmit, psHidden, piIndex) {
+    var lo_Opener = window.opener;
+    if (!lo_Opener || lo_Opener.closed) { window.close(); return; }
+    var lo_Box = lo_Opener.document.getElementById(String(psRequestBox || psBox).trim());
+    if (psHidden && poLink && lo_Opener.document.getElementById(psHidden)) {
+        var lo_Row = poLink;
+        while (lo_Row && lo_Row.tagName != 'TR') lo_Row = lo_Row.parentNode;
+        if (lo_Row && lo_Row.cells[piIndex]) lo_Opener.document.getElementById(psHidden).value = lo_Row.cells[piIndex].textContent.trim();
+    }
+    if (lo_Box) {
+        lo_Box.value = psValue;
+        if (pbSubmit === true || pbSubmit === 'true') lo_Opener.fC_PostBack(lo_Box.name, '');
+        else lo_Opener.fC_Changed(lo_Box);
+    }
+    window.close();
+}
+
+// ---- Answers that the server reads back ----
+// Security profiles: whether the users of the changed profile (or template) take the change too.
+function UpdateEmployeeSecurity(psOperation, psText) {
+    var lsQuestion = (psOperation == 'SAVE_EMPLOYEE' || psOperation == 'UPDATE_EMPLOYEE_HAVING_SAME_TEMPLATE') ? psText :
+        'Would you like to update the security of the users who have the `' + psText + '` profile assigned too?';
+    var lbYes = lsQuestion != '' && confirm(lsQuestion);
+    fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=UPDATEEMPLOYEESECURITY', 'pOperation=' + encodeURIComponent(psOperation) +
+        '&yesNo=' + (lbYes ? 'YES' : 'NO') + '&txtTemplate=' + encodeURIComponent(psText) + '&txtEmployee=' + encodeURIComponent(psText));
+}
+
+// Billing Review: frees the entries that another session of the user kept, then opens the page again.
+function UnlockTEELWithWait() {
+    document.body.style.cursor = 'wait';
+    fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=RESETCURRENTBRIDSESSION');
+    window.location.href = window.location.href;
+}
+
+// To-Do: the hours typed in the task's time entry boxes are saved as a time entry before the task
+// (pbOnly: the entry alone); the task's save goes on only when the entry was saved or none was asked.
+function OpenTEDialog(pbOnly) {
+    var lo_Hours = fC_El('txtHoursTE');
+    if (!lo_Hours) return true;
+    if (lo_Hours.value.trim() == '') {
+        if (pbOnly) { alert('Please enter the hours of the time entry.'); return false; }
+        return true;
+    }
+    if (!confirm('Would you like to save a time entry of ' + lo_Hours.value + ' hours for this task?')) return !pbOnly;
+    var lsAnswer = fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=FP_SAVETODO_TE' +
+        ['pTEdate=txtDateTE', 'pEmployeeID=txtEmployeeTE', 'pActivityID=txtActivityTE', 'paHours=txtHoursTE', 'pProjectID=txtProjectTE', 'pDescription=txtDescTE', 'pMemo=txtMemoTE']
+            .map(function (s) { var la = s.split('='); return '&' + la[0] + '=' + encodeURIComponent(fC_El(la[1]) ? fC_El(la[1]).value : ''); }).join(''));
+    if (lsAnswer != 'true') { alert(lsAnswer || 'The time entry could not be saved.'); return false; }
+    lo_Hours.value = '';
+    return true;
+}
+
+// Custom Labels: the picked field (table caption||field) and its label settings
+// (caption||mask||type||size||UI type||list).
+function fillCustomLabels(psSettings, psField, psTree) {
+    var la_Field = psField.split('||'), la = psSettings.split('||');
+    document.getElementsByName('lblTableName')[0].value = la_Field[0];
+    document.getElementsByName('lblFieldName')[0].value = la_Field[1];
+    var la_Boxes = ['txtcaption', 'txtMask', 'cmbDataType', 'txtSize', 'cmbUIType', 'cmbCustomList'];
+    for (var i = 0; i < la_Boxes.length; i++) if (fC_El(la_Boxes[i])) fC_El(la_Boxes[i]).value = la[i] || '';
+}
+
+function GetTreeVwNodeId(e) {
+    return true;
+}
+
+// The fields that several tables share (state, zip, phone, fax, ...) may change in all of them.
+function chkIsGlobal(psOperation) {
+    var lsField = document.getElementsByName('lblFieldName')[0].value;
+    var lbAll = lsField != '' && !/^(Other|Custom)/i.test(lsField) &&
+        confirm('Would you like to ' + (psOperation == 'reset' ? 'reset' : 'update') + ' the ' + lsField + ' label of all the tables that have it?');
+    fC_El('hidoprstatus').value = lbAll ? '1' : '0';
+    return true;
+}
+
+// Global Settings: ticking auto-approval may approve the entries already made too.
+function chkTEAutoConfirmation(psType) {
+    var lo = window.event ? window.event.target : null;
+    fC_El('HiddenTETab').value = (lo && lo.checked && confirm('Would you like to approve the existing unapproved ' + (psType == 'TIME' ? 'time' : 'expense') + ' entries too?')) ? '1' : '0';
+    return true;
+}
+
+function chkBlankInvMsg(psMessage) {
+    fC_El('HiddenField1').value = confirm(psMessage) ? 'True' : 'False';
+}
+
+// Employee and vendor save: the web user mark and the fee schedules that follow the cost rate.
+function GiveConfirmation(psMayUpdate) {
+    var lo_Rate = fC_El('txtEmpCR'), lo_Previous = fC_El('hdnPreviousCostRateValue');
+    var lbRateChanged = lo_Rate && lo_Previous && lo_Previous.value != '' && lo_Previous.value != lo_Rate.value.trim();
+    if (fC_El('hdnConfirmStatus')) fC_El('hdnConfirmStatus').value = (lbRateChanged && fC_El('hdnFSDirectMulti').value == 'true' && psMayUpdate == 'true' &&
+        confirm('The cost rate changed. Would you like to update the fee schedules that use it?')) ? 'true' : 'false';
+    if (fC_El('hdnRemoveUser') && fC_El('chkWebUser')) fC_El('hdnRemoveUser').value = fC_El('chkWebUser').checked ? 'false' : 'true';
+    return true;
+}
+
+function ConfirmUnmarkingWebUser() {
+    var lo_Box = fC_El('chkWebUser'), lo = fC_El('hdnConfirmUnmarkingWebUser');
+    if (lo_Box && lo) lo.value = lo_Box.checked ? 'false' : (lo_Box.defaultChecked && confirm('Would you like to remove the web user access of this employee?') ? 'true' : '');
+    return GiveConfirmation('true');
+}
+
+function getFeeScheduleDetail() {
+    var lo_Rate = fC_El('txtEmpCR'), lo_Previous = fC_El('hdnPreviousCostRateValue');
+    if (lo_Previous && lo_Previous.value == '') lo_Previous.value = lo_Rate.defaultValue.trim();
+    fC_El('hdnFSDirectMulti').value = fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=GETFEESCHEDULEDETAIL&employeeID=' + encodeURIComponent(fC_El('txtEmpID').value)) == 'true' ? 'true' : 'false';
+}
+
+// Project edit: changes of a main project that its phases may take too.
+function chkProAddrsss(poBox, piField, psMessage) {
+    fC_El('hdnMainProjAddress').value = confirm(psMessage) ? 'True' : 'False';
+    return true;
+}
+
+var gsC_PreviousStatus = null;
+function fp_getPrvPrjPhaseStatus(poStatus) {
+    if (gsC_PreviousStatus == null) gsC_PreviousStatus = poStatus.value;
+}
+
+function fillProPhaseStatus(poBox) {
+    var lsField = poBox.id == 'cmbStatus' ? 'hdnPrjPhasesStatusChange' : (poBox.id == 'txtContractAmt' ? 'hdnContractAmountPhaseChanged' : 'hdnPrjPhasesCustomInvoicenoChange');
+    var lsWhat = poBox.id == 'cmbStatus' ? 'status' : (poBox.id == 'txtContractAmt' ? 'contract amount' : 'invoice number settings');
+    fC_El(lsField).value = confirm('Would you like the ' + lsWhat + ' of this project to be applied to all its phases?') ? 'True' : 'False';
+}
+
+function chkProPhaseStatus() {
+    var lo = fC_El('cmbStatus'), lo_Flag = fC_El('hdnPrjPhasesStatusChange');
+    if (lo && lo_Flag && lo_Flag.value == '' && gsC_PreviousStatus != null && lo.value != gsC_PreviousStatus) fillProPhaseStatus(lo);
+}
+
+// The project's history: the changed field and its earlier value (Client is the first of the
+// trail's slots: Client, ProjectManager, PONumber, SFS, EFS, Term, ProjectDueDate).
+function trackProjectchange(psField) {
+    var la_Slots = ['Client', 'ProjectManager', 'PONumber', 'SFS', 'EFS', 'Term', 'ProjectDueDate'];
+    var la_Boxes = { Client: 'txtClientAjax' };
+    var lo_Fields = fC_El('hdnProjectChangeTrackFields'), lo_Values = fC_El('hdnProjectChangeTrackPrevValues');
+    var la_Fields = (lo_Fields.value == '' || lo_Fields.value == 'False') ? [] : lo_Fields.value.split('\u00fe');
+    if (la_Fields.indexOf(psField) >= 0) return;
+    la_Fields.push(psField);
+    var la_Values = lo_Values.value == '' ? la_Slots.map(function () { return ''; }) : lo_Values.value.split('\u00fe');
+    la_Values[la_Slots.indexOf(psField)] = fC_El(la_Boxes[psField]).defaultValue;
+    lo_Fields.value = la_Fields.join('\u00fe');
+    lo_Values.value = la_Values.join('\u00fe');
+}
+
+function contractAmt() {
+    if (fC_El('hdnContractAmountChanged')) fC_El('hdnContractAmountChanged').value = 'True';
+}
+
+// Purchase order: making a PO with received items inactive asks first (1 yes, 2 no, 0 active again).
+function MsgInCaseChangedToInactivePO(psLabel) {
+    var lo = fC_El('ChkIsActive');
+    fC_Field('HiddenInActivePO').value = lo.checked ? '0' : (confirm('This ' + psLabel + ' has received items. Would you like to make it inactive?') ? '1' : '2');
+}
+
+function ShowBudgetScreenOnSave() {
+    fC_Field('HiddenShowBudget').value = confirm('Would you like to open the new budget?') ? '1' : '0';
+}
+
+// ---- The simple time card and expense log: the focused day cell's memo and options ----
+var goC_Cell = null, gbC_CellLocked = false;
+function fC_CellPart(psPart) {
+    var la = goC_Cell ? goC_Cell.id.match(/^(.*)[HA](\d+)$/) : null;
+    return la ? fC_El(la[1] + psPart + la[2]) : null;
+}
+
+function SimpleTEOnFocus(poCell, psFlag) {
+    goC_Cell = /[H]\d+$/.test(poCell.id) ? poCell : null;
+    gbC_CellLocked = !!psFlag;
+    var lo_Memo = fC_CellPart('TEMemo'), lo_Options = fC_CellPart('hdnSTCMoreOptions');
+    if (lo_Memo && fC_El('txtMemo')) fC_El('txtMemo').value = lo_Memo.value;
+    if (!lo_Options) return;
+    var la = lo_Options.value.split('|');
+    if (fC_El('chkBillable')) fC_El('chkBillable').checked = la[0] == '-1' || la[0] == '1' || la[0] == 'True';
+    if (fC_El('chkOT')) fC_El('chkOT').checked = la[1] == '-1' || la[1] == '1' || la[1] == 'True';
+    if (fC_El('chkXtra')) fC_El('chkXtra').checked = la[2] == '-1' || la[2] == '1' || la[2] == 'True';
+    if (fC_El('txtBHrs')) fC_El('txtBHrs').value = la[4] || '';
+}
+
+function txtMemoOnChange(poMemo) {
+    var lo = fC_CellPart('TEMemo');
+    if (lo && !gbC_CellLocked) lo.value = poMemo.value;
+}
+
+// TEBill|TEOT|TEXtraWork|TEBillStatus|TEHours
+function chkOnClickSTCMoreOptions() {
+    var lo = fC_CellPart('hdnSTCMoreOptions');
+    if (!lo || gbC_CellLocked) return;
+    var la = lo.value.split('|');
+    while (la.length < 5) la.push('');
+    la[0] = fC_El('chkBillable').checked ? '-1' : '0';
+    la[1] = fC_El('chkOT').checked ? '-1' : '0';
+    la[2] = fC_El('chkXtra').checked ? '-1' : '0';
+    if (la[3] == '') la[3] = 'N';
+    la[4] = fC_El('txtBHrs') ? fC_El('txtBHrs').value : la[4];
+    lo.value = la.join('|');
+}
+
+function SimpleELOnFocus(poCell, psFlag) {
+    goC_Cell = /[HA]\d+$/.test(poCell.id) ? poCell : null;
+    gbC_CellLocked = !!psFlag;
+    var lo_Memo = fC_CellPart('ELMemo'), lo_Options = fC_CellPart('hdnELMoreOptions');
+    if (lo_Memo && fC_El('txtMemo')) fC_El('txtMemo').value = lo_Memo.value;
+    if (!lo_Options) return;
+    var la = lo_Options.value.split('|');
+    var la_Boxes = { chkReimb: 0, chkPaid: 1, chkApproved: 3, chkBillable: 4, chkCostIncludesPurchaseTax: 6 };
+    for (var k in la_Boxes) if (fC_El(k)) fC_El(k).checked = la[la_Boxes[k]] != null && la[la_Boxes[k]] != '' && la[la_Boxes[k]] != '0';
+}
+
+function txtMemoOnChangeEL(poMemo) {
+    var lo = fC_CellPart('ELMemo');
+    if (lo && !gbC_CellLocked) lo.value = poMemo.value;
+}
+
+// Reimb|Paid|Xtra|Approval|Billable|ELBilled|PurchTaxFlag|PurchTaxRate
+function chkMoreOptionsOnChangeEL(poBox) {
+    var lo = fC_CellPart('hdnELMoreOptions');
+    if (!lo || gbC_CellLocked) return;
+    var la = lo.value.split('|');
+    while (la.length < 8) la.push('');
+    var li = { chkReimb: 0, chkPaid: 1, chkApproved: 3, chkBillable: 4, chkCostIncludesPurchaseTax: 6 }[poBox.id];
+    if (li == null) return;
+    la[li] = poBox.checked ? (li == 3 ? '2' : '-1') : '0';
+    lo.value = la.join('|');
+}
+
+// ---- Postbacks that the server handles ----
+// Payment and credit memo: un-applying an invoice's amount reverts its disbursements.
+function ShowConfirmation(pAmount, psInvoice) {
+    var lo = typeof pAmount == 'string' ? fC_El(pAmount) : pAmount;
+    if (confirm('The amount applied to invoice ' + psInvoice + ' will be reverted. Would you like to continue?')) fC_PostBack(lo.name, psInvoice);
+}
+
+// Payment: the client or project typed in its box loads its open invoices.
+function onclicklist2() {
+    var lo = window.event ? window.event.target : null;
+    if (lo && lo.value != lo.defaultValue) fC_PostBack(lo.name, '');
+}
+
+// Submit: the reviewer list serves the "submit to" choice only.
+function EnableRB() {
+    var lo = fC_El('cmbEmp');
+    if (lo) lo.disabled = !(fC_El('rbSubmitTo') && fC_El('rbSubmitTo').checked);
+}
+
+function UpdateExpenseCost(psBox, psHidden) {
+    fC_El(psHidden).value = fC_El(psBox).value;
+}
+
+function calculateValues(psField) {
+    fC_PostBack('calTotalAmt', psField);
+}
+
+function checkStatus(psHidden) {
+    fC_El(psHidden).value = 'True';
+}
+
+// The time/expense review grids: a row whose approval box is back where it was needs no new
+// workflow step ("99"); a changed row does.
+function fp_setRowHdnApprovalStatus_OnCheckChange(poBox, psWas) {
+    var lo = fC_El(poBox.id.replace(/chkApproved$/, 'HdnApprovalSatus'));
+    if (lo) lo.value = (poBox.checked == (psWas == 'True')) ? '99' : '';
+    return true;
+}
+
+function fp_setRowHdnApprovalStatus_OnSelectAll(psHeader, psBox, psGrid, piColumn, psHidden) {
+    var lo_Grid = fC_El(psGrid);
+    if (!lo_Grid) return;
+    var la = lo_Grid.querySelectorAll('input[type=checkbox][id$="' + psBox + '"]');
+    for (var i = 0; i < la.length; i++) {
+        var lo = fC_El(la[i].id.replace(new RegExp(psBox + '$'), psHidden));
+        if (lo) lo.value = la[i].checked == la[i].defaultChecked ? '99' : '';
+    }
+}
+
+// ---- Rate boxes that the server keeps as given: the time card's and the Timer's bill and cost
+// rates (the entry's own rate lookup) and the expense log's cost (the expense code's), filled when
+// the employee, project, activity or expense code is chosen ----
+function fC_Rates(pa_Boxes, pfKeys, psBill, psCost) {
+    var lfFill = function () {
+        var la = pfKeys();
+        if (!la[0] || !la[1] || !la[2]) return;
+        fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=GETTIMEENTRYRATES&EmployeeID=' + encodeURIComponent(la[0]) + '&ProjectID=' +
+            encodeURIComponent(la[1]) + '&ActivityID=' + encodeURIComponent(la[2]) + '&OT=' + (fC_El('chkOT') && fC_El('chkOT').checked), null, function (psText) {
+                var la_Rates = psText.split('|');
+                if (la_Rates.length != 2) return;
+                fC_El(psBill).value = la_Rates[0];
+                fC_El(psCost).value = la_Rates[1];
+            });
+    };
+    pa_Boxes.forEach(function (s) { if (fC_El(s)) fC_El(s).addEventListener('change', lfFill); });
+    if (fC_El(psBill).value == '' && fC_El(psCost).value == '') lfFill();
+}
+
+window.addEventListener('DOMContentLoaded', function () {
+    var lfV = function (s) { return fC_El(s) ? fC_El(s).value.trim() : ''; };
+    if (fC_El('txtTEBillRate') && fC_El('txtTECostRate') && fC_El('txtEmpProj2')) {
+        // The time card: view by employee or vendor holds the employee first, by project the project.
+        fC_Rates(['txtEmpProj', 'txtEmpProj2', 'txtActivity', 'chkOT'], function () {
+            var lbByProject = fC_El('cmbViewBy') && fC_El('cmbViewBy').selectedIndex == 1;
+            return lbByProject ? [lfV('txtEmpProj2'), lfV('txtEmpProj'), lfV('txtActivity')] : [lfV('txtEmpProj'), lfV('txtEmpProj2'), lfV('txtActivity')];
+        }, 'txtTEBillRate', 'txtTECostRate');
+    } else if (fC_El('txtBR') && fC_El('txtCR') && fC_El('txtempproj2')) {
+        // The Timer: txtempProj the project, txtempproj2 the employee.
+        fC_Rates(['txtempProj', 'txtempproj2', 'txtActivity', 'chkOT'], function () {
+            return [lfV('txtempproj2'), lfV('txtempProj'), lfV('txtActivity')];
+        }, 'txtBR', 'txtCR');
+    } else if (fC_El('txtForeignCost') && fC_El('txtExpense') && fC_El('txtCost')) {
+        var lfCost = function () {
+            if (lfV('txtExpense') == '') return;
+            fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=GETEXPENSECOST&ExpID=' + encodeURIComponent(lfV('txtExpense')), null, function (psCost) {
+                if (psCost == '') return;
+                ['txtForeignCost', 'txtCost', 'hdnActualForeignCost'].forEach(function (s) { if (fC_El(s)) fC_El(s).value = psCost; });
+            });
+        };
+        fC_El('txtExpense').addEventListener('change', lfCost);
+        if (lfV('txtForeignCost') == '' && lfV('txtCost') == '') lfCost();
+    }
+});
