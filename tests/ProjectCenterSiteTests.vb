@@ -196,7 +196,9 @@ Public Class ProjectCenterSiteTests
         Const lsTab As String = "ProjectCenter/frmProjCenterTimeExpense.aspx?projID=PC15TP3"
         Dim lsPage As String = fp_TimeExpenseTab("PC15TP3", "11", lcSession)
         Assert.Matches(New Regex("PC15 taxi.*?PC15 time 2.*?PC15 time 1", RegexOptions.Singleline), lsPage)
-        lsPage = LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=on")
+        ' The page's script clears a row's HdnApprovalSatus ("99": nothing to record) when its box changes.
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=on",
+                                    "grdReviewer$ctl02$HdnApprovalSatus=", "grdReviewer$ctl03$HdnApprovalSatus=")
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000101"))
@@ -206,7 +208,7 @@ Public Class ProjectCenterSiteTests
         Assert.Contains("Some entries were skipped", LoginSite.PostBack(lsTab, lsPage, "LnkBtnMarkBilled", lcSession, "grdReviewer$ctl03$chkSelected=on", "grdReviewer$ctl04$chkSelected=on"))
         Assert.Equal("P|", LoginSite.Scalar("SELECT GROUP_CONCAT(IFNULL(TEBillStatus, ''), '|') FROM (SELECT TEBillStatus FROM TimeEntry WHERE EmployeeID = 'PC15TEE' AND TEDescription LIKE 'PC15 time %' ORDER BY TEDescription DESC)"))
         Assert.Contains("None of the time or expense records have been selected.", LoginSite.PostBack(lsTab, lsPage, "lnkSubmit", lcSession))
-        LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=")
+        LoginSite.PostBack(lsTab, lsPage, "lnkApprove", lcSession, "grdReviewer$ctl02$chkApproved=on", "grdReviewer$ctl03$chkApproved=", "grdReviewer$ctl03$HdnApprovalSatus=")
         Assert.Equal("0|0|", fs_Status("TimeEntry", "000000000102"))
         Assert.Equal("2,5", fs_Actions("000000000102"))
         Assert.Equal("2|-1|SUPERVISOR", fs_Status("ExpenseLog", "000000000103"))

@@ -51,6 +51,11 @@ function fC_Field(psName) {
     return lo;
 }
 
+// The control psID in the same row (naming container) as po, found by its posted name.
+function fC_Sibling(po, psID) {
+    return po && po.name ? document.getElementsByName(po.name.replace(/[^$]*$/, psID))[0] : null;
+}
+
 function fC_Changed(po) {
     po.dispatchEvent(new Event('change', { bubbles: true }));
 }
@@ -377,12 +382,12 @@ function ShowBudgetScreenOnSave() {
 // ---- The simple time card and expense log: the focused day cell's memo and options ----
 var goC_Cell = null, gbC_CellLocked = false;
 function fC_CellPart(psPart) {
-    var la = goC_Cell ? goC_Cell.id.match(/^(.*)[HA](\d+)$/) : null;
-    return la ? fC_El(la[1] + psPart + la[2]) : null;
+    var la = goC_Cell ? goC_Cell.name.match(/[HA](\d+)$/) : null;
+    return la ? fC_Sibling(goC_Cell, psPart + la[1]) : null;
 }
 
 function SimpleTEOnFocus(poCell, psFlag) {
-    goC_Cell = /[H]\d+$/.test(poCell.id) ? poCell : null;
+    goC_Cell = /\$H\d+$/.test(poCell.name) ? poCell : null;
     gbC_CellLocked = !!psFlag;
     var lo_Memo = fC_CellPart('TEMemo'), lo_Options = fC_CellPart('hdnSTCMoreOptions');
     if (lo_Memo && fC_El('txtMemo')) fC_El('txtMemo').value = lo_Memo.value;
@@ -414,7 +419,7 @@ function chkOnClickSTCMoreOptions() {
 }
 
 function SimpleELOnFocus(poCell, psFlag) {
-    goC_Cell = /[HA]\d+$/.test(poCell.id) ? poCell : null;
+    goC_Cell = /\$[HA]\d+$/.test(poCell.name) ? poCell : null;
     gbC_CellLocked = !!psFlag;
     var lo_Memo = fC_CellPart('ELMemo'), lo_Options = fC_CellPart('hdnELMoreOptions');
     if (lo_Memo && fC_El('txtMemo')) fC_El('txtMemo').value = lo_Memo.value;
@@ -475,7 +480,7 @@ function checkStatus(psHidden) {
 // The time/expense review grids: a row whose approval box is back where it was needs no new
 // workflow step ("99"); a changed row does.
 function fp_setRowHdnApprovalStatus_OnCheckChange(poBox, psWas) {
-    var lo = fC_El(poBox.id.replace(/chkApproved$/, 'HdnApprovalSatus'));
+    var lo = fC_Sibling(poBox, 'HdnApprovalSatus');
     if (lo) lo.value = (poBox.checked == (psWas == 'True')) ? '99' : '';
     return true;
 }
@@ -483,9 +488,9 @@ function fp_setRowHdnApprovalStatus_OnCheckChange(poBox, psWas) {
 function fp_setRowHdnApprovalStatus_OnSelectAll(psHeader, psBox, psGrid, piColumn, psHidden) {
     var lo_Grid = fC_El(psGrid);
     if (!lo_Grid) return;
-    var la = lo_Grid.querySelectorAll('input[type=checkbox][id$="' + psBox + '"]');
+    var la = lo_Grid.querySelectorAll('input[type=checkbox][name$="$' + psBox + '"]');
     for (var i = 0; i < la.length; i++) {
-        var lo = fC_El(la[i].id.replace(new RegExp(psBox + '$'), psHidden));
+        var lo = fC_Sibling(la[i], psHidden);
         if (lo) lo.value = la[i].checked == la[i].defaultChecked ? '99' : '';
     }
 }
