@@ -273,13 +273,18 @@ function OpenTEDialog(pbOnly) {
 }
 
 // Custom Labels: the picked field (table caption||field) and its label settings
-// (caption||mask||type||size||UI type||list).
+// (caption||mask||type||size||UI type||list), whose boxes the page opens for editing.
 function fillCustomLabels(psSettings, psField, psTree) {
     var la_Field = psField.split('||'), la = psSettings.split('||');
     document.getElementsByName('lblTableName')[0].value = la_Field[0];
     document.getElementsByName('lblFieldName')[0].value = la_Field[1];
-    var la_Boxes = ['txtcaption', 'txtMask', 'cmbDataType', 'txtSize', 'cmbUIType', 'cmbCustomList'];
-    for (var i = 0; i < la_Boxes.length; i++) if (fC_El(la_Boxes[i])) fC_El(la_Boxes[i]).value = la[i] || '';
+    var la_Boxes = ['txtcaption', 'txtMask', 'cmbDataType', 'txtSize', 'cmbUIType', 'cmbCustomList', 'cmbMask'];
+    for (var i = 0; i < la_Boxes.length; i++) {
+        var lo = fC_El(la_Boxes[i]);
+        if (!lo) continue;
+        if (i < 6) lo.value = la[i] || '';
+        lo.disabled = false;
+    }
 }
 
 function GetTreeVwNodeId(e) {
