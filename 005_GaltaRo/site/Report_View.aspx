@@ -2,7 +2,9 @@
 <%@ Register Assembly="Stubs" Namespace="CrystalDecisions.Web" TagPrefix="CR" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title></title></head>
+<head runat="server"><title></title>
+  <script type="text/javascript" src="_JSScript/ReportCenter.js"></script>
+</head>
 <body>
   <form id="Form1" runat="server">
     <asp:Panel ID="Panel3" runat="server" />
@@ -26,7 +28,7 @@
     <asp:ImageButton ID="btnSortDesc" runat="server" />
     <asp:Label ID="lblTotalRecords" runat="server" />
     <asp:Label ID="lblSortText" runat="server" />
-    <asp:ListBox ID="ListEmail" runat="server" />
+    <asp:ListBox ID="ListEmail" runat="server"><asp:ListItem Value="0">PDF</asp:ListItem><asp:ListItem Value="1">Excel</asp:ListItem><asp:ListItem Value="2">Word</asp:ListItem></asp:ListBox>
     <asp:ImageButton ID="cmdEmail" runat="server" />
     <asp:ImageButton ID="cmdClosepage" runat="server" />
     <asp:Label ID="lblReportIndex" runat="server" />

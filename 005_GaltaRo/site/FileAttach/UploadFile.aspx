@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="WebSuite.FileAttach_UploadFile" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>Attach File</title></head>
+<head runat="server"><title>Attach File</title>
+  <script type="text/javascript" src="../_JSScript/ReportCenter.js"></script>
+</head>
 <body>
   <form id="form1" runat="server" enctype="multipart/form-data">
     <asp:Panel ID="pnlAttachFile" runat="server">

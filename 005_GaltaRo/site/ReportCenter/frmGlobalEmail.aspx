@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="GaltaRo.GlobalEmail" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title></title></head>
+<head runat="server"><title></title>
+  <script type="text/javascript" src="../_JSScript/ReportCenter.js"></script>
+</head>
 <body>
   <form id="form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
