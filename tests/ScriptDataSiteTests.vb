@@ -110,6 +110,13 @@ Public Class ScriptDataSiteTests
         Assert.Equal("1|0", LoginSite.Scalar("SELECT (SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '{7A2E0000-0000-4000-8000-000000000001}') || '|' || (SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '{7A2E0000-0000-4000-8000-000000000002}')"))
     End Sub
 
+    ''' <summary>The list window's links hand the pick back to the opener (updateWin) with a script that runs: no Submit flag is false.</summary>
+    <Fact>
+    Public Sub TheListWindowsLinksHandThePickBack()
+        Dim lsPage As String = LoginSite.GetPage("TimeExpense/frmList.aspx?txtBx=1&ReqObj=1&reqtextbxName=txtFrom&flts=False", mcSession)
+        Assert.Contains("updateWin(&quot;J2TP1&quot;,&#39;1&#39;,&#39;1&#39;, &#39;txtFrom&#39;,this,undefined,false,&#39;&#39;,0);", lsPage)
+    End Sub
+
     ''' <summary>The Report Center's filter lists come from its own list handler, in its own session (WebSuite's link hands the company over).</summary>
     <Fact>
     Public Sub TheReportCentersFullListAnswersInItsOwnSession()

@@ -534,8 +534,11 @@ Partial Public Class frmList : Inherits System.Web.UI.Page
 		Dim text As String = CStr(value)
 		Dim flag As Boolean
 		Dim number As Double
-		If String.IsNullOrEmpty(text) OrElse Boolean.TryParse(text, flag) OrElse _
-		   Double.TryParse(text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, number) Then
+		' A script literal: no value is false and a flag is written as the script's true/false
+		' (an empty argument or VB's True would end the link's script in an error).
+		If String.IsNullOrEmpty(text) Then Return "false"
+		If Boolean.TryParse(text, flag) Then Return If(flag, "true", "false")
+		If Double.TryParse(text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, number) Then
 			Return text
 		End If
 		Return "'" & JsLinkText(text) & "'"
