@@ -138,8 +138,8 @@ Public Class BillingSiteTests
         Assert.Contains("This feature is not available in", LoginSite.GetPage("Collection/CollectionInvoices.aspx", lcSession))
         Assert.Equal("", LoginSite.GetPage("Collection/Collection_Journal.aspx", lcSession).Trim())
         Assert.Contains("Paid amount must be less than invoice amount", LoginSite.GetPage("Billing/frmPaymentDetail.aspx?pPaidToday=500&pTotal=440", lcSession))
-        Dim lsPage As String = LoginSite.GetPage("ChartOfAccounts/ChartOfAccounts.aspx", lcSession)
-        Assert.Contains("Account Type, Account Number and Account Name are required fields.", LoginSite.PostBack("ChartOfAccounts/ChartOfAccounts.aspx", lsPage, "lnkSave", lcSession, "txtaccno=BST1"))
+        Dim lsPage As String = LoginSite.GetPage("ChartofAccounts/ChartofAccounts.aspx", lcSession)
+        Assert.Contains("Account Type, Account Number and Account Name are required fields.", LoginSite.PostBack("ChartofAccounts/ChartofAccounts.aspx", lsPage, "lnkSave", lcSession, "txtaccno=BST1"))
     End Sub
 
     ' A project made through the project screens (its client through the project's new-client
@@ -275,7 +275,7 @@ Public Class BillingSiteTests
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("DELETE FROM AccountList WHERE AccountID LIKE 'BST%'")
         LoginSite.Execute("DELETE FROM Deposit WHERE DepositToAccountID = 'BSTB100'")
-        Const lsUrl As String = "ChartOfAccounts/ChartOfAccounts.aspx"
+        Const lsUrl As String = "ChartofAccounts/ChartofAccounts.aspx"
         Dim lsPage As String = LoginSite.GetPage(lsUrl, lcSession)
         Assert.Contains("<option value=""6"">Expense</option>", lsPage)
         lsPage = LoginSite.PostBack(lsUrl, LoginSite.PostBack(lsUrl, lsPage, "DDAcctype", lcSession, "DDAcctype=6"), "lnkSave", lcSession, "txtaccno=BST6000", "txtaccname=Bst Travel", "txtaccDescrpsn=Bst trips")

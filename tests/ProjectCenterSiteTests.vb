@@ -350,9 +350,9 @@ Public Class ProjectCenterSiteTests
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP3")
         LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'PC15TP3'")
         LoginSite.Execute("INSERT OR REPLACE INTO Payment (PayID, PayDate, PayMethod) VALUES ('{15AE0000-0000-4000-8000-000000000001}', '2026-11-20 00:00:00', '1')")
-        LoginSite.Execute("INSERT OR REPLACE INTO TransactionTable (TransactionID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, PayID, TransactionPayAmtApplied, ProjectID, ClientID) VALUES " &
-                          "('{15AF0000-0000-4000-8000-000000000001}', 'PC15-1', '2026-11-05 00:00:00', 500, NULL, NULL, 'PC15TP3', 'PC15TCLI'), " &
-                          "('{15AF0000-0000-4000-8000-000000000002}', 'PC15-1', NULL, NULL, '{15AE0000-0000-4000-8000-000000000001}', 200, 'PC15TP3', 'PC15TCLI')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TransactionTable (TransactionID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, PayID, TransactionPayAmtApplied, ProjectID, ClientID, TransactionJointInv, TransactionManInv) VALUES " &
+                          "('{15AF0000-0000-4000-8000-000000000001}', 'PC15-1', '2026-11-05 00:00:00', 500, NULL, NULL, 'PC15TP3', 'PC15TCLI', 0, 0), " &
+                          "('{15AF0000-0000-4000-8000-000000000002}', 'PC15-1', NULL, NULL, '{15AE0000-0000-4000-8000-000000000001}', 200, 'PC15TP3', 'PC15TCLI', 0, 0)")
         Dim lsPage As String = Regex.Replace(LoginSite.GetPage("ProjectCenter/frmProjCenterHistory.aspx", lcSession), "<[^>]*>", " ")
         Assert.Matches("Invoice\s+11/5/2026\s+PC15-1\s+500\s.*?Payment\s+11/20/2026\s+PC15-1\s+-200\s", Regex.Replace(lsPage, "\s+", " "))
         Assert.Contains("Total: $300.00", lsPage)

@@ -18,7 +18,7 @@ Public Class ReportCenterSiteTests
             "INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, Status, ClientEmail, EmployeeID) VALUES ('RCSC1','Rcs One','One','Active','one@rcs.example','RCSANN'), ('RCSC2','Rcs Two','Two','Active','two@rcs.example','RCSANN')",
             "INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, ClientID, EmployeeID, PreventTEEL) VALUES ('RCSP1','Rcs Office','Active','RCSC1','RCSANN',0), ('RCSP2','Rcs Bridge','Active','RCSC2','RCSANN',0)",
             "INSERT OR REPLACE INTO Expense (ExpID, ExpDescription, ExpBillable, ExpCost, Reimbursable, IsInActive) VALUES ('RCSEXP','Rcs Mileage',-1,0.5,-1,0)",
-            "INSERT OR REPLACE INTO TransactionTable (TransactionID, ClientID, ProjectID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, TransactionPayAmtApplied) VALUES ('{5C500000-0000-0000-0000-000000000001}','RCSC1','RCSP1','RCS1','2026-11-01',500,0), ('{5C500000-0000-0000-0000-000000000002}','RCSC2','RCSP2','RCS2','2026-11-02',300,0)",
+            "INSERT OR REPLACE INTO TransactionTable (TransactionID, ClientID, ProjectID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, TransactionPayAmtApplied, TransactionJointInv, TransactionManInv) VALUES ('{5C500000-0000-0000-0000-000000000001}','RCSC1','RCSP1','RCS1','2026-11-01',500,0,0,0), ('{5C500000-0000-0000-0000-000000000002}','RCSC2','RCSP2','RCS2','2026-11-02',300,0,0,0)",
             "INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportGroup, ReportFileName, isSystemReport, Description) VALUES ('" & ReportID & "','Rcs Projects','RcsGroup','Rcs Projects.rpt',1,'Projects')"}
             LoginSite.Execute(lsSQL)
         Next

@@ -73,7 +73,7 @@
     <a id="tab_projectjournal" runat="server" href="#">tab_projectjournal</a>
     <a id="tab_currencymanager" runat="server" href="javascript:pageLoadfromTabs('CurrencyMultiplier.aspx','ts_management','Currency Manager','tab_currencymanager')">Currency Manager</a>
     <a id="btnaccounting" runat="server" href="javascript:pageLoad('PurchaseOrder/PurchaseOrder.aspx','ts_accounting','Purchase Orders','btnaccounting')">Purchase Orders</a>
-    <a id="tab_chartofaccount" runat="server" href="javascript:pageLoadfromTabs('ChartOfAccounts/ChartOfAccounts.aspx','ts_accounting','Chart of Accounts','tab_chartofaccount')">Chart of Accounts</a>
+    <a id="tab_chartofaccount" runat="server" href="javascript:pageLoadfromTabs('ChartofAccounts/ChartofAccounts.aspx','ts_accounting','Chart of Accounts','tab_chartofaccount')">Chart of Accounts</a>
     <a id="tab_Class" runat="server" href="javascript:pageLoadfromTabs('Company/ClassList.aspx','ts_accounting','Class','tab_Class')">Class</a>
     <a id="tab_purchaseorder" runat="server" href="#">tab_purchaseorder</a>
     <a id="tab_receiveitem" runat="server" href="#">tab_receiveitem</a>
