@@ -120,6 +120,10 @@ error_log $RUN/nginx-error.log;
 events { worker_connections 256; }
 http {
   include /etc/nginx/mime.types;
+  # The pages are UTF-8 (ASP.NET's default response and request encoding), but Mono names no charset
+  # in their Content-Type: without it a browser reads them, and posts their forms and links, as
+  # windows-1252 (the lists' Chr(254) separator reached the server as U+FFFD).
+  charset utf-8;
   access_log $RUN/nginx-access.log;
   client_body_temp_path $RUN/tmp/body;
   fastcgi_temp_path $RUN/tmp/fastcgi;
