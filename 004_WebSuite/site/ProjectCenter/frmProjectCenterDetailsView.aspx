@@ -10,13 +10,13 @@
   <form id="form1" runat="server">
     <asp:Label ID="lbl_id" runat="server" />
     <asp:Label ID="lbl_name" runat="server" />
-    <asp:Panel ID="btnOverview" runat="server" />
-    <asp:Panel ID="btnTimeexpense" runat="server" />
-    <asp:Panel ID="btnJournal" runat="server" />
-    <asp:Panel ID="btndocs_files" runat="server" />
+    <asp:Panel ID="btnOverview" runat="server">Overview</asp:Panel>
+    <asp:Panel ID="btnTimeexpense" runat="server">Timeexpense</asp:Panel>
+    <asp:Panel ID="btnJournal" runat="server">Journal</asp:Panel>
+    <asp:Panel ID="btndocs_files" runat="server">docs_files</asp:Panel>
     <asp:LinkButton ID="Lnk_assign" runat="server" Text="_assign" />
     <asp:LinkButton ID="lnkAllocate" runat="server" Text="Allocate" />
-    <asp:Panel ID="btnAccount" runat="server" />
+    <asp:Panel ID="btnAccount" runat="server">Account</asp:Panel>
     <asp:LinkButton ID="lnkProjHistory" runat="server" Text="ProjHistory" />
     <iframe id="ifrmProjectCenter" name="ifrmProjectCenter" src="about:blank" frameborder="0" style="width:100%;height:600px;border:0"></iframe>
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" OnClick="lnkPrevious_Click" />
