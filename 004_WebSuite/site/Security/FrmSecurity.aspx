@@ -19,7 +19,7 @@
     <asp:Panel ID="PanelMain" runat="server" />
     <asp:LinkButton ID="LnkBtn1" runat="server" Text="LnkBtn1" />
     <asp:Label ID="lblEmployee" runat="server" />
-    <asp:TextBox ID="txtEmployee" runat="server" />
+    <asp:TextBox ID="txtEmployee" runat="server" AutoPostBack="True" />
     <asp:Image ID="imgList" runat="server" />
     <asp:Label ID="lblShow" runat="server" />
     <asp:DropDownList ID="ddShowList" runat="server" AutoPostBack="True"><asp:ListItem>Security Profiles</asp:ListItem><asp:ListItem>Employee</asp:ListItem></asp:DropDownList>
