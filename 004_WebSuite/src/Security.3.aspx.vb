@@ -946,9 +946,10 @@ Partial Public Class Security
                 dRow(1) = pModName
                 dRow(2) = sAccCaption.Split(";")(nSettingIdx)
                 ' Split("|") on "1|0|" gives "1", "0" and a trailing empty string. CType turns "1"
-                ' into True and "0" into False. The empty tail or a position past the end throws,
-                ' which ends the loop through the catch and leaves the rows added so far.
-                dRow(3) = CType(pSettingValue.Split("|")(nSettingIdx + nCap_Len), Boolean)
+                ' into True and "0" into False. A flag that is blank or past the end reads as "1",
+                ' as the padding above and the caller's blanks do.
+                Dim lsFlag As String = If(nSettingIdx + nCap_Len < pSettingValue.Split("|").Length, pSettingValue.Split("|")(nSettingIdx + nCap_Len).Trim, "")
+                dRow(3) = CType(If(lsFlag = "", "1", lsFlag), Boolean)
                 f_DtAccessName.Rows.Add(dRow)
             Next
             ' Binds the whole table, including rows from earlier calls that were not cleared.
