@@ -91,21 +91,6 @@ Partial Public Class ExpenseCode_ExpenseCode
         End If
     End Sub
 
-    ' A single value of the company database, the query taking psValue as its parameter.
-    Private Function ff_Scalar(ByVal psSQL As String, ByVal psValue As String) As Object
-        Dim oCn As OleDbConnection = CType(Session("cnGlobal"), OleDbConnection)
-        Using oCmd As New OleDbCommand(psSQL, oCn)
-            oCmd.Parameters.AddWithValue("@p1", psValue)
-            Dim bWasClosed As Boolean = (oCn.State = ConnectionState.Closed)
-            If bWasClosed Then oCn.Open()
-            Try
-                Return oCmd.ExecuteScalar()
-            Finally
-                If bWasClosed Then oCn.Close()
-            End Try
-        End Using
-    End Function
-
     ' The code's row, through an adapter whose command builder writes it back.
     Private Function ff_ExpenseAdapter(ByVal psExpID As String, ByVal pdt As DataTable) As OleDbDataAdapter
         Dim lda As New OleDbDataAdapter("SELECT * FROM Expense WHERE ExpID = ?;", CType(Session("cnGlobal"), OleDbConnection))
@@ -213,7 +198,7 @@ Partial Public Class ExpenseCode_ExpenseCode
     Private Sub fp_saveRecord()
         If Not ff_GeneralRequiredFieldsExists() Then Exit Sub
         Dim ls_ExpID As String = txtexpcode.Text.Trim & ":" & txtexpsub.Text.Trim
-        If CInt(ff_Scalar("SELECT COUNT(*) FROM Expense WHERE ExpID = ?;", ls_ExpID)) > 0 Then
+        If CInt(fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Expense WHERE ExpID = ?;", ls_ExpID)) > 0 Then
             Alert.Show(Session("EC_CustomLabel") & " ID already exists.", "", False, "", Page.Title)
             Exit Sub
         End If
@@ -258,7 +243,7 @@ Partial Public Class ExpenseCode_ExpenseCode
 
     Private Sub fp_DelRecord(ByVal psExpID As String)
         ' A code used in the expense log stays: it can be marked inactive instead.
-        If CInt(ff_Scalar("SELECT COUNT(*) FROM ExpenseLog WHERE ExpID = ?;", psExpID)) > 0 Then
+        If CInt(fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM ExpenseLog WHERE ExpID = ?;", psExpID)) > 0 Then
             Alert.Show("You have used this " & Session("EC_CustomLabel") & " in " & Session("ELCustomLabel") & ". You cannot delete it. We recommend marking it as inactive.", "", False, "", Page.Title)
             Exit Sub
         End If

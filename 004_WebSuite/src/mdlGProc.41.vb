@@ -58,7 +58,7 @@ Partial Public Module mdlGProc
     ''' use (the session's SqlClient connection for SQL, pConn or the session's OLE DB connection
     ''' otherwise). Returns the first value when pScalar, else Nothing.
     ''' </summary>
-    Private Function fp_RunWithParameters(ByVal pScalar As Boolean, ByVal pConn As OleDbConnection, ByVal pSQL As String, ByVal ParamArray pValues() As Object) As Object
+    Friend Function fp_RunWithParameters(ByVal pScalar As Boolean, ByVal pConn As OleDbConnection, ByVal pSQL As String, ByVal ParamArray pValues() As Object) As Object
         If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
             Dim ls_Parts() As String = pSQL.Split("?"c)
             Dim ls_SQL As String = ls_Parts(0)
