@@ -198,13 +198,10 @@ function NotPermittedTE() { alert('You do not have permission to create time ent
 function displayPCMessage() { gf_DisplayUpdateAddMessage('Cloning the project. Please wait...', 'MID'); }
 // Due memorized invoices, once per login on the home page.
 function fCheckMemorizedInvoices() {
-    var x = new XMLHttpRequest();
-    x.open('GET', gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=GETMEMORIZEDINVOICES');
-    x.onload = function () {
-        var n = parseInt(x.responseText, 10);
+    fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=GETMEMORIZEDINVOICES', null, function (psText) {
+        var n = parseInt(psText, 10);
         if (n > 0) alert('You have ' + n + ' memorized invoice(s) due for processing.');
-    };
-    x.send();
+    });
 }
 
 // Confirms. A row's delete ticks the row's box, which the server's delete requires.
@@ -265,15 +262,6 @@ function confirmPOClientUpdate() {
 }
 
 // ---- C. Data that the server reads back ----
-
-// The site's root (where this file's folder sits), for the handlers that the code names from there.
-var gsC_Root = (function () {
-    var lo_Scripts = document.getElementsByTagName('script');
-    for (var i = lo_Scripts.length - 1; i >= 0; i--) {
-        if (/_JSScript\/WebSuite\.js/i.test(lo_Scripts[i].src)) return lo_Scripts[i].src.replace(/_JSScript\/WebSuite\.js.*$/i, '');
-    }
-    return '/';
-})();
 
 function fC_El(psID) { return document.getElementById(psID); }
 
@@ -385,7 +373,7 @@ function SwapListMatch(poControl) {
 // the hidden field psHidden ----
 function GetFullList(psQuery, psDiv, psBox, pbPost, psHidden, piColumn) {
     goC_ListOwner = goC_ListOwner || fC_El(psBox);
-    fC_ListPage(gsC_Root + 'ListHandler.ashx?' + psQuery, psDiv, psBox, pbPost, psHidden, piColumn);
+    fC_ListPage(gs_NavSiteRoot + 'ListHandler.ashx?' + psQuery, psDiv, psBox, pbPost, psHidden, piColumn);
 }
 
 function fC_ListPage(psUrl, psDiv, psBox, pbPost, psHidden, piColumn) {
@@ -421,7 +409,7 @@ function fC_ListPage(psUrl, psDiv, psBox, pbPost, psHidden, piColumn) {
         lo_Page.href = '#'; lo_Page.textContent = ' ' + p;
         if (p == la_Pages[1]) lo_Page.style.fontWeight = 'bold';
         lo_Page.onclick = (function (pi) {
-            return function () { fC_ListPage(gsC_Root + 'ListHandler.ashx?PageNumber=' + pi, psDiv, psBox, pbPost, psHidden, piColumn); return false; };
+            return function () { fC_ListPage(gs_NavSiteRoot + 'ListHandler.ashx?PageNumber=' + pi, psDiv, psBox, pbPost, psHidden, piColumn); return false; };
         })(p);
         lo_Div.appendChild(lo_Page);
     }
@@ -471,7 +459,7 @@ function GetCallingObject(psBox) {
 function js_CheckTemplateChange(poBox, psProjectID, psType) {
     fC_El('Hdn_CheckTemplateChange').value = 'false';
     if (!confirm('Would you like to use the template ' + poBox.value + ' for the ' + psType + ' of ' + psProjectID + ' from now on?')) return;
-    fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=UPDATEINVOICETEMPLATE&pIsInvStandardJointOrManual=' + encodeURIComponent(psType) +
+    fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=UPDATEINVOICETEMPLATE&pIsInvStandardJointOrManual=' + encodeURIComponent(psType) +
         '&pNewInvTemplate=' + encodeURIComponent(poBox.value) + '&pProjectID=' + encodeURIComponent(psProjectID));
 }
 
@@ -501,14 +489,14 @@ function UpdateEmployeeSecurity(psOperation, psText) {
     var lsQuestion = (psOperation == 'SAVE_EMPLOYEE' || psOperation == 'UPDATE_EMPLOYEE_HAVING_SAME_TEMPLATE') ? psText :
         'Would you like to update the security of the users who have the `' + psText + '` profile assigned too?';
     var lbYes = lsQuestion != '' && confirm(lsQuestion);
-    fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=UPDATEEMPLOYEESECURITY', 'pOperation=' + encodeURIComponent(psOperation) +
+    fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=UPDATEEMPLOYEESECURITY', 'pOperation=' + encodeURIComponent(psOperation) +
         '&yesNo=' + (lbYes ? 'YES' : 'NO') + '&txtTemplate=' + encodeURIComponent(psText) + '&txtEmployee=' + encodeURIComponent(psText));
 }
 
 // Billing Review: frees the entries that another session of the user kept, then opens the page again.
 function UnlockTEELWithWait() {
     document.body.style.cursor = 'wait';
-    fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=RESETCURRENTBRIDSESSION');
+    fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=RESETCURRENTBRIDSESSION');
     window.location.href = window.location.href;
 }
 
@@ -522,7 +510,7 @@ function OpenTEDialog(pbOnly) {
         return true;
     }
     if (!confirm('Would you like to save a time entry of ' + lo_Hours.value + ' hours for this task?')) return !pbOnly;
-    var lsAnswer = fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=FP_SAVETODO_TE' +
+    var lsAnswer = fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=FP_SAVETODO_TE' +
         ['pTEdate=txtDateTE', 'pEmployeeID=txtEmployeeTE', 'pActivityID=txtActivityTE', 'paHours=txtHoursTE', 'pProjectID=txtProjectTE', 'pDescription=txtDescTE', 'pMemo=txtMemoTE']
             .map(function (s) { var la = s.split('='); return '&' + la[0] + '=' + encodeURIComponent(fC_El(la[1]) ? fC_El(la[1]).value : ''); }).join(''));
     if (lsAnswer != 'true') { alert(lsAnswer || 'The time entry could not be saved.'); return false; }
@@ -588,7 +576,7 @@ function ConfirmUnmarkingWebUser() {
 function getFeeScheduleDetail() {
     var lo_Rate = fC_El('txtEmpCR'), lo_Previous = fC_El('hdnPreviousCostRateValue');
     if (lo_Previous && lo_Previous.value == '') lo_Previous.value = lo_Rate.defaultValue.trim();
-    fC_El('hdnFSDirectMulti').value = fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=GETFEESCHEDULEDETAIL&employeeID=' + encodeURIComponent(fC_El('txtEmpID').value)) == 'true' ? 'true' : 'false';
+    fC_El('hdnFSDirectMulti').value = fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=GETFEESCHEDULEDETAIL&employeeID=' + encodeURIComponent(fC_El('txtEmpID').value)) == 'true' ? 'true' : 'false';
 }
 
 // Project edit: changes of a main project that its phases may take too.
@@ -765,7 +753,7 @@ function fC_Rates(pa_Boxes, pfKeys, psBill, psCost) {
     var lfFill = function () {
         var la = pfKeys();
         if (!la[0] || !la[1] || !la[2]) return;
-        fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=GETTIMEENTRYRATES&EmployeeID=' + encodeURIComponent(la[0]) + '&ProjectID=' +
+        fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=GETTIMEENTRYRATES&EmployeeID=' + encodeURIComponent(la[0]) + '&ProjectID=' +
             encodeURIComponent(la[1]) + '&ActivityID=' + encodeURIComponent(la[2]) + '&OT=' + (fC_El('chkOT') && fC_El('chkOT').checked), null, function (psText) {
                 var la_Rates = psText.split('|');
                 if (la_Rates.length != 2) return;
@@ -793,7 +781,7 @@ window.addEventListener('DOMContentLoaded', function () {
     } else if (fC_El('txtForeignCost') && fC_El('txtExpense') && fC_El('txtCost')) {
         var lfCost = function () {
             if (lfV('txtExpense') == '') return;
-            fC_Ask(gsC_Root + 'MultiPurposeAJAXFunctions.aspx?operation=GETEXPENSECOST&ExpID=' + encodeURIComponent(lfV('txtExpense')), null, function (psCost) {
+            fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=GETEXPENSECOST&ExpID=' + encodeURIComponent(lfV('txtExpense')), null, function (psCost) {
                 if (psCost == '') return;
                 ['txtForeignCost', 'txtCost', 'hdnActualForeignCost'].forEach(function (s) { if (fC_El(s)) fC_El(s).value = psCost; });
             });
