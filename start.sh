@@ -8,14 +8,17 @@
 #   ./start.sh status    say whether it runs
 #
 # PORT (default 8080) sets the port; BUILD=0 skips the build. Logs, pids and the generated nginx
-# configuration are in run/.
+# configuration are in run/. SITES (default: this folder) names the folder that holds the three
+# site folders (<part>/site) and RUN (default: run/) the folder for logs and pids: the tests serve a
+# copy of the sites with a company file and settings of their own (tests/LoginSiteTests.vb).
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")" && pwd)
-RUN=$ROOT/run
+SITES=${SITES:-$ROOT}
+RUN=${RUN:-$ROOT/run}
 PORT=${PORT:-8080}
-WS=$ROOT/004_WebSuite/site
-RC=$ROOT/005_GaltaRo/site
-AD=$ROOT/002_WebSuiteAdmin/site
+WS=$SITES/004_WebSuite/site
+RC=$SITES/005_GaltaRo/site
+AD=$SITES/002_WebSuiteAdmin/site
 SCHEMA=$WS/App_Data/schema.sql
 DB=$WS/App_Data/Company.mdb
 INI=$WS/Setting/BQWEBIS2015.ini

@@ -1,7 +1,7 @@
 ' The administration site through the running site (./start.sh serves it at /Admin/): company file
 ' options and the new company database, posted as a browser does. Each test names its own WebSuite
 ' folder in ReturnPath, so the settings file it writes is <that folder>\Setting\BQWEBIS2015.ini;
-' only the test of the new JET database names WebSuite's own folder, and puts its file back after.
+' only the test of the new JET database names the served WebSuite folder, and puts its file back after.
 Public Class AdminTests
     Implements IClassFixture(Of AdminSite), IDisposable
 
@@ -60,7 +60,7 @@ Public Class AdminTests
     ' WebSuite's login then opens: the login shows its company name.
     <Fact>
     Public Sub NewJetDatabaseIsTheOneWebSuiteOpens()
-        Dim lsWebSuite As String = IO.Path.Combine(Site.Root, "004_WebSuite", "site")
+        Dim lsWebSuite As String = TestSite.WebSuite
         Dim lsIni As String = IO.Path.Combine(lsWebSuite, "Setting", "BQWEBIS2015.ini")
         Dim lbIni As Byte() = IO.File.ReadAllBytes(lsIni)
         Try
@@ -84,20 +84,13 @@ Public Class AdminTests
 
 End Class
 
-' Uses the site that ./start.sh runs, or starts one on a free port and stops it when done.
+' Starts the tests' own site (TestSite) at the first request and stops it when done.
 Public Class AdminSite
     Implements IDisposable
 
-    Public ReadOnly Root As String
+    Public ReadOnly Root As String = TestSite.Root
     Private ReadOnly msBaseUrl As New Lazy(Of String)(AddressOf fs_StartSite)
-    Private mbStarted As Boolean
-
-    Public Sub New()
-        Root = AppDomain.CurrentDomain.BaseDirectory
-        Do Until IO.File.Exists(IO.Path.Combine(Root, "start.sh"))
-            Root = IO.Path.GetDirectoryName(Root.TrimEnd("/"c))
-        Loop
-    End Sub
+    Private mtSite As TestSite
 
     ' Opens the options page as WebSuite's link does (ReturnPath = psWebSuite), picks an option
     ' (0 open, 1 new) and a provider, then posts the database page with the given fields.
@@ -154,32 +147,12 @@ Public Class AdminSite
     End Function
 
     Private Function fs_StartSite() As String
-        Dim lsPortFile As String = IO.Path.Combine(Root, "run", "port")
-        If fn_RunStart("status", "") = 0 AndAlso IO.File.Exists(lsPortFile) Then
-            Return "http://127.0.0.1:" & IO.File.ReadAllText(lsPortFile).Trim() & "/"
-        End If
-        Dim llListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        llListener.Start()
-        Dim lsPort As String = CType(llListener.LocalEndpoint, System.Net.IPEndPoint).Port.ToString()
-        llListener.Stop()
-        If fn_RunStart("start", lsPort) <> 0 Then Throw New InvalidOperationException("./start.sh did not start the site: see run/")
-        mbStarted = True
-        Return "http://127.0.0.1:" & lsPort & "/"
-    End Function
-
-    Private Function fn_RunStart(ByVal psCommand As String, ByVal psPort As String) As Integer
-        Dim lpInfo As New System.Diagnostics.ProcessStartInfo("bash", "start.sh " & psCommand)
-        lpInfo.WorkingDirectory = Root
-        lpInfo.UseShellExecute = False
-        If psPort <> "" Then lpInfo.EnvironmentVariables("PORT") = psPort
-        Using lpStart As System.Diagnostics.Process = System.Diagnostics.Process.Start(lpInfo)
-            lpStart.WaitForExit()
-            Return lpStart.ExitCode
-        End Using
+        mtSite = New TestSite()
+        Return mtSite.BaseUrl
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If mbStarted Then fn_RunStart("stop", "")
+        If mtSite IsNot Nothing Then mtSite.Dispose()
     End Sub
 
 End Class

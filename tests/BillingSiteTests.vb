@@ -299,11 +299,7 @@ Public Class BillingSiteTests
     ' tree) to the opener's box.
     <Fact>
     Public Sub TheTemplateWindowListsAFoldersTemplatesAndHandsOneBack()
-        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until System.IO.File.Exists(System.IO.Path.Combine(lsRoot, "start.sh"))
-            lsRoot = System.IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
-        Loop
-        Dim lsFolder As String = System.IO.Path.Combine(lsRoot, "004_WebSuite", "site", "Invoices", "BstStandard")
+        Dim lsFolder As String = System.IO.Path.Combine(LoginSite.Site, "Invoices", "BstStandard")
         System.IO.Directory.CreateDirectory(lsFolder)
         Try
             System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, "BstA.rpc"), "")

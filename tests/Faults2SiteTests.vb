@@ -133,11 +133,7 @@ Public Class Faults2SiteTests
         Const ReportID As String = "{5C500000-0000-0000-0000-0000000000C2}"
         LoginSite.Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportGroup, ReportFileName, isSystemReport, Description) VALUES (@p0, 'K2 Favourite', 'K2Group', 'K2 Favourite.rpt', 1, 'K2')", ReportID)
         LoginSite.Execute("DELETE FROM MyReports WHERE ReportID = @p0", ReportID)
-        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until IO.File.Exists(IO.Path.Combine(lsRoot, "start.sh"))
-            lsRoot = IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
-        Loop
-        Dim lsFile As String = IO.Path.Combine(lsRoot, "004_WebSuite", "site", "Reports", "K2Group", "K2 Favourite.rpt")
+        Dim lsFile As String = IO.Path.Combine(LoginSite.Site, "Reports", "K2Group", "K2 Favourite.rpt")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsFile))
         If Not IO.File.Exists(lsFile) Then IO.File.WriteAllText(lsFile, "")
         Const Reports As String = "ReportCenter/ReportCenter/MoreReports.aspx"

@@ -73,11 +73,7 @@ Public Class LinkedPagesSiteTests
     ''' reports folder's folders, a folder's reports on expanding it, and hands the picked one back.</summary>
     <Fact>
     Public Sub TheTemplatePickerListsAndHandsBackAReport()
-        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until IO.File.Exists(IO.Path.Combine(lsRoot, "start.sh"))
-            lsRoot = IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
-        Loop
-        Dim lsIni As String = IO.File.ReadAllText(IO.Path.Combine(lsRoot, "004_WebSuite", "site", "Setting", "BQWEBIS2015.ini"))
+        Dim lsIni As String = IO.File.ReadAllText(IO.Path.Combine(LoginSite.Site, "Setting", "BQWEBIS2015.ini"))
         Dim lsFolder As String = IO.Path.Combine(Regex.Match(lsIni, "ReportsPath=(.*)").Groups(1).Value.Trim().Replace("\", "/"), "G1Layouts")
         IO.Directory.CreateDirectory(lsFolder)
         IO.File.WriteAllText(IO.Path.Combine(lsFolder, "G1 Statement.rpt"), "")

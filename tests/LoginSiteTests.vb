@@ -41,9 +41,9 @@ Public Class SiteCollection
     Implements ICollectionFixture(Of LoginSite)
 End Class
 
-' Uses the site that ./start.sh runs, or starts one on a free port at the first request and stops
-' it when the tests of the collection are done. For as long as it is in use, the site holds the test
-' handler LoggedInSession (this assembly in its bin and a .ashx naming it), removed at the end.
+' Starts the tests' own site (TestSite) at the first request and stops it when the tests of the
+' collection are done. The site holds the test handler LoggedInSession (this assembly in its bin and
+' a .ashx naming it).
 Public Class LoginSite
     Implements IDisposable
 
@@ -52,8 +52,7 @@ Public Class LoginSite
     Private Const LoggedInHandler As String = "TestLoggedInSession.ashx"
 
     Private ReadOnly msBaseUrl As New Lazy(Of String)(AddressOf fs_StartSite)
-    Private msStartedIn As String = ""
-    Private msSite As String = ""
+    Private mtSite As TestSite
 
     ' A browser's session, opened at the login page, that LoggedInSession has given what a
     ' successful gf_LoginValidateCode gives it.
@@ -70,6 +69,15 @@ Public Class LoginSite
     Public ReadOnly Property BaseUrl As String
         Get
             Return msBaseUrl.Value
+        End Get
+    End Property
+
+    ' The WebSuite folder that the site serves (its company file, Setting, Reports, Invoices), once
+    ' the site is started: starting it makes the folder anew.
+    Public ReadOnly Property Site As String
+        Get
+            Dim lsStarted As String = msBaseUrl.Value
+            Return TestSite.WebSuite
         End Get
     End Property
 
@@ -126,7 +134,7 @@ Public Class LoginSite
 
     ' A value of the running site's company database (in WAL mode, as the OleDb stand-in keeps it).
     Public Function Scalar(ByVal psSQL As String, ParamArray psValues As String()) As String
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(Site, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -140,7 +148,7 @@ Public Class LoginSite
 
     ' A row in the running site's company database.
     Public Sub Execute(ByVal psSQL As String, ParamArray psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(Site, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -195,32 +203,76 @@ Public Class LoginSite
     End Function
 
     Private Function fs_StartSite() As String
-        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until System.IO.File.Exists(System.IO.Path.Combine(lsRoot, "start.sh"))
-            lsRoot = System.IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
-        Loop
-        msSite = System.IO.Path.Combine(lsRoot, "004_WebSuite", "site")
-        System.IO.File.Copy(GetType(LoggedInSession).Assembly.Location, System.IO.Path.Combine(msSite, "bin", "Tests.dll"), True)
-        System.IO.File.WriteAllText(System.IO.Path.Combine(msSite, LoggedInHandler), "<%@ WebHandler Class=""Tests.LoggedInSession"" %>" & vbLf)
-        Dim lsPortFile As String = System.IO.Path.Combine(lsRoot, "run", "port")
-        If fn_RunStart(lsRoot, "status", "") = 0 AndAlso System.IO.File.Exists(lsPortFile) Then
-            Return "http://127.0.0.1:" & System.IO.File.ReadAllText(lsPortFile).Trim() & "/"
-        End If
+        mtSite = New TestSite(Sub(psSite As String)
+                                  System.IO.File.Copy(GetType(LoggedInSession).Assembly.Location, System.IO.Path.Combine(psSite, "bin", "Tests.dll"))
+                                  System.IO.File.WriteAllText(System.IO.Path.Combine(psSite, LoggedInHandler), "<%@ WebHandler Class=""Tests.LoggedInSession"" %>" & vbLf)
+                              End Sub)
+        Return mtSite.BaseUrl
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mtSite IsNot Nothing Then mtSite.Dispose()
+    End Sub
+
+End Class
+
+' The site that the tests run: ./start.sh serves a copy of the three site folders under run/tests/
+' (SITES), with its own run/ folder (RUN), on a free port, never the site that ./start.sh runs for
+' the user. The copy leaves out the settings file, the company file and the attachments, so that
+' start.sh makes them fresh; the program's own company file and settings get no test rows.
+Public Class TestSite
+    Implements IDisposable
+
+    Public Shared ReadOnly Root As String = fs_Root()
+    Public Shared ReadOnly Sites As String = System.IO.Path.Combine(Root, "run", "tests")
+    Public Shared ReadOnly WebSuite As String = System.IO.Path.Combine(Sites, "004_WebSuite", "site")
+    Public ReadOnly BaseUrl As String
+
+    ' ppPrepare takes the copy's WebSuite folder before the site starts.
+    Public Sub New(Optional ByVal ppPrepare As Action(Of String) = Nothing)
+        ' A site left running by tests that were cut short.
+        fn_RunStart("stop", "")
+        If System.IO.Directory.Exists(Sites) Then System.IO.Directory.Delete(Sites, True)
+        For Each lsPart As String In {"004_WebSuite", "005_GaltaRo", "002_WebSuiteAdmin"}
+            fp_Copy(System.IO.Path.Combine(Root, lsPart, "site"), System.IO.Path.Combine(Sites, lsPart, "site"))
+        Next
+        If ppPrepare IsNot Nothing Then ppPrepare(WebSuite)
         Dim llListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
         llListener.Start()
         Dim lsPort As String = CType(llListener.LocalEndpoint, System.Net.IPEndPoint).Port.ToString()
         llListener.Stop()
-        If fn_RunStart(lsRoot, "start", lsPort) <> 0 Then
-            Throw New InvalidOperationException("./start.sh did not start the site: see run/")
+        If fn_RunStart("start", lsPort) <> 0 Then
+            Throw New InvalidOperationException("./start.sh did not start the tests' site: see run/tests/run/")
         End If
-        msStartedIn = lsRoot
-        Return "http://127.0.0.1:" & lsPort & "/"
+        BaseUrl = "http://127.0.0.1:" & lsPort & "/"
+    End Sub
+
+    Private Shared Function fs_Root() As String
+        Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until System.IO.File.Exists(System.IO.Path.Combine(lsRoot, "start.sh"))
+            lsRoot = System.IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
+        Loop
+        Return lsRoot
     End Function
 
-    Private Function fn_RunStart(ByVal psRoot As String, ByVal psCommand As String, ByVal psPort As String) As Integer
+    Private Shared Sub fp_Copy(ByVal psFrom As String, ByVal psTo As String)
+        System.IO.Directory.CreateDirectory(psTo)
+        For Each lsFile As String In System.IO.Directory.GetFiles(psFrom)
+            Dim lsName As String = System.IO.Path.GetFileName(lsFile)
+            If lsName = "BQWEBIS2015.ini" OrElse lsName.StartsWith("Company.mdb") OrElse lsName = "Tests.dll" Then Continue For
+            System.IO.File.Copy(lsFile, System.IO.Path.Combine(psTo, lsName))
+        Next
+        For Each lsFolder As String In System.IO.Directory.GetDirectories(psFrom)
+            If System.IO.Path.GetFileName(lsFolder) <> "FileAttachment" Then fp_Copy(lsFolder, System.IO.Path.Combine(psTo, System.IO.Path.GetFileName(lsFolder)))
+        Next
+    End Sub
+
+    Private Shared Function fn_RunStart(ByVal psCommand As String, ByVal psPort As String) As Integer
         Dim lpInfo As New System.Diagnostics.ProcessStartInfo("bash", "start.sh " & psCommand)
-        lpInfo.WorkingDirectory = psRoot
+        lpInfo.WorkingDirectory = Root
         lpInfo.UseShellExecute = False
+        lpInfo.EnvironmentVariables("SITES") = Sites
+        lpInfo.EnvironmentVariables("RUN") = System.IO.Path.Combine(Sites, "run")
         ' dotnet test has just built the sites.
         lpInfo.EnvironmentVariables("BUILD") = "0"
         If psPort <> "" Then lpInfo.EnvironmentVariables("PORT") = psPort
@@ -231,11 +283,7 @@ Public Class LoginSite
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If msStartedIn <> "" Then fn_RunStart(msStartedIn, "stop", "")
-        If msSite <> "" Then
-            System.IO.File.Delete(System.IO.Path.Combine(msSite, LoggedInHandler))
-            System.IO.File.Delete(System.IO.Path.Combine(msSite, "bin", "Tests.dll"))
-        End If
+        fn_RunStart("stop", "")
     End Sub
 
 End Class

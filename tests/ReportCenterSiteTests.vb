@@ -11,7 +11,7 @@ Public Class ReportCenterSiteTests
 
     Public Sub New(ByVal pSite As LoginSite)
         LoginSite = pSite
-        ' The first request finds (or starts) the site whose company database Execute writes.
+        ' The first request starts the site whose company database Execute writes.
         LoginSite.GetPage("Default.aspx", New CookieContainer())
         For Each lsSQL As String In {
             "INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpLName, EmpFName, Status, IsSub, EmpEmail) VALUES ('RCSANN','RCSANN','Lee','Ann','Active',0,'ann@rcs.example'), ('RCSVEN','RCSVEN','Rcs Supply','','Active',-1,NULL)",
@@ -23,21 +23,11 @@ Public Class ReportCenterSiteTests
             LoginSite.Execute(lsSQL)
         Next
         For Each lsFile As String In {"Billing/Statement(by client).rpt", "Billing/Statement(by project).rpt", "Billing/Statement(detail).rpt", "RcsGroup/Rcs Projects.rpt"}
-            Dim lsPath As String = IO.Path.Combine(Root, "004_WebSuite", "site", "Reports", lsFile)
+            Dim lsPath As String = IO.Path.Combine(LoginSite.Site, "Reports", lsFile)
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsPath))
             If Not IO.File.Exists(lsPath) Then IO.File.WriteAllText(lsPath, "")
         Next
     End Sub
-
-    Private Shared ReadOnly Property Root As String
-        Get
-            Dim lsRoot As String = AppDomain.CurrentDomain.BaseDirectory
-            Do Until IO.File.Exists(IO.Path.Combine(lsRoot, "start.sh"))
-                lsRoot = IO.Path.GetDirectoryName(lsRoot.TrimEnd("/"c))
-            Loop
-            Return lsRoot
-        End Get
-    End Property
 
     ' The report that a print opened in Report_ViewPDF, as the report stand-in lists it.
     Private Function Pdf(ByVal pcSession As CookieContainer) As String
@@ -88,7 +78,7 @@ Public Class ReportCenterSiteTests
     End Function
 
     Private Function SiteUrl() As String
-        Return "http://127.0.0.1:" & IO.File.ReadAllText(IO.Path.Combine(Root, "run", "port")).Trim() & "/"
+        Return LoginSite.BaseUrl
     End Function
 
     ' The engines answer the typed start of an ID with JSON only: empVen from the employees it

@@ -211,34 +211,17 @@ Public Class ReportCenterBrowser
     End Function
 End Class
 
-' The Report Center at /ReportCenter/ of the site that ./start.sh runs, started on a free port
-' when it does not run yet.
+' The Report Center at /ReportCenter/ of the tests' own site (TestSite).
 Public Class ReportCenterSite
     Implements IDisposable
 
-    Private ReadOnly msRoot As String
-    Private ReadOnly msBaseUrl As String
-    Private ReadOnly mbStarted As Boolean
-
-    Public Sub New()
-        msRoot = AppDomain.CurrentDomain.BaseDirectory
-        Do Until System.IO.File.Exists(System.IO.Path.Combine(msRoot, "start.sh"))
-            msRoot = System.IO.Path.GetDirectoryName(msRoot.TrimEnd("/"c))
-        Loop
-        If fn_Start("bash start.sh status") <> 0 Then
-            Dim llListener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-            llListener.Start()
-            Dim lsPort As String = CType(llListener.LocalEndpoint, System.Net.IPEndPoint).Port.ToString()
-            llListener.Stop()
-            If fn_Start("PORT=" & lsPort & " bash start.sh start") <> 0 Then Throw New InvalidOperationException("./start.sh did not start the site: see run/")
-            mbStarted = True
-        End If
-        msBaseUrl = "http://127.0.0.1:" & System.IO.File.ReadAllText(System.IO.Path.Combine(msRoot, "run", "port")).Trim() & "/ReportCenter/"
-    End Sub
+    Private ReadOnly msSite As String = TestSite.WebSuite
+    Private ReadOnly mtSite As New TestSite()
+    Private ReadOnly msBaseUrl As String = mtSite.BaseUrl & "ReportCenter/"
 
     ' What WebSuite's session holds for a JET company: its OLE DB connection string and the user.
     Public Function ConfigInfo(ByVal psUserID As String) As String
-        Dim lsConnect As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & System.IO.Path.Combine(msRoot, "004_WebSuite", "site", "App_Data", "Company.mdb") & ";Jet OLEDB:Database Password="
+        Dim lsConnect As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Jet OLEDB:Database Password="
         Dim lsConfig As String = "&DataProvider=JET&DBConString=" & fs_Encrypt(lsConnect) & "&IsSecurityOn=False&UserID=" & fs_Encrypt(psUserID) &
             "&UserPassword= " & fs_Encrypt(psUserID) & "&currentCulture=en-US&FileAttachmentPath=" & System.IO.Path.GetTempPath() & "&DBID=&ReportExportsPath="
         Return fs_Encrypt(lsConfig)
@@ -262,7 +245,7 @@ Public Class ReportCenterSite
     ' that the same report replaces its row) and a placeholder for its file in the reports folder that
     ' the settings name (the report stand-in reads no layout).
     Public Sub AddReport(ByVal psGroup As String, ByVal psFile As String)
-        Dim lsFolder As String = System.IO.Path.Combine(msRoot, "004_WebSuite", "site", "Reports", psGroup)
+        Dim lsFolder As String = System.IO.Path.Combine(msSite, "Reports", psGroup)
         System.IO.Directory.CreateDirectory(lsFolder)
         System.IO.File.WriteAllText(System.IO.Path.Combine(lsFolder, psFile), "")
         Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportGroup, ReportFileName, isSystemReport) VALUES (@p0, @p1, @p2, @p3, 1)",
@@ -271,7 +254,7 @@ Public Class ReportCenterSite
     End Sub
 
     Public Sub Execute(ByVal psSQL As String, ByVal psValues As String())
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msRoot, "004_WebSuite", "site", "App_Data", "Company.mdb") & ";Journal Mode=Wal")
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & System.IO.Path.Combine(msSite, "App_Data", "Company.mdb") & ";Journal Mode=Wal")
             cn.Open()
             Using cmd As Mono.Data.Sqlite.SqliteCommand = cn.CreateCommand()
                 cmd.CommandText = psSQL
@@ -295,17 +278,8 @@ Public Class ReportCenterSite
         End Try
     End Function
 
-    ' psArgs: the start.sh command, with the variables it reads before it (dotnet test has built).
-    Private Function fn_Start(ByVal psArgs As String) As Integer
-        Dim lpInfo As New System.Diagnostics.ProcessStartInfo("env", "BUILD=0 " & psArgs) With {.WorkingDirectory = msRoot, .UseShellExecute = False}
-        Using lpStart As System.Diagnostics.Process = System.Diagnostics.Process.Start(lpInfo)
-            lpStart.WaitForExit()
-            Return lpStart.ExitCode
-        End Using
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
-        If mbStarted Then fn_Start("bash start.sh stop")
+        mtSite.Dispose()
     End Sub
 
 End Class
