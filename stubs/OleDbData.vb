@@ -4,7 +4,7 @@
 ' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date;
 ' columns declared REAL, which Mono.Data.Sqlite reads as Single, come back as the Double SQLite stores;
 ' an expression column whose first value is a date or a GUID in the stored text form comes back as
-' dates or Guids.
+' dates or Guids (and an empty text in a GUID column as Null).
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -91,6 +91,9 @@ Public Class OleDbDataReader
             Dim g As Guid
             If TypeOf v Is String AndAlso Guid.TryParse(CStr(v), g) Then Return g
             If TypeOf v Is Byte() AndAlso CType(v, Byte()).Length = 16 Then Return New Guid(CType(v, Byte()))
+            ' Access holds no '' in a GUID column: such an expression's '' (IIf(IsNull(POID),'',POID)
+            ' after a first row with a GUID) reads as Null, which the column of Guids can store.
+            If TypeOf v Is String AndAlso CStr(v) = "" Then Return DBNull.Value
         End If
         Return v
     End Function
