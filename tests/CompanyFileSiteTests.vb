@@ -1,5 +1,5 @@
 ' Rows that the pages make and read back from the company file (issue 29): vendor bills with and
-' without a purchase order. Test rows carry IDs that start with CF.
+' without a purchase order, and a budget's activity line. Test rows carry IDs that start with CF.
 <Collection("Site")>
 Public Class CompanyFileSiteTests
 
@@ -20,6 +20,24 @@ Public Class CompanyFileSiteTests
         Dim lsPage As String = LoginSite.GetPage("VendorBills/frmVendorBills.aspx", LoginSite.LoggedIn("supervisor", "supervisor"))
         Assert.DoesNotContain("Unrecognized Guid format", lsPage)
         Assert.Contains("gridPreviousVBs", lsPage)
+    End Sub
+
+    ' An activity line of an employee without rates, its cost rate's box left empty, is stored with
+    ' the hours and rate typed and a cost rate of 0.
+    <Fact>
+    Public Sub ABudgetActivityLineOfAnEmployeeWithoutRatesIsStored()
+        Const Url As String = "Budget/Budget.aspx"
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('CFE1', 'Cf', 'Norates', 0, 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription) VALUES ('CFA1', 'Cf design')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('CFB1', 'Cf budget', 'Active', 0)")
+        LoginSite.Execute("DELETE FROM BudgetActivity WHERE BudgetID = 'CFB1'")
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "ddBudgetId", lcSession, "ddBudgetId=CFB1")
+        lsPage = LoginSite.PostBack(Url, lsPage, Regex.Match(lsPage, "gridService\$ctl\d+\$lnkAddNewAct").Value, lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtEmp", lcSession, "txtEmp=CFE1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtact", lcSession, "txtact=CFA1")
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtHrs=10", "txtRate=50")
+        Assert.Equal("CFE1|CFA1|10.0|50.0|0.0", LoginSite.Scalar("SELECT EmployeeID || '|' || ActivityID || '|' || BAHours || '|' || BARate || '|' || BACostRate FROM BudgetActivity WHERE BudgetID = 'CFB1'"))
     End Sub
 
 End Class

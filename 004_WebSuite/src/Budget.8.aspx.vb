@@ -67,6 +67,11 @@ Partial Public Class Budget
                     If Me.txtTax3.Text = vbNullString Then
                         Me.txtTax3.Text = 0
                     End If
+                    ' Empty hours and rates are stored as 0, as fp_UpdateBudgetActivity stores them: an
+                    ' employee without rates leaves them empty, and the cost rate's box may be hidden.
+                    If Me.txtHrs.Text.Trim = "" Then Me.txtHrs.Text = 0
+                    If Me.txtRate.Text.Trim = "" Then Me.txtRate.Text = 0
+                    If Me.TxtCostRate.Text.Trim = "" Then Me.TxtCostRate.Text = 0
 
                     If Request.QueryString("ProjectToBudget") IsNot Nothing AndAlso Request.QueryString("ProjectToBudget") = "true" AndAlso Request.QueryString("pType") IsNot Nothing AndAlso Request.QueryString("pType") = "Main" Then
                         ls_ProjectID = Me.ddCProjectID.SelectedValue

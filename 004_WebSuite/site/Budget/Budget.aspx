@@ -173,6 +173,7 @@
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <input type="hidden" id="Hidden2" value="0" />
   </form>
 </body>
 </html>
