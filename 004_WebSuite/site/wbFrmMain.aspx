@@ -22,7 +22,7 @@
     <a id="btnhome" runat="server" href="javascript:pageLoad('Home.aspx','ts_home','Home','btnhome')">Home</a>
     <a id="tab_newDashboard" runat="server" href="javascript:pageLoadfromTabs('Dashboard.aspx','ts_home','Dashboard','tab_newDashboard')">Dashboard</a>
     <a id="tab_message" runat="server" href="javascript:pageLoadfromTabs('Message/MessageList.aspx','ts_home','Message','tab_message')">Message</a>
-    <a id="tab_find" runat="server" href="#">tab_find</a>
+    <a id="tab_find" runat="server" href="javascript:pageLoadfromTabs('Wbfrm_Find.aspx','ts_home','Find','tab_find')">Find</a>
     <a id="tab_help" runat="server" href="#">tab_help</a>
     <a id="tab_QBOnline" runat="server" href="#">tab_QBOnline</a>
     <a id="btntime" runat="server" href="javascript:pageLoad('TimeExpense/SimpleTE.aspx','ts_time','Simple Time Card','btntime')">Simple Time Card</a>
@@ -57,7 +57,7 @@
     <a id="tab_manualinvoice" runat="server" href="javascript:pageLoadfromTabs('Billing/ManualInvoice.aspx','ts_billing','Manual Invoice','tab_manualinvoice')">Manual Invoice</a>
     <a id="tab_billingschedule" runat="server" href="javascript:pageLoadfromTabs('Billing/BillingSchedule.aspx','ts_billing','Billing Schedule','tab_billingschedule')">Billing Schedule</a>
     <a id="tab_memorizedinvoices" runat="server" href="javascript:pageLoadfromTabs('Billing/MemorizedInvoicesList.aspx','ts_billing','Memorized Invoices','tab_memorizedinvoices')">Memorized Invoices</a>
-    <a id="tab_Statements" runat="server" href="javascript:pageLoadfromTabs('ReportCenter/ReportCenter/Statements.aspx','ts_billing','Statements','tab_Statements')">Statements</a>
+    <a id="tab_Statements" runat="server" href="javascript:pageLoadfromTabs('Default.aspx?LoadApp=Statements','ts_billing','Statements','tab_Statements')">Statements</a>
     <a id="tab_retainerhistory" runat="server" href="javascript:pageLoadfromTabs('Billing/RetainerHistory.aspx','ts_billing','Retainer History','tab_retainerhistory')">Retainer History</a>
     <a id="tab_creditmemo" runat="server" href="javascript:pageLoadfromTabs('Payments/CreditMemo.aspx','ts_billing','Credit Memo','tab_creditmemo')">Credit Memo</a>
     <a id="tab_collection" runat="server" href="javascript:pageLoadfromTabs('Collection/CollectionInvoices.aspx','ts_billing','Collection','tab_collection')">Collection</a>
@@ -79,8 +79,8 @@
     <a id="tab_receiveitem" runat="server" href="#">tab_receiveitem</a>
     <a id="tab_receiveitemandcreatebill" runat="server" href="#">tab_receiveitemandcreatebill</a>
     <a id="tab_vendorbill" runat="server" href="#">tab_vendorbill</a>
-    <a id="btnreport" runat="server" href="javascript:pageLoad('ReportCenter/MoreReports.aspx','ts_report','Report Center','btnreport')">Report Center</a>
-    <a id="tab_rptaging" runat="server" href="javascript:pageLoadfromTabs('ReportCenter/MoreReports.aspx','ts_report','Report Center','tab_rptaging')">Report Center</a>
+    <a id="btnreport" runat="server" href="javascript:pageLoad('Default.aspx?LoadApp=ReportCenter','ts_report','Report Center','btnreport')">Report Center</a>
+    <a id="tab_rptaging" runat="server" href="javascript:pageLoadfromTabs('Default.aspx?LoadApp=ReportCenter','ts_report','Report Center','tab_rptaging')">Report Center</a>
     <a id="btnsetting" runat="server" href="javascript:pageLoad('ApplicationSettings/UserPreference.aspx','ts_setting','Preferences','btnsetting')">Preferences</a>
     <a id="tab_userpreference" runat="server" href="javascript:pageLoadfromTabs('ApplicationSettings/UserPreference.aspx','ts_setting','Preferences','tab_userpreference')">Preferences</a>
     <a id="tab_globalsetting" runat="server" href="javascript:pageLoadfromTabs('ApplicationSettings/GlobalSettings.aspx','ts_setting','Global Settings','tab_globalsetting')">Global Settings</a>

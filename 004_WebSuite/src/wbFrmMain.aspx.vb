@@ -378,7 +378,8 @@ Partial Public Class wbFrmMain
                 strHBtn = "btntime"
                 strHTabStrip = "tab_timer"
             Case "allreports"
-                strPage = "ReportCenter/MoreReports.aspx"
+                ' The Report Center opens through the login page's hand-over of the session (gp_LaunchReportCenterApplication).
+                strPage = "Default.aspx?LoadApp=ReportCenter"
                 strTabStrip = "ts_report"
                 strHPage = "Report Center"
                 strHBtn = "btnreport"
