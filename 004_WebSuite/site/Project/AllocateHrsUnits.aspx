@@ -106,6 +106,7 @@
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
     <asp:HiddenField ID="hdnAllowAddNew" runat="server" />
     <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+    <input type="hidden" id="hdn_doPostBackProject" value="0" />
   </form>
 </body>
 </html>

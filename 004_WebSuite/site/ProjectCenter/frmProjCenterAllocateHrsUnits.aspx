@@ -65,6 +65,7 @@
     <asp:HiddenField ID="hdnExpense" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+    <input type="hidden" id="hdn_doPostBackProject" value="0" />
   </form>
 </body>
 </html>

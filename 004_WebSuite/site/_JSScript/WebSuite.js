@@ -790,3 +790,18 @@ window.addEventListener('DOMContentLoaded', function () {
         if (lfV('txtForeignCost') == '' && lfV('txtCost') == '') lfCost();
     }
 });
+
+// ---- Full-list pickers: the values that a list's query takes from the page, and where the list opens ----
+// The value of the box psID, as the list's query takes it (&cPID=, &cEID=).
+function returnValue(psID) { return encodeURIComponent(fC_El(psID).value); }
+// The project-control switch of the list's query (&PC=). The allocation pages hold none: an empty
+// PC, which the lists read as on (frmList.aspx.vb:45-47).
+function returnPCVal() { return ''; }
+// The full list that GetFullList has just filled opens under the control named ('#id').
+function swapDivFullList(psSelector) {
+    var lo = document.querySelector(psSelector), lo_Div = fC_El('divFullList');
+    if (!lo || !lo_Div) return;
+    var lr = lo.getBoundingClientRect();
+    lo_Div.style.left = (lr.left + window.pageXOffset) + 'px';
+    lo_Div.style.top = (lr.bottom + window.pageYOffset) + 'px';
+}
