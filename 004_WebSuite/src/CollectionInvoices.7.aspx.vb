@@ -264,8 +264,14 @@ Partial Public Class CollectionInvoices
       StrSelectedText = ddPTOPeriod.SelectedValue.ToString.ToUpper
 
       Select Case StrSelectedText
-         ' "ALL" and "CUSTOM" leave both dates at their default value.
+         ' "ALL" writes 1/1/1970 to 1/1/2099 itself, "AS OF" runs from 1/1/1970 to today, and
+         ' "CUSTOM" keeps the dates typed in the boxes.
          Case "ALL"
+            txtDateFrom1.Text = CDate("1/1/1970").Date
+            txtDateTo1.Text = CDate("1/1/2099").Date
+         Case "AS OF"
+            ldt_BeginDate = CDate("1/1/1970")
+            ldt_EndDate = Today
          Case "THIS MONTH"
             ldt_BeginDate = CDate(Now.ToString)
             ldt_EndDate = CDate(Now.ToString)
@@ -327,9 +333,12 @@ Partial Public Class CollectionInvoices
             ldt_EndDate = DateAdd(DateInterval.Day, -1, ldt_EndDate)
             ldt_BeginDate = CDate(DateAdd(DateInterval.Month, -2, ldt_BeginDate).ToString)
          Case "CUSTOM"
+            Exit Sub
       End Select
 
       If ddPTOPeriod.SelectedValue.ToString.ToUpper <> "ALL" Then
+         txtDateFrom1.Text = ldt_BeginDate.Date
+         txtDateTo1.Text = ldt_EndDate.Date
       End If
 
    End Sub
