@@ -22,6 +22,7 @@
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lbl_AdjTime" runat="server" />
     <asp:TextBox ID="txtTime" runat="server" />
+    <input type="button" id="lnk1" value="Adjust" onclick="document.getElementById('txtTime').select();" />
     <asp:Label ID="lbl_hrs1" runat="server" />
     <asp:Label ID="lbl_beep" runat="server" />
     <asp:TextBox ID="txtBeep" runat="server" />

@@ -790,3 +790,38 @@ window.addEventListener('DOMContentLoaded', function () {
         if (lfV('txtForeignCost') == '' && lfV('txtCost') == '') lfCost();
     }
 });
+
+// ---- The Timer's stop watch (TimeExpense/WbfrmTimer.aspx, its Start and Stop links) ----
+// Start counts on from the time shown in the time box (hh:mm:ss); from 00:00:00 it keeps the
+// moment in txtStartTime (h:mm:ss AM, the entry's start time that Log reads). Stop writes the
+// elapsed time into txtTime in hours, rounded up to the minimum time increment (txtMinTimeIncrement,
+// in minutes), which Log stores. Both keep their links from posting back.
+var stopWatch = {
+    mnBase: 0, mnStart: 0, moTick: null,
+    elapsed: function () { return this.mnBase + (this.moTick ? Date.now() - this.mnStart : 0); },
+    show: function () {
+        var ln = Math.floor(this.elapsed() / 1000), lf = function (n) { return (n < 10 ? '0' : '') + n; };
+        fC_El('time').value = lf(Math.floor(ln / 3600)) + ':' + lf(Math.floor(ln / 60) % 60) + ':' + lf(ln % 60);
+    },
+    start: function () {
+        if (this.moTick) return false;
+        var la = fC_El('time').value.split(':'), ld = new Date();
+        this.mnBase = la.length == 3 ? ((+la[0] * 60 + +la[1]) * 60 + +la[2]) * 1000 || 0 : 0;
+        if (this.mnBase == 0)
+            fC_El('txtStartTime').value = (ld.getHours() % 12 || 12) + ':' + ('0' + ld.getMinutes()).slice(-2) + ':' + ('0' + ld.getSeconds()).slice(-2) + (ld.getHours() < 12 ? ' AM' : ' PM');
+        this.mnStart = Date.now();
+        this.moTick = setInterval(function () { stopWatch.show(); }, 1000);
+        this.show();
+        return false;
+    },
+    stop: function () {
+        if (!this.moTick) return false;
+        this.mnBase = this.elapsed();
+        clearInterval(this.moTick); this.moTick = null;
+        this.show();
+        var lnIncr = parseFloat(fC_El('txtMinTimeIncrement').value) || 0, lnMin = this.mnBase / 60000;
+        if (lnIncr > 0) lnMin = Math.ceil(lnMin / lnIncr) * lnIncr;
+        fC_El('txtTime').value = (lnMin / 60).toFixed(2);
+        return false;
+    }
+};
