@@ -222,6 +222,8 @@ Partial Class Message_MessageList
         End If
         If Session("giMS_AllowSend") = False Then
             lnkComposeMessage.Enabled = False
+        Else
+            lnkComposeMessage.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx';return false;")
         End If
         If Session("giMS_AllowDelete") = False Then
             lnkDelete.Enabled = False

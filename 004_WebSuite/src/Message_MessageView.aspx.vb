@@ -98,6 +98,10 @@ Public Class Message_MessageView
             Response.Write(gs_SecurityPermissionMessage)
             Response.End()
         End If
+        ' Compose, Reply (to the sender) and Forward (the message's text) open MessageCompose.
+        Me.lnkComposeMessage.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx';return false;")
+        Me.lnkReply.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx?To='+encodeURIComponent(document.getElementById('txtFromID').value);return false;")
+        Me.lnkForward.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx?Message='+encodeURIComponent(document.getElementById('txtMessage').value);return false;")
         If Session("giMS_AllowSend") = False Then
             Me.lnkForward.Enabled = False
             Me.lnkForward.Attributes.Remove("onclick")

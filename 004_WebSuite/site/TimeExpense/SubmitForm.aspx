@@ -21,6 +21,7 @@
     <asp:TextBox ID="txtMemo" runat="server" />
     <asp:Panel ID="pnlTB" runat="server" />
     <asp:LinkButton ID="lnkOK" runat="server" Text="lnkOK" />
+    <input type="hidden" id="HiddenShowReminder" name="HiddenShowReminder" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="lnkCancel" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblSubmitTo" runat="server" />

@@ -229,7 +229,12 @@ function getRow(pLink, pTaskID) {
 }
 function DeletePaymentRecord(pDelete) { return confirm(pDelete ? 'Are you sure you want to delete this payment?' : 'Are you sure you want to void this payment?'); }
 function DeletePaymentCM(pDelete) { return confirm(pDelete ? 'Are you sure you want to delete this credit payment?' : 'Are you sure you want to void this credit payment?'); }
-function PTORejectMessageConfirm() { return confirm('Are you sure you want to reject the selected PTO request(s)?'); }
+// PTO reject: HiddenMessage 1 opens a message to the requesters once they are rejected.
+function PTORejectMessageConfirm() {
+    if (!confirm('Are you sure you want to reject the selected PTO request(s)?')) return false;
+    document.getElementById('HiddenMessage').value = confirm('Do you want to send a message to the requester(s)?') ? 1 : 0;
+    return true;
+}
 function resetConfirm() { return confirm('Are you sure you want to reset the report security?'); }
 // The vendor bill's OK: the server adds the ticked items only when the answer field reads True.
 function chkUnbilledRI(pVendorLabel) {
@@ -244,9 +249,15 @@ function chkUnbilledTEConfirm() {
 function JS_showMsgToConvertToPdf(pLink) {
     document.getElementById('Hdn_ConvertToPdfFlag').value = confirm('Do you want to save a PDF copy of the posted invoice(s) on the server?') ? 'true' : 'false';
 }
-// Reject / unsubmit: the OK link asks first.
+// Reject / unsubmit: the OK link asks first; for a purchase order or vendor bill HiddenShowReminder 1
+// then opens a message to its submitter.
 function AttachMsgOnSave(pLinkID, pAction) {
-    document.getElementById(pLinkID).onclick = function () { return confirm('Are you sure you want to ' + (pAction == 'reject' ? 'Reject' : 'UnSubmit') + ' the Entries?'); };
+    document.getElementById(pLinkID).onclick = function () {
+        if (!confirm('Are you sure you want to ' + (pAction == 'reject' ? 'Reject' : 'UnSubmit') + ' the Entries?')) return false;
+        if (/[?&](pCalledFrmPO=PO|pCalledFrmVB=VB)(&|$)/.test(location.search))
+            document.getElementById('HiddenShowReminder').value = confirm('Do you want to send a message to the submitter?') ? '1' : '0';
+        return true;
+    };
 }
 // Project save notes (the save goes on): a phase's percent sets its contract amount from its main
 // project's (not for hourly contracts), and a changed client moves the project's purchase orders.
