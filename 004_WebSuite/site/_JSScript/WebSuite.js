@@ -229,7 +229,12 @@ function getRow(pLink, pTaskID) {
 }
 function DeletePaymentRecord(pDelete) { return confirm(pDelete ? 'Are you sure you want to delete this payment?' : 'Are you sure you want to void this payment?'); }
 function DeletePaymentCM(pDelete) { return confirm(pDelete ? 'Are you sure you want to delete this credit payment?' : 'Are you sure you want to void this credit payment?'); }
-function PTORejectMessageConfirm() { return confirm('Are you sure you want to reject the selected PTO request(s)?'); }
+// PTO reject: HiddenMessage 1 opens a message to the requesters once they are rejected.
+function PTORejectMessageConfirm() {
+    if (!confirm('Are you sure you want to reject the selected PTO request(s)?')) return false;
+    document.getElementById('HiddenMessage').value = confirm('Do you want to send a message to the requester(s)?') ? 1 : 0;
+    return true;
+}
 function resetConfirm() { return confirm('Are you sure you want to reset the report security?'); }
 // The vendor bill's OK: the server adds the ticked items only when the answer field reads True.
 function chkUnbilledRI(pVendorLabel) {
@@ -244,9 +249,15 @@ function chkUnbilledTEConfirm() {
 function JS_showMsgToConvertToPdf(pLink) {
     document.getElementById('Hdn_ConvertToPdfFlag').value = confirm('Do you want to save a PDF copy of the posted invoice(s) on the server?') ? 'true' : 'false';
 }
-// Reject / unsubmit: the OK link asks first.
+// Reject / unsubmit: the OK link asks first; for a purchase order or vendor bill HiddenShowReminder 1
+// then opens a message to its submitter.
 function AttachMsgOnSave(pLinkID, pAction) {
-    document.getElementById(pLinkID).onclick = function () { return confirm('Are you sure you want to ' + (pAction == 'reject' ? 'Reject' : 'UnSubmit') + ' the Entries?'); };
+    document.getElementById(pLinkID).onclick = function () {
+        if (!confirm('Are you sure you want to ' + (pAction == 'reject' ? 'Reject' : 'UnSubmit') + ' the Entries?')) return false;
+        if (/[?&](pCalledFrmPO=PO|pCalledFrmVB=VB)(&|$)/.test(location.search))
+            document.getElementById('HiddenShowReminder').value = confirm('Do you want to send a message to the submitter?') ? '1' : '0';
+        return true;
+    };
 }
 // Project save notes (the save goes on): a phase's percent sets its contract amount from its main
 // project's (not for hourly contracts), and a changed client moves the project's purchase orders.
@@ -805,3 +816,38 @@ function swapDivFullList(psSelector) {
     lo_Div.style.left = (lr.left + window.pageXOffset) + 'px';
     lo_Div.style.top = (lr.bottom + window.pageYOffset) + 'px';
 }
+
+// ---- The Timer's stop watch (TimeExpense/WbfrmTimer.aspx, its Start and Stop links) ----
+// Start counts on from the time shown in the time box (hh:mm:ss); from 00:00:00 it keeps the
+// moment in txtStartTime (h:mm:ss AM, the entry's start time that Log reads). Stop writes the
+// elapsed time into txtTime in hours, rounded up to the minimum time increment (txtMinTimeIncrement,
+// in minutes), which Log stores. Both keep their links from posting back.
+var stopWatch = {
+    mnBase: 0, mnStart: 0, moTick: null,
+    elapsed: function () { return this.mnBase + (this.moTick ? Date.now() - this.mnStart : 0); },
+    show: function () {
+        var ln = Math.floor(this.elapsed() / 1000), lf = function (n) { return (n < 10 ? '0' : '') + n; };
+        fC_El('time').value = lf(Math.floor(ln / 3600)) + ':' + lf(Math.floor(ln / 60) % 60) + ':' + lf(ln % 60);
+    },
+    start: function () {
+        if (this.moTick) return false;
+        var la = fC_El('time').value.split(':'), ld = new Date();
+        this.mnBase = la.length == 3 ? ((+la[0] * 60 + +la[1]) * 60 + +la[2]) * 1000 || 0 : 0;
+        if (this.mnBase == 0)
+            fC_El('txtStartTime').value = (ld.getHours() % 12 || 12) + ':' + ('0' + ld.getMinutes()).slice(-2) + ':' + ('0' + ld.getSeconds()).slice(-2) + (ld.getHours() < 12 ? ' AM' : ' PM');
+        this.mnStart = Date.now();
+        this.moTick = setInterval(function () { stopWatch.show(); }, 1000);
+        this.show();
+        return false;
+    },
+    stop: function () {
+        if (!this.moTick) return false;
+        this.mnBase = this.elapsed();
+        clearInterval(this.moTick); this.moTick = null;
+        this.show();
+        var lnIncr = parseFloat(fC_El('txtMinTimeIncrement').value) || 0, lnMin = this.mnBase / 60000;
+        if (lnIncr > 0) lnMin = Math.ceil(lnMin / lnIncr) * lnIncr;
+        fC_El('txtTime').value = (lnMin / 60).toFixed(2);
+        return false;
+    }
+};
