@@ -423,6 +423,9 @@ Partial Class Security
             GrdModule.Enabled = True
             grdAccessName.Enabled = True
             chkSelect.Enabled = True
+            ' The box's type-ahead list (GetItems 'SecManagerData'): the profiles, as the template's
+            ' save reloads it; the employees in the other view.
+            Session("SecManagerData") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), "SELECT DISTINCT SettingName AS ID FROM EmpSecurityTemplate WHERE SettingName <>'Billing and AP' ORDER BY SettingName;", True)
         Else
             Me.lblEmployee.Text = ddShowList.SelectedItem.Text & ":"
             Me.txtEmployee.Text = Session("gs_UserID")
@@ -430,6 +433,7 @@ Partial Class Security
             txtReType.Enabled = True
             lnkChange.Enabled = CBool(Session("AllowChangePwd_Sec"))
             lnkReset.Enabled = CBool(Session("AllowUpdate_Sec"))
+            Session("SecManagerData") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), "SELECT EmployeeID AS ID FROM Employee ORDER BY EmployeeID;", True)
         End If
 
         fp_ReadShownSettings(True)

@@ -116,6 +116,7 @@
     <asp:TextBox ID="txtInv_ClientID" runat="server" />
     <asp:Image ID="lstclient" runat="server" />
     <asp:TextBox ID="txtProjectID" runat="server" />
+    <asp:HiddenField ID="HiddenDoPostBackProj" runat="server" />
     <asp:Image ID="lstproject" runat="server" />
     <asp:TextBox ID="lblJsRtn" runat="server" />
     <asp:HiddenField ID="hdnConfirm" runat="server" />

@@ -419,12 +419,16 @@ function fC_ListPage(psUrl, psDiv, psBox, pbPost, psHidden, piColumn) {
 // psSnName; a pick puts the ID in the box and part piPart of the item ("ID |. Name |. ...") in psHidden ----
 function GetItemsGeneral(poBox, e, psEngine, psSnName, pbPost, p6, p7, psHidden, piPart) {
     e = e || window.event;
+    // Left with a value typed, the box posts back as a pick does (hideListbox).
+    poBox.bC_Post = pbPost === true || pbPost === 'true';
     var lo_Div = fC_El('divTypeAhead');
     if (e && (e.keyCode == 9 || e.keyCode == 13 || e.keyCode == 27 || poBox.value.trim() == '')) {
         if (lo_Div) lo_Div.style.display = 'none';
         return;
     }
-    fC_Ask(psEngine + 'ids=' + encodeURIComponent(poBox.value) + '&SnName=' + encodeURIComponent(psSnName), null, function (psText) {
+    var lsTyped = poBox.value;
+    fC_Ask(psEngine + 'ids=' + encodeURIComponent(lsTyped) + '&SnName=' + encodeURIComponent(psSnName), null, function (psText) {
+        if (poBox.value != lsTyped) return;
         var la;
         try { la = JSON.parse(psText); } catch (x) { la = []; }
         lo_Div = fC_ListBox('divTypeAhead', poBox);
@@ -790,3 +794,123 @@ window.addEventListener('DOMContentLoaded', function () {
         if (lfV('txtForeignCost') == '' && lfV('txtCost') == '') lfCost();
     }
 });
+
+// ---- Type-ahead boxes ----
+// The boxes' lists are those that the pages keep in the session (GetItems and its variants name
+// them, or they follow from the page, the box and its view), shown by GetItemsGeneral. The project
+// engine answers any session list by its name, as the to-do pages ask it (frmTasks:
+// GetItemsExistingTasks with Proj_Engine.aspx and TasksGetExisting; ToDo_TasksNew: the same list
+// without the engine).
+var gsC_ListEngine = gs_NavSiteRoot + 'TimeExpense/Script/Proj_Engine.aspx?';
+
+function GetItems(poBox, e, psSnName, pbPost) {
+    if (psSnName) GetItemsGeneral(poBox, e, gsC_ListEngine, psSnName, pbPost);
+}
+
+// The purchase orders' lists ("POID |. number | vendor") match the number; a pick's POID goes into
+// HiddenFieldPOID, from which the page takes the order as from its full list.
+function GetItemsExistingPO(poBox, e, psSnName, pbPost) {
+    GetItemsGeneral(poBox, e, gsC_ListEngine + 'matchbyname=true&', psSnName, pbPost, null, null, 'HiddenFieldPOID', 0);
+}
+
+function GetItemsExistingTasks(poBox, e, psEngine, psSnName, pbPost) {
+    if (/Engine\.aspx/i.test(psEngine)) GetItemsGeneral(poBox, e, psEngine, psSnName, pbPost);
+    else GetItems(poBox, e, psEngine, psSnName);
+}
+
+// A box of the calendar's time entry: the pick's name (part piPart) goes into psName.
+function BindScriptToProjectTextBox(poBox, e, psSnName, pbPost, po6, po7, psName, piPart) {
+    GetItemsGeneral(poBox, e, gsC_ListEngine, psSnName, pbPost, po6, po7, psName, piPart);
+}
+
+// The lists of the simple time card, the simple expense log and the expense log, by the box (a
+// row's box by its own ID: gridTESimple_ctl02_txtProjectID_0) and the view (employee or vendor;
+// the expense log's also project). The boxes outside the grid post back, their TextChanged fills
+// the lists of the others. The employees and vendors that the expense logs keep no list of yet
+// come from the engine ("tn=E&|list": its table, kept in the list where the page has none).
+function GetItemsTE(poBox, psViewBy, e) {
+    var li = fC_El(psViewBy) ? fC_El(psViewBy).selectedIndex : 0;
+    var lo_Lists = {
+        SimpleTE: { txtEmpProj: ['TcSTEmployeeTableAJAX', 'TcSTEmpVenTableAJAX'][li], txtProjectID: 'TcSTProjectTableAJAX', txtProjectName: 'TcSTProjectNameTableAJAX', txtActivityID: 'TcSTActivityTableAJAX' },
+        SimpleEL: { txtEmpProj: ['tn=E&|', 'tn=V&|'][li], txtProjectID: 'ELSTProjectTableAJAX', txtProjectName: 'ELSTProjectNameTableAJAX', txtExpID: 'ExpenseTableAJAX' },
+        EL1: { txtEmpProj: ['tn=E&|ExpEmployeeTableAJAX', 'ExpProjectTableAJAX', 'tn=V&|ExpVendorTableAJAX'][li], txtEmpProj2: li == 1 ? 'ExpEmpVenTableAJAX' : 'ExpProjectTableAJAX', txtExpense: 'ExpenseTableAJAX' }
+    }[location.pathname.replace(/^.*\/|\.aspx$/gi, '')] || {};
+    var lsBox = (poBox.id.match(/(?:^|_)(txt\w+?)(?:_\d+)?$/) || [])[1], la_List = (lo_Lists[lsBox] || '').split('|');
+    if (la_List[0] == '') return;
+    // The expense log's expense: "ID |. name |. B |. cost |. markup |. NR"; its markup goes into txtMU.
+    GetItemsGeneral(poBox, e, la_List.length > 1 ? gs_NavSiteRoot + 'TimeExpense/Script/EmpVen_Engine.aspx?' + la_List[0] : gsC_ListEngine, la_List.pop(), poBox.name.indexOf('$') < 0,
+        null, null, lsBox == 'txtExpense' ? 'txtMU' : '', 4);
+}
+
+// Payments: the project box lists the projects; the other box what the view names. The page posts
+// both boxes back when they are left (onclicklist2).
+function GetItemsPayment(poBox, psViewBy, e) {
+    GetItems(poBox, e, poBox.id == 'txtProjectID' ? 'PayProjects' : ['PayClients', 'PayProjects', 'PayInvoices', 'PayReferenceNumbers'][fC_El(psViewBy).selectedIndex], false);
+}
+
+// The Timer: employee or vendor, project, activity; the first two post back.
+function GetItemsTimer(poBox, e) {
+    GetItems(poBox, e, { txtempproj2: 'TimerEmpVenTableAJAX', txtempProj: 'TimerProjectTableAJAX', txtActivity: 'TimerActivityTableAJAX' }[poBox.id], poBox.id != 'txtActivity');
+}
+
+// Billing Review: the list of the view chosen (* lists all).
+function GetItemsBR(poBox, psViewBy, e) {
+    GetItems(poBox, e, 'BRTableAjax', false);
+}
+
+// Fee schedules: employees, activities or expenses; the detail's employee posts back.
+function GetItemsFS(poBox, psList, e) {
+    GetItems(poBox, e, { Emp: 'FeeSchSEmpTable', Act: 'FeeSchActivityTable', Exp: 'FeeSchExpTable' }[psList], poBox.id == 'txtEmp');
+}
+
+function GetItemsBudget(poBox, psList, e) {
+    GetItems(poBox, e, { txtEmp: 'BudgetEmployeeTableAJAX', txtCreatedby: 'BudgetVenEmpTableAJAX', txtact: 'BudgetActTableAJAX', txtExp: 'BudgetExpTableAJAX' }[poBox.id], true);
+}
+
+function GetItemsEstimate(poBox, psList, e) {
+    GetItems(poBox, e, { txtcreatedby: 'EstEmployeeTableAJAX', txtact: 'EstActTableAJAX', txtExp: 'EstExpTableAJAX' }[poBox.id], true);
+}
+
+function GetItemsProjAssign(poBox, e) {
+    GetItems(poBox, e, 'AssignTableAjax', true);
+}
+
+function GetItemsClient(poBox, e) {
+    GetItems(poBox, e, 'cClientConTableAjax', false);
+}
+
+// Leaving a box closes the list; a box whose type-ahead posts back posts back what was typed in it
+// as a pick does (unless a postback is under way). The box is the one left (or named).
+function hideListbox(psList, psBox, poBox) {
+    var lo_Div = fC_El('divTypeAhead');
+    if (lo_Div) lo_Div.style.display = 'none';
+    poBox = poBox || (window.event && window.event.type == 'blur' ? window.event.target : fC_El(psBox));
+    if (poBox && poBox.bC_Post && poBox.value != poBox.defaultValue && fC_Field('__EVENTTARGET').value == '') fC_PostBack(poBox.name, '');
+}
+function hideListboxGen(psList, psBox, poBox) { hideListbox(psList, psBox, poBox); }
+function hideListboxFS(psList, psBox) { hideListbox(psList, psBox); }
+function hideListboxBudg(psList, psBox) { hideListbox(psList, psBox); }
+function hideListboxEstimate(psList, psBox) { hideListbox(psList, psBox); }
+function hideListboxAssign(psList, psBox) { hideListbox(psList, psBox); }
+function hideListboxBR(psList, psBox) { hideListbox(psList, psBox); }
+function hideListboxClient(psList, psBox) { hideListbox(psList, psBox); }
+function hideTimerListbox(psList, psBox) { hideListbox(psList, psBox); }
+function HideListBoxOnClick(poBox) { hideListbox('', '', poBox); }
+
+// The clone pages: an item typed or picked whole ("ID |. Name") keeps its ID.
+function gf_HideListBox(psList, psBox, psPage, psSeparator) {
+    var lo = fC_El(psBox);
+    if (lo && lo.value.indexOf(psSeparator) >= 0) lo.value = lo.value.split(psSeparator)[0].trim();
+    hideListbox(psList, psBox);
+}
+
+// The list opens under its box wherever the box is (Project Control calls this first).
+function adjustAjax() {
+}
+
+// To-do: the time entry's lists follow the employee and project typed.
+function setProjectControl() {
+    fC_Ask(gs_NavSiteRoot + 'MultiPurposeAJAXFunctions.aspx?operation=SETPROJECTCONTROLTODO&currentEmployeeID=' + encodeURIComponent(fC_El('txtEmployeeTE').value) +
+        '&currentProjectID=' + encodeURIComponent(fC_El('txtProjectTE').value), null, function () { });
+}
+
