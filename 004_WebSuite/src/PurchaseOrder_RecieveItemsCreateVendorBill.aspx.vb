@@ -333,6 +333,8 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
     Protected Sub TxtBxAjxPON_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxtBxAjxListPON.TextChanged
         Try
             If Trim(TxtBxAjxListPON.Text) = "" Then Return
+            ' A number typed (a list's pick sets the POID itself): its order's POID.
+            If sender IsNot Nothing Then Session("POIDFromAjxListPORecieveItems") = Convert.ToString(fp_RunWithParameters(True, Nothing, "SELECT POID FROM PurchaseOrder WHERE PONumber = ?", TxtBxAjxListPON.Text.Trim))
             fp_FillPurchaseOrder()
             fp_isAddNewMode("D")
             fp_BindGrid(Session("POIDFromAjxListPORecieveItems"), Me.GridPODetail.CurrentPageIndex)

@@ -23,6 +23,9 @@ Partial Public Module mdlGProc
         ' The list window's switches, from the query string that the list window and the list
         ' handler both read (same keys, the list window's defaults).
         Dim RUD_EmpMNGR As Boolean = fb_ListSwitch("EmpMNGR", False)
+        ' The employees one manages only for a user who may not read all employees' data (as the time
+        ' card's filter reads the two rights); unsaid, the handler's default: may (JAY_List.ashx.vb).
+        Dim TERUDNUrTEs As Boolean = fb_ListSwitch("TERUDNUrTEs", True)
         Dim status As Boolean = fb_ListSwitch("status", True)
         Dim projectcontrol As Boolean = fb_ListSwitch("PC", False, True)
         Dim clientRule As Boolean = fb_ListSwitch("CRul", False)
@@ -48,7 +51,7 @@ Partial Public Module mdlGProc
                     ls_Where.Add("Employee.EmployeeID IN (SELECT EmployeeID FROM WebUsers)")
                 End If
                 If status Then ls_Where.Add("Status = 'Active'")
-                If RUD_EmpMNGR Then
+                If RUD_EmpMNGR AndAlso Not TERUDNUrTEs Then
                     ls_Where.Add("(EmpManager = ? OR Employee.EmployeeID = ?)") : lo_Values.Add(pUserID) : lo_Values.Add(pUserID)
                 End If
                 If projectcontrol AndAlso pProjectID <> "" Then

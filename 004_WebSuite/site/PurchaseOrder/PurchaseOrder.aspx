@@ -53,10 +53,12 @@
     <asp:LinkButton ID="LnkClone" runat="server" Text="LnkClone" />
     <asp:Label ID="lblVendorID" runat="server" />
     <asp:TextBox ID="TxtAjxVendor" runat="server" />
+    <asp:HiddenField ID="Hidden2" runat="server" />
     <asp:DropDownList ID="cmbPaymentTerm" runat="server" />
     <asp:TextBox ID="TxtPONOAjx" runat="server" />
     <asp:LinkButton ID="LnkBtnViewPO" runat="server" Text="View Previous POs" />
     <asp:TextBox ID="TxtBxAjxListPON" runat="server" Visible="False" />
+    <asp:HiddenField ID="HiddnDoPostBkPONO" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:Label ID="lblTotAmt" runat="server" />
     <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
@@ -127,6 +129,7 @@
     <asp:LinkButton ID="lnkAddLineItem" runat="server" Text="AddLineItem" />
     <asp:CheckBox ID="chkFilters" runat="server" />
     <asp:TextBox ID="txtShipToAjx" runat="server" />
+    <asp:HiddenField ID="Hidden3" runat="server" />
     <asp:TextBox ID="txtShipAddress" runat="server" />
     <asp:DropDownList ID="cmbShipTo" runat="server" />
     <asp:TextBox ID="txtPODate" runat="server" />
@@ -139,7 +142,9 @@
     <asp:TextBox ID="txtUnits" runat="server" />
     <asp:TextBox ID="txtrate" runat="server" />
     <asp:TextBox ID="txtProjectIDajxForPoDet" runat="server" />
+    <asp:HiddenField ID="HiddencDoPostBackProject" runat="server" />
     <asp:TextBox ID="txtItemIDajxForPoDet" runat="server" />
+    <asp:HiddenField ID="HiddencDoPostBackActivity" runat="server" />
     <asp:TextBox ID="TxtDescription" runat="server" />
     <asp:TextBox ID="txtAmount" runat="server" />
     <asp:TextBox ID="TxtLineItemMemo" runat="server" />

@@ -31,6 +31,7 @@
     <asp:DropDownList ID="cmbShipTo" runat="server" />
     <asp:TextBox ID="txtVBDate" runat="server" />
     <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
+    <asp:HiddenField ID="HiddnDoPostBkPONO" runat="server" />
     <asp:Image ID="ImgListPONOS" runat="server" />
     <asp:CheckBox ID="ChckShowAllPOS" runat="server" />
     <asp:Image ID="imgSubmit" runat="server" />
