@@ -795,7 +795,7 @@ window.addEventListener('DOMContentLoaded', function () {
     }
 });
 
-// ---- Type-ahead boxes ----
+// ---- Type-ahead boxes, and the payment's check before its save ----
 // The boxes' lists are those that the pages keep in the session (GetItems and its variants name
 // them, or they follow from the page, the box and its view), shown by GetItemsGeneral. The project
 // engine answers any session list by its name, as the to-do pages ask it (frmTasks:
@@ -914,3 +914,19 @@ function setProjectControl() {
         '&currentProjectID=' + encodeURIComponent(fC_El('txtProjectTE').value), null, function () { });
 }
 
+// Payments' Save: the save needs the client (or, by the view, the invoice or reference number
+// that the box holds; the server's own message) and the payment's amount (the credit memo's
+// message for it).
+function SavePaymentRecord() {
+    var lo_Label = fC_El('lblClient_Inv_ID');
+    if (fC_El('txtInv_ClientID').value.trim() == '') {
+        BRINOMEXShowModalAlert('Payment', 'Please specify ' + (fC_El('ddViewBy').selectedIndex == 0 && lo_Label ? lo_Label.textContent.replace(/\s*ID:\s*$/, '') : 'Client') + ' ID or Invoice ID');
+        return false;
+    }
+    var lsAmount = fC_El('txtAmount').value.split(window.decGroupSep || ',').join('').replace(window.decCurrSym || '$', '').replace(window.decChar || '.', '.');
+    if (!(parseFloat(lsAmount) > 0)) {
+        BRINOMEXShowModalAlert('Payment', 'Please enter payment amount to be applied.');
+        return false;
+    }
+    return true;
+}
