@@ -10,7 +10,8 @@ Partial Public Module mdlGProc
     ' Procedure:	ff_Build_ddTables
     ' Purpose:	The rows of one list for the list window: ID (what the link hands back) and Name,
     '           the active rows only while status is on, the user's saved filters while FiltersOn,
-    '           the project's (or employee's) assigned rows under project control, at most
+    '           the project's (or employee's) assigned rows under project control (where the
+    '           project has such rows and its control is on: gf_GetProjectCtrlItems), at most
     '           MaxRecords rows (0 for all). The query is kept in Session("lstsSQL") for the
     '           grid's and the handler's paging and sorting when it takes no values (a query with
     '           values can't be run again from its text, and is then not kept).
@@ -54,7 +55,7 @@ Partial Public Module mdlGProc
                 If RUD_EmpMNGR AndAlso Not TERUDNUrTEs Then
                     ls_Where.Add("(EmpManager = ? OR Employee.EmployeeID = ?)") : lo_Values.Add(pUserID) : lo_Values.Add(pUserID)
                 End If
-                If projectcontrol AndAlso pProjectID <> "" Then
+                If projectcontrol AndAlso pProjectID <> "" AndAlso gf_GetProjectCtrlItems(1, pProjectID, CN) <> "" Then
                     ls_Where.Add("Employee.EmployeeID IN (SELECT ControlID FROM ProjectControl WHERE ProjectID = ? AND ControlType = 1)") : lo_Values.Add(pProjectID)
                 End If
                 ls_Filter = "EMP_FILTERS"
@@ -77,14 +78,14 @@ Partial Public Module mdlGProc
             Case "Activity", "TimeEntryActivity", "Items", "ControlActivity"
                 ls_ID = "ActivityID" : ls_Name = "ActivityDescription" : ls_From = "Activity"
                 If status Then ls_Where.Add("IsInActive = 0")
-                If (pTableName = "ControlActivity" OrElse projectcontrol) AndAlso pProjectID <> "" Then
+                If (pTableName = "ControlActivity" OrElse (projectcontrol AndAlso gf_GetProjectCtrlItems(2, pProjectID, CN) <> "")) AndAlso pProjectID <> "" Then
                     ls_Where.Add("ActivityID IN (SELECT ControlID FROM ProjectControl WHERE ProjectID = ? AND ControlType = 2)") : lo_Values.Add(pProjectID)
                 End If
                 ls_Filter = "ACTIVITY_FILTERS"
             Case "Expense", "ControlExpenses"
                 ls_ID = "ExpID" : ls_Name = "ExpDescription" : ls_From = "Expense"
                 If status Then ls_Where.Add("IsInActive = 0")
-                If (pTableName = "ControlExpenses" OrElse projectcontrol) AndAlso pProjectID <> "" Then
+                If (pTableName = "ControlExpenses" OrElse (projectcontrol AndAlso gf_GetProjectCtrlItems(3, pProjectID, CN) <> "")) AndAlso pProjectID <> "" Then
                     ls_Where.Add("ExpID IN (SELECT ControlID FROM ProjectControl WHERE ProjectID = ? AND ControlType = 3)") : lo_Values.Add(pProjectID)
                 End If
                 ls_Filter = "EXPENSE_FILTERS"

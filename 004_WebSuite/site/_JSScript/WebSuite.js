@@ -940,6 +940,12 @@ function GetItemsClient(poBox, e) {
     GetItems(poBox, e, 'cClientConTableAjax', false);
 }
 
+// The allocation and project control pages: the list named, or the one that the page keeps for the
+// box (ProjCtrl2EV, ProjCtrl2Proj, ProjCtrl2Act, ProjCtrl2Exp).
+function GetItemsPC(poBox, e, psSnName, pbPost) {
+    GetItems(poBox, e, typeof psSnName == 'string' ? psSnName : 'ProjCtrl2' + { txtEmployee: 'EV', txtProject: 'Proj', txtActivity: 'Act', txtExpense: 'Exp' }[poBox.id], pbPost);
+}
+
 // Leaving a box closes the list; a box whose type-ahead posts back posts back what was typed in it
 // as a pick does (unless a postback is under way). The box is the one left (or named).
 function hideListbox(psList, psBox, poBox) {
