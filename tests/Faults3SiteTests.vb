@@ -49,17 +49,22 @@ Public Class Faults3SiteTests
 
     ''' <summary>The allocation's activity list under project control (PC empty, read as on) lists
     ''' every active activity for a project that controls none, and only the controlled ones for a
-    ''' project that does.</summary>
+    ''' project that does. Its rows go first in the lists (IDs 0K3...) and are removed after.</summary>
     <Fact>
     Public Sub TheListUnderProjectControlFiltersOnlyAProjectThatControls()
-        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, IsInActive) VALUES ('K3A1', 'K3 Design', 0), ('K3A2', 'K3 Drafting', 0)")
-        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectControlOff) VALUES ('K3P1', 'K3 Free', 'Active', 0), ('K3P2', 'K3 Controlled', 'Active', 0)")
-        LoginSite.Execute("DELETE FROM ProjectControl WHERE ProjectID IN ('K3P1', 'K3P2')")
-        LoginSite.Execute("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID) VALUES ('{33333333-0000-4000-8000-000000000003}', 'K3P2', 2, 'K3A2')")
-        Dim lfList = Function(psProjectID As String) String.Join("|", Regex.Matches(Open("ListHandler.ashx?frm=tc1&txtBx=3&ReqObj=0&CRul=False&flts=False&FromPC=False&PC=&SkipEmployeeControl=True&cPID=" & psProjectID),
-                                                                                   """ID"":""(K3[^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
-        Assert.Equal("K3A1|K3A2", lfList("K3P1"))
-        Assert.Equal("K3A2", lfList("K3P2"))
+        Try
+            LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription, IsInActive) VALUES ('0K3A1', 'K3 Design', 0), ('0K3A2', 'K3 Drafting', 0)")
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectControlOff) VALUES ('0K3P1', 'K3 Free', 'Active', 0), ('0K3P2', 'K3 Controlled', 'Active', 0)")
+            LoginSite.Execute("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID) VALUES ('{33333333-0000-4000-8000-000000000003}', '0K3P2', 2, '0K3A2')")
+            Dim lfList = Function(psProjectID As String) String.Join("|", Regex.Matches(Open("ListHandler.ashx?frm=tc1&txtBx=3&ReqObj=0&CRul=False&flts=False&FromPC=False&PC=&SkipEmployeeControl=True&cPID=" & psProjectID),
+                                                                                       """ID"":""(0K3[^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
+            Assert.Equal("0K3A1|0K3A2", lfList("0K3P1"))
+            Assert.Equal("0K3A2", lfList("0K3P2"))
+        Finally
+            LoginSite.Execute("DELETE FROM ProjectControl WHERE ProjectID LIKE '0K3%'")
+            LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE '0K3%'")
+            LoginSite.Execute("DELETE FROM Activity WHERE ActivityID LIKE '0K3%'")
+        End Try
     End Sub
 
 End Class
