@@ -1,7 +1,8 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER JOIN,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER, LEFT or RIGHT JOIN,
+' DSum in an UPDATE,
 ' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...),
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
@@ -43,6 +44,7 @@ Friend Module AccessSql
     End Function
 
     Friend Function Translate(ByVal sql As String) As String
+        sql = DSums(sql)
         Dim sb As New StringBuilder(sql.Length + 16)
         Dim limits As New Dictionary(Of Integer, String)
         Dim depth As Integer = 0, i As Integer = 0, n As Integer = sql.Length
@@ -178,21 +180,58 @@ Friend Module AccessSql
     End Function
 
     Private Const Name As String = "(\w+|""[^""]+"")"
-    Private ReadOnly UpdateJoin As New Regex("^\s*UPDATE\s+" & Name & "\s+INNER\s+JOIN\s+" & Name & "\s+ON\s+(.*?)\s+SET\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly UpdateJoin As New Regex("^\s*UPDATE\s+" & Name & "\s+(INNER|LEFT|RIGHT)\s+JOIN\s+" & Name & "\s+ON\s+(.*?)\s+SET\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
     ''' <summary>
     ''' Access's UPDATE A INNER JOIN B ON c SET T.x = ... WHERE w becomes SQLite's
     ''' UPDATE T SET x = ... FROM (the other table) WHERE (c) AND (w); T is the table the SET names.
+    ''' With a LEFT or RIGHT JOIN, T's rows that have no match take part too: UPDATE T SET x = ...
+    ''' WHERE rowid IN (the rows of T that A LEFT/RIGHT JOIN B ON c WHERE w gives).
     ''' </summary>
     Private Function UpdateFrom(ByVal sql As String) As String
         Dim m = UpdateJoin.Match(sql)
         If Not m.Success Then Return UpdateSets(sql)
-        Dim a = m.Groups(1).Value, b = m.Groups(2).Value, sets = m.Groups(4).Value
+        Dim a = m.Groups(1).Value, b = m.Groups(3).Value, sets = m.Groups(5).Value
         Dim target = If(sets.TrimStart().StartsWith(b & ".", StringComparison.OrdinalIgnoreCase), b, a)
         Dim other = If(target = a, b, a)
         sets = Regex.Replace(sets, "(^|,)\s*" & Regex.Escape(target) & "\.", "$1 ", RegexOptions.IgnoreCase)
-        Dim where = "(" & m.Groups(3).Value & ")" & If(m.Groups(5).Success, " AND (" & m.Groups(5).Value & ")", "")
+        If Not m.Groups(2).Value.Equals("INNER", StringComparison.OrdinalIgnoreCase) Then
+            Return "UPDATE " & target & " SET " & sets & " WHERE rowid IN (SELECT " & target & ".rowid FROM " & a & " " & m.Groups(2).Value & " JOIN " & b &
+                " ON " & m.Groups(4).Value & If(m.Groups(6).Success, " WHERE " & m.Groups(6).Value, "") & ")"
+        End If
+        Dim where = "(" & m.Groups(4).Value & ")" & If(m.Groups(6).Success, " AND (" & m.Groups(6).Value & ")", "")
         Return "UPDATE " & target & " SET " & sets & " FROM " & other & " WHERE " & where
+    End Function
+
+    Private ReadOnly DSumCall As New Regex("\bDSum\(\s*'([^']*)'\s*,\s*'(\w+)'\s*,\s*('(?:[^']|'')*'(?:\s*&\s*\[\w+\]\s*&\s*'(?:[^']|'')*')*)\s*\)", RegexOptions.IgnoreCase)
+    Private ReadOnly DSumPart As New Regex("'((?:[^']|'')*)'|\[(\w+)\]")
+
+    ''' <summary>
+    ''' Access's DSum('expr', 'Domain', 'criteria ' &amp; [Column] &amp; ' ...') in UPDATE T sums expr
+    ''' over Domain's rows that the criteria, built for each row of T with that row's values, picks.
+    ''' It becomes (SELECT Sum(CASE WHEN criteria THEN expr END) FROM Domain AS DSumDomain), whose
+    ''' criteria read the values from T's row (T.[Column], without the # or ' that the text puts
+    ''' round them). CASE, not WHERE, picks the rows, so that the SET list still ends at the
+    ''' UPDATE's own WHERE (UpdateSets).
+    ''' </summary>
+    Private Function DSums(ByVal sql As String) As String
+        Dim t = Regex.Match(sql, "^\s*UPDATE\s+(\w+)", RegexOptions.IgnoreCase)
+        If Not t.Success OrElse sql.IndexOf("DSum", StringComparison.OrdinalIgnoreCase) < 0 Then Return sql
+        Return DSumCall.Replace(sql, Function(m As Match)
+                                         Dim crit As New StringBuilder, mark = ""
+                                         For Each p As Match In DSumPart.Matches(m.Groups(3).Value)
+                                             If p.Groups(2).Success Then
+                                                 mark = If(crit.Length > 0 AndAlso "#'".Contains(crit(crit.Length - 1)), crit(crit.Length - 1).ToString(), "")
+                                                 crit.Length -= mark.Length
+                                                 crit.Append(t.Groups(1).Value).Append(".[").Append(p.Groups(2).Value).Append("]")
+                                             Else
+                                                 Dim s = p.Groups(1).Value.Replace("''", "'")
+                                                 If mark <> "" AndAlso s.StartsWith(mark) Then s = s.Substring(1)
+                                                 crit.Append(s) : mark = ""
+                                             End If
+                                         Next
+                                         Return "(SELECT Sum(CASE WHEN " & crit.ToString() & " THEN " & m.Groups(1).Value & " END) FROM " & m.Groups(2).Value & " AS DSumDomain)"
+                                     End Function)
     End Function
 
     Private ReadOnly UpdatePlain As New Regex("^(\s*UPDATE\s+" & Name & "(?:\s+AS\s+(\w+))?\s+SET\s+)(.*?)(\s+WHERE\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)

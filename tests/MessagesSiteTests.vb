@@ -22,16 +22,20 @@ Public Class MessagesSiteTests
 
         Dim lsList As String = LoginSite.GetPage("Message/MessageList.aspx", lcSession)
         Assert.Contains("id=""lnkComposeMessage"" onclick=""javascript:location.href=&#39;MessageCompose.aspx&#39;;", lsList)
-        Dim lsView As String = LoginSite.GetPage("Message/" & WebUtility.HtmlDecode(Regex.Match(lsList, "href=""(MessageView\.aspx\?MessageID=[^""]*)"">MST survey done<").Groups(1).Value), lcSession)
+        Dim lsViewPath As String = "Message/" & WebUtility.HtmlDecode(Regex.Match(lsList, "href=""(MessageView\.aspx\?MessageID=[^""]*)"">MST survey done<").Groups(1).Value)
+        Dim lsView As String = LoginSite.GetPage(lsViewPath, lcSession)
         Assert.Contains("value=""MSTE1"" readonly=""ReadOnly"" name=""txtFromID""", lsView)
         Assert.Contains("MessageCompose.aspx?To=&#39;+encodeURIComponent(document.getElementById(&#39;txtFromID&#39;).value)", lsView)
-        Assert.Contains("MessageCompose.aspx?Message=&#39;+encodeURIComponent(document.getElementById(&#39;txtMessage&#39;).value)", lsView)
 
         Dim lsReply As String = LoginSite.GetPage("Message/MessageCompose.aspx?To=MSTE1", lcSession)
         Assert.Contains("value=""MSTE1"" name=""txtTo""", lsReply)
         LoginSite.PostBack("Message/MessageCompose.aspx?To=MSTE1", lsReply, "lnkSend", lcSession, "txtMessage=MST thanks")
         Assert.Equal("SUPERVISOR|MST thanks", LoginSite.Scalar("SELECT MessageFrom || '|' || Message FROM MessageTable WHERE MessageTo = 'MSTE1'"))
-        Assert.Contains("From : MSTE1" & vbLf & "MST survey done</textarea>", LoginSite.GetPage("Message/MessageCompose.aspx?Message=" & Uri.EscapeDataString("From : MSTE1" & vbLf & "MST survey done"), lcSession))
+        ' Forward posts the view back, which hands its text to the compose page (not in the address).
+        Dim lsForward As String = LoginSite.PostBack(lsViewPath, lsView, "lnkForward", lcSession)
+        Assert.Contains("name=""txtTo""", lsForward)
+        Assert.Contains("From : MSTE1" & vbLf & "To : SUPERVISOR" & vbLf, lsForward)
+        Assert.Contains(vbLf & "MST survey done</textarea>", lsForward)
     End Sub
 
 End Class

@@ -3,9 +3,10 @@ Imports System.Web
 ''' <summary>
 ''' A new message. The pages that open it (a submitted purchase order, a rejected PTO request: the
 ''' query string's CalledFrm) leave the employees to write to in Session("pSubmittedBy"), one ID or
-''' several joined by commas; the message pages' Reply and Forward give the query string's To (the
-''' sender) or Message (the text forwarded). Send stores one message a recipient through
-''' gf_SendMessage, as the notifications are stored, where MessageList and MessageView read them.
+''' several joined by commas; the message pages' Reply gives the query string's To (the sender),
+''' Forward leaves the text forwarded in Session("pForwardMessage"). Send stores one message a
+''' recipient through gf_SendMessage, as the notifications are stored, where MessageList and
+''' MessageView read them.
 ''' </summary>
 Public Class Message_MessageCompose
     Inherits System.Web.UI.Page
@@ -19,7 +20,8 @@ Public Class Message_MessageCompose
         End If
         If Not Page.IsPostBack Then
             txtTo.Text = IIf(Request.QueryString("CalledFrm") <> "", Session("pSubmittedBy"), Request.QueryString("To")) & ""
-            txtMessage.Text = Request.QueryString("Message") & ""
+            txtMessage.Text = Session("pForwardMessage") & ""
+            Session("pForwardMessage") = Nothing
         End If
     End Sub
 

@@ -98,10 +98,9 @@ Public Class Message_MessageView
             Response.Write(gs_SecurityPermissionMessage)
             Response.End()
         End If
-        ' Compose, Reply (to the sender) and Forward (the message's text) open MessageCompose.
+        ' Compose and Reply (to the sender) open MessageCompose; Forward (lnkForward_Click) too.
         Me.lnkComposeMessage.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx';return false;")
         Me.lnkReply.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx?To='+encodeURIComponent(document.getElementById('txtFromID').value);return false;")
-        Me.lnkForward.Attributes.Add("onclick", "javascript:location.href='MessageCompose.aspx?Message='+encodeURIComponent(document.getElementById('txtMessage').value);return false;")
         If Session("giMS_AllowSend") = False Then
             Me.lnkForward.Enabled = False
             Me.lnkForward.Attributes.Remove("onclick")
@@ -163,6 +162,12 @@ Public Class Message_MessageView
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageView), "MyWin", ls_ScriptString + "," & "'FileAttach'," & Session("FileLinkingWindowsOpenParams") & ");Wnd.focus();</script>")
         End If
 
+    End Sub
+
+    ' Forward hands the message's text to MessageCompose in Session("pForwardMessage").
+    Protected Sub lnkForward_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkForward.Click
+        Session("pForwardMessage") = txtMessage.Text
+        Response.Redirect("MessageCompose.aspx")
     End Sub
 
     Protected Sub lnkDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkDelete.Click

@@ -40,7 +40,7 @@ Partial Public Class Wbfrm_result
     Private Sub gridResult_ItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles gridResult.ItemDataBound
         If e.Item.ItemType <> ListItemType.Item And e.Item.ItemType <> ListItemType.AlternatingItem Then Exit Sub
         Dim lrw_Row As DataRowView = CType(e.Item.DataItem, DataRowView)
-        Dim ls_ID As String = lrw_Row(0) & ""
+        Dim ls_ID As String = lrw_Row(0).ToString
         Dim ls_URL As String
         If Session("FindURLPart1") & "" = "ClientContactFromFind" Then
             ls_URL = "javascript: parent.pageLoadfromTabs('Client/ClientContact.aspx?cliID=" & HttpUtility.JavaScriptStringEncode(Uri.EscapeDataString(lrw_Row("ClientID") & "")) & "&CliConID="

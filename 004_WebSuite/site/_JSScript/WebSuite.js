@@ -645,6 +645,15 @@ function ShowBudgetScreenOnSave() {
     fC_Field('HiddenShowBudget').value = confirm('Would you like to open the new budget?') ? '1' : '0';
 }
 
+// Find: the search takes a keyword line only when its box is ticked; typing a keyword ticks it.
+// Picking a field in the list searches that field (Field, not All Fields).
+function CheckMe() {
+    for (var i = 1; i <= 5; i++) {
+        if (fC_El('txt_keyword' + i).value != '') fC_El('ckb_' + i).checked = true;
+    }
+}
+function CheckMe_ddl() { fC_El('chk_optall_1').checked = true; }
+
 // ---- The simple time card and expense log: the focused day cell's memo and options ----
 var goC_Cell = null, gbC_CellLocked = false;
 function fC_CellPart(psPart) {
