@@ -27,7 +27,7 @@
     <asp:Label ID="lblExpenseEntry0" runat="server" />
     <asp:Label ID="lblTimeEntry" runat="server" />
     <asp:CheckBox ID="chkTEAuto" runat="server" />
-    <asp:ImageButton ID="cmdApplyAutoApproveTE" runat="server" />
+    <asp:ImageButton ID="cmdApplyAutoApproveTE" runat="server" AlternateText="Apply Auto Approve Time to All Projects" />
     <asp:CheckBox ID="ichkAllowNegTE" runat="server" />
     <asp:CheckBox ID="ichkDoNotShowTotals" runat="server" />
     <asp:CheckBox ID="chkEvalTEBillableHrs" runat="server" />
@@ -35,7 +35,7 @@
     <asp:CheckBox ID="ichkShowAHrs" runat="server" />
     <asp:CheckBox ID="chkAllowZeroHrTE" runat="server" />
     <asp:CheckBox ID="chkTnEentryEval" runat="server" />
-    <asp:ImageButton ID="cmdTnEentryEval" runat="server" />
+    <asp:ImageButton ID="cmdTnEentryEval" runat="server" AlternateText="Apply Skip Evaluation to All Projects" />
     <asp:CheckBox ID="chkCompareAmountSpentWithBudget" runat="server" />
     <asp:CheckBox ID="chkShowMemoOnJournal" runat="server" />
     <asp:CheckBox ID="chkStartStopBHrs" runat="server" />
@@ -54,7 +54,7 @@
     <asp:CheckBox ID="chkBHrsOnly" runat="server" />
     <asp:Label ID="lblExpenseEntry" runat="server" />
     <asp:CheckBox ID="chkAppExpLog" runat="server" />
-    <asp:ImageButton ID="cmdApplyAutoApproveEL" runat="server" />
+    <asp:ImageButton ID="cmdApplyAutoApproveEL" runat="server" AlternateText="Apply Auto Approve Expenses to All Projects" />
     <asp:Label ID="lblELDateBefore" runat="server" />
     <asp:TextBox ID="itxtDateEntOlderexp" runat="server" />
     <asp:Label ID="lblELNumberDays1" runat="server" />
@@ -64,16 +64,16 @@
     <asp:CheckBox ID="chkSortRecentProjectInSTC" runat="server" />
     <asp:CheckBox ID="chkAutoApproveTEEmp" runat="server" />
     <asp:CheckBox ID="chkTEMemoRequired" runat="server" />
-    <asp:ImageButton ID="cmdTEMemoRequired" runat="server" />
+    <asp:ImageButton ID="cmdTEMemoRequired" runat="server" AlternateText="Apply Time Memo Required to All Projects" />
     <asp:CheckBox ID="chkPromptSubmitTEEntries" runat="server" />
     <asp:CheckBox ID="chkShowXtra" runat="server" />
     <asp:CheckBox ID="chkAutoApproveELEmp" runat="server" />
     <asp:CheckBox ID="chkELMemoRequired" runat="server" />
     <asp:CheckBox ID="chkELShowPurchaseTax" runat="server" />
     <asp:CheckBox ID="chkShowELForeignAmt" runat="server" />
-    <asp:ImageButton ID="cmdELMemoRequired" runat="server" />
-    <asp:ImageButton ID="cmdAutoApproveELEmp" runat="server" />
-    <asp:ImageButton ID="cmdAutoApproveTEEmp" runat="server" />
+    <asp:ImageButton ID="cmdELMemoRequired" runat="server" AlternateText="Apply Expense Memo Required to All Projects" />
+    <asp:ImageButton ID="cmdAutoApproveELEmp" runat="server" AlternateText="Apply Auto Approve Expenses to All Employees" />
+    <asp:ImageButton ID="cmdAutoApproveTEEmp" runat="server" AlternateText="Apply Auto Approve Time to All Employees" />
     <asp:HiddenField ID="HiddenTETab" runat="server" />
     <asp:Panel ID="pnlActivity" runat="server" />
     <asp:Label ID="Label81" runat="server" />
@@ -85,7 +85,7 @@
     <asp:CheckBox ID="chkAutoTrackProjectChanges" runat="server" />
     <asp:CheckBox ID="chkExpensePartOfContractAmt" runat="server" />
     <asp:CheckBox ID="chkUseRatesInActivityCodes" runat="server" />
-    <asp:ImageButton ID="cmdUseRatesInActivityCodes" runat="server" />
+    <asp:ImageButton ID="cmdUseRatesInActivityCodes" runat="server" AlternateText="Apply Activity Code Rates to All Projects" />
     <asp:CheckBox ID="chkAllowZeroRatesSFS" runat="server" />
     <asp:Label ID="Label1" runat="server" />
     <asp:Label ID="Label4" runat="server" />
@@ -278,7 +278,7 @@
     <asp:TextBox ID="txtIntrestDays" runat="server" />
     <asp:RadioButton ID="rdbApplyBlank" runat="server" />
     <asp:RadioButton ID="rdbApplyNonBlankRates" runat="server" />
-    <asp:ImageButton ID="cmdApplyRates" runat="server" />
+    <asp:ImageButton ID="cmdApplyRates" runat="server" AlternateText="Apply Interest Rate" />
     <asp:CheckBox ID="chkShowBillingThruOnInv" runat="server" />
     <asp:CheckBox ID="chkEmailRetainerReceipt" runat="server" />
     <asp:CheckBox ID="chkShowAccountSummary" runat="server" />
@@ -305,7 +305,7 @@
     <asp:TextBox ID="txtMainServiceTaxCT" runat="server" />
     <asp:TextBox ID="txtMainExpenseTaxCT" runat="server" />
     <asp:Label ID="lblShowFields2" runat="server" />
-    <asp:ImageButton ID="cmdApplyTaxes" runat="server" />
+    <asp:ImageButton ID="cmdApplyTaxes" runat="server" AlternateText="Apply Taxes" />
     <asp:Label ID="lblShowFields0" runat="server" />
     <asp:Label ID="Label42" runat="server" />
     <asp:CheckBox ID="chkTETax1" runat="server" />
@@ -330,8 +330,8 @@
     <asp:CheckBox ID="chkMETExcludeExpTax" runat="server" />
     <asp:Panel ID="pnlSecurity" runat="server" />
     <asp:Label ID="Label65" runat="server" />
-    <asp:CheckBox ID="chkDCAACompliant" runat="server" />
-    <asp:CheckBox ID="chkPwdClosingDate" runat="server" />
+    <asp:CheckBox ID="chkDCAACompliant" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkPwdClosingDate" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="lnkChangeDCAAPassword" runat="server" Text="ChangeDCAAPassword" />
     <asp:LinkButton ID="lnkSetClosingDatePassword" runat="server" Text="SetClosingDatePassword" />
     <asp:LinkButton ID="lnkRemoveDCAAPassword" runat="server" Text="RemoveDCAAPassword" />
@@ -392,7 +392,7 @@
     <asp:Image ID="Image1" runat="server" />
     <asp:CheckBox ID="chkUseSSL" runat="server" />
     <asp:Label ID="Label61" runat="server" />
-    <asp:ImageButton ID="cmdTestSMTP" runat="server" />
+    <asp:ImageButton ID="cmdTestSMTP" runat="server" AlternateText="Test SMTP" />
     <asp:Label ID="Label78" runat="server" />
     <div id="divUserInfo" runat="server"></div>
     <asp:Label ID="lblUserName" runat="server" />
@@ -424,9 +424,9 @@
     <asp:Label ID="Label97" runat="server" />
     <asp:Panel ID="pnlChangeDCAASetting" runat="server" />
     <asp:Panel ID="Panel2" runat="server" />
-    <asp:ImageButton ID="cmdDACCOk" runat="server" />
+    <asp:ImageButton ID="cmdDACCOk" runat="server" AlternateText="OK" />
     <asp:LinkButton ID="lnkDACCOk" runat="server" Text="DACCOk" />
-    <asp:ImageButton ID="cmdDCAAClose" runat="server" />
+    <asp:ImageButton ID="cmdDCAAClose" runat="server" AlternateText="Close" />
     <asp:LinkButton ID="lnkDCAAClose" runat="server" Text="DCAAClose" />
     <asp:Label ID="Label68" runat="server" />
     <asp:TextBox ID="txtDCAAPass" runat="server" />

@@ -10,6 +10,7 @@
     <asp:Panel ID="pnlTB" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <input type="hidden" id="cmdDelete" disabled="disabled" />
     <asp:LinkButton ID="lnkComposeMessage" runat="server" Text="ComposeMessage" />
     <asp:Panel ID="Panel2" runat="server" />
     <asp:LinkButton ID="lnkInbox" runat="server" Text="Inbox" PostBackUrl="MessageList.aspx" />
@@ -32,7 +33,7 @@
         <asp:BoundColumn DataField="MessageDate" HeaderText="Date" SortExpression="MessageDate" />
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:LinkButton ID="imgLinkFile" runat="server" />
+            <asp:LinkButton ID="imgLinkFile" runat="server" Text="Link Files" />
           </ItemTemplate>
         </asp:TemplateColumn>
         <asp:BoundColumn Visible="False" />
