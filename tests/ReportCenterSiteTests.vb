@@ -243,6 +243,24 @@ Public Class ReportCenterSiteTests
         Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM MyReports WHERE ReportID = @p0", ReportID))
     End Sub
 
+    ' The default view lists the system reports' groups (the master data's ReportList, which the
+    ' company file that start.sh makes takes too), a group's reports on expanding it, and View
+    ' Report opens the picked one in the viewer.
+    <Fact>
+    Public Sub TheDefaultViewListsTheSystemReportsAndViewsOne()
+        Dim lsPage As String = ""
+        Dim lcSession As CookieContainer = HandOver("ReportCenter", lsPage)
+        Dim lmGroup As Match = Regex.Match(lsPage, "TreeView_ToggleExpand \(&#39;tv&#39;,&#39;([0-9_]+)&#39;,&#39;Client&#39;")
+        Assert.True(lmGroup.Success, lsPage)
+        Dim lsGroup As String = lmGroup.Groups(1).Value
+        Dim lsReports As String = LoginSite.PostBack(Reports, lsPage, "", lcSession, "__CALLBACKID=tv", "__CALLBACKPARAM=" & lsGroup & "|Client||||")
+        Dim lsReport As String = Regex.Match(lsReports, "(sel\|[0-9_]+)&#39;\)""[^>]*>Client List<").Groups(1).Value
+        lsPage = LoginSite.PostBack(Reports, lsPage, "tv", lcSession, "__EVENTARGUMENT=" & lsReport, "tv_PopulatedStates=|" & lsGroup & "|")
+        LoginSite.PostBack(Reports, lsPage, "lnkViewReport", lcSession)
+        Dim lsView As String = LoginSite.GetPage("ReportCenter/ReportCenter/Report_View.aspx", lcSession)
+        Assert.Contains("<td>Report</td><td>Name</td><td>Client List</td>", lsView)
+    End Sub
+
     ' MeldaZa (BQAccounting) through WebSuite: a vendor bill saved with an expense line on the
     ' vendor bill page is posted to accounts payable by InsertVBIntoAPTables: the AP account is
     ' credited and the expense account debited with the line's amount.
