@@ -10,16 +10,16 @@
     <asp:RadioButton ID="Opt8a" runat="server" />
     <asp:RadioButton ID="Opt8o" runat="server" />
     <asp:CheckBox ID="chkNOT8" runat="server" />
-    <asp:DropDownList ID="cmbField8" runat="server" />
-    <asp:RadioButton ID="OptRange6" runat="server" />
+    <asp:DropDownList ID="cmbField8" runat="server" AutoPostBack="True" />
+    <asp:RadioButton ID="OptRange6" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtFrom6" runat="server" />
     <asp:Image ID="ImgListFrom6" runat="server" />
     <asp:TextBox ID="TxtTo6" runat="server" />
     <asp:Image ID="ImgListTo6" runat="server" />
     <asp:Panel ID="pnlOpt6" runat="server" />
-    <asp:RadioButton ID="OptDiscrete6" runat="server" />
+    <asp:RadioButton ID="OptDiscrete6" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDiscrete6" runat="server" />
-    <asp:ImageButton ID="btnSelectItems6" runat="server" />
+    <asp:ImageButton ID="btnSelectItems6" runat="server" AlternateText="Select Items" />
     <div id="divmfilters" runat="server"></div>
     <asp:Label ID="Label26" runat="server" />
     <asp:Label ID="Label27" runat="server" />
@@ -29,10 +29,10 @@
     <asp:RadioButton ID="Opt5a" runat="server" />
     <asp:RadioButton ID="Opt5o" runat="server" />
     <asp:CheckBox ID="chkNOT5" runat="server" />
-    <asp:DropDownList ID="cmbField5" runat="server" />
+    <asp:DropDownList ID="cmbField5" runat="server" AutoPostBack="True" />
     <asp:Label ID="Label30" runat="server" />
     <asp:Label ID="Label31" runat="server" />
-    <asp:RadioButton ID="OptRange3" runat="server" />
+    <asp:RadioButton ID="OptRange3" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtFrom3" runat="server" />
     <asp:Image ID="ImgListFrom3" runat="server" />
     <asp:DropDownList ID="cmbFrom5" runat="server" />
@@ -40,15 +40,15 @@
     <asp:Image ID="ImgListTo3" runat="server" />
     <asp:DropDownList ID="cmbTo5" runat="server" />
     <asp:Panel ID="pnlOpt3" runat="server" />
-    <asp:RadioButton ID="OptDiscrete3" runat="server" />
+    <asp:RadioButton ID="OptDiscrete3" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDiscrete3" runat="server" />
-    <asp:ImageButton ID="btnSelectItems3" runat="server" />
+    <asp:ImageButton ID="btnSelectItems3" runat="server" AlternateText="Select Items" />
     <asp:CheckBox ID="chk6" runat="server" />
     <asp:RadioButton ID="Opt6a" runat="server" />
     <asp:RadioButton ID="Opt6o" runat="server" />
     <asp:CheckBox ID="chkNOT6" runat="server" />
-    <asp:DropDownList ID="cmbField6" runat="server" />
-    <asp:RadioButton ID="OptRange4" runat="server" />
+    <asp:DropDownList ID="cmbField6" runat="server" AutoPostBack="True" />
+    <asp:RadioButton ID="OptRange4" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtFrom4" runat="server" />
     <asp:Image ID="ImgListFrom4" runat="server" />
     <asp:DropDownList ID="cmbFrom6" runat="server" />
@@ -56,9 +56,9 @@
     <asp:Image ID="ImgListTo4" runat="server" />
     <asp:DropDownList ID="cmbTo6" runat="server" />
     <asp:Panel ID="pnlOpt4" runat="server" />
-    <asp:RadioButton ID="OptDiscrete4" runat="server" />
+    <asp:RadioButton ID="OptDiscrete4" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDiscrete4" runat="server" />
-    <asp:ImageButton ID="btnSelectItems4" runat="server" />
+    <asp:ImageButton ID="btnSelectItems4" runat="server" AlternateText="Select Items" />
     <div id="divcquery" runat="server"></div>
     <asp:RadioButton ID="OptQSa" runat="server" />
     <asp:RadioButton ID="OptQSo" runat="server" />
@@ -69,13 +69,13 @@
     <asp:DataList ID="DataList1" runat="server"><ItemTemplate><asp:LinkButton ID="link" runat="server" OnClick="lnkSimilar_Click" Text='<%# Eval("ReportName") %>' ToolTip='<%# Eval("FullReportName") %>' CommandArgument='<%# Eval("ReportFileName") %>' /></ItemTemplate></asp:DataList>
     <asp:Panel ID="pnlMemorizeReport" runat="server" />
     <asp:Panel ID="Panel1" runat="server" />
-    <asp:LinkButton ID="lnkMemorizeHelp" runat="server" />
-    <asp:LinkButton ID="lnkMemorizeOk" runat="server" />
+    <asp:LinkButton ID="lnkMemorizeHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkMemorizeOk" runat="server" Text="OK" />
     <asp:RadioButton ID="opt2a" runat="server" />
     <asp:RadioButton ID="opt2o" runat="server" />
     <asp:CheckBox ID="chkNOT2" runat="server" />
     <asp:DropDownList ID="cmbField2" runat="server" />
-    <asp:DropDownList ID="cmbDate2" runat="server" />
+    <asp:DropDownList ID="cmbDate2" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDateFrom2" runat="server" />
     <asp:TextBox ID="txtDateTo2" runat="server" />
     <div id="divoFilters" runat="server"></div>
@@ -89,8 +89,8 @@
     <asp:RadioButton ID="Opt3a" runat="server" />
     <asp:RadioButton ID="Opt3o" runat="server" />
     <asp:CheckBox ID="chkNOT3" runat="server" />
-    <asp:DropDownList ID="cmbField3" runat="server" />
-    <asp:RadioButton ID="OptRange1" runat="server" />
+    <asp:DropDownList ID="cmbField3" runat="server" AutoPostBack="True" />
+    <asp:RadioButton ID="OptRange1" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtFrom1" runat="server" />
     <asp:Image ID="ImgListFrom1" runat="server" />
     <asp:DropDownList ID="cmbFrom3" runat="server" />
@@ -98,15 +98,15 @@
     <asp:Image ID="ImgListTo1" runat="server" />
     <asp:DropDownList ID="cmbTo3" runat="server" />
     <asp:Panel ID="pnlOpt1" runat="server" />
-    <asp:RadioButton ID="OptDiscrete1" runat="server" />
+    <asp:RadioButton ID="OptDiscrete1" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDiscrete1" runat="server" />
-    <asp:ImageButton ID="btnSelectItems1" runat="server" />
+    <asp:ImageButton ID="btnSelectItems1" runat="server" AlternateText="Select Items" />
     <asp:CheckBox ID="chk4" runat="server" />
     <asp:RadioButton ID="Opt4a" runat="server" />
     <asp:RadioButton ID="Opt4o" runat="server" />
     <asp:CheckBox ID="chkNOT4" runat="server" />
-    <asp:DropDownList ID="cmbField4" runat="server" />
-    <asp:RadioButton ID="OptRange2" runat="server" />
+    <asp:DropDownList ID="cmbField4" runat="server" AutoPostBack="True" />
+    <asp:RadioButton ID="OptRange2" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtFrom2" runat="server" />
     <asp:Image ID="ImgListFrom2" runat="server" />
     <asp:DropDownList ID="cmbFrom4" runat="server" />
@@ -114,9 +114,9 @@
     <asp:Image ID="ImgListTo2" runat="server" />
     <asp:DropDownList ID="cmbTo4" runat="server" />
     <asp:Panel ID="pnlOpt2" runat="server" />
-    <asp:RadioButton ID="OptDiscrete2" runat="server" />
+    <asp:RadioButton ID="OptDiscrete2" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDiscrete2" runat="server" />
-    <asp:ImageButton ID="btnSelectItems2" runat="server" />
+    <asp:ImageButton ID="btnSelectItems2" runat="server" AlternateText="Select Items" />
     <div id="divgfilters" runat="server"></div>
     <asp:Label ID="Label9" runat="server" />
     <asp:Label ID="Label11" runat="server" />
@@ -128,42 +128,42 @@
     <asp:RadioButton ID="Opt7a" runat="server" />
     <asp:RadioButton ID="Opt7o" runat="server" />
     <asp:CheckBox ID="chkNOT7" runat="server" />
-    <asp:DropDownList ID="cmbField7" runat="server" />
-    <asp:RadioButton ID="OptRange5" runat="server" />
+    <asp:DropDownList ID="cmbField7" runat="server" AutoPostBack="True" />
+    <asp:RadioButton ID="OptRange5" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtFrom5" runat="server" />
     <asp:Image ID="ImgListFrom5" runat="server" />
     <asp:TextBox ID="TxtTo5" runat="server" />
     <asp:Image ID="ImgListTo5" runat="server" />
     <asp:Panel ID="pnlOpt5" runat="server" />
-    <asp:RadioButton ID="OptDiscrete5" runat="server" />
+    <asp:RadioButton ID="OptDiscrete5" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtDiscrete5" runat="server" />
-    <asp:ImageButton ID="btnSelectItems5" runat="server" />
+    <asp:ImageButton ID="btnSelectItems5" runat="server" AlternateText="Select Items" />
     <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" />
-    <asp:LinkButton ID="lnkDelete" runat="server" />
-    <asp:LinkButton ID="lnkDeleteCustomReports" runat="server" />
-    <asp:LinkButton ID="lnkAdd" runat="server" />
-    <asp:LinkButton ID="lnkPDF" runat="server" />
-    <asp:LinkButton ID="lnkClose" runat="server" />
-    <asp:LinkButton ID="lnkSave" runat="server" />
-    <asp:LinkButton ID="lnkSaveAs" runat="server" />
-    <asp:LinkButton ID="lnkMemorize" runat="server" />
-    <asp:LinkButton ID="lnkFavorite" runat="server" />
-    <asp:LinkButton ID="lnkClear" runat="server" />
-    <asp:LinkButton ID="lnkClearAll" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+    <asp:LinkButton ID="lnkDeleteCustomReports" runat="server" Text="Delete Custom Report" />
+    <asp:LinkButton ID="lnkAdd" runat="server" Text="Add" />
+    <asp:LinkButton ID="lnkPDF" runat="server" Text="PDF" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkSaveAs" runat="server" Text="Save As" />
+    <asp:LinkButton ID="lnkMemorize" runat="server" Text="Memorize" />
+    <asp:LinkButton ID="lnkFavorite" runat="server" Text="Favorite" />
+    <asp:LinkButton ID="lnkClear" runat="server" Text="Clear" />
+    <asp:LinkButton ID="lnkClearAll" runat="server" Text="Clear All" />
     <asp:CheckBox ID="chkLegacyView" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkPrivateMEMReport" runat="server" />
-    <asp:LinkButton ID="lnkAddreports" runat="server" />
-    <asp:LinkButton ID="lnkExportPDF" runat="server" />
-    <asp:LinkButton ID="lnkExportExcel" runat="server" />
-    <asp:LinkButton ID="lnkExportWord" runat="server" />
-    <asp:LinkButton ID="lnkExportRTF" runat="server" />
-    <asp:LinkButton ID="lnkExportCSV" runat="server" />
-    <asp:LinkButton ID="lnkExportXML" runat="server" />
-    <asp:LinkButton ID="lnkViewReport" runat="server" />
-    <asp:LinkButton ID="lnkEmailPDF" runat="server" />
-    <asp:LinkButton ID="lnkEmailExcel" runat="server" />
-    <asp:LinkButton ID="lnkEmailWord" runat="server" />
+    <asp:LinkButton ID="lnkAddreports" runat="server" Text="Add Custom Report" />
+    <asp:LinkButton ID="lnkExportPDF" runat="server" Text="Export PDF" />
+    <asp:LinkButton ID="lnkExportExcel" runat="server" Text="Export Excel" />
+    <asp:LinkButton ID="lnkExportWord" runat="server" Text="Export Word" />
+    <asp:LinkButton ID="lnkExportRTF" runat="server" Text="Export RTF" />
+    <asp:LinkButton ID="lnkExportCSV" runat="server" Text="Export CSV" />
+    <asp:LinkButton ID="lnkExportXML" runat="server" Text="Export XML" />
+    <asp:LinkButton ID="lnkViewReport" runat="server" Text="View Report" />
+    <asp:LinkButton ID="lnkEmailPDF" runat="server" Text="Email PDF" />
+    <asp:LinkButton ID="lnkEmailExcel" runat="server" Text="Email Excel" />
+    <asp:LinkButton ID="lnkEmailWord" runat="server" Text="Email Word" />
     <asp:Panel ID="Panel2" runat="server" />
     <asp:Panel ID="pnlStandardTab" runat="server" />
     <asp:Panel ID="pnlMemorizedTab" runat="server" />
@@ -184,12 +184,12 @@
     <asp:Label ID="lblDateFrom" runat="server" />
     <asp:DropDownList ID="cmbField1" runat="server" />
     <asp:Label ID="Label15" runat="server" />
-    <asp:LinkButton ID="lnkMemorizeCancel" runat="server" />
+    <asp:LinkButton ID="lnkMemorizeCancel" runat="server" Text="Cancel" />
     <asp:TextBox ID="txtMemorizeReportName" runat="server" />
     <asp:Label ID="Label36" runat="server" />
     <asp:TextBox ID="txtMemorizeReportGroupName" runat="server" />
-    <asp:CheckBox ID="chkMemorizeReportGroup" runat="server" />
-    <asp:CheckBox ID="chkNewGroup" runat="server" />
+    <asp:CheckBox ID="chkMemorizeReportGroup" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkNewGroup" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkIsPrivate" runat="server" />
     <asp:DropDownList ID="ddReportGroupList" runat="server" />
     <asp:Panel ID="overlayDiv" runat="server" />
@@ -220,7 +220,7 @@
     <asp:CheckBox ID="chk1" runat="server" />
     <asp:TextBox ID="txtDateFrom1" runat="server" />
     <asp:TextBox ID="txtDateTo1" runat="server" />
-    <asp:DropDownList ID="cmbDate1" runat="server" />
+    <asp:DropDownList ID="cmbDate1" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chk2" runat="server" />
   </form>
 </body>

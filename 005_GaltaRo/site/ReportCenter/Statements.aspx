@@ -8,24 +8,24 @@
   <form id="form1" runat="server">
     <asp:ScriptManager ID="ScriptManager1" runat="server" />
     <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" />
-    <asp:LinkButton ID="lnkPrint" runat="server" />
-    <asp:LinkButton ID="lnkEmail" runat="server" />
-    <asp:LinkButton ID="lnkClose" runat="server" />
-    <asp:LinkButton ID="lnkClient" runat="server" />
-    <asp:LinkButton ID="lnkClientManager" runat="server" />
-    <asp:LinkButton ID="lnkSWPreview" runat="server" />
-    <asp:LinkButton ID="lnkOther" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkClient" runat="server" Text="Email to Client" />
+    <asp:LinkButton ID="lnkClientManager" runat="server" Text="Email to Client Manager" />
+    <asp:LinkButton ID="lnkSWPreview" runat="server" Text="Email without Preview" />
+    <asp:LinkButton ID="lnkOther" runat="server" Text="Email to Other" />
     <asp:UpdatePanel ID="UpdatePanel" runat="server" />
     <asp:Panel ID="Panel2" runat="server" />
     <asp:Label ID="Label1" runat="server" />
-    <asp:RadioButtonList ID="InvoiceDateFilters" runat="server">
+    <asp:RadioButtonList ID="InvoiceDateFilters" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">All Dates</asp:ListItem>
       <asp:ListItem>As Of</asp:ListItem>
       <asp:ListItem>Date Range</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="cmbStatDate" runat="server" />
-    <asp:DropDownList ID="cmbDateShortCuts" runat="server">
+    <asp:DropDownList ID="cmbDateShortCuts" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">This Month</asp:ListItem>
       <asp:ListItem>This Quarter</asp:ListItem>
       <asp:ListItem>This Year</asp:ListItem>
@@ -39,8 +39,8 @@
     <asp:Label ID="lblTO" runat="server" />
     <asp:TextBox ID="dateTo1" runat="server" />
     <asp:Label ID="Label4" runat="server" />
-    <asp:CheckBox ID="chkExclude" runat="server" />
-    <asp:DropDownList ID="cmbDateShortCuts1" runat="server">
+    <asp:CheckBox ID="chkExclude" runat="server" AutoPostBack="True" />
+    <asp:DropDownList ID="cmbDateShortCuts1" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">This Month</asp:ListItem>
       <asp:ListItem>This Quarter</asp:ListItem>
       <asp:ListItem>This Year</asp:ListItem>
@@ -54,13 +54,13 @@
     <asp:Label ID="lblTO_EX" runat="server" />
     <asp:TextBox ID="dateTo_EX" runat="server" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:RadioButtonList ID="StatementType" runat="server">
+    <asp:RadioButtonList ID="StatementType" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">Statement by Client</asp:ListItem>
       <asp:ListItem>Statement by Project</asp:ListItem>
       <asp:ListItem Value="optCustomStat">Custom Statement</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="cmbTemplates" runat="server" />
-    <asp:ImageButton ID="imgbtnStatementTypes" runat="server" />
+    <asp:ImageButton ID="imgbtnStatementTypes" runat="server" AlternateText="Select Statement Template" />
     <asp:Image ID="cmdBrowseReports" runat="server" />
     <asp:Panel ID="PnlStatementType" runat="server" />
     <div id="DivStatementType" runat="server"></div>
@@ -75,45 +75,45 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:LinkButton ID="btnBasic" runat="server" Text="Basic" />
     <asp:LinkButton ID="btnGroups" runat="server" Text="Groups" />
-    <asp:RadioButtonList ID="Basic_AllClients" runat="server">
+    <asp:RadioButtonList ID="Basic_AllClients" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">All Clients</asp:ListItem>
       <asp:ListItem>Selected Clients</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete1" runat="server" />
-    <asp:ImageButton ID="imgtxtDiscrete1" runat="server" />
-    <asp:RadioButtonList ID="Basic_AllProjects" runat="server">
+    <asp:ImageButton ID="imgtxtDiscrete1" runat="server" AlternateText="Select Items" />
+    <asp:RadioButtonList ID="Basic_AllProjects" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">All Projects</asp:ListItem>
       <asp:ListItem>Selected Projects</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete2" runat="server" />
-    <asp:ImageButton ID="imgtxtDiscrete2" runat="server" />
-    <asp:RadioButtonList ID="Basic_AllManagers" runat="server">
+    <asp:ImageButton ID="imgtxtDiscrete2" runat="server" AlternateText="Select Items" />
+    <asp:RadioButtonList ID="Basic_AllManagers" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">All Managers</asp:ListItem>
       <asp:ListItem>Selected Managers</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete3" runat="server" />
-    <asp:ImageButton ID="imgtxtDiscrete3" runat="server" />
-    <asp:RadioButtonList ID="Groups_AllClients" runat="server">
+    <asp:ImageButton ID="imgtxtDiscrete3" runat="server" AlternateText="Select Items" />
+    <asp:RadioButtonList ID="Groups_AllClients" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">All Clients</asp:ListItem>
       <asp:ListItem>Selected Clients</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete4" runat="server" />
-    <asp:ImageButton ID="imgtxtDiscrete4" runat="server" />
-    <asp:RadioButtonList ID="Groups_AllProjects" runat="server">
+    <asp:ImageButton ID="imgtxtDiscrete4" runat="server" AlternateText="Select Items" />
+    <asp:RadioButtonList ID="Groups_AllProjects" runat="server" AutoPostBack="True">
       <asp:ListItem Selected="True">All Projects</asp:ListItem>
       <asp:ListItem>Selected Projects</asp:ListItem>
     </asp:RadioButtonList>
     <asp:TextBox ID="txtDiscrete5" runat="server" />
-    <asp:ImageButton ID="imgtxtDiscrete5" runat="server" />
+    <asp:ImageButton ID="imgtxtDiscrete5" runat="server" AlternateText="Select Items" />
     <asp:CheckBox ID="chkBalanceCheck" runat="server" />
     <asp:TextBox ID="txtBalance" runat="server" />
-    <asp:CheckBox ID="ChkActiveClients" runat="server" />
-    <asp:CheckBox ID="ChkActiveProjects" runat="server" />
+    <asp:CheckBox ID="ChkActiveClients" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="ChkActiveProjects" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkAging" runat="server" />
     <asp:TextBox ID="txtAging" runat="server" />
     <asp:Label ID="Label3" runat="server" />
-    <asp:CheckBox ID="ChkInActiveClients" runat="server" />
-    <asp:CheckBox ID="ChkInActiveProjects" runat="server" />
+    <asp:CheckBox ID="ChkInActiveClients" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="ChkInActiveProjects" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtMessageonStatement" runat="server" />
     <asp:Panel ID="PnlStatementType_PC" runat="server" />
     <div id="DivPnlStatementType_PC" runat="server"></div>

@@ -5,12 +5,13 @@
   <script type="text/javascript" src="../_JSScript/ReportCenter.js"></script>
 </head>
 <body>
+  <div id="LoadingDivC"></div>
   <form id="form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" />
-    <asp:LinkButton ID="lnkSend" runat="server" />
-    <asp:LinkButton ID="lnkAttach" runat="server" />
-    <asp:LinkButton ID="lnkCancel" runat="server" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkSend" runat="server" Text="Send" />
+    <asp:LinkButton ID="lnkAttach" runat="server" Text="Attach" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Label ID="lblTo" runat="server" />
     <asp:TextBox ID="txtTo" runat="server" />
