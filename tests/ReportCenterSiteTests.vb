@@ -245,7 +245,7 @@ Public Class ReportCenterSiteTests
 
     ' The default view lists the system reports' groups (the master data's ReportList, which the
     ' company file that start.sh makes takes too), a group's reports on expanding it, and View
-    ' Report opens the picked one in the viewer.
+    ' Report opens the picked one in the viewer, which shows it again on its Next page.
     <Fact>
     Public Sub TheDefaultViewListsTheSystemReportsAndViewsOne()
         Dim lsPage As String = ""
@@ -259,6 +259,8 @@ Public Class ReportCenterSiteTests
         LoginSite.PostBack(Reports, lsPage, "lnkViewReport", lcSession)
         Dim lsView As String = LoginSite.GetPage("ReportCenter/ReportCenter/Report_View.aspx", lcSession)
         Assert.Contains("<td>Report</td><td>Name</td><td>Client List</td>", lsView)
+        ' The viewer's page buttons post back, and the page links the report again (fp_ReLinkReport).
+        Assert.Contains("<td>Report</td><td>Name</td><td>Client List</td>", LoginSite.PostBack("ReportCenter/ReportCenter/Report_View.aspx", lsView, "lnknext", lcSession))
     End Sub
 
     ' MeldaZa (BQAccounting) through WebSuite: a vendor bill saved with an expense line on the

@@ -35,6 +35,13 @@ Namespace CrystalDecisions.Web
             RaiseEvent ReportRefresh(Me, New ViewerEventArgs())
         End Sub
 
+        ''' <summary>The report source is not kept across postbacks (the page sets it on its first load):
+        ''' a postback that finds none asks the page for it again through DataBinding, as the viewer does.</summary>
+        Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+            If ReportSource Is Nothing AndAlso Page IsNot Nothing AndAlso Page.IsPostBack Then OnDataBinding(EventArgs.Empty)
+            MyBase.OnPreRender(e)
+        End Sub
+
         Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
             Get
                 Return HtmlTextWriterTag.Div
