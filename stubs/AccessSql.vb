@@ -2,7 +2,7 @@
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
 ' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER JOIN,
-' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...),
+' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...), SELECT ... INTO T FROM,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
@@ -161,7 +161,14 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return BracedGuid.Replace(UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString())))), "('{' || trim($1, '{}') || '}')")
+        Return BracedGuid.Replace(SelectInto(UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString()))))), "('{' || trim($1, '{}') || '}')")
+    End Function
+
+    ' Access's SELECT ... INTO T FROM ... makes the table T of the rows; SQLite's CREATE TABLE T AS SELECT.
+    Private ReadOnly IntoTable As New Regex("^\s*SELECT\s+(.*?)\s+INTO\s+(\w+)\s+(?=FROM\b)", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+
+    Private Function SelectInto(ByVal sql As String) As String
+        Return IntoTable.Replace(sql, "CREATE TABLE $2 AS SELECT $1 ")
     End Function
 
     ' '{' + LinkedRecordID + '}' compares a text column that holds a GUID with a GUID column: Access

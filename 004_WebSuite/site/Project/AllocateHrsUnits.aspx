@@ -7,19 +7,43 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:DropDownList ID="ddViewByCalView" runat="server" />
-    <asp:DropDownList ID="ddInterval" runat="server" />
+    <asp:DropDownList ID="ddViewByCalView" runat="server" AutoPostBack="True" />
+    <asp:DropDownList ID="ddInterval" runat="server" AutoPostBack="True">
+      <asp:ListItem>Week</asp:ListItem>
+      <asp:ListItem>Month</asp:ListItem>
+    </asp:DropDownList>
     <asp:TextBox ID="txtPeriodIncluding" runat="server" />
     <asp:CheckBox ID="chk_Conflict" runat="server" />
-    <asp:GridView ID="gridCalview" runat="server" AutoGenerateColumns="False">
+    <asp:GridView ID="gridCalview" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
-        <asp:BoundField DataField="!" />
-        <asp:BoundField DataField="!" />
-        <asp:BoundField DataField="!" />
-        <asp:BoundField DataField="!" />
-        <asp:BoundField DataField="!" />
-        <asp:BoundField DataField="!" />
-        <asp:BoundField DataField="!" />
+        <asp:TemplateField><ItemTemplate>
+          <asp:GridView ID="gridChildCalview" runat="server" AutoGenerateColumns="False" OnRowDataBound="gridChildCalview_RowDataBound">
+            <Columns>
+              <asp:BoundField DataField="Name" HeaderText="Name" />
+              <asp:BoundField DataField="EID" HeaderText="EID" />
+              <asp:BoundField DataField="ID" HeaderText="ID" />
+              <asp:BoundField DataField="EmployeeTitle" HeaderText="Title" />
+              <asp:BoundField DataField="Actual Hours" HeaderText="Actual" />
+              <asp:BoundField DataField="SchHours" HeaderText="Scheduled" />
+              <asp:BoundField DataField="WEEK1" HeaderText="WEEK1" />
+              <asp:BoundField DataField="WEEK2" HeaderText="WEEK2" />
+              <asp:BoundField DataField="WEEK3" HeaderText="WEEK3" />
+              <asp:BoundField DataField="WEEK4" HeaderText="WEEK4" />
+              <asp:BoundField DataField="WEEK5" HeaderText="WEEK5" />
+            </Columns>
+          </asp:GridView>
+        </ItemTemplate></asp:TemplateField>
+        <asp:BoundField DataField="ID" />
+        <asp:BoundField DataField="EmpName" />
+        <asp:BoundField DataField="EmpTitle" />
+        <asp:BoundField DataField="StandardHours" HeaderText="StandardHours" />
+        <asp:BoundField DataField="Actual Hours" />
+        <asp:BoundField DataField="SchHours" />
+        <asp:BoundField DataField="WEEK1" HeaderText="WEEK1" />
+        <asp:BoundField DataField="WEEK2" HeaderText="WEEK2" />
+        <asp:BoundField DataField="WEEK3" HeaderText="WEEK3" />
+        <asp:BoundField DataField="WEEK4" HeaderText="WEEK4" />
+        <asp:BoundField DataField="WEEK5" HeaderText="WEEK5" />
       </Columns>
     </asp:GridView>
     <asp:Panel ID="pannelTB" runat="server" />
@@ -47,8 +71,8 @@
     <asp:TextBox ID="txtProject" runat="server" />
     <asp:Image ID="imgList" runat="server" />
     <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" />
-    <asp:CheckBox ID="chk_Vendor" runat="server" />
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chk_Vendor" runat="server" AutoPostBack="True" />
     <asp:Panel ID="panelmain2" runat="server" />
     <asp:Label ID="lblActivity" runat="server" />
     <asp:TextBox ID="txtActivity" runat="server" />
@@ -89,7 +113,7 @@
     <asp:Label ID="lblInterval" runat="server" />
     <asp:Label ID="lblPeriodIncluding" runat="server" />
     <asp:Label ID="lblMode" runat="server" />
-    <asp:DropDownList ID="ddMode" runat="server" />
+    <asp:DropDownList ID="ddMode" runat="server" AutoPostBack="True" />
     <asp:HiddenField ID="lineid" runat="server" />
     <asp:HiddenField ID="hdnViewBY" runat="server" />
     <asp:HiddenField ID="hdnMore" runat="server" />

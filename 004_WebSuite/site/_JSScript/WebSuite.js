@@ -941,9 +941,12 @@ function GetItemsClient(poBox, e) {
 }
 
 // The allocation and project control pages: the list named, or the one that the page keeps for the
-// box (ProjCtrl2EV, ProjCtrl2Proj, ProjCtrl2Act, ProjCtrl2Exp).
+// box (ProjCtrl2EV, ProjCtrl2Proj, ProjCtrl2Act, ProjCtrl2Exp). Where a number stands for the list
+// (the allocation's boxes), a pick's kind ("ID |. name |. kind": IsGroup, Expense) goes into the
+// box's hidden field (hdnEmployee, hdnActivity), which the save reads.
 function GetItemsPC(poBox, e, psSnName, pbPost) {
-    GetItems(poBox, e, typeof psSnName == 'string' ? psSnName : 'ProjCtrl2' + { txtEmployee: 'EV', txtProject: 'Proj', txtActivity: 'Act', txtExpense: 'Exp' }[poBox.id], pbPost);
+    GetItemsGeneral(poBox, e, gsC_ListEngine, typeof psSnName == 'string' ? psSnName : 'ProjCtrl2' + { txtEmployee: 'EV', txtProject: 'Proj', txtActivity: 'Act', txtExpense: 'Exp' }[poBox.id], pbPost,
+        null, null, typeof psSnName == 'number' ? poBox.id.replace(/^txt/, 'hdn') : '', 2);
 }
 
 // Leaving a box closes the list; a box whose type-ahead posts back posts back what was typed in it
