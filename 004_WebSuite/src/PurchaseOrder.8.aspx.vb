@@ -124,7 +124,8 @@ Partial Public Class PurchaseOrder_PurchaseOrder : Inherits BasePage
                 Exit Sub
             End If
 
-            fp_FillPurchaseOrder("", False)
+            ' The order of the number in the box (typed, or set from a list's pick).
+            fp_FillPurchaseOrder(TxtBxAjxListPON.Text.Trim, True)
 
             fp_isAddNewMode("D")
 

@@ -25,7 +25,7 @@
     <asp:TextBox ID="txtPoCloneDate" runat="server" />
     <asp:TextBox ID="txtShipAddress" runat="server" />
     <asp:Label ID="lblMemo" runat="server" />
-    <asp:DropDownList ID="cmbShipTo" runat="server" />
+    <asp:DropDownList ID="cmbShipTo" runat="server" DataTextField="ShipTo" AutoPostBack="True" />
     <asp:CheckBox ID="ChkIsActive" runat="server" />
     <asp:Label ID="Label2" runat="server" />
     <asp:DropDownList ID="cmbPaymentTerm" runat="server" />
@@ -36,6 +36,8 @@
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
     <asp:HiddenField ID="currentDateString" runat="server" />
+    <input type="hidden" id="Hidden_DoPostBackTxtShipTo" value="0" />
+    <input type="hidden" id="HiddnDoPostBkPONO" value="0" />
   </form>
 </body>
 </html>

@@ -26,7 +26,7 @@
     <asp:Image ID="imgApprovalStatus" runat="server" />
     <asp:Label ID="lblMemo" runat="server" />
     <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:CheckBox ID="ChkShowActive" runat="server" />
+    <asp:CheckBox ID="ChkShowActive" runat="server" AutoPostBack="True" />
     <asp:DataGrid ID="GridPOHistory" runat="server" AutoGenerateColumns="False" AllowSorting="True">
       <Columns>
         <asp:BoundColumn DataField="Type" HeaderText="Type" SortExpression="Type" />
@@ -43,6 +43,7 @@
     <asp:Panel ID="pnlMemo" runat="server" />
     <asp:TextBox ID="txtliMemo" runat="server" TextMode="MultiLine" />
     <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
+    <input type="hidden" id="HiddnDoPostBkPONO" value="0" />
   </form>
 </body>
 </html>

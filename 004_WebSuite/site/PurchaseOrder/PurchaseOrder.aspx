@@ -48,7 +48,7 @@
     <asp:LinkButton ID="lnkPrintSV2" runat="server" Text="PrintSV2" />
     <asp:LinkButton ID="lnkPrintSV3" runat="server" Text="PrintSV3" />
     <asp:LinkButton ID="LinkBtnRI" runat="server" Text="LinkBtnRI" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="LnkBttnPOhistory" runat="server" Text="LnkBttnPOhistory" />
     <asp:LinkButton ID="LnkClone" runat="server" Text="LnkClone" />
     <asp:Label ID="lblVendorID" runat="server" />
@@ -119,19 +119,19 @@
     <asp:RadioButton ID="RadServicesOnly" runat="server" />
     <asp:RadioButton ID="RadBoth" runat="server" />
     <asp:Label ID="lblTextDesc" runat="server" />
-    <asp:Button ID="cmdPnlAlertOk" runat="server" />
-    <asp:Button ID="cmdPnlAlertCancel" runat="server" />
+    <asp:Button ID="cmdPnlAlertOk" runat="server" Text="OK" />
+    <asp:Button ID="cmdPnlAlertCancel" runat="server" Text="Cancel" />
     <asp:LinkButton ID="LnkSave" runat="server" Text="LnkSave" />
     <asp:LinkButton ID="LnlClose" runat="server" Text="LnlClose" />
     <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
     <asp:Label ID="lblRows" runat="server" />
     <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
     <asp:LinkButton ID="lnkAddLineItem" runat="server" Text="AddLineItem" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtShipToAjx" runat="server" />
     <asp:HiddenField ID="Hidden3" runat="server" />
     <asp:TextBox ID="txtShipAddress" runat="server" />
-    <asp:DropDownList ID="cmbShipTo" runat="server" />
+    <asp:DropDownList ID="cmbShipTo" runat="server" DataTextField="ShipTo" AutoPostBack="True" />
     <asp:TextBox ID="txtPODate" runat="server" />
     <asp:TextBox ID="txtDueDate" runat="server" />
     <asp:CheckBox ID="ChkIsActive" runat="server" />

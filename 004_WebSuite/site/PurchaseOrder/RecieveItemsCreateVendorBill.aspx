@@ -28,7 +28,7 @@
     <asp:TextBox ID="TxtAjxVendor" runat="server" />
     <asp:Label ID="lblReferenceNumber" runat="server" />
     <asp:TextBox ID="txtReferenceNumber" runat="server" />
-    <asp:DropDownList ID="cmbShipTo" runat="server" />
+    <asp:DropDownList ID="cmbShipTo" runat="server" DataTextField="ShipTo" />
     <asp:TextBox ID="txtVBDate" runat="server" />
     <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
     <asp:HiddenField ID="HiddnDoPostBkPONO" runat="server" />
@@ -37,9 +37,9 @@
     <asp:Image ID="imgSubmit" runat="server" />
     <asp:Label ID="lblShipTo0" runat="server" />
     <asp:TextBox ID="txtApprovedBy" runat="server" />
-    <asp:CheckBox ID="chkShowAll" runat="server" />
+    <asp:CheckBox ID="chkShowAll" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="ChkBxCreateVndrBill" runat="server" />
-    <asp:CheckBox ID="CheckBox1" runat="server" />
+    <asp:CheckBox ID="CheckBox1" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblAmount" runat="server" />
     <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>

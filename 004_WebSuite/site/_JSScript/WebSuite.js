@@ -874,6 +874,9 @@ function GetItemsExistingPO(poBox, e, psSnName, pbPost) {
     GetItemsGeneral(poBox, e, gsC_ListEngine + 'matchbyname=true&', psSnName, pbPost, null, null, 'HiddenFieldPOID', 0);
 }
 
+// PO Clone's boxes hand GetItems the text they had last (unused here).
+var PrevTextCli = '', PrevTextVendor = '', PrevTextPO = '';
+
 function GetItemsExistingTasks(poBox, e, psEngine, psSnName, pbPost) {
     if (/Engine\.aspx/i.test(psEngine)) GetItemsGeneral(poBox, e, psEngine, psSnName, pbPost);
     else GetItems(poBox, e, psEngine, psSnName);
