@@ -109,6 +109,8 @@ Partial Public Class EL1
         ElseIf dtTemp.Rows.Count < 1 Then
             Exit Sub
         End If
+        ' An entry saved without a foreign cost (the simple expense log's) costs its ELCost.
+        If IsDBNull(dtTemp.Rows(0).Item("ELCostForeign")) Then dtTemp.Rows(0).Item("ELCostForeign") = dtTemp.Rows(0).Item("ELCost")
 
         ' When ELDate is null, dDate keeps the Date default (01/01/0001). That value is shown in
         ' txtNewDate and is always on or before any closing date, so the check below disables
@@ -145,7 +147,7 @@ Partial Public Class EL1
         txtExpense.Text = CStr(dtTemp.Rows(0).Item("ExpID"))
         Session("PreviousExpID") = dtTemp.Rows(0).Item("ExpID")
 
-        txtELDescription.Text = CStr(dtTemp.Rows(0).Item("ELDescription")) 'Description
+        txtELDescription.Text = dtTemp.Rows(0).Item("ELDescription") & "" 'Description
 
         txtUnits.Text = CStr(dtTemp.Rows(0).Item("ELUnits"))
         Session("PreviousELUnits") = dtTemp.Rows(0).Item("ELUnits")

@@ -61,6 +61,7 @@ Partial Public Class TimeExpense_SimpleEL
 
             If Session("SessionExpired") = "False" Then
                 fp_GetLastUserInfo()
+                txtEmpProj_TextChanged(Nothing, Nothing)
                 ' The view the printed expense logs title and list by, as the view-by change sets it.
                 Session("ViewBy") = If(cmbViewBy.SelectedIndex = 0, Session("gs_Employee_CusLabels_0"), Session("VNDRCustonLabel"))
                 If txtEmpProj.Text <> "" Then

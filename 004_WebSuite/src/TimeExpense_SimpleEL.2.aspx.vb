@@ -129,7 +129,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         ' The build loop below compares each row only with the one before it, so this order must
         ' keep rows of one group together and in ascending date order.
-        l_sSQL &= "ORDER BY ExpenseLog.ProjectID + ExpID + ELDescription,ExpenseLog.ELDate;"
+        l_sSQL &= "ORDER BY ExpenseLog.ProjectID, ExpID, ELDescription, ExpenseLog.ELDate;"
 
         ' The summary totals below reuse this clause. It leaves out the approval filter, so the
         ' totals cover every approval status.
@@ -164,7 +164,7 @@ Partial Public Class TimeExpense_SimpleEL
             For ioCount = 0 To dt.Rows.Count - 1
 
                 ls_strDate = dt.Rows(ioCount).Item("ELDate") & ""
-                ls_GrpFld = dt.Rows(ioCount).Item("GrpFld") & ""
+                ls_GrpFld = dt.Rows(ioCount).Item("ProjectID") & "|" & dt.Rows(ioCount).Item("ExpID") & "|" & dt.Rows(ioCount).Item("ELDescription")
 
                 ' Rows arrive sorted by group and then date, so a row continues the current grid
                 ' line only when it has the same group and a later date. A second entry for the
@@ -202,7 +202,7 @@ Partial Public Class TimeExpense_SimpleEL
                         drNew.Item("ELMemo" & ls_strDateSaturday) = ""
                     End If
                     strDate = dt.Rows(ioCount).Item("ELDate") & ""
-                    strGrpFld = dt.Rows(ioCount).Item("GrpFld") & ""
+                    strGrpFld = ls_GrpFld
                     dblExpenseH(ls_strDateSaturday) += dt.Rows(ioCount).Item("ELUnits")
                     dblExpenseA(ls_strDateSaturday) += (dt.Rows(ioCount).Item("ELCost") * dt.Rows(ioCount).Item("ELUnits"))
                     drNew.Item("ApprovalStatus" & ls_strDateSaturday) = dt.Rows(ioCount).Item("ApprovalStatus")
@@ -223,7 +223,7 @@ Partial Public Class TimeExpense_SimpleEL
                     drNew = dtNew.NewRow
 
                     strDate = dt.Rows(ioCount).Item("ELDate") & ""
-                    strGrpFld = dt.Rows(ioCount).Item("GrpFld") & ""
+                    strGrpFld = ls_GrpFld
 
 
                     drNew.Item("ProjectID") = dt.Rows(ioCount).Item("ProjectID") & ""

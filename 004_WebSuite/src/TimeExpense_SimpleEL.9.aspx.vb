@@ -467,6 +467,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         obj_GetDataTable.ProjectFieldNames = "ProjectName + ' |. ' + ProjectID"
         Session("ELSTProjectNameTableAJAX") = obj_GetDataTable.GetDataTable(BQENUMS.BQWS_TableName.Projects, BQENUMS.BQWS_Status.Active, BQENUMS.BQWS_CallingPage.SimpleExpenseLog, "ByProjectName", 999)
+        Session("ExpenseTableAJAX") = obj_GetDataTable.GetDataTable(BQENUMS.BQWS_TableName.Expenses, BQENUMS.BQWS_Status.Active, BQENUMS.BQWS_CallingPage.SimpleExpenseLog, "", 999)
 
         fp_SaveDisplaySettings()
 
