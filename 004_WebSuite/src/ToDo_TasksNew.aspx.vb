@@ -65,6 +65,7 @@ Partial Public Class ToDo_TasksNew
 
             ' read the EntryType passed in from the query string
             fi_EntryType = Convert.ToInt32(Request.QueryString("EntryType"))
+            fp_GetExistingTasks(CType(fi_EntryType, enTables).ToString)
             fi_LinkedRecordID = Request.QueryString("pLinkedrecordID")
             fp_SetFormTitleCustomlabels(fi_EntryType)
 

@@ -714,6 +714,8 @@ Partial Class ToDo_frmTasks
         Dim l_Dt As DataTable
 
         Try
+            ' The select-existing box lists the tasks of this entry type.
+            fp_GetExistingTasks(pModuleID.ToString)
             vs_SelectQ = "SELECT * FROM ToDoTable "
 
             If pbSchemaOnly = False Then

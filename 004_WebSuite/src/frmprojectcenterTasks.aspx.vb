@@ -429,6 +429,8 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
         Dim ls_SQL As String
 
         Try
+            ' The select-existing box lists the tasks of this entry type.
+            fp_GetExistingTasks(pModuleID.ToString)
             ls_SQL = "SELECT * FROM ToDoTable "
 
             If pbSchemaOnly = False Then

@@ -874,9 +874,11 @@ function GetItemsExistingPO(poBox, e, psSnName, pbPost) {
     GetItemsGeneral(poBox, e, gsC_ListEngine + 'matchbyname=true&', psSnName, pbPost, null, null, 'HiddenFieldPOID', 0);
 }
 
+// The to-do pages' existing tasks ("ToDoID |. subject | priority | owner | assigned") match the
+// subject; a pick's ToDoID goes into hdnCloneFromGuid, from which the page fills the task.
 function GetItemsExistingTasks(poBox, e, psEngine, psSnName, pbPost) {
-    if (/Engine\.aspx/i.test(psEngine)) GetItemsGeneral(poBox, e, psEngine, psSnName, pbPost);
-    else GetItems(poBox, e, psEngine, psSnName);
+    if (!/Engine\.aspx/i.test(psEngine)) { pbPost = psSnName; psSnName = psEngine; }
+    GetItemsGeneral(poBox, e, gsC_ListEngine + 'matchbyname=true&', psSnName, pbPost, null, null, 'hdnCloneFromGuid', 0);
 }
 
 // A box of the calendar's time entry: the pick's name (part piPart) goes into psName.
