@@ -11,19 +11,19 @@
     <asp:HiddenField ID="hdnIsExistingTaskGUID" runat="server" />
     <asp:HiddenField ID="hdnCloneFromGuid" runat="server" />
     <asp:Panel ID="pnlTB" runat="server" />
-    <asp:ImageButton ID="cmdHelp" runat="server" />
+    <asp:ImageButton ID="cmdHelp" runat="server" AlternateText="Help" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:ImageButton ID="cmdPrint" runat="server" />
+    <asp:ImageButton ID="cmdPrint" runat="server" AlternateText="Print" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:ImageButton ID="cmdClone" runat="server" />
+    <asp:ImageButton ID="cmdClone" runat="server" AlternateText="Clone" />
     <asp:LinkButton ID="lnkClone" runat="server" Text="Clone" />
-    <asp:ImageButton ID="cmdUpdate" runat="server" />
+    <asp:ImageButton ID="cmdUpdate" runat="server" AlternateText="Update" />
     <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
-    <asp:ImageButton ID="cmdNew" runat="server" />
+    <asp:ImageButton ID="cmdNew" runat="server" AlternateText="New" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
-    <asp:ImageButton ID="cmdReturn" runat="server" />
+    <asp:ImageButton ID="cmdReturn" runat="server" AlternateText="Return" />
     <asp:LinkButton ID="lnkReturn" runat="server" Text="Return" />
-    <asp:ImageButton ID="cmdClose" runat="server" />
+    <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
     <asp:CheckBox ID="chkActiveOnly" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="lnkPrintToDoEntrType" runat="server" Text="PrintToDoEntrType" />
     <asp:LinkButton ID="lnkPrintToDoPriority" runat="server" Text="PrintToDoPriority" />

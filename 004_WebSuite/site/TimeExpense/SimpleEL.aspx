@@ -47,7 +47,7 @@
     <asp:CheckBox ID="chkMemoOnInvoice" runat="server" />
     <asp:CheckBox ID="chkMatchByName" runat="server" />
     <asp:CheckBox ID="chkShowTotals" runat="server" />
-    <asp:CheckBox ID="chkShowWeekends" runat="server" />
+    <asp:CheckBox ID="chkShowWeekends" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkShowControlUnits" runat="server" />
     <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="LnkEmpProjFilters" />
     <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="lnkWorkFlow" />
@@ -87,7 +87,7 @@
     <asp:Panel ID="pnlSummary" runat="server" />
     <asp:Label ID="lblSummary" runat="server" />
     <asp:Panel ID="pnlTotal" runat="server" />
-    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" />
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
     <asp:Label ID="lblTotalBillablePerc" runat="server" />
     <asp:Label ID="lblCaptionBillableUnits" runat="server" />
     <asp:Label ID="lblBillableUnits" runat="server" />
