@@ -1216,7 +1216,7 @@ CREATE TABLE PurchaseOrderDetail (
   Units REAL
 );
 CREATE TABLE PurchaseOrderReceived (
-  POReceiveID TEXT PRIMARY KEY,
+  POReceiveID GUID PRIMARY KEY,
   DateReceived DATETIME,
   LastUpdated DATETIME,
   PODetailID GUID,

@@ -17,13 +17,13 @@
     <asp:LinkButton ID="lnkPayment" runat="server" Text="Payment" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblCreditMemo" runat="server" />
     <asp:Label ID="lblReference" runat="server" />
     <asp:Label ID="lblClient_Inv_ID" runat="server" />
     <asp:Label ID="lblProjectID" runat="server" />
-    <asp:CheckBox ID="chkAutoApply" runat="server" />
+    <asp:CheckBox ID="chkAutoApply" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtAmount" runat="server" />
     <asp:Label ID="lblMemo" runat="server" />
     <asp:Label ID="Label1" runat="server" />
@@ -84,6 +84,7 @@
     </asp:DataGrid>
     <asp:HiddenField ID="hdnConfirm" runat="server" />
     <asp:HiddenField ID="hdnjson" runat="server" />
+    <input type="hidden" id="HdnDoPostBack" value="0" />
     <asp:HiddenField ID="hdnAmountAvailable" runat="server" />
     <asp:HiddenField ID="hdnSave" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />

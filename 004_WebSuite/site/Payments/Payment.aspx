@@ -15,7 +15,7 @@
     <asp:TextBox ID="txtPreviousPayment" runat="server" />
     <img id="imgbtnPaymentgrid" runat="server" alt="" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:CheckBox ID="chkHidePaidInvoices" runat="server" />
+    <asp:CheckBox ID="chkHidePaidInvoices" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkAutoApply" runat="server" />
     <asp:TextBox ID="txtClientRetainerAvailable" runat="server" />
     <asp:TextBox ID="txtProjectRetainerAvailable" runat="server" />
@@ -23,17 +23,17 @@
     <asp:TextBox ID="txtReference" runat="server" />
     <asp:TextBox ID="txtMemo" runat="server" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:ListBox ID="lstbxReference" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server">
+    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True">
       <asp:ListItem>Client</asp:ListItem>
       <asp:ListItem>Project</asp:ListItem>
       <asp:ListItem>Invoice</asp:ListItem>
       <asp:ListItem>Reference Number</asp:ListItem>
     </asp:DropDownList>
     <asp:Label ID="lblClient_Inv_ID" runat="server" />
-    <asp:CheckBox ID="chkShowActiveClientOnly" runat="server" />
-    <asp:CheckBox ID="chkShowActiveProjectIDonly" runat="server" />
+    <asp:CheckBox ID="chkShowActiveClientOnly" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkShowActiveProjectIDonly" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkApplyRet" runat="server" />
     <asp:DropDownList ID="ddPayMethod" runat="server">
       <asp:ListItem>Check</asp:ListItem>
@@ -58,22 +58,22 @@
     <div id="divPreviousPayment" runat="server"></div>
     <asp:DataGrid ID="gridPreviousPayments" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
+        <asp:ButtonColumn CommandName="Select" Text="Select" />
+        <asp:BoundColumn DataField="TransactionInvNum" />
+        <asp:BoundColumn DataField="PaymentID" />
+        <asp:BoundColumn DataField="ClientID" />
+        <asp:BoundColumn DataField="PayDate" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="PayAmt" />
+        <asp:BoundColumn DataField="TransactionPayAmtApplied" />
+        <asp:BoundColumn DataField="PayID" Visible="False" />
+        <asp:BoundColumn DataField="PayRef" Visible="False" />
+        <asp:BoundColumn DataField="PayMethod" Visible="False" />
+        <asp:BoundColumn DataField="PayMemo" Visible="False" />
+        <asp:BoundColumn DataField="PayRetainer" Visible="False" />
+        <asp:BoundColumn DataField="IsVoid" Visible="False" />
       </Columns>
     </asp:DataGrid>
-    <asp:CheckBox ID="ChkShowVoidPayments" runat="server" />
+    <asp:CheckBox ID="ChkShowVoidPayments" runat="server" AutoPostBack="True" />
     <asp:ListBox ID="lstReporttypes" runat="server" />
     <asp:ListBox ID="lstbxmemo" runat="server" />
     <div id="DivgridHeaderid" runat="server"></div>
@@ -92,7 +92,7 @@
         </asp:TemplateColumn>
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" PostBackUrl='<%# GetPostBackUrl(Eval("InvNum").ToString(), Eval("ProjectID").ToString()).ToString() %>' />
+            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" PostBackUrl='<%# GetPostBackUrl(Eval("InvNum").ToString(), HttpUtility.UrlEncode(Eval("ProjectID").ToString())).ToString() %>' />
             <asp:LinkButton ID="lstProjJournal" runat="server" Text="Journal" />
           </ItemTemplate>
         </asp:TemplateColumn>

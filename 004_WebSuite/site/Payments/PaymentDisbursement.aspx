@@ -12,7 +12,7 @@
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlTotal" runat="server" />
     <asp:Label ID="lblIvoiceNo" runat="server" />
     <asp:Label ID="lblIvoiceNoDisplay" runat="server" />
@@ -28,8 +28,8 @@
     <asp:TextBox ID="txtApplyToServices" runat="server" />
     <asp:Label ID="lblApplyToExpenses" runat="server" />
     <asp:TextBox ID="txtApplyToExpenses" runat="server" />
-    <asp:Button ID="btnApplyServices" runat="server" />
-    <asp:Button ID="btnApplyExpenses" runat="server" />
+    <asp:Button ID="btnApplyServices" runat="server" Text="Apply to Services" />
+    <asp:Button ID="btnApplyExpenses" runat="server" Text="Apply to Expenses" />
     <asp:DataGrid ID="gridDetails" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True">
       <Columns>
         <asp:TemplateColumn>

@@ -23,9 +23,9 @@
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
     <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="WorkFlow" />
     <asp:LinkButton ID="lnkTD" runat="server" Text="TD" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:Panel ID="VendorBillsTabs" runat="server" />
     <asp:LinkButton ID="lnkViewGeneralTab" runat="server" Text="ViewGeneralTab" />
     <asp:LinkButton ID="lnkPORecvClose" runat="server" Text="PORecvClose" />
@@ -33,28 +33,34 @@
     <asp:HiddenField ID="HiddenFieldUnReceivedPOs" runat="server" />
     <asp:DataGrid ID="gridPORecv" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
         <asp:TemplateColumn>
           <HeaderTemplate>
             <asp:CheckBox ID="chkSelAll" runat="server" />
           </HeaderTemplate>
+          <ItemTemplate>
+            <asp:CheckBox ID="chkSel" runat="server" />
+          </ItemTemplate>
         </asp:TemplateColumn>
+        <asp:BoundColumn DataField="PODate" HeaderText="PO Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="PONumber" HeaderText="PO Number" />
+        <asp:BoundColumn DataField="POID" Visible="False" />
+        <asp:BoundColumn DataField="DueDate" HeaderText="Due Date" DataFormatString="{0:d}" />
       </Columns>
     </asp:DataGrid>
     <asp:DataGrid ID="gridPORecvItemDetails" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
         <asp:TemplateColumn>
           <HeaderTemplate>
             <asp:CheckBox ID="chkSelAll" runat="server" />
           </HeaderTemplate>
+          <ItemTemplate>
+            <asp:CheckBox ID="chkSel" runat="server" />
+          </ItemTemplate>
         </asp:TemplateColumn>
+        <asp:BoundColumn DataField="PODate" HeaderText="Received" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="PONumber" HeaderText="PO Number" />
+        <asp:BoundColumn DataField="POReceiveID" Visible="False" />
+        <asp:BoundColumn DataField="ItemID" HeaderText="Item ID" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlfrmTE" runat="server" />
@@ -73,8 +79,6 @@
     <asp:HiddenField ID="HiddenFieldUnbilledTE" runat="server" />
     <asp:DataGrid ID="grdFrmTE" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
         <asp:TemplateColumn>
           <HeaderTemplate>
             <asp:CheckBox ID="chkSelAll" runat="server" />
@@ -83,6 +87,13 @@
             <asp:CheckBox ID="chkSel" runat="server" />
           </ItemTemplate>
         </asp:TemplateColumn>
+        <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
+        <asp:BoundColumn DataField="ItemID" HeaderText="Item ID" />
+        <asp:BoundColumn DataField="Description" HeaderText="Description" />
+        <asp:BoundColumn DataField="Cost" HeaderText="Cost" />
+        <asp:BoundColumn DataField="dDate" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="gID" Visible="False" />
+        <asp:BoundColumn DataField="Units" HeaderText="Units" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="PnlUnbilledTes" runat="server" />
@@ -96,8 +107,8 @@
     <asp:Button ID="cmdAlertCancel" runat="server" Text="AlertCancel" />
     <asp:HiddenField ID="HiddenField1" runat="server" />
     <asp:HiddenField ID="HiddenField2" runat="server" />
-    <asp:HiddenField ID="hdnCancel" runat="server" />
-    <asp:HiddenField ID="hdnCancel2" runat="server" />
+    <asp:HiddenField ID="hdnCancel" runat="server" Value="0" />
+    <asp:HiddenField ID="hdnCancel2" runat="server" Value="0" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
     <asp:LinkButton ID="lnkEPreviousBillsTab" runat="server" Text="EPreviousBillsTab" />
@@ -107,7 +118,7 @@
     <asp:Label ID="lblReference" runat="server" />
     <asp:TextBox ID="txtReference" runat="server" />
     <asp:Label ID="lblVBTerm" runat="server" />
-    <asp:DropDownList ID="ddVBTerm" runat="server" />
+    <asp:DropDownList ID="ddVBTerm" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblAcctPayable" runat="server" />
     <asp:DropDownList ID="ddAcctPayable" runat="server" />
     <asp:Label ID="lblVendorID" runat="server" />
@@ -121,7 +132,7 @@
     <asp:LinkButton ID="FilterEmpVen" runat="server" Text="FilterEmpVen" />
     <asp:Image ID="imgBillNo" runat="server" />
     <asp:TextBox ID="txtMemo" runat="server" />
-    <asp:LinkButton ID="LnkBtnViewVB" runat="server" Text="BtnViewVB" />
+    <asp:LinkButton ID="LnkBtnViewVB" runat="server" Text="View Previous Bills" />
     <asp:Image ID="imgSubmitVB" runat="server" />
     <asp:CheckBox ID="chkChangeBillNo" runat="server" />
     <asp:TextBox ID="txtChangeBillNo" runat="server" />
@@ -142,8 +153,10 @@
     <asp:Label ID="lblUnits" runat="server" />
     <asp:Label ID="Lblproject" runat="server" />
     <asp:TextBox ID="txtProj" runat="server" />
+    <input type="hidden" id="HiddencDoPostBackProject" value="0" />
     <asp:Image ID="imgListPro" runat="server" />
     <asp:TextBox ID="txtActivity" runat="server" />
+    <input type="hidden" id="HiddnDoPostBkActivity" value="0" />
     <asp:Image ID="ImgListActivity" runat="server" />
     <asp:TextBox ID="txtAmount" runat="server" />
     <asp:Label ID="lblAmount" runat="server" />
@@ -226,33 +239,36 @@
     <asp:Panel ID="pnlGridPreviousVBs" runat="server" />
     <asp:DataGrid ID="gridPreviousVBs" runat="server" AutoGenerateColumns="False">
       <Columns>
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
-        <asp:BoundColumn DataField="!" />
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:LinkButton ID="LnkBillNumber" runat="server" />
-            <asp:HiddenField ID="HdnApprovalSatusValue" runat="server" />
+            <asp:HiddenField ID="HdnApprovalSatusValue" runat="server" Value='<%# Eval("ApprovalStatus") %>' />
             <asp:Image ID="imgSubmit" runat="server" />
           </ItemTemplate>
         </asp:TemplateColumn>
+        <asp:BoundColumn DataField="VendorBillID" Visible="False" />
+        <asp:TemplateColumn HeaderText="Bill Number">
+          <ItemTemplate>
+            <asp:LinkButton ID="LnkBillNumber" runat="server" CommandName="Select" Text='<%# Eval("BillNumber") %>' />
+          </ItemTemplate>
+        </asp:TemplateColumn>
+        <asp:BoundColumn DataField="BillDate" HeaderText="Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="VendorID" HeaderText="Vendor ID" />
+        <asp:BoundColumn DataField="VBAmount" HeaderText="Amount" />
+        <asp:BoundColumn DataField="BillDueDate" HeaderText="Due Date" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="BillRef" HeaderText="Reference" />
+        <asp:BoundColumn DataField="PONumber" HeaderText="PO Number" />
+        <asp:BoundColumn DataField="POID" Visible="False" />
+        <asp:BoundColumn DataField="BillMemo" HeaderText="Memo" />
       </Columns>
     </asp:DataGrid>
     <asp:Panel ID="pnlPODetails" runat="server" />
     <asp:Panel ID="Panel4" runat="server" />
     <asp:Label ID="lblTitle" runat="server" />
     <asp:Panel ID="Panel5" runat="server" />
-    <asp:CheckBox ID="chkShowItemLevelDetails" runat="server" />
+    <asp:CheckBox ID="chkShowItemLevelDetails" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="lnkPORecvHelp" runat="server" Text="PORecvHelp" />
     <asp:LinkButton ID="lnkPORecvPrint" runat="server" Text="PORecvPrint" />
-    <asp:ImageButton ID="cmdPORecvPrint" runat="server" />
+    <asp:ImageButton ID="cmdPORecvPrint" runat="server" AlternateText="Print" />
   </form>
 </body>
 </html>

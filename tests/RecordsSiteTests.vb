@@ -1,0 +1,54 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+' Records opened from their lists (issue 33) through the running site, behind the login. The rows
+' this file makes have IDs that start with RST.
+<Collection("Site")>
+Public Class RecordsSiteTests
+
+    Private ReadOnly LoginSite As LoginSite
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+    End Sub
+
+    ''' <summary>A vendor with received, unbilled items: the vendor bill's item level list shows
+    ''' each receipt, and the ticked receipts with Ok (the confirm answered OK) go on a new bill as
+    ''' an expense line and a time entry, with their payables, and the receipts are marked billed.</summary>
+    <Fact>
+    Public Sub TickedReceivedItemsGoOnTheBill()
+        Const Url As String = "VendorBills/frmVendorBills.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Const OfOrder As String = "(SELECT PODetailID FROM PurchaseOrderDetail WHERE POID = '{0E570000-0000-0000-0000-000000000001}')"
+        LoginSite.Execute("DELETE FROM ExpenseLog WHERE EmployeeID = 'RST-V1'")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE EmployeeID = 'RST-V1'")
+        LoginSite.Execute("DELETE FROM PurchaseOrderReceived WHERE PODetailID IN " & OfOrder)
+        LoginSite.Execute("DELETE FROM VendorBill WHERE VendorID = 'RST-V1'")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('RST-V1', 'Rst', 'Vendor', -1, 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('RST-C1', 'Rst Alder', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus, NoTax) VALUES ('RST-P1', 'Rst Build', 'RST-C1', 'Hourly', 0, 'Active', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO Expense (ExpID, ExpDescription) VALUES ('RST-E1', 'Rst lumber')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Activity (ActivityID, ActivityDescription) VALUES ('RST-A1', 'Rst design')")
+        LoginSite.Execute("INSERT OR REPLACE INTO PurchaseOrder (POID, PONumber, VendorID, ClientID, PODate, DueDate, IsInActive) VALUES ('{0E570000-0000-0000-0000-000000000001}', 'RST-600', 'RST-V1', 'RST-C1', '2026-06-01 00:00:00', '2026-07-01 00:00:00', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO PurchaseOrderDetail (PODetailID, POID, ProjectID, ClientID, ItemID, ItemType, Description, Units, Rate) VALUES " &
+                          "('{0E570000-0000-0000-0000-000000000002}', '{0E570000-0000-0000-0000-000000000001}', 'RST-P1', 'RST-C1', 'RST-E1', 0, 'Rst boards', 4, 12.5), " &
+                          "('{0E570000-0000-0000-0000-000000000003}', '{0E570000-0000-0000-0000-000000000001}', 'RST-P1', 'RST-C1', 'RST-A1', 1, 'Rst drafting', 2, 40)")
+        LoginSite.Execute("INSERT INTO PurchaseOrderReceived (POReceiveID, PODetailID, UnitsReceived, DateReceived) VALUES " &
+                          "('{0E570000-0000-0000-0000-000000000004}', '{0E570000-0000-0000-0000-000000000002}', 3, '2026-06-05 00:00:00'), " &
+                          "('{0E570000-0000-0000-0000-000000000005}', '{0E570000-0000-0000-0000-000000000003}', 2, '2026-06-05 00:00:00')")
+
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "txtVendorID", lcSession, "txtVendorID=RST-V1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "!cmdPnlOk", lcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, "chkShowItemLevelDetails", lcSession, "chkShowItemLevelDetails=on")
+        Dim lsRows As String() = Regex.Matches(lsPage, "name=""(gridPORecvItemDetails\$ctl\d+\$chkSel)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value & "=on").ToArray()
+        Assert.Equal(2, lsRows.Length)
+        LoginSite.PostBack(Url, lsPage, "lnkOk", lcSession, lsRows.Concat({"HiddenFieldUnReceivedPOs=True"}).ToArray())
+
+        Dim lsOfBill As String = "(SELECT VendorBillID FROM VendorBill WHERE VendorID = 'RST-V1')"
+        Assert.Equal("2", LoginSite.Scalar("SELECT COUNT(*) FROM PurchaseOrderReceived WHERE PODetailID IN " & OfOrder & " AND VendorBillID = " & lsOfBill))
+        Assert.Equal("RST-E1|3|12.5", LoginSite.Scalar("SELECT ExpID || '|' || ELUnits || '|' || ELCost FROM ExpenseLog WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("RST-A1|2|40.0", LoginSite.Scalar("SELECT ActivityID || '|' || aHours || '|' || TECostRate FROM TimeEntry WHERE VendorBillID = " & lsOfBill))
+        Assert.Equal("117.5|117.5", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
+    End Sub
+
+End Class
