@@ -51,4 +51,23 @@ Public Class RecordsSiteTests
         Assert.Equal("117.5|117.5", LoginSite.Scalar("SELECT SUM(DebitAmount) || '|' || SUM(CreditAmount) FROM APTransactionDetails WHERE VendorBillID = " & lsOfBill))
     End Sub
 
+    ''' <summary>A bill picked in the previous bills list opens with its lines and its balance (the
+    ''' balance reads the credits used against the bill).</summary>
+    <Fact>
+    Public Sub APreviousBillOpensWithItsLines()
+        Const Url As String = "VendorBills/frmVendorBills.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('RST-V2', 'Rst', 'Stone', -1, 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, BillDueDate, BillRef, IsSystem) VALUES ('{0E570000-0000-0000-0000-000000000011}', 'RST-B1', 'RST-V2', '2026-06-02 00:00:00', '2026-07-02 00:00:00', 'RST-REF', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO ExpenseLog (ELID, ELDate, EmployeeID, ProjectID, ExpID, ELDescription, ELUnits, ELCost, ELChgAmt, VendorBillID) VALUES ('{0E570000-0000-0000-0000-000000000012}', '2026-06-02 00:00:00', 'RST-V2', 'RST-P1', 'RST-E1', 'Rst gravel', '4', 20, 80, '{0E570000-0000-0000-0000-000000000011}')")
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkEPreviousBillsTab", lcSession)
+        Dim lsLink As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridPreviousVBs\$ctl\d+\$LnkBillNumber)&#39;,&#39;&#39;\)"">RST-B1<").Groups(1).Value
+        Assert.NotEqual("", lsLink)
+        lsPage = LoginSite.PostBack(Url, lsPage, lsLink, lcSession)
+        Assert.DoesNotContain("SQLite error", lsPage)
+        Assert.Contains("value=""RST-REF"" name=""txtReference""", lsPage)
+        Assert.Contains(">Rst gravel<", lsPage)
+        Assert.Contains(">$80.00<", lsPage)
+    End Sub
+
 End Class

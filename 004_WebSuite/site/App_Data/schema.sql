@@ -100,7 +100,8 @@ CREATE TABLE ActivityGroupDetail (
 );
 CREATE TABLE APCreditUsed (
   Amount REAL,
-  BillCreditTransactionID TEXT
+  BillCreditTransactionID TEXT,
+  VendorBillID GUID
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
