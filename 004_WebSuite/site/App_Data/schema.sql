@@ -100,7 +100,8 @@ CREATE TABLE ActivityGroupDetail (
 );
 CREATE TABLE APCreditUsed (
   Amount REAL,
-  BillCreditTransactionID TEXT
+  BillCreditTransactionID TEXT,
+  VendorBillID GUID
 );
 CREATE TABLE APTransactionDetails (
   APTransDetailID TEXT PRIMARY KEY,
@@ -1217,7 +1218,7 @@ CREATE TABLE PurchaseOrderDetail (
   Units REAL
 );
 CREATE TABLE PurchaseOrderReceived (
-  POReceiveID TEXT PRIMARY KEY,
+  POReceiveID GUID PRIMARY KEY,
   DateReceived DATETIME,
   LastUpdated DATETIME,
   PODetailID GUID,
