@@ -31,6 +31,7 @@
     <asp:Image ID="imgLstPG" runat="server" />
     <asp:TextBox ID="txtCG" runat="server" AutoPostBack="True" />
     <asp:Image ID="imgLstCG" runat="server" />
+    <input type="hidden" id="hdnListPostback" value="0" />
     <asp:DataGrid ID="gridAssignFS" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <PagerStyle Mode="NumericPages" />
       <Columns>

@@ -9,7 +9,7 @@
   <form id="form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:TextBox ID="txtFind" runat="server" />
-    <asp:ImageButton ID="cmdFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />

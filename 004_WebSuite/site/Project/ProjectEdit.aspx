@@ -75,7 +75,7 @@
     <asp:TextBox ID="txtStreet2" runat="server" />
     <asp:TextBox ID="txtCode" runat="server" />
     <asp:TextBox ID="txtPhase" runat="server" />
-    <asp:DropDownList ID="cmbContractType" runat="server"><asp:ListItem>Hourly</asp:ListItem><asp:ListItem>Fixed</asp:ListItem><asp:ListItem>Percentage</asp:ListItem><asp:ListItem>Hourly Not to Exceed</asp:ListItem><asp:ListItem>Recurring</asp:ListItem><asp:ListItem>Recurring With Cap</asp:ListItem><asp:ListItem>Recurring + Expense</asp:ListItem><asp:ListItem>Recurring + Hourly</asp:ListItem><asp:ListItem>Cost + Fixed Fee</asp:ListItem><asp:ListItem>Cost + Percentage</asp:ListItem><asp:ListItem>Marketing</asp:ListItem><asp:ListItem>Overhead</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="cmbContractType" runat="server" AutoPostBack="True"><asp:ListItem>Hourly</asp:ListItem><asp:ListItem>Fixed</asp:ListItem><asp:ListItem>Percentage</asp:ListItem><asp:ListItem>Hourly Not to Exceed</asp:ListItem><asp:ListItem>Recurring</asp:ListItem><asp:ListItem>Recurring With Cap</asp:ListItem><asp:ListItem>Recurring + Expense</asp:ListItem><asp:ListItem>Recurring + Hourly</asp:ListItem><asp:ListItem>Cost + Fixed Fee</asp:ListItem><asp:ListItem>Cost + Percentage</asp:ListItem><asp:ListItem>Marketing</asp:ListItem><asp:ListItem>Overhead</asp:ListItem></asp:DropDownList>
     <asp:DropDownList ID="cmbStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem><asp:ListItem>Main</asp:ListItem><asp:ListItem>Completed</asp:ListItem><asp:ListItem>Hold</asp:ListItem><asp:ListItem>Canceled</asp:ListItem><asp:ListItem>Archived</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtContractAmt" runat="server" />
     <asp:TextBox ID="lblID" runat="server" />
@@ -186,13 +186,13 @@
     <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="lnkAssign" runat="server" Text="Assign" />
     <asp:LinkButton ID="lnkProjHistory" runat="server" Text="ProjHistory" />
     <asp:Image ID="imgList" runat="server" />
     <asp:Image ID="imgLstClient" runat="server" />
     <asp:LinkButton ID="listlinkMgr" runat="server" Text="listlinkMgr" />
-    <asp:ImageButton ID="imgBillingSchedule" runat="server" />
+    <asp:ImageButton ID="imgBillingSchedule" runat="server" AlternateText="BillingSchedule" />
     <asp:TextBox ID="txtContAmtHide" runat="server" />
     <asp:TextBox ID="txtFixedFee" runat="server" />
     <asp:TextBox ID="txtFixedFeePercentage" runat="server" />
@@ -266,7 +266,7 @@
     <asp:TextBox ID="lblTotalAmtOwed" runat="server" />
     <asp:Label ID="Label74" runat="server" />
     <asp:TextBox ID="lblCliRetainerAvl" runat="server" />
-    <asp:CheckBox ID="chkCumulativeData" runat="server" />
+    <asp:CheckBox ID="chkCumulativeData" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="lblBillAmt" runat="server" />
     <asp:Label ID="lblHeaderBilled" runat="server" />
     <asp:Label ID="Label122" runat="server" />
@@ -303,7 +303,7 @@
     <asp:Label ID="Label23" runat="server" />
     <asp:Label ID="lblCustomHR" runat="server" />
     <asp:Label ID="Label8" runat="server" />
-    <asp:ImageButton ID="cmdAddNewClient" runat="server" />
+    <asp:ImageButton ID="cmdAddNewClient" runat="server" AlternateText="AddNewClient" />
     <asp:Label ID="Label30" runat="server" />
     <asp:Label ID="Label31" runat="server" />
     <asp:TextBox ID="txtExpAmt" runat="server" />
@@ -316,7 +316,7 @@
     <asp:CheckBox ID="ChkSameasClient" runat="server" />
     <asp:LinkButton ID="lnkClientFilters" runat="server" Text="ClientFilters" />
     <asp:LinkButton ID="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
-    <asp:Button ID="btnCreatePhase" runat="server" />
+    <asp:Button ID="btnCreatePhase" runat="server" Text="CreatePhase" />
     <asp:Panel ID="PanelCustomContainer" runat="server" />
     <asp:Label ID="lblProjOther1" runat="server" />
     <asp:Label ID="lblProjOther2" runat="server" />
@@ -341,7 +341,7 @@
     <asp:DropDownList ID="cmbFreq" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Weekly</asp:ListItem><asp:ListItem>Biweekly</asp:ListItem><asp:ListItem>Semimonthly</asp:ListItem><asp:ListItem>Monthly</asp:ListItem><asp:ListItem>Bimonthly</asp:ListItem><asp:ListItem>Quarterly</asp:ListItem><asp:ListItem>Semi-Annually</asp:ListItem><asp:ListItem>Annually</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label45" runat="server" />
     <asp:TextBox ID="mskRetainerAmt" runat="server" />
-    <asp:ImageButton ID="cmdRetainerPrint" runat="server" />
+    <asp:ImageButton ID="cmdRetainerPrint" runat="server" AlternateText="RetainerPrint" />
     <asp:Label ID="Label36" runat="server" />
     <asp:Label ID="lblSFS" runat="server" />
     <asp:Label ID="lblExpFS" runat="server" />
@@ -370,7 +370,7 @@
     <asp:TextBox ID="txtProfileCode" runat="server" />
     <asp:Label ID="Label44" runat="server" />
     <asp:DropDownList ID="cmbContact2" runat="server" DataValueField="CliConID" DataTextField="CliConID" />
-    <asp:ImageButton ID="imgClientContact" runat="server" />
+    <asp:ImageButton ID="imgClientContact" runat="server" AlternateText="ClientContact" />
     <asp:CheckBox ID="SendInvoiceToContacts" runat="server" />
     <asp:Label ID="Label90" runat="server" />
     <asp:CheckBox ID="chkCustInvoiceNo" runat="server" />

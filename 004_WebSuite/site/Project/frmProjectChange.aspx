@@ -17,7 +17,7 @@
     <asp:Label ID="lblApplyChangesTo" runat="server" />
     <asp:RadioButton ID="optProjects" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
     <asp:TextBox ID="txtSelectProj" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="List" />
     <asp:Panel ID="PanProj" runat="server" />
     <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="False">
       <Columns>
@@ -76,7 +76,7 @@
     <asp:DropDownList ID="cmbFeeSchd" runat="server" DataValueField="FSID" DataTextField="myText" />
     <asp:DropDownList ID="cmbRecrFreq" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem>Weekly</asp:ListItem><asp:ListItem>Biweekly</asp:ListItem><asp:ListItem>Semimonthly</asp:ListItem><asp:ListItem>Monthly</asp:ListItem><asp:ListItem>Bimonthly</asp:ListItem><asp:ListItem>Quarterly</asp:ListItem><asp:ListItem>Semi-Annually</asp:ListItem><asp:ListItem>Annually</asp:ListItem></asp:DropDownList>
     <asp:DropDownList ID="cboTerms" runat="server" />
-    <asp:ImageButton ID="imgCustomSection" runat="server" />
+    <asp:ImageButton ID="imgCustomSection" runat="server" AlternateText="CustomSection" />
     <asp:CheckBox ID="chkOther1" runat="server" />
     <asp:Label ID="lblOther1" runat="server" />
     <asp:TextBox ID="txtOther1" runat="server" />

@@ -46,12 +46,12 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Label ID="lblTitle" runat="server" />
     <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:ImageButton ID="cmdClose" runat="server" />
-    <asp:ImageButton ID="cmdSave" runat="server" />
+    <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
+    <asp:ImageButton ID="cmdSave" runat="server" AlternateText="Save" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:ImageButton ID="cmdHelp" runat="server" />
+    <asp:ImageButton ID="cmdHelp" runat="server" AlternateText="Help" />
   </form>
 </body>
 </html>

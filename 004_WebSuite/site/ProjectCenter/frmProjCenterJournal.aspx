@@ -45,7 +45,7 @@
     <asp:Label ID="lblTo" runat="server" />
     <asp:TextBox ID="txtDateTo" runat="server" />
     <asp:Panel ID="PanList" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="List" />
     <asp:TextBox ID="txtMultiProjectIDS" runat="server" />
     <asp:Panel ID="PanListProject" runat="server" />
     <asp:DataGrid ID="gridProjectList" runat="server" AutoGenerateColumns="False">
@@ -99,6 +99,7 @@
     <asp:TextBox ID="txtProjID" runat="server" />
     <asp:Image ID="lstNewProjID" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
+    <input type="hidden" id="Hidden2" value="0" />
   </form>
 </body>
 </html>

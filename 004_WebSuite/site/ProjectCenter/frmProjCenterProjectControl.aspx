@@ -32,6 +32,7 @@
     <asp:LinkButton ID="EmployeeReAssign" runat="server" Text="EmployeeReAssign" />
     <asp:Panel ID="PanelMain1" runat="server" />
     <asp:HiddenField ID="hddnECMesage" runat="server" />
+    <input type="hidden" id="Hidden1" value="0" />
     <asp:TextBox ID="txtProject" runat="server" />
     <asp:TextBox ID="txtProjectName" runat="server" />
     <asp:Label ID="lblProject" runat="server" />

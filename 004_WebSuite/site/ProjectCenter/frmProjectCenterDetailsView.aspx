@@ -122,6 +122,7 @@
     <asp:Chart ID="cht_TimeLine" runat="server" />
     <asp:Panel ID="pnlHistory" runat="server" />
     <div id="ifProjectHistory" runat="server"></div>
+    <asp:Panel ID="Advancedmemo" runat="server" />
     <img id="memoTimeStamp" runat="server" alt="" />
     <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
     <asp:LinkButton ID="Lnkcleartxtmemo" runat="server" Text="cleartxtmemo" />

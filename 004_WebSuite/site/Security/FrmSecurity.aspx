@@ -14,7 +14,7 @@
     <asp:LinkButton ID="lnkClone" runat="server" Text="lnkClone" />
     <asp:LinkButton ID="lnkReportSecurity" runat="server" Text="lnkReportSecurity" />
     <asp:LinkButton ID="lnkReset" runat="server" Text="lnkReset" />
-    <asp:CheckBox ID="chkSelect" runat="server" />
+    <asp:CheckBox ID="chkSelect" runat="server" AutoPostBack="True" />
     <asp:Panel ID="mainDiv" runat="server" />
     <asp:Panel ID="PanelMain" runat="server" />
     <asp:LinkButton ID="LnkBtn1" runat="server" Text="LnkBtn1" />
@@ -46,9 +46,9 @@
     </asp:GridView>
     <asp:Panel ID="pnlTemplateName" runat="server" />
     <asp:Panel ID="Panel1" runat="server" />
-    <asp:ImageButton ID="cmdTemplateNameOk" runat="server" />
+    <asp:ImageButton ID="cmdTemplateNameOk" runat="server" AlternateText="TemplateNameOk" />
     <asp:LinkButton ID="lnkTemplateNameOk" runat="server" Text="lnkTemplateNameOk" />
-    <asp:ImageButton ID="cmdTemplateNameCancel" runat="server" />
+    <asp:ImageButton ID="cmdTemplateNameCancel" runat="server" AlternateText="TemplateNameCancel" />
     <asp:LinkButton ID="lnkTemplateNameCancel" runat="server" Text="lnkTemplateNameCancel" />
     <asp:TextBox ID="txtTemplateName" runat="server" />
     <asp:Label ID="Label36" runat="server" />

@@ -21,7 +21,7 @@
     <asp:TextBox ID="txtClass" runat="server" />
     <asp:TextBox ID="txtClassification" runat="server" />
     <asp:TextBox ID="txtddMonthPaid" runat="server" />
-    <asp:CheckBox ID="chkPaid" runat="server" />
+    <asp:CheckBox ID="chkPaid" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="TxtCstm1" runat="server" style="position:absolute; top:600px; left:0px; width:150px;" />
     <asp:TextBox ID="TxtCstm2" runat="server" style="position:absolute; top:625px; left:0px; width:150px;" />
     <asp:TextBox ID="TxtCstm3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" />
@@ -87,7 +87,7 @@
         <asp:BoundColumn DataField="ForeignAmount" HeaderText="Foreign Amount" SortExpression="ForeignAmount" />
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="CostAmt" HeaderText="Cost Amount" SortExpression="CostAmt" />
-        <asp:TemplateColumn Visible="False"><ItemTemplate><asp:LinkButton ID="imgAttachments" runat="server" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn Visible="False"><ItemTemplate><asp:LinkButton ID="imgAttachments" runat="server" Text="Attachments" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:TextBox ID="txtEmpProj2" runat="server" />
@@ -180,7 +180,7 @@
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="CallFromFrmList" runat="server" />
     <asp:Panel ID="pnlTotal" runat="server" />
-    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" />
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
     <asp:Label ID="lblTotalBillablePerc" runat="server" />
     <asp:Label ID="lblCaptionBillableUnits" runat="server" />
     <asp:Label ID="lblBillableUnits" runat="server" />

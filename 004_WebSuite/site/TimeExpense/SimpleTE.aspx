@@ -45,7 +45,7 @@
     <asp:Panel ID="pnlSummary" runat="server" />
     <asp:Label ID="lblSummary" runat="server" />
     <asp:Panel ID="pnlTotal" runat="server" />
-    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" />
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
     <asp:Label ID="lblBillablePercentage" runat="server" />
     <asp:Label ID="lblBillableHours" runat="server" />
     <asp:Label ID="lblNonBillableHours" runat="server" />
@@ -54,7 +54,7 @@
     <asp:HiddenField ID="hdnSTCOPtionalPanelSecurity" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="lnkAttachFiles" />
-    <asp:CheckBox ID="chkShowWeekends" runat="server" />
+    <asp:CheckBox ID="chkShowWeekends" runat="server" AutoPostBack="True" />
     <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList>
     <asp:TextBox ID="txtEmpProj" runat="server" />
     <asp:TextBox ID="txtMsg" runat="server" />
@@ -82,7 +82,7 @@
     <asp:CheckBox ID="chkShowTotals" runat="server" />
     <asp:CheckBox ID="chkShowControlHours" runat="server" />
     <asp:CheckBox ID="chkMatchByName" runat="server" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="LnkEmpProjFilters" />
     <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="lnkWorkFlow" />
     <asp:LinkButton ID="lnkClearBlankRows" runat="server" Text="lnkClearBlankRows" />

@@ -26,7 +26,7 @@
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblSubmitTo" runat="server" />
     <div id="divSubmitTo" runat="server"></div>
-    <asp:CheckBox ID="chk_ShowVendors" runat="server" />
+    <asp:CheckBox ID="chk_ShowVendors" runat="server" AutoPostBack="True" />
     <div id="divCustom" runat="server"></div>
     <asp:Label ID="lblCustom" runat="server" />
     <asp:Label ID="lblWorkFlowType" runat="server" />

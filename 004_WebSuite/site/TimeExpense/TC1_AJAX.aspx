@@ -13,7 +13,7 @@
     <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="lnkNew" />
     <asp:LinkButton ID="lnkCancelAll" runat="server" Text="lnkCancelAll" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:DataGrid ID="gridTE" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgEdit" runat="server" CommandName="Select" Text="Edit" /></ItemTemplate></asp:TemplateColumn>
@@ -113,7 +113,7 @@
     <asp:Label ID="lblNonBillableHours" runat="server" />
     <asp:Label ID="lblBillablePercentage" runat="server" />
     <asp:Label ID="lblTotHrs" runat="server" />
-    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" />
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
     <asp:Label ID="lblQuickEntry" runat="server" />
     <asp:Panel ID="pnlNewEntry" runat="server" />
     <asp:Label ID="lblQEDateHeader" runat="server" />

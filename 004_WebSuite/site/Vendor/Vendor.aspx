@@ -9,6 +9,7 @@
   <form id="Form2" runat="server">
     <asp:HiddenField ID="hdnVendorFocus" runat="server" />
     <asp:Panel ID="pnlBottom" runat="server" />
+    <asp:Panel ID="pnlOptions" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="lnkNew" />

@@ -50,7 +50,7 @@
     <asp:TextBox ID="txtReminderDate" runat="server" />
     <asp:Label ID="Label21" runat="server" />
     <asp:TextBox ID="txtRemindersFor" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="List" />
     <asp:Panel ID="PanVendor" runat="server" />
     <asp:DataGrid ID="gridVendor" runat="server" AutoGenerateColumns="False">
       <Columns>
@@ -134,7 +134,7 @@
     <asp:LinkButton ID="lnkViewTasks" runat="server" Text="lnkViewTasks" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="lnkAttachFiles" />
     <asp:LinkButton ID="lnkClone" runat="server" Text="lnkClone" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:Panel ID="VendorTabs" runat="server" />
     <asp:Panel ID="btnVenGeneral" runat="server" />
     <asp:Panel ID="btnVenRate" runat="server" />

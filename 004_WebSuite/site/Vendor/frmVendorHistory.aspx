@@ -13,7 +13,7 @@
     <asp:Label ID="Label4" runat="server" />
     <asp:Label ID="lblTotAmtPO" runat="server" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:ImageButton ID="cmdClose" runat="server" />
+    <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
     <asp:DataGrid ID="grdPO" runat="server" AutoGenerateColumns="False" AllowSorting="True">
       <Columns>
         <asp:BoundColumn DataField="PONumber" HeaderText="PO Number" SortExpression="PONumber" />

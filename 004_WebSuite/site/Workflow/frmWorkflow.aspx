@@ -24,7 +24,7 @@
     <asp:Label ID="lblFrom" runat="server" />
     <asp:Label ID="lblPeriod" runat="server" />
     <asp:Label ID="lblActionBy" runat="server" />
-    <asp:DropDownList ID="cmbTimeFrame" runat="server">
+    <asp:DropDownList ID="cmbTimeFrame" runat="server" DataTextField="Name" AutoPostBack="True">
       <asp:ListItem>All</asp:ListItem>
       <asp:ListItem>Day</asp:ListItem>
       <asp:ListItem>Week</asp:ListItem>
