@@ -39,7 +39,7 @@
           <asp:BoundColumn DataField="ModuleType" HeaderText="Module" SortExpression="ModuleType" />
           <asp:BoundColumn DataField="Action" HeaderText="Action" SortExpression="Action" />
           <asp:BoundColumn DataField="EntryID" HeaderText="Entry" SortExpression="EntryID" />
-          <asp:TemplateColumn HeaderText="Status"><ItemTemplate><asp:LinkButton ID="Status" runat="server" CssClass="icon-info" /></ItemTemplate></asp:TemplateColumn>
+          <asp:TemplateColumn HeaderText="Status"><ItemTemplate><asp:LinkButton ID="Status" runat="server" CssClass="icon-info" Text="Status" /></ItemTemplate></asp:TemplateColumn>
           <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="lnkDeleteRow" runat="server" CommandName="Select" CommandArgument="DELETEROW" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
         </Columns>
       </asp:DataGrid>

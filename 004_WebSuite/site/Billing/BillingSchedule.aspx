@@ -18,7 +18,7 @@
     <asp:LinkButton ID="lnkEditClose" runat="server" Text="EditClose" />
     <asp:Label ID="lblRows" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="Label1" runat="server" />
     <asp:TextBox ID="txtProj" runat="server" />

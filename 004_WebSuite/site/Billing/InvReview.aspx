@@ -7,7 +7,7 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
@@ -24,7 +24,7 @@
     <asp:LinkButton ID="lnkProjFilter" runat="server" Text="ProjFilter" />
     <asp:LinkButton ID="lnkClientFilters" runat="server" Text="ClientFilters" />
     <asp:Label ID="Label8" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
     <asp:LinkButton ID="lnkReverse" runat="server" Text="Reverse" />
@@ -65,8 +65,8 @@
     <asp:CheckBox ID="chkISC" runat="server" />
     <asp:CheckBox ID="chkPrinted" runat="server" />
     <asp:CheckBox ID="chkUnprinted" runat="server" />
-    <asp:CheckBox ID="chkDraftInv" runat="server" />
-    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" />
+    <asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkShowVoidInvoices" runat="server" />
     <asp:CheckBox ID="chkVoidInvoicesOnly" runat="server" />
     <asp:Panel ID="pnlMore" runat="server" />

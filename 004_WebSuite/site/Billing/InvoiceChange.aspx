@@ -20,7 +20,7 @@
     <asp:CheckBox ID="chkChangMemo" runat="server" />
     <asp:CheckBox ID="chkTemplateTo" runat="server" />
     <asp:TextBox ID="txt_DateTo" runat="server" />
-    <asp:ImageButton ID="ImgBtnBrowseTemplate" runat="server" />
+    <asp:ImageButton ID="ImgBtnBrowseTemplate" runat="server" AlternateText="..." />
     <asp:CheckBox ID="chkChang2ndMemo" runat="server" />
     <asp:TextBox ID="txtChange2ndMemoTo" runat="server" TextMode="MultiLine" />
     <asp:Image ID="memoTimeStamp2" runat="server" />

@@ -110,6 +110,7 @@
     <asp:HiddenField ID="hdnContrilIdToFocus" runat="server" />
     <asp:HiddenField ID="currentDateCulture" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
+    <input type="hidden" id="hdnPostback" value="0" />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkProjJournal" runat="server" Text="ProjJournal" />
@@ -123,7 +124,7 @@
     <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
     <asp:Label ID="lblRows" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:LinkButton ID="lnkTD" runat="server" Text="TD" />
     <asp:LinkButton ID="lnkExpDetails" runat="server" Text="ExpDetails" />
     <asp:Panel ID="Panel1" runat="server" />

@@ -42,7 +42,7 @@
     <asp:Image ID="imgLstClient" runat="server" />
     <asp:DataGrid ID="gridClientRH" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" AlternateText="+" /></ItemTemplate></asp:TemplateColumn>
         <asp:ButtonColumn CommandName="Select" Text="Select" />
         <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" SortExpression="Client.ClientID" />
         <asp:BoundColumn DataField="ClientCompany" HeaderText="Company" SortExpression="Client.ClientCompany" />

@@ -48,7 +48,7 @@
         <asp:BoundColumn DataField="TransactionInvBillAmt" HeaderText="Invoiced" />
         <asp:BoundColumn DataField="TransactionPayAmtApplied" HeaderText="Received" />
         <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice No." />
-        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgEdit" runat="server" CommandName="Select" ToolTip="Edit" /><asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Delete" ToolTip="Delete" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgEdit" runat="server" CommandName="Select" ToolTip="Edit" AlternateText="Edit" /><asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Delete" ToolTip="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />

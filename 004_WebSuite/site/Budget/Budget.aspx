@@ -8,11 +8,11 @@
 <body>
   <form id="Form1" runat="server">
     <asp:Label ID="Label12" runat="server" />
-    <asp:DropDownList ID="ddEFS" runat="server" />
-    <asp:CheckBox ID="chkShowVendors" runat="server" />
+    <asp:DropDownList ID="ddEFS" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkShowVendors" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkApprove" runat="server" />
     <asp:LinkButton ID="lnkbtnshowEst" runat="server" Text="btnshowEst" />
-    <asp:CheckBox ID="ChkApprovedOnly" runat="server" />
+    <asp:CheckBox ID="ChkApprovedOnly" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlTotalSummary" runat="server" />
     <asp:Label ID="Label1" runat="server" />
     <asp:TextBox ID="txtLabTotal" runat="server" />
@@ -22,7 +22,7 @@
     <asp:TextBox ID="txtMiscAmt" runat="server" />
     <asp:Label ID="Label4" runat="server" />
     <asp:TextBox ID="txtTotal" runat="server" />
-    <asp:CheckBox ID="chkGetRatesFromActivity" runat="server" />
+    <asp:CheckBox ID="chkGetRatesFromActivity" runat="server" AutoPostBack="True" />
     <asp:Panel ID="Panel1" runat="server" />
     <asp:LinkButton ID="btnService" runat="server" Text="Service" />
     <asp:LinkButton ID="btnExpense" runat="server" Text="Expense" />
@@ -99,11 +99,11 @@
     <asp:Label ID="lblUnit" runat="server" />
     <asp:TextBox ID="txtUnit" runat="server" />
     <asp:Label ID="Label14" runat="server" />
-    <asp:DropDownList ID="ddEmpGroupId" runat="server" />
+    <asp:DropDownList ID="ddEmpGroupId" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblAGID" runat="server" />
-    <asp:DropDownList ID="ddAGID" runat="server" />
+    <asp:DropDownList ID="ddAGID" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblXGID" runat="server" />
-    <asp:DropDownList ID="ddXGID" runat="server" />
+    <asp:DropDownList ID="ddXGID" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblCost" runat="server" />
     <asp:TextBox ID="txtCost" runat="server" />
     <asp:Label ID="lblCostRate" runat="server" />
@@ -158,7 +158,7 @@
     <asp:Label ID="Label10" runat="server" />
     <asp:TextBox ID="txtBudgetDesc" runat="server" />
     <asp:Label ID="Label9" runat="server" />
-    <asp:DropDownList ID="ddSFS" runat="server" />
+    <asp:DropDownList ID="ddSFS" runat="server" AutoPostBack="True" />
     <asp:TextBox ID="txtTax2" runat="server" />
     <asp:Label ID="lblMU" runat="server" />
     <asp:TextBox ID="txtMU" runat="server" />

@@ -9,7 +9,7 @@
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:TextBox ID="txtFind" runat="server" />
-    <asp:ImageButton ID="cmdFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
@@ -29,7 +29,7 @@
     <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
     <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
-        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" AlternateText="+" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="ClientID" Visible="False" />
         <asp:BoundColumn DataField="ClientID" HeaderText="ID" SortExpression="ClientID" />
         <asp:BoundColumn DataField="ClientCompany" HeaderText="Company" SortExpression="ClientCompany" />

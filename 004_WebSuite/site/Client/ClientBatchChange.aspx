@@ -17,7 +17,7 @@
     <asp:Label ID="lblApplyChangesTo" runat="server" />
     <asp:RadioButton ID="optClients" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
     <asp:TextBox ID="txtClientSelections" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="..." />
     <asp:Panel ID="PanClient" runat="server" />
     <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False">
       <Columns>

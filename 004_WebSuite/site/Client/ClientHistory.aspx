@@ -12,7 +12,7 @@
     <asp:Label ID="lblClientID" runat="server" />
     <asp:Label ID="lblClientName" runat="server" />
     <asp:Label ID="lblTotAmt" runat="server" />
-    <asp:ImageButton ID="cmdClose" runat="server" />
+    <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:Label ID="lblRows" runat="server" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" OnSelectedIndexChanged="ddRows_SelectedIndexChanged" />

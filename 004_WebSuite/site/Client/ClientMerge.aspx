@@ -12,7 +12,7 @@
     <asp:LinkButton ID="lnkOK" runat="server" Text="OK" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:TextBox ID="txtFind" runat="server" />
-    <asp:ImageButton ID="cmdFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
     <asp:Label ID="lblselclient" runat="server" />
     <asp:Label ID="lblMerge" runat="server" />
     <asp:TextBox ID="txtMergeWith" runat="server" />

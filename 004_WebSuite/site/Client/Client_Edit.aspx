@@ -127,16 +127,16 @@
     <asp:LinkButton ID="lnkPrintClientTranDetails" runat="server" Text="PrintClientTranDetails" />
     <asp:LinkButton ID="lnkPrintClientRetainerStatus" runat="server" Text="PrintClientRetainerStatus" />
     <asp:LinkButton ID="lnkPrintClientTESummary" runat="server" Text="PrintClientTESummary" />
-    <asp:ImageButton ID="cmdContact" runat="server" />
+    <asp:ImageButton ID="cmdContact" runat="server" AlternateText="Contact" />
     <asp:LinkButton ID="LnkContact" runat="server" Text="LnkContact" />
-    <asp:ImageButton ID="cmdTasks" runat="server" />
+    <asp:ImageButton ID="cmdTasks" runat="server" AlternateText="Tasks" />
     <asp:LinkButton ID="lnkTasks" runat="server" Text="Tasks" />
-    <asp:ImageButton ID="cmdViewTasks" runat="server" />
+    <asp:ImageButton ID="cmdViewTasks" runat="server" AlternateText="View Tasks" />
     <asp:LinkButton ID="lnkViewTasks" runat="server" Text="ViewTasks" />
     <asp:LinkButton ID="lnkClone" runat="server" Text="Clone" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
-    <asp:CheckBox ID="chk_Status" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Panel ID="btnGeneral" runat="server" />
     <asp:Panel ID="btnBilling" runat="server" />
@@ -146,7 +146,7 @@
     <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" />
     <asp:LinkButton ID="lnkNext" runat="server" Text="Next" />
     <asp:Panel ID="ClientGeneral" runat="server" />
-    <asp:CheckBox ID="chkAutoAdd" runat="server" />
+    <asp:CheckBox ID="chkAutoAdd" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlAddNewProj" runat="server" />
     <asp:Label ID="Label14" runat="server" />
     <asp:TextBox ID="txtcProjectID" runat="server" />
@@ -234,6 +234,7 @@
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="Hidden1" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <input type="hidden" id="Hidden2" name="Hidden2" />
   </form>
 </body>
 </html>

@@ -13,7 +13,7 @@
     <asp:LinkButton ID="lnkSelectLinkFile" runat="server" Text="SelectLinkFile" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:Label ID="Label8" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
     <asp:LinkButton ID="lnkSelectExisting" runat="server" Text="SelectExisting" />
     <asp:Panel ID="Panel4" runat="server" />
@@ -21,15 +21,15 @@
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
     <asp:LinkButton ID="lnkReverse" runat="server" Text="Reverse" />
     <asp:LinkButton ID="lnkMemorize" runat="server" Text="Memorize" />
-    <asp:ImageButton ID="cmdClient" runat="server" />
+    <asp:ImageButton ID="cmdClient" runat="server" AlternateText="Client" />
     <asp:LinkButton ID="lnkClient" runat="server" Text="Client" />
-    <asp:ImageButton ID="cmdClientManager" runat="server" />
+    <asp:ImageButton ID="cmdClientManager" runat="server" AlternateText="Client Manager" />
     <asp:LinkButton ID="lnkClientManager" runat="server" Text="ClientManager" />
-    <asp:ImageButton ID="cmdProjectManager" runat="server" />
+    <asp:ImageButton ID="cmdProjectManager" runat="server" AlternateText="Project Manager" />
     <asp:LinkButton ID="lnkProjectManager" runat="server" Text="ProjectManager" />
-    <asp:ImageButton ID="cmdSWPreview" runat="server" />
+    <asp:ImageButton ID="cmdSWPreview" runat="server" AlternateText="SW Preview" />
     <asp:LinkButton ID="lnkSWPreview" runat="server" Text="SWPreview" />
-    <asp:ImageButton ID="cmdOther" runat="server" />
+    <asp:ImageButton ID="cmdOther" runat="server" AlternateText="Other" />
     <asp:LinkButton ID="lnkOther" runat="server" Text="Other" />
     <div id="Div1" runat="server"></div>
     <asp:Panel ID="pnlMain" runat="server" />
@@ -58,8 +58,8 @@
     <asp:CheckBox ID="chkISC" runat="server" />
     <asp:CheckBox ID="chkPrinted" runat="server" />
     <asp:CheckBox ID="chkUnprinted" runat="server" />
-    <asp:CheckBox ID="chkDraftInv" runat="server" />
-    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" />
+    <asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkShowVoidInvoices" runat="server" />
     <asp:LinkButton ID="lnkColChooser" runat="server" Text="ColChooser" />
     <asp:Panel ID="pnlSelectionPanel" runat="server" />
@@ -71,7 +71,7 @@
     <asp:TextBox ID="txtTo" runat="server" />
     <asp:Image ID="imgListTo" runat="server" />
     <asp:DropDownList ID="cmbTo" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" />
+    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblViewBy2" runat="server" />
     <asp:TextBox ID="txtDateFrom1" runat="server" />
     <asp:TextBox ID="txtDateTo1" runat="server" />

@@ -16,10 +16,10 @@
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:Label ID="Label8" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:Panel ID="PnlProjCtlFilters" runat="server" />
     <asp:TextBox ID="txtProjectID" runat="server" />
-    <asp:CheckBox ID="chkActiveJournals" runat="server" />
+    <asp:CheckBox ID="chkActiveJournals" runat="server" AutoPostBack="True" />
     <asp:ListBox ID="lstReporttypes" runat="server" />
     <asp:Panel ID="Panel3" runat="server" />
     <asp:TextBox ID="txtJournalNotes" runat="server" />
@@ -57,6 +57,7 @@
     <asp:CheckBox ID="chkNewJournalActive" runat="server" />
     <asp:DropDownList ID="ddJournalType" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
+    <input type="hidden" id="Hidden2" value="0" />
   </form>
 </body>
 </html>

@@ -54,7 +54,7 @@
       <asp:TextBox ID="txtcust5" runat="server" style="top:120px;left:0px;width:150px;" />
       <asp:Label ID="Label13" runat="server" Text="Message on Invoice:" />
       <asp:TextBox ID="txtMsgOnInvoice" runat="server" />
-      <asp:ImageButton ID="btnImgApply" runat="server" />
+      <asp:ImageButton ID="btnImgApply" runat="server" AlternateText="Apply" />
       <asp:Label ID="Label19" runat="server" />
       <asp:Label ID="lblLogo" runat="server" Text="Logo:" />
       <asp:Label ID="Label1" runat="server" />

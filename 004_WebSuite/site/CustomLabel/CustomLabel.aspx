@@ -40,6 +40,7 @@
     <asp:TextBox ID="lblTableName" runat="server" />
     <asp:TextBox ID="lblFieldName" runat="server" />
     <asp:HiddenField ID="HiddenField1" runat="server" />
+    <a id="cmdHelp" href="#" onfocus="if(document.getElementById('HiddenField1').value==1) __doPostBack('fillCustomListCombo','');"></a>
   </form>
 </body>
 </html>

@@ -18,7 +18,7 @@
     <asp:Label ID="lblApplyChangesTo" runat="server" />
     <asp:RadioButton ID="optEmps" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
     <asp:TextBox ID="txtSelectEmp" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="..." />
     <asp:Panel ID="PanEmp" runat="server" />
     <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False">
       <Columns>

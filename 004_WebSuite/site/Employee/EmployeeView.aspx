@@ -105,7 +105,7 @@
     <asp:LinkButton ID="lnkTasks" runat="server" Text="Tasks" />
     <asp:LinkButton ID="lnkViewTasks" runat="server" Text="ViewTasks" />
     <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:Panel ID="EmployeeTabs" runat="server" />
     <asp:Panel ID="btnEmpGeneral" runat="server" />
     <asp:Panel ID="btnEmpRate" runat="server" />
@@ -131,7 +131,7 @@
     <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
     <asp:Label ID="lblEmpRole" runat="server" />
     <asp:DropDownList ID="ddEmpRole" runat="server" DataTextField="EmpRole" DataValueField="EmpRoleIndex" />
-    <asp:ImageButton ID="imgAllocateUnitsHours" runat="server" />
+    <asp:ImageButton ID="imgAllocateUnitsHours" runat="server" AlternateText="Allocate Hours/Units" />
     <asp:Label ID="lblEmpSecurity" runat="server" />
     <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label16" runat="server" />
@@ -145,7 +145,7 @@
     <asp:TextBox ID="txtEmpTitle" runat="server" />
     <asp:Label ID="lblSubmitTo" runat="server" />
     <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Client Manager</asp:ListItem><asp:ListItem>Project Manager</asp:ListItem><asp:ListItem>Employee Manager</asp:ListItem></asp:DropDownList>
-    <asp:ImageButton ID="imgEditSecurity" runat="server" />
+    <asp:ImageButton ID="imgEditSecurity" runat="server" AlternateText="Edit Security" />
     <asp:Label ID="lblEmpManager" runat="server" />
     <asp:TextBox ID="txtMangr" runat="server" />
     <asp:Image ID="lstcmbEmpMgr" runat="server" />
@@ -244,7 +244,7 @@
     <asp:TextBox ID="txtEmpDedAmt2Amt" runat="server" />
     <asp:Label ID="Label6" runat="server" />
     <asp:Panel ID="EmployeePerformance" runat="server" />
-    <asp:DropDownList ID="cmbDateShortCuts" runat="server">
+    <asp:DropDownList ID="cmbDateShortCuts" runat="server" AutoPostBack="True">
       <asp:ListItem>This Week</asp:ListItem>
       <asp:ListItem>This Week to Date</asp:ListItem>
       <asp:ListItem>This Month</asp:ListItem>
@@ -334,7 +334,7 @@
     <asp:TextBox ID="txtEmpRemindMess" runat="server" />
     <asp:Label ID="Label21" runat="server" />
     <asp:TextBox ID="txtRemindersFor" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="..." />
     <asp:Panel ID="PanEmp" runat="server" />
     <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False">
       <Columns>

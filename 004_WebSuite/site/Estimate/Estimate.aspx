@@ -111,9 +111,9 @@
     <asp:TextBox ID="txtact" runat="server" />
     <asp:Image ID="lstact" runat="server" />
     <asp:Label ID="lblActivityGrp" runat="server" />
-    <asp:DropDownList ID="ddAGID" runat="server" />
+    <asp:DropDownList ID="ddAGID" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblExpGrp" runat="server" />
-    <asp:DropDownList ID="ddXGID" runat="server" />
+    <asp:DropDownList ID="ddXGID" runat="server" AutoPostBack="True" />
     <asp:Label ID="lblUnit" runat="server" />
     <asp:TextBox ID="txtUnit" runat="server" />
     <asp:Label ID="lblHrs" runat="server" />
@@ -162,6 +162,8 @@
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
+    <input type="hidden" id="Hidden2" value="0" />
+    <input type="hidden" id="cmdDeletEstimate" />
     <div id="Conformationdiv" runat="server"></div>
   </form>
 </body>

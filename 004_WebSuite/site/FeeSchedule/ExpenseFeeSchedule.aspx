@@ -23,7 +23,7 @@
     <asp:LinkButton ID="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
     <asp:LinkButton ID="lnkExpensFilters" runat="server" Text="ExpensFilters" />
     <asp:LinkButton ID="LnkAssign" runat="server" Text="LnkAssign" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlSchedule" runat="server" />
     <asp:Label ID="lblShID" runat="server" />
     <asp:DropDownList ID="ddScheduleID" runat="server" AutoPostBack="True" DataTextField="FSExpID" />

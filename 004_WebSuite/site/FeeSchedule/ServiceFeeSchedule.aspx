@@ -74,6 +74,7 @@
     <asp:TextBox ID="TxtFSAssigned" runat="server" />
     <asp:ListBox ID="LstReports" runat="server" />
     <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
+    <input type="hidden" id="Hidden1" value="0" />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
     <asp:LinkButton ID="lnkPrintSFS" runat="server" Text="lnkPrintSFS" />
@@ -90,7 +91,7 @@
     <asp:LinkButton ID="lnkEmpProjFilters" runat="server" Text="lnkEmpProjFilters" />
     <asp:LinkButton ID="lnkActivityFilters" runat="server" Text="lnkActivityFilters" />
     <asp:LinkButton ID="LnkAssign" runat="server" Text="LnkAssign" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
     <asp:CheckBox ID="chkActiveSfs" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlSchedule" runat="server" />
     <asp:Label ID="lblScheduleID" runat="server" />

@@ -9,7 +9,7 @@
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:TextBox ID="txtFind" runat="server" />
-    <asp:ImageButton ID="cmdFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
@@ -38,6 +38,7 @@
         <asp:BoundField DataField="Col5" HeaderText="Col5" SortExpression="Col5" />
       </Columns>
     </asp:GridView>
+    <input type="hidden" id="Hidden2" value="0" />
     <asp:Panel ID="Panel3" runat="server" />
     <asp:Button ID="cmdAdd" runat="server" Text="Add" />
     <asp:Button ID="cmdRemove" runat="server" Text="Remove" />

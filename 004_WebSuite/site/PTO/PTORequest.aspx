@@ -16,7 +16,7 @@
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:LinkButton ID="lnkPrintPTO2" runat="server" Text="PrintPTO2" />
     <asp:LinkButton ID="lnkPrintPTO3" runat="server" Text="PrintPTO3" />
-    <asp:CheckBox ID="chkShowEmployeesOnly" runat="server" />
+    <asp:CheckBox ID="chkShowEmployeesOnly" runat="server" AutoPostBack="True" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Label ID="lblEmployee" runat="server" />
     <asp:TextBox ID="txtEmpFrom" runat="server" />

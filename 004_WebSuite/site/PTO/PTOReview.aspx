@@ -33,7 +33,7 @@
     <asp:TextBox ID="txtTo" runat="server" />
     <asp:Image ID="imgListTo" runat="server" />
     <asp:TextBox ID="txtEmployeeIDS" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" />
+    <asp:ImageButton ID="Image1" runat="server" AlternateText="..." />
     <asp:Panel ID="PanFilter" runat="server" />
     <asp:CheckBox ID="chkApprovedOnly" runat="server" />
     <asp:CheckBox ID="chkUnApprovedOnly" runat="server" />
@@ -70,6 +70,7 @@
     </asp:DataGrid>
     <asp:HiddenField ID="HiddenMessage" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
+    <input type="hidden" id="cmdDelete" />
   </form>
 </body>
 </html>
