@@ -1,6 +1,6 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
-' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), TOP n,
+' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), + and - with dates, TOP n,
 ' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER, LEFT or RIGHT JOIN,
 ' DSum in an UPDATE,
 ' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...), SELECT ... INTO T FROM,
@@ -256,6 +256,7 @@ Friend Module AccessSql
 
     Private Const Amp As String = ChrW(1)
     Private Const Plus As String = ChrW(2)
+    Private Const Minus As String = ChrW(3)
     Private ReadOnly Token As New Regex("\s+|'(?:[^']|'')*'|""(?:[^""]|"""")*""|[A-Za-z_][A-Za-z0-9_]*|[0-9][A-Za-z0-9.]*|<=|>=|<>|\|\||.", RegexOptions.Singleline)
     Private ReadOnly Keywords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "SELECT", "DISTINCT", "AS", "FROM", "WHERE", "AND", "OR", "NOT", "ON", "WHEN", "THEN", "ELSE",
@@ -286,33 +287,36 @@ Friend Module AccessSql
     End Function
 
     ''' <summary>
-    ''' Access's + between two columns or values joins text and adds numbers: a + b with no * / %
-    ''' beside it becomes acc('PLUS', a, b); beside those it stays arithmetic.
+    ''' Access's + between two columns or values joins text and adds numbers, and + and - count days
+    ''' with a date (a date minus a date is the days between them): a + b and a - b with no * / %
+    ''' beside them become acc('PLUS', a, b) and acc('MINUS', a, b), left to right; beside those, or
+    ''' with no left operand (a negative number), they stay arithmetic.
     ''' </summary>
     Private Function PlusText(ByVal sql As String) As String
-        If Not sql.Contains(Plus) Then Return sql
+        If Not sql.Contains(Plus) AndAlso Not sql.Contains("-") Then Return sql
         Dim t As New List(Of String)
         For Each m As Match In Token.Matches(sql) : t.Add(m.Value) : Next
-        Dim k = t.IndexOf(Plus)
+        Dim k = t.FindIndex(Function(x) x = Plus OrElse x = "-")
         While k >= 0
             Dim a = Operand(t, k, -1, False), b = Operand(t, k, 1, False)
             Dim p = a - 1, q = b + 1
             While p >= 0 AndAlso t(p).Trim() = "" : p -= 1 : End While
             While q < t.Count AndAlso t(q).Trim() = "" : q += 1 : End While
             If a = k OrElse b = k OrElse (p >= 0 AndAlso "*/%".Contains(t(p))) OrElse (q < t.Count AndAlso "*/%".Contains(t(q))) Then
-                t(k) = "+"
+                t(k) = If(t(k) = Plus, "+", Minus)
             Else
                 Dim left = String.Concat(t.GetRange(a, k - a)).Trim(), right = String.Concat(t.GetRange(k + 1, b - k)).Trim()
+                Dim name = If(t(k) = Plus, "PLUS", "MINUS")
                 t.RemoveRange(a, b - a + 1)
-                t.Insert(a, "acc('PLUS', " & left & ", " & right & ")")
-                ' A + inside either operand becomes its own token again.
+                t.Insert(a, "acc('" & name & "', " & left & ", " & right & ")")
+                ' A + or - inside either operand becomes its own token again.
                 Dim joined = String.Concat(t)
                 t.Clear()
                 For Each m As Match In Token.Matches(joined) : t.Add(m.Value) : Next
             End If
-            k = t.IndexOf(Plus)
+            k = t.FindIndex(Function(x) x = Plus OrElse x = "-")
         End While
-        Return String.Concat(t)
+        Return String.Concat(t).Replace(Minus, "-")
     End Function
 
     Private Function Wrap(ByVal operand As String) As String
@@ -486,6 +490,16 @@ Friend Module AccessSql
             Case "VAL" : Return Conversion.Val(Str(a(0)))
             Case "STR" : Return If(Num(a(0)) >= 0, " ", "") & Str(a(0))
             Case "CSTR" : Return Str(a(0))
+            Case "MINUS"
+                If IsNullValue(a(0)) OrElse IsNullValue(a(1)) Then Return DBNull.Value
+                Dim d0, d1 As Date
+                If TypeOf a(0) Is String AndAlso Date.TryParseExact(CStr(a(0)), DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, d0) Then
+                    ' A date less a date is the days between them; less a number, a date that many days before.
+                    If TypeOf a(1) Is String AndAlso Date.TryParseExact(CStr(a(1)), DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, d1) Then Return (d0 - d1).TotalDays
+                    Return ToStored(d0.AddDays(-Num(a(1))))
+                End If
+                If TypeOf a(0) Is Long AndAlso TypeOf a(1) Is Long Then Return CLng(a(0)) - CLng(a(1))
+                Return Num(a(0)) - Num(a(1))
             Case "PLUS"
                 If IsNullValue(a(1)) Then Return DBNull.Value
                 Dim x As Double, dt As Date

@@ -1,8 +1,10 @@
 ' Issue 34 items 4 and 5 through the running site, behind the login: the simple expense log's lists
 ' and its entries without a description, the to-do pages' list of existing tasks. The rows this
-' file makes have IDs that start with F5.
+' file makes have IDs that start with F5; its projects are removed after each test (the project
+' lists' first page holds 30).
 <Collection("Site")>
 Public Class Faults5SiteTests
+    Implements IDisposable
 
     Private Const SimpleLog As String = "TimeExpense/SimpleEL.aspx"
     Private Const ExpenseLog As String = "TimeExpense/EL1.aspx"
@@ -75,6 +77,10 @@ Public Class Faults5SiteTests
             Assert.Contains(" |. F5 Survey photos | Medium | SUPERVISOR | F5E1", lsList)
             Assert.DoesNotContain("F5 Order paper", lsList)
         Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'F5P%'")
     End Sub
 
 End Class

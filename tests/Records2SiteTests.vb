@@ -15,22 +15,26 @@ Public Class Records2SiteTests
 
     ''' <summary>The allocation's calendar view spreads an allocation over the weeks it spans
     ''' (Tuesday to the Monday after next, 40 hours: 16, 20 and 4), under its project and under its
-    ''' employee.</summary>
+    ''' employee. Its project is removed after (the project lists' first page holds 30).</summary>
     <Fact>
     Public Sub TheCalendarViewShowsAllocationsByWeek()
         Const Url As String = "Project/AllocateHrsUnits.aspx"
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpBillRate) VALUES ('R2SE1', 'Rae', 'Stone', 'Active', 0, 100)")
-        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('R2SP1:01', 'R2S Hall', 'Active', 'SUPERVISOR')")
-        LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'R2SP1:01'")
-        LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsExpense, IsItemGroup, IsEmployeeGroup, Units, StartDate, EndDate) " &
-                          "VALUES ('{52000000-0000-0000-0000-000000000001}', 'R2SE1', 'R2SP1:01', 'R2SA:', 0, 0, 0, 40, '2030-03-05 00:00:00', '2030-03-18 00:00:00')")
+        Try
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('R2SP1:01', 'R2S Hall', 'Active', 'SUPERVISOR')")
+            LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'R2SP1:01'")
+            LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsExpense, IsItemGroup, IsEmployeeGroup, Units, StartDate, EndDate) " &
+                              "VALUES ('{52000000-0000-0000-0000-000000000001}', 'R2SE1', 'R2SP1:01', 'R2SA:', 0, 0, 0, 40, '2030-03-05 00:00:00', '2030-03-18 00:00:00')")
 
-        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkCalView", lcSession,
-                                                  "ddViewByCalView=Project, Hours", "ddInterval=Week", "ddMode=Distributive View", "txtPeriodIncluding=3/5/2030")
-        Assert.Matches("R2SP1:01</td><td[^>]*>&nbsp;</td><td[^>]*>R2S Hall</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
-        lsPage = LoginSite.PostBack(Url, lsPage, "ddViewByCalView", lcSession, "ddViewByCalView=Employee, Hours")
-        Assert.Matches("R2SE1</td><td[^>]*>Rae Stone</td><td>R2SE1</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
+            Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkCalView", lcSession,
+                                                      "ddViewByCalView=Project, Hours", "ddInterval=Week", "ddMode=Distributive View", "txtPeriodIncluding=3/5/2030")
+            Assert.Matches("R2SP1:01</td><td[^>]*>&nbsp;</td><td[^>]*>R2S Hall</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
+            lsPage = LoginSite.PostBack(Url, lsPage, "ddViewByCalView", lcSession, "ddViewByCalView=Employee, Hours")
+            Assert.Matches("R2SE1</td><td[^>]*>Rae Stone</td><td>R2SE1</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
+        Finally
+            LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'R2SP1:01'")
+        End Try
     End Sub
 
     ''' <summary>A PO number typed in View Previous POs opens that order, not the one shown.</summary>
