@@ -15,12 +15,14 @@ Public Class Records2SiteTests
 
     ''' <summary>The allocation's calendar view spreads an allocation over the weeks it spans
     ''' (Tuesday to the Monday after next, 40 hours: 16, 20 and 4), under its project and under its
-    ''' employee. Its project is removed after (the project lists' first page holds 30).</summary>
+    ''' employee, also after Global Settings' Save has written the allocation views again. Its
+    ''' project is removed after (the project lists' first page holds 30).</summary>
     <Fact>
     Public Sub TheCalendarViewShowsAllocationsByWeek()
         Const Url As String = "Project/AllocateHrsUnits.aspx"
         Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
         LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpBillRate) VALUES ('R2SE1', 'Rae', 'Stone', 'Active', 0, 100)")
+        LoginSite.PostBack("ApplicationSettings/GlobalSettings.aspx", LoginSite.GetPage("ApplicationSettings/GlobalSettings.aspx", lcSession), "lnkSave", lcSession)
         Try
             LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('R2SP1:01', 'R2S Hall', 'Active', 'SUPERVISOR')")
             LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'R2SP1:01'")
