@@ -60,7 +60,7 @@
     <a id="tab_Statements" runat="server" href="javascript:pageLoadfromTabs('Default.aspx?LoadApp=Statements','ts_billing','Statements','tab_Statements')">Statements</a>
     <a id="tab_retainerhistory" runat="server" href="javascript:pageLoadfromTabs('Billing/RetainerHistory.aspx','ts_billing','Retainer History','tab_retainerhistory')">Retainer History</a>
     <a id="tab_creditmemo" runat="server" href="javascript:pageLoadfromTabs('Payments/CreditMemo.aspx','ts_billing','Credit Memo','tab_creditmemo')">Credit Memo</a>
-    <a id="tab_collection" runat="server" href="javascript:pageLoadfromTabs('Collection/CollectionInvoices.aspx','ts_billing','Collection','tab_collection')">Collection</a>
+    <a id="tab_collection" runat="server" href="javascript:pageLoadfromTabs('Collection/Collection.htm','ts_billing','Collection','tab_collection')">Collection</a>
     <a id="btnmanagement" runat="server" href="#">btnmanagement</a>
     <a id="tab_budget" runat="server" href="#">tab_budget</a>
     <a id="tab_estimate" runat="server" href="#">tab_estimate</a>

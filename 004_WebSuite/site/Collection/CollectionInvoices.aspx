@@ -188,7 +188,7 @@
     <asp:HiddenField ID="Hdn_CheckTemplateChange" runat="server" />
     <asp:HiddenField ID="Hdn_PreviousInvTemplate" runat="server" />
     <asp:HiddenField ID="Hdn_ConvertToPdfFlag" runat="server" />
-    <asp:HiddenField ID="Hdn_AllowReadPayment" runat="server" />
+    <asp:HiddenField ID="Hdn_AllowReadPayment" runat="server" Value="True" />
     <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
   </form>
 </body>
