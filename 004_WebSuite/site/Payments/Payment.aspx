@@ -92,7 +92,7 @@
         </asp:TemplateColumn>
         <asp:TemplateColumn>
           <ItemTemplate>
-            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" PostBackUrl='<%# GetPostBackUrl(Eval("InvNum").ToString(), HttpUtility.UrlEncode(Eval("ProjectID").ToString())).ToString() %>' />
+            <asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" OnClientClick="fp_NavPostToWindow(this, 'PaymentDisbursement')" PostBackUrl='<%# GetPostBackUrl(Eval("InvNum").ToString(), HttpUtility.UrlEncode(Eval("ProjectID").ToString())).ToString() %>' />
             <asp:LinkButton ID="lstProjJournal" runat="server" Text="Journal" />
           </ItemTemplate>
         </asp:TemplateColumn>

@@ -84,6 +84,15 @@ function fp_NavOpenWindow(pURL, pName, pFeatures) {
     if (lWnd) lWnd.focus();
     return false;
 }
+// A button with a PostBackUrl whose page opens in a window of its own (Payments' and Credit Memo's
+// row details): the form posts (a cross-page post) into the named window, whose opener is this page;
+// the page's own postbacks afterwards go to the page itself again.
+function fp_NavPostToWindow(pButton, pName) {
+    var lForm = pButton.form, lAction = lForm.action;
+    fp_NavOpenWindow('', pName);
+    lForm.target = pName;
+    setTimeout(function () { lForm.target = ''; lForm.action = lAction; }, 0);
+}
 function OpenCustomizedPage(pURL, pName, pFeatures) { fp_NavOpenWindow(pURL, pName, pFeatures); }
 function OpenBatchScreen(pURL, pName, pWidth, pHeight, pScroll) {
     fp_NavOpenWindow(pURL, pName, 'status=0,toolbar=0,resizable=1,width=' + pWidth + ',height=' + pHeight + ',scrollbars=' + pScroll);
