@@ -68,18 +68,18 @@
     <asp:DataGrid ID="gridP" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
-        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDetails" runat="server" AlternateText="Details" style="visibility:hidden" /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDetails" runat="server" CommandName="View_Details" AlternateText="Details" OnClientClick="fp_NavPostToWindow(this, 'PaymentDisbursement')" PostBackUrl='<%# GetPostBackUrl(Eval("Inv #").ToString(), HttpUtility.UrlEncode(Eval("ProjectID").ToString())).ToString() %>' style="visibility:hidden" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" SortExpression="ProjectID" />
         <asp:BoundColumn DataField="Inv #" HeaderText="Inv #" SortExpression="Inv #" />
         <asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" />
-        <asp:BoundColumn DataField="BillAmt" HeaderText="Bill Amount" />
         <asp:BoundColumn DataField="NetBill" HeaderText="Net Bill" />
+        <asp:BoundColumn DataField="Paid" HeaderText="Paid" />
         <asp:BoundColumn DataField="Bal" HeaderText="Balance" />
         <asp:TemplateColumn HeaderText="Apply"><ItemTemplate><asp:TextBox ID="txtAmntApp" runat="server" Text='<%# Eval("AmtApplied") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="ApplyTo" HeaderText="ApplyTo" Visible="False" />
-        <asp:BoundColumn DataField="TransactionInvDiscount" HeaderText="Discount" />
+        <asp:BoundColumn DataField="BillAmt" HeaderText="Bill Amount" />
         <asp:BoundColumn DataField="InvRetainerAmtApplied" HeaderText="Retainer" />
-        <asp:BoundColumn DataField="Paid" HeaderText="Paid" />
+        <asp:BoundColumn DataField="TransactionInvDiscount" HeaderText="Discount" />
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="hdnConfirm" runat="server" />
