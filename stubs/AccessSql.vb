@@ -150,6 +150,7 @@ Friend Module AccessSql
                     While k < n AndAlso Char.IsWhiteSpace(sql(k)) : k += 1 : End While
                     Dim joins = sb.ToString().TrimEnd().EndsWith("'") OrElse (k < n AndAlso (sql(k) = "'"c OrElse sql(k) = """"c))
                     sb.Append(If(joins, "||", Plus))
+                Case "-"c : sb.Append(Minus)
                 Case "("c : depth += 1 : sb.Append(c)
                 Case ")"c
                     If limits.ContainsKey(depth) Then sb.Append(limits(depth)) : limits.Remove(depth)
@@ -293,17 +294,18 @@ Friend Module AccessSql
     ''' with no left operand (a negative number), they stay arithmetic.
     ''' </summary>
     Private Function PlusText(ByVal sql As String) As String
-        If Not sql.Contains(Plus) AndAlso Not sql.Contains("-") Then Return sql
+        If Not sql.Contains(Plus) AndAlso Not sql.Contains(Minus) Then Return sql
         Dim t As New List(Of String)
         For Each m As Match In Token.Matches(sql) : t.Add(m.Value) : Next
-        Dim k = t.FindIndex(Function(x) x = Plus OrElse x = "-")
+        Dim isSign As Predicate(Of String) = Function(x) x = Plus OrElse x = Minus
+        Dim k = t.FindIndex(isSign)
         While k >= 0
             Dim a = Operand(t, k, -1, False), b = Operand(t, k, 1, False)
             Dim p = a - 1, q = b + 1
             While p >= 0 AndAlso t(p).Trim() = "" : p -= 1 : End While
             While q < t.Count AndAlso t(q).Trim() = "" : q += 1 : End While
             If a = k OrElse b = k OrElse (p >= 0 AndAlso "*/%".Contains(t(p))) OrElse (q < t.Count AndAlso "*/%".Contains(t(q))) Then
-                t(k) = If(t(k) = Plus, "+", Minus)
+                t(k) = If(t(k) = Plus, "+", "-")
             Else
                 Dim left = String.Concat(t.GetRange(a, k - a)).Trim(), right = String.Concat(t.GetRange(k + 1, b - k)).Trim()
                 Dim name = If(t(k) = Plus, "PLUS", "MINUS")
@@ -314,9 +316,9 @@ Friend Module AccessSql
                 t.Clear()
                 For Each m As Match In Token.Matches(joined) : t.Add(m.Value) : Next
             End If
-            k = t.FindIndex(Function(x) x = Plus OrElse x = "-")
+            k = t.FindIndex(isSign)
         End While
-        Return String.Concat(t).Replace(Minus, "-")
+        Return String.Concat(t)
     End Function
 
     Private Function Wrap(ByVal operand As String) As String
@@ -336,7 +338,7 @@ Friend Module AccessSql
         Do
             While inRange(i) AndAlso t(i).Trim() = "" : i += d : End While
             If Not inRange(i) Then Exit Do
-            If d > 0 AndAlso t(i) = "-" Then i += 1 : Continue Do
+            If d > 0 AndAlso (t(i) = "-" OrElse t(i) = Minus) Then i += 1 : Continue Do
             If t(i) = open Then
                 Dim depth = 0
                 Do
