@@ -55,7 +55,7 @@ database() {
   sqlite3 -bail "$DB.new" <"$SCHEMA"
   # The Report Center's system reports, from the master data that a new company takes
   # (frmNewdatabase's gp_ImportReportList): the administration site's Setting/Activity.cdb.
-  sqlite3 -bail "$DB.new" "ATTACH '$AD/Setting/Activity.cdb' AS m; INSERT INTO ReportList (ReportID, ReportName, ReportFileName, isSystemReport, ReportGroup, Industry, Description, LastUpdated) SELECT ReportID, ReportName, ReportFileName, isSystemReport, ReportGroup, Industry, Description, datetime('now') FROM m.ReportList;"
+  sqlite3 -bail -cmd "ATTACH '$AD/Setting/Activity.cdb' AS m" "$DB.new" <"$AD/Setting/ImportReportList.sql"
   # A write-ahead log left by an earlier file of that name would be taken for this one's.
   rm -f "$DB-wal" "$DB-shm"
   mv "$DB.new" "$DB"
