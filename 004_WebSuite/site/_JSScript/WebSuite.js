@@ -67,9 +67,12 @@ function LogoutNavigator(pIsPopup) {
     else location.href = gs_NavSiteRoot + 'wbFrmMain.aspx';
 }
 
-// Project Center's details view: a tab's page opens in the view's inner frame.
+// Project Center's details view: a tab's page opens in the view's inner frame, in place of the
+// view's own tabs.
 function openProjectcenter(pURL, pButton) {
+    fp_NavShowPanel('', fp_NavTabPanels());
     document.getElementById('ifrmProjectCenter').src = pURL;
+    document.getElementById('ifrmProjectCenter').style.display = 'block';
     var lOld = document.querySelectorAll('.selected');
     for (var i = 0; i < lOld.length; i++) lOld[i].className = lOld[i].className.replace(/\s*\bselected\b/g, '');
     if (document.getElementById(pButton)) document.getElementById(pButton).className += ' selected';
@@ -155,10 +158,56 @@ function fp_NavShowPanel(pShow, pPanels) {
         if (e) e.style.display = pPanels[i] == pShow ? 'block' : 'none';
     }
 }
-function showGeneralPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pGeneral, [pGeneral, pAccounts, pDetails, pBilling]); }
-function showAccountPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pAccounts, [pGeneral, pAccounts, pDetails, pBilling]); }
+function showGeneralPanel(pGeneral, pAccounts, pDetails, pBilling) {
+    if (!pGeneral) fp_NavFormTab('General'); else fp_NavShowPanel(pGeneral, [pGeneral, pAccounts, pDetails, pBilling]);
+}
+function showAccountPanel(pGeneral, pAccounts, pDetails, pBilling) {
+    if (!pGeneral) fp_NavFormTab('Account'); else fp_NavShowPanel(pAccounts, [pGeneral, pAccounts, pDetails, pBilling]);
+}
 function showOtherPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pDetails, [pGeneral, pAccounts, pDetails, pBilling]); }
 function showBillingPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pBilling, [pGeneral, pAccounts, pDetails, pBilling]); }
+// The employee and vendor forms name no panels: their tabs are Employee<Tab> or Vendor<Tab>.
+function fp_NavFormTab(pTab) {
+    var lsForm = document.getElementById('EmployeeGeneral') ? 'Employee' : 'Vendor';
+    var la = ['General', 'Rate', 'Detail', 'Tax', 'Allowance', 'Performance', 'Account', 'History'];
+    for (var i = 0; i < la.length; i++) la[i] = lsForm + la[i];
+    fp_NavShowPanel(lsForm + pTab, la);
+}
+function showRateAllowancePanel() { fp_NavFormTab('Rate'); }
+function showDetailPanel() { fp_NavFormTab('Detail'); }
+function showTaxPanel() { fp_NavFormTab('Tax'); }
+function showAllowancePanel() { fp_NavFormTab('Allowance'); }
+function showPerformancePanel() { fp_NavFormTab('Performance'); }
+// Tabs of the other pages: the tab button's panel shows, the panels of the page's other tab
+// buttons (those that their showPanel calls name) hide, and the box named third takes the focus.
+function fp_NavTabPanels() {
+    var la = [], lo = document.querySelectorAll('[onclick*="showPanel("]');
+    for (var i = 0; i < lo.length; i++) {
+        var m = /showPanel\(\s*'(\w+)'/.exec(lo[i].getAttribute('onclick'));
+        if (m) la.push(m[1]);
+    }
+    return la;
+}
+function showPanel(pPanel, pButton, pFocus) {
+    fp_NavShowPanel(pPanel, fp_NavTabPanels());
+    if (document.getElementById('ifrmProjectCenter')) document.getElementById('ifrmProjectCenter').style.display = 'none';
+    var e = pFocus ? document.getElementById(pFocus) : null;
+    if (e && e.offsetParent) e.focus();
+}
+// A page with tabs opens on the tab that its tab field (txtpnl or PanelToShow: the tab buttons
+// write it, and the server after some saves) names, else on its first.
+window.addEventListener('load', function () {
+    var lo = document.querySelectorAll('[onclick*="setTextValue(\'"], [onclick*="PanelToShow\').value="], [onclick*="txtpnl\').value="]');
+    var lf = document.getElementById('txtpnl') || document.getElementById('PanelToShow');
+    var lsWant = lf && lf.value ? String(lf.value) : '1', loFirst = null, loWant = null;
+    for (var i = 0; i < lo.length; i++) {
+        var m = /(?:setTextValue\('|\.value=)(\d+)/.exec(lo[i].getAttribute('onclick'));
+        if (!m) continue;
+        if (m[1] == lsWant) loWant = lo[i];
+        if (m[1] == '1') loFirst = lo[i];
+    }
+    if (loWant || loFirst) (loWant || loFirst).onclick();
+});
 function fp_NavOpenHistory(pPanel, pFrame, pURL) {
     if (document.getElementById(pPanel)) document.getElementById(pPanel).style.display = 'block';
     document.getElementById(pFrame).src = pURL;
