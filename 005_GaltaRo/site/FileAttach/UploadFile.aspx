@@ -7,9 +7,9 @@
 <body>
   <form id="form1" runat="server" enctype="multipart/form-data">
     <asp:Panel ID="pnlAttachFile" runat="server">
-      <asp:Label ID="Label1" runat="server" Text="Select a file to attach" />
+      <asp:Label ID="Label1" runat="server" Text="Select a file to attach" /><br />
       <asp:Label ID="Label2" runat="server" />
-      <input type="file" id="myFile" runat="server" />
+      <input type="file" id="myFile" runat="server" /><br />
       <asp:Panel ID="pnlWait" runat="server">
         <asp:Label ID="lblUploadStatus" runat="server" />
         <asp:Label ID="lblWaitStatus" runat="server" Text="Uploading... Please wait." />
@@ -19,9 +19,9 @@
     </asp:Panel>
     <asp:Panel ID="pnlAddLink" runat="server">
       <asp:Label ID="lblLinkFile" runat="server" Text="Link" />
-      <asp:TextBox ID="txtAddLink" runat="server" />
+      <asp:TextBox ID="txtAddLink" runat="server" /><br />
       <asp:Label ID="lblDescription" runat="server" Text="Description" />
-      <asp:TextBox ID="txtDescription" runat="server" />
+      <asp:TextBox ID="txtDescription" runat="server" /><br />
       <asp:Label ID="lblStatus" runat="server" />
       <asp:Button ID="btnSaveLink" runat="server" Text="Save" />
       <asp:Button ID="btnCloseLink" runat="server" Text="Close" />

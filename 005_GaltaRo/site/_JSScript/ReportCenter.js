@@ -38,6 +38,32 @@ function PrintReport() {
     window.print();
 }
 
+// ---- Panels ----
+// Tabs: the tab button's panel shows, the panels that the page's other showPanel calls name hide,
+// and the box named third takes the focus.
+function showPanel(psPanel, psButton, psFocus) {
+    var lo = document.querySelectorAll('[onclick*="showPanel("]');
+    for (var i = 0; i < lo.length; i++) {
+        var m = /showPanel\(\s*'(\w+)'/.exec(lo[i].getAttribute('onclick')), lo_Panel = m && fR_El(m[1]);
+        if (lo_Panel) lo_Panel.style.display = m[1] == psPanel ? 'block' : 'none';
+    }
+    var e = psFocus ? fR_El(psFocus) : null;
+    if (e && e.offsetParent) e.focus();
+}
+// A page with tabs opens on the tab whose number its txtpnl field holds, else on its first.
+window.addEventListener('load', function () {
+    var lo = document.querySelectorAll('[onclick*="txtpnl\').value="]'), lf = fR_El('txtpnl'), loWant = lo[0];
+    for (var i = 0; i < lo.length; i++) {
+        if (lf && lf.value && new RegExp("txtpnl'\\)\\.value=" + lf.value + '\\b').test(lo[i].getAttribute('onclick'))) loWant = lo[i];
+    }
+    if (loWant) loWant.onclick();
+});
+// The memorized report's private box shows again after the postback that loaded the report.
+function fp_makeIsPrivateVisible() {
+    var e = fR_El('chkPrivateMEMReport');
+    if (e) (e.parentNode.tagName == 'SPAN' ? e.parentNode : e).style.display = 'inline';
+}
+
 // ---- The page's own messages ----
 function BRINOMEXShowModalAlert(psTitle, psMessage) {
     alert(psMessage);
