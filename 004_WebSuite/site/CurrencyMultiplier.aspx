@@ -10,7 +10,7 @@
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:Label ID="Label2" runat="server" />
+    <asp:Label ID="Label2" runat="server" Text="Rows per page" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
     <asp:DataGrid ID="gridCM" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True">
       <Columns>
@@ -24,7 +24,7 @@
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate><FooterTemplate><asp:LinkButton ID="lnkInsert" runat="server" CommandName="Insert" Text="Add" /></FooterTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:LinkButton ID="lnkExchangeRate" runat="server" Text="ExchangeRate" />
+    <asp:LinkButton ID="lnkExchangeRate" runat="server" Text="Exchange Rates" />
   </form>
 </body>
 </html>

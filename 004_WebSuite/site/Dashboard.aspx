@@ -7,22 +7,23 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <a id="lnkHelp" runat="server" href="#">lnkHelp</a>
-    <asp:CheckBox ID="chkCompany" runat="server" />
-    <asp:CheckBox ID="chkManagement" runat="server" />
-    <asp:CheckBox ID="chkBilling" runat="server" />
-    <asp:CheckBox ID="chkTE" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server">
+    <a id="lnkHelp" runat="server" href="#">Help</a><br />
+    <asp:CheckBox ID="chkCompany" runat="server" Text="Company" /><br />
+    <asp:CheckBox ID="chkManagement" runat="server" Text="Management" /><br />
+    <asp:CheckBox ID="chkBilling" runat="server" Text="Billing" /><br />
+    <asp:CheckBox ID="chkTE" runat="server" Text="Time and Expense" /><br />
+    </asp:Panel>
     <div id="MaincontentDashBoard" runat="server"></div>
     <div id="Label1" runat="server"></div>
     <div id="Label6" runat="server"></div>
     <div id="Label4" runat="server"></div>
     <div id="Label7" runat="server"></div>
-    <asp:Label ID="lblddReportName" runat="server" />
-    <asp:DropDownList ID="ddReportName" runat="server" />
-    <asp:Label ID="lblYear" runat="server" />
-    <asp:DropDownList ID="ddYear" runat="server" />
-    <asp:Button ID="btnSaveFilters" runat="server" Text="btnSaveFilters" />
+    <asp:Label ID="lblddReportName" runat="server" Text="Report" />
+    <asp:DropDownList ID="ddReportName" runat="server" /><br />
+    <asp:Label ID="lblYear" runat="server" Text="Year" />
+    <asp:DropDownList ID="ddYear" runat="server" /><br />
+    <asp:Button ID="btnSaveFilters" runat="server" Text="Save Filters" />
     <asp:HiddenField ID="hdnDashboardState" runat="server" />
     <asp:HiddenField ID="hdnFilters_Billing" runat="server" />
     <asp:HiddenField ID="hdnFilters_Company" runat="server" />

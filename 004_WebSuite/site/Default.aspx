@@ -24,8 +24,9 @@
       <p><asp:Label ID="lblStatus" runat="server" /></p>
     </asp:Panel>
     <asp:Panel ID="pnlDisclaimer" runat="server">
+      <label for="txtDisclaimer">Disclaimer</label>
+      <asp:TextBox ID="txtDisclaimer" runat="server" TextMode="MultiLine" ReadOnly="true" /><br />
       <asp:CheckBox ID="chkDisclaimer" runat="server" Text="I agree" />
-      <asp:TextBox ID="txtDisclaimer" runat="server" TextMode="MultiLine" ReadOnly="true" />
     </asp:Panel>
     <asp:Panel ID="pnlEvalAlert" runat="server" Visible="false">
       <asp:Label ID="lblEvalMsg" runat="server" />
