@@ -17,32 +17,45 @@
     <asp:HiddenField ID="postback" runat="server" />
     <asp:ScriptManager ID="ScriptManager1" runat="server" />
     <asp:Panel ID="pnlTB" runat="server" />
-    <asp:HyperLink ID="lnkHelp" runat="server" />
+    <asp:HyperLink ID="lnkHelp" runat="server" Text="Help" />
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:TextBox ID="txtGotoDate" runat="server" />
-    <asp:CheckBox ID="chkShowWeekends" runat="server" />
+    Go to date
+    <asp:TextBox ID="txtGotoDate" runat="server" /><br />
+    <asp:CheckBox ID="chkShowWeekends" runat="server" Text="Show weekends" /><br />
     <div id="calendar" runat="server"></div>
-    <asp:TextBox ID="txtStartDateUpdate" runat="server" />
-    <asp:TextBox ID="txtStartTimeUpdate" runat="server" />
-    <asp:TextBox ID="txtEndDateUpdate" runat="server" />
-    <asp:TextBox ID="txtEndTimeUpdate" runat="server" />
+    Start date
+    <asp:TextBox ID="txtStartDateUpdate" runat="server" /><br />
+    Start time
+    <asp:TextBox ID="txtStartTimeUpdate" runat="server" /><br />
+    End date
+    <asp:TextBox ID="txtEndDateUpdate" runat="server" /><br />
+    End time
+    <asp:TextBox ID="txtEndTimeUpdate" runat="server" /><br />
     <div id="saveAsTimeEntry" runat="server"></div>
     <asp:HiddenField ID="HiddenID" runat="server" />
     <asp:HiddenField ID="HiddenTEID" runat="server" />
     <table id="Table2" runat="server"><tr><td></td></tr></table>
-    <asp:CheckBox ID="chkMatchByName" runat="server" />
-    <asp:Label ID="lblMatchByName" runat="server" />
+    <asp:CheckBox ID="chkMatchByName" runat="server" Text="Match by name" />
+    <asp:Label ID="lblMatchByName" runat="server" /><br />
+    Project
     <asp:TextBox ID="txtProjectID_SaveTE" runat="server" />
-    <asp:Image ID="lstProjectID" runat="server" />
-    <asp:TextBox ID="txtProjectName" runat="server" />
-    <asp:TextBox ID="txtDescription" runat="server" />
+    <asp:Image ID="lstProjectID" runat="server" /><br />
+    Project name
+    <asp:TextBox ID="txtProjectName" runat="server" /><br />
+    Description
+    <asp:TextBox ID="txtDescription" runat="server" /><br />
     <table><tr><td id="Td4" runat="server"></td></tr></table>
+    Activity
     <asp:TextBox ID="txtActivityID_SaveTE" runat="server" />
-    <asp:Image ID="lstActivityID" runat="server" />
-    <asp:TextBox ID="txtDate" runat="server" />
-    <asp:TextBox ID="txtStartTimeSave" runat="server" />
-    <asp:TextBox ID="txtEndTimeSave" runat="server" />
-    <asp:TextBox ID="txtDuration" runat="server" />
+    <asp:Image ID="lstActivityID" runat="server" /><br />
+    Date
+    <asp:TextBox ID="txtDate" runat="server" /><br />
+    Start time
+    <asp:TextBox ID="txtStartTimeSave" runat="server" /><br />
+    End time
+    <asp:TextBox ID="txtEndTimeSave" runat="server" /><br />
+    Duration
+    <asp:TextBox ID="txtDuration" runat="server" /><br />
     <div id="jsonDiv" runat="server"></div>
     <asp:HiddenField ID="hdn_LoggedInWebSuiteUserID" runat="server" />
     <input type="hidden" id="hdClient" runat="server" />
