@@ -14,27 +14,29 @@
     <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="LnkNew" runat="server" Text="New" />
-    <asp:Panel ID="pnlAccountEdit" runat="server" />
+    <asp:Panel ID="pnlAccountEdit" runat="server">
     <asp:Label ID="Label10" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:DropDownList ID="DDAcctype" runat="server" AutoPostBack="True" DataTextField="AccountTypeName" DataValueField="AccountTypeID" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:TextBox ID="txtaccname" runat="server" />
-    <asp:Label ID="lblNewGroupID" runat="server" />
-    <asp:TextBox ID="txtaccno" runat="server" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="DDSubAcctOf" runat="server" DataTextField="Name" DataValueField="AccountID" />
+    <asp:Label ID="Label1" runat="server" Text="Account type" />
+    <asp:DropDownList ID="DDAcctype" runat="server" AutoPostBack="True" DataTextField="AccountTypeName" DataValueField="AccountTypeID" /><br />
+    <asp:Label ID="Label2" runat="server" Text="Account name" />
+    <asp:TextBox ID="txtaccname" runat="server" /><br />
+    <asp:Label ID="lblNewGroupID" runat="server" Text="Account number" />
+    <asp:TextBox ID="txtaccno" runat="server" /><br />
+    <asp:Label ID="Label3" runat="server" Text="Sub-account of" />
+    <asp:DropDownList ID="DDSubAcctOf" runat="server" DataTextField="Name" DataValueField="AccountID" /><br />
     <asp:Label ID="Label6" runat="server" />
-    <asp:CheckBox ID="chkinactive" runat="server" />
-    <asp:Label ID="Label7" runat="server" />
-    <asp:TextBox ID="txtaccDescrpsn" runat="server" TextMode="MultiLine" />
-    <asp:Panel ID="pnlOpeningBalance" runat="server" />
-    <asp:Label ID="Label4" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:TextBox ID="txtaccBlnc" runat="server" />
-    <asp:TextBox ID="txtBalanceDate" runat="server" />
+    <asp:CheckBox ID="chkinactive" runat="server" Text="Inactive" /><br />
+    <asp:Label ID="Label7" runat="server" Text="Description" />
+    <asp:TextBox ID="txtaccDescrpsn" runat="server" TextMode="MultiLine" /><br />
+    <asp:Panel ID="pnlOpeningBalance" runat="server">
+    <asp:Label ID="Label4" runat="server" Text="Opening balance" />
+    <asp:TextBox ID="txtaccBlnc" runat="server" /><br />
+    <asp:Label ID="Label5" runat="server" Text="Opening balance date" />
+    <asp:TextBox ID="txtBalanceDate" runat="server" /><br />
+    </asp:Panel>
+    </asp:Panel>
     <asp:Panel ID="pnlAccountTree" runat="server" />
-    <asp:Label ID="Label8" runat="server" />
+    <asp:Label ID="Label8" runat="server" Text="Accounts" />
     <asp:TreeView ID="TreeView1" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />

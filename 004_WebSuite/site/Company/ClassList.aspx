@@ -8,8 +8,8 @@
 <body>
   <form id="form1" runat="server">
     <asp:HiddenField ID="hdnFromProject" runat="server" />
-    <asp:LinkButton ID="lnkHelpClassList" runat="server" Text="HelpClassList" />
-    <asp:LinkButton ID="lnkCloseClassList" runat="server" Text="CloseClassList" />
+    <asp:LinkButton ID="lnkHelpClassList" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkCloseClassList" runat="server" Text="Close" />
     <asp:DataGrid ID="gridClassList" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True" AllowPaging="True" PageSize="15">
       <Columns>
         <asp:TemplateColumn Visible="False"><ItemTemplate><asp:Label ID="lblClassID" runat="server" Text='<%# Eval("ClassID") %>' /></ItemTemplate><EditItemTemplate><asp:Label ID="lblClassID" runat="server" Text='<%# Eval("ClassID") %>' /></EditItemTemplate></asp:TemplateColumn>
