@@ -17,7 +17,7 @@
     <asp:Panel ID="plnMain" runat="server" />
     <asp:Label ID="lblListName" runat="server" />
     <asp:DropDownList ID="ddItemList" runat="server" AutoPostBack="True" />
-    <asp:TextBox ID="txtItemName" runat="server" />
+    <asp:TextBox ID="txtItemName" runat="server" Visible="False" /><br />
     <asp:DataGrid ID="gridList" runat="server" AutoGenerateColumns="False" ShowFooter="True">
       <Columns>
         <asp:TemplateColumn Visible="False"><ItemTemplate><asp:Label ID="lblListDetailID" runat="server" Text='<%# Eval("ListDetailID") %>' /></ItemTemplate><EditItemTemplate><asp:Label ID="lblListDetailID" runat="server" Text='<%# Eval("ListDetailID") %>' /></EditItemTemplate></asp:TemplateColumn>
