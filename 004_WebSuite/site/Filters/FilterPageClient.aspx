@@ -10,8 +10,8 @@
     <asp:Panel ID="Panel4" runat="server" />
     <asp:Label ID="Label1" runat="server" />
     <asp:Label ID="Label2" runat="server" />
-    <asp:LinkButton ID="lnkSaveClieFilters" runat="server" Text="SaveClieFilters" />
-    <asp:LinkButton ID="LinkReturn" runat="server" Text="LinkReturn" />
+    <asp:LinkButton ID="lnkSaveClieFilters" runat="server" Text="Save Filters" />
+    <asp:LinkButton ID="LinkReturn" runat="server" Text="Return" />
     <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" AllowSorting="True" AllowPaging="True" PageSize="10000" PagerStyle-Visible="False">
       <Columns>
         <asp:BoundColumn DataField="ClientLName" HeaderText="Last Name" SortExpression="ClientLName" />

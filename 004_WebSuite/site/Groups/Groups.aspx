@@ -12,13 +12,13 @@
     <asp:LinkButton ID="lnkOk" runat="server" Text="Ok" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:Panel ID="pnlCtrls" runat="server" />
-    <asp:Label ID="LblGroupId" runat="server" />
-    <asp:Label ID="lblGroupName" runat="server" />
-    <asp:TextBox ID="txtGrpID" runat="server" />
-    <asp:TextBox ID="txtGrpName" runat="server" />
-    <asp:CheckBox ID="chkBasedOn" runat="server" />
-    <asp:Label ID="lblBasedOnL" runat="server" />
-    <asp:DropDownList ID="ddBasedOnPrevGrps" runat="server" DataTextField="GNAME" DataValueField="GID" />
+    <asp:Label ID="LblGroupId" runat="server" Text="Group ID" />
+    <asp:TextBox ID="txtGrpID" runat="server" /><br />
+    <asp:Label ID="lblGroupName" runat="server" Text="Group name" />
+    <asp:TextBox ID="txtGrpName" runat="server" /><br />
+    <asp:CheckBox ID="chkBasedOn" runat="server" Text="Based on an existing group" /><br />
+    <asp:Label ID="lblBasedOnL" runat="server" Text="Existing group" />
+    <asp:DropDownList ID="ddBasedOnPrevGrps" runat="server" DataTextField="GNAME" DataValueField="GID" /><br />
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Label ID="lblTitle" runat="server" />
     <asp:Label ID="lblBasedOn" runat="server" />

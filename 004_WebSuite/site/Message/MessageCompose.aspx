@@ -8,7 +8,10 @@
 <body>
   <form id="form1" runat="server">
     <asp:LinkButton ID="lnkSend" runat="server" Text="Send" />
-    <asp:TextBox ID="txtTo" runat="server" />
+    <br />
+    To
+    <asp:TextBox ID="txtTo" runat="server" /><br />
+    Message
     <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" Rows="15" Columns="80" />
   </form>
 </body>

@@ -11,7 +11,7 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
     <input type="hidden" id="cmdDelete" disabled="disabled" />
-    <asp:LinkButton ID="lnkComposeMessage" runat="server" Text="ComposeMessage" />
+    <asp:LinkButton ID="lnkComposeMessage" runat="server" Text="Compose Message" />
     <asp:Panel ID="Panel2" runat="server" />
     <asp:LinkButton ID="lnkInbox" runat="server" Text="Inbox" PostBackUrl="MessageList.aspx" />
     <asp:LinkButton ID="lnkSendItem" runat="server" Text="Sent Items" PostBackUrl="MessageList.aspx?List=SendItem" />

@@ -21,7 +21,8 @@
     </asp:Panel>
     <asp:Panel ID="Panel3" runat="server">
       <asp:Label ID="Label1" runat="server" Text="From:" />
-      <asp:TextBox ID="txtFromID" runat="server" ReadOnly="True" />
+      <asp:TextBox ID="txtFromID" runat="server" ReadOnly="True" /><br />
+      Message
       <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" ReadOnly="True" Rows="15" Columns="80" />
     </asp:Panel>
   </form>
