@@ -46,6 +46,7 @@
     <asp:Button ID="cmdRemove" runat="server" Text="Remove" />
     <asp:Button ID="cmdAddAll" runat="server" Text="Add All" />
     <asp:Button ID="cmdRemoveAll" runat="server" Text="Remove All" />
+    <br />
     <asp:Label ID="lblHeading2" runat="server" Text="Assigned" />
     <asp:GridView ID="gridAssignedItems" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
       <Columns>
