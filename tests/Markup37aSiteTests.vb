@@ -1,0 +1,67 @@
+' Issue 37 through the running site, behind the login: Global Settings' and Preferences' tab
+' panels hold their tabs' fields and their tab buttons show captions, Global Settings' dialogs
+' are rendered only once opened, and its save stores two settings and refuses an empty purchase
+' order number.
+<Collection("Site")>
+Public Class Markup37aSiteTests
+
+    Private Const Settings As String = "ApplicationSettings/GlobalSettings.aspx"
+    Private ReadOnly LoginSite As LoginSite
+    Private ReadOnly mcSession As System.Net.CookieContainer
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+        mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
+    End Sub
+
+    ' The markup between the panel psPanel's opening tag and the next panel psNext's.
+    Private Shared Function Section(ByVal psPage As String, ByVal psPanel As String, ByVal psNext As String) As String
+        Dim liStart As Integer = psPage.IndexOf("<div id=""" & psPanel & """")
+        Assert.True(liStart >= 0, psPanel)
+        Return psPage.Substring(liStart, psPage.IndexOf("<div id=""" & psNext & """", liStart) - liStart)
+    End Function
+
+    <Fact>
+    Public Sub GlobalSettingsTabsHoldTheirFieldsAndTheDialogsShowOnlyWhenOpened()
+        Dim lsPage As String = LoginSite.GetPage(Settings, mcSession)
+        Assert.Matches("<div id=""pnlTabMisc""[^>]*>\s*Billing and Miscellaneous", lsPage)
+        Assert.Matches("<div id=""pnlTabSecurity""[^>]*>\s*Security", lsPage)
+        Assert.Contains("id=""txtAgingPeriod""", Section(lsPage, "pnlMisc", "pnlMore"))
+        Assert.Contains("Aging period (days)", Section(lsPage, "pnlMisc", "pnlMore"))
+        Assert.Contains("id=""chkDCAACompliant""", Section(lsPage, "pnlSecurity", "pnlMail"))
+        Assert.DoesNotContain("id=""txtAgingPeriod""", Section(lsPage, "pnlSecurity", "pnlMail"))
+        Assert.DoesNotContain("id=""txtDCAAPass""", lsPage)
+        Assert.DoesNotContain("id=""txtNewPass""", lsPage)
+        lsPage = LoginSite.PostBack(Settings, lsPage, "lnkChangeDCAAPassword", mcSession)
+        Assert.Contains("Confirm new password", lsPage)
+        Assert.Contains("id=""txtNewPass""", lsPage)
+        Assert.DoesNotContain("id=""txtDCAAPass""", lsPage)
+        Assert.DoesNotContain("id=""txtNewPass""", LoginSite.PostBack(Settings, lsPage, "lnkChangePassClose", mcSession))
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettingsSaveStoresTwoSettingsAndRefusesAnEmptyPurchaseOrderNumber()
+        Dim lsPage As String = LoginSite.GetPage(Settings, mcSession)
+        Try
+            Assert.Contains("Data Saved Successfully.", LoginSite.PostBack(Settings, lsPage, "lnkSave", mcSession, "txtAgingPeriod=37"))
+            Assert.Equal("37", LoginSite.Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'FRMREPORTS_AGING'"))
+            LoginSite.PostBack(Settings, lsPage, "lnkSave", mcSession, "ddDaysofWeek=MONDAY")
+            Assert.Equal("MONDAY", LoginSite.Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'WEEK_WEEKBEGINDAY'"))
+            Dim lsPO As String = LoginSite.Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'PO_LASTPONUM'")
+            Assert.Contains("Invalid Purchase Order Number within curly brackets.", LoginSite.PostBack(Settings, lsPage, "lnkSave", mcSession, "txtLastPurchaseOrderNo="))
+            Assert.Equal(lsPO, LoginSite.Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'PO_LASTPONUM'"))
+        Finally
+            LoginSite.PostBack(Settings, lsPage, "lnkSave", mcSession, "txtAgingPeriod=30", "ddDaysofWeek=SUNDAY")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PreferencesTabsHoldTheirFields()
+        Dim lsPage As String = LoginSite.GetPage("ApplicationSettings/UserPreference.aspx", mcSession)
+        Assert.Matches("<div id=""pnlTabMore""[^>]*>\s*Notifications and More", lsPage)
+        Assert.Contains("Notify me when time and expenses are submitted to me", Section(lsPage, "pnlMoreMiddle", "pnlFilterMiddle"))
+        Assert.Contains("id=""lnkClientFilter""", Section(lsPage, "pnlFilterMiddle", "pnlCalendarServerDetails"))
+        Assert.DoesNotContain("id=""chkNotifyViaEmail""", Section(lsPage, "pnlTEMiddle", "pnlMoreMiddle"))
+    End Sub
+
+End Class
