@@ -13,31 +13,31 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:Label ID="lblChangeActivity" runat="server" />
-    <asp:CheckBox ID="chkCostRate" runat="server" />
-    <asp:TextBox ID="txtCostRate" runat="server" />
-    <asp:CheckBox ID="chkIncAccIDActivity" runat="server" />
-    <asp:DropDownList ID="cmbChangeACTIncAccID" runat="server" />
-    <asp:CheckBox ID="chkBillrate" runat="server" />
-    <asp:TextBox ID="txtBillRate" runat="server" />
-    <asp:CheckBox ID="chkExpAccIDActivity" runat="server" />
-    <asp:TextBox ID="txtMinHrs" runat="server" />
-    <asp:DropDownList ID="cmbChangeACTExpAccID" runat="server" />
-    <asp:DropDownList ID="ddClassChange" runat="server" />
-    <asp:CheckBox ID="cHkTax1" runat="server" />
-    <asp:TextBox ID="txTAx1" runat="server" />
-    <asp:CheckBox ID="chkMinHrs" runat="server" />
-    <asp:CheckBox ID="chkTax2" runat="server" />
-    <asp:TextBox ID="Txtax2" runat="server" />
-    <asp:CheckBox ID="ChkTax3" runat="server" />
-    <asp:TextBox ID="txTax3" runat="server" />
-    <asp:CheckBox ID="chkInactive" runat="server" />
-    <asp:CheckBox ID="chkInactive1" runat="server" />
-    <asp:CheckBox ID="ChkAcDescription" runat="server" />
-    <asp:CheckBox ID="chkClassChange" runat="server" />
-    <asp:TextBox ID="txtDesc" runat="server" />
-    <asp:CheckBox ID="chkBill" runat="server" />
-    <asp:CheckBox ID="chkBill1" runat="server" />
+    <asp:Label ID="lblChangeActivity" runat="server" /><br />
+    <asp:CheckBox ID="chkCostRate" runat="server" Text="Change cost rate" /><br />
+    Cost Rate: <asp:TextBox ID="txtCostRate" runat="server" /><br />
+    <asp:CheckBox ID="chkIncAccIDActivity" runat="server" Text="Change income account" /><br />
+    Income Account: <asp:DropDownList ID="cmbChangeACTIncAccID" runat="server" /><br />
+    <asp:CheckBox ID="chkBillrate" runat="server" Text="Change bill rate" /><br />
+    Bill Rate: <asp:TextBox ID="txtBillRate" runat="server" /><br />
+    <asp:CheckBox ID="chkExpAccIDActivity" runat="server" Text="Change expense account" /><br />
+    Expense Account: <asp:DropDownList ID="cmbChangeACTExpAccID" runat="server" /><br />
+    <asp:CheckBox ID="chkMinHrs" runat="server" Text="Change minimum hours" /><br />
+    Minimum Hours: <asp:TextBox ID="txtMinHrs" runat="server" /><br />
+    <asp:CheckBox ID="chkClassChange" runat="server" Text="Change class" /><br />
+    Class: <asp:DropDownList ID="ddClassChange" runat="server" /><br />
+    <asp:CheckBox ID="cHkTax1" runat="server" Text="Tax 1" /><br />
+    Tax 1 Rate: <asp:TextBox ID="txTAx1" runat="server" /><br />
+    <asp:CheckBox ID="chkTax2" runat="server" Text="Tax 2" /><br />
+    Tax 2 Rate: <asp:TextBox ID="Txtax2" runat="server" /><br />
+    <asp:CheckBox ID="ChkTax3" runat="server" Text="Tax 3" /><br />
+    Tax 3 Rate: <asp:TextBox ID="txTax3" runat="server" /><br />
+    <asp:CheckBox ID="chkInactive" runat="server" Text="Change inactive" /><br />
+    <asp:CheckBox ID="chkInactive1" runat="server" Text="Inactive" /><br />
+    <asp:CheckBox ID="ChkAcDescription" runat="server" Text="Change description" /><br />
+    Description: <asp:TextBox ID="txtDesc" runat="server" /><br />
+    <asp:CheckBox ID="chkBill" runat="server" Text="Change billable" /><br />
+    <asp:CheckBox ID="chkBill1" runat="server" Text="Billable" /><br />
   </form>
 </body>
 </html>

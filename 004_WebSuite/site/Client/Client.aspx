@@ -8,25 +8,26 @@
 <body>
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:TextBox ID="txtFind" runat="server" />
-    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
+    Find: <asp:TextBox ID="txtFind" runat="server" />
+    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" /><br />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
-    <asp:LinkButton ID="lnkPrintClientDetailList" runat="server" Text="PrintClientDetailList" />
-    <asp:LinkButton ID="lnkPrintClientList" runat="server" Text="PrintClientList" />
-    <asp:LinkButton ID="lnkPrintClientWorkInHand" runat="server" Text="PrintClientWorkInHand" />
-    <asp:LinkButton ID="lnkPrintClientInvRegister" runat="server" Text="PrintClientInvRegister" />
-    <asp:LinkButton ID="lnkPrintClientGraphServices" runat="server" Text="PrintClientGraphServices" />
-    <asp:LinkButton ID="lnkPrintClientTranDetails" runat="server" Text="PrintClientTranDetails" />
-    <asp:LinkButton ID="lnkPrintClientRetainerStatus" runat="server" Text="PrintClientRetainerStatus" />
-    <asp:LinkButton ID="lnkPrintClientTESummary" runat="server" Text="PrintClientTESummary" />
+    <asp:LinkButton ID="lnkPrintClientDetailList" runat="server" Text="Print Client List (Detail)" />
+    <asp:LinkButton ID="lnkPrintClientList" runat="server" Text="Print Client List" />
+    <asp:LinkButton ID="lnkPrintClientWorkInHand" runat="server" Text="Print Work In Hand By Client" />
+    <asp:LinkButton ID="lnkPrintClientInvRegister" runat="server" Text="Print Invoice Register by Client" />
+    <asp:LinkButton ID="lnkPrintClientGraphServices" runat="server" Text="Print Graph Services By Client" />
+    <asp:LinkButton ID="lnkPrintClientTranDetails" runat="server" Text="Print Client Transaction Details" />
+    <asp:LinkButton ID="lnkPrintClientRetainerStatus" runat="server" Text="Print Retainer Status by Client" />
+    <asp:LinkButton ID="lnkPrintClientTESummary" runat="server" Text="Print Time &amp; Expense Summarized By Client" />
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
     <asp:LinkButton ID="lnkMerge" runat="server" Text="Merge" />
     <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
+    <br />
+    <asp:Label ID="Label2" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+    <br />
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" Text="Show active only" /><br />
     <asp:DataGrid ID="gridClient" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" AlternateText="+" /></ItemTemplate></asp:TemplateColumn>

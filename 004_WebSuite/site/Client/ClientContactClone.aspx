@@ -11,11 +11,8 @@
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:TextBox ID="txtcClientConID" runat="server" />
-    <asp:Image ID="imgListCli" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:TextBox ID="txtCloneID" runat="server" />
+    <asp:Label ID="Label1" runat="server" Text="Clone from:" /> <asp:TextBox ID="txtcClientConID" runat="server" /> <asp:Image ID="imgListCli" runat="server" /><br />
+    <asp:Label ID="Label2" runat="server" Text="Clone to:" /> <asp:TextBox ID="txtCloneID" runat="server" /><br />
   </form>
 </body>
 </html>

@@ -14,8 +14,8 @@
     <asp:Label ID="lblTotAmt" runat="server" />
     <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" OnSelectedIndexChanged="ddRows_SelectedIndexChanged" />
+    <br />
+    <asp:Label ID="lblRows" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" OnSelectedIndexChanged="ddRows_SelectedIndexChanged" />
     <asp:DataGrid ID="grdClientHistory" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" OnSortCommand="grdClientHistory_SortCommand" OnPageIndexChanged="grdClientHistory_PageIndexChanged" OnSelectedIndexChanged="grdClientHistory_SelectedIndexChanged">
       <Columns>
         <asp:BoundColumn DataField="TranType" HeaderText="Type" SortExpression="TranType" />
