@@ -11,18 +11,17 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
-    <asp:LinkButton ID="lnkPrintEmpDetailList" runat="server" Text="PrintEmpDetailList" />
-    <asp:LinkButton ID="lnkPrintEmpPerformance" runat="server" Text="PrintEmpPerformance" />
-    <asp:LinkButton ID="lnkPrintEmpTCardSumm" runat="server" Text="PrintEmpTCardSumm" />
-    <asp:LinkButton ID="lnkPrintEmpVacHolCmp" runat="server" Text="PrintEmpVacHolCmp" />
-    <asp:LinkButton ID="lnkPrintEmpGrps" runat="server" Text="PrintEmpGrps" />
-    <asp:LinkButton ID="lnkPrintEmpDailTCard" runat="server" Text="PrintEmpDailTCard" />
-    <asp:LinkButton ID="lnkPrintEmpMonTCard" runat="server" Text="PrintEmpMonTCard" />
+    <asp:LinkButton ID="lnkPrintEmpDetailList" runat="server" Text="Print Employee Master File (Detail)" />
+    <asp:LinkButton ID="lnkPrintEmpPerformance" runat="server" Text="Print Employee Performance Tab" />
+    <asp:LinkButton ID="lnkPrintEmpTCardSumm" runat="server" Text="Print Employee Time Card Summary" />
+    <asp:LinkButton ID="lnkPrintEmpVacHolCmp" runat="server" Text="Print Employee Vac Sick Holiday (Comparison)" />
+    <asp:LinkButton ID="lnkPrintEmpGrps" runat="server" Text="Print Employee Master File By Groups" />
+    <asp:LinkButton ID="lnkPrintEmpDailTCard" runat="server" Text="Print Employee Time Card (Daily)" />
+    <asp:LinkButton ID="lnkPrintEmpMonTCard" runat="server" Text="Print Employee Time Card (Monthly)" />
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
-    <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
+    <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" /><br />
+    <asp:Label ID="Label2" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" /><br />
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" Text="Show active only" /><br />
     <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:ButtonColumn CommandName="Select" Text="Select" />

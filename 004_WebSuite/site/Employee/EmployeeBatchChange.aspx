@@ -15,10 +15,9 @@
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
     <asp:Panel ID="PnlEmployeeBatchChange" runat="server" />
-    <asp:Label ID="lblApplyChangesTo" runat="server" />
-    <asp:RadioButton ID="optEmps" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
-    <asp:TextBox ID="txtSelectEmp" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" AlternateText="..." />
+    <asp:Label ID="lblApplyChangesTo" runat="server" Text="Apply changes to:" /><br />
+    <asp:RadioButton ID="optEmps" runat="server" GroupName="ApplyTo" AutoPostBack="True" Text="Employee(s):" /><br />
+    Selected: <asp:TextBox ID="txtSelectEmp" runat="server" /> <asp:ImageButton ID="Image1" runat="server" AlternateText="..." /><br />
     <asp:Panel ID="PanEmp" runat="server" />
     <asp:DataGrid ID="gridEmployee" runat="server" AutoGenerateColumns="False">
       <Columns>
@@ -29,69 +28,67 @@
         <asp:BoundColumn DataField="EmpTitle" HeaderText="Title" />
       </Columns>
     </asp:DataGrid>
-    <asp:RadioButton ID="optEmpGrp" runat="server" GroupName="ApplyTo" AutoPostBack="True" />
-    <asp:TextBox ID="txtEmpGroups" runat="server" />
-    <asp:Image ID="imgListGroups" runat="server" />
-    <asp:Label ID="lblMainDetails" runat="server" />
-    <asp:CheckBox ID="chkEmpDeptt" runat="server" />
-    <asp:TextBox ID="txtEmpDept" runat="server" />
-    <asp:CheckBox ID="chkEmpTitle" runat="server" />
-    <asp:TextBox ID="txtEmpTitle" runat="server" />
-    <asp:CheckBox ID="chkEmpMgr" runat="server" />
-    <asp:TextBox ID="txtMangr" runat="server" />
-    <asp:Image ID="imgListMangr" runat="server" />
-    <asp:CheckBox ID="chkEmpSubmitTo" runat="server" />
-    <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Client Manager</asp:ListItem><asp:ListItem>Project Manager</asp:ListItem><asp:ListItem>Employee Manager</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkEmpRole" runat="server" />
-    <asp:DropDownList ID="ddEmpRole" runat="server"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Principal/Management</asp:ListItem><asp:ListItem>Billing</asp:ListItem><asp:ListItem>Time and Expense</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkEmpStatus" runat="server" />
-    <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkSecurity" runat="server" />
-    <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
+    <asp:RadioButton ID="optEmpGrp" runat="server" GroupName="ApplyTo" AutoPostBack="True" Text="Group:" /><br />
+    Group: <asp:TextBox ID="txtEmpGroups" runat="server" /> <asp:Image ID="imgListGroups" runat="server" /><br />
+    <asp:Label ID="lblMainDetails" runat="server" Text="Main Details" /><br />
+    <asp:CheckBox ID="chkEmpDeptt" runat="server" Text="Change department" /><br />
+    Department: <asp:TextBox ID="txtEmpDept" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpTitle" runat="server" Text="Change title" /><br />
+    Title: <asp:TextBox ID="txtEmpTitle" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpMgr" runat="server" Text="Change manager" /><br />
+    Manager: <asp:TextBox ID="txtMangr" runat="server" /> <asp:Image ID="imgListMangr" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpSubmitTo" runat="server" Text="Change submit to" /><br />
+    Submit To: <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Client Manager</asp:ListItem><asp:ListItem>Project Manager</asp:ListItem><asp:ListItem>Employee Manager</asp:ListItem></asp:DropDownList><br />
+    <asp:CheckBox ID="chkEmpRole" runat="server" Text="Change role" /><br />
+    Role: <asp:DropDownList ID="ddEmpRole" runat="server"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Principal/Management</asp:ListItem><asp:ListItem>Billing</asp:ListItem><asp:ListItem>Time and Expense</asp:ListItem></asp:DropDownList><br />
+    <asp:CheckBox ID="chkEmpStatus" runat="server" Text="Change status" /><br />
+    Status: <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList><br />
+    <asp:CheckBox ID="chkSecurity" runat="server" Text="Change security" /><br />
+    Security: <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList><br />
     <div id="Div1" runat="server"></div>
-    <asp:Label ID="lblAddressDetails" runat="server" />
-    <asp:CheckBox ID="chkEmpCity" runat="server" />
-    <asp:TextBox ID="txtEmpCity" runat="server" />
-    <asp:CheckBox ID="chkEmpState" runat="server" />
-    <asp:TextBox ID="txtEmpState" runat="server" />
-    <asp:CheckBox ID="chkEmpCountry" runat="server" />
-    <asp:TextBox ID="txtEmpCountry" runat="server" />
-    <asp:CheckBox ID="chkEmpZIP" runat="server" />
-    <asp:TextBox ID="txtEmpZip" runat="server" />
-    <asp:Label ID="lblContact" runat="server" />
-    <asp:CheckBox ID="chkEmpConName" runat="server" />
-    <asp:TextBox ID="txtContactName" runat="server" />
-    <asp:CheckBox ID="chkEmpConRelation" runat="server" />
-    <asp:TextBox ID="txtContactRelationship" runat="server" />
-    <asp:Label ID="lblChaneOtherSettings" runat="server" />
-    <asp:Label ID="lblHrs" runat="server" />
-    <asp:CheckBox ID="chkEmpVaccHrs" runat="server" />
-    <asp:TextBox ID="txtVacHrs" runat="server" />
-    <asp:CheckBox ID="chkEmpHolHrs" runat="server" />
-    <asp:TextBox ID="txtHolHrs" runat="server" />
-    <asp:CheckBox ID="chkEmpSickHrs" runat="server" />
-    <asp:TextBox ID="txtSickHrs" runat="server" />
-    <asp:Label ID="lblStandardHours" runat="server" />
-    <asp:CheckBox ID="chkStanHrsDaily" runat="server" />
-    <asp:TextBox ID="txtStanHrsDaily" runat="server" />
-    <asp:CheckBox ID="chkEmpStanHrsWeekly" runat="server" />
-    <asp:TextBox ID="txtStanHrsWeekly" runat="server" />
-    <asp:Label ID="lblCompTimeDetails" runat="server" />
-    <asp:CheckBox ID="cmbEmpFrquency" runat="server" />
-    <asp:DropDownList ID="ddCTFreq" runat="server"><asp:ListItem>Daily</asp:ListItem><asp:ListItem>Weekly</asp:ListItem><asp:ListItem>Bi-Weekly</asp:ListItem><asp:ListItem>Semi-Monthly</asp:ListItem><asp:ListItem>Monthly</asp:ListItem><asp:ListItem>Yearly</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkHrsCT" runat="server" />
-    <asp:TextBox ID="txtCompTimeHrs" runat="server" />
-    <asp:CheckBox ID="chkAutoOT" runat="server" />
-    <asp:Label ID="lblChangeRates" runat="server" />
-    <asp:CheckBox ID="chkEmpCostRate" runat="server" />
-    <asp:TextBox ID="txtCostRate" runat="server" />
-    <asp:CheckBox ID="chkEmpBillRate" runat="server" />
-    <asp:TextBox ID="txtBillRate" runat="server" />
-    <asp:CheckBox ID="chkEmpOHF" runat="server" />
-    <asp:TextBox ID="txtEmpOHF" runat="server" />
-    <asp:CheckBox ID="chkMemo" runat="server" />
-    <asp:TextBox ID="txtEmpMemo" runat="server" />
-    <asp:RadioButtonList ID="MemoTextOptions" runat="server"><asp:ListItem>Append Top</asp:ListItem><asp:ListItem Selected="True">Append Bottom</asp:ListItem><asp:ListItem>Overwrite</asp:ListItem></asp:RadioButtonList>
+    <asp:Label ID="lblAddressDetails" runat="server" Text="Address Details" /><br />
+    <asp:CheckBox ID="chkEmpCity" runat="server" Text="Change city" /><br />
+    City: <asp:TextBox ID="txtEmpCity" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpState" runat="server" Text="Change state" /><br />
+    State: <asp:TextBox ID="txtEmpState" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpCountry" runat="server" Text="Change country" /><br />
+    Country: <asp:TextBox ID="txtEmpCountry" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpZIP" runat="server" Text="Change zip" /><br />
+    Zip: <asp:TextBox ID="txtEmpZip" runat="server" /><br />
+    <asp:Label ID="lblContact" runat="server" Text="Emergency Contact" /><br />
+    <asp:CheckBox ID="chkEmpConName" runat="server" Text="Change contact name" /><br />
+    Contact Name: <asp:TextBox ID="txtContactName" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpConRelation" runat="server" Text="Change relationship" /><br />
+    Relationship: <asp:TextBox ID="txtContactRelationship" runat="server" /><br />
+    <asp:Label ID="lblChaneOtherSettings" runat="server" Text="Other Settings" /><br />
+    <asp:Label ID="lblHrs" runat="server" Text="Allowed Hours" /><br />
+    <asp:CheckBox ID="chkEmpVaccHrs" runat="server" Text="Change vacation hours" /><br />
+    Vacation Hours: <asp:TextBox ID="txtVacHrs" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpHolHrs" runat="server" Text="Change holiday hours" /><br />
+    Holiday Hours: <asp:TextBox ID="txtHolHrs" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpSickHrs" runat="server" Text="Change sick hours" /><br />
+    Sick Hours: <asp:TextBox ID="txtSickHrs" runat="server" /><br />
+    <asp:Label ID="lblStandardHours" runat="server" Text="Standard Hours" /><br />
+    <asp:CheckBox ID="chkStanHrsDaily" runat="server" Text="Change hours per day" /><br />
+    Hours per Day: <asp:TextBox ID="txtStanHrsDaily" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpStanHrsWeekly" runat="server" Text="Change hours per week" /><br />
+    Hours per Week: <asp:TextBox ID="txtStanHrsWeekly" runat="server" /><br />
+    <asp:Label ID="lblCompTimeDetails" runat="server" Text="Comp Time" /><br />
+    <asp:CheckBox ID="cmbEmpFrquency" runat="server" Text="Change comp time frequency" /><br />
+    Comp Time Frequency: <asp:DropDownList ID="ddCTFreq" runat="server"><asp:ListItem>Daily</asp:ListItem><asp:ListItem>Weekly</asp:ListItem><asp:ListItem>Bi-Weekly</asp:ListItem><asp:ListItem>Semi-Monthly</asp:ListItem><asp:ListItem>Monthly</asp:ListItem><asp:ListItem>Yearly</asp:ListItem></asp:DropDownList><br />
+    <asp:CheckBox ID="chkHrsCT" runat="server" Text="Change comp time hours" /><br />
+    Comp Time Hours: <asp:TextBox ID="txtCompTimeHrs" runat="server" /><br />
+    <asp:CheckBox ID="chkAutoOT" runat="server" Text="Automatic overtime" /><br />
+    <asp:Label ID="lblChangeRates" runat="server" Text="Rates" /><br />
+    <asp:CheckBox ID="chkEmpCostRate" runat="server" Text="Change cost rate" /><br />
+    Cost Rate: <asp:TextBox ID="txtCostRate" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpBillRate" runat="server" Text="Change bill rate" /><br />
+    Bill Rate: <asp:TextBox ID="txtBillRate" runat="server" /><br />
+    <asp:CheckBox ID="chkEmpOHF" runat="server" Text="Change overhead factor" /><br />
+    Overhead Factor: <asp:TextBox ID="txtEmpOHF" runat="server" /><br />
+    <asp:CheckBox ID="chkMemo" runat="server" Text="Change memo" /><br />
+    Memo: <asp:TextBox ID="txtEmpMemo" runat="server" /><br />
+    Memo change: <asp:RadioButtonList ID="MemoTextOptions" runat="server"><asp:ListItem>Append Top</asp:ListItem><asp:ListItem Selected="True">Append Bottom</asp:ListItem><asp:ListItem>Overwrite</asp:ListItem></asp:RadioButtonList>
   </form>
 </body>
 </html>

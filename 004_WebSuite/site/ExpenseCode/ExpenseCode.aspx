@@ -11,7 +11,7 @@
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
     <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
-    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" /><br />
     <asp:HiddenField ID="hidSelectedRow" runat="server" />
     <asp:DataGrid ID="gridExpense" runat="server" AutoGenerateColumns="False">
       <Columns>
@@ -24,30 +24,27 @@
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" CommandName="DeleteRow" CommandArgument='<%# Eval("ExpID") %>' Text="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:Label ID="lblSelectedExpense" runat="server" />
-    <asp:TextBox ID="txtexpcode" runat="server" />
-    <asp:TextBox ID="txtexpsub" runat="server" />
-    <asp:TextBox ID="txtexpdesc" runat="server" />
-    <asp:TextBox ID="txtexpcost" runat="server" />
-    <asp:TextBox ID="txtexpmarkup" runat="server" />
-    <asp:CheckBox ID="chkBillable" runat="server" Text="Billable" />
-    <asp:CheckBox ID="chkReimbursable" runat="server" Text="Reimbursable" />
-    <asp:Label ID="lbtax1" runat="server" />
-    <asp:TextBox ID="txtexprat1" runat="server" />
-    <asp:Label ID="lbtax2" runat="server" />
-    <asp:TextBox ID="txtexprat2" runat="server" />
-    <asp:Label ID="lbtax3" runat="server" />
-    <asp:TextBox ID="txtexprat3" runat="server" />
-    <asp:TextBox ID="txtPurchaseTax" runat="server" />
-    <asp:DropDownList ID="ddExpType" runat="server"><asp:ListItem>Expense</asp:ListItem><asp:ListItem>Product</asp:ListItem></asp:DropDownList>
-    <asp:DropDownList ID="DDIncAccntID" runat="server" />
-    <asp:DropDownList ID="DDExpnseAccntID" runat="server" />
-    <asp:DropDownList ID="ddClass" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" />
-    <asp:TextBox ID="TxtOther2" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" />
-    <asp:TextBox ID="txtexpmemo" runat="server" TextMode="MultiLine" />
-    <asp:CheckBox ID="chkinactive" runat="server" Text="Inactive" />
+    <asp:Label ID="lblSelectedExpense" runat="server" /><br />
+    Code: <asp:TextBox ID="txtexpcode" runat="server" /><br />
+    Sub: <asp:TextBox ID="txtexpsub" runat="server" /><br />
+    Description: <asp:TextBox ID="txtexpdesc" runat="server" /><br />
+    Cost: <asp:TextBox ID="txtexpcost" runat="server" /><br />
+    Markup %: <asp:TextBox ID="txtexpmarkup" runat="server" /><br />
+    <asp:CheckBox ID="chkBillable" runat="server" Text="Billable" /><br />
+    <asp:CheckBox ID="chkReimbursable" runat="server" Text="Reimbursable" /><br />
+    <asp:Label ID="lbtax1" runat="server" /> <asp:TextBox ID="txtexprat1" runat="server" /><br />
+    <asp:Label ID="lbtax2" runat="server" /> <asp:TextBox ID="txtexprat2" runat="server" /><br />
+    <asp:Label ID="lbtax3" runat="server" /> <asp:TextBox ID="txtexprat3" runat="server" /><br />
+    Purchase Tax: <asp:TextBox ID="txtPurchaseTax" runat="server" /><br />
+    Type: <asp:DropDownList ID="ddExpType" runat="server"><asp:ListItem>Expense</asp:ListItem><asp:ListItem>Product</asp:ListItem></asp:DropDownList><br />
+    Income Account: <asp:DropDownList ID="DDIncAccntID" runat="server" /><br />
+    Expense Account: <asp:DropDownList ID="DDExpnseAccntID" runat="server" /><br />
+    Class: <asp:DropDownList ID="ddClass" runat="server" /><br />
+    Other 1: <asp:TextBox ID="TxtOther1" runat="server" /><br />
+    Other 2: <asp:TextBox ID="TxtOther2" runat="server" /><br />
+    Other 3: <asp:TextBox ID="TxtOther3" runat="server" /><br />
+    Memo: <asp:TextBox ID="txtexpmemo" runat="server" TextMode="MultiLine" /><br />
+    <asp:CheckBox ID="chkinactive" runat="server" Text="Inactive" /><br />
   </form>
 </body>
 </html>

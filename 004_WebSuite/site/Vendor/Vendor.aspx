@@ -10,14 +10,13 @@
     <asp:HiddenField ID="hdnVendorFocus" runat="server" />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:Panel ID="pnlOptions" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
-    <asp:LinkButton ID="lnkNew" runat="server" Text="lnkNew" />
-    <asp:LinkButton ID="lnkChange" runat="server" Text="lnkChange" />
-    <asp:LinkButton ID="lnkGroup" runat="server" Text="lnkGroup" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" />
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+    <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
+    <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" /><br />
+    <asp:Label ID="Label3" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" /><br />
+    <asp:CheckBox ID="chk_Status" runat="server" AutoPostBack="True" Text="Show active only" /><br />
     <asp:DataGrid ID="gridEmp" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>

@@ -8,14 +8,11 @@
 <body>
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="lnkCancel" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:TextBox ID="txtEmpClone" runat="server" />
-    <asp:Image ID="imgList" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:TextBox ID="txtCloneID" runat="server" />
+    <asp:Label ID="Label1" runat="server" Text="Clone from:" /> <asp:TextBox ID="txtEmpClone" runat="server" /> <asp:Image ID="imgList" runat="server" /><br />
+    <asp:Label ID="Label2" runat="server" Text="Clone to:" /> <asp:TextBox ID="txtCloneID" runat="server" /><br />
     <asp:Label ID="Label3" runat="server" />
   </form>
 </body>

@@ -9,7 +9,7 @@
   <form id="form1" runat="server">
     <asp:Label ID="lblHeadingPO" runat="server" />
     <asp:Panel ID="Panel1" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" />
+    Rows per page: <asp:DropDownList ID="ddRows" runat="server" /><br />
     <asp:Label ID="Label4" runat="server" />
     <asp:Label ID="lblTotAmtPO" runat="server" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
@@ -37,7 +37,7 @@
         <asp:BoundColumn DataField="VendorBillID" HeaderText="ID" SortExpression="VendorBillID" />
       </Columns>
     </asp:DataGrid>
-    <asp:Label ID="lblCredits" runat="server" />
+    <asp:Label ID="lblCredits" runat="server" Text="Credits" />
     <asp:Label ID="lblTotAmtCredits" runat="server" />
     <asp:HiddenField ID="hdnTotalCreditAmount" runat="server" Value="0" />
     <asp:DataGrid ID="gridVendorCredit" runat="server" AutoGenerateColumns="False" AllowSorting="True">
