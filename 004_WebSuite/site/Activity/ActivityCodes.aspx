@@ -71,12 +71,12 @@
     <asp:Label ID="Label4" runat="server" Text="Expense Account:" /> <asp:DropDownList ID="DDExpnseAccntID" runat="server" /><br />
     Class: <asp:DropDownList ID="ddClass" runat="server" /><br />
     Inactive class: <asp:TextBox ID="txtClassID" runat="server" /><br />
-    <asp:Label ID="Lbl1Other1" runat="server" /> <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px;" /><br />
-    <asp:Label ID="Lbl1Other2" runat="server" /> <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px;" /><br />
-    <asp:Label ID="Lbl1Other3" runat="server" /> <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px;" /><br />
-    <asp:Label ID="lblOther4" runat="server" /> <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px;" /><br />
-    <asp:Label ID="lblOther5" runat="server" /> <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px;" /><br />
-    <asp:Label ID="lblOther6" runat="server" /> <asp:TextBox ID="txtOther6" runat="server" style="top:144px;left:0px;width:150px;" /><br />
+    <asp:Label ID="Lbl1Other1" runat="server" Text="Other 1:" /> <asp:TextBox ID="TxtOther1" runat="server" style="top:24px;left:0px;width:150px;" /><br />
+    <asp:Label ID="Lbl1Other2" runat="server" Text="Other 2:" /> <asp:TextBox ID="TxtOther2" runat="server" style="top:48px;left:0px;width:150px;" /><br />
+    <asp:Label ID="Lbl1Other3" runat="server" Text="Other 3:" /> <asp:TextBox ID="TxtOther3" runat="server" style="top:72px;left:0px;width:150px;" /><br />
+    <asp:Label ID="lblOther4" runat="server" Text="Other 4:" /> <asp:TextBox ID="txtOther4" runat="server" style="top:96px;left:0px;width:150px;" /><br />
+    <asp:Label ID="lblOther5" runat="server" Text="Other 5:" /> <asp:TextBox ID="txtOther5" runat="server" style="top:120px;left:0px;width:150px;" /><br />
+    <asp:Label ID="lblOther6" runat="server" Text="Other 6:" /> <asp:TextBox ID="txtOther6" runat="server" style="top:144px;left:0px;width:150px;" /><br />
     Memo: <img id="memoTimeStamp" runat="server" alt="" /> <asp:TextBox ID="txtactmemo" runat="server" /><br />
     </asp:Panel>
     <asp:HiddenField ID="txtDecPlaces" runat="server" />

@@ -12,7 +12,7 @@
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" /><br />
     <asp:Label ID="lblChangeActivity" runat="server" /><br />
     <asp:CheckBox ID="chkCostRate" runat="server" Text="Change cost rate" /><br />
     Cost Rate: <asp:TextBox ID="txtCostRate" runat="server" /><br />

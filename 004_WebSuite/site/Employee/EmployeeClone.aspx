@@ -10,7 +10,7 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" /><br />
     <asp:Label ID="Label1" runat="server" Text="Clone from:" /> <asp:TextBox ID="txtEmpClone" runat="server" /> <asp:Image ID="imgList" runat="server" /><br />
     <asp:Label ID="Label2" runat="server" Text="Clone to:" /> <asp:TextBox ID="txtCloneID" runat="server" /><br />
     <asp:Label ID="Label3" runat="server" />

@@ -13,7 +13,7 @@
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" /><br />
     <asp:Label ID="lblChangeExpense" runat="server" /><br />
     <asp:CheckBox ID="chkCost" runat="server" Text="Change cost" /><br />
     Cost: <asp:TextBox ID="txtCost" runat="server" /><br />
