@@ -11,11 +11,10 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkSend" runat="server" Text="Send" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:Panel ID="Panel1" runat="server" />
-    <asp:TextBox ID="txtTo" runat="server" />
-    <asp:Label ID="lblTo" runat="server" />
-    <asp:Label ID="lblBody" runat="server" />
-    <textarea id="txtAreaBody" runat="server"></textarea>
+    <asp:Panel ID="Panel1" runat="server">
+    <asp:Label ID="lblTo" runat="server" Text="To" /> <asp:TextBox ID="txtTo" runat="server" /><br />
+    <asp:Label ID="lblBody" runat="server" Text="Message" /> <textarea id="txtAreaBody" runat="server"></textarea><br />
+    </asp:Panel>
   </form>
 </body>
 </html>

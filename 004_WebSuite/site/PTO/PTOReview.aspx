@@ -11,45 +11,34 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
-    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="WorkFlow" />
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="Workflow" />
     <asp:LinkButton ID="lnkForward" runat="server" Text="Forward" />
     <asp:LinkButton ID="lnkUnapprove" runat="server" Text="Unapprove" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:LinkButton ID="lnkPrintPTO1" runat="server" Text="PrintPTO1" />
-    <asp:LinkButton ID="lnkPrintPTO2" runat="server" Text="PrintPTO2" />
-    <asp:LinkButton ID="lnkPrintPTO3" runat="server" Text="PrintPTO3" />
+    <asp:LinkButton ID="lnkPrintPTO1" runat="server" Text="Print Personal Time Off By Approval Status" />
+    <asp:LinkButton ID="lnkPrintPTO2" runat="server" Text="Print Personal Time Off By Employee" />
+    <asp:LinkButton ID="lnkPrintPTO3" runat="server" Text="Print Employee Vac Sick Holiday Hours" />
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
     <asp:LinkButton ID="lnkReject" runat="server" Text="Reject" />
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem><asp:ListItem>Employee Group</asp:ListItem><asp:ListItem>Vendor Group</asp:ListItem></asp:DropDownList>
-    <asp:Label ID="lblFrom" runat="server" />
-    <asp:TextBox ID="txtFrom" runat="server" />
-    <asp:Image ID="imgListFrom" runat="server" />
-    <asp:Label ID="lblTo" runat="server" />
-    <asp:TextBox ID="txtTo" runat="server" />
-    <asp:Image ID="imgListTo" runat="server" />
-    <asp:TextBox ID="txtEmployeeIDS" runat="server" />
-    <asp:ImageButton ID="Image1" runat="server" AlternateText="..." />
+    <asp:Label ID="lblViewBy" runat="server" Text="View By" /> <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem><asp:ListItem>Employee Group</asp:ListItem><asp:ListItem>Vendor Group</asp:ListItem></asp:DropDownList><br />
+    <asp:Label ID="lblFrom" runat="server" Text="From" /> <asp:TextBox ID="txtFrom" runat="server" /><asp:Image ID="imgListFrom" runat="server" /><br />
+    <asp:Label ID="lblTo" runat="server" Text="To" /> <asp:TextBox ID="txtTo" runat="server" /><asp:Image ID="imgListTo" runat="server" /><br />
+    Employee IDs <asp:TextBox ID="txtEmployeeIDS" runat="server" /><asp:ImageButton ID="Image1" runat="server" AlternateText="..." /><br />
     <asp:Panel ID="PanFilter" runat="server" />
-    <asp:CheckBox ID="chkApprovedOnly" runat="server" />
-    <asp:CheckBox ID="chkUnApprovedOnly" runat="server" />
-    <asp:CheckBox ID="chkSubmittedOnly" runat="server" />
-    <asp:CheckBox ID="chkRejectedOnly" runat="server" />
-    <asp:Label ID="lblPeriod" runat="server" />
-    <asp:DropDownList ID="ddPTOPeriod" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As Of Last Month</asp:ListItem><asp:ListItem>This Year To Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last 2 Months</asp:ListItem><asp:ListItem>Last 3 Months</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
-    <asp:Label ID="Label4" runat="server" />
-    <asp:TextBox ID="txtDateFrom" runat="server" />
-    <asp:Label ID="lblToday" runat="server" />
-    <asp:TextBox ID="txtDateTo" runat="server" />
+    <asp:CheckBox ID="chkApprovedOnly" runat="server" Text="Approved Only" /><br />
+    <asp:CheckBox ID="chkUnApprovedOnly" runat="server" Text="Unapproved Only" /><br />
+    <asp:CheckBox ID="chkSubmittedOnly" runat="server" Text="Submitted Only" /><br />
+    <asp:CheckBox ID="chkRejectedOnly" runat="server" Text="Rejected Only" /><br />
+    <asp:Label ID="lblPeriod" runat="server" Text="Period" /> <asp:DropDownList ID="ddPTOPeriod" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As Of Last Month</asp:ListItem><asp:ListItem>This Year To Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last 2 Months</asp:ListItem><asp:ListItem>Last 3 Months</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList><br />
+    <asp:Label ID="Label4" runat="server" Text="From" /> <asp:TextBox ID="txtDateFrom" runat="server" /><br />
+    <asp:Label ID="lblToday" runat="server" Text="To" /> <asp:TextBox ID="txtDateTo" runat="server" /><br />
     <asp:Panel ID="pnlTextBox" runat="server" />
-    <asp:Label ID="lblRequestText" runat="server" />
-    <textarea id="txtAreaPTORequest" runat="server"></textarea>
-    <asp:Label ID="lblApprovedNote" runat="server" />
-    <textarea id="txtAreaPTOApproval" runat="server"></textarea>
+    <asp:Label ID="lblRequestText" runat="server" Text="Request" /> <textarea id="txtAreaPTORequest" runat="server"></textarea><br />
+    <asp:Label ID="lblApprovedNote" runat="server" Text="Approval Note" /> <textarea id="txtAreaPTOApproval" runat="server"></textarea><br />
     <asp:DataGrid ID="gridPTOReview" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:BoundColumn DataField="PTOID" Visible="False" />

@@ -9,7 +9,7 @@
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="cmdPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkShowMemos" runat="server" Text="ShowMemos" />
+    <asp:LinkButton ID="lnkShowMemos" runat="server" Text="Show Memos" />
     <asp:LinkButton ID="cmdClose" runat="server" Text="Close" />
     <asp:Label ID="lblCoName" runat="server" />
     <asp:Label ID="Label2" runat="server" />

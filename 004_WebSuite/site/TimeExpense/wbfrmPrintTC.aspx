@@ -9,8 +9,8 @@
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="cmdPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkShowMemoswithTime" runat="server" Text="ShowMemoswithTime" />
-    <asp:LinkButton ID="lnkShowMemos" runat="server" Text="ShowMemos" />
+    <asp:LinkButton ID="lnkShowMemoswithTime" runat="server" Text="Show Memos with Time" />
+    <asp:LinkButton ID="lnkShowMemos" runat="server" Text="Show Memos" />
     <asp:LinkButton ID="cmdClose" runat="server" Text="Close" />
     <asp:Label ID="lblCoName" runat="server" />
     <asp:Label ID="Label7" runat="server" />
