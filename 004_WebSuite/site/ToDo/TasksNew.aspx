@@ -10,60 +10,39 @@
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnIsExistingGUID" runat="server" />
     <asp:HiddenField ID="hdnCloneFromGuid" runat="server" />
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
-    <asp:LinkButton ID="lnkClone" runat="server" Text="lnkClone" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-    <asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" />
-    <asp:Panel ID="NewTask" runat="server" />
-    <asp:Label ID="lblSubject" runat="server" />
-    <asp:TextBox ID="txtSubject" runat="server" />
-    <asp:Label ID="lblAssignedTo" runat="server" />
-    <asp:TextBox ID="txtAssignedTo" runat="server" />
-    <asp:Image ID="imgList" runat="server" />
-    <asp:Label ID="lblStatus" runat="server" />
-    <asp:DropDownList ID="cmbStatus" runat="server" />
-    <asp:Label ID="lblPriority" runat="server" />
-    <asp:DropDownList ID="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" />
-    <div id="ExistingTasks" runat="server"></div>
-    <asp:Label ID="lblViewTasksBy" runat="server" />
-    <asp:DropDownList ID="ddViewTasksBy" runat="server" />
-    <asp:Label ID="lblSelectExisting" runat="server" />
-    <asp:TextBox ID="txtSelectExisting" runat="server" />
-    <asp:Label ID="lblComplete" runat="server" />
-    <asp:TextBox ID="txtCompletePercent" runat="server" />
-    <asp:Label ID="lblEntryType" runat="server" />
-    <asp:DropDownList ID="cmbEntryType" runat="server" />
-    <asp:Label ID="lblDates" runat="server" />
-    <asp:Label ID="lblStart" runat="server" />
-    <asp:TextBox ID="dtpStartDate" runat="server" />
-    <asp:Label ID="lblEnd" runat="server" />
-    <asp:TextBox ID="dtpEndDate" runat="server" />
-    <asp:Label ID="lblCompleted" runat="server" />
-    <asp:TextBox ID="dtpDateCompleted" runat="server" />
-    <asp:Label ID="lblRemindOn" runat="server" />
-    <asp:TextBox ID="dtpRemindOn" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" />
-    <div id="Div1" runat="server"></div>
-    <asp:Label ID="lblDateTE" runat="server" />
-    <asp:TextBox ID="txtDateTE" runat="server" />
-    <asp:Label ID="lblProjectTE" runat="server" />
-    <asp:TextBox ID="txtProjectTE" runat="server" />
-    <asp:Image ID="imgLstProjectTE" runat="server" />
-    <asp:Label ID="lblActivityTE" runat="server" />
-    <asp:TextBox ID="txtActivityTE" runat="server" />
-    <asp:Image ID="imgActivityTE" runat="server" />
-    <asp:Label ID="lblEmployeeTE" runat="server" />
-    <asp:TextBox ID="txtEmployeeTE" runat="server" />
-    <asp:Image ID="imgEmployeeTE" runat="server" />
-    <asp:Label ID="lblHoursTE" runat="server" />
-    <asp:TextBox ID="txtHoursTE" runat="server" />
-    <asp:Label ID="lblDescTE" runat="server" />
-    <asp:TextBox ID="txtDescTE" runat="server" />
-    <asp:Label ID="lblMEmoTE" runat="server" />
-    <img id="memoTimeStampTE" runat="server" src="" alt="" />
-    <asp:TextBox ID="txtMemoTE" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server">
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkClone" runat="server" Text="Clone" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    </asp:Panel>
+    <asp:Panel ID="NewTask" runat="server">
+    <asp:Label ID="lblSubject" runat="server" Text="Subject" /> <asp:TextBox ID="txtSubject" runat="server" /><br />
+    <asp:Label ID="lblAssignedTo" runat="server" Text="Assigned To" /> <asp:TextBox ID="txtAssignedTo" runat="server" /><asp:Image ID="imgList" runat="server" /><br />
+    <asp:Label ID="lblStatus" runat="server" Text="Status" /> <asp:DropDownList ID="cmbStatus" runat="server" /><br />
+    <asp:Label ID="lblPriority" runat="server" Text="Priority" /> <asp:DropDownList ID="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" /><br />
+    <div id="ExistingTasks" runat="server">
+    <asp:Label ID="lblViewTasksBy" runat="server" Text="View Tasks By" /> <asp:DropDownList ID="ddViewTasksBy" runat="server" /><br />
+    <asp:Label ID="lblSelectExisting" runat="server" Text="Select Existing Task" /> <asp:TextBox ID="txtSelectExisting" runat="server" /><br />
+    </div>
+    <asp:Label ID="lblComplete" runat="server" Text="% Complete" /> <asp:TextBox ID="txtCompletePercent" runat="server" /><br />
+    <asp:Label ID="lblEntryType" runat="server" Text="Entry Type" /> <asp:DropDownList ID="cmbEntryType" runat="server" /><br />
+    <asp:Label ID="lblDates" runat="server" Text="Dates" /><br />
+    <asp:Label ID="lblStart" runat="server" Text="Start" /> <asp:TextBox ID="dtpStartDate" runat="server" /><br />
+    <asp:Label ID="lblEnd" runat="server" Text="Due" /> <asp:TextBox ID="dtpEndDate" runat="server" /><br />
+    <asp:Label ID="lblCompleted" runat="server" Text="Completed" /> <asp:TextBox ID="dtpDateCompleted" runat="server" /><br />
+    <asp:Label ID="lblRemindOn" runat="server" Text="Remind On" /> <asp:TextBox ID="dtpRemindOn" runat="server" /><br />
+    <asp:Label ID="lblMemo" runat="server" Text="Memo" /> <asp:TextBox ID="txtMemo" runat="server" /><br />
+    <div id="Div1" runat="server">
+    <asp:Label ID="lblDateTE" runat="server" Text="Time Entry Date" /> <asp:TextBox ID="txtDateTE" runat="server" /><br />
+    <asp:Label ID="lblProjectTE" runat="server" Text="Project" /> <asp:TextBox ID="txtProjectTE" runat="server" /><asp:Image ID="imgLstProjectTE" runat="server" /><br />
+    <asp:Label ID="lblActivityTE" runat="server" Text="Activity" /> <asp:TextBox ID="txtActivityTE" runat="server" /><asp:Image ID="imgActivityTE" runat="server" /><br />
+    <asp:Label ID="lblEmployeeTE" runat="server" Text="Employee" /> <asp:TextBox ID="txtEmployeeTE" runat="server" /><asp:Image ID="imgEmployeeTE" runat="server" /><br />
+    <asp:Label ID="lblHoursTE" runat="server" Text="Hours" /> <asp:TextBox ID="txtHoursTE" runat="server" /><br />
+    <asp:Label ID="lblDescTE" runat="server" Text="Description" /> <asp:TextBox ID="txtDescTE" runat="server" /><br />
+    <asp:Label ID="lblMEmoTE" runat="server" Text="Memo" /> <asp:TextBox ID="txtMemoTE" runat="server" /><img id="memoTimeStampTE" runat="server" src="" alt="" /><br />
+    </div>
+    </asp:Panel>
   </form>
 </body>
 </html>

@@ -16,17 +16,17 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkOptions" runat="server" Text="Options" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkMakeTE" runat="server" Text="MakeTE" />
+    <asp:LinkButton ID="lnkMakeTE" runat="server" Text="Make Time Entry" />
     <asp:LinkButton ID="lnkClone" runat="server" Text="Clone" />
     <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
     <asp:LinkButton ID="lnkReturn" runat="server" Text="Return" />
-    <asp:LinkButton ID="lnkPrintToDoEntrType" runat="server" Text="PrintToDoEntrType" />
-    <asp:LinkButton ID="lnkPrintToDoPriority" runat="server" Text="PrintToDoPriority" />
-    <asp:LinkButton ID="lnkExportToExcel" runat="server" Text="ExportToExcel" />
-    <asp:CheckBox ID="chkActiveOnly" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
+    <asp:LinkButton ID="lnkPrintToDoEntrType" runat="server" Text="Print To-Do Tasks By Entry Type" />
+    <asp:LinkButton ID="lnkPrintToDoPriority" runat="server" Text="Print To-Do Tasks By Priority" />
+    <asp:LinkButton ID="lnkExportToExcel" runat="server" Text="Export to Excel" />
+    <br />
+    <asp:CheckBox ID="chkActiveOnly" runat="server" AutoPostBack="True" Text="Active Only" /><br />
+    <asp:Label ID="lblViewBy" runat="server" Text="View By" /> <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" /><br />
     <asp:DataGrid ID="gridToDoLists" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="20">
       <Columns>
         <asp:ButtonColumn CommandName="Select" Text="Select" />
@@ -42,59 +42,34 @@
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="imgDeleteButton" runat="server" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="PnlNewTask" runat="server" />
-    <asp:Label ID="lblSubject" runat="server" />
-    <asp:TextBox ID="txtSubject" runat="server" />
-    <asp:Label ID="lblAssignedTo" runat="server" />
-    <asp:TextBox ID="txtAssignedTo" runat="server" />
-    <asp:Image ID="imgList" runat="server" />
-    <asp:Label ID="lblStatus" runat="server" />
-    <asp:DropDownList ID="cmbStatus" runat="server" />
-    <asp:Label ID="lblPriority" runat="server" />
-    <asp:DropDownList ID="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" />
-    <asp:Label ID="lblViewTasksBy" runat="server" />
-    <asp:DropDownList ID="ddViewTasksBy" runat="server" />
-    <asp:Label ID="lblSelectExisting" runat="server" />
-    <asp:TextBox ID="txtSelectExisting" runat="server" />
-    <asp:Label ID="lblComplete" runat="server" />
-    <asp:TextBox ID="txtCompletePercent" runat="server" />
-    <asp:Label ID="lblEntryType" runat="server" />
-    <asp:DropDownList ID="cmbEntryType" runat="server" />
-    <asp:Label ID="lblDates" runat="server" />
-    <asp:Label ID="lblStart" runat="server" />
-    <asp:TextBox ID="dtpStartDate" runat="server" />
-    <asp:Label ID="lblEnd" runat="server" />
-    <asp:TextBox ID="dtpEndDate" runat="server" />
-    <asp:Label ID="lblRemindOn" runat="server" />
-    <asp:TextBox ID="dtpRemindOn" runat="server" />
-    <asp:Label ID="lblTaskOf" runat="server" />
-    <asp:TextBox ID="txtTaskOf" runat="server" />
-    <asp:Image ID="imgTaskOf" runat="server" />
-    <asp:Label ID="lblCompleted" runat="server" />
-    <asp:TextBox ID="dtpDateCompleted" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
     <div id="txtMsg" runat="server"></div>
+    <asp:Panel ID="PnlNewTask" runat="server">
+    <asp:Label ID="lblSubject" runat="server" Text="Subject" /> <asp:TextBox ID="txtSubject" runat="server" /><br />
+    <asp:Label ID="lblAssignedTo" runat="server" Text="Assigned To" /> <asp:TextBox ID="txtAssignedTo" runat="server" /><asp:Image ID="imgList" runat="server" /><br />
+    <asp:Label ID="lblStatus" runat="server" Text="Status" /> <asp:DropDownList ID="cmbStatus" runat="server" /><br />
+    <asp:Label ID="lblPriority" runat="server" Text="Priority" /> <asp:DropDownList ID="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" /><br />
+    <asp:Label ID="lblViewTasksBy" runat="server" Text="View Tasks By" /> <asp:DropDownList ID="ddViewTasksBy" runat="server" /><br />
+    <asp:Label ID="lblSelectExisting" runat="server" Text="Select Existing Task" /> <asp:TextBox ID="txtSelectExisting" runat="server" /><br />
+    <asp:Label ID="lblComplete" runat="server" Text="% Complete" /> <asp:TextBox ID="txtCompletePercent" runat="server" /><br />
+    <asp:Label ID="lblEntryType" runat="server" Text="Entry Type" /> <asp:DropDownList ID="cmbEntryType" runat="server" /><br />
+    <asp:Label ID="lblDates" runat="server" Text="Dates" /><br />
+    <asp:Label ID="lblStart" runat="server" Text="Start" /> <asp:TextBox ID="dtpStartDate" runat="server" /><br />
+    <asp:Label ID="lblEnd" runat="server" Text="Due" /> <asp:TextBox ID="dtpEndDate" runat="server" /><br />
+    <asp:Label ID="lblRemindOn" runat="server" Text="Remind On" /> <asp:TextBox ID="dtpRemindOn" runat="server" /><br />
+    <asp:Label ID="lblTaskOf" runat="server" Text="Task Of" /> <asp:TextBox ID="txtTaskOf" runat="server" /><asp:Image ID="imgTaskOf" runat="server" /><br />
+    <asp:Label ID="lblCompleted" runat="server" Text="Completed" /> <asp:TextBox ID="dtpDateCompleted" runat="server" /><br />
+    <asp:Label ID="lblMemo" runat="server" Text="Memo" /> <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
     <div id="divTimeEntry" runat="server"></div>
-    <div id="Div1" runat="server"></div>
-    <asp:Label ID="lblDateTE" runat="server" />
-    <asp:TextBox ID="txtDateTE" runat="server" />
-    <asp:Label ID="lblProjectTE" runat="server" />
-    <asp:TextBox ID="txtProjectTE" runat="server" />
-    <asp:Image ID="imgLstProjectTE" runat="server" />
-    <asp:Label ID="lblActivityTE" runat="server" />
-    <asp:TextBox ID="txtActivityTE" runat="server" />
-    <asp:Image ID="imgActivityTE" runat="server" />
-    <asp:Label ID="lblEmployeeTE" runat="server" />
-    <asp:TextBox ID="txtEmployeeTE" runat="server" />
-    <asp:Image ID="imgEmployeeTE" runat="server" />
-    <asp:Label ID="lblHoursTE" runat="server" />
-    <asp:TextBox ID="txtHoursTE" runat="server" />
-    <asp:Label ID="lblDescTE" runat="server" />
-    <asp:TextBox ID="txtDescTE" runat="server" />
-    <asp:Label ID="lblMEmoTE" runat="server" />
-    <img id="memoTimeStampTE" runat="server" alt="" />
-    <asp:TextBox ID="txtMemoTE" runat="server" />
+    <div id="Div1" runat="server">
+    <asp:Label ID="lblDateTE" runat="server" Text="Time Entry Date" /> <asp:TextBox ID="txtDateTE" runat="server" /><br />
+    <asp:Label ID="lblProjectTE" runat="server" Text="Project" /> <asp:TextBox ID="txtProjectTE" runat="server" /><asp:Image ID="imgLstProjectTE" runat="server" /><br />
+    <asp:Label ID="lblActivityTE" runat="server" Text="Activity" /> <asp:TextBox ID="txtActivityTE" runat="server" /><asp:Image ID="imgActivityTE" runat="server" /><br />
+    <asp:Label ID="lblEmployeeTE" runat="server" Text="Employee" /> <asp:TextBox ID="txtEmployeeTE" runat="server" /><asp:Image ID="imgEmployeeTE" runat="server" /><br />
+    <asp:Label ID="lblHoursTE" runat="server" Text="Hours" /> <asp:TextBox ID="txtHoursTE" runat="server" /><br />
+    <asp:Label ID="lblDescTE" runat="server" Text="Description" /> <asp:TextBox ID="txtDescTE" runat="server" /><br />
+    <asp:Label ID="lblMEmoTE" runat="server" Text="Memo" /> <asp:TextBox ID="txtMemoTE" runat="server" /><img id="memoTimeStampTE" runat="server" alt="" /><br />
+    </div>
+    </asp:Panel>
   </form>
 </body>
 </html>

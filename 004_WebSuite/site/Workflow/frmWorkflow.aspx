@@ -11,20 +11,15 @@
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-    <asp:LinkButton ID="lnkPrintWF1" runat="server" Text="PrintWF1" />
-    <asp:LinkButton ID="lnkPrintWF2" runat="server" Text="PrintWF2" />
+    <asp:LinkButton ID="lnkPrintWF1" runat="server" Text="Print Work Flow Detail" />
+    <asp:LinkButton ID="lnkPrintWF2" runat="server" Text="Print Work Flow Detail with Memo" />
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
     <asp:LinkButton ID="lnkReject" runat="server" Text="Reject" />
     <asp:LinkButton ID="lnkForward" runat="server" Text="Forward" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    <br />
+    <asp:Label ID="Label3" runat="server" Text="Rows" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" /><br />
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:Label ID="lblTo" runat="server" />
-    <asp:Label ID="lblFrom" runat="server" />
-    <asp:Label ID="lblPeriod" runat="server" />
-    <asp:Label ID="lblActionBy" runat="server" />
-    <asp:DropDownList ID="cmbTimeFrame" runat="server" DataTextField="Name" AutoPostBack="True">
+    <asp:Label ID="lblPeriod" runat="server" Text="Period" /> <asp:DropDownList ID="cmbTimeFrame" runat="server" DataTextField="Name" AutoPostBack="True">
       <asp:ListItem>All</asp:ListItem>
       <asp:ListItem>Day</asp:ListItem>
       <asp:ListItem>Week</asp:ListItem>
@@ -32,16 +27,13 @@
       <asp:ListItem>Month</asp:ListItem>
       <asp:ListItem>Year</asp:ListItem>
       <asp:ListItem>Custom</asp:ListItem>
-    </asp:DropDownList>
-    <asp:DropDownList ID="cmbModuleId" runat="server" />
-    <asp:Label ID="lblMuduleID" runat="server" />
-    <asp:DropDownList ID="cmbActionType" runat="server" />
-    <asp:Label ID="lblActionType" runat="server" />
-    <asp:TextBox ID="dateFrom" runat="server" />
-    <asp:TextBox ID="dateTo" runat="server" />
-    <asp:TextBox ID="txtActionBy" runat="server" />
-    <asp:Image ID="imgList" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    </asp:DropDownList><br />
+    <asp:Label ID="lblMuduleID" runat="server" Text="Module" /> <asp:DropDownList ID="cmbModuleId" runat="server" /><br />
+    <asp:Label ID="lblActionType" runat="server" Text="Action Type" /> <asp:DropDownList ID="cmbActionType" runat="server" /><br />
+    <asp:Label ID="lblFrom" runat="server" Text="Period Incl:" /> <asp:TextBox ID="dateFrom" runat="server" /><br />
+    <asp:Label ID="lblTo" runat="server" Text="To" /> <asp:TextBox ID="dateTo" runat="server" /><br />
+    <asp:Label ID="lblActionBy" runat="server" Text="Action By" /> <asp:TextBox ID="txtActionBy" runat="server" /><asp:Image ID="imgList" runat="server" /><br />
+    <asp:Label ID="lblMemo" runat="server" Text="Memo" /> <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
     <asp:DataGrid ID="gridWorkFlow" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:ButtonColumn CommandName="Select" Text="Select" />
