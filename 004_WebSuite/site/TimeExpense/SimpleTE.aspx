@@ -4,16 +4,14 @@
 <head runat="server" id="Head1">
   <title></title>
   <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
+  <style type="text/css">.BQGridCellDisplayNone { display: none; }</style>
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Label ID="lblPeriodIncl" runat="server" />
-    <asp:TextBox ID="txtPeriodDate" runat="server" />
-    <asp:Calendar ID="Calendar1" runat="server" />
-    <asp:Label ID="lblMoreFilters" runat="server" />
-    <asp:DropDownList ID="ddApplyFilters" runat="server" />
-    <asp:LinkButton ID="lnkPrevious" runat="server" Text="lnkPrevious" />
-    <asp:LinkButton ID="lnkNext" runat="server" Text="lnkNext" />
+    <asp:Label ID="lblPeriodIncl" runat="server" Text="Period Incl" /> <asp:TextBox ID="txtPeriodDate" runat="server" /><asp:Calendar ID="Calendar1" runat="server" /><br />
+    <asp:Label ID="lblMoreFilters" runat="server" Text="More Filters" /> <asp:DropDownList ID="ddApplyFilters" runat="server" /><br />
+    <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" />
+    <asp:LinkButton ID="lnkNext" runat="server" Text="Next" /><br />
     <asp:GridView ID="gridTESimple" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
         <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtProjectID" runat="server" Text='<%# Eval("ProjectID") %>' /></ItemTemplate></asp:TemplateField>
@@ -32,68 +30,64 @@
     </asp:GridView>
     <asp:Image ID="lstProject" runat="server" />
     <asp:Image ID="lstActivity" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" />
-    <asp:CheckBox ID="chkBillable" runat="server" />
-    <asp:CheckBox ID="chkOT" runat="server" />
-    <asp:CheckBox ID="chkXtra" runat="server" />
-    <asp:Label ID="lblBHrs" runat="server" />
-    <asp:TextBox ID="txtBHrs" runat="server" />
+    Memo <asp:TextBox ID="txtMemo" runat="server" /><br />
+    <asp:CheckBox ID="chkBillable" runat="server" Text="Billable" /><br />
+    <asp:CheckBox ID="chkOT" runat="server" Text="Overtime" /><br />
+    <asp:CheckBox ID="chkXtra" runat="server" Text="Extra" /><br />
+    <asp:Label ID="lblBHrs" runat="server" Text="B-Hrs" /> <asp:TextBox ID="txtBHrs" runat="server" /><br />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="HiddenF1" runat="server" />
     <asp:HiddenField ID="txtBufferState" runat="server" />
     <asp:HiddenField ID="txtHiddenIsDirty" runat="server" />
-    <asp:Panel ID="pnlSummary" runat="server" />
-    <asp:Label ID="lblSummary" runat="server" />
-    <asp:Panel ID="pnlTotal" runat="server" />
-    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
-    <asp:Label ID="lblBillablePercentage" runat="server" />
-    <asp:Label ID="lblBillableHours" runat="server" />
-    <asp:Label ID="lblNonBillableHours" runat="server" />
-    <asp:Label ID="lblTotHrs" runat="server" />
+    <asp:Panel ID="pnlSummary" runat="server"><asp:Label ID="lblSummary" runat="server" /></asp:Panel>
+    <asp:Panel ID="pnlTotal" runat="server">
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" /><br />
+    <asp:Label ID="lblBillablePercentage" runat="server" /><br />
+    <asp:Label ID="lblBillableHours" runat="server" /><br />
+    <asp:Label ID="lblNonBillableHours" runat="server" /><br />
+    <asp:Label ID="lblTotHrs" runat="server" /><br />
+    </asp:Panel>
     <asp:HiddenField ID="CallFromFrmList" runat="server" />
     <asp:HiddenField ID="hdnSTCOPtionalPanelSecurity" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
-    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="lnkAttachFiles" />
-    <asp:CheckBox ID="chkShowWeekends" runat="server" AutoPostBack="True" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList>
-    <asp:TextBox ID="txtEmpProj" runat="server" />
-    <asp:TextBox ID="txtMsg" runat="server" />
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
-    <asp:LinkButton ID="LnkCopy" runat="server" Text="LnkCopy" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
-    <asp:LinkButton ID="lnkSubmit" runat="server" Text="lnkSubmit" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-    <asp:LinkButton ID="lnkRefresh" runat="server" Text="lnkRefresh" />
-    <asp:LinkButton ID="lnkPrintSV1" runat="server" Text="lnkPrintSV1" />
-    <asp:LinkButton ID="lnkPrintSV2" runat="server" Text="lnkPrintSV2" />
-    <asp:LinkButton ID="lnkPrintSV3" runat="server" Text="lnkPrintSV3" />
-    <asp:LinkButton ID="lnkPrintSV4" runat="server" Text="lnkPrintSV4" />
-    <asp:LinkButton ID="lnkPrintSV5" runat="server" Text="lnkPrintSV5" />
-    <asp:LinkButton ID="lnkPrintSV6" runat="server" Text="lnkPrintSV6" />
-    <asp:LinkButton ID="lnkPrintSV7" runat="server" Text="lnkPrintSV7" />
-    <asp:LinkButton ID="lnkPrintSV8" runat="server" Text="lnkPrintSV8" />
-    <asp:LinkButton ID="lnkPrintSV9" runat="server" Text="lnkPrintSV9" />
-    <asp:LinkButton ID="lnkPrintSV10" runat="server" Text="lnkPrintSV10" />
-    <asp:CheckBox ID="chkShowMemo" runat="server" />
-    <asp:CheckBox ID="chkSTCMoreOptions" runat="server" />
-    <asp:CheckBox ID="chkMemoOnJournal" runat="server" />
-    <asp:CheckBox ID="chkMemoOnInvoice" runat="server" />
-    <asp:CheckBox ID="chkShowTotals" runat="server" />
-    <asp:CheckBox ID="chkShowControlHours" runat="server" />
-    <asp:CheckBox ID="chkMatchByName" runat="server" />
-    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
-    <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="LnkEmpProjFilters" />
-    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="lnkWorkFlow" />
-    <asp:LinkButton ID="lnkClearBlankRows" runat="server" Text="lnkClearBlankRows" />
-    <asp:Label ID="lblCopyPaste" runat="server" />
-    <asp:TextBox ID="txtddCopyPasteMonth" runat="server" />
-    <asp:LinkButton ID="lnkPasteWeekTimeEntries" runat="server" Text="lnkPasteWeekTimeEntries" />
-    <asp:LinkButton ID="lnkCancelCopy" runat="server" Text="lnkCancelCopy" />
-    <asp:Panel ID="pnlSelection" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:Label ID="lblEmpProj" runat="server" />
-    <asp:Image ID="lstcmbEmp1" runat="server" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
+    <asp:CheckBox ID="chkShowWeekends" runat="server" AutoPostBack="True" Text="Show Weekends" /><br />
+    <asp:Panel ID="pnlSelection" runat="server">
+    <asp:Label ID="lblViewBy" runat="server" Text="View By" /> <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList><br />
+    <asp:Label ID="lblEmpProj" runat="server" Text="Employee:" /> <asp:TextBox ID="txtEmpProj" runat="server" /><asp:Image ID="lstcmbEmp1" runat="server" /> <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="Filters" /><br />
+    </asp:Panel>
+    Message <asp:TextBox ID="txtMsg" runat="server" /><br />
+    <asp:Panel ID="pnlBottom" runat="server">
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="LnkCopy" runat="server" Text="Copy" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    <asp:LinkButton ID="lnkPrintSV1" runat="server" Text="Print Weekview Timecard" />
+    <asp:LinkButton ID="lnkPrintSV2" runat="server" Text="Print Time Card" />
+    <asp:LinkButton ID="lnkPrintSV3" runat="server" Text="Print Employee Time Card (bi-weekly)" />
+    <asp:LinkButton ID="lnkPrintSV4" runat="server" Text="Print Employee Time Card (daily)" />
+    <asp:LinkButton ID="lnkPrintSV5" runat="server" Text="Print Employee Time Records with Start and Stop Time" />
+    <asp:LinkButton ID="lnkPrintSV6" runat="server" Text="Print Time Verification" />
+    <asp:LinkButton ID="lnkPrintSV7" runat="server" Text="Print Time Verification (with memo)" />
+    <asp:LinkButton ID="lnkPrintSV8" runat="server" Text="Print Project Time Records" />
+    <asp:LinkButton ID="lnkPrintSV9" runat="server" Text="Print Project Time Records (by emp-activity)" />
+    <asp:LinkButton ID="lnkPrintSV10" runat="server" Text="Print Project Control Hours Comparison" />
+    </asp:Panel>
+    <asp:CheckBox ID="chkShowMemo" runat="server" Text="Show Memo" /><br />
+    <asp:CheckBox ID="chkSTCMoreOptions" runat="server" Text="More Options" /><br />
+    <asp:CheckBox ID="chkMemoOnJournal" runat="server" Text="Show Memo on Journal" /><br />
+    <asp:CheckBox ID="chkMemoOnInvoice" runat="server" Text="Show Memo on Invoice" /><br />
+    <asp:CheckBox ID="chkShowTotals" runat="server" Text="Show Totals" /><br />
+    <asp:CheckBox ID="chkShowControlHours" runat="server" Text="Show Control Hours" /><br />
+    <asp:CheckBox ID="chkMatchByName" runat="server" Text="Match By Name" /><br />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" Text="Filters" /><br />
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="Workflow" />
+    <asp:LinkButton ID="lnkClearBlankRows" runat="server" Text="Clear Blank Rows" />
+    <asp:Label ID="lblCopyPaste" runat="server" Text="Copy From Week Of" /> <asp:TextBox ID="txtddCopyPasteMonth" runat="server" /><br />
+    <asp:LinkButton ID="lnkPasteWeekTimeEntries" runat="server" Text="Paste Week Time Entries" />
+    <asp:LinkButton ID="lnkCancelCopy" runat="server" Text="Cancel Copy" />
   </form>
 </body>
 </html>
