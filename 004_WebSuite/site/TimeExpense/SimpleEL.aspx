@@ -7,8 +7,8 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:RadioButton ID="optUnits" runat="server" GroupName="grpUnitsAmount" Checked="True" />
-    <asp:RadioButton ID="optAmount" runat="server" GroupName="grpUnitsAmount" />
+    <asp:RadioButton ID="optUnits" runat="server" GroupName="grpUnitsAmount" Checked="True" Text="Units" /><br />
+    <asp:RadioButton ID="optAmount" runat="server" GroupName="grpUnitsAmount" Text="Amount" /><br />
     <asp:GridView ID="gridELSimple" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
         <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtProjectID" runat="server" Text='<%# Eval("ProjectID") %>' /></ItemTemplate></asp:TemplateField>
@@ -33,79 +33,70 @@
         <asp:BoundField DataField="RowTotalCost" HeaderText="Amount" />
       </Columns>
     </asp:GridView>
-    <asp:TextBox ID="txtMsg" runat="server" />
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
-    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="lnkAttachFiles" />
-    <asp:LinkButton ID="lnkSubmit" runat="server" Text="lnkSubmit" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-    <asp:LinkButton ID="lnkRefresh" runat="server" Text="lnkRefresh" />
-    <asp:CheckBox ID="chkFilters" runat="server" />
-    <asp:CheckBox ID="chkShowMemo" runat="server" />
-    <asp:CheckBox ID="chkMemoOnJournal" runat="server" />
-    <asp:CheckBox ID="chkMemoOnInvoice" runat="server" />
-    <asp:CheckBox ID="chkMatchByName" runat="server" />
-    <asp:CheckBox ID="chkShowTotals" runat="server" />
-    <asp:CheckBox ID="chkShowWeekends" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowControlUnits" runat="server" />
-    <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="LnkEmpProjFilters" />
-    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="lnkWorkFlow" />
-    <asp:LinkButton ID="lnkClearBlankRows" runat="server" Text="lnkClearBlankRows" />
-    <asp:LinkButton ID="lnkPrintEL1" runat="server" Text="lnkPrintEL1" />
-    <asp:LinkButton ID="lnkPrintEL2" runat="server" Text="lnkPrintEL2" />
-    <asp:LinkButton ID="lnkPrintEL3" runat="server" Text="lnkPrintEL3" />
-    <asp:LinkButton ID="lnkPrintEL4" runat="server" Text="lnkPrintEL4" />
-    <asp:LinkButton ID="lnkPrintEL5" runat="server" Text="lnkPrintEL5" />
-    <asp:LinkButton ID="lnkPrevious" runat="server" Text="lnkPrevious" />
-    <asp:LinkButton ID="lnkNext" runat="server" Text="lnkNext" />
-    <asp:Panel ID="pnlSelection" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList>
-    <asp:Label ID="lblEmpProj" runat="server" />
-    <asp:TextBox ID="txtEmpProj" runat="server" />
-    <asp:Image ID="lstcmbEmp1" runat="server" />
-    <asp:Label ID="lblPeriodIncl" runat="server" />
-    <asp:Label ID="lblMoreFilters" runat="server" />
-    <asp:DropDownList ID="ddApplyFilters" runat="server" />
+    Message <asp:TextBox ID="txtMsg" runat="server" /><br />
+    <asp:Panel ID="pnlBottom" runat="server">
+    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
+    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    </asp:Panel>
+    <asp:CheckBox ID="chkFilters" runat="server" Text="Filters" /><br />
+    <asp:CheckBox ID="chkShowMemo" runat="server" Text="Show Memo" /><br />
+    <asp:CheckBox ID="chkMemoOnJournal" runat="server" Text="Show Memo on Journal" /><br />
+    <asp:CheckBox ID="chkMemoOnInvoice" runat="server" Text="Show Memo on Invoice" /><br />
+    <asp:CheckBox ID="chkMatchByName" runat="server" Text="Match By Name" /><br />
+    <asp:CheckBox ID="chkShowTotals" runat="server" Text="Show Totals" /><br />
+    <asp:CheckBox ID="chkShowWeekends" runat="server" AutoPostBack="True" Text="Show Weekends" /><br />
+    <asp:CheckBox ID="chkShowControlUnits" runat="server" Text="Show Control Units" /><br />
+    <asp:LinkButton ID="LnkEmpProjFilters" runat="server" Text="Filters" />
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="Workflow" />
+    <asp:LinkButton ID="lnkClearBlankRows" runat="server" Text="Clear Blank Rows" />
+    <asp:LinkButton ID="lnkPrintEL1" runat="server" Text="Print Employee Expenses" />
+    <asp:LinkButton ID="lnkPrintEL2" runat="server" Text="Print Expense Log" />
+    <asp:LinkButton ID="lnkPrintEL3" runat="server" Text="Print Project Expense" />
+    <asp:LinkButton ID="lnkPrintEL4" runat="server" Text="Print Project Expense (with memo)" />
+    <asp:LinkButton ID="lnkPrintEL5" runat="server" Text="Print Project Expense by Expense Code" />
+    <asp:LinkButton ID="lnkPrevious" runat="server" Text="Previous" />
+    <asp:LinkButton ID="lnkNext" runat="server" Text="Next" /><br />
+    <asp:Panel ID="pnlSelection" runat="server">
+    <asp:Label ID="lblViewBy" runat="server" Text="View By" /> <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList><br />
+    <asp:Label ID="lblEmpProj" runat="server" Text="Employee:" /> <asp:TextBox ID="txtEmpProj" runat="server" /><asp:Image ID="lstcmbEmp1" runat="server" /><br />
+    </asp:Panel>
+    <asp:Label ID="lblPeriodIncl" runat="server" Text="Period Incl" /> <asp:TextBox ID="txtSimpleELDate" runat="server" /><br />
+    <asp:Label ID="lblMoreFilters" runat="server" Text="More Filters" /> <asp:DropDownList ID="ddApplyFilters" runat="server" /><br />
     <asp:Image ID="lstProject" runat="server" />
     <asp:Image ID="lstExpense" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" />
-    <asp:CheckBox ID="chkSELShowMore" runat="server" />
-    <asp:CheckBox ID="chkBillable" runat="server" />
-    <asp:CheckBox ID="chkApproved" runat="server" />
-    <asp:CheckBox ID="chkBillStatus" runat="server" />
-    <asp:CheckBox ID="chkReimb" runat="server" />
-    <asp:CheckBox ID="chkPaid" runat="server" />
-    <asp:CheckBox ID="chkELXtra" runat="server" />
-    <asp:CheckBox ID="chkCostIncludesPurchaseTax" runat="server" />
+    Memo <asp:TextBox ID="txtMemo" runat="server" /><br />
+    <asp:CheckBox ID="chkSELShowMore" runat="server" Text="Show More" /><br />
+    <asp:CheckBox ID="chkBillable" runat="server" Text="Billable" /><br />
+    <asp:CheckBox ID="chkApproved" runat="server" Text="Approved" /><br />
+    <asp:CheckBox ID="chkBillStatus" runat="server" Text="Billed" /><br />
+    <asp:CheckBox ID="chkReimb" runat="server" Text="Reimbursable" /><br />
+    <asp:CheckBox ID="chkPaid" runat="server" Text="Paid" /><br />
+    <asp:CheckBox ID="chkELXtra" runat="server" Text="Extra" /><br />
+    <asp:CheckBox ID="chkCostIncludesPurchaseTax" runat="server" Text="Cost Includes Purchase Tax" /><br />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="txtHiddenIsDirty" runat="server" />
     <asp:HiddenField ID="txtShowAmount" runat="server" Value="0" />
     <asp:HiddenField ID="txtBufferState" runat="server" />
     <asp:HiddenField ID="HiddenF1" runat="server" />
-    <asp:Panel ID="pnlSummary" runat="server" />
-    <asp:Label ID="lblSummary" runat="server" />
-    <asp:Panel ID="pnlTotal" runat="server" />
-    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
-    <asp:Label ID="lblTotalBillablePerc" runat="server" />
-    <asp:Label ID="lblCaptionBillableUnits" runat="server" />
-    <asp:Label ID="lblBillableUnits" runat="server" />
-    <asp:Label ID="lblCaptionNonBillableUnits" runat="server" />
-    <asp:Label ID="lblNonBillableUnits" runat="server" />
-    <asp:Label ID="lblCaptionTotalCostAmount" runat="server" />
-    <asp:Label ID="lblTotalCostAmt" runat="server" />
-    <asp:Label ID="lblCaptionTotalUnits" runat="server" />
-    <asp:Label ID="lblTotalUnits" runat="server" />
-    <asp:Label ID="lblCaptionTotalBillableAmt" runat="server" />
-    <asp:Label ID="lblTotalBillableAmt" runat="server" />
-    <asp:Label ID="lblCaptionTotalNonBillableAmt" runat="server" />
-    <asp:Label ID="lblTotalNonBillableAmt" runat="server" />
+    <asp:Panel ID="pnlSummary" runat="server"><asp:Label ID="lblSummary" runat="server" /></asp:Panel>
+    <asp:Panel ID="pnlTotal" runat="server">
+    <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" /><br />
+    Billable Percentage <asp:Label ID="lblTotalBillablePerc" runat="server" /><br />
+    <asp:Label ID="lblCaptionBillableUnits" runat="server" Text="Billable Units" /> <asp:Label ID="lblBillableUnits" runat="server" /><br />
+    <asp:Label ID="lblCaptionNonBillableUnits" runat="server" Text="Non-Billable Units" /> <asp:Label ID="lblNonBillableUnits" runat="server" /><br />
+    <asp:Label ID="lblCaptionTotalCostAmount" runat="server" Text="Total Cost Amount" /> <asp:Label ID="lblTotalCostAmt" runat="server" /><br />
+    <asp:Label ID="lblCaptionTotalUnits" runat="server" Text="Total Units" /> <asp:Label ID="lblTotalUnits" runat="server" /><br />
+    <asp:Label ID="lblCaptionTotalBillableAmt" runat="server" Text="Total Billable Amount" /> <asp:Label ID="lblTotalBillableAmt" runat="server" /><br />
+    <asp:Label ID="lblCaptionTotalNonBillableAmt" runat="server" Text="Total Non-Billable Amount" /> <asp:Label ID="lblTotalNonBillableAmt" runat="server" /><br />
+    </asp:Panel>
     <asp:HiddenField ID="CallFromFrmList" runat="server" />
     <asp:HiddenField ID="hdnSELOPtionalPanelSecurity" runat="server" />
     <asp:HiddenField ID="hdnCostIncludesPurchaseTax" runat="server" Value="False" />
     <asp:HiddenField ID="currentDateString" runat="server" />
-    <asp:TextBox ID="txtSimpleELDate" runat="server" />
   </form>
 </body>
 </html>
