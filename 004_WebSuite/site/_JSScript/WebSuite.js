@@ -159,13 +159,13 @@ function fp_NavShowPanel(pShow, pPanels) {
     }
 }
 function showGeneralPanel(pGeneral, pAccounts, pDetails, pBilling) {
-    if (!pGeneral) fp_NavFormTab('General'); else fp_NavShowPanel(pGeneral, [pGeneral, pAccounts, pDetails, pBilling]);
+    if (!pGeneral) fp_NavFormTab('General'); else fp_NavShowPanel(pGeneral, [pGeneral, pAccounts, pDetails, pBilling, 'ClientHistory']);
 }
 function showAccountPanel(pGeneral, pAccounts, pDetails, pBilling) {
-    if (!pGeneral) fp_NavFormTab('Account'); else fp_NavShowPanel(pAccounts, [pGeneral, pAccounts, pDetails, pBilling]);
+    if (!pGeneral) fp_NavFormTab('Account'); else fp_NavShowPanel(pAccounts, [pGeneral, pAccounts, pDetails, pBilling, 'ClientHistory']);
 }
-function showOtherPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pDetails, [pGeneral, pAccounts, pDetails, pBilling]); }
-function showBillingPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pBilling, [pGeneral, pAccounts, pDetails, pBilling]); }
+function showOtherPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pDetails, [pGeneral, pAccounts, pDetails, pBilling, 'ClientHistory']); }
+function showBillingPanel(pGeneral, pAccounts, pDetails, pBilling) { fp_NavShowPanel(pBilling, [pGeneral, pAccounts, pDetails, pBilling, 'ClientHistory']); }
 // The employee and vendor forms name no panels: their tabs are Employee<Tab> or Vendor<Tab>.
 function fp_NavFormTab(pTab) {
     var lsForm = document.getElementById('EmployeeGeneral') ? 'Employee' : 'Vendor';
@@ -217,7 +217,7 @@ function openClientHistory(pURL) {
     fp_NavShowPanel('', ['ClientGeneral', 'ClientAccounts', 'ClientDetails', 'ClientBilling']);
     fp_NavOpenHistory('ClientHistory', 'ifClientHistory', pURL);
 }
-function openVendorHistory(pURL) { fp_NavOpenHistory('VendorHistory', 'ifVendorHistory', pURL); }
+function openVendorHistory(pURL) { fp_NavFormTab('History'); fp_NavOpenHistory('VendorHistory', 'ifVendorHistory', pURL); }
 function openProjectHistory(pURL) { fp_NavOpenHistory('pnlHistory', 'ifProjectHistory', pURL); }
 
 // ---- B. Messages and confirms ----
