@@ -786,6 +786,50 @@ function ShowConfirmation(pAmount, psInvoice) {
     if (confirm('The amount applied to invoice ' + psInvoice + ' will be reverted. Would you like to continue?')) fC_PostBack(lo.name, psInvoice);
 }
 
+// Payment and credit memo invoices: a ticked row with an amount shows its Details icon (the
+// disbursement window), also when the page opens on such rows.
+function fC_Num(ps) { var ln = parseFloat(String(ps).replace(/[^0-9.\-]/g, '')); return isNaN(ln) ? 0 : ln; }
+function ShowDetailsIcon() {
+    var lo = document.querySelectorAll('[name$="$imgDetails"]');
+    for (var i = 0; i < lo.length; i++) {
+        var lo_Chk = fC_Sibling(lo[i], 'chkSelInv') || fC_Sibling(lo[i], 'chkSel'), lo_Amt = fC_Sibling(lo[i], 'txtAmntApp');
+        lo[i].style.visibility = lo_Chk && lo_Chk.checked && lo_Amt && fC_Num(lo_Amt.value) > 0 ? 'visible' : 'hidden';
+    }
+}
+window.addEventListener('load', function () { if (fC_El('grdApplyPayments') || fC_El('gridP')) ShowDetailsIcon(); });
+// Payment: the amount typed less what the ticked invoices but poExcept hold (null while none is
+// typed); txtrem keeps it, which the save books as a retainer.
+function fC_PayUnused(poExcept) {
+    if (fC_El('txtAmount').value.trim() == '') return null;
+    var ln = fC_Num(fC_El('txtAmount').value), lo = document.querySelectorAll('[name$="$txtAmntApp"]');
+    for (var i = 0; i < lo.length; i++) if (lo[i] != poExcept && fC_Sibling(lo[i], 'chkSelInv').checked) ln -= fC_Num(lo[i].value);
+    return ln;
+}
+function fC_PayRemainder() { var ln = fC_PayUnused(null); fC_El('txtrem').value = ln == null ? '' : Math.max(0, ln).toFixed(2); }
+function fillRemainder() { fC_PayRemainder(); }
+// A number typed takes the company's decimal places for its kind (Amount, Rate).
+function EnforceNumberOfGlobalDecimals(po, psKind) {
+    var ln = parseFloat(po.value.replace(new RegExp('[^0-9\\-' + (window.decChar || '.') + ']', 'g'), '').replace(window.decChar || '.', '.'));
+    if (!isNaN(ln)) po.value = ln.toFixed(parseInt(psKind == 'Rate' ? window.jsg_decPlacesRates : window.jsg_decPlacesAmount) || 2).replace('.', window.decChar || '.');
+}
+// A ticked invoice takes the unused amount up to its balance (the balance while no amount is typed).
+function CheckApplyPayment(psBox, pBalance, pUnused, psAmount, psImage) {
+    var lo_Amt = fC_El(psAmount), ln = fC_PayUnused(lo_Amt);
+    lo_Amt.value = fC_El(psBox).checked ? (ln == null ? fC_Num(pBalance) : Math.max(0, Math.min(fC_Num(pBalance), ln))).toFixed(2) : '';
+    fC_PayRemainder();
+}
+// Auto Apply spreads the amount over the invoices in their order; unticked, it clears them.
+function AutoApply() {
+    var ln = fC_El('chkAutoApply').checked ? fC_Num(fC_El('txtAmount').value) : 0, lo = document.querySelectorAll('[name$="$chkSelInv"]');
+    for (var i = 0; i < lo.length; i++) {
+        var m = /CheckApplyPayment\('[^']*','([^']*)'/.exec(lo[i].getAttribute('onclick') || ''), ln_Apply = Math.max(0, Math.min(ln, m ? fC_Num(m[1]) : 0));
+        lo[i].checked = ln_Apply > 0;
+        fC_Sibling(lo[i], 'txtAmntApp').value = ln_Apply > 0 ? ln_Apply.toFixed(2) : '';
+        ln -= ln_Apply;
+    }
+    fC_PayRemainder();
+}
+
 // Payment: the client or project typed in its box loads its open invoices.
 function onclicklist2() {
     var lo = window.event ? window.event.target : null;

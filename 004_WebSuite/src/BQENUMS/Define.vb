@@ -26,6 +26,15 @@ Namespace BQENUMS
         Invoice = 3
         ReferenceNum = 4
     End Enum
+    ''' <summary>
+    ''' Payments' View By list (ddViewBy) in its order, compared with its SelectedIndex.
+    ''' </summary>
+    Public Enum DORVEDOR_ViewBY
+        Client
+        Project
+        Invoice
+        Reference
+    End Enum
     Public Enum BQWS_TableName
         Employees
         Projects

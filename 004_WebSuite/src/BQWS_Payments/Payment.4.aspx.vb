@@ -67,8 +67,10 @@ Partial Public Class Payment
                 End If
 
                 ' With the amount box disabled, the working details and hdnjson are cleared, and
-                ' the paid invoice's details go to Session("PreviousPayment") instead.
+                ' the paid invoice's details go to Session("PreviousPayment") instead, and the
+                ' amount the saved payment applied to the invoice to the details window.
                 If txtAmount.Enabled = False Then
+                    hdnAmountAvailable.Value = FormatCurrency(Val(gf_ConvertNumToUSDecimal(CType(e.Item.FindControl("txtAmntApp"), TextBox).Text.Trim)), gs_DecimalPlacesForAmounts)
                     If fdt_PayDetails.Rows.Count > 0 Then
                         fdt_PayDetails.Rows.Clear()
                     End If

@@ -47,9 +47,9 @@ Partial Public Class Payment
         '*********************************************************************************
         Select Case ddViewBy.SelectedIndex
 
-            ' SelectedIndex is compared with BQWS_ViewBY values, so the order of the ddViewBy
+            ' SelectedIndex is compared with DORVEDOR_ViewBY values, so the order of the ddViewBy
             ' items must match that enum.
-            Case BQENUMS.BQWS_ViewBY.Client, BQENUMS.BQWS_ViewBY.Project
+            Case BQENUMS.DORVEDOR_ViewBY.Client, BQENUMS.DORVEDOR_ViewBY.Project
                 Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
                 Obj_DL_Payment.ClientID = txtInv_ClientID.Text.Trim
                 If txtInv_ClientID.Text.Trim.Length <= 0 Then
@@ -59,7 +59,7 @@ Partial Public Class Payment
                     ' save.
                     Return Nothing
                 End If
-            Case WebSuite.BQENUMS.BQWS_ViewBY.Invoice
+            Case WebSuite.BQENUMS.DORVEDOR_ViewBY.Invoice
                 ' The session value is used once and then cleared, so a later save cannot pick up
                 ' a client from an earlier lookup.
                 If Not IsNothing(Session("Projects_ClientForInvoiceMode")) Then
@@ -68,7 +68,7 @@ Partial Public Class Payment
                     Session("Projects_ClientForInvoiceMode") = Nothing
                 End If
                 If txtInv_ClientID.Text <> String.Empty Then Obj_DL_Payment.InvoiceNo = txtInv_ClientID.Text.Trim
-            Case WebSuite.BQENUMS.BQWS_ViewBY.ReferenceNum
+            Case WebSuite.BQENUMS.DORVEDOR_ViewBY.Reference
                 If Not IsNothing(Session("Projects_ClientForReferenceMode")) Then
                     Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
                     Obj_DL_Payment.ClientID = CType(Session("Projects_ClientForReferenceMode"), String)
@@ -513,18 +513,18 @@ Partial Public Class Payment
         'Reference Mode: TransactionTable.ReferenceNum <- Reference Entered
         '*********************************************************************************
         Select Case ddViewBy.SelectedIndex
-            Case BQENUMS.BQWS_ViewBY.Client
+            Case BQENUMS.DORVEDOR_ViewBY.Client
                 Obj_DL_Payment.ClientID = txtInv_ClientID.Text.Trim
                 Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
-            Case BQWS_ViewBY.Project
+            Case DORVEDOR_ViewBY.Project
                 Obj_DL_Payment.ClientID = txtInv_ClientID.Text.Trim
                 Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
-            Case BQENUMS.BQWS_ViewBY.Invoice
+            Case BQENUMS.DORVEDOR_ViewBY.Invoice
                 If txtInv_ClientID.Text <> String.Empty Then Obj_DL_Payment.InvoiceNo = txtInv_ClientID.Text.Trim
                 ' In Invoice and Reference views, the header is keyed by the number entered, so
                 ' ProjectID is cleared.
                 Obj_DL_Payment.ProjectID = String.Empty
-            Case BQENUMS.BQWS_ViewBY.ReferenceNum
+            Case BQENUMS.DORVEDOR_ViewBY.Reference
                 If txtInv_ClientID.Text <> String.Empty Then Obj_DL_Payment.ReferenceNum = txtInv_ClientID.Text.Trim
                 Obj_DL_Payment.ProjectID = String.Empty
         End Select
@@ -603,10 +603,10 @@ Partial Public Class Payment
         '***********************************************************************************************
         '//For Client or Reference or Invoice selection
         '***********************************************************************************************
-        If ddViewBy.SelectedIndex = BQWS_ViewBY.Client Or ddViewBy.SelectedIndex = BQWS_ViewBY.Invoice Or ddViewBy.SelectedIndex = BQWS_ViewBY.ReferenceNum Then
+        If ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Client Or ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Invoice Or ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Reference Then
             Call txtInv_ClientID_TextChanged(Nothing, Nothing)
 
-        ElseIf ddViewBy.SelectedIndex = BQWS_ViewBY.Project Then
+        ElseIf ddViewBy.SelectedIndex = DORVEDOR_ViewBY.Project Then
             Call txtProjectID_TextChanged(Nothing, Nothing)
 
         End If
