@@ -511,6 +511,8 @@ function GetItemsGeneral(poBox, e, psEngine, psSnName, pbPost, p6, p7, psHidden,
                 var la_Parts = String(po_Item.ID).split(' |. ');
                 lo_Div.style.display = 'none';
                 if (psHidden && fC_El(psHidden)) fC_El(psHidden).value = la_Parts[piPart] == null ? '' : la_Parts[piPart].trim();
+                // A purchase order's or vendor bill's item: its kind (the third part) ticks the Service box for a Service.
+                if (fC_El('chkdServiceOrExp') && /^(Service|Expense)$/.test((la_Parts[2] || '').trim())) fC_El('chkdServiceOrExp').checked = la_Parts[2].trim() == 'Service';
                 fC_Picked(poBox, la_Parts[0].trim(), pbPost);
             };
         });
