@@ -8,38 +8,38 @@
 <body>
   <form id="form1" runat="server">
     <asp:HiddenField ID="currentDateString" runat="server" />
-    <asp:Panel ID="CommandPanel" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="LnlClose" runat="server" Text="LnlClose" />
-    <asp:TextBox ID="TxtBxID_Hidden" runat="server" />
-    <asp:Panel ID="pnlSchedule" runat="server" />
-    <asp:Label ID="lblVendorID" runat="server" />
-    <asp:Label ID="lblScheduleStatus" runat="server" />
-    <asp:Label ID="LblEmp" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:Label ID="lblShipTo" runat="server" />
-    <asp:TextBox ID="txtShipToAjx" runat="server" />
-    <asp:TextBox ID="txtShipAddress" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:TextBox ID="TxtAjxVendor" runat="server" />
-    <asp:Label ID="lblReferenceNumber" runat="server" />
-    <asp:TextBox ID="txtReferenceNumber" runat="server" />
-    <asp:DropDownList ID="cmbShipTo" runat="server" DataTextField="ShipTo" />
-    <asp:TextBox ID="txtVBDate" runat="server" />
-    <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
-    <asp:HiddenField ID="HiddnDoPostBkPONO" runat="server" />
-    <asp:Image ID="ImgListPONOS" runat="server" />
-    <asp:CheckBox ID="ChckShowAllPOS" runat="server" />
-    <asp:Image ID="imgSubmit" runat="server" />
-    <asp:Label ID="lblShipTo0" runat="server" />
-    <asp:TextBox ID="txtApprovedBy" runat="server" />
-    <asp:CheckBox ID="chkShowAll" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="ChkBxCreateVndrBill" runat="server" />
-    <asp:CheckBox ID="CheckBox1" runat="server" AutoPostBack="True" />
+    <asp:Panel ID="CommandPanel" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+      <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+      <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="LnlClose" runat="server" Text="Close" />
+    </asp:Panel>
+    <asp:Panel ID="pnlSchedule" runat="server">
+      <asp:Label ID="lblShipTo" runat="server" />
+      <asp:TextBox ID="txtShipToAjx" runat="server" /><br />
+      <asp:Label ID="Label1" runat="server" Text="Ship To Address" />
+      <asp:TextBox ID="txtShipAddress" runat="server" /><br />
+      <asp:Label ID="lblVendorID" runat="server" />
+      <asp:TextBox ID="TxtAjxVendor" runat="server" /><br />
+      <asp:Label ID="lblReferenceNumber" runat="server" Text="Reference Number" />
+      <asp:TextBox ID="txtReferenceNumber" runat="server" /><br />
+      <asp:Label ID="LblEmp" runat="server" Text="Ship To" />
+      <asp:DropDownList ID="cmbShipTo" runat="server" DataTextField="ShipTo" /><br />
+      <asp:Label ID="lblScheduleStatus" runat="server" Text="Date" />
+      <asp:TextBox ID="txtVBDate" runat="server" /><br />
+      PO Number <asp:TextBox ID="TxtBxAjxListPON" runat="server" />
+      <asp:HiddenField ID="HiddnDoPostBkPONO" runat="server" />
+      <asp:Image ID="ImgListPONOS" runat="server" AlternateText="..." />
+      <asp:Image ID="imgSubmit" runat="server" /><br />
+      <asp:CheckBox ID="ChckShowAllPOS" runat="server" Text="Show all POs" /><br />
+      <asp:Label ID="lblShipTo0" runat="server" Text="Approved By" />
+      <asp:TextBox ID="txtApprovedBy" runat="server" /><br />
+      <asp:CheckBox ID="chkShowAll" runat="server" AutoPostBack="True" Text="Show received lines too" /><br />
+      <asp:CheckBox ID="ChkBxCreateVndrBill" runat="server" Text="Create Vendor Bill On Save" /><br />
+      <asp:CheckBox ID="CheckBox1" runat="server" AutoPostBack="True" Text="Select lines to receive" /><br />
+    </asp:Panel>
     <asp:Label ID="lblAmount" runat="server" />
     <asp:DataGrid ID="GridPODetail" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
@@ -105,9 +105,12 @@
         </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="pnlMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" />
-    <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
+    <asp:Panel ID="pnlMemo" runat="server">
+      Line ID <asp:TextBox ID="TxtBxID_Hidden" runat="server" /><br />
+      <asp:Label ID="lblMemo" runat="server" Text="Memo" />
+      <asp:TextBox ID="txtMemo" runat="server" />
+      <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="Save Memo" />
+    </asp:Panel>
     <asp:HiddenField ID="HiddenFieldPOID" runat="server" Value="3" />
   </form>
 </body>
