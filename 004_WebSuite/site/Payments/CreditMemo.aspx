@@ -7,42 +7,44 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:Panel ID="pnlTB" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
-    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkVoid" runat="server" Text="Void" />
-    <asp:LinkButton ID="lnkPayment" runat="server" Text="Payment" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblCreditMemo" runat="server" />
-    <asp:Label ID="lblReference" runat="server" />
-    <asp:Label ID="lblClient_Inv_ID" runat="server" />
-    <asp:Label ID="lblProjectID" runat="server" />
-    <asp:CheckBox ID="chkAutoApply" runat="server" AutoPostBack="True" />
-    <asp:TextBox ID="txtAmount" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:TextBox ID="txtPaymentDate" runat="server" />
-    <asp:Label ID="lblAmount" runat="server" />
-    <asp:TextBox ID="txtReference" runat="server" />
-    <asp:Image ID="imgListaaaa" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:Image ID="imgbtnReference" runat="server" />
-    <asp:TextBox ID="txtProjectID" runat="server" />
-    <asp:Image ID="lstproject" runat="server" />
-    <asp:TextBox ID="txtClientID" runat="server" />
-    <asp:Image ID="lstclient" runat="server" />
-    <asp:Label ID="lblReference0" runat="server" />
-    <asp:ListBox ID="lstbxmemo" runat="server" />
-    <asp:ListBox ID="lstbxReference" runat="server" />
-    <asp:TextBox ID="txtDescCM" runat="server" />
-    <asp:TextBox ID="txtShowCreditDate" runat="server" />
-    <img id="imgbtnCreditPaymenttgrid" runat="server" />
+    <asp:Panel ID="pnlTB" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+      <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+      <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="lnkVoid" runat="server" Text="Void" />
+      <asp:LinkButton ID="lnkPayment" runat="server" Text="Payment" />
+      <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" /><br />
+      <asp:Label ID="lblRows" runat="server" Text="Rows" />
+      <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    </asp:Panel>
+    <asp:Panel ID="pnlMain" runat="server">
+      <asp:CheckBox ID="chkAutoApply" runat="server" AutoPostBack="True" Text="Auto Apply" /><br />
+      <asp:Label ID="lblAmount" runat="server" Text="Amount" />
+      <asp:TextBox ID="txtAmount" runat="server" /><br />
+      <asp:Label ID="Label1" runat="server" Text="Date" />
+      <asp:TextBox ID="txtPaymentDate" runat="server" /><br />
+      <asp:Label ID="lblReference" runat="server" Text="Reference" />
+      <asp:TextBox ID="txtReference" runat="server" />
+      <asp:Image ID="imgListaaaa" runat="server" AlternateText="..." /><br />
+      <asp:Label ID="lblMemo" runat="server" Text="Memo" />
+      <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+      <asp:Image ID="imgbtnReference" runat="server" AlternateText="..." /><br />
+      <asp:Label ID="lblProjectID" runat="server" />
+      <asp:TextBox ID="txtProjectID" runat="server" />
+      <asp:Image ID="lstproject" runat="server" AlternateText="..." /><br />
+      <asp:Label ID="lblClient_Inv_ID" runat="server" />
+      <asp:TextBox ID="txtClientID" runat="server" />
+      <asp:Image ID="lstclient" runat="server" AlternateText="..." /><br />
+      Earlier Memos <asp:ListBox ID="lstbxmemo" runat="server" /><br />
+      Earlier References <asp:ListBox ID="lstbxReference" runat="server" /><br />
+      <asp:Label ID="lblReference0" runat="server" Text="Notes" />
+      <asp:TextBox ID="txtDescCM" runat="server" /><br />
+      <asp:Label ID="lblCreditMemo" runat="server" Text="Credit Memo Date" />
+      <asp:TextBox ID="txtShowCreditDate" runat="server" />
+      <img id="imgbtnCreditPaymenttgrid" runat="server" alt="Credit Memos" />
+    </asp:Panel>
     <asp:HiddenField ID="lblJsRtn" runat="server" />
     <div id="divPreviousPayment" runat="server"></div>
     <asp:DataGrid ID="gridCmbCreditMemo" runat="server" AutoGenerateColumns="False">
