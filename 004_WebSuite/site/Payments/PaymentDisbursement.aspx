@@ -7,29 +7,31 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Panel ID="pnlTB" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:Panel ID="pnlTotal" runat="server" />
-    <asp:Label ID="lblIvoiceNo" runat="server" />
-    <asp:Label ID="lblIvoiceNoDisplay" runat="server" />
-    <asp:Label ID="lblAmountAvailable" runat="server" />
-    <asp:Label ID="lblAmountAppliedDisplay" runat="server" />
-    <asp:Label ID="lblUnusedPayment" runat="server" />
-    <asp:Label ID="lblUnusedPaymentDisplay" runat="server" />
-    <asp:Label ID="lblTotalUnPaidServices" runat="server" />
-    <asp:Label ID="lblTotalUnPaidServicesDisplay" runat="server" />
-    <asp:Label ID="lblTotalUnPaidExpenses" runat="server" />
-    <asp:Label ID="lblTotalUnPaidExpensesDisplay" runat="server" />
-    <asp:Label ID="lblApplyToServices" runat="server" />
-    <asp:TextBox ID="txtApplyToServices" runat="server" />
-    <asp:Label ID="lblApplyToExpenses" runat="server" />
-    <asp:TextBox ID="txtApplyToExpenses" runat="server" />
-    <asp:Button ID="btnApplyServices" runat="server" Text="Apply to Services" />
-    <asp:Button ID="btnApplyExpenses" runat="server" Text="Apply to Expenses" />
+    <asp:Panel ID="pnlTB" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+      <asp:Label ID="Label11" runat="server" Text="Rows" />
+      <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    </asp:Panel>
+    <asp:Panel ID="pnlTotal" runat="server">
+      <asp:Label ID="lblIvoiceNo" runat="server" Text="Invoice" />
+      <asp:Label ID="lblIvoiceNoDisplay" runat="server" /><br />
+      <asp:Label ID="lblAmountAvailable" runat="server" Text="Amount Applied" />
+      <asp:Label ID="lblAmountAppliedDisplay" runat="server" /><br />
+      <asp:Label ID="lblUnusedPayment" runat="server" Text="Unused Payment" />
+      <asp:Label ID="lblUnusedPaymentDisplay" runat="server" /><br />
+      <asp:Label ID="lblTotalUnPaidServices" runat="server" Text="Unpaid Services" />
+      <asp:Label ID="lblTotalUnPaidServicesDisplay" runat="server" /><br />
+      <asp:Label ID="lblTotalUnPaidExpenses" runat="server" Text="Unpaid Expenses" />
+      <asp:Label ID="lblTotalUnPaidExpensesDisplay" runat="server" /><br />
+      <asp:Label ID="lblApplyToServices" runat="server" Text="Apply to Services" />
+      <asp:TextBox ID="txtApplyToServices" runat="server" />
+      <asp:Button ID="btnApplyServices" runat="server" Text="Apply to Services" /><br />
+      <asp:Label ID="lblApplyToExpenses" runat="server" Text="Apply to Expenses" />
+      <asp:TextBox ID="txtApplyToExpenses" runat="server" />
+      <asp:Button ID="btnApplyExpenses" runat="server" Text="Apply to Expenses" />
+    </asp:Panel>
     <asp:DataGrid ID="gridDetails" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True">
       <Columns>
         <asp:TemplateColumn>
