@@ -2,9 +2,11 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ' Issue 40 items 3 and 4 through the running site, behind the login: Payments' Client view and its
-' details window. The rows this file makes have IDs that start with F6.
+' details window. The rows this file makes have IDs that start with F6; its project is removed
+' after each test (the project lists' first page holds 30).
 <Collection("Site")>
 Public Class Faults6SiteTests
+    Implements IDisposable
 
     Private Const Url As String = "Payments/Payment.aspx"
     Private ReadOnly LoginSite As LoginSite
@@ -53,6 +55,10 @@ Public Class Faults6SiteTests
         Assert.DoesNotContain("FormatException", lsDetails)
         Assert.Matches("F6 survey.*F6 ferry", Regex.Replace(lsDetails, "\s+", " "))
         Assert.Contains("$90.00", lsDetails)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'F6P'")
     End Sub
 
 End Class
