@@ -8,12 +8,12 @@
 <body>
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblTop" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:TextBox ID="txtMemo2" runat="server" TextMode="MultiLine" />
+    <asp:Label ID="lblTop" runat="server" /><br />
+    Memo <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
+    <asp:Label ID="Label1" runat="server" Text="2nd Memo" />
+    <asp:TextBox ID="txtMemo2" runat="server" TextMode="MultiLine" /><br />
     <asp:Label ID="lblProjectID" runat="server" />
-    <asp:DropDownList ID="cmbProjectID" runat="server" />
+    <asp:DropDownList ID="cmbProjectID" runat="server" /><br />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="LnkClose" runat="server" Text="Close" />

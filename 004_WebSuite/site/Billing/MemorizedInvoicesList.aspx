@@ -7,11 +7,12 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Panel ID="pnlTB" runat="server" />
+    <asp:Panel ID="pnlTB" runat="server">
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkExportToExcel" runat="server" Text="ExportToExcel" />
+    <asp:LinkButton ID="lnkExportToExcel" runat="server" Text="Export to Excel" />
     <asp:LinkButton ID="lnkProcess" runat="server" Text="Process" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    </asp:Panel>
     <asp:DataGrid ID="gridMI" runat="server" AutoGenerateColumns="False">
       <Columns>
         <asp:BoundColumn DataField="RecurringID" Visible="False" />

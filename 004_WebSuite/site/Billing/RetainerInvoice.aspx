@@ -15,29 +15,29 @@
     <asp:LinkButton ID="lnkProcess" runat="server" Text="Process" />
     <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:LinkButton ID="lnkRetainerInvoice1" runat="server" Text="RetainerInvoice1" />
-    <asp:LinkButton ID="lnkRetainerInvoice2" runat="server" Text="RetainerInvoice2" />
-    <asp:LinkButton ID="lnkRetainerInvoice3" runat="server" Text="RetainerInvoice3" />
-    <asp:LinkButton ID="lnkRetainerInvoiceEmail1" runat="server" Text="RetainerInvoiceEmail1" />
-    <asp:LinkButton ID="lnkRetainerInvoiceEmail2" runat="server" Text="RetainerInvoiceEmail2" />
-    <asp:LinkButton ID="lnkRetainerInvoiceEmail3" runat="server" Text="RetainerInvoiceEmail3" />
+    <asp:LinkButton ID="lnkRetainerInvoice1" runat="server" Text="Print Retainer Invoice" />
+    <asp:LinkButton ID="lnkRetainerInvoice2" runat="server" Text="Print Retainer Invoice with Memo" />
+    <asp:LinkButton ID="lnkRetainerInvoice3" runat="server" Text="Print Retainer Invoice (Template-2)" />
+    <asp:LinkButton ID="lnkRetainerInvoiceEmail1" runat="server" Text="Email Retainer Invoice" />
+    <asp:LinkButton ID="lnkRetainerInvoiceEmail2" runat="server" Text="Email Retainer Invoice with Memo" />
+    <asp:LinkButton ID="lnkRetainerInvoiceEmail3" runat="server" Text="Email Retainer Invoice (Template-2)" />
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblDate" runat="server" />
-    <asp:TextBox ID="txtDate" runat="server" />
-    <asp:Label ID="lblInvoice" runat="server" />
-    <asp:TextBox ID="txtInvoiceNo" runat="server" />
+    <asp:Label ID="lblDate" runat="server" Text="Date" />
+    <asp:TextBox ID="txtDate" runat="server" /><br />
+    <asp:Label ID="lblInvoice" runat="server" Text="Invoice No." />
+    <asp:TextBox ID="txtInvoiceNo" runat="server" /><br />
     <asp:Label ID="lblProject" runat="server" />
     <asp:TextBox ID="txtProjectID" runat="server" />
-    <asp:Image ID="lnkList" runat="server" />
-    <asp:Label ID="lblRetainerAmount" runat="server" />
-    <asp:TextBox ID="txtRetainerAmount" runat="server" />
+    <asp:Image ID="lnkList" runat="server" /><br />
+    <asp:Label ID="lblRetainerAmount" runat="server" Text="Retainer Amount" />
+    <asp:TextBox ID="txtRetainerAmount" runat="server" /><br />
     <asp:Label ID="lblAddress" runat="server" />
     <asp:TextBox ID="txtAddress" runat="server" />
-    <asp:LinkButton ID="lnkChangeClientAddress" runat="server" Text="ChangeClientAddress" />
-    <asp:Label ID="lblDescription" runat="server" />
-    <asp:TextBox ID="txtDescription" runat="server" />
-    <asp:Label ID="lblRetainerInvoiceFor" runat="server" />
-    <asp:DropDownList ID="ddRetainerInvoiceFor" runat="server" />
+    <asp:LinkButton ID="lnkChangeClientAddress" runat="server" Text="Change Client Address" /><br />
+    <asp:Label ID="lblDescription" runat="server" Text="Description" />
+    <asp:TextBox ID="txtDescription" runat="server" /><br />
+    <asp:Label ID="lblRetainerInvoiceFor" runat="server" Text="Retainer Invoice For" />
+    <asp:DropDownList ID="ddRetainerInvoiceFor" runat="server" /><br />
     <asp:DataGrid ID="gridRI" runat="server" AutoGenerateColumns="False">
       <Columns>
         <asp:BoundColumn DataField="TransactionID" />

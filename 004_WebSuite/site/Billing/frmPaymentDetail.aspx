@@ -8,21 +8,21 @@
 <body>
   <form id="Form1" runat="server">
     <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblToalProjPercent" runat="server" />
-    <asp:Label ID="lblDate" runat="server" />
-    <asp:Label ID="lblClientNote" runat="server" />
+    <asp:Label ID="lblPaid" runat="server" Text="Paid Today" />
+    <asp:TextBox ID="txtPayAmt" runat="server" /><br />
+    Previous Memos <asp:DropDownList ID="cmbMemo" runat="server" /><br />
+    <asp:Label ID="lblToalProjPercent" runat="server" Text="Memo" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
+    <asp:Label ID="lblCPayMethod" runat="server" Text="Payment Method" />
+    <asp:DropDownList ID="cmbMethod" runat="server" /><br />
+    <asp:Label ID="lblClientNote" runat="server" Text="Client Note" />
     <asp:Image ID="memoTimeStamp" runat="server" />
-    <asp:Label ID="lblReference" runat="server" />
-    <asp:Label ID="lblCPayMethod" runat="server" />
-    <asp:TextBox ID="txtPayAmt" runat="server" />
-    <asp:DropDownList ID="cmbMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:DropDownList ID="cmbMethod" runat="server" />
-    <asp:TextBox ID="txtCliNotes" runat="server" TextMode="MultiLine" />
-    <asp:DropDownList ID="cmbRef" runat="server" />
-    <asp:TextBox ID="txtRef" runat="server" />
-    <asp:TextBox ID="txtDate" runat="server" />
-    <asp:Label ID="lblPaid" runat="server" />
+    <asp:TextBox ID="txtCliNotes" runat="server" TextMode="MultiLine" /><br />
+    Previous References <asp:DropDownList ID="cmbRef" runat="server" /><br />
+    <asp:Label ID="lblReference" runat="server" Text="Reference" />
+    <asp:TextBox ID="txtRef" runat="server" /><br />
+    <asp:Label ID="lblDate" runat="server" Text="Date" />
+    <asp:TextBox ID="txtDate" runat="server" /><br />
     <asp:Panel ID="pnltolBar" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
