@@ -7,23 +7,23 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
+    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" Text="Filters" />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
-    <asp:LinkButton ID="lnkUpdateInvNo" runat="server" Text="UpdateInvNo" />
+    <asp:LinkButton ID="lnkUpdateInvNo" runat="server" Text="Update Invoice No." />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkPDF" runat="server" Text="PDF" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:LinkButton ID="lnkMemo" runat="server" Text="Memo" />
-    <asp:LinkButton ID="lnkMarkPrinted" runat="server" Text="MarkPrinted" />
-    <asp:LinkButton ID="LnkBtnChangeInvoice" runat="server" Text="LnkBtnChangeInvoice" />
+    <asp:LinkButton ID="lnkMarkPrinted" runat="server" Text="Mark Printed" />
+    <asp:LinkButton ID="LnkBtnChangeInvoice" runat="server" Text="Change Invoices" />
     <asp:LinkButton ID="lnkClear" runat="server" Text="Clear" />
-    <asp:LinkButton ID="LinkInvoiceDetails" runat="server" Text="LinkInvoiceDetails" />
-    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="WorkFlow" />
-    <asp:LinkButton ID="lnkProjFilter" runat="server" Text="ProjFilter" />
-    <asp:LinkButton ID="lnkClientFilters" runat="server" Text="ClientFilters" />
-    <asp:Label ID="Label8" runat="server" />
+    <asp:LinkButton ID="LinkInvoiceDetails" runat="server" Text="Invoice Details" />
+    <asp:LinkButton ID="lnkWorkFlow" runat="server" Text="Workflow" />
+    <asp:LinkButton ID="lnkProjFilter" runat="server" Text="Project Filter" />
+    <asp:LinkButton ID="lnkClientFilters" runat="server" Text="Client Filter" />
+    <asp:Label ID="Label8" runat="server" Text="Rows" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
@@ -31,64 +31,64 @@
     <asp:LinkButton ID="lnkVoid" runat="server" Text="Void" />
     <asp:LinkButton ID="lnkMemorize" runat="server" Text="Memorize" />
     <asp:LinkButton ID="lnkClient" runat="server" Text="Client" />
-    <asp:LinkButton ID="lnkClientManager" runat="server" Text="ClientManager" />
-    <asp:LinkButton ID="lnkProjectManager" runat="server" Text="ProjectManager" />
-    <asp:LinkButton ID="lnkSWPreview" runat="server" Text="SWPreview" />
+    <asp:LinkButton ID="lnkClientManager" runat="server" Text="Client Manager" />
+    <asp:LinkButton ID="lnkProjectManager" runat="server" Text="Project Manager" />
+    <asp:LinkButton ID="lnkSWPreview" runat="server" Text="Send Without Preview" />
     <asp:LinkButton ID="lnkOther" runat="server" Text="Other" />
-    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:LinkButton ID="lnkSelectExisting" runat="server" Text="SelectExisting" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
+    <asp:LinkButton ID="lnkSelectExisting" runat="server" Text="Select Existing File" />
     <asp:Label ID="lblCompany" runat="server" />
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Panel ID="Panel3" runat="server" />
-    <asp:Button ID="lnkCalLateFee" runat="server" Text="CalLateFee" />
-    <asp:Label ID="lblLateFeeUpTo" runat="server" />
-    <asp:TextBox ID="txtLateFeeDate" runat="server" />
-    <asp:CheckBox ID="chkLateFee" runat="server" />
-    <asp:CheckBox ID="chkUseBalance" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:CheckBox ID="chkInv" runat="server" />
-    <asp:TextBox ID="txtInvNo" runat="server" />
-    <asp:Image ID="lstInvo" runat="server" />
-    <asp:ListBox ID="lbInvNo" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:CheckBox ID="chkProj" runat="server" />
+    <asp:Button ID="lnkCalLateFee" runat="server" Text="Calculate Late Fee" />
+    <asp:Label ID="lblLateFeeUpTo" runat="server" Text="Late Fee Up To" />
+    <asp:TextBox ID="txtLateFeeDate" runat="server" /><br />
+    <asp:CheckBox ID="chkLateFee" runat="server" Text="Late Fee" /><br />
+    <asp:CheckBox ID="chkUseBalance" runat="server" Text="Use Balance" /><br />
+    <asp:Label ID="lblViewBy" runat="server" Text="View By" /><br />
+    <asp:CheckBox ID="chkInv" runat="server" Text="Filter by Invoice No." /><br />
+    Invoice No. <asp:TextBox ID="txtInvNo" runat="server" />
+    <asp:Image ID="lstInvo" runat="server" /><br />
+    Selected Invoices <asp:ListBox ID="lbInvNo" runat="server" /><br />
+    <asp:CheckBox ID="chkProj" runat="server" Text="Filter by Project" /><br />
+    <asp:Label ID="Label1" runat="server" Text="Project" />
     <asp:TextBox ID="txtProj" runat="server" />
-    <asp:Image ID="lstproj" runat="server" />
-    <asp:ListBox ID="lbProject" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:CheckBox ID="chkClient" runat="server" />
+    <asp:Image ID="lstproj" runat="server" /><br />
+    Selected Projects <asp:ListBox ID="lbProject" runat="server" /><br />
+    <asp:CheckBox ID="chkClient" runat="server" Text="Filter by Client" /><br />
+    <asp:Label ID="Label2" runat="server" Text="Client" />
     <asp:TextBox ID="txtClient" runat="server" />
-    <asp:Image ID="lstclient" runat="server" />
-    <asp:ListBox ID="lbClient" runat="server" />
+    <asp:Image ID="lstclient" runat="server" /><br />
+    Selected Clients <asp:ListBox ID="lbClient" runat="server" /><br />
     <asp:Panel ID="pnlStatus" runat="server" />
-    <asp:CheckBox ID="chkISO" runat="server" />
-    <asp:CheckBox ID="chkISC" runat="server" />
-    <asp:CheckBox ID="chkPrinted" runat="server" />
-    <asp:CheckBox ID="chkUnprinted" runat="server" />
-    <asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowVoidInvoices" runat="server" />
-    <asp:CheckBox ID="chkVoidInvoicesOnly" runat="server" />
+    <asp:CheckBox ID="chkISO" runat="server" Text="Open Invoices" /><br />
+    <asp:CheckBox ID="chkISC" runat="server" Text="Closed Invoices" /><br />
+    <asp:CheckBox ID="chkPrinted" runat="server" Text="Printed" /><br />
+    <asp:CheckBox ID="chkUnprinted" runat="server" Text="Unprinted" /><br />
+    <asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" Text="Draft Invoices" /><br />
+    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" Text="Late Fee Invoices" /><br />
+    <asp:CheckBox ID="chkShowVoidInvoices" runat="server" Text="Show Void Invoices" /><br />
+    <asp:CheckBox ID="chkVoidInvoicesOnly" runat="server" Text="Void Invoices Only" /><br />
     <asp:Panel ID="pnlMore" runat="server" />
-    <asp:Label ID="Label3" runat="server" />
+    <asp:CheckBox ID="chkPM" runat="server" Text="Filter by Project Manager" /><br />
+    <asp:Label ID="Label3" runat="server" Text="Project Manager" />
     <asp:TextBox ID="txtPM" runat="server" />
     <asp:Image ID="lstemp" runat="server" />
-    <asp:CheckBox ID="chkPG" runat="server" />
-    <asp:Label ID="Label4" runat="server" />
-    <asp:TextBox ID="txtPG" runat="server" />
-    <asp:CheckBox ID="chkCG" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:TextBox ID="txtCG" runat="server" />
-    <asp:Label ID="Label7" runat="server" />
-    <asp:Label ID="Label6" runat="server" />
-    <asp:TextBox ID="txtDateFrom" runat="server" />
-    <asp:CheckBox ID="chkDated" runat="server" />
-    <asp:TextBox ID="txtDateTo" runat="server" />
-    <asp:CheckBox ID="chkPM" runat="server" />
-    <asp:LinkButton ID="lnkPMFilters" runat="server" Text="PMFilters" />
-    <asp:ListBox ID="lbPM" runat="server" />
-    <asp:ListBox ID="lbPG" runat="server" />
-    <asp:ListBox ID="lbCG" runat="server" />
+    <asp:LinkButton ID="lnkPMFilters" runat="server" Text="Project Manager Filter" /><br />
+    Selected Project Managers <asp:ListBox ID="lbPM" runat="server" /><br />
+    <asp:CheckBox ID="chkPG" runat="server" Text="Filter by Project Group" /><br />
+    <asp:Label ID="Label4" runat="server" Text="Project Group" />
+    <asp:TextBox ID="txtPG" runat="server" /><br />
+    Selected Project Groups <asp:ListBox ID="lbPG" runat="server" /><br />
+    <asp:CheckBox ID="chkCG" runat="server" Text="Filter by Client Group" /><br />
+    <asp:Label ID="Label5" runat="server" Text="Client Group" />
+    <asp:TextBox ID="txtCG" runat="server" /><br />
+    Selected Client Groups <asp:ListBox ID="lbCG" runat="server" /><br />
+    <asp:CheckBox ID="chkDated" runat="server" Text="Filter by Date" /><br />
+    <asp:Label ID="Label7" runat="server" Text="Date From" />
+    <asp:TextBox ID="txtDateFrom" runat="server" /><br />
+    <asp:Label ID="Label6" runat="server" Text="Date To" />
+    <asp:TextBox ID="txtDateTo" runat="server" /><br />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
     <asp:DataGrid ID="gridIR" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True" PageSize="25">
