@@ -9,16 +9,16 @@
   <form id="form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkInvoice" runat="server" Text="Invoice" />
+    <asp:LinkButton ID="lnkInvoice" runat="server" Text="Memorized Invoice List" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:LinkButton ID="lnkEditClose" runat="server" Text="EditClose" />
-    <asp:LinkButton ID="lnkManualInvoice" runat="server" Text="ManualInvoice" />
-    <asp:LinkButton ID="lnkInvoiceReview" runat="server" Text="InvoiceReview" />
-    <asp:LinkButton ID="lnkRetainerHistory" runat="server" Text="RetainerHistory" />
-    <asp:Panel ID="pnlMain" runat="server" />
+    <asp:LinkButton ID="lnkEditClose" runat="server" Text="Close" />
+    <asp:LinkButton ID="lnkManualInvoice" runat="server" Text="Manual Invoice" />
+    <asp:LinkButton ID="lnkInvoiceReview" runat="server" Text="Invoice Review" />
+    <asp:LinkButton ID="lnkRetainerHistory" runat="server" Text="Retainer History" />
+    <asp:Panel ID="pnlMain" runat="server">
     <asp:DataGrid ID="gridMI" runat="server" AutoGenerateColumns="False">
       <Columns>
         <asp:BoundColumn DataField="RecurringID" HeaderText="RecurringID" Visible="False" />
@@ -49,18 +49,18 @@
         <asp:BoundColumn DataField="ProcessAsDraft" Visible="False" />
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="pnlEditPanel" runat="server" />
+    </asp:Panel>
+    <asp:Panel ID="pnlEditPanel" runat="server">
     <asp:Label ID="lblInvoice" runat="server" />
-    <asp:Label ID="lblInvoice0" runat="server" />
-    <asp:Label ID="lblInvoice1" runat="server" />
-    <asp:Label ID="lblSchedule" runat="server" />
-    <asp:Label ID="lblchgAmt" runat="server" />
-    <asp:TextBox ID="txtAmount" runat="server" />
-    <asp:TextBox ID="txtInvoice" runat="server" />
-    <asp:TextBox ID="txtDescription" runat="server" />
-    <asp:TextBox ID="txtName" runat="server" />
-    <asp:Label ID="lblInvoice4" runat="server" />
-    <asp:Label ID="lblInvoice3" runat="server" />
+    <asp:TextBox ID="txtInvoice" runat="server" /><br />
+    <asp:Label ID="lblchgAmt" runat="server" Text="Amount" />
+    <asp:TextBox ID="txtAmount" runat="server" /><br />
+    <asp:Label ID="lblInvoice0" runat="server" Text="Description" />
+    <asp:TextBox ID="txtDescription" runat="server" /><br />
+    <asp:Label ID="lblInvoice1" runat="server" Text="Name" />
+    <asp:TextBox ID="txtName" runat="server" /><br />
+    <asp:Label ID="lblSchedule" runat="server" Text="Schedule" /><br />
+    <asp:Label ID="lblInvoice4" runat="server" Text="Frequency" />
     <asp:DropDownList ID="ddFrequency" runat="server">
         <asp:ListItem Value="Daily">Daily</asp:ListItem>
         <asp:ListItem Value="Weekly">Weekly</asp:ListItem>
@@ -71,38 +71,41 @@
         <asp:ListItem Value="Quarterly">Quarterly</asp:ListItem>
         <asp:ListItem Value="Semi-Annually">Semi-Annually</asp:ListItem>
         <asp:ListItem Value="Annually">Annually</asp:ListItem>
-    </asp:DropDownList>
-    <asp:RadioButton ID="optNeverExpires" runat="server" GroupName="Expire" Checked="True" />
-    <asp:RadioButton ID="optRepeat" runat="server" GroupName="Expire" />
-    <asp:RadioButton ID="optEndDate" runat="server" GroupName="Expire" />
-    <asp:Label ID="lblNotifySettings" runat="server" />
-    <asp:RadioButton ID="optProcessedBy" runat="server" GroupName="Take" Checked="True" />
-    <asp:RadioButton ID="optAutomaticallyProcess" runat="server" GroupName="Take" />
-    <asp:TextBox ID="txtProcessedByEmp" runat="server" AutoPostBack="True" />
-    <asp:Image ID="lstEmp1" runat="server" />
-    <asp:TextBox ID="txtInformToEmp" runat="server" AutoPostBack="True" />
-    <asp:Image ID="lstEmp2" runat="server" />
-    <asp:TextBox ID="txtRepeat" runat="server" />
-    <asp:Label ID="lblTimes" runat="server" />
-    <asp:TextBox ID="txtStartDate" runat="server" />
-    <asp:TextBox ID="txtEndDate" runat="server" />
-    <asp:Panel ID="pnlNotifySettings" runat="server" />
-    <asp:Label ID="lblOtherSettings" runat="server" />
-    <asp:RadioButton ID="optNextInvoiceNo" runat="server" GroupName="InvNo" Checked="True" />
-    <asp:RadioButton ID="optCustomInvoiceNo" runat="server" GroupName="InvNo" />
-    <asp:CheckBox ID="chkUseMemo" runat="server" />
-    <asp:CheckBox ID="chkReleaseTime" runat="server" />
-    <asp:CheckBox ID="chkReleaseExpenses" runat="server" />
-    <asp:Label ID="lblPrefix" runat="server" />
-    <asp:Label ID="lblSuffix" runat="server" />
-    <asp:Label ID="lblLastInvoiceNumber" runat="server" />
-    <asp:TextBox ID="txtPrefix" runat="server" />
-    <asp:TextBox ID="txtLastInvoiceNo" runat="server" />
-    <asp:TextBox ID="txtSuffix" runat="server" />
-    <asp:CheckBox ID="chkProcessAsDraft" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:CheckBox ID="chkInactive" runat="server" />
+    </asp:DropDownList><br />
+    <asp:Label ID="lblInvoice3" runat="server" Text="Start Date" />
+    <asp:TextBox ID="txtStartDate" runat="server" /><br />
+    <asp:RadioButton ID="optNeverExpires" runat="server" GroupName="Expire" Checked="True" Text="Never Expires" /><br />
+    <asp:RadioButton ID="optRepeat" runat="server" GroupName="Expire" Text="Repeat" /><br />
+    <asp:Label ID="lblTimes" runat="server" Text="Times" />
+    <asp:TextBox ID="txtRepeat" runat="server" /><br />
+    <asp:RadioButton ID="optEndDate" runat="server" GroupName="Expire" Text="End by Date" /><br />
+    End Date <asp:TextBox ID="txtEndDate" runat="server" /><br />
+    <asp:Label ID="lblNotifySettings" runat="server" Text="Notify Settings" /><br />
+    <asp:RadioButton ID="optProcessedBy" runat="server" GroupName="Take" Checked="True" Text="To Be Processed By" /><br />
+    Employee <asp:TextBox ID="txtProcessedByEmp" runat="server" AutoPostBack="True" />
+    <asp:Image ID="lstEmp1" runat="server" /><br />
+    <asp:RadioButton ID="optAutomaticallyProcess" runat="server" GroupName="Take" Text="Process Automatically and Inform" /><br />
+    Employee to Inform <asp:TextBox ID="txtInformToEmp" runat="server" AutoPostBack="True" />
+    <asp:Image ID="lstEmp2" runat="server" /><br />
+    <asp:Panel ID="pnlNotifySettings" runat="server">
+    <asp:Label ID="lblOtherSettings" runat="server" Text="Other Settings" /><br />
+    <asp:RadioButton ID="optNextInvoiceNo" runat="server" GroupName="InvNo" Checked="True" Text="Use Next Invoice No." /><br />
+    <asp:RadioButton ID="optCustomInvoiceNo" runat="server" GroupName="InvNo" Text="Use Custom Invoice No." /><br />
+    <asp:CheckBox ID="chkUseMemo" runat="server" Text="Use Memo on Invoice" /><br />
+    <asp:CheckBox ID="chkReleaseTime" runat="server" Text="Release Time Entries" /><br />
+    <asp:CheckBox ID="chkReleaseExpenses" runat="server" Text="Release Expenses" /><br />
+    <asp:Label ID="lblPrefix" runat="server" Text="Prefix" />
+    <asp:TextBox ID="txtPrefix" runat="server" /><br />
+    <asp:Label ID="lblLastInvoiceNumber" runat="server" Text="Last Invoice No." />
+    <asp:TextBox ID="txtLastInvoiceNo" runat="server" /><br />
+    <asp:Label ID="lblSuffix" runat="server" Text="Suffix" />
+    <asp:TextBox ID="txtSuffix" runat="server" /><br />
+    </asp:Panel>
+    <asp:CheckBox ID="chkProcessAsDraft" runat="server" Text="Process as Draft" /><br />
+    <asp:Label ID="lblMemo" runat="server" Text="Memo" />
+    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
+    <asp:CheckBox ID="chkInactive" runat="server" Text="Inactive" /><br />
+    </asp:Panel>
     <asp:HiddenField ID="currentDateString" runat="server" />
   </form>
 </body>

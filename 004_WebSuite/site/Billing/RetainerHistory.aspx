@@ -8,38 +8,41 @@
 <body>
   <form id="form1" runat="server">
     <asp:Panel ID="pnlBottom" runat="server" />
-    <div id="toolbar" runat="server"></div>
+    <div id="toolbar" runat="server">
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
-    <asp:LinkButton ID="LnkBtnCreatInv" runat="server" Text="BtnCreatInv" />
+    <asp:LinkButton ID="LnkBtnCreatInv" runat="server" Text="Create Retainer Invoice" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <div id="toolbar2" runat="server"></div>
-    <asp:LinkButton ID="Linkhelp" runat="server" Text="Linkhelp" />
-    <asp:LinkButton ID="LinkBtnDeleteRetInv" runat="server" Text="LinkBtnDeleteRetInv" />
-    <asp:LinkButton ID="LinkBtnRetInvEmail" runat="server" Text="LinkBtnRetInvEmail" />
-    <asp:LinkButton ID="LinkBtnRetInvPdf" runat="server" Text="LinkBtnRetInvPdf" />
-    <asp:LinkButton ID="LinkBtnRetInvMemorize" runat="server" Text="LinkBtnRetInvMemorize" />
-    <asp:LinkButton ID="LinkBtnRetInvMemo" runat="server" Text="LinkBtnRetInvMemo" />
-    <asp:LinkButton ID="LnkBtnPayDetPrint" runat="server" Text="BtnPayDetPrint" />
-    <asp:LinkButton ID="LnkBtnReturnToMain" runat="server" Text="BtnReturnToMain" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" />
-    <asp:LinkButton ID="lnkPrintRH1" runat="server" Text="PrintRH1" />
-    <asp:LinkButton ID="lnkPrintRH2" runat="server" Text="PrintRH2" />
-    <asp:LinkButton ID="lnkPrintRH3" runat="server" Text="PrintRH3" />
-    <asp:LinkButton ID="lnkEmailRH1" runat="server" Text="EmailRH1" />
-    <asp:LinkButton ID="lnkEmailRH2" runat="server" Text="EmailRH2" />
-    <asp:LinkButton ID="lnkEmailRH3" runat="server" Text="EmailRH3" />
-    <asp:Panel ID="pnlFilters" runat="server" />
-    <asp:CheckBox ID="chkProject" runat="server" />
-    <asp:CheckBox ID="chkClient" runat="server" />
-    <asp:TextBox ID="txtProject" runat="server" />
-    <asp:Image ID="imgLstProject" runat="server" />
-    <asp:TextBox ID="txtClient" runat="server" />
-    <asp:Image ID="imgLstClient" runat="server" />
+    </div>
+    <div id="toolbar2" runat="server">
+    <asp:LinkButton ID="Linkhelp" runat="server" Text="Help" />
+    <asp:LinkButton ID="LinkBtnDeleteRetInv" runat="server" Text="Delete Retainer Invoice" />
+    <asp:LinkButton ID="LinkBtnRetInvEmail" runat="server" Text="Email Retainer Invoice" />
+    <asp:LinkButton ID="LinkBtnRetInvPdf" runat="server" Text="Retainer Invoice PDF" />
+    <asp:LinkButton ID="LinkBtnRetInvMemorize" runat="server" Text="Memorize Retainer Invoice" />
+    <asp:LinkButton ID="LinkBtnRetInvMemo" runat="server" Text="Retainer Invoice Memo" />
+    <asp:LinkButton ID="LnkBtnPayDetPrint" runat="server" Text="Print Account Transaction" />
+    <asp:LinkButton ID="LnkBtnReturnToMain" runat="server" Text="Return" />
+    </div>
+    <asp:Label ID="Label3" runat="server" Text="Rows" />
+    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" /><br />
+    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" Text="Show Active Only" /><br />
+    <asp:LinkButton ID="lnkPrintRH1" runat="server" Text="Print Account Transaction" />
+    <asp:LinkButton ID="lnkPrintRH2" runat="server" Text="Print Client Retainer Summary" />
+    <asp:LinkButton ID="lnkPrintRH3" runat="server" Text="Print Retainer History" />
+    <asp:LinkButton ID="lnkEmailRH1" runat="server" Text="Email Account Transaction" />
+    <asp:LinkButton ID="lnkEmailRH2" runat="server" Text="Email Client Retainer Summary" />
+    <asp:LinkButton ID="lnkEmailRH3" runat="server" Text="Email Retainer History" />
+    <asp:Panel ID="pnlFilters" runat="server">
+    <asp:CheckBox ID="chkProject" runat="server" Text="Filter by Project" /><br />
+    Project <asp:TextBox ID="txtProject" runat="server" />
+    <asp:Image ID="imgLstProject" runat="server" /><br />
+    <asp:CheckBox ID="chkClient" runat="server" Text="Filter by Client" /><br />
+    Client <asp:TextBox ID="txtClient" runat="server" />
+    <asp:Image ID="imgLstClient" runat="server" /><br />
+    </asp:Panel>
     <asp:DataGrid ID="gridClientRH" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" AlternateText="+" /></ItemTemplate></asp:TemplateColumn>
@@ -63,31 +66,31 @@
         </ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="pnlEditPanel" runat="server" />
+    <asp:Panel ID="pnlEditPanel" runat="server">
     <asp:Label ID="LabelClientDetail" runat="server" />
-    <asp:Label ID="LblDispClientID" runat="server" />
-    <asp:Label ID="LblDispProjID" runat="server" />
+    <asp:Label ID="LblDispClientID" runat="server" /><br />
     <asp:Label ID="lblCliRetPaid0" runat="server" />
-    <asp:TextBox ID="lblCliRetPaid" runat="server" />
-    <asp:Label ID="lblCliCompany0" runat="server" />
-    <asp:TextBox ID="lblCliCompany" runat="server" />
+    <asp:TextBox ID="lblCliRetPaid" runat="server" /><br />
+    <asp:Label ID="lblCliCompany0" runat="server" Text="Client Name" />
+    <asp:TextBox ID="lblCliCompany" runat="server" /><br />
     <asp:Label ID="LblCRetApp0" runat="server" />
-    <asp:TextBox ID="txtCRetApp" runat="server" />
+    <asp:TextBox ID="txtCRetApp" runat="server" /><br />
     <asp:Label ID="LblCliID0" runat="server" />
-    <asp:TextBox ID="LblCliID" runat="server" />
+    <asp:TextBox ID="LblCliID" runat="server" /><br />
     <asp:Label ID="lblClientRetAvail0" runat="server" />
-    <asp:TextBox ID="lblClientRetAvail" runat="server" />
-    <asp:Label ID="lblTotAvlbl" runat="server" />
+    <asp:TextBox ID="lblClientRetAvail" runat="server" /><br />
     <asp:Label ID="LblProjectDetail" runat="server" />
+    <asp:Label ID="LblDispProjID" runat="server" /><br />
     <asp:Label ID="lblProjectRetAvlbl" runat="server" />
+    <asp:TextBox ID="lblProjRetPaid" runat="server" /><br />
     <asp:Label ID="lblProjectRetAppld" runat="server" />
+    <asp:TextBox ID="lblPRetApp" runat="server" /><br />
     <asp:Label ID="LblProjectID0" runat="server" />
-    <asp:TextBox ID="lblProjRetPaid" runat="server" />
-    <asp:TextBox ID="lblPRetApp" runat="server" />
-    <asp:TextBox ID="LblProjectID" runat="server" />
-    <asp:TextBox ID="lblTotalRetainer" runat="server" />
+    <asp:TextBox ID="LblProjectID" runat="server" /><br />
     <asp:Label ID="lblProjRetAvail0" runat="server" />
-    <asp:TextBox ID="lblProjRetAvail" runat="server" />
+    <asp:TextBox ID="lblProjRetAvail" runat="server" /><br />
+    <asp:Label ID="lblTotAvlbl" runat="server" Text="Total Retainer Available" />
+    <asp:TextBox ID="lblTotalRetainer" runat="server" /><br />
     <asp:DataGrid ID="grdRetainerHistoryUsed" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" ShowFooter="True">
       <Columns>
         <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
@@ -113,12 +116,15 @@
         <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" />
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="PanelSumaryTabs" runat="server" />
-    <asp:LinkButton ID="btnRetainerHistUsed" runat="server" Text="RetainerHistUsed" />
-    <asp:LinkButton ID="btnRetHistPayment" runat="server" Text="RetHistPayment" />
-    <asp:Panel ID="pnlMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
+    </asp:Panel>
+    <asp:Panel ID="PanelSumaryTabs" runat="server">
+    <asp:LinkButton ID="btnRetainerHistUsed" runat="server" Text="Retainer Used" />
+    <asp:LinkButton ID="btnRetHistPayment" runat="server" Text="Retainer Payments" />
+    </asp:Panel>
+    <asp:Panel ID="pnlMemo" runat="server">
+    Memo <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+    <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="Save Memo" />
+    </asp:Panel>
     <asp:HiddenField ID="Hidden3" runat="server" />
     <asp:HiddenField ID="hdnfChkgridChkBox" runat="server" />
     <asp:HiddenField ID="hdnScrollPos" runat="server" />

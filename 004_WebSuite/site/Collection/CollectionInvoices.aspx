@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
   <title></title>
+  <style type="text/css">.hiddenColumn { display: none; }</style>
   <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
@@ -10,12 +11,12 @@
     <asp:Panel ID="pnlTB" runat="server" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkSelectLinkFile" runat="server" Text="SelectLinkFile" />
+    <asp:LinkButton ID="lnkSelectLinkFile" runat="server" Text="Select Linked File" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-    <asp:Label ID="Label8" runat="server" />
+    <asp:Label ID="Label8" runat="server" Text="Rows" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:LinkButton ID="lnkSelectExisting" runat="server" Text="SelectExisting" />
+    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
+    <asp:LinkButton ID="lnkSelectExisting" runat="server" Text="Select Existing File" />
     <asp:Panel ID="Panel4" runat="server" />
     <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
     <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
@@ -24,59 +25,56 @@
     <asp:ImageButton ID="cmdClient" runat="server" AlternateText="Client" />
     <asp:LinkButton ID="lnkClient" runat="server" Text="Client" />
     <asp:ImageButton ID="cmdClientManager" runat="server" AlternateText="Client Manager" />
-    <asp:LinkButton ID="lnkClientManager" runat="server" Text="ClientManager" />
+    <asp:LinkButton ID="lnkClientManager" runat="server" Text="Client Manager" />
     <asp:ImageButton ID="cmdProjectManager" runat="server" AlternateText="Project Manager" />
-    <asp:LinkButton ID="lnkProjectManager" runat="server" Text="ProjectManager" />
+    <asp:LinkButton ID="lnkProjectManager" runat="server" Text="Project Manager" />
     <asp:ImageButton ID="cmdSWPreview" runat="server" AlternateText="SW Preview" />
-    <asp:LinkButton ID="lnkSWPreview" runat="server" Text="SWPreview" />
+    <asp:LinkButton ID="lnkSWPreview" runat="server" Text="Send Without Preview" />
     <asp:ImageButton ID="cmdOther" runat="server" AlternateText="Other" />
     <asp:LinkButton ID="lnkOther" runat="server" Text="Other" />
     <div id="Div1" runat="server"></div>
     <asp:Panel ID="pnlMain" runat="server" />
     <asp:Panel ID="Panel3" runat="server" />
-    <asp:LinkButton ID="lnkCalLateFee" runat="server" Text="CalLateFee" />
-    <asp:Label ID="lblLateFeeUpTo" runat="server" />
-    <asp:TextBox ID="txtLateFeeDate" runat="server" />
-    <asp:CheckBox ID="chkLateFee" runat="server" />
-    <asp:CheckBox ID="chkUseBalance" runat="server" />
-    <asp:CheckBox ID="chkProj" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
+    <asp:LinkButton ID="lnkCalLateFee" runat="server" Text="Calculate Late Fee" />
+    <asp:Label ID="lblLateFeeUpTo" runat="server" Text="Late Fee Up To" />
+    <asp:TextBox ID="txtLateFeeDate" runat="server" /><br />
+    <asp:CheckBox ID="chkLateFee" runat="server" Text="Late Fee" /><br />
+    <asp:CheckBox ID="chkUseBalance" runat="server" Text="Use Balance" /><br />
+    <asp:Label ID="lblViewBy" runat="server" Text="Filters" /><br />
+    <asp:CheckBox ID="chkProj" runat="server" Text="Filter by Project" /><br />
+    <asp:Label ID="Label1" runat="server" Text="Project" />
     <asp:TextBox ID="txtProj" runat="server" />
-    <asp:CheckBox ID="chkClient" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
+    <asp:Image ID="lstproj" runat="server" /><br />
+    <asp:CheckBox ID="chkClient" runat="server" Text="Filter by Client" /><br />
+    <asp:Label ID="Label2" runat="server" Text="Client" />
     <asp:TextBox ID="txtClient" runat="server" />
-    <asp:ListBox ID="lbClient" runat="server" />
-    <asp:ListBox ID="lbInvNo" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:CheckBox ID="chkInv" runat="server" />
-    <asp:TextBox ID="txtInvNo" runat="server" />
-    <asp:Image ID="lstproj" runat="server" />
-    <asp:Image ID="lstclient" runat="server" />
-    <asp:Label ID="lblViewBy0" runat="server" />
+    <asp:Image ID="lstclient" runat="server" /><br />
+    Selected Clients <asp:ListBox ID="lbClient" runat="server" /><br />
+    <asp:CheckBox ID="chkInv" runat="server" Text="Filter by Invoice No." /><br />
+    Invoice No. <asp:TextBox ID="txtInvNo" runat="server" /><br />
+    Selected Invoices <asp:ListBox ID="lbInvNo" runat="server" /><br />
+    <asp:Label ID="lblViewBy0" runat="server" Text="Status" /><br />
     <asp:Panel ID="pnlStatus" runat="server" />
-    <asp:CheckBox ID="chkISO" runat="server" />
-    <asp:CheckBox ID="chkISC" runat="server" />
-    <asp:CheckBox ID="chkPrinted" runat="server" />
-    <asp:CheckBox ID="chkUnprinted" runat="server" />
-    <asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowVoidInvoices" runat="server" />
-    <asp:LinkButton ID="lnkColChooser" runat="server" Text="ColChooser" />
+    <asp:CheckBox ID="chkISO" runat="server" Text="Open Invoices" /><br />
+    <asp:CheckBox ID="chkISC" runat="server" Text="Closed Invoices" /><br />
+    <asp:CheckBox ID="chkPrinted" runat="server" Text="Printed" /><br />
+    <asp:CheckBox ID="chkUnprinted" runat="server" Text="Unprinted" /><br />
+    <asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" Text="Draft Invoices" /><br />
+    <asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" Text="Late Fee Invoices" /><br />
+    <asp:CheckBox ID="chkShowVoidInvoices" runat="server" Text="Show Void Invoices" /><br />
+    <asp:LinkButton ID="lnkColChooser" runat="server" Text="Column Chooser" />
     <asp:Panel ID="pnlSelectionPanel" runat="server" />
-    <asp:Label ID="lblFrom" runat="server" />
+    <asp:Label ID="lblViewBy2" runat="server" Text="View By" />
+    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" /><br />
+    <asp:Label ID="lblFrom" runat="server" Text="From" />
     <asp:TextBox ID="txtFrom" runat="server" />
     <asp:Image ID="imgListFrom" runat="server" />
-    <asp:DropDownList ID="cmbFrom" runat="server" />
-    <asp:Label ID="lblTo" runat="server" />
+    <asp:DropDownList ID="cmbFrom" runat="server" Visible="False" /><br />
+    <asp:Label ID="lblTo" runat="server" Text="To" />
     <asp:TextBox ID="txtTo" runat="server" />
     <asp:Image ID="imgListTo" runat="server" />
-    <asp:DropDownList ID="cmbTo" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblViewBy2" runat="server" />
-    <asp:TextBox ID="txtDateFrom1" runat="server" />
-    <asp:TextBox ID="txtDateTo1" runat="server" />
-    <asp:Label ID="lblDateFrom" runat="server" />
-    <asp:Label ID="lblDateTo" runat="server" />
+    <asp:DropDownList ID="cmbTo" runat="server" Visible="False" /><br />
+    <asp:Label ID="lblPeriod" runat="server" Text="Period" />
     <asp:DropDownList ID="ddPTOPeriod" runat="server" AutoPostBack="True">
       <asp:ListItem>All</asp:ListItem>
       <asp:ListItem>As Of</asp:ListItem>
@@ -90,28 +88,31 @@
       <asp:ListItem>Last 2 Months</asp:ListItem>
       <asp:ListItem>Last 3 Months</asp:ListItem>
       <asp:ListItem>Custom</asp:ListItem>
-    </asp:DropDownList>
-    <asp:Label ID="lblPeriod" runat="server" />
+    </asp:DropDownList><br />
+    <asp:Label ID="lblDateFrom" runat="server" Text="Date From" />
+    <asp:TextBox ID="txtDateFrom1" runat="server" />
+    <asp:Label ID="lblDateTo" runat="server" Text="Date To" />
+    <asp:TextBox ID="txtDateTo1" runat="server" /><br />
     <asp:Panel ID="pnlMore" runat="server" />
-    <asp:Label ID="Label3" runat="server" />
+    <asp:CheckBox ID="chkPM" runat="server" Text="Filter by Project Manager" /><br />
+    <asp:Label ID="Label3" runat="server" Text="Project Manager" />
     <asp:TextBox ID="txtPM" runat="server" />
-    <asp:ListBox ID="lbPM" runat="server" />
-    <asp:CheckBox ID="chkPG" runat="server" />
-    <asp:Label ID="Label4" runat="server" />
-    <asp:TextBox ID="txtPG" runat="server" />
-    <asp:ListBox ID="lbPG" runat="server" />
-    <asp:CheckBox ID="chkCG" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:TextBox ID="txtCG" runat="server" />
-    <asp:ListBox ID="lbCG" runat="server" />
-    <asp:Label ID="Label7" runat="server" />
-    <asp:Label ID="Label6" runat="server" />
-    <asp:TextBox ID="txtDateFrom" runat="server" />
-    <asp:CheckBox ID="chkDated" runat="server" />
-    <asp:TextBox ID="txtDateTo" runat="server" />
-    <asp:CheckBox ID="chkPM" runat="server" />
-    <asp:LinkButton ID="lnkPMFilters" runat="server" Text="PMFilters" />
     <asp:Image ID="lstemp" runat="server" />
+    <asp:LinkButton ID="lnkPMFilters" runat="server" Text="Project Manager Filter" /><br />
+    Selected Project Managers <asp:ListBox ID="lbPM" runat="server" /><br />
+    <asp:CheckBox ID="chkPG" runat="server" Text="Filter by Project Group" /><br />
+    <asp:Label ID="Label4" runat="server" Text="Project Group" />
+    <asp:TextBox ID="txtPG" runat="server" /><br />
+    Selected Project Groups <asp:ListBox ID="lbPG" runat="server" /><br />
+    <asp:CheckBox ID="chkCG" runat="server" Text="Filter by Client Group" /><br />
+    <asp:Label ID="Label5" runat="server" Text="Client Group" />
+    <asp:TextBox ID="txtCG" runat="server" /><br />
+    Selected Client Groups <asp:ListBox ID="lbCG" runat="server" /><br />
+    <asp:CheckBox ID="chkDated" runat="server" Text="Filter by Date" /><br />
+    <asp:Label ID="Label7" runat="server" Text="Date From" />
+    <asp:TextBox ID="txtDateFrom" runat="server" /><br />
+    <asp:Label ID="Label6" runat="server" Text="Date To" />
+    <asp:TextBox ID="txtDateTo" runat="server" /><br />
     <div id="DivgridHeaderid" runat="server"></div>
     <div id="Divgrid" runat="server"></div>
     <asp:DataGrid ID="gridIRCC" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowSorting="True">
