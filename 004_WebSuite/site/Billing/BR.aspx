@@ -12,7 +12,7 @@
       <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
       <asp:LinkButton ID="lnkAddProjects" runat="server" Text="Add Projects" />
       <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-      <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
+      <asp:LinkButton ID="lnkViewjournal" runat="server" Text="View Journal" />
       <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
       <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
       <asp:LinkButton ID="lnkClear" runat="server" Text="Clear" />
@@ -174,34 +174,34 @@
     </asp:Panel>
     <asp:Panel ID="pnlDetails" runat="server">
       <asp:Label ID="lblCurrentID" runat="server" />
-      <asp:Label ID="lblProjectID" runat="server" Text="Project ID" />
-      <asp:Label ID="txtProjectID" runat="server" /><br />
-      <asp:Label ID="lblConType" runat="server" Text="Contract Type" />
-      <asp:Label ID="txtConType" runat="server" /><br />
-      <asp:Label ID="lblConAmount" runat="server" Text="Contract Amount" />
-      <asp:Label ID="txtConAmount" runat="server" /><br />
-      <asp:Label ID="lblProjectName" runat="server" Text="Project Name" />
-      <asp:Label ID="txtProjectName" runat="server" /><br />
-      <asp:Label ID="lblManager" runat="server" Text="Manager" />
-      <asp:Label ID="txtManager" runat="server" /><br />
-      <asp:Label ID="lblClientID" runat="server" Text="Client ID" />
-      <asp:Label ID="txtClientID" runat="server" /><br />
-      <asp:Label ID="lblBilled" runat="server" Text="Billed" />
-      <asp:Label ID="txtBilled" runat="server" /><br />
-      <asp:Label ID="lblPaid" runat="server" Text="Paid" />
-      <asp:Label ID="txtPaid" runat="server" /><br />
-      <asp:Label ID="lblOwed" runat="server" Text="Owed" />
-      <asp:Label ID="txtOwed" runat="server" /><br />
-      <asp:Label ID="lblFixedFee" runat="server" Text="Fixed Fee" />
-      <asp:Label ID="txtFixedFee" runat="server" /><br />
-      <asp:Label ID="lblRetainage" runat="server" Text="Retainage" />
-      <asp:Label ID="txtRetainage" runat="server" /><br />
-      <asp:Label ID="lblProjectRetainer" runat="server" Text="Project Retainer" />
-      <asp:Label ID="txtProjectRetainer" runat="server" /><br />
-      <asp:Label ID="lblClientRetainer" runat="server" Text="Client Retainer" />
-      <asp:Label ID="txtClientRetainer" runat="server" /><br />
-      <asp:Label ID="lblMST" runat="server" Text="Main Service Tax" />
-      <asp:Label ID="txtMST" runat="server" /><br />
+      <asp:Label ID="lblProjectID" runat="server" />
+      <asp:Label ID="txtProjectID" runat="server" />
+      <asp:Label ID="lblConType" runat="server" />
+      <asp:Label ID="txtConType" runat="server" />
+      <asp:Label ID="lblConAmount" runat="server" />
+      <asp:Label ID="txtConAmount" runat="server" />
+      <asp:Label ID="lblProjectName" runat="server" />
+      <asp:Label ID="txtProjectName" runat="server" />
+      <asp:Label ID="lblManager" runat="server" />
+      <asp:Label ID="txtManager" runat="server" />
+      <asp:Label ID="lblClientID" runat="server" />
+      <asp:Label ID="txtClientID" runat="server" />
+      <asp:Label ID="lblBilled" runat="server" />
+      <asp:Label ID="txtBilled" runat="server" />
+      <asp:Label ID="lblPaid" runat="server" />
+      <asp:Label ID="txtPaid" runat="server" />
+      <asp:Label ID="lblOwed" runat="server" />
+      <asp:Label ID="txtOwed" runat="server" />
+      <asp:Label ID="lblFixedFee" runat="server" />
+      <asp:Label ID="txtFixedFee" runat="server" />
+      <asp:Label ID="lblRetainage" runat="server" />
+      <asp:Label ID="txtRetainage" runat="server" />
+      <asp:Label ID="lblProjectRetainer" runat="server" />
+      <asp:Label ID="txtProjectRetainer" runat="server" />
+      <asp:Label ID="lblClientRetainer" runat="server" />
+      <asp:Label ID="txtClientRetainer" runat="server" />
+      <asp:Label ID="lblMST" runat="server" />
+      <asp:Label ID="txtMST" runat="server" />
       Details <asp:ListBox ID="lstDetails" runat="server" /><br />
       Search <asp:TextBox ID="txtSearchProj" runat="server" />
     </asp:Panel>

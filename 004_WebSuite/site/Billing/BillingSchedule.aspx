@@ -20,7 +20,7 @@
     <asp:DropDownList ID="ddRows" runat="server"><asp:ListItem>10</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" Text="Filters" />
     <asp:Panel ID="pnlMain" runat="server">
-    <asp:Label ID="Label1" runat="server" Text="Project" />
+    <asp:Label ID="Label1" runat="server" />
     <asp:TextBox ID="txtProj" runat="server" />
     <asp:Image ID="lstproj" runat="server" />
     <asp:LinkButton ID="lnkProjFilter" runat="server" Text="Project Filter" /><br />
@@ -28,11 +28,11 @@
     <asp:TextBox ID="txtContractAmt" runat="server" /><br />
     <asp:Label ID="Label3" runat="server" Text="Contract Type" />
     <asp:TextBox ID="txtContractType" runat="server" /><br />
-    <asp:Label ID="Label4" runat="server" Text="Project Retainer" />
+    <asp:Label ID="Label4" runat="server" />
     <asp:TextBox ID="txtRetAmt" runat="server" /><br />
-    <asp:Label ID="Label5" runat="server" Text="Net Billable" />
-    <asp:TextBox ID="txtNetBillable" runat="server" /><br />
-    Client Retainer <asp:TextBox ID="txtClientRetainer" runat="server" /><br />
+    Net Billable <asp:TextBox ID="txtNetBillable" runat="server" /><br />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:TextBox ID="txtClientRetainer" runat="server" /><br />
     </asp:Panel>
     <asp:Panel ID="pnlEditPanel" runat="server">
     <asp:HiddenField ID="Hidden2" runat="server" />
@@ -44,7 +44,7 @@
     <asp:TextBox ID="txtAmtEdtble" runat="server" /><br />
     <asp:Label ID="Label6" runat="server" Text="Retainer" />
     <asp:TextBox ID="txtRetEdtble" runat="server" /><br />
-    <asp:Label ID="Label7" runat="server" Text="Net Bill" />
+    <asp:Label ID="Label7" runat="server" />
     <asp:TextBox ID="txtNetBilEdble" runat="server" /><br />
     <asp:Label ID="Label8" runat="server" Text="Amount %" />
     <asp:TextBox ID="txtPerCntAmtEdtble" runat="server" /><br />

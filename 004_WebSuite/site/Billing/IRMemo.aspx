@@ -12,8 +12,8 @@
     Memo <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
     <asp:Label ID="Label1" runat="server" Text="2nd Memo" />
     <asp:TextBox ID="txtMemo2" runat="server" TextMode="MultiLine" /><br />
-    <asp:Label ID="lblProjectID" runat="server" />
-    <asp:DropDownList ID="cmbProjectID" runat="server" /><br />
+    <asp:Label ID="lblProjectID" runat="server" Visible="False" />
+    <asp:DropDownList ID="cmbProjectID" runat="server" Visible="False" /><br />
     <asp:Panel ID="pnlBottom" runat="server" />
     <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
     <asp:LinkButton ID="LnkClose" runat="server" Text="Close" />

@@ -21,12 +21,12 @@
     <asp:TextBox ID="lblinvDate" runat="server" /><br />
     <asp:Label ID="Label8" runat="server" Text="Due Date" />
     <asp:TextBox ID="lblDueDate" runat="server" /><br />
-    <asp:Label ID="Label9" runat="server" Text="Project ID" />
+    <asp:Label ID="Label9" runat="server" />
     <asp:TextBox ID="lblProjectID" runat="server" />
     <asp:DropDownList ID="lblProject" runat="server" Visible="False" /><br />
     <asp:Label ID="Label10" runat="server" Text="Terms" />
     <asp:TextBox ID="lblTerms" runat="server" /><br />
-    <asp:Label ID="Label11" runat="server" Text="Client ID" />
+    <asp:Label ID="Label11" runat="server" />
     <asp:TextBox ID="lblClientID" runat="server" /><br />
     Project Name <asp:TextBox ID="lblProjectName" runat="server" /><br />
     <asp:Label ID="Label12" runat="server" Text="Contract Type" />

@@ -51,7 +51,7 @@
     </asp:DataGrid>
     </asp:Panel>
     <asp:Panel ID="pnlEditPanel" runat="server">
-    <asp:Label ID="lblInvoice" runat="server" />
+    <asp:Label ID="lblInvoice" runat="server" Text="Invoice:" />
     <asp:TextBox ID="txtInvoice" runat="server" /><br />
     <asp:Label ID="lblchgAmt" runat="server" Text="Amount" />
     <asp:TextBox ID="txtAmount" runat="server" /><br />
