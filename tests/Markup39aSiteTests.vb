@@ -1,6 +1,7 @@
 ' Issue 39 for the billing and collection pages, through the running site behind the login: the
 ' panels that the code shows or hides hold their controls, and the pages' jobs still run through
-' them. The test data uses IDs that begin with M39.
+' them. The test data uses IDs that begin with M39; the project's, W39MI:01, sorts after the projects
+' that the time card's list test looks for on the list's first page.
 <Collection("Site")>
 Public Class Markup39aSiteTests
 
@@ -42,7 +43,7 @@ Public Class Markup39aSiteTests
     <Fact>
     Public Sub ManualInvoicesConfirmationShowsOnlyWhenProcessAsks()
         Const Url As String = "Billing/ManualInvoice.aspx"
-        Dim lsProject As String = NewProject("M39MI")
+        Dim lsProject As String = NewProject("W39MI")
         Dim lsPage As String = Post(Url, Open(Url), "txtProjectID", "txtProjectID=" & lsProject)
         Assert.DoesNotContain("name=""btnNo""", lsPage)
         lsPage = Post(Url, lsPage, "lnkAddItem", "grdManualInv$ctl02$txtNewDescription=M39 survey", "grdManualInv$ctl02$txtNewAmount=250")
