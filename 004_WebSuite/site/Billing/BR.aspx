@@ -10,25 +10,25 @@
   <form id="BR" runat="server">
     <asp:Panel ID="pnlactionstrip" runat="server">
       <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-      <asp:LinkButton ID="lnkAddProjects" runat="server" Text="AddProjects" />
+      <asp:LinkButton ID="lnkAddProjects" runat="server" Text="Add Projects" />
       <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-      <asp:LinkButton ID="lnkViewjournal" runat="server" Text="Viewjournal" />
+      <asp:LinkButton ID="lnkViewjournal" runat="server" Text="View Journal" />
       <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
       <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
       <asp:LinkButton ID="lnkClear" runat="server" Text="Clear" />
-      <asp:LinkButton ID="lnkProcessDraft" runat="server" Text="ProcessDraft" />
+      <asp:LinkButton ID="lnkProcessDraft" runat="server" Text="Process as Draft" />
       <asp:LinkButton ID="lnkProcess" runat="server" Text="Process" />
       <asp:CheckBox ID="chkFilters" runat="server" Text="Filters" />
     </asp:Panel>
     <asp:Panel ID="selectionPanel" runat="server">
       <asp:Label ID="lblViewBy" runat="server" Text="View By" />
-      <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="true" />
+      <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="true" /><br />
       <asp:Label ID="lblItemFrom" runat="server" Text="From" />
       <asp:TextBox ID="txtIDFrom" runat="server" />
-      <asp:Image ID="lnkListIDFrom" runat="server" />
+      <asp:Image ID="lnkListIDFrom" runat="server" /><br />
       <asp:Label ID="lblItemTo" runat="server" Text="To" />
       <asp:TextBox ID="txtIDTo" runat="server" />
-      <asp:Image ID="lnkListIDTo" runat="server" />
+      <asp:Image ID="lnkListIDTo" runat="server" /><br />
       <asp:Label ID="lblPeriod" runat="server" Text="Period" />
       <asp:DropDownList ID="cmbPeriod" runat="server">
         <asp:ListItem>All</asp:ListItem>
@@ -43,12 +43,12 @@
         <asp:ListItem>Last 2 Months</asp:ListItem>
         <asp:ListItem>Last 3 Months</asp:ListItem>
         <asp:ListItem>Custom</asp:ListItem>
-      </asp:DropDownList>
+      </asp:DropDownList><br />
       <asp:Label ID="lblDateFrom" runat="server" Text="Date From" />
-      <asp:TextBox ID="txtDateFrom" runat="server" />
+      <asp:TextBox ID="txtDateFrom" runat="server" /><br />
       <asp:Label ID="lblDateTo" runat="server" Text="Date To" />
-      <asp:TextBox ID="txtDateTo" runat="server" />
-      <asp:TextBox ID="txtminBillAmt" runat="server" />
+      <asp:TextBox ID="txtDateTo" runat="server" /><br />
+      Minimum Bill Amount <asp:TextBox ID="txtminBillAmt" runat="server" /><br />
       <asp:LinkButton ID="lnkFilter" runat="server" Text="Filter" />
     </asp:Panel>
     <asp:Panel ID="pnlBRGrid" runat="server">
@@ -202,11 +202,11 @@
       <asp:Label ID="txtClientRetainer" runat="server" />
       <asp:Label ID="lblMST" runat="server" />
       <asp:Label ID="txtMST" runat="server" />
-      <asp:ListBox ID="lstDetails" runat="server" />
-      <asp:TextBox ID="txtSearchProj" runat="server" />
+      Details <asp:ListBox ID="lstDetails" runat="server" /><br />
+      Search <asp:TextBox ID="txtSearchProj" runat="server" />
     </asp:Panel>
     <asp:Panel ID="pnlMemo" runat="server">
-      <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+      Memo <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
     </asp:Panel>
     <asp:HiddenField ID="txtBufferState" runat="server" Value="0" />
     <asp:HiddenField ID="currentDateString" runat="server" />
