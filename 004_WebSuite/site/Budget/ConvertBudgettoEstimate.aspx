@@ -7,8 +7,8 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:TextBox ID="txtEstimateID" runat="server" />
-    <asp:TextBox ID="txtEstimateDesc" runat="server" />
+    Estimate ID: <asp:TextBox ID="txtEstimateID" runat="server" /><br />
+    Description: <asp:TextBox ID="txtEstimateDesc" runat="server" /><br />
     <asp:LinkButton ID="lnkNewOk" runat="server" Text="OK" />
     <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
   </form>

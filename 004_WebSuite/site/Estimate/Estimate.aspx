@@ -7,47 +7,24 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <div id="toolbar" runat="server"></div>
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkPrintEst" runat="server" Text="PrintEst" />
-    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
-    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
-    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:LinkButton ID="lnkDeleteEstimate" runat="server" Text="DeleteEstimate" />
-    <asp:LinkButton ID="lnkInvoice" runat="server" Text="Invoice" />
-    <asp:LinkButton ID="lnkAssign" runat="server" Text="Assign" />
-    <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
-    <asp:LinkButton ID="lnkCreatebudget" runat="server" Text="Createbudget" />
-    <asp:LinkButton ID="lnkWorkflow" runat="server" Text="Workflow" />
-    <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblEstimateID" runat="server" />
-    <asp:DropDownList ID="ddEstimateId" runat="server" AutoPostBack="True" />
-    <asp:Label ID="Label10" runat="server" />
-    <asp:TextBox ID="txEstimateDesc" runat="server" />
-    <asp:Label ID="Label8" runat="server" />
-    <asp:TextBox ID="txtcreatedby" runat="server" />
-    <asp:Image ID="lstEmp" runat="server" />
-    <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
-    <asp:CheckBox ID="chkApprove" runat="server" />
-    <asp:LinkButton ID="lnkbtnshowbudget" runat="server" Text="btnshowbudget" />
-    <asp:Panel ID="Panel1" runat="server" />
-    <asp:CustomValidator ID="CVMiscAmt" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:TextBox ID="txtLabTotal" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:TextBox ID="txtExpTotal" runat="server" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:TextBox ID="txtMiscAmt" runat="server" />
-    <asp:Label ID="Label4" runat="server" />
-    <asp:TextBox ID="txtTotal" runat="server" />
-    <asp:Panel ID="Paneltab" runat="server" />
-    <asp:Panel ID="Panel3" runat="server" />
-    <asp:LinkButton ID="lnkservices" runat="server" Text="services" />
-    <asp:Panel ID="Panel4" runat="server" />
-    <asp:LinkButton ID="lnkExpenses" runat="server" Text="Expenses" />
+    <asp:Panel ID="pnlMain" runat="server">
+      <asp:Label ID="lblEstimateID" runat="server" /> <asp:DropDownList ID="ddEstimateId" runat="server" AutoPostBack="True" /><br />
+      <asp:Label ID="Label10" runat="server" Text="Description:" /> <asp:TextBox ID="txEstimateDesc" runat="server" /><br />
+      <asp:Label ID="Label8" runat="server" Text="Created By:" /> <asp:TextBox ID="txtcreatedby" runat="server" /><asp:Image ID="lstEmp" runat="server" /><br />
+      <asp:Label ID="Label11" runat="server" Text="Status:" /> <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList><br />
+      <asp:CheckBox ID="chkApprove" runat="server" Text="Approved" /><br />
+      <asp:LinkButton ID="lnkbtnshowbudget" runat="server" Text="Show Budget..." />
+    </asp:Panel>
+    <asp:Panel ID="Panel1" runat="server">
+      <asp:Label ID="Label1" runat="server" Text="Service Total:" /> <asp:TextBox ID="txtLabTotal" runat="server" /><br />
+      <asp:Label ID="Label2" runat="server" /> <asp:TextBox ID="txtExpTotal" runat="server" /><br />
+      <asp:Label ID="Label3" runat="server" Text="Misc. Amount:" /> <asp:TextBox ID="txtMiscAmt" runat="server" /><asp:CustomValidator ID="CVMiscAmt" runat="server" /><br />
+      <asp:Label ID="Label4" runat="server" Text="Total:" /> <asp:TextBox ID="txtTotal" runat="server" /><br />
+    </asp:Panel>
+    <asp:Panel ID="Paneltab" runat="server">
+      <asp:Panel ID="Panel3" runat="server"><asp:LinkButton ID="lnkservices" runat="server" Text="Services" /></asp:Panel>
+      <asp:Panel ID="Panel4" runat="server"><asp:LinkButton ID="lnkExpenses" runat="server" Text="Expenses" /></asp:Panel>
+    </asp:Panel>
     <asp:DataGrid ID="gridService" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="10">
       <PagerStyle Mode="NumericPages" Position="TopAndBottom" />
       <Columns>
@@ -92,73 +69,60 @@
         </asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="pnlEditTB" runat="server" />
-    <asp:LinkButton ID="lnkHelpEditTB" runat="server" Text="HelpEditTB" />
-    <asp:LinkButton ID="lnkPrintEditTB" runat="server" Text="PrintEditTB" />
-    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkAddNewExpenseEditTB" runat="server" Text="AddNewExpenseEditTB" />
-    <asp:LinkButton ID="lnkAddNewActivityEditTB" runat="server" Text="AddNewActivityEditTB" />
-    <asp:LinkButton ID="lnkReturnEditTB" runat="server" Text="ReturnEditTB" />
-    <asp:Panel ID="pnlEditPanel" runat="server" />
-    <asp:Label ID="Label25" runat="server" />
-    <asp:Label ID="lblAC" runat="server" />
-    <asp:Label ID="lblEC" runat="server" />
-    <asp:TextBox ID="txtExp" runat="server" />
-    <asp:Image ID="lstexp" runat="server" />
-    <asp:TextBox ID="txtact" runat="server" />
-    <asp:Image ID="lstact" runat="server" />
-    <asp:Label ID="lblActivityGrp" runat="server" />
-    <asp:DropDownList ID="ddAGID" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblExpGrp" runat="server" />
-    <asp:DropDownList ID="ddXGID" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblUnit" runat="server" />
-    <asp:TextBox ID="txtUnit" runat="server" />
-    <asp:Label ID="lblHrs" runat="server" />
-    <asp:TextBox ID="txtHrs" runat="server" />
-    <asp:Label ID="lblTax1" runat="server" />
-    <asp:TextBox ID="txtTax1" runat="server" />
-    <asp:Label ID="Label17" runat="server" />
-    <asp:TextBox ID="txtDesc" runat="server" />
-    <asp:Label ID="lblRate" runat="server" />
-    <asp:TextBox ID="txtRate" runat="server" />
-    <asp:Label ID="lblCost" runat="server" />
-    <asp:TextBox ID="txtCost" runat="server" />
-    <asp:Label ID="lblTax2" runat="server" />
-    <asp:TextBox ID="txtTax2" runat="server" />
-    <asp:Label ID="Label24" runat="server" />
-    <asp:TextBox ID="txtDone" runat="server" />
-    <asp:Label ID="lblTax3" runat="server" />
-    <asp:TextBox ID="txtTax3" runat="server" />
-    <asp:Label ID="lblMU" runat="server" />
-    <asp:TextBox ID="txtMU" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:Panel ID="PanelCustomFields22" runat="server" />
-    <asp:Label ID="Lbl1Other1" runat="server" />
-    <asp:Label ID="Lbl1Other2" runat="server" />
-    <asp:TextBox ID="TxtOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px;" />
-    <asp:TextBox ID="TxtOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px;" />
-    <asp:Label ID="Lbl1Other3" runat="server" />
-    <asp:TextBox ID="TxtOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" />
-    <asp:Image ID="imgCustom1" runat="server" />
-    <asp:Image ID="imgCustom2" runat="server" />
-    <asp:Image ID="imgCustom3" runat="server" />
-    <asp:Label ID="lblMemo" runat="server" />
-    <asp:Panel ID="PanelMemo" runat="server" />
-    <asp:TextBox ID="txtEstimateItemMemo" runat="server" />
-    <asp:CustomValidator ID="CVDone" runat="server" />
-    <asp:CustomValidator ID="CVMu" runat="server" />
-    <asp:CustomValidator ID="CVTax3" runat="server" />
-    <asp:CustomValidator ID="CVTax2" runat="server" />
-    <asp:CustomValidator ID="CVTax1" runat="server" />
-    <asp:CustomValidator ID="CVCost" runat="server" />
-    <asp:CustomValidator ID="CVRate" runat="server" />
-    <asp:CustomValidator ID="CVUnit" runat="server" />
-    <asp:CustomValidator ID="CVHrs" runat="server" />
-    <asp:LinkButton ID="lnkExpandMemo" runat="server" Text="ExpandMemo" />
-    <asp:LinkButton ID="lnkShowCustomFields" runat="server" Text="ShowCustomFields" />
+    <asp:Panel ID="pnlEditTB" runat="server">
+      <asp:LinkButton ID="lnkHelpEditTB" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrintEditTB" runat="server" Text="Print Estimate Details" />
+      <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+      <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+      <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="lnkAddNewExpenseEditTB" runat="server" Text="Add New Expense" />
+      <asp:LinkButton ID="lnkAddNewActivityEditTB" runat="server" Text="Add New Activity" />
+      <asp:LinkButton ID="lnkReturnEditTB" runat="server" Text="Return" />
+    </asp:Panel>
+    <asp:Panel ID="pnlEditPanel" runat="server">
+      <asp:Label ID="Label25" runat="server" />
+      <asp:Label ID="lblAC" runat="server" /> <asp:TextBox ID="txtact" runat="server" /><asp:Image ID="lstact" runat="server" /><br />
+      <asp:Label ID="lblActivityGrp" runat="server" /> <asp:DropDownList ID="ddAGID" runat="server" AutoPostBack="True" /><br />
+      <asp:Label ID="lblEC" runat="server" /> <asp:TextBox ID="txtExp" runat="server" /><asp:Image ID="lstexp" runat="server" /><br />
+      <asp:Label ID="lblExpGrp" runat="server" /> <asp:DropDownList ID="ddXGID" runat="server" AutoPostBack="True" /><br />
+      <asp:Label ID="lblUnit" runat="server" Text="Units:" /> <asp:TextBox ID="txtUnit" runat="server" /><asp:CustomValidator ID="CVUnit" runat="server" /><br />
+      <asp:Label ID="lblHrs" runat="server" Text="Hours:" /> <asp:TextBox ID="txtHrs" runat="server" /><asp:CustomValidator ID="CVHrs" runat="server" /><br />
+      <asp:Label ID="Label17" runat="server" Text="Description:" /> <asp:TextBox ID="txtDesc" runat="server" /><br />
+      <asp:Label ID="lblRate" runat="server" Text="Bill Rate:" /> <asp:TextBox ID="txtRate" runat="server" /><asp:CustomValidator ID="CVRate" runat="server" /><br />
+      <asp:Label ID="lblCost" runat="server" Text="Cost:" /> <asp:TextBox ID="txtCost" runat="server" /><asp:CustomValidator ID="CVCost" runat="server" /><br />
+      <asp:Label ID="lblMU" runat="server" Text="Markup:" /> <asp:TextBox ID="txtMU" runat="server" /><asp:CustomValidator ID="CVMu" runat="server" /><br />
+      <asp:Label ID="lblTax1" runat="server" Text="Tax 1:" /> <asp:TextBox ID="txtTax1" runat="server" /><asp:CustomValidator ID="CVTax1" runat="server" /><br />
+      <asp:Label ID="lblTax2" runat="server" Text="Tax 2:" /> <asp:TextBox ID="txtTax2" runat="server" /><asp:CustomValidator ID="CVTax2" runat="server" /><br />
+      <asp:Label ID="lblTax3" runat="server" Text="Tax 3:" /> <asp:TextBox ID="txtTax3" runat="server" /><asp:CustomValidator ID="CVTax3" runat="server" /><br />
+      <asp:Label ID="Label24" runat="server" Text="% Complete:" /> <asp:TextBox ID="txtDone" runat="server" /><asp:CustomValidator ID="CVDone" runat="server" /><br />
+      <asp:Label ID="Label5" runat="server" />
+      <asp:LinkButton ID="lnkShowCustomFields" runat="server" Text="(--) Custom Fields" />
+      <asp:Panel ID="PanelCustomFields22" runat="server">
+        <asp:Label ID="Lbl1Other1" runat="server" /> <asp:TextBox ID="TxtOther1" runat="server" style="position:absolute; top:600px; left:0px; width:150px;" /><asp:Image ID="imgCustom1" runat="server" /><br />
+        <asp:Label ID="Lbl1Other2" runat="server" /> <asp:TextBox ID="TxtOther2" runat="server" style="position:absolute; top:625px; left:0px; width:150px;" /><asp:Image ID="imgCustom2" runat="server" /><br />
+        <asp:Label ID="Lbl1Other3" runat="server" /> <asp:TextBox ID="TxtOther3" runat="server" style="position:absolute; top:650px; left:0px; width:150px;" /><asp:Image ID="imgCustom3" runat="server" /><br />
+      </asp:Panel>
+      <asp:LinkButton ID="lnkExpandMemo" runat="server" Text="(--) Memo" />
+      <asp:Panel ID="PanelMemo" runat="server">
+        <asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtEstimateItemMemo" runat="server" /><br />
+      </asp:Panel>
+    </asp:Panel>
+    <asp:Panel ID="pnlBottom" runat="server">
+      <div id="toolbar" runat="server"></div>
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrintEst" runat="server" Text="Print Estimate Details" />
+      <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
+      <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+      <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+      <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+      <asp:LinkButton ID="lnkDeleteEstimate" runat="server" Text="Delete Estimate" />
+      <asp:LinkButton ID="lnkInvoice" runat="server" Text="Invoice" />
+      <asp:LinkButton ID="lnkAssign" runat="server" Text="Assign" />
+      <asp:LinkButton ID="lnkEmail" runat="server" Text="Email" />
+      <asp:LinkButton ID="lnkCreatebudget" runat="server" Text="Create Budget" />
+      <asp:LinkButton ID="lnkWorkflow" runat="server" Text="Workflow" />
+    </asp:Panel>
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
     <asp:HiddenField ID="hdnCurrentTab" runat="server" />
