@@ -7,17 +7,17 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="LnlClose" runat="server" Text="LnlClose" />
-    <asp:Panel ID="pnlNewScheduleID" runat="server" />
-    <asp:Label ID="lblSchedID" runat="server" />
-    <asp:Label ID="lblSchedDesc" runat="server" />
-    <asp:TextBox ID="txtSFSID" runat="server" />
-    <asp:TextBox ID="txtSFSDesc" runat="server" />
-    <asp:DropDownList ID="cboSchBasedOn" runat="server" />
-    <asp:CheckBox ID="SFSBasedOn" runat="server" />
+    <asp:Panel ID="pnlNewScheduleID" runat="server">
+      <asp:Label ID="lblSchedID" runat="server" Text="Schedule ID:" /> <asp:TextBox ID="txtSFSID" runat="server" /><br />
+      <asp:Label ID="lblSchedDesc" runat="server" Text="Description:" /> <asp:TextBox ID="txtSFSDesc" runat="server" /><br />
+      <asp:CheckBox ID="SFSBasedOn" runat="server" Text="Base schedule on" /><br />
+      Schedule to base on: <asp:DropDownList ID="cboSchBasedOn" runat="server" /><br />
+    </asp:Panel>
+    <asp:Panel ID="pnlBottom" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="LnlClose" runat="server" Text="Close" />
+    </asp:Panel>
   </form>
 </body>
 </html>

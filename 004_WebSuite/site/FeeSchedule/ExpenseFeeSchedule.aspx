@@ -7,44 +7,42 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkPrintEFS" runat="server" Text="PrintEFS" />
-    <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
-    <asp:LinkButton ID="lnkNewScheduleID" runat="server" Text="NewScheduleID" />
-    <asp:LinkButton ID="lnkSaveEFS" runat="server" Text="SaveEFS" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
-    <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
-    <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
-    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:LinkButton ID="lnkdelsched" runat="server" Text="delsched" />
-    <asp:LinkButton ID="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
-    <asp:LinkButton ID="lnkExpensFilters" runat="server" Text="ExpensFilters" />
-    <asp:LinkButton ID="LnkAssign" runat="server" Text="LnkAssign" />
-    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
-    <asp:Panel ID="pnlSchedule" runat="server" />
-    <asp:Label ID="lblShID" runat="server" />
-    <asp:DropDownList ID="ddScheduleID" runat="server" AutoPostBack="True" DataTextField="FSExpID" />
-    <asp:Label ID="lblDesc" runat="server" />
-    <asp:TextBox ID="txtDescription" runat="server" />
-    <asp:Label ID="lblstatus" runat="server" />
-    <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
-    <div id="DivMoreFilters" runat="server"></div>
-    <asp:Panel ID="pnlMore" runat="server" />
-    <asp:CheckBox ID="chkEmployee" runat="server" />
-    <asp:TextBox ID="txtEmployee" runat="server" />
-    <asp:Image ID="lnklistEmployee" runat="server" />
-    <asp:CheckBox ID="chkEmployeeGrp" runat="server" />
-    <asp:TextBox ID="txtEmpGrpID" runat="server" />
-    <asp:Image ID="lnklistEmployeeGrpID" runat="server" />
-    <asp:CheckBox ID="chkFExpense" runat="server" />
-    <asp:TextBox ID="txtFExpense" runat="server" />
-    <asp:Image ID="lnklistExpense" runat="server" />
-    <asp:CheckBox ID="chkFExpenseGrp" runat="server" />
-    <asp:TextBox ID="txtFExpenseGrp" runat="server" />
-    <asp:Image ID="lnklistFExpenseGrp" runat="server" />
+    <asp:Panel ID="pnlBottom" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrintEFS" runat="server" Text="Print Expense Fee Schedule List" />
+      <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
+      <asp:LinkButton ID="lnkNewScheduleID" runat="server" Text="New Schedule" />
+      <asp:LinkButton ID="lnkSaveEFS" runat="server" Text="Save Schedule" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="lnkUpdate" runat="server" Text="Update" />
+      <asp:LinkButton ID="lnkDelete" runat="server" Text="Delete" />
+      <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
+      <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+      <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+      <asp:LinkButton ID="lnkdelsched" runat="server" Text="Delete Schedule" />
+      <asp:LinkButton ID="lnkEmpProjFilters" runat="server" Text="Employee Filters" />
+      <asp:LinkButton ID="lnkExpensFilters" runat="server" Text="Expense Filters" />
+      <asp:LinkButton ID="LnkAssign" runat="server" Text="Assign" /><br />
+      <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" Text="Apply filters" />
+    </asp:Panel>
+    <asp:Panel ID="pnlSchedule" runat="server">
+      <asp:Label ID="lblShID" runat="server" Text="Schedule ID:" /> <asp:DropDownList ID="ddScheduleID" runat="server" AutoPostBack="True" DataTextField="FSExpID" /><br />
+      <asp:Label ID="lblDesc" runat="server" Text="Description:" /> <asp:TextBox ID="txtDescription" runat="server" /><br />
+      <asp:Label ID="lblstatus" runat="server" Text="Status:" /> <asp:DropDownList ID="ddStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList><br />
+      Assigned: <asp:TextBox ID="TxtFSAssigned" runat="server" /><br />
+    </asp:Panel>
+    <div id="DivMoreFilters" runat="server">
+      <asp:Panel ID="pnlMore" runat="server">
+        <asp:CheckBox ID="chkEmployee" runat="server" Text="Filter by employee" /><br />
+        Employee: <asp:TextBox ID="txtEmployee" runat="server" /><asp:Image ID="lnklistEmployee" runat="server" /><br />
+        <asp:CheckBox ID="chkEmployeeGrp" runat="server" Text="Filter by employee group" /><br />
+        Employee Group: <asp:TextBox ID="txtEmpGrpID" runat="server" /><asp:Image ID="lnklistEmployeeGrpID" runat="server" /><br />
+        <asp:CheckBox ID="chkFExpense" runat="server" Text="Filter by expense" /><br />
+        Expense: <asp:TextBox ID="txtFExpense" runat="server" /><asp:Image ID="lnklistExpense" runat="server" /><br />
+        <asp:CheckBox ID="chkFExpenseGrp" runat="server" Text="Filter by expense group" /><br />
+        Expense Group: <asp:TextBox ID="txtFExpenseGrp" runat="server" /><asp:Image ID="lnklistFExpenseGrp" runat="server" /><br />
+      </asp:Panel>
+    </div>
     <asp:DataGrid ID="grdExpenseFeeSchedule" runat="server" AutoGenerateColumns="False" ShowFooter="True" AllowSorting="True">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="lnkSelect" runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Select" /></ItemTemplate></asp:TemplateColumn>
@@ -68,35 +66,21 @@
         <asp:BoundColumn DataField="Tax3_Rate" HeaderText="Tax 3" />
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="Panel1" runat="server" />
-    <asp:Label ID="Label10" runat="server" />
-    <asp:TextBox ID="txtEmp" runat="server" />
-    <asp:Image ID="imgListEmp" runat="server" />
-    <asp:Label ID="Label11" runat="server" />
-    <asp:DropDownList ID="ddEGID" runat="server" />
-    <asp:Label ID="Label12" runat="server" />
-    <asp:TextBox ID="txtExp" runat="server" />
-    <asp:Image ID="ImgListExpense" runat="server" />
-    <asp:Label ID="Label13" runat="server" />
-    <asp:DropDownList ID="ddXGID" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:TextBox ID="txtMarkup" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:TextBox ID="txtcost" runat="server" />
-    <asp:Label ID="Label4" runat="server" />
-    <asp:TextBox ID="txtTax1" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:TextBox ID="txtTax2" runat="server" />
-    <asp:Label ID="Label6" runat="server" />
-    <asp:TextBox ID="txtTax3" runat="server" />
-    <asp:CheckBox ID="chkReimb" runat="server" />
-    <asp:DropDownList ID="cmboClassification" runat="server" />
-    <asp:Label ID="lblClassification" runat="server" />
-    <asp:TextBox ID="txtAddComboItem" runat="server" />
-    <asp:LinkButton ID="lnkShowCombo" runat="server" Text="ShowCombo" />
-    <asp:DropDownList ID="ddPriorityNum" runat="server" />
-    <asp:Label ID="lblPriority" runat="server" />
-    <asp:TextBox ID="TxtFSAssigned" runat="server" />
+    <asp:Panel ID="Panel1" runat="server">
+      <asp:Label ID="Label10" runat="server" Text="Employee:" /> <asp:TextBox ID="txtEmp" runat="server" /><asp:Image ID="imgListEmp" runat="server" /><br />
+      <asp:Label ID="Label11" runat="server" Text="Employee Group:" /> <asp:DropDownList ID="ddEGID" runat="server" /><br />
+      <asp:Label ID="Label12" runat="server" Text="Expense:" /> <asp:TextBox ID="txtExp" runat="server" /><asp:Image ID="ImgListExpense" runat="server" /><br />
+      <asp:Label ID="Label13" runat="server" Text="Expense Group:" /> <asp:DropDownList ID="ddXGID" runat="server" /><br />
+      <asp:Label ID="Label2" runat="server" Text="Markup %:" /> <asp:TextBox ID="txtMarkup" runat="server" /><br />
+      <asp:Label ID="Label1" runat="server" Text="Cost:" /> <asp:TextBox ID="txtcost" runat="server" /><br />
+      <asp:Label ID="Label4" runat="server" Text="Tax 1:" /> <asp:TextBox ID="txtTax1" runat="server" /><br />
+      <asp:Label ID="Label5" runat="server" Text="Tax 2:" /> <asp:TextBox ID="txtTax2" runat="server" /><br />
+      <asp:Label ID="Label6" runat="server" Text="Tax 3:" /> <asp:TextBox ID="txtTax3" runat="server" /><br />
+      <asp:CheckBox ID="chkReimb" runat="server" Text="Reimbursable" /><br />
+      <asp:Label ID="lblClassification" runat="server" Text="Classification:" /> <asp:DropDownList ID="cmboClassification" runat="server" /><br />
+      New classification: <asp:TextBox ID="txtAddComboItem" runat="server" /><asp:LinkButton ID="lnkShowCombo" runat="server" Text="List" /><br />
+      <asp:Label ID="lblPriority" runat="server" Text="Priority:" /> <asp:DropDownList ID="ddPriorityNum" runat="server" /><br />
+    </asp:Panel>
     <asp:Label ID="lblWarning" runat="server" />
     <asp:HiddenField ID="txtDecPlaces" runat="server" />
     <asp:HiddenField ID="hdnAccordionNodeState" runat="server" />
