@@ -10,9 +10,9 @@
     <asp:Panel ID="pnlTBar" runat="server">
       <asp:LinkButton ID="lnkOptions" runat="server" Text="Options" />
       <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-      <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-      <asp:CheckBox ID="chkActive" runat="server" Text="Active only" Checked="True" AutoPostBack="True" />
-      <asp:CheckBox ID="chkShowVendors" runat="server" AutoPostBack="True" />
+      <asp:LinkButton ID="lnkClose" runat="server" Text="Close" /><br />
+      <asp:CheckBox ID="chkActive" runat="server" Text="Active only" Checked="True" AutoPostBack="True" /><br />
+      <asp:CheckBox ID="chkShowVendors" runat="server" AutoPostBack="True" Text="Show Vendors" />
     </asp:Panel>
     <asp:GridView ID="grdNotification" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True" ShowFooter="True">
       <Columns>
@@ -38,9 +38,9 @@
         </asp:TemplateField>
       </Columns>
       <EmptyDataTemplate>
-        <asp:TextBox ID="txtNewEmpID" runat="server" />
-        <asp:DropDownList ID="ddlNewWhen" runat="server"><asp:ListItem>Upon Update</asp:ListItem><asp:ListItem>Upon Completion</asp:ListItem></asp:DropDownList>
-        <asp:DropDownList ID="ddlNewHow" runat="server"><asp:ListItem>Message</asp:ListItem><asp:ListItem>Email</asp:ListItem><asp:ListItem>Both</asp:ListItem></asp:DropDownList>
+        Notify: <asp:TextBox ID="txtNewEmpID" runat="server" /><br />
+        When: <asp:DropDownList ID="ddlNewWhen" runat="server"><asp:ListItem>Upon Update</asp:ListItem><asp:ListItem>Upon Completion</asp:ListItem></asp:DropDownList><br />
+        How: <asp:DropDownList ID="ddlNewHow" runat="server"><asp:ListItem>Message</asp:ListItem><asp:ListItem>Email</asp:ListItem><asp:ListItem>Both</asp:ListItem></asp:DropDownList>
         <asp:LinkButton ID="imgInsertButton" runat="server" CommandName="InsertNotification" Text="Add" />
       </EmptyDataTemplate>
     </asp:GridView>

@@ -7,26 +7,25 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Panel ID="pnlBottom" runat="server" />
-    <asp:TextBox ID="txtFind" runat="server" />
-    <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
-    <asp:LinkButton ID="lnkPrintProjectDetailList" runat="server" Text="PrintProjectDetailList" />
-    <asp:LinkButton ID="lnkPrintProjectAcctTranDetails" runat="server" Text="PrintProjectAcctTranDetails" />
-    <asp:LinkButton ID="lnkPrintProjectTEAcct" runat="server" Text="PrintProjectTEAcct" />
-    <asp:LinkButton ID="lnkPrintProjectExpenseByExp" runat="server" Text="PrintProjectExpenseByExp" />
-    <asp:LinkButton ID="lnkPrintProjectGrps" runat="server" Text="PrintProjectGrps" />
-    <asp:LinkButton ID="lnkPrintProjectMgrBillngAnalys" runat="server" Text="PrintProjectMgrBillngAnalys" />
-    <asp:LinkButton ID="lnkPrintProjectTE" runat="server" Text="PrintProjectTE" />
-    <asp:LinkButton ID="lnkPrintProjectTimeRecords" runat="server" Text="PrintProjectTimeRecords" />
-    <asp:LinkButton ID="lnkPrintProjectDueDate" runat="server" Text="PrintProjectDueDate" />
-    <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
-    <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" />
+    <asp:Panel ID="pnlBottom" runat="server">
+      Find: <asp:TextBox ID="txtFind" runat="server" /><asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+      <asp:LinkButton ID="lnkNew" runat="server" Text="New" />
+      <asp:LinkButton ID="lnkPrintProjectDetailList" runat="server" Text="Print Project Master File (detail)" />
+      <asp:LinkButton ID="lnkPrintProjectAcctTranDetails" runat="server" Text="Print Account Transaction" />
+      <asp:LinkButton ID="lnkPrintProjectTEAcct" runat="server" Text="Print Project Account Details" />
+      <asp:LinkButton ID="lnkPrintProjectExpenseByExp" runat="server" Text="Print Project Expense By Expense Code" />
+      <asp:LinkButton ID="lnkPrintProjectGrps" runat="server" Text="Print Project Groups" />
+      <asp:LinkButton ID="lnkPrintProjectMgrBillngAnalys" runat="server" Text="Print Project Manager Billing Analysis" />
+      <asp:LinkButton ID="lnkPrintProjectTE" runat="server" Text="Print Project Time and Expense" />
+      <asp:LinkButton ID="lnkPrintProjectTimeRecords" runat="server" Text="Print Project Time Records" />
+      <asp:LinkButton ID="lnkPrintProjectDueDate" runat="server" Text="Print Project Due Date" />
+      <asp:LinkButton ID="lnkChange" runat="server" Text="Change" />
+      <asp:LinkButton ID="lnkGroup" runat="server" Text="Group" /><br />
+      <asp:Label ID="Label3" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" /><br />
+      <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" Text="Show active projects only" />
+    </asp:Panel>
     <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
       <PagerStyle Mode="NumericPages" />
       <Columns>
@@ -93,6 +92,6 @@
     <asp:HiddenField ID="Hidden3" runat="server" />
     <asp:HiddenField ID="hidSelectedRow" runat="server" />
     <asp:HiddenField ID="hdnScrollPos" runat="server" />
-  </form>
+</form>
 </body>
 </html>

@@ -7,18 +7,16 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Panel ID="pnlTop" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
-    <asp:Panel ID="Panel1" runat="server" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:TextBox ID="cmbEmpToReassign" runat="server" />
-    <asp:Image ID="imgList" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:TextBox ID="cmbReassignWith" runat="server" />
-    <asp:Image ID="imgList1" runat="server" />
+    <asp:Panel ID="pnlTop" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+    </asp:Panel>
+    <asp:Panel ID="Panel1" runat="server">
+      <asp:Label ID="Label3" runat="server" Text="Employee to re-assign:" /> <asp:TextBox ID="cmbEmpToReassign" runat="server" /><asp:Image ID="imgList" runat="server" /><br />
+      <asp:Label ID="Label2" runat="server" Text="Re-assign with:" /> <asp:TextBox ID="cmbReassignWith" runat="server" /><asp:Image ID="imgList1" runat="server" /><br />
+    </asp:Panel>
     <asp:HiddenField ID="Hidden1" runat="server" />
-  </form>
+</form>
 </body>
 </html>
