@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
   <title>Project</title>
+  <style type="text/css">.hiddenColumn { display: none; }</style>
   <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>

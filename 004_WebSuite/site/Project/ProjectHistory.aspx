@@ -9,9 +9,9 @@
   <form id="form1" runat="server">
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Label ID="lblProjHistory" runat="server" />
-    <asp:Label ID="lblView" runat="server" />
+    <asp:Label ID="lblView" runat="server" Text="View:" />
     <asp:DropDownList ID="ddProjectHistyoryViews" runat="server" AutoPostBack="True"><asp:ListItem>Invoices</asp:ListItem><asp:ListItem>Purchase Orders</asp:ListItem><asp:ListItem>Vendor Bills</asp:ListItem><asp:ListItem>Retainers</asp:ListItem></asp:DropDownList>
-    <asp:Label ID="Label4" runat="server" />
+    <asp:Label ID="Label4" runat="server" Text="Rows per page:" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>30</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
     <asp:Button ID="btnOpeningBalance" runat="server" Text="Enter Opening Balance" />
     <asp:Panel ID="pnlBottom" runat="server" />

@@ -7,40 +7,39 @@
 </head>
 <body>
   <form id="Form1" runat="server">
-    <asp:Panel ID="pannelTB" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkSkipECFor" runat="server" Text="SkipECFor" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
-    <asp:LinkButton ID="lnkcancel" runat="server" Text="cancel" />
-    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-    <asp:LinkButton ID="lnkFromBudget" runat="server" Text="FromBudget" />
-    <asp:LinkButton ID="lnkClone" runat="server" Text="Clone" />
-    <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblProjectGroup" runat="server" />
-    <asp:Panel ID="PanelMain" runat="server" />
-    <asp:Panel ID="pAssign" runat="server" />
-    <asp:Label ID="Label1" runat="server" />
-    <asp:RadioButton ID="rbEmployee" runat="server" GroupName="rbAssignTo" Checked="True" AutoPostBack="True" />
-    <asp:RadioButton ID="rbActivity" runat="server" GroupName="rbAssignTo" AutoPostBack="True" />
-    <asp:RadioButton ID="rbExpense" runat="server" GroupName="rbAssignTo" AutoPostBack="True" />
-    <asp:CheckBox ID="chkOnlyAssigned" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowVendors" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkUnAssigned" runat="server" AutoPostBack="True" />
-    <asp:LinkButton ID="EmployeeReAssign" runat="server" Text="EmployeeReAssign" />
-    <asp:Panel ID="PanelMain1" runat="server" />
-    <asp:HiddenField ID="hddnECMesage" runat="server" />
-    <input type="hidden" id="Hidden1" value="0" />
-    <asp:TextBox ID="txtProject" runat="server" />
-    <asp:TextBox ID="txtProjectName" runat="server" />
-    <asp:Label ID="lblProject" runat="server" />
-    <asp:Label ID="lblProjectName" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:Image ID="imgList" runat="server" />
-    <asp:TextBox ID="txtAssignFlagFrmEmp" runat="server" />
+    <asp:Panel ID="pannelTB" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkSkipECFor" runat="server" Text="Skip Employee Control For" />
+      <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+      <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
+      <asp:LinkButton ID="lnkcancel" runat="server" Text="Cancel" />
+      <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+      <asp:LinkButton ID="lnkFromBudget" runat="server" Text="Budget" />
+      <asp:LinkButton ID="lnkClone" runat="server" Text="Clone" /><br />
+      <asp:Label ID="lblRows" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+      <asp:Label ID="lblProjectGroup" runat="server" />
+    </asp:Panel>
+    <asp:Panel ID="PanelMain" runat="server">
+      <asp:Panel ID="PanelMain1" runat="server">
+        <asp:HiddenField ID="hddnECMesage" runat="server" />
+        <input type="hidden" id="Hidden1" value="0" />
+        <asp:Label ID="lblViewBy" runat="server" Text="View By:" /> <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" /><br />
+        <asp:Label ID="lblProject" runat="server" Text="Project ID:" /> <asp:TextBox ID="txtProject" runat="server" /><asp:Image ID="imgList" runat="server" /><br />
+        <asp:Label ID="lblProjectName" runat="server" Text="Project Name:" /> <asp:TextBox ID="txtProjectName" runat="server" /><br />
+        Assign flag: <asp:TextBox ID="txtAssignFlagFrmEmp" runat="server" /><br />
+      </asp:Panel>
+    </asp:Panel>
+    <asp:Panel ID="pAssign" runat="server">
+      <asp:Label ID="Label1" runat="server" Text="Show:" /><br />
+      <asp:RadioButton ID="rbEmployee" runat="server" GroupName="rbAssignTo" Checked="True" AutoPostBack="True" Text="Employee" /><br />
+      <asp:RadioButton ID="rbActivity" runat="server" GroupName="rbAssignTo" AutoPostBack="True" Text="Activity" /><br />
+      <asp:RadioButton ID="rbExpense" runat="server" GroupName="rbAssignTo" AutoPostBack="True" Text="Expense" /><br />
+      <asp:CheckBox ID="chkOnlyAssigned" runat="server" AutoPostBack="True" Text="Assigned only" /><br />
+      <asp:CheckBox ID="chkUnAssigned" runat="server" AutoPostBack="True" Text="Unassigned only" /><br />
+      <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" Text="Active only" /><br />
+      <asp:CheckBox ID="chkShowVendors" runat="server" AutoPostBack="True" Text="Show Vendors" /><br />
+      <asp:LinkButton ID="EmployeeReAssign" runat="server" Text="Re-Assign Employee" />
+    </asp:Panel>
     <asp:DataGrid ID="GridProjectControl" runat="server" AutoGenerateColumns="False" AllowPaging="True" PageSize="15">
       <Columns>
         <asp:BoundColumn DataField="ItemID" />
@@ -59,6 +58,6 @@
         <asp:BoundColumn DataField="EcPcID" Visible="False" />
       </Columns>
     </asp:DataGrid>
-  </form>
+</form>
 </body>
 </html>

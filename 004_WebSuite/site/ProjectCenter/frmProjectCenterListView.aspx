@@ -4,6 +4,7 @@
 <html>
 <head id="Head1" runat="server">
   <title></title>
+  <style type="text/css">.hiddenColumn { display: none; }</style>
   <script type="text/javascript" src="../_JSScript/WebSuite.js"></script>
 </head>
 <body>
