@@ -8,29 +8,45 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:TextBox ID="txtTo" runat="server" />
-    <asp:DropDownList ID="cmbTo" runat="server" />
-    <asp:Image ID="imgListTo" runat="server" />
-    <asp:Panel ID="pnlSelectionPanelnew" runat="server" />
-    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-    <asp:LinkButton ID="lnkShowFilters" runat="server" Text="ShowFilters" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:TextBox ID="txtDateFrom" runat="server" />
-    <asp:Label ID="lblToday" runat="server" />
-    <asp:TextBox ID="txtDateTo" runat="server" />
-    <asp:Panel ID="PanelMoreFilters" runat="server" />
-    <asp:CheckBox ID="chkApprovedOnly" runat="server" />
-    <asp:CheckBox ID="chkUnApprovedOnly" runat="server" />
-    <asp:CheckBox ID="chkBilledOnly" runat="server" />
-    <asp:CheckBox ID="chkUnBilledOnly" runat="server" />
-    <asp:CheckBox ID="chkSubmittedOnly" runat="server" />
-    <asp:CheckBox ID="chkUnSubmittedOnly" runat="server" />
-    <asp:CheckBox ID="chkRejectedOnly" runat="server" />
-    <asp:CheckBox ID="Chck_ShowVendorBills" runat="server" />
-    <asp:CheckBox ID="Chck_ShowBillableOnly" runat="server" />
-    <asp:CheckBox ID="Chck_ShowNonBillableOnly" runat="server" />
-    <asp:CheckBox ID="Chck_ShowTEntryOnly" runat="server" />
-    <asp:CheckBox ID="Chck_ShowExpenseEntryOnly" runat="server" />
+    <asp:Panel ID="pnlToolBar" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+      <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+      <asp:LinkButton ID="lnkPrintRV1" runat="server" Text="Print Time and Expense Details" />
+      <asp:LinkButton ID="lnkPrintRV2" runat="server" Text="Print Approved Time and Expense" />
+      <asp:LinkButton ID="lnkFilterEmpVen" runat="server" Text="Employee Filters" />
+      <asp:LinkButton ID="lnkFilterProj" runat="server" Text="Project Filters" />
+      <asp:LinkButton ID="LnkBtnMarkBilled" runat="server" Text="Mark Billed" />
+      <asp:LinkButton ID="LnkBtnMarkUnBilled" runat="server" Text="Mark Unbilled" />
+      <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" /><br />
+      <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" Text="Apply filters" /><br />
+      <asp:Label ID="lblRows" runat="server" Text="Rows per page:" /> <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
+    </asp:Panel>
+    <asp:Panel ID="pnlSelectionPanel" runat="server">
+      <asp:Label ID="lblViewBy" runat="server" Text="View By:" /> <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" /><br />
+      <asp:Label ID="lblFrom" runat="server" Text="From:" /> <asp:TextBox ID="txtFrom" runat="server" /><asp:DropDownList ID="cmbFrom" runat="server" Visible="False" /><asp:Image ID="imgListFrom" runat="server" /><br />
+      <asp:Label ID="lblTo" runat="server" Text="To:" /> <asp:TextBox ID="txtTo" runat="server" /><asp:DropDownList ID="cmbTo" runat="server" Visible="False" /><asp:Image ID="imgListTo" runat="server" /><br />
+    </asp:Panel>
+    <asp:Panel ID="pnlSelectionPanelnew" runat="server">
+      <asp:Label ID="Label3" runat="server" Text="Date From:" /> <asp:TextBox ID="txtDateFrom" runat="server" /><br />
+      <asp:Label ID="lblToday" runat="server" Text="Date To:" /> <asp:TextBox ID="txtDateTo" runat="server" /><br />
+      <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+      <asp:LinkButton ID="lnkShowFilters" runat="server" Text="Show More Filters" />
+    </asp:Panel>
+    <asp:Panel ID="PanelMoreFilters" runat="server" Visible="False">
+      <asp:CheckBox ID="chkApprovedOnly" runat="server" Text="Approved only" /><br />
+      <asp:CheckBox ID="chkUnApprovedOnly" runat="server" Text="Unapproved only" /><br />
+      <asp:CheckBox ID="chkBilledOnly" runat="server" Text="Billed only" /><br />
+      <asp:CheckBox ID="chkUnBilledOnly" runat="server" Text="Unbilled only" /><br />
+      <asp:CheckBox ID="chkSubmittedOnly" runat="server" Text="Submitted only" /><br />
+      <asp:CheckBox ID="chkUnSubmittedOnly" runat="server" Text="Unsubmitted only" /><br />
+      <asp:CheckBox ID="chkRejectedOnly" runat="server" Text="Rejected only" /><br />
+      <asp:CheckBox ID="Chck_ShowVendorBills" runat="server" Text="Show vendor bills" /><br />
+      <asp:CheckBox ID="Chck_ShowBillableOnly" runat="server" Text="Billable only" /><br />
+      <asp:CheckBox ID="Chck_ShowNonBillableOnly" runat="server" Text="Non-billable only" /><br />
+      <asp:CheckBox ID="Chck_ShowTEntryOnly" runat="server" Text="Time entries only" /><br />
+      <asp:CheckBox ID="Chck_ShowExpenseEntryOnly" runat="server" Text="Expense entries only" /><br />
+    </asp:Panel>
     <asp:HiddenField ID="hdnTEELID" runat="server" />
     <asp:HiddenField ID="hdnType" runat="server" />
     <asp:HiddenField ID="HiddenFieldProjectID" runat="server" />
@@ -78,55 +94,39 @@
         <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgType" runat="server" AlternateText="Details" /></ItemTemplate></asp:TemplateColumn>
       </Columns>
     </asp:DataGrid>
-    <asp:Panel ID="pnlMemo" runat="server" />
-    <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
-    <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="SaveMemo" />
-    <asp:Panel ID="pnlDetails" runat="server" />
-    <asp:Label ID="lblCurrentID" runat="server" />
-    <asp:Label ID="lblCostRate" runat="server" />
-    <asp:Label ID="txtCostRate" runat="server" />
-    <asp:Label ID="lblBillRate" runat="server" />
-    <asp:Label ID="txtBillRate" runat="server" />
-    <asp:Label ID="lblInvNum" runat="server" />
-    <asp:Label ID="txtInvNum" runat="server" />
-    <asp:Label ID="lblApprovedBy" runat="server" />
-    <asp:Label ID="txtApprovedBy" runat="server" />
-    <asp:Label ID="lblBilled" runat="server" />
-    <asp:Label ID="txtBilled" runat="server" />
-    <asp:CheckBox ID="chkMemoOnInv" runat="server" />
-    <asp:CheckBox ID="chkMemoOnJournal" runat="server" />
-    <asp:CheckBox ID="chkExtra" runat="server" />
-    <asp:CheckBox ID="chkOT" runat="server" />
-    <asp:CheckBox ID="chkCT" runat="server" />
-    <asp:CheckBox ID="chkFlag1" runat="server" />
-    <asp:CheckBox ID="chkFlag2" runat="server" />
-    <asp:CheckBox ID="chkFlag3" runat="server" />
-    <asp:Label ID="lblVendorBill" runat="server" />
-    <asp:LinkButton ID="lnkVendorBill" runat="server" Text="VendorBill" />
-    <asp:Label ID="lblCostAmount" runat="server" />
-    <asp:Label ID="txtCostAmount" runat="server" />
-    <asp:Label ID="lblMarkup" runat="server" />
-    <asp:Label ID="txtMarkup" runat="server" />
-    <asp:Label ID="lblOther1" runat="server" />
-    <asp:Label ID="txtOther1" runat="server" />
-    <asp:Label ID="lblOther2" runat="server" />
-    <asp:Label ID="txtOther2" runat="server" />
-    <asp:Label ID="lblOther3" runat="server" />
-    <asp:Label ID="txtOther3" runat="server" />
-    <asp:Label ID="lblOther4" runat="server" />
-    <asp:Label ID="txtOther4" runat="server" />
-    <asp:Label ID="lblOther5" runat="server" />
-    <asp:Label ID="txtOther5" runat="server" />
-    <asp:Label ID="lblOther6" runat="server" />
-    <asp:Label ID="txtOther6" runat="server" />
-    <asp:Label ID="lblCreatedOn" runat="server" />
-    <asp:Label ID="txtCreatedOn" runat="server" />
-    <asp:Label ID="lblLinkFile" runat="server" />
-    <asp:LinkButton ID="lnkLinkFile" runat="server" Text="LinkFile" />
-    <asp:Label ID="lblClassification" runat="server" />
-    <asp:Label ID="txtClassification" runat="server" />
-    <asp:Label ID="lblAhoursUnits" runat="server" />
-    <asp:Label ID="txtAhoursUnits" runat="server" />
+    <asp:Panel ID="pnlMemo" runat="server">
+      Memo: <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /><br />
+      <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="Save Memo" />
+    </asp:Panel>
+    <asp:Panel ID="pnlDetails" runat="server">
+      <asp:Label ID="lblCurrentID" runat="server" /><br />
+      <asp:Label ID="lblCostRate" runat="server" Text="Cost Rate:" /> <asp:Label ID="txtCostRate" runat="server" /><br />
+      <asp:Label ID="lblBillRate" runat="server" Text="Bill Rate:" /> <asp:Label ID="txtBillRate" runat="server" /><br />
+      <asp:Label ID="lblInvNum" runat="server" Text="Invoice No.:" /> <asp:Label ID="txtInvNum" runat="server" /><br />
+      <asp:Label ID="lblApprovedBy" runat="server" Text="Approved By:" /> <asp:Label ID="txtApprovedBy" runat="server" /><br />
+      <asp:Label ID="lblBilled" runat="server" Text="Billed:" /> <asp:Label ID="txtBilled" runat="server" /><br />
+      <asp:CheckBox ID="chkMemoOnInv" runat="server" Text="Memo on invoice" /><br />
+      <asp:CheckBox ID="chkMemoOnJournal" runat="server" Text="Memo on journal" /><br />
+      <asp:CheckBox ID="chkExtra" runat="server" Text="Extra" /><br />
+      <asp:CheckBox ID="chkOT" runat="server" Text="Overtime" /><br />
+      <asp:CheckBox ID="chkCT" runat="server" Text="Comp time" /><br />
+      <asp:CheckBox ID="chkFlag1" runat="server" Text="Flag 1" /><br />
+      <asp:CheckBox ID="chkFlag2" runat="server" Text="Flag 2" /><br />
+      <asp:CheckBox ID="chkFlag3" runat="server" Text="Flag 3" /><br />
+      <asp:Label ID="lblVendorBill" runat="server" Text="Vendor Bill:" /> <asp:LinkButton ID="lnkVendorBill" runat="server" Text="Vendor Bill" /><br />
+      <asp:Label ID="lblCostAmount" runat="server" Text="Cost Amount:" /> <asp:Label ID="txtCostAmount" runat="server" /><br />
+      <asp:Label ID="lblMarkup" runat="server" Text="Markup:" /> <asp:Label ID="txtMarkup" runat="server" /><br />
+      <asp:Label ID="lblOther1" runat="server" /> <asp:Label ID="txtOther1" runat="server" /><br />
+      <asp:Label ID="lblOther2" runat="server" /> <asp:Label ID="txtOther2" runat="server" /><br />
+      <asp:Label ID="lblOther3" runat="server" /> <asp:Label ID="txtOther3" runat="server" /><br />
+      <asp:Label ID="lblOther4" runat="server" /> <asp:Label ID="txtOther4" runat="server" /><br />
+      <asp:Label ID="lblOther5" runat="server" /> <asp:Label ID="txtOther5" runat="server" /><br />
+      <asp:Label ID="lblOther6" runat="server" /> <asp:Label ID="txtOther6" runat="server" /><br />
+      <asp:Label ID="lblCreatedOn" runat="server" Text="Created On:" /> <asp:Label ID="txtCreatedOn" runat="server" /><br />
+      <asp:Label ID="lblLinkFile" runat="server" Text="Linked File:" /> <asp:LinkButton ID="lnkLinkFile" runat="server" Text="Link File" /><br />
+      <asp:Label ID="lblClassification" runat="server" Text="Classification:" /> <asp:Label ID="txtClassification" runat="server" /><br />
+      <asp:Label ID="lblAhoursUnits" runat="server" Text="Actual Hours/Units:" /> <asp:Label ID="txtAhoursUnits" runat="server" /><br />
+    </asp:Panel>
     <asp:HiddenField ID="HidenFocus" runat="server" />
     <asp:HiddenField ID="HdnChkSecurity_ShowExpnsCostAmunt" runat="server" />
     <asp:HiddenField ID="HdnChkScrity_ShowBillCostRate" runat="server" />
@@ -137,28 +137,6 @@
     <asp:HiddenField ID="hdnTEOtherCustomLabels" runat="server" />
     <asp:HiddenField ID="hdnELOtherCustomLabels" runat="server" />
     <asp:HiddenField ID="currentDateString" runat="server" />
-    <asp:Panel ID="pnlToolBar" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
-    <asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
-    <asp:LinkButton ID="lnkPrintRV1" runat="server" Text="PrintRV1" />
-    <asp:LinkButton ID="lnkPrintRV2" runat="server" Text="PrintRV2" />
-    <asp:LinkButton ID="lnkFilterEmpVen" runat="server" Text="FilterEmpVen" />
-    <asp:LinkButton ID="lnkFilterProj" runat="server" Text="FilterProj" />
-    <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
-    <asp:LinkButton ID="LnkBtnMarkBilled" runat="server" Text="BtnMarkBilled" />
-    <asp:LinkButton ID="LnkBtnMarkUnBilled" runat="server" Text="BtnMarkUnBilled" />
-    <asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
-    <asp:Label ID="lblRows" runat="server" />
-    <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:Panel ID="pnlSelectionPanel" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblFrom" runat="server" />
-    <asp:TextBox ID="txtFrom" runat="server" />
-    <asp:DropDownList ID="cmbFrom" runat="server" />
-    <asp:Image ID="imgListFrom" runat="server" />
-    <asp:Label ID="lblTo" runat="server" />
-  </form>
+</form>
 </body>
 </html>

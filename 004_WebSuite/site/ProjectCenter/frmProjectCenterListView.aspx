@@ -13,12 +13,12 @@
     <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
     <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
     <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:TextBox ID="txtFind" runat="server" />
+    <br />Find: <asp:TextBox ID="txtFind" runat="server" />
     <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
-    <asp:Label ID="Label3" runat="server" Text="Rows:" />
+    <br /><asp:Label ID="Label3" runat="server" Text="Rows:" />
     <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True" />
-    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" Text="Show Active Only" />
-    <asp:TextBox ID="txtSelectEmp" runat="server" />
+    <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" Text="Show Active Only" /><br />
+    Managers: <asp:TextBox ID="txtSelectEmp" runat="server" />
     <asp:ImageButton ID="imgbtn_filtermanagers" runat="server" AlternateText="Managers" />
     <asp:RadioButtonList ID="test" runat="server" />
     <asp:Panel ID="PanEmp" runat="server">

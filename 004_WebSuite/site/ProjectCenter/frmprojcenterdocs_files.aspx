@@ -7,33 +7,31 @@
 </head>
 <body>
   <form id="form1" runat="server">
-    <asp:Panel ID="pnlCommands" runat="server" />
-    <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
-    <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
-    <asp:Panel ID="pnlMain" runat="server" />
-    <asp:Label ID="lblViewBy" runat="server" />
-    <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />
-    <asp:Label ID="lblPeriod" runat="server" />
-    <asp:DropDownList ID="ddPeriod" runat="server" AutoPostBack="True">
+    <asp:Panel ID="pnlCommands" runat="server">
+      <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+      <asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+    </asp:Panel>
+    <asp:Panel ID="pnlMain" runat="server">
+      <asp:Label ID="lblViewBy" runat="server" Text="View By:" /> <asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" /><br />
+      <asp:Label ID="lblPeriod" runat="server" Text="Period:" /> <asp:DropDownList ID="ddPeriod" runat="server" AutoPostBack="True">
       <asp:ListItem>All</asp:ListItem>
       <asp:ListItem>This Month</asp:ListItem>
       <asp:ListItem>Last Month</asp:ListItem>
       <asp:ListItem>As Of Last Month</asp:ListItem>
       <asp:ListItem>Custom</asp:ListItem>
-    </asp:DropDownList>
-    <asp:Label ID="Label4" runat="server" />
-    <asp:Panel ID="pnlDateFrom" runat="server" />
-    <asp:TextBox ID="txtDateFrom" runat="server" />
-    <asp:Label ID="lblToday" runat="server" />
-    <asp:Panel ID="pnlDateTo" runat="server" />
-    <asp:TextBox ID="txtDateTo" runat="server" />
-    <div id="divFromTo" runat="server"></div>
-    <asp:TextBox ID="txtFrom" runat="server" />
-    <asp:Image ID="lstFromID" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:TextBox ID="txtTo" runat="server" />
-    <asp:Image ID="lstToID" runat="server" />
-    <asp:Label ID="lblToday0" runat="server" />
+    </asp:DropDownList><br />
+      <asp:Panel ID="pnlDateFrom" runat="server">
+        <asp:Label ID="Label4" runat="server" Text="From:" /> <asp:TextBox ID="txtDateFrom" runat="server" />
+      </asp:Panel>
+      <asp:Panel ID="pnlDateTo" runat="server">
+        <asp:Label ID="lblToday" runat="server" Text="To:" /> <asp:TextBox ID="txtDateTo" runat="server" />
+      </asp:Panel>
+      <div id="divFromTo" runat="server">
+        From: <asp:TextBox ID="txtFrom" runat="server" /><asp:Image ID="lstFromID" runat="server" /><br />
+        <asp:Label ID="Label5" runat="server" Text="To:" /> <asp:TextBox ID="txtTo" runat="server" /><asp:Image ID="lstToID" runat="server" />
+        <asp:Label ID="lblToday0" runat="server" />
+      </div>
+    </asp:Panel>
     <asp:DataGrid ID="gridLinkedDocuments" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="15">
       <Columns>
         <asp:BoundColumn DataField="LinkedFileID" Visible="False" />
@@ -51,6 +49,6 @@
       </Columns>
     </asp:DataGrid>
     <asp:HiddenField ID="currentDateString" runat="server" />
-  </form>
+</form>
 </body>
 </html>
