@@ -29,8 +29,10 @@ Public Class Records2SiteTests
             LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsExpense, IsItemGroup, IsEmployeeGroup, Units, StartDate, EndDate) " &
                               "VALUES ('{52000000-0000-0000-0000-000000000001}', 'R2SE1', 'R2SP1:01', 'R2SA:', 0, 0, 0, 40, '2030-03-05 00:00:00', '2030-03-18 00:00:00')")
 
-            Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkCalView", lcSession,
-                                                      "ddViewByCalView=Project, Hours", "ddInterval=Week", "ddMode=Distributive View", "txtPeriodIncluding=3/5/2030")
+            ' The calendar's boxes show once Calendar View is pressed; Refresh then reads them.
+            Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkCalView", lcSession)
+            lsPage = LoginSite.PostBack(Url, lsPage, "lnkRefresh", lcSession,
+                                        "ddViewByCalView=Project, Hours", "ddInterval=Week", "ddMode=Distributive View", "txtPeriodIncluding=3/5/2030")
             Assert.Matches("R2SP1:01</td><td[^>]*>&nbsp;</td><td[^>]*>R2S Hall</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
             lsPage = LoginSite.PostBack(Url, lsPage, "ddViewByCalView", lcSession, "ddViewByCalView=Employee, Hours")
             Assert.Matches("R2SE1</td><td[^>]*>Rae Stone</td><td>R2SE1</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
