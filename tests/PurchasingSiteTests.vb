@@ -241,7 +241,7 @@ Public Class PurchasingSiteTests
     End Sub
 
     ' A credit memo for the client's project is applied to its two open invoices; saving one
-    ' without a client ends in the page's own message.
+    ' without a client, or before the amount is applied, ends in the page's own message.
     <Fact>
     Public Sub ACreditMemoIsAppliedToInvoices()
         Const Url As String = "Payments/CreditMemo.aspx"
@@ -258,6 +258,7 @@ Public Class PurchasingSiteTests
         Dim lsRow1 As String = Regex.Match(lsPage, ">PST-CM1<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
         Dim lsRow2 As String = Regex.Match(lsPage, ">PST-CM2<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
         Assert.NotEqual("", lsRow1)
+        Assert.Contains("Please apply payment amount to invoices.", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtAmount=150", lsRow1 & "$chkSel=on", lsRow1 & "$txtAmntApp=100"))
         LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "hdnSave=True", "txtAmount=150", lsRow1 & "$chkSel=on", lsRow1 & "$txtAmntApp=100", lsRow2 & "$chkSel=on", lsRow2 & "$txtAmntApp=50")
         Assert.Equal("PST-CM1|100.0;PST-CM2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
     End Sub

@@ -88,7 +88,7 @@
     <asp:HiddenField ID="hdnjson" runat="server" />
     <input type="hidden" id="HdnDoPostBack" value="0" />
     <asp:HiddenField ID="hdnAmountAvailable" runat="server" />
-    <asp:HiddenField ID="hdnSave" runat="server" />
+    <asp:HiddenField ID="hdnSave" runat="server" Value="False" />
     <asp:HiddenField ID="currentDateString" runat="server" />
   </form>
 </body>

@@ -208,6 +208,11 @@ window.addEventListener('load', function () {
     }
     if (loWant || loFirst) (loWant || loFirst).onclick();
 });
+// Project history: the retainers' view shows its own grid, the other views the history grid.
+function displayGrid(psView) {
+    if (document.getElementById('grdProjectHistory')) document.getElementById('grdProjectHistory').style.display = psView == 'retainer' ? 'none' : '';
+    if (document.getElementById('gridRetainerHistory')) document.getElementById('gridRetainerHistory').style.display = psView == 'retainer' ? '' : 'none';
+}
 function fp_NavOpenHistory(pPanel, pFrame, pURL) {
     if (document.getElementById(pPanel)) document.getElementById(pPanel).style.display = 'block';
     document.getElementById(pFrame).src = pURL;
