@@ -432,6 +432,43 @@ Friend Module AccessSql
         Return Num(v).ToString(fmt, US)
     End Function
 
+    Private ReadOnly FromWord As New Regex("\G\s+FROM\b", RegexOptions.IgnoreCase)
+    Private ReadOnly Aliased As New Regex("^\s*(?:SELECT\s+(?:DISTINCT\s+|TOP\s+\d+\s+)?)?(.*?)\s+AS\s+\[?([^\]]*?)\]?\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly Conversions As String() = {"CDBL", "CSNG", "CINT", "CLNG", "CCUR", "CSTR", "CDATE", "CBOOL"}
+    Private ReadOnly Converted As Type() = {GetType(Double), GetType(Single), GetType(Short), GetType(Integer), GetType(Decimal), GetType(String), GetType(Date), GetType(Boolean)}
+
+    ''' <summary>Access types an expression column from its expression, rows or none: CDbl(...) as a
+    ''' Double (and so on for the other conversions), a quoted text as a String, arithmetic (* or /)
+    ''' as a Double. The first SELECT's named expressions (x AS name) and those types, for a result
+    ''' without rows, whose expression columns SQLite leaves untyped (OleDbDataReader).</summary>
+    Friend Function ExpressionTypes(ByVal sql As String) As Dictionary(Of String, Type)
+        Dim types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
+        Dim depth = 0, start = 0, quote As Char = Nothing
+        For i = 0 To sql.Length
+            Dim c As Char = If(i < sql.Length, sql(i), ","c)
+            If quote <> Nothing Then
+                If c = quote Then quote = Nothing
+            ElseIf c = "'"c OrElse c = """"c OrElse c = "["c Then
+                quote = If(c = "["c, "]"c, c)
+            ElseIf c = "("c OrElse c = ")"c Then
+                depth += If(c = "("c, 1, -1)
+            ElseIf depth = 0 AndAlso (c = ","c OrElse FromWord.IsMatch(sql, i)) Then
+                Dim m = Aliased.Match(sql.Substring(start, i - start)), e = m.Groups(1).Value
+                Dim k = Array.IndexOf(Conversions, Regex.Match(e, "^\w+(?=\s*\()").Value.ToUpperInvariant())
+                If k >= 0 Then
+                    types(m.Groups(2).Value) = Converted(k)
+                ElseIf Regex.IsMatch(e, "^('[^']*'|""[^""]*"")$") Then
+                    types(m.Groups(2).Value) = GetType(String)
+                ElseIf Regex.IsMatch(e, "^[^'""&]*[*/][^'""&]*$") Then
+                    types(m.Groups(2).Value) = GetType(Double)
+                End If
+                If c <> ","c Then Exit For
+                start = i + 1
+            End If
+        Next
+        Return types
+    End Function
+
     ''' <summary>Access's meaning of each function that Translate sends as acc('NAME', ...).</summary>
     Friend Function Invoke(ByVal name As String, ByVal a As Object()) As Object
         Select Case name

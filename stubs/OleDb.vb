@@ -451,7 +451,7 @@ Public Class OleDbCommand
             Dim r As DbDataReader = Build().ExecuteReader(behavior And Not CommandBehavior.CloseConnection)
             _connection.Readers.RemoveAll(Function(o) o.IsClosed)
             _connection.Readers.Add(r)
-            Return New OleDbDataReader(r, True, If(behavior.HasFlag(CommandBehavior.CloseConnection), _connection, Nothing), behavior.HasFlag(CommandBehavior.KeyInfo))
+            Return New OleDbDataReader(r, True, If(behavior.HasFlag(CommandBehavior.CloseConnection), _connection, Nothing), behavior.HasFlag(CommandBehavior.KeyInfo), _text)
         Catch ex As Exception When Fail(ex) IsNot ex
             Throw Fail(ex)
         End Try

@@ -4,7 +4,8 @@
 ' number (Access's days since 1899-12-30, as gf_GetDecimalDate writes it) comes back as that date;
 ' columns declared REAL, which Mono.Data.Sqlite reads as Single, come back as the Double SQLite stores;
 ' an expression column whose first value is a date or a GUID in the stored text form comes back as
-' dates or Guids (and an empty text in a GUID column as Null).
+' dates or Guids (and an empty text in a GUID column as Null); in a result without rows, an expression
+' column takes the type that Access gives its expression (AccessSql.ExpressionTypes).
 Imports System.Data.Common
 
 Public Class OleDbDataReader
@@ -16,6 +17,7 @@ Public Class OleDbDataReader
     ' Expression columns (no declared type) whose first value is a date in the stored text form,
     ' such as Access's date + days (StartDate + ProcessCounter): Access hands them back as dates.
     Private ReadOnly _date As Boolean()
+    Private ReadOnly _typed As Type()
     ' The connection that Close closes (CommandBehavior.CloseConnection), through OleDbConnection.Close.
     Private ReadOnly _closes As OleDbConnection
 
@@ -23,14 +25,16 @@ Public Class OleDbDataReader
     ' builder asks): without it OleDb names no key columns, so DataTable.Load sets no primary key.
     Private ReadOnly _keyInfo As Boolean
 
-    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing, Optional ByVal keyInfo As Boolean = True)
+    Friend Sub New(ByVal inner As DbDataReader, ByVal jet As Boolean, Optional ByVal closes As OleDbConnection = Nothing, Optional ByVal keyInfo As Boolean = True, Optional ByVal sql As String = Nothing)
         _inner = inner
         _closes = closes
         _keyInfo = keyInfo
         ReDim _guid(Math.Max(inner.FieldCount, 1) - 1)
         ReDim _single(Math.Max(inner.FieldCount, 1) - 1)
         ReDim _date(Math.Max(inner.FieldCount, 1) - 1)
+        ReDim _typed(Math.Max(inner.FieldCount, 1) - 1)
         If jet Then
+            Dim typed = If(sql Is Nothing OrElse inner.HasRows, Nothing, AccessSql.ExpressionTypes(sql))
             For i = 0 To inner.FieldCount - 1
                 Dim t As String = If(inner.GetDataTypeName(i), "").ToUpperInvariant()
                 ' An expression column (no declared type) whose first value is a GUID in its stored
@@ -41,6 +45,7 @@ Public Class OleDbDataReader
                 _guid(i) = t.Contains("GUID") OrElse t.Contains("UNIQUEIDENTIFIER") OrElse (first IsNot Nothing AndAlso Text.RegularExpressions.Regex.IsMatch(first, "^\{[0-9A-F]{8}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{4}-[0-9A-F]{12}\}$"))
                 _single(i) = inner.GetFieldType(i) Is GetType(Single)
                 _date(i) = StoredDate(first, d)
+                If typed IsNot Nothing AndAlso t = "" Then typed.TryGetValue(inner.GetName(i), _typed(i))
             Next
         End If
     End Sub
@@ -105,6 +110,7 @@ Public Class OleDbDataReader
     End Function
 
     Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
+        If _typed(ordinal) IsNot Nothing Then Return _typed(ordinal)
         If _guid(ordinal) Then Return GetType(Guid)
         If _single(ordinal) Then Return GetType(Double)
         If _date(ordinal) Then Return GetType(Date)
@@ -119,6 +125,7 @@ Public Class OleDbDataReader
                 If _guid(i) Then row("DataType") = GetType(Guid)
                 If _single(i) Then row("DataType") = GetType(Double)
                 If _date(i) Then row("DataType") = GetType(Date)
+                If _typed(i) IsNot Nothing Then row("DataType") = _typed(i)
                 If Not _keyInfo Then
                     ' A join's rows that share the first table's key were merged into one (the
                     ' manual invoice's lines, loaded with DataTable.Load, kept only the last).

@@ -1,8 +1,9 @@
-' Issue 40 item 1 through the running site, behind the login: text compared without regard to
-' case. The rows this file makes have IDs that start with F7.
+' Issue 40 items 1 and 5 through the running site, behind the login: text compared without regard
+' to case, a manual invoice's payment details. The rows this file makes have IDs that start with F7.
 <Collection("Site")>
 Public Class Faults7SiteTests
 
+    Private Const Payments As String = "Payments/Payment.aspx"
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As System.Net.CookieContainer
 
@@ -22,6 +23,25 @@ Public Class Faults7SiteTests
         lsPage = LoginSite.PostBack(Users, lsPage, Regex.Match(lsPage, ">F7ALICE<.*?__doPostBack\(&#39;([^&]*)&#39;", RegexOptions.Singleline).Groups(1).Value, mcSession)
         Assert.Contains("Password changed successfully.", LoginSite.PostBack(Users, lsPage, "!btnSavePassword", mcSession, "txtNewPwd=Tulip7", "txtConfirmPwd=Tulip7"))
         LoginSite.LoggedIn("f7alice", "Tulip7")
+    End Sub
+
+    ''' <summary>The details of a manual invoice, which has no time or expense entries, open without
+    ''' an alert.</summary>
+    <Fact>
+    Public Sub AManualInvoicesPaymentDetailsOpen()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('F7C', 'Seventh Co', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectStatus) VALUES ('F7P', 'Seventh site', 'F7C', 'Active')")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ClientID = 'F7C'")
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PAYMENT_DISPLAYSETTINGS'")
+        LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                          "VALUES ('{F7000000-0000-0000-0000-000000000001}', 'F7-INV1', 'F7P', 'F7C', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 400, 400, 0, 0, 0, 0, 0, -1, 1, '$|,|.')")
+        Dim lsPage As String = LoginSite.PostBack(Payments, LoginSite.GetPage(Payments, mcSession), "txtInv_ClientID", mcSession, "ddViewBy=Client", "txtInv_ClientID=F7C")
+        Dim lsRow As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*F7-INV1").Groups(1).Value
+        Assert.NotEqual("", lsRow)
+        Dim lsDetails As String = LoginSite.PostBackTo("Payments/PaymentDisbursement.aspx?pInvNum=F7-INV1&pProjectId=F7P", Payments, lsPage, "!" & lsRow & "$imgDetails.x", mcSession,
+                                                       "txtAmount=400", lsRow & "$chkSelInv=on", lsRow & "$txtAmntApp=400", lsRow & "$imgDetails.x=3", lsRow & "$imgDetails.y=3")
+        Assert.DoesNotContain("DataType property mismatch", lsDetails)
+        Assert.Contains("F7-INV1", lsDetails)
     End Sub
 
 End Class
