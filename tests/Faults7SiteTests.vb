@@ -1,5 +1,6 @@
-' Issue 40 items 1 and 5 through the running site, behind the login: text compared without regard
-' to case, a manual invoice's payment details. The rows this file makes have IDs that start with F7.
+' Issue 40 items 1, 5 and 7 through the running site, behind the login: text compared without
+' regard to case, a manual invoice's payment details, the company's first employee. The rows this
+' file makes have IDs that start with F7.
 <Collection("Site")>
 Public Class Faults7SiteTests
 
@@ -42,6 +43,14 @@ Public Class Faults7SiteTests
                                                        "txtAmount=400", lsRow & "$chkSelInv=on", lsRow & "$txtAmntApp=400", lsRow & "$imgDetails.x=3", lsRow & "$imgDetails.y=3")
         Assert.DoesNotContain("DataType property mismatch", lsDetails)
         Assert.Contains("F7-INV1", lsDetails)
+    End Sub
+
+    ''' <summary>The company's first employee, SUPERVISOR, opens on the employee page with its rates.</summary>
+    <Fact>
+    Public Sub TheFirstEmployeeOpensWithItsRecord()
+        Dim lsPage As String = LoginSite.GetPage("Employee/EmployeeView.aspx?EmployeeID=SUPERVISOR", mcSession)
+        Assert.DoesNotContain("Conversion from string", lsPage)
+        Assert.Matches("value=""\$\d+\.\d\d""[^>]*name=""txtEmpBR""", lsPage)
     End Sub
 
 End Class
