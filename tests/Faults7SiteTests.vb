@@ -1,8 +1,10 @@
 ' Issue 40 items 1, 5 and 7 through the running site, behind the login: text compared without
 ' regard to case, a manual invoice's payment details, the company's first employee. The rows this
-' file makes have IDs that start with F7.
+' file makes have IDs that start with F7. Its project is removed after each test (the project
+' lists' first page holds 30).
 <Collection("Site")>
 Public Class Faults7SiteTests
+    Implements IDisposable
 
     Private Const Payments As String = "Payments/Payment.aspx"
     Private ReadOnly LoginSite As LoginSite
@@ -51,6 +53,10 @@ Public Class Faults7SiteTests
         Dim lsPage As String = LoginSite.GetPage("Employee/EmployeeView.aspx?EmployeeID=SUPERVISOR", mcSession)
         Assert.DoesNotContain("Conversion from string", lsPage)
         Assert.Matches("value=""\$\d+\.\d\d""[^>]*name=""txtEmpBR""", lsPage)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'F7P'")
     End Sub
 
 End Class
