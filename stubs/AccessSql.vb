@@ -369,6 +369,11 @@ Friend Module AccessSql
         Return v Is Nothing OrElse IsDBNull(v)
     End Function
 
+    ' Whether s is a date in the stored text form (DateForm), and that date.
+    Friend Function StoredDate(ByVal s As String, ByRef d As Date) As Boolean
+        Return s IsNot Nothing AndAlso Date.TryParseExact(s, DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, d)
+    End Function
+
     Private Function AsDate(ByVal v As Object) As Date
         If TypeOf v Is Date Then Return CDate(v)
         If TypeOf v Is Double OrElse TypeOf v Is Long Then Return Date.FromOADate(CDbl(v))
@@ -532,9 +537,9 @@ Friend Module AccessSql
             Case "MINUS"
                 If IsNullValue(a(0)) OrElse IsNullValue(a(1)) Then Return DBNull.Value
                 Dim d0, d1 As Date
-                If TypeOf a(0) Is String AndAlso Date.TryParseExact(CStr(a(0)), DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, d0) Then
+                If TypeOf a(0) Is String AndAlso StoredDate(CStr(a(0)), d0) Then
                     ' A date less a date is the days between them; less a number, a date that many days before.
-                    If TypeOf a(1) Is String AndAlso Date.TryParseExact(CStr(a(1)), DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, d1) Then Return (d0 - d1).TotalDays
+                    If TypeOf a(1) Is String AndAlso StoredDate(CStr(a(1)), d1) Then Return (d0 - d1).TotalDays
                     Return ToStored(d0.AddDays(-Num(a(1))))
                 End If
                 If TypeOf a(0) Is Long AndAlso TypeOf a(1) Is Long Then Return CLng(a(0)) - CLng(a(1))
@@ -549,7 +554,7 @@ Friend Module AccessSql
                     Return Num(a(0)) + Num(a(1))
                 End If
                 ' A date and a number add days.
-                If yn AndAlso Date.TryParseExact(CStr(a(0)), DateForm, CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then Return ToStored(dt.AddDays(Num(a(1))))
+                If yn AndAlso StoredDate(CStr(a(0)), dt) Then Return ToStored(dt.AddDays(Num(a(1))))
                 Return Str(a(0)) & Str(a(1))
             Case "CINT", "CLNG" : Return CLng(Math.Round(Num(a(0)), MidpointRounding.ToEven))
             Case "CDBL", "CCUR", "CSNG" : Return Num(a(0))

@@ -60,11 +60,6 @@ Public Class OleDbDataReader
         End Try
     End Function
 
-    ' Whether s is a date in the stored text form (AccessSql.DateForm), and that date.
-    Private Shared Function StoredDate(ByVal s As String, ByRef d As Date) As Boolean
-        Return s IsNot Nothing AndAlso Date.TryParseExact(s, AccessSql.DateForm, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d)
-    End Function
-
     Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
         Dim v As Object
         Try

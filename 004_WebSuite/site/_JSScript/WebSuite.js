@@ -812,8 +812,7 @@ function fC_PayUnused(poExcept) {
     for (var i = 0; i < lo.length; i++) if (lo[i] != poExcept && fC_Sibling(lo[i], 'chkSelInv').checked) ln -= fC_Num(lo[i].value);
     return ln;
 }
-function fC_PayRemainder() { var ln = fC_PayUnused(null); fC_El('txtrem').value = ln == null ? '' : Math.max(0, ln).toFixed(2); }
-function fillRemainder() { fC_PayRemainder(); }
+function fillRemainder() { var ln = fC_PayUnused(null); fC_El('txtrem').value = ln == null ? '' : Math.max(0, ln).toFixed(2); }
 // A number typed takes the company's decimal places for its kind (Amount, Rate).
 function EnforceNumberOfGlobalDecimals(po, psKind) {
     var ln = parseFloat(po.value.replace(new RegExp('[^0-9\\-' + (window.decChar || '.') + ']', 'g'), '').replace(window.decChar || '.', '.'));
@@ -823,7 +822,7 @@ function EnforceNumberOfGlobalDecimals(po, psKind) {
 function CheckApplyPayment(psBox, pBalance, pUnused, psAmount, psImage) {
     var lo_Amt = fC_El(psAmount), ln = fC_PayUnused(lo_Amt);
     lo_Amt.value = fC_El(psBox).checked ? (ln == null ? fC_Num(pBalance) : Math.max(0, Math.min(fC_Num(pBalance), ln))).toFixed(2) : '';
-    fC_PayRemainder();
+    fillRemainder();
 }
 // Auto Apply spreads the amount over the invoices in their order; unticked, it clears them.
 function AutoApply() {
@@ -834,7 +833,7 @@ function AutoApply() {
         fC_Sibling(lo[i], 'txtAmntApp').value = ln_Apply > 0 ? ln_Apply.toFixed(2) : '';
         ln -= ln_Apply;
     }
-    fC_PayRemainder();
+    fillRemainder();
 }
 
 // Payment: the client or project typed in its box loads its open invoices.
