@@ -287,3 +287,20 @@ Public Class TestSite
     End Sub
 
 End Class
+
+' The markup tests' reading of a page.
+Friend Module PageMarkup
+
+    ' What the panel (a div) with the ID holds, nested divs included.
+    Friend Function Panel(ByVal psPage As String, ByVal psID As String) As String
+        Dim liStart As Integer = psPage.IndexOf("<div id=""" & psID & """")
+        Assert.True(liStart >= 0, "no panel " & psID)
+        Dim liDepth As Integer = 0
+        For Each lmTag As Match In New Regex("<div\b|</div>").Matches(psPage, liStart)
+            liDepth += If(lmTag.Value = "</div>", -1, 1)
+            If liDepth = 0 Then Return psPage.Substring(liStart, lmTag.Index - liStart)
+        Next
+        Return psPage.Substring(liStart)
+    End Function
+
+End Module

@@ -14,22 +14,15 @@ Public Class Markup37aSiteTests
         mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
     End Sub
 
-    ' The markup between the panel psPanel's opening tag and the next panel psNext's.
-    Private Shared Function Section(ByVal psPage As String, ByVal psPanel As String, ByVal psNext As String) As String
-        Dim liStart As Integer = psPage.IndexOf("<div id=""" & psPanel & """")
-        Assert.True(liStart >= 0, psPanel)
-        Return psPage.Substring(liStart, psPage.IndexOf("<div id=""" & psNext & """", liStart) - liStart)
-    End Function
-
     <Fact>
     Public Sub GlobalSettingsTabsHoldTheirFieldsAndTheDialogsShowOnlyWhenOpened()
         Dim lsPage As String = LoginSite.GetPage(Settings, mcSession)
         Assert.Matches("<div id=""pnlTabMisc""[^>]*>\s*Billing and Miscellaneous", lsPage)
         Assert.Matches("<div id=""pnlTabSecurity""[^>]*>\s*Security", lsPage)
-        Assert.Contains("id=""txtAgingPeriod""", Section(lsPage, "pnlMisc", "pnlMore"))
-        Assert.Contains("Aging period (days)", Section(lsPage, "pnlMisc", "pnlMore"))
-        Assert.Contains("id=""chkDCAACompliant""", Section(lsPage, "pnlSecurity", "pnlMail"))
-        Assert.DoesNotContain("id=""txtAgingPeriod""", Section(lsPage, "pnlSecurity", "pnlMail"))
+        Assert.Contains("id=""txtAgingPeriod""", Panel(lsPage, "pnlMisc"))
+        Assert.Contains("Aging period (days)", Panel(lsPage, "pnlMisc"))
+        Assert.Contains("id=""chkDCAACompliant""", Panel(lsPage, "pnlSecurity"))
+        Assert.DoesNotContain("id=""txtAgingPeriod""", Panel(lsPage, "pnlSecurity"))
         Assert.DoesNotContain("id=""txtDCAAPass""", lsPage)
         Assert.DoesNotContain("id=""txtNewPass""", lsPage)
         lsPage = LoginSite.PostBack(Settings, lsPage, "lnkChangeDCAAPassword", mcSession)
@@ -59,9 +52,9 @@ Public Class Markup37aSiteTests
     Public Sub PreferencesTabsHoldTheirFields()
         Dim lsPage As String = LoginSite.GetPage("ApplicationSettings/UserPreference.aspx", mcSession)
         Assert.Matches("<div id=""pnlTabMore""[^>]*>\s*Notifications and More", lsPage)
-        Assert.Contains("Notify me when time and expenses are submitted to me", Section(lsPage, "pnlMoreMiddle", "pnlFilterMiddle"))
-        Assert.Contains("id=""lnkClientFilter""", Section(lsPage, "pnlFilterMiddle", "pnlCalendarServerDetails"))
-        Assert.DoesNotContain("id=""chkNotifyViaEmail""", Section(lsPage, "pnlTEMiddle", "pnlMoreMiddle"))
+        Assert.Contains("Notify me when time and expenses are submitted to me", Panel(lsPage, "pnlMoreMiddle"))
+        Assert.Contains("id=""lnkClientFilter""", Panel(lsPage, "pnlFilterMiddle"))
+        Assert.DoesNotContain("id=""chkNotifyViaEmail""", Panel(lsPage, "pnlTEMiddle"))
     End Sub
 
 End Class

@@ -20,18 +20,6 @@ Public Class Markup37bSiteTests
         Return LoginSite.PostBack(psPath, psPage, psTarget, mcSession, psFields)
     End Function
 
-    ' What the panel (a div) with the ID holds, nested divs included.
-    Private Shared Function Panel(ByVal psPage As String, ByVal psID As String) As String
-        Dim liStart As Integer = psPage.IndexOf("<div id=""" & psID & """")
-        Assert.True(liStart >= 0, "no panel " & psID)
-        Dim liDepth As Integer = 0
-        For Each lmTag As Match In New Regex("<div\b|</div>").Matches(psPage, liStart)
-            liDepth += If(lmTag.Value = "</div>", -1, 1)
-            If liDepth = 0 Then Return psPage.Substring(liStart, lmTag.Index - liStart)
-        Next
-        Return psPage.Substring(liStart)
-    End Function
-
     ' Asserts that the panel holds each field and that the field's own line begins with its name.
     Private Shared Sub Holds(ByVal psPanel As String, ParamArray psNameAndField As String())
         For i As Integer = 0 To psNameAndField.Length - 1 Step 2
