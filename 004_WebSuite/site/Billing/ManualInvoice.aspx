@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Inherits="WebSuite.ManualInvoice" %>
+<%@ Page AutoEventWireup="false" Inherits="WebSuite.ManualInvoice" EnableEventValidation="false" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -852,6 +852,34 @@ function UpdateExpenseCost(psBox, psHidden) {
     fC_El(psHidden).value = fC_El(psBox).value;
 }
 
+// The expense log's save prefers a box's hdnActual… field (the entry's stored value, or the cost of
+// the expense picked) to the box: a value typed goes there too, and the focused cost box shows the
+// field's whole value again.
+function fp_SaveActualValues(poBox) {
+    var lo = fC_El({ txtUnits: 'hdnActualUnits', txtForeignCost: 'hdnActualForeignCost', txtMU: 'hdnActualMU', txtchgAmt: 'hdnActualChargeAmt', txtForeignAmount: 'hdnActualForeignAmount' }[poBox.id]);
+    if (lo) lo.value = poBox.value;
+}
+
+function ShowActualCostOnFocus(poBox, pbShow, psHidden) {
+    if (pbShow && fC_El(psHidden) && fC_El(psHidden).value != '') poBox.value = fC_El(psHidden).value;
+}
+
+// A manual invoice line ('new': the changed box's row of txtNew… boxes): units x rate give the
+// amount, or the amount typed over the units the rate (pbAmount); then the server totals the lines,
+// as the row's % complete and tax boxes have it do, and the focus goes on to psNext.
+function chkAmountOnChange(psRow, psKind, psNext, pbAmount) {
+    var lo = window.event.target, lf = function (s) { return fC_Sibling(lo, 'txtNew' + s); };
+    if (pbAmount && fC_Num(lf('Units').value) != 0) {
+        lf('Rate').value = fC_Num(lf('Amount').value) / fC_Num(lf('Units').value);
+        EnforceNumberOfGlobalDecimals(lf('Rate'), 'Rate');
+    } else if (!pbAmount && lf('Units').value.trim() != '' && lf('Rate').value.trim() != '') {
+        lf('Amount').value = fC_Num(lf('Units').value) * fC_Num(lf('Rate').value);
+        EnforceNumberOfGlobalDecimals(lf('Amount'), 'Amount');
+    }
+    fC_El('hdnContrilIdToFocus').value = psRow + '_' + psNext;
+    fC_PostBack('lnkAddItem', 'DontAddRow');
+}
+
 function calculateValues(psField) {
     fC_PostBack('calTotalAmt', psField);
 }
