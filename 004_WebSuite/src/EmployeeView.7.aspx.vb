@@ -283,7 +283,7 @@ Partial Public Class Employee_EmployeeView
             dr_EmpInfo("EPStateDI") = gf_ValidateConstraints(txtEmpStateDI.Text.Trim(), "String")
             dr_EmpInfo("EPStatesUI") = gf_ValidateConstraints(txtStateUnemp.Text.Trim(), "String")
             dr_EmpInfo("EPStateW2ID") = gf_ValidateConstraints(txtEmpStateW2.Text.Trim(), "String")
-            dr_EmpInfo("EPStateW2ID") = gf_ValidateConstraints(txtStateWith.Text.Trim(), "String")
+            dr_EmpInfo("EPStatesWH") = gf_ValidateConstraints(txtStateWith.Text.Trim(), "String")
             If ddEmpLocalStatus.SelectedItem.Value <> "" Then       'prevents nothing from being stored and the constraint violation error
                 dr_EmpInfo("EPLocalStatus") = ddEmpLocalStatus.SelectedItem.Value
             Else
