@@ -22,7 +22,12 @@ Public Module mdlGProc
 
         Try
 
-            SecuritySettings = gf_ExecuteQueryScalar(sql, Conn)
+            If pIsSecurityProfile Then
+                ' A profile's rights stand in EmpSecurityTemplate under its name, where Security saves them.
+                SecuritySettings = gf_ConvertNullToEmptyString(fp_RunWithParameters(True, Conn, "SELECT Settings FROM EmpSecurityTemplate WHERE ModuleID=? AND SettingName=?;", moduleID, empID))
+            Else
+                SecuritySettings = gf_ExecuteQueryScalar(sql, Conn)
+            End If
 
             If SecuritySettings Is Nothing Then SecuritySettings = ""
 

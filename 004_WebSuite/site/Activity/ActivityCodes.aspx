@@ -26,9 +26,9 @@
         <asp:TemplateColumn HeaderText="ID" SortExpression="ActivityID"><ItemTemplate><asp:LinkButton ID="lnk_ActivityID" runat="server" CommandName="Select" CommandArgument="SelectRow" Text='<%# Eval("ActivityID") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="ActivityDescription" HeaderText="Description" SortExpression="ActivityDescription" />
         <asp:BoundColumn DataField="ActivityBillable" HeaderText="Billable" SortExpression="ActivityBillable" />
-        <asp:BoundColumn DataField="Other1" HeaderText="Other1" SortExpression="Other1" />
-        <asp:BoundColumn DataField="Other2" HeaderText="Other2" SortExpression="Other2" />
-        <asp:BoundColumn DataField="Other3" HeaderText="Other3" SortExpression="Other3" />
+        <asp:BoundColumn DataField="Tax1_Rate" HeaderText="Tax1" SortExpression="Tax1_Rate" />
+        <asp:BoundColumn DataField="Tax2_Rate" HeaderText="Tax2" SortExpression="Tax2_Rate" />
+        <asp:BoundColumn DataField="Tax3_Rate" HeaderText="Tax3" SortExpression="Tax3_Rate" />
         <asp:BoundColumn DataField="AC_CostRate" HeaderText="Cost Rate" SortExpression="AC_CostRate" />
         <asp:BoundColumn DataField="AC_BillRate" HeaderText="Bill Rate" SortExpression="AC_BillRate" />
         <asp:BoundColumn DataField="OTBR" HeaderText="OT Bill Rate" SortExpression="OTBR" />

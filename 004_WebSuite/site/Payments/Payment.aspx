@@ -78,7 +78,7 @@
       <asp:TextBox ID="txtPaymentDate" runat="server" /><br />
       <asp:Label ID="lblUnUsedPayment" runat="server" Text="Unused Amount" />
       <asp:TextBox ID="txtrem" runat="server" /><br />
-      <div id="divPreviousPayment" runat="server"></div>
+      <div id="divPreviousPayment" runat="server">
       <asp:DataGrid ID="gridPreviousPayments" runat="server" AutoGenerateColumns="False">
         <Columns>
           <asp:ButtonColumn CommandName="Select" Text="Select" />
@@ -96,6 +96,7 @@
           <asp:BoundColumn DataField="IsVoid" Visible="False" />
         </Columns>
       </asp:DataGrid>
+      </div>
       <asp:CheckBox ID="ChkShowVoidPayments" runat="server" AutoPostBack="True" Text="Show void payments" /><br />
       <div id="DivgridHeaderid" runat="server"></div>
       <div id="Divgrid" runat="server"></div>

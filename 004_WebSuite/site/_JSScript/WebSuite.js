@@ -835,6 +835,12 @@ function AutoApply() {
     }
     fillRemainder();
 }
+// Payment: the Previous Payments image shows or hides the previous payments, which the server
+// hides (divPreviousPayment); without the right, the server gives the image its alert instead.
+window.addEventListener('load', function () {
+    var lo = fC_El('imgbtnPaymentgrid'), lo_Div = fC_El('divPreviousPayment');
+    if (lo && lo_Div && !lo.getAttribute('onclick')) lo.onclick = function () { lo_Div.style.visibility = 'visible'; lo_Div.style.display = lo_Div.style.display == 'none' ? 'inline' : 'none'; };
+});
 
 // Payment: the client or project typed in its box loads its open invoices.
 function onclicklist2() {
