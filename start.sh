@@ -68,7 +68,10 @@ database() {
 # database password are kept encrypted by the program's own mdlEncryption.DoEncrypt. The password
 # is the one frmNewdatabase gives a JET company file (admin): mdlOptimize opens the file through
 # DAO to rebuild its saved queries only when it has the password. The report and invoice layout
-# folders are the ones WebSuite's start-up names (gp_LoadApplicationSettings), under its site.
+# folders are the ones WebSuite's start-up names (gp_LoadApplicationSettings), under its site; the
+# log folder is where the log goes without one (the application root). The paths are written with
+# "\" separators, as the code reads them (frmNewdatabase takes a name without "\" for a bare file
+# name); MONO_IOMAP maps them.
 settings() {
   [ -f "$INI" ] && return
   mkdir -p "$(dirname "$INI")" "$WS/App_Data/FileAttachment"
@@ -76,18 +79,20 @@ settings() {
   prodcode=$(cd "$WS/bin" && csharp -r:./WebSuite.dll -e 'print(WebSuite.mdlEncryption.DoEncrypt("WS2015E"));')
   local password
   password=$(cd "$WS/bin" && csharp -r:./WebSuite.dll -e 'print(WebSuite.mdlEncryption.DoEncrypt("admin"));')
+  local ws=${WS//\//\\}
   cat >"$INI" <<EOF
 [APPSETTINGS]
 DataProvider=JET
-DBName=$DB
+DBName=$ws\\App_Data\\Company.mdb
 Password=$password
 ProdCode=$prodcode
 BQAPPMODE=Exists
-FileAttachmentPath=$WS/App_Data/FileAttachment/
+FileAttachmentPath=$ws\\App_Data\\FileAttachment\\
 ShowErrors=-1
 LogEvents=False
-ReportsPath=$WS\Reports
-InvoicesPath=$WS\Invoices
+LogPath=$ws\\
+ReportsPath=$ws\\Reports
+InvoicesPath=$ws\\Invoices
 EOF
   echo "wrote the settings file $INI"
 }
