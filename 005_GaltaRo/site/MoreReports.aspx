@@ -14,7 +14,7 @@
     <asp:Panel ID="pnlMemorizedTab" runat="server">Memorized</asp:Panel>
     <asp:Panel ID="pnlFavoritesTab" runat="server">Favorites</asp:Panel>
     <asp:TreeView ID="tv" runat="server" />
-    <asp:TreeView ID="tvMemorized" runat="server" />
+    <asp:TreeView ID="tvMemorized" runat="server" PopulateNodesFromClient="false" />
     <asp:TreeView ID="tvFavorites" runat="server" />
     </div>
     <div id="divLegacyView" runat="server"></div>
