@@ -75,8 +75,8 @@
     <asp:Label ID="lblEmpFax" runat="server" Text="Fax:" /> <asp:TextBox ID="txtEmpFax" runat="server" /><br />
     <asp:Label ID="lblMobNo" runat="server" Text="Mobile:" /> <asp:TextBox ID="txtMobNo" runat="server" /><br />
     <asp:Label ID="lblEmpEmail" runat="server" Text="Email:" /> <asp:TextBox ID="txtEmpEmail" runat="server" /><br />
-    <asp:Label ID="lblEmpOther1" runat="server" /> <asp:TextBox ID="txtEmpOther1" runat="server" style="position:absolute; top:600px; left:400px; width:150px;" /><br />
-    <asp:Label ID="lblEmpOther2" runat="server" /> <asp:TextBox ID="txtEmpOther2" runat="server" style="position:absolute; top:625px; left:400px; width:150px;" /><br />
+    <asp:Label ID="lblEmpOther1" runat="server" style="position:absolute; top:600px; left:330px;" /> <asp:TextBox ID="txtEmpOther1" runat="server" style="position:absolute; top:600px; left:400px; width:150px;" /><br />
+    <asp:Label ID="lblEmpOther2" runat="server" style="position:absolute; top:625px; left:330px;" /> <asp:TextBox ID="txtEmpOther2" runat="server" style="position:absolute; top:625px; left:400px; width:150px;" /><br />
     <asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <img id="memoTimeStamp" runat="server" alt="" /> <asp:TextBox ID="txtEmpMemo" runat="server" /><br />
     <asp:CheckBox ID="chkWebUser" runat="server" Text="Web user" /><br />
     <asp:CheckBox ID="chkEmpBQUser" runat="server" Text="Application user" /><br />
@@ -138,9 +138,9 @@
     <asp:CheckBox ID="chkEmpAutoOvertime" runat="server" Text="Automatic overtime" /><br />
     <asp:Label ID="Label1" runat="server" />
     <asp:Label ID="lblCTFrequency" runat="server" Text="Comp Time Frequency:" /> <asp:DropDownList ID="ddCTFreq" runat="server" DataTextField="Frequency" DataValueField="No" /><br />
-    <asp:Label ID="lblEmpOther3" runat="server" /> <asp:TextBox ID="txtEmpOther3" runat="server" style="position:absolute; top:650px; left:400px; width:150px;" /><br />
-    <asp:Label ID="lblEmpOther4" runat="server" /> <asp:TextBox ID="txtEmpOther4" runat="server" style="position:absolute; top:675px; left:400px; width:150px;" /><br />
-    <asp:Label ID="lblEmpOther5" runat="server" /> <asp:TextBox ID="txtEmpOther5" runat="server" style="position:absolute; top:700px; left:400px; width:150px;" /><br />
+    <asp:Label ID="lblEmpOther3" runat="server" style="position:absolute; top:650px; left:330px;" /> <asp:TextBox ID="txtEmpOther3" runat="server" style="position:absolute; top:650px; left:400px; width:150px;" /><br />
+    <asp:Label ID="lblEmpOther4" runat="server" style="position:absolute; top:675px; left:330px;" /> <asp:TextBox ID="txtEmpOther4" runat="server" style="position:absolute; top:675px; left:400px; width:150px;" /><br />
+    <asp:Label ID="lblEmpOther5" runat="server" style="position:absolute; top:700px; left:330px;" /> <asp:TextBox ID="txtEmpOther5" runat="server" style="position:absolute; top:700px; left:400px; width:150px;" /><br />
     <asp:CheckBox ID="chkAutoApproveTE" runat="server" Text="Auto-approve time entries" /><br />
     <asp:CheckBox ID="chkAutoApproveEL" runat="server" Text="Auto-approve expense entries" /><br />
     <asp:Label ID="Label12" runat="server" />
