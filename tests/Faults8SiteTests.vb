@@ -1,10 +1,12 @@
-' Issue 43 item 3 through the running site, behind the login: a new employee's state withholding.
-' The rows this file makes have IDs that start with F8; they are removed after each test.
+' Issue 43 items 3 and 4 through the running site, behind the login: a new employee's state
+' withholding, a security profile's rights. The rows this file makes have IDs and names that start
+' with F8; they are removed after each test.
 <Collection("Site")>
 Public Class Faults8SiteTests
     Implements IDisposable
 
     Private Const EmployeeView As String = "Employee/EmployeeView.aspx"
+    Private Const Security As String = "Security/FrmSecurity.aspx"
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As System.Net.CookieContainer
 
@@ -22,9 +24,26 @@ Public Class Faults8SiteTests
         Assert.Equal("W2-F8|WH-F8", LoginSite.Scalar("SELECT EPStateW2ID || '|' || EPStatesWH FROM Employee WHERE EmployeeID = 'F8EMP'"))
     End Sub
 
+    ''' <summary>A profile's module unticked and saved is still unticked when the profile is opened
+    ''' again.</summary>
+    <Fact>
+    Public Sub AProfilesChangedRightReadsBackAfterReopening()
+        LoginSite.Execute("INSERT OR REPLACE INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (0, 'F8PROFILE', @p0)", "|1|" & String.Concat(Enumerable.Repeat("1|", 74)))
+        Const Budget As String = "<input[^>]*checked=""checked""[^>]*/></td><td>Budget</td>"
+        Dim lsPage As String = LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "txtEmployee", mcSession, "txtEmployee=F8PROFILE")
+        Assert.Matches(Budget, lsPage)
+        ' The user unticks Budget and saves.
+        lsPage = Regex.Replace(lsPage, "(<input[^>]*)checked=""checked""([^>]*/></td><td>Budget</td>)", "$1$2")
+        LoginSite.PostBack(Security, lsPage, "lnkSave", mcSession, "HiddenField4=1")
+        lsPage = LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "txtEmployee", mcSession, "txtEmployee=F8PROFILE")
+        Assert.DoesNotMatch(Budget, lsPage)
+        Assert.Matches("<input[^>]*checked=""checked""[^>]*/></td><td>Billing</td>", lsPage)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID LIKE 'F8%'")
         LoginSite.Execute("DELETE FROM Employee WHERE EmployeeID LIKE 'F8%'")
+        LoginSite.Execute("DELETE FROM EmpSecurityTemplate WHERE SettingName LIKE 'F8%'")
     End Sub
 
 End Class
