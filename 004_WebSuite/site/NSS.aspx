@@ -16,7 +16,7 @@
     <asp:Panel ID="Panel1" runat="server" />
     <asp:Label ID="lbl_three" runat="server" Text="Employee:" /><br />
     <asp:Label ID="lbl_first" runat="server" Text="Security profile" />
-    <asp:DropDownList ID="cmdTemplate" runat="server" /><br />
+    <asp:DropDownList ID="cmdTemplate" runat="server" DataTextField="myText" DataValueField="myText" /><br />
     <asp:Label ID="lbl_four" runat="server" Text="Profile name" />
     <asp:TextBox ID="txtTemplate" runat="server" />
     <asp:HiddenField ID="hddOverwriteTemplate" runat="server" />

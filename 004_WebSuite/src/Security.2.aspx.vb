@@ -61,6 +61,9 @@ Partial Public Class Security
 
         If Session("AllowUpdate_Sec") = True Then
             lnkReportSecurity.Attributes.Add("onclick", "javascript:return resetConfirm();")
+            ' The profiles and copy pop-ups (NSS reads the shown name from Session("SUser") and the view from its query string).
+            lnkNss.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../NSS.aspx?ddShowList=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(ddShowList.SelectedValue)) & "','NSS','status=0,top=200,left=250,toolbar=0,height=250,scrollbars=0,resizable=0,width=442');Nwnd.focus();return false;")
+            lnkClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('CopyTo.aspx','CopyTo','status=0,top=300,left=250,toolbar=0,height=250,scrollbars=0,resizable=0,width=455');Nwnd.focus();return false;")
         End If
         If txtEmployee.Text.ToUpper() <> "SUPERVISOR" Then
 
