@@ -190,6 +190,7 @@ Partial Public Class Project_AllocateHrsUnits
         lnkUpdate.Enabled = True
         lnkDelete.Enabled = True
         ImgNotifications.Visible = True
+        If Not ff_IsDenied("Allocate_Allow_Access_To_ Notifications") Then ImgNotifications.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('NotificationSubscribers.aspx?LineID=" & ls_ID & "','NotificationSubscribers','status=0,top=150,left=200,toolbar=0,height=400,scrollbars=1,resizable=1,width=600');Nwnd.focus();return false;")
     End Sub
 
     ''' <summary>
