@@ -1,6 +1,6 @@
-' Issue 43 items 3 and 4 through the running site, behind the login: a new employee's state
-' withholding, a security profile's rights. The rows this file makes have IDs and names that start
-' with F8; they are removed after each test.
+' Issue 43 items 3 and 4 and issue 46 item 5 through the running site, behind the login: a new
+' employee's state withholding, a security profile's rights, a new profile's right. The rows this file
+' makes have IDs and names that start with F8; they are removed after each test.
 <Collection("Site")>
 Public Class Faults8SiteTests
     Implements IDisposable
@@ -38,6 +38,25 @@ Public Class Faults8SiteTests
         lsPage = LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "txtEmployee", mcSession, "txtEmployee=F8PROFILE")
         Assert.DoesNotMatch(Budget, lsPage)
         Assert.Matches("<input[^>]*checked=""checked""[^>]*/></td><td>Billing</td>", lsPage)
+    End Sub
+
+    ''' <summary>A profile made from Full Access on a fresh company keeps a Billing right unticked and
+    ''' saved on it.</summary>
+    <Fact>
+    Public Sub ANewProfileKeepsABillingRightSavedOnIt()
+        Const AllowToBill As String = "<input[^>]*checked=""checked""[^>]*/></td><td>03. Allow to Bill</td>"
+        Dim lsPage As String = LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "ddShowList", mcSession, "ddShowList=Security Profiles")
+        lsPage = LoginSite.PostBack(Security, LoginSite.PostBack(Security, lsPage, "lnkSave", mcSession), "lnkTemplateNameOk", mcSession, "txtTemplateName=F8P2")
+        lsPage = LoginSite.PostBack(Security, lsPage, "txtEmployee", mcSession, "txtEmployee=F8P2")
+        Dim lsBilling As String = Regex.Match(lsPage, "(GrdModule\$ctl\d+\$ctl00)[^>]*>Select</a></td><td>4</td>").Groups(1).Value
+        lsPage = LoginSite.PostBack(Security, lsPage, lsBilling, mcSession)
+        Assert.Matches(AllowToBill, lsPage)
+        ' The user unticks "03. Allow to Bill" and saves; the profile is opened again.
+        LoginSite.PostBack(Security, Regex.Replace(lsPage, "(<input[^>]*)checked=""checked""([^>]*/></td><td>03. Allow to Bill</td>)", "$1$2"), "lnkSave", mcSession)
+        lsPage = LoginSite.PostBack(Security, LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "ddShowList", mcSession, "ddShowList=Security Profiles"), "txtEmployee", mcSession, "txtEmployee=F8P2")
+        lsPage = LoginSite.PostBack(Security, lsPage, lsBilling, mcSession)
+        Assert.DoesNotMatch(AllowToBill, lsPage)
+        Assert.Matches("<input[^>]*checked=""checked""[^>]*/></td><td>02. Allow Update</td>", lsPage)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
