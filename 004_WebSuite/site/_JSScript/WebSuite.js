@@ -101,6 +101,8 @@ function OpenBatchScreen(pURL, pName, pWidth, pHeight, pScroll) {
     fp_NavOpenWindow(pURL, pName, 'status=0,toolbar=0,resizable=1,width=' + pWidth + ',height=' + pHeight + ',scrollbars=' + pScroll);
 }
 function OpenTEELDetailsScreen(pURL) { fp_NavOpenWindow(pURL, 'TEELDetails'); }
+// Invoice Review's Memo (the page lies beside Invoice Review): the ticked invoice's two memos.
+function ShowMemoIR() { fp_NavOpenWindow('IRMemo.aspx', 'IRMemo', 'status=0,top=200,left=250,toolbar=0,height=330,scrollbars=0,resizable=0,width=480'); }
 function OpenPageFrmBudget(pURL, pName) { fp_NavOpenWindow(pURL, pName); }
 function OpenPageFrmEstimate(pURL, pName) { fp_NavOpenWindow(pURL, pName); }
 function FindScreen() { fp_NavOpenWindow(gs_NavSiteRoot + 'Wbfrm_Find.aspx?requestedBy=EL', 'Find'); }
