@@ -206,6 +206,11 @@ Public Class NSS
         lnkClose.Attributes.Add("href", "javascript:window.close()")
         txtTemplate.Attributes.Add("onblur", "javascript:CleanString(this)")
         txtTemplate.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
+        ' Save replaces a profile that the list holds only when the user agrees (hddOverwriteTemplate
+        ' is 1, which fp_SaveTemp reads); each Save sets the field afresh.
+        lnkSave.Attributes.Add("onclick", "javascript:var lo=document.getElementById('hddOverwriteTemplate'),ls=document.getElementById('txtTemplate').value.trim();" &
+            "lo.value=[].some.call(document.getElementById('cmdTemplate').options,function(o){return o.value.toUpperCase()==ls.toUpperCase()})?'1':'0';" &
+            "if(lo.value=='1'&&!confirm('The security profile `'+ls+'` already exists. Would you like to replace it?'))return false;")
     End Sub
 
 

@@ -152,6 +152,7 @@ Partial Public Class Security
     Private Sub AddControlAttributes()
 
         lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/security.htm','false')")
+        lnkChange.Attributes.Add("onclick", "javascript:document.getElementById('HiddenField3').value=confirm('Are you sure you want to change the user password?' );")
     End Sub
 
     Private Sub ApplyToolTips()
