@@ -1,5 +1,6 @@
-' Issue 43 items 3 and 4 and issue 46 item 5 through the running site, behind the login: a new
-' employee's state withholding, a security profile's rights, a new profile's right. The rows this file
+' Issue 43 items 3 and 4, issue 46 item 5 and issue 49 items 1 and 2 through the running site, behind
+' the login: a new employee's state withholding, a security profile's rights, a new profile's right,
+' an employee's password change, a profile saved over. The rows this file
 ' makes have IDs and names that start with F8; they are removed after each test.
 <Collection("Site")>
 Public Class Faults8SiteTests
@@ -57,6 +58,42 @@ Public Class Faults8SiteTests
         lsPage = LoginSite.PostBack(Security, lsPage, lsBilling, mcSession)
         Assert.DoesNotMatch(AllowToBill, lsPage)
         Assert.Matches("<input[^>]*checked=""checked""[^>]*/></td><td>02. Allow Update</td>", lsPage)
+    End Sub
+
+    ''' <summary>Change Password asks from the employee's first showing, and OK stores the new encrypted
+    ''' password in the module-0 row, its flags kept.</summary>
+    <Fact>
+    Public Sub ChangePasswordStoresTheNewPasswordOnItsFirstClick()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpLName, Status, IsSub, EmpNSS) VALUES ('F8PWD', 'Pwd', 'Active', 0, 'Default')")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'F8PWD', @p0)", WebSuite.mdlEncryption.DoEncrypt("F8OLD") & "|1|1|0|1|")
+        Dim lsPage As String = LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "ddShowList", mcSession, "ddShowList=Employee")
+        lsPage = LoginSite.PostBack(Security, lsPage, "txtEmployee", mcSession, "txtEmployee=F8PWD")
+        ' The link's confirm fills HiddenField3; OK gives "true".
+        Assert.Contains("document.getElementById('HiddenField3').value=confirm(", WebUtility.HtmlDecode(Regex.Match(lsPage, "<a[^>]*id=""lnkChange""[^>]*>").Value))
+        LoginSite.PostBack(Security, lsPage, "lnkChange", mcSession, "txtPassword=F8New77", "txtReType=F8New77", "HiddenField3=true")
+        Dim lsSettings As String = LoginSite.Scalar("SELECT Settings FROM SecurityTable WHERE EmployeeID = 'F8PWD' AND ModuleID = 0")
+        Assert.Equal("F8New77", WebSuite.mdlEncryption.DoDecrypt(lsSettings.Substring(0, lsSettings.IndexOf("|"c))))
+        Assert.Equal("|1|1|0|1|", lsSettings.Substring(lsSettings.IndexOf("|"c)))
+    End Sub
+
+    ''' <summary>NSS's Save over a listed profile asks first; agreeing leaves one set of the profile's rows,
+    ''' carrying the rights saved now.</summary>
+    <Fact>
+    Public Sub SavingOverAProfileAfterAgreeingLeavesOneSetOfItsRows()
+        Const Nss As String = "NSS.aspx?ddShowList=Employee"
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpLName, Status, IsSub, EmpNSS) VALUES ('F8NSS', 'Nss', 'Active', 0, 'Default')")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'F8NSS', @p0)", WebSuite.mdlEncryption.DoEncrypt("F8NSS") & "|1|1|1|1|")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (4, 'F8NSS', '1|0|1|1|')")
+        ' The Security page shows the employee, whose rights NSS saves.
+        LoginSite.PostBack(Security, LoginSite.PostBack(Security, LoginSite.GetPage(Security, mcSession), "ddShowList", mcSession, "ddShowList=Employee"), "txtEmployee", mcSession, "txtEmployee=F8NSS")
+        LoginSite.PostBack(Nss, LoginSite.GetPage(Nss, mcSession), "lnkSave", mcSession, "txtTemplate=F8P2")
+        LoginSite.Execute("UPDATE SecurityTable SET Settings = '1|1|0|1|' WHERE EmployeeID = 'F8NSS' AND ModuleID = 4")
+        Dim lsPage As String = LoginSite.GetPage(Nss, mcSession)
+        ' Save's confirm, answered OK for a listed name, sets hddOverwriteTemplate to 1.
+        Assert.Matches("hddOverwriteTemplate.*confirm\(", WebUtility.HtmlDecode(Regex.Match(lsPage, "<a[^>]*id=""lnkSave""[^>]*>").Value))
+        LoginSite.PostBack(Nss, lsPage, "lnkSave", mcSession, "txtTemplate=F8P2", "hddOverwriteTemplate=1")
+        Assert.Equal("1", LoginSite.Scalar("SELECT MAX(n) FROM (SELECT COUNT(*) AS n FROM EmpSecurityTemplate WHERE SettingName = 'F8P2' GROUP BY ModuleID)"))
+        Assert.StartsWith("1|1|0|1|", LoginSite.Scalar("SELECT Settings FROM EmpSecurityTemplate WHERE SettingName = 'F8P2' AND ModuleID = 4"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -51,6 +51,12 @@ Partial Public Class Security
     End Sub 'grdAccessName_SelectedIndexChanged
 
     Protected Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.PreRender
+        ' NSS's Load stored a profile's rights for the shown name and posts the page back: after the
+        ' postback's own events, the grids show the rights now stored for the selected module.
+        If Page.IsPostBack AndAlso Session("SecurityRefreshedByNSS") = True Then
+            Session("SecurityRefreshedByNSS") = Nothing
+            txtEmployee_TextChanged(Nothing, Nothing)
+        End If
 
         txtEmployee.Attributes.Add("onkeyup", "javascript:GetItems(this,event,'SecManagerData',true)")
         txtEmployee.Attributes.Add("autocomplete", "off")

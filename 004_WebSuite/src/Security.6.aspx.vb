@@ -35,12 +35,6 @@ Partial Class Security
         ' through the adapter that Page_Init makes.
         f_daSecurity.SelectCommand = New OleDbCommand("SELECT * FROM SecurityTable WHERE ModuleID=0;", CType(Session("cnGlobal"), OleDbConnection))
         f_daSecurity.Fill(f_dsSecurity, "Security")
-        ' NSS's Load stored a profile's rights for the shown name and posts the page back: the grids
-        ' show the rights now stored for the selected module.
-        If Page.IsPostBack AndAlso Session("SecurityRefreshedByNSS") = True Then
-            Session("SecurityRefreshedByNSS") = Nothing
-            txtEmployee_TextChanged(Nothing, Nothing)
-        End If
 
         If Not Page.IsPostBack Then
             AddControlAttributes()
