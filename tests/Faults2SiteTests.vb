@@ -126,6 +126,22 @@ Public Class Faults2SiteTests
         End Try
     End Sub
 
+    ''' <summary>The start-up options opened again in the same session by a link that names no
+    ''' ReturnURL or ReturnPath open the company file's form.</summary>
+    <Fact>
+    Public Sub TheStartupOptionsOpenWithoutAReturnURL()
+        Dim lsDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "m52-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(IO.Path.Combine(lsDir, "Setting"))
+        Try
+            IO.File.WriteAllText(IO.Path.Combine(lsDir, "Setting", "BQWEBIS2015.ini"), "[APPSETTINGS]" & vbLf & "DataProvider=JET" & vbLf & "BQAPPMODE=Exists" & vbLf)
+            Dim lcSession As New CookieContainer()
+            LoginSite.GetPage("Admin/frmStartupOptions.aspx?ReturnURL=" & LoginSite.BaseUrl & "default.aspx&ReturnPath=" & lsDir, lcSession)
+            Assert.Contains("Please enter full path of your company data file", LoginSite.GetPage("Admin/frmStartupOptions.aspx?OpenAs=Open", lcSession))
+        Finally
+            IO.Directory.Delete(lsDir, True)
+        End Try
+    End Sub
+
     ''' <summary>MoreReports: marking as favourite a report that another Report Center session has
     ''' marked since it was found stores it again without an error.</summary>
     <Fact>

@@ -28,9 +28,9 @@ Public Class frmStartupOptions
                 If Request.QueryString.Count > 0 Then
 
                     Dim ls_BQAPPMode As String
-                    Dim ls_ReturnURL As String = Request.QueryString("ReturnURL").ToString
+                    Dim ls_ReturnURL As String = Request.QueryString("ReturnURL") & ""
                     Dim ls_DataMode As String
-                    Dim ls_ReturnPath As String = Request.QueryString("ReturnPath").ToString
+                    Dim ls_ReturnPath As String = Request.QueryString("ReturnPath") & ""
                     Session("strRequestReturnURL") = ls_ReturnURL
                     Session("strRequestReturnPath") = ls_ReturnPath.Replace("/", "\")
 
@@ -211,6 +211,8 @@ Public Class frmStartupOptions
                         ls_sampledatafile = ls_DestDirName & "\Sample_Datafile2015.mdb"
                         System.Threading.Thread.Sleep(6000)
                     Catch ex As Exception
+                        txtMessage.Text = "Sample Data file could not be copied. " & ex.Message
+                        Exit Sub
                     End Try
                 Else
                     txtMessage.Text = "Installed Sample Data file could not be located."
@@ -249,6 +251,7 @@ Public Class frmStartupOptions
             Dim lsMsg As String
             lsMsg = fp_checkValidDB(cn)
             If lsMsg <> "" Then
+                cn.Close()
                 HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(lsMsg, "", ""))
                 HttpContext.Current.Response.End()
                 Exit Sub
@@ -257,6 +260,7 @@ Public Class frmStartupOptions
         Catch ex As OleDbException
             If ex.Message.ToLower.Contains("not a valid password") Then
                 Dim ls_pwdfile As String = ls_sampledatafile.Substring(0, ls_sampledatafile.Length - 3) & "PWD"
+                ls_saPWD = ""
 
                 If System.IO.File.Exists(ls_pwdfile) Then
                     Dim objStreamReader As New System.IO.StreamReader(ls_pwdfile)
@@ -279,6 +283,8 @@ Public Class frmStartupOptions
                     End If
                 End Try
             End If
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             Dim lsScript As String
             'handle unexpected other error
@@ -311,7 +317,8 @@ Public Class frmStartupOptions
         End If
 
         Dim ls_return As String = Session("strRequestReturnURL") & ""
-        If ls_return.Length > 0 Then
+        Dim lu_return As Uri = Nothing
+        If ls_return.Length > 0 AndAlso Uri.TryCreate(Request.Url, ls_return, lu_return) AndAlso String.Equals(lu_return.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
             ls_return = ls_return.Substring(0, ls_return.LastIndexOf("/"))
             ls_return = ls_return & "/default.aspx"
 
