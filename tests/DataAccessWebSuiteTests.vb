@@ -76,6 +76,14 @@ Public Class DataAccessWebSuiteTests
         Assert.Equal(1.0, WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Count(*) FROM TimeEntry", cn, "Int"))
     End Sub
 
+    ' A field type other than "GUID" or "Integer" deletes nothing: no DELETE without a WHERE.
+    <Fact>
+    Public Sub DeleteRecordOfAnotherFieldTypeKeepsEveryRow()
+        Dim cn = OpenCompany("CREATE TABLE Client (ClientID TEXT); INSERT INTO Client VALUES ('A'),('B');")
+        Assert.Equal(1S, WebSuite.mdlGDataAccess.gf_DeleteRecord("A", "Text", "ClientID", "Client", "JET", cn))
+        Assert.Equal(2.0, WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Count(*) FROM Client", cn, "Int"))
+    End Sub
+
     ''' <summary>The schema that WebSuite ships (004_WebSuite/site/App_Data/schema.sql).</summary>
     Private Shared Function ShippedSchema() As String
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory

@@ -546,7 +546,12 @@ Public Module mdlGDataAccess
                     iObjCmd.CommandTimeout = HttpContext.Current.Session("BQCommandTimeOut")
                 End If
 
-                Return iObjCmd.ExecuteReader(CommandBehavior.CloseConnection)
+                Try
+                    Return iObjCmd.ExecuteReader(CommandBehavior.CloseConnection)
+                Catch
+                    cn.Close()
+                    Throw
+                End Try
         End Select
     End Function
 
@@ -573,12 +578,17 @@ Public Module mdlGDataAccess
             iObjCmd.CommandTimeout = HttpContext.Current.Session("BQCommandTimeOut")
         End If
 
-        Return iObjCmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            Return iObjCmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            cn.Close()
+            Throw
+        End Try
     End Function
 
     ''' <summary>
-    ''' Returns 1 when any argument is empty or the value does not parse for its field type, and 0
-    ''' otherwise. 0 only means a statement was sent: the result of gf_ExecuteQuery is discarded, so
+    ''' Returns 1 when any argument is empty, the field type is neither "GUID" nor "Integer", or the
+    ''' value does not parse for its field type, and 0 otherwise. 0 only means a statement was sent: the result of gf_ExecuteQuery is discarded, so
     ''' a failed or zero-row delete also returns 0.
     ''' </summary>
     Public Function gf_DeleteRecord(ByVal ls_FieldValue As String, _
@@ -620,6 +630,8 @@ Public Module mdlGDataAccess
                     Return 1
                 End If
                 ls_SQL = ls_SQL & "WHERE " & ls_FieldName & " = " & ll_Value.ToString(CultureInfo.InvariantCulture) & ";"
+            Case Else
+                Return 1
         End Select
         gf_ExecuteQuery(pCN, ls_SQL)
         Return 0
@@ -776,7 +788,7 @@ Public Module mdlGDataAccess
             If HttpContext.Current.Session("cnGlobal") IsNot Nothing Then
                 ' The stored connection is reused only while its ConnectionString equals the
                 ' session's "WithoutPassword" string. Otherwise a new connection replaces it in
-                ' the session, and the old one is not closed here.
+                ' the session, and the old one is closed when it is replaced.
                 If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectStringWithoutPassword") Then
                     If CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then
                         Try
@@ -825,6 +837,7 @@ Public Module mdlGDataAccess
                         End If
                         ' Stored only after the Jet open succeeds, so a failed open never replaces
                         ' the session connection.
+                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Close()
                         HttpContext.Current.Session("cnGlobal") = lo_cnGlobal
 
                         Select Case UCase(HttpContext.Current.Session("gs_DataProvider"))
@@ -1253,10 +1266,11 @@ Public Module mdlGDataAccess
                 pPassword = HttpContext.Current.Session("gs_saPWD")
             End If
 
-            ' Replace swaps every occurrence of the database name. For example, database "Sales"
-            ' becomes "SalesARK" in the catalog, but also anywhere else "Sales" appears in the
-            ' string, such as the server name or user ID.
-            ls_CNString = cn.ConnectionString.Replace(cn.Database, cn.Database & "ARK")
+            ' Only the Initial Catalog entry is changed. For example, database "Sales" becomes
+            ' "SalesARK" in the catalog, and nothing else in the string is touched. When no such
+            ' entry is found, the companion database is skipped.
+            ls_CNString = cn.ConnectionString.Replace("Initial Catalog=" & cn.Database & ";", "Initial Catalog=" & cn.Database & "ARK;")
+            If ls_CNString = cn.ConnectionString Then Exit Sub
             ' The string read back from an OLE DB connection may not contain the password, so it
             ' is appended unless the string already has one or uses integrated security. The
             ' integrated-security test matches only the exact spellings "= SSPI", as built by
@@ -1287,28 +1301,42 @@ Public Module mdlGDataAccess
         On Error Resume Next
         Dim ls_SQL As String = ""
 
-        ' Each statement goes through gf_ExecuteQuery, which catches its own errors, so an
+        ' Each statement goes through gp_ExecuteOnConnection, which catches its own errors, so an
         ' existing login or user does not stop the later steps. Logins are server-wide and users
         ' belong to one database, so on a repeat pass against the same server the CREATE LOGIN
         ' fails and only the user and role steps can add anything.
         ls_SQL = "CREATE LOGIN [BillQuickSQL] WITH PASSWORD=N'<SQL_LOGIN_PASSWORD>', "
         ls_SQL &= "DEFAULT_DATABASE=[master], CHECK_EXPIRATION=OFF, CHECK_POLICY=OFF "
-        ' When Session("gs_DataProvider") is "SQL", gf_ExecuteQuery ignores cn and runs each
-        ' statement on a new connection built from Session("gs_ConnectStringSQLNative"). Only
-        ' other providers actually use the connection passed in here.
-        gf_ExecuteQuery(cn, ls_SQL)
+        ' An open connection passed in is used directly. A closed one goes through
+        ' gf_ExecuteQuery, which with the "SQL" provider runs each statement on a new connection
+        ' built from Session("gs_ConnectStringSQLNative").
+        gp_ExecuteOnConnection(cn, ls_SQL)
         ls_SQL = "CREATE USER [BillQuickSQL] FOR LOGIN [BillQuickSQL] "
-        gf_ExecuteQuery(cn, ls_SQL)
+        gp_ExecuteOnConnection(cn, ls_SQL)
         ls_SQL = "EXEC sp_addrolemember N'db_owner', N'BillQuickSQL'"
-        gf_ExecuteQuery(cn, ls_SQL)
+        gp_ExecuteOnConnection(cn, ls_SQL)
 
         ls_SQL = "CREATE LOGIN [BillQuickGuest] WITH PASSWORD=N'<GUEST_LOGIN_PASSWORD>', "
         ls_SQL &= "DEFAULT_DATABASE=[master], CHECK_EXPIRATION=OFF, CHECK_POLICY=OFF "
-        gf_ExecuteQuery(cn, ls_SQL)
+        gp_ExecuteOnConnection(cn, ls_SQL)
         ls_SQL = "CREATE USER [BillQuickGuest] FOR LOGIN [BillQuickGuest] "
-        gf_ExecuteQuery(cn, ls_SQL)
+        gp_ExecuteOnConnection(cn, ls_SQL)
         ls_SQL = "EXEC sp_addrolemember N'db_owner', N'BillQuickGuest'"
-        gf_ExecuteQuery(cn, ls_SQL)
+        gp_ExecuteOnConnection(cn, ls_SQL)
 
+    End Sub
+
+    Private Sub gp_ExecuteOnConnection(ByVal pCN As OleDbConnection, ByVal pString As String)
+        Dim lo_Cmd As OleDbCommand
+
+        If pCN Is Nothing OrElse pCN.State <> ConnectionState.Open Then
+            gf_ExecuteQuery(pCN, pString)
+            Exit Sub
+        End If
+        lo_Cmd = New OleDbCommand(pString, pCN)
+        Try
+            lo_Cmd.ExecuteNonQuery()
+        Catch
+        End Try
     End Sub
 End Module

@@ -174,6 +174,7 @@ Public Module mdlGDataAccess
                         End If
                         ' The session is updated only after a successful JET open, so a failed
                         ' open leaves the previous object in place.
+                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Close()
                         HttpContext.Current.Session("cnGlobal") = pcnGlobal
                         If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                             gp_cnGlobalSQLNative(Flag)
@@ -1122,7 +1123,12 @@ Public Module mdlGDataAccess
             ' CloseConnection ties the new connection to the reader. The caller must close or
             ' dispose the reader, or the connection stays open. Errors from Open or ExecuteReader
             ' are not caught and reach the caller.
-            aReader = plComm.ExecuteReader(CommandBehavior.CloseConnection)
+            Try
+                aReader = plComm.ExecuteReader(CommandBehavior.CloseConnection)
+            Catch
+                pcnGlobal.Close()
+                Throw
+            End Try
         End If
         Return aReader
     End Function
@@ -1147,14 +1153,20 @@ Public Module mdlGDataAccess
         End If
         ' The pCN argument is not used. Each reader gets its own connection from
         ' gs_ConnectStringSQLNative, closed when the reader is closed.
-        aReader = plComm.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            aReader = plComm.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            pcnGlobal.Close()
+            Throw
+        End Try
         Return aReader
     End Function
 
     ''' <summary>
-    ''' Returns 1 when any argument is blank and 0 otherwise, even when the delete fails or matches
-    ''' no row, because the delete's result is not read. ls_DataProvider is only checked for
-    ''' blankness. The provider actually used comes from the session.
+    ''' Returns 1 when any argument is blank or the field type is neither "GUID" nor "Integer", and
+    ''' 0 otherwise, even when the delete fails or matches no row, because the delete's result is
+    ''' not read. ls_DataProvider is only checked for blankness. The provider actually used comes
+    ''' from the session.
     ''' </summary>
     Public Function gf_DeleteRecord(ByVal ls_FieldValue As String, ByVal ls_FieldType As String, _
                ByVal ls_FieldName As String, ByVal ls_TableName As String, _
@@ -1185,14 +1197,14 @@ Public Module mdlGDataAccess
 
 
         'Delete from multi tables in one function
-        ls_SQLString = "DELETE FROM " & gf_QuoteIdentifier(ls_TableName) & " "
         ' Only "GUID" and "Integer" go through the keyed, parameterised delete, and the match is
-        ' case-sensitive.
+        ' case-sensitive. Any other type deletes nothing.
         Select Case ls_FieldType
             Case "GUID", "Integer"
                 gf_ExecuteDeleteByKey(pCN, ls_TableName, ls_FieldName, ls_FieldValue, ls_FieldType)
             Case Else
-                gf_ExecuteQuery(pCN, ls_SQLString)
+                gf_DeleteRecord = 1
+                Exit Function
         End Select
         gf_DeleteRecord = 0
 

@@ -736,7 +736,7 @@ PROC_EXIT:
                 If pPassword = "" Then
                     pPassword = DoDecrypt(ff_GetSettings("APPSETTINGS", "Password", HttpContext.Current.Session("gs_SettingPath")))
                 End If
-                lConnStr = cn.ConnectionString.Replace(cn.Database, cn.Database & "ARK")
+                lConnStr = cn.ConnectionString.Replace("Initial Catalog=" & cn.Database & ";", "Initial Catalog=" & cn.Database & "ARK;")
                 If lConnStr.Contains(";Password") = False AndAlso lConnStr.Contains(";Integrated Security = SSPI") = False AndAlso lConnStr.Contains(";Integrated Security = true") = False Then
                     lConnStr = lConnStr & "Password = " + pPassword + ";"
                 End If
