@@ -22,12 +22,12 @@ Public Module mdlGEncryption
             Dim Str1 = Src$
             Randomize()
             r = Rnd() * 10000 Mod 255 + 1
-            Dest$ = Hex$(r)
+            Dest$ = Hex$(r).PadLeft(2, "0"c)
             For n = 1 To Len(Src$)
                 c = (Asc(Mid$(Src$, n, 1)) + r) Mod 255
                 If i < C1 Then i += 1 Else i = 1
                 c = c Xor Asc(Mid$(Key, i, 1))
-                Dest$ = Dest$ & Hex$(c)
+                Dest$ = Dest$ & Hex$(c).PadLeft(2, "0"c)
                 r = c
             Next
         Else
@@ -96,7 +96,7 @@ Public Module mdlGEncryption
     Public Function DoEncryptSafeMode(ByVal strData As String) As String
         If Not String.IsNullOrEmpty(strData) Then
             If strData.Length > 92160 Then
-                Return "Error. Data String too large. Keep within 90Kb."
+                Throw New ArgumentException("Data String too large. Keep within 90Kb.")
             End If
             Dim dataLength = String.Format("{0,5:00000}", strData.Length)
             strData = dataLength & Convert.ToString(strData)
@@ -109,11 +109,11 @@ Public Module mdlGEncryption
     Public Function EncryptWithoutDataLength(ByVal strData As String) As String 'no length
 
         If strData.Length > 92160 Then
-            Return "Error. Data String too large. Keep within 90Kb."
+            Throw New ArgumentException("Data String too large. Keep within 90Kb.")
         End If
 
-        Dim byteArray(strData.Length - 1) As Byte
-        Dim objASCII As New ASCIIEncoding()
+        Dim objASCII As New UTF8Encoding()
+        Dim byteArray(objASCII.GetByteCount(strData) - 1) As Byte
         objASCII.GetBytes((strData), 0, strData.Length, byteArray, 0)
 
         Dim objDESProvider As New DESCryptoServiceProvider()
@@ -182,11 +182,12 @@ Public Module mdlGEncryption
         intByteLength = strData.Length
         Do While byteArray.Length > intOffset
             objCryptoStream.Write(byteArray, intOffset, byteArray.Length - intOffset)
-            intOffset = objOutputStream.Length
+            objCryptoStream.FlushFinalBlock()
+            intOffset = byteArray.Length
 
         Loop
 
-        Dim strDecryptedData As String = New ASCIIEncoding().GetString(objOutputStream.GetBuffer, 0, objOutputStream.Length)
+        Dim strDecryptedData As String = New UTF8Encoding().GetString(objOutputStream.GetBuffer, 0, objOutputStream.Length)
         Return strDecryptedData
 
 
