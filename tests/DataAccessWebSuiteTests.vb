@@ -84,6 +84,13 @@ Public Class DataAccessWebSuiteTests
         Assert.Equal(2.0, WebSuite.mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Count(*) FROM Client", cn, "Int"))
     End Sub
 
+    ' An employee with no stored rights for a module (not 0) gets that module's default flags whole.
+    <Fact>
+    Public Sub DefaultRightsOfAModuleKeepTheirFirstFlag()
+        Dim cn = OpenCompany("CREATE TABLE SecurityTable (ModuleID INTEGER, EmployeeID TEXT, Settings TEXT);")
+        Assert.Equal("1|1|1|1|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|0|", WebSuite.mdlGProc.gf_GetSecuritySettings(8, "E1", cn))
+    End Sub
+
     ''' <summary>The schema that WebSuite ships (004_WebSuite/site/App_Data/schema.sql).</summary>
     Private Shared Function ShippedSchema() As String
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory

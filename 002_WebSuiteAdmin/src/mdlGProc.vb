@@ -74,7 +74,7 @@ Public Module mdlGProc
 
                 ' For module 0 this strips the employee ID that the default string starts with. An
                 ' empty default has no "|", so it stays "".
-                If RemovePWDField Then SecuritySettings = SecuritySettings.Remove(0, SecuritySettings.IndexOf("|") + 1)
+                If RemovePWDField AndAlso moduleID = 0 Then SecuritySettings = SecuritySettings.Remove(0, SecuritySettings.IndexOf("|") + 1)
 
             End If
 
@@ -379,7 +379,8 @@ Public Module mdlGProc
 
         ' Each ' becomes '' so the text can sit inside a quoted SQL literal. Nothing or blank
         ' input returns "".
-        For lIndexString = 1 To Len(Trim(sInput))
+        sInput = Trim(sInput)
+        For lIndexString = 1 To Len(sInput)
             If Mid(sInput, lIndexString, 1) = "'" Then
                 ' I will convert it to double single quote                
                 lCleaned = lCleaned & "''"
@@ -425,12 +426,15 @@ Public Module mdlGProc
         SettingName = Replace(SettingName, "'", "''")
 
         pSQLCmd = "SELECT Count(ParamName) FROM BQSTable WHERE ParamName = '" & SettingName & "';"
-        ' On Error Resume Next stays in force until the end of the Sub. A failed count leaves
-        ' pCount at 0, which leads to the INSERT path, and errors from the final write are
-        ' swallowed too.
+        ' On Error Resume Next covers only the count. A failed count is raised to the caller
+        ' instead of taking the INSERT path, and errors from the final write reach the caller
+        ' too.
         On Error Resume Next
         pCount = gf_ExecuteQueryScalar(pSQLCmd, pcnGlobal, "Integer")
+        Dim pCountError As Exception = Err.GetException()
         Err.Clear()
+        On Error GoTo 0
+        If pCountError IsNot Nothing Then Throw pCountError
 
         ' Single quotes are doubled so the value can sit inside the quoted SQL literals below. A
         ' blank value is stored as NULL rather than an empty string.
@@ -837,14 +841,15 @@ Public Module mdlGProc
 
         ' A value that already contains "}" past its first character is used as stored. Anything
         ' else is normalised, and the normalised value is written back to Miscellaneous.
-        If gs_LastInvNum.IndexOf("}") > 0 Then
+        If InvNum.IndexOf("}") > 0 Then
             ' no need to call Add curly funciton
         Else
 
-            gs_LastInvNum = gp_AddCurlyBrackets(session, gs_LastInvNum)
+            InvNum = gp_AddCurlyBrackets(session, InvNum)
         End If
 
-        session("LastInvNum") = gs_LastInvNum
+        session("LastInvNum") = InvNum
+        gs_LastInvNum = InvNum
 
         Dim LastDraftInvNum As String = "1000"
         LastDraftInvNum = gf_GetSettings(session("cnGlobal"), "GENERAL_LASTDRAFTINVNUM", "1000", False)
@@ -945,7 +950,7 @@ Public Module mdlGProc
                 End Try
 
                 'check if a new version is available
-                If CInt(ServerMajor) >= CInt(vMajor) And CInt(ServerMinor) >= CInt(vMinor) And CInt(ServerBuild) > CInt(vBuild) Then
+                If CInt(ServerMajor) > CInt(vMajor) Or (CInt(ServerMajor) = CInt(vMajor) And (CInt(ServerMinor) > CInt(vMinor) Or (CInt(ServerMinor) = CInt(vMinor) And CInt(ServerBuild) > CInt(vBuild)))) Then
 
                     ' A mandatory update ("1") returns "". A non-mandatory one returns the message
                     ' only when MessageOnly is True.
@@ -1030,14 +1035,18 @@ Public Module mdlGProc
             ARequest.Timeout = 5000 '1000 = 1 sec
             AResponse = ARequest.GetResponse()
 
-            ' With ShowProgress True the body is never read, so the result is "".
-            If ShowProgress Then 'for Upgrade
-            Else 'For general
-                objSR = New System.IO.StreamReader(AResponse.GetResponseStream(), System.Text.Encoding.UTF7)
+            Try
+                ' With ShowProgress True the body is never read, so the result is "".
+                If ShowProgress Then 'for Upgrade
+                Else 'For general
+                    objSR = New System.IO.StreamReader(AResponse.GetResponseStream(), System.Text.Encoding.UTF7)
 
-                strHTMLDoc = objSR.ReadToEnd()
-                objSR.Close()
-            End If
+                    strHTMLDoc = objSR.ReadToEnd()
+                    objSR.Close()
+                End If
+            Finally
+                AResponse.Close()
+            End Try
 
 
             Return strHTMLDoc
@@ -1579,7 +1588,8 @@ Public Module mdlGProc
         pDirectorySecurity = pdInfo.GetAccessControl()
         Try
             pDirectorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(Environment.MachineName.ToString() + "\" + "ASPNET", Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.AccessControlType.Allow))
-            ' Each account gets two FullControl rules. One covers the folder itself, and an
+            ' Each account gets two rules, FullControl except read and execute for IUSR. One
+            ' covers the folder itself, and an
             ' InheritOnly rule covers subfolders and files. Every SetAccessControl writes the
             ' whole accumulated object, including rules added for earlier accounts.
             pDirectorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(Environment.MachineName.ToString() + "\" + "ASPNET", Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.InheritanceFlags.ContainerInherit Or Security.AccessControl.InheritanceFlags.ObjectInherit, Security.AccessControl.PropagationFlags.InheritOnly, Security.AccessControl.AccessControlType.Allow))
@@ -1595,8 +1605,8 @@ Public Module mdlGProc
         End Try
 
         Try
-            pDirectorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("IUSR", Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.AccessControlType.Allow))
-            pDirectorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("IUSR", Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.InheritanceFlags.ContainerInherit Or Security.AccessControl.InheritanceFlags.ObjectInherit, Security.AccessControl.PropagationFlags.InheritOnly, Security.AccessControl.AccessControlType.Allow))
+            pDirectorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("IUSR", Security.AccessControl.FileSystemRights.ReadAndExecute, Security.AccessControl.AccessControlType.Allow))
+            pDirectorySecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("IUSR", Security.AccessControl.FileSystemRights.ReadAndExecute, Security.AccessControl.InheritanceFlags.ContainerInherit Or Security.AccessControl.InheritanceFlags.ObjectInherit, Security.AccessControl.PropagationFlags.InheritOnly, Security.AccessControl.AccessControlType.Allow))
             pdInfo.SetAccessControl(pDirectorySecurity)
         Catch ex As Exception
         End Try

@@ -407,11 +407,11 @@ NextRecord:
 
         Try
             dirAC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("IUSR",
-             System.Security.AccessControl.FileSystemRights.FullControl,
+             System.Security.AccessControl.FileSystemRights.ReadAndExecute,
              System.Security.AccessControl.AccessControlType.Allow)
             )
             dirAC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("IUSR",
-             System.Security.AccessControl.FileSystemRights.FullControl,
+             System.Security.AccessControl.FileSystemRights.ReadAndExecute,
              System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit,
              System.Security.AccessControl.PropagationFlags.InheritOnly,
              System.Security.AccessControl.AccessControlType.Allow)

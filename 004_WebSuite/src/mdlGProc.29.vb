@@ -72,7 +72,7 @@ Public Module mdlGProc
 
                 ' For module 0 this strips the employee ID that the default string starts with. An
                 ' empty default has no "|", so it stays "".
-                If RemovePWDField Then SecuritySettings = SecuritySettings.Remove(0, SecuritySettings.IndexOf("|") + 1)
+                If RemovePWDField AndAlso moduleID = 0 Then SecuritySettings = SecuritySettings.Remove(0, SecuritySettings.IndexOf("|") + 1)
 
             End If
 
@@ -377,7 +377,8 @@ Public Module mdlGProc
 
         ' Each ' becomes '' so the text can sit inside a quoted SQL literal. Nothing or blank
         ' input returns "".
-        For lIndexString = 1 To Len(Trim(sInput))
+        sInput = Trim(sInput)
+        For lIndexString = 1 To Len(sInput)
             If Mid(sInput, lIndexString, 1) = "'" Then
                 ' I will convert it to double single quote                
                 lCleaned = lCleaned & "''"

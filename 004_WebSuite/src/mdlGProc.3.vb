@@ -399,9 +399,10 @@ Partial Public Module mdlGProc
 
         ' IndexOf("}") <= 0 also catches a "}" in the first position. The converted template is
         ' also written back to Miscellaneous.
-        If gs_LastInvNum.IndexOf("}") <= 0 Then gs_LastInvNum = gp_AddCurlyBrackets(session, gs_LastInvNum)
+        If sAdoSQL.IndexOf("}") <= 0 Then sAdoSQL = gp_AddCurlyBrackets(session, sAdoSQL)
 
-        session("LastInvNum") = gs_LastInvNum
+        session("LastInvNum") = sAdoSQL
+        gs_LastInvNum = sAdoSQL
 
         Dim lsLastDraft As String = "1000"
         ' Reading with the default "1000" and writing it straight back makes sure the setting
@@ -622,14 +623,18 @@ Partial Public Module mdlGProc
 
             myresp = socket.GetResponse()
 
-            ' With ShowProgress set, the body is not read and an empty string is returned.
-            If ShowProgress = True Then
+            Try
+                ' With ShowProgress set, the body is not read and an empty string is returned.
+                If ShowProgress = True Then
 
-            Else
-                Dim mysr As New StreamReader(myresp.GetResponseStream, Text.Encoding.UTF8)
-                strData = mysr.ReadToEnd()
-                mysr.Close()
-            End If
+                Else
+                    Dim mysr As New StreamReader(myresp.GetResponseStream, Text.Encoding.UTF8)
+                    strData = mysr.ReadToEnd()
+                    mysr.Close()
+                End If
+            Finally
+                myresp.Close()
+            End Try
 
             Return strData
 
