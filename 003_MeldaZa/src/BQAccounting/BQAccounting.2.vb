@@ -108,7 +108,7 @@ Partial Public Class BQAccounting
             Dim strCompare3 As String = "  ) as d "
             strCompare3 = strCompare3 & " ON  t.LinkedRecordID = d.actransactionid "
             strCompare3 = strCompare3 & " AND  t.TransactionType = d.TransactionType "
-            If gs_DataProvider = "SQL" Then
+            If gs_DataProvider.ToUpper = "SQL" Then
                 ' Nulls become an empty GUID, '' or 0 on both sides, because = never matches two
                 ' NULLs. Without this, an unchanged transaction would look different.
                 strCompare3 = strCompare3 & " AND  ISNULL(t.ClassID,'00000000-0000-0000-0000-000000000000') = ISNULL(d.ClassID ,'00000000-0000-0000-0000-000000000000') "
@@ -370,7 +370,7 @@ Partial Public Class BQAccounting
             ' intYes rows are stored, all intYes of them matched (intNo), and the query returns
             ' that many rows. Example: 2 stored, 2 matching and 2 generated leaves the table
             ' unchanged, while 0 stored always writes.
-            If (Not intNo = intYes) Or intYes = 0 Or (Not intNoOfRecords = intYes) Then
+            If Not dt Is Nothing AndAlso ((Not intNo = intYes) Or intYes = 0 Or (Not intNoOfRecords = intYes)) Then
                 If Not pNoDelete Then
                     If pTransactionID <> "" Then
                         ' Stored rows are deleted here only for a single ID and only without
@@ -422,12 +422,12 @@ Partial Public Class BQAccounting
             If pAllRecords OrElse pTransactionID = "" Then
                 sbAR.Clear()
                 If gs_DataProvider.ToUpper = "SQL" Then
-                    ' Credit lines on the default liability account for retainer applications (no
+                    ' Debit lines on the default liability account for retainer applications (no
                     ' PayID) move to the project's LiabilityAccountID, or stay on the default when
                     ' that is null.
-                    sbAR.Append("UPDATE AR SET AR.CreditAccountID=ISNULL(P.LiabilityAccountID,'" & cDefaultRetainerLiabilityAccount & "'),AR.ThisAccountID=ISNULL(P.LiabilityAccountID,'" & cDefaultRetainerLiabilityAccount & "') ")
+                    sbAR.Append("UPDATE AR SET AR.DebitAccountID=ISNULL(P.LiabilityAccountID,'" & cDefaultRetainerLiabilityAccount & "'),AR.ThisAccountID=ISNULL(P.LiabilityAccountID,'" & cDefaultRetainerLiabilityAccount & "') ")
                     sbAR.Append(" FROM ((TransactionTable TT INNER JOIN Project P  ON TT.ProjectID=P.ProjectID) INNER JOIN ARTransactionDetails AR ON AR.LinkedRecordID=TT.TransactionID) WHERE TT.PayID IS NULL AND TT.InvRetainerAmtApplied<>0 AND TT.InvRetainerAmtApplied IS NOT NULL  " &
-                 " AND AR.CreditAccountID='" & cDefaultRetainerLiabilityAccount & "'  " & " ")
+                 " AND AR.DebitAccountID='" & cDefaultRetainerLiabilityAccount & "'  " & " ")
                     ' In list runs the same ID filter is added. It refers to TT, which every
                     ' UPDATE here uses as an alias.
                     If Not pAllRecords Then
@@ -455,9 +455,9 @@ Partial Public Class BQAccounting
                     End If
                     gf_ExecuteQuery(sbAR.ToString, , 90)
                 Else
-                    sbAR.Append("UPDATE    ((TransactionTable TT INNER JOIN Project P  ON TT.ProjectID=P.ProjectID) INNER JOIN ARTransactionDetails AR ON AR.LinkedRecordID=TT.TransactionID)  SET AR.CreditAccountID=IIF(ISNULL(P.LiabilityAccountID),'" & cDefaultRetainerLiabilityAccount & "',P.LiabilityAccountID),AR.ThisAccountID=IIF(ISNULL(P.LiabilityAccountID),'" & cDefaultRetainerLiabilityAccount & "',P.LiabilityAccountID) ")
+                    sbAR.Append("UPDATE    ((TransactionTable TT INNER JOIN Project P  ON TT.ProjectID=P.ProjectID) INNER JOIN ARTransactionDetails AR ON AR.LinkedRecordID=TT.TransactionID)  SET AR.DebitAccountID=IIF(ISNULL(P.LiabilityAccountID),'" & cDefaultRetainerLiabilityAccount & "',P.LiabilityAccountID),AR.ThisAccountID=IIF(ISNULL(P.LiabilityAccountID),'" & cDefaultRetainerLiabilityAccount & "',P.LiabilityAccountID) ")
                     sbAR.Append(" WHERE TT.PayID IS NULL AND TT.InvRetainerAmtApplied<>0 AND TT.InvRetainerAmtApplied IS NOT NULL " &
-                 " AND AR.CreditAccountID='" & cDefaultRetainerLiabilityAccount & "' ")
+                 " AND AR.DebitAccountID='" & cDefaultRetainerLiabilityAccount & "' ")
                     If Not pAllRecords Then
                         sbAR.Append(strTransactionIDRestriction)
                     End If

@@ -1,0 +1,23 @@
+' Posting payments to the receivables (MeldaZa's BQAccounting, through WebSuite's mdlAP wrapper that
+' the payment pages call), run in process on a company database made from the schema that WebSuite
+' ships.
+Public Class Mends52BSiteTests
+    Inherits CompanySession
+
+    Private Const Payment As String = "52B00000-0000-0000-0000-000000000002"
+
+    Public Sub New()
+        Run("INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, PayID, TransactionPayAmtApplied, TransactionManInv) VALUES ('{" & Payment & "}', 'P52', 'I-52', '{52B00000-0000-0000-0000-0000000000AA}', 60, 0)")
+        ' The rows an earlier posting stored for the payment.
+        Run("INSERT INTO ARTransactionDetails (TransactionDetailID, LinkedRecordID, TransactionType, DebitAccountID, DebitAmount, ThisAccountID) VALUES ('{52B00000-0000-0000-0000-0000000000D1}', '{" & Payment & "}', 16, '12000', 60, '12000')",
+            "INSERT INTO ARTransactionDetails (TransactionDetailID, LinkedRecordID, TransactionType, CreditAccountID, CreditAmount, ThisAccountID) VALUES ('{52B00000-0000-0000-0000-0000000000D2}', '{" & Payment & "}', 16, '11000', 60, '11000')")
+    End Sub
+
+    ' Posting a payment again, when its rows can't be worked out, leaves the rows it had.
+    <Fact>
+    Public Sub PostingAPaymentAgainKeepsItsStoredRows()
+        WebSuite.mdlAP.gp_InsertPaymentsIntoAR(Payment, False, False, Nothing)
+        Assert.Equal("2", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & Payment & "}'"))
+    End Sub
+
+End Class
