@@ -1111,7 +1111,7 @@ Partial Public Class BQAccounting
 
 
                 End If
-                gf_ExecuteQuery("DELETE FROM APTransactionDetails WHERE DebitAmount IS NULL AND CreditAmount IS NULL", Nothing, 90)
+                gf_ExecuteQuery("DELETE FROM ARTransactionDetails WHERE DebitAmount IS NULL AND CreditAmount IS NULL" & lTransactionIDCondition.Replace("TransactionTable.TransactionID", "LinkedRecordID"), Nothing, 90)
             End If
         Catch ex As Exception
 
