@@ -8,7 +8,7 @@ Partial Public Class BQAccounting
     Public Sub DeleteARTransactionDetail(ByVal pTransactionID As String, Optional ByVal pTransactionIds As ArrayList = Nothing)
         Try
             SetDefaultAccounts()
-            If pTransactionID = "" AndAlso pTransactionIds Is Nothing Then Exit Sub
+            If pTransactionID = "" AndAlso (pTransactionIds Is Nothing OrElse pTransactionIds.Count = 0) Then Exit Sub
             Dim lsUpdateCL As String
             Dim lsWhere As String
             ' A non-empty single ID takes precedence, and the list is then ignored.
@@ -56,7 +56,7 @@ Partial Public Class BQAccounting
                 lsUpdateCL &= " '" & MakeUSDATE(Date.UtcNow, True) & "' AS LastUpdated, 1 AS OperationID"
             Else
                 ' Access date literals are delimited with #.
-                lsUpdateCL &= " #" & Date.UtcNow & "#  AS LastUpdated, 1 AS OperationID"
+                lsUpdateCL &= " #" & Date.UtcNow.ToString("MM/dd/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "#  AS LastUpdated, 1 AS OperationID"
             End If
 
             lsUpdateCL &= " FROM ARTransactionDetails "
@@ -65,7 +65,7 @@ Partial Public Class BQAccounting
             lsUpdateCL = "DELETE FROM  ARTransactionDetails WHERE " & lsWhere
             gf_ExecuteQuery(lsUpdateCL, Nothing, 90)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
