@@ -70,6 +70,9 @@ Partial Public Class BQAccounting
             If rsEL Is Nothing OrElse rsEL.Rows.Count = 0 Then Exit Sub
 
             For i = 0 To rsEL.Rows.Count - 1
+                bDeleteVB = False
+                bUpdateInfo = False
+                bMoveEL = False
 
                 If rsEL.Rows(i).Item("VendorBillID") Is DBNull.Value Then
                     ' Only entries with ApprovalStatus 2, ELPaid 0 and a nonzero Reimbursable get
@@ -193,11 +196,11 @@ Partial Public Class BQAccounting
                     End If
                 Else
 
-                    ' A bill the user created is only reposted. Exit Sub ends the whole call, so
-                    ' later entries in pELID are not processed.
+                    ' A bill the user created is only reposted, and the loop moves on to the next
+                    ' entry in pELID.
                     If rsEL.Rows(i).Item("IsSystem") Is DBNull.Value OrElse rsEL.Rows(i).Item("IsSystem") = 0 Then
                         InsertVBIntoAPTables(rsEL.Rows(i).Item("VendorBillID").ToString, PayeeType.VENDOR)
-                        Exit Sub
+                        Continue For
                     Else
 
                         ' ELPaid -1 and 1 both count as paid. The bill is then dropped only if it
@@ -298,9 +301,9 @@ nextrecord:
             Next
 
         Catch ex As Exception
-            ' Any exception ends the call without rethrowing. Statements already executed stay
-            ' written.
-            Exit Sub
+            ' Any exception ends the call and is passed on to the caller. Statements already
+            ' executed stay written.
+            Throw
         Finally
             If Not rsEL Is Nothing Then rsEL.Dispose()
             If Not rsAP2 Is Nothing Then rsAP2.Dispose()
@@ -325,9 +328,9 @@ nextrecord:
             If Not Guid.TryParse(pVBID, gVBID) Then Exit Sub
 
             If gs_DataProvider.ToUpper = "SQL" Then
-                sSQL = "INSERT INTO ChangeIDHistory VALUES ('VendorBill','" & pVBID & "','" & pVBID & "','" & EscapeSqlText(gs_UserID) & "','" & Date.UtcNow.ToString & "',1) "
+                sSQL = "INSERT INTO ChangeIDHistory VALUES ('VendorBill','" & pVBID & "','" & pVBID & "','" & EscapeSqlText(gs_UserID) & "','" & MakeUSDATE(Date.UtcNow, True) & "',1) "
             Else
-                sSQL = "INSERT INTO ChangeIDHistory VALUES ('VendorBill','" & pVBID & "','" & pVBID & "','" & EscapeSqlText(gs_UserID) & "',#" & Date.UtcNow.ToString & "#,1) "
+                sSQL = "INSERT INTO ChangeIDHistory VALUES ('VendorBill','" & pVBID & "','" & pVBID & "','" & EscapeSqlText(gs_UserID) & "',#" & MakeUSDATE(Date.UtcNow, True) & "#,1) "
             End If
 
             gf_ExecuteQuery(sSQL, Nothing, 90)
@@ -340,7 +343,7 @@ nextrecord:
 
         Catch ex As Exception
 
-            Exit Sub
+            Throw
         End Try
 
     End Sub
