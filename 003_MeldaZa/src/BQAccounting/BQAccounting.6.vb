@@ -53,7 +53,7 @@ Partial Public Class BQAccounting
 
                 ' The closing parenthesis keeps the OR chain grouped. Without it, "IS NULL AND a
                 ' OR b" would update rows matching b whatever their current value.
-                lTransactionIDs.Append(")")
+                If lTransactionIDs.Length > 0 Then lTransactionIDs.Append(")")
             End If
 
             ' SQL Server form: UPDATE alias SET ... FROM join. The Jet branch below puts the join
@@ -418,7 +418,7 @@ Partial Public Class BQAccounting
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -483,6 +483,7 @@ Partial Public Class BQAccounting
             Next
 
         Catch ex As Exception
+            Throw
         Finally
             ' The table is disposed whether or not a row fails.
             If lDT IsNot Nothing Then
