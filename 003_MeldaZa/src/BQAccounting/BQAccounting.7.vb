@@ -133,7 +133,8 @@ Namespace BQAccounting
                                                                " AND TEID=" & IIf(gs_DataProvider.ToUpper() = "SQL", "'" & pTEELID & "'", "{guid {" & pTEELID & "}};")
 
                 ' MAX reduces several matching bills to one bill number. A NULL result becomes ""
-                ' through the & "" concatenation.
+                ' through the & "" concatenation. A failing lookup here (the company file's TimeExpense
+                ' has no TEID) falls through to the counts below, whose errors count as linked.
                 lcSQL = gf_ExecuteQueryScalar(lcSQL, cnGlobalBQAccounting) & ""
 
                 If lcSQL <> "" Then
@@ -147,7 +148,7 @@ Namespace BQAccounting
 
                 ' Time entries are checked first, then expense entries. False is returned only
                 ' when neither table has a qualifying AP detail row for the id.
-                If Val(gf_ExecuteQueryScalar("SELECT Count(*) " & _
+                If Val(ExecuteScalarOrRaise("SELECT Count(*) " & _
                                 " FROM APTransactionDetails AD INNER JOIN TimeEntry TE ON AD.APTransactionID=TE.APTransactionID" & _
                                 " WHERE   TransactionType<>" & _
                                        TransactionType.Bill & _
@@ -158,7 +159,7 @@ Namespace BQAccounting
                                                " AND   TEID=" & IIf(gs_DataProvider.ToUpper() = "SQL", _
                                                                     "'" & pTEELID & "'", "{guid {" & pTEELID & "}}")) & "") = 0 Then
 
-                    If Val(gf_ExecuteQueryScalar("SELECT Count(*) " & _
+                    If Val(ExecuteScalarOrRaise("SELECT Count(*) " & _
                                    " FROM APTransactionDetails AD INNER JOIN ExpenseLog TE ON AD.APTransactionID=TE.APTransactionID" & _
                                    " WHERE  TransactionType<>" & _
                                        TransactionType.Bill & _
@@ -197,6 +198,20 @@ Namespace BQAccounting
 
             End Try
 
+        End Function
+
+        ''' <summary>
+        ''' Returns the first column of the first row as text, or "" for NULL. Errors are raised to
+        ''' the caller.
+        ''' </summary>
+        Private Function ExecuteScalarOrRaise(ByVal pString As String) As String
+            Using lcCmd As New OleDbCommand(pString, cnGlobalBQAccounting)
+                lcCmd.CommandType = CommandType.Text
+                lcCmd.CommandTimeout = 90
+                Dim lcValue As Object = lcCmd.ExecuteScalar()
+                If lcValue Is Nothing OrElse lcValue Is Convert.DBNull Then Return ""
+                Return lcValue.ToString()
+            End Using
         End Function
 
         ''' <summary>
