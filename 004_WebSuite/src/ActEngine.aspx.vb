@@ -47,6 +47,8 @@ Public Class ServerEngines_ActEngine
         m_InputDataString = m_InputDataString.Replace("'", "''")
         m_InputDataString = m_InputDataString.Replace("[", "")
         m_InputDataString = m_InputDataString.Replace("]", "")
+        m_InputDataString = m_InputDataString.Replace("*", "[*]")
+        m_InputDataString = m_InputDataString.Replace("%", "[%]")
 
         'Don't even bother to try if the user is just starting to type
         If m_InputDataString.Length <= 0 Then Exit Sub
@@ -100,7 +102,7 @@ Public Class ServerEngines_ActEngine
         'More on JSON format at http://www.json.org
         Dim writer As New JsonTextWriter(Response.Output)
         writer.WriteStartArray()
-        Dim ctr As Int16
+        Dim ctr As Integer
         For ctr = 0 To (m_DV1.Count - 1)
 
             writer.WriteStartObject()

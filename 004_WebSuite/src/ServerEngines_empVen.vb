@@ -43,6 +43,8 @@ Public Class ServerEngines_empVen
         m_InputDataString = m_InputDataString.Replace("'", "''")
         m_InputDataString = m_InputDataString.Replace("[", "")
         m_InputDataString = m_InputDataString.Replace("]", "")
+        m_InputDataString = m_InputDataString.Replace("*", "[*]")
+        m_InputDataString = m_InputDataString.Replace("%", "[%]")
         If m_InputDataString.Length <= 0 Then Exit Sub
 
 
@@ -111,7 +113,7 @@ Public Class ServerEngines_empVen
         Dim jsonWriter As New Jayrock.Json.JsonTextWriter(Response.Output)
 
         Dim iDS As String
-        Dim I As Int16
+        Dim I As Integer
 
         jsonWriter.WriteStartArray()
 

@@ -33,6 +33,8 @@ Public Class ServerEngines_getProjects
         m_InputDataString = m_InputDataString.Replace("'", "''")
         m_InputDataString = m_InputDataString.Replace("[", "")
         m_InputDataString = m_InputDataString.Replace("]", "")
+        m_InputDataString = m_InputDataString.Replace("*", "[*]")
+        m_InputDataString = m_InputDataString.Replace("%", "[%]")
         If m_InputDataString.Length <= 0 Then Exit Sub
 
         SnName = Request.QueryString("SnName")
@@ -89,7 +91,7 @@ Public Class ServerEngines_getProjects
 
         Dim iDS As String
 
-        Dim I As Int16
+        Dim I As Integer
 
         jsonWriter.WriteStartArray()
 

@@ -44,6 +44,8 @@ Class ServerEngines_ActEngine
         m_InputDataString = m_InputDataString.Replace("'", "''")
         m_InputDataString = m_InputDataString.Replace("[", "")
         m_InputDataString = m_InputDataString.Replace("]", "")
+        m_InputDataString = m_InputDataString.Replace("*", "[*]")
+        m_InputDataString = m_InputDataString.Replace("%", "[%]")
         If m_InputDataString.Length <= 0 Then Exit Sub
 
         m_MaxRecords = 1000
@@ -80,7 +82,7 @@ Class ServerEngines_ActEngine
         Dim jsonWriter As New Jayrock.Json.JsonTextWriter(Response.Output)
 
         Dim iDS As String
-        Dim I As Int16
+        Dim I As Integer
 
         jsonWriter.WriteStartArray()
 

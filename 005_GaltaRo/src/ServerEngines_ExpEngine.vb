@@ -42,6 +42,8 @@ Public Class ServerEngines_ExpEngine
         m_InputDataString = m_InputDataString.Replace("'", "''")
         m_InputDataString = m_InputDataString.Replace("[", "")
         m_InputDataString = m_InputDataString.Replace("]", "")
+        m_InputDataString = m_InputDataString.Replace("*", "[*]")
+        m_InputDataString = m_InputDataString.Replace("%", "[%]")
         If m_InputDataString.Length <= 0 Then Exit Sub
 
         m_DataProvider = Session("gs_DataProvider").ToString.ToUpper
@@ -86,7 +88,7 @@ Public Class ServerEngines_ExpEngine
         Dim jsonWriter As New Jayrock.Json.JsonTextWriter(Response.Output)
 
         Dim iDS As String
-        Dim I As Int16
+        Dim I As Integer
 
         jsonWriter.WriteStartArray()
 
