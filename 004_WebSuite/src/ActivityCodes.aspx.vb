@@ -406,7 +406,6 @@ Public Class ActivityCodes
             txtactcostrate.Visible = False
             txtactotbillrate.Visible = False
             ' Columns 10 and 11 hold the cost and bill rates.
-            gridActivity.Columns(9).Visible = False
             gridActivity.Columns(10).Visible = False
             gridActivity.Columns(11).Visible = False
         End If
@@ -2004,6 +2003,7 @@ Public Class ActivityCodes
                 ActivityID = Uri.EscapeDataString(Request.QueryString("ActivityID"))
             End If
 
+            ' Escaped a second time: FileAttach unescapes the ID again after the request's own decoding.
             Dim strJscript As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?" & "ID=" & Uri.EscapeDataString(ActivityID) & ""
             strJscript += "&Type=" & FileAttachmentEntryType.Activity & "'"
             If ActivityID <> "" Then
