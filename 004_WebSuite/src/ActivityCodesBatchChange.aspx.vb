@@ -112,8 +112,14 @@ Public Class ActivityCodesBatchChange
                     ' O'K becomes 'O''K'.
                     l_sb_sql.Append("'" & Replace(Server.UrlDecode(ViewState("SelectedActivityIDs")(l_int_Count)).ToString(), "'", "''") & "',")
                 Next
-                ' Drops the trailing comma, so "IN('A','B'," becomes "IN('A','B')".
-                l_str_SQL = l_sb_sql.ToString().Substring(0, l_sb_sql.ToString().Length - 1) & ")"
+                ' Drops the trailing comma, so "IN('A','B'," becomes "IN('A','B')". With no IDs the
+                ' list becomes "IN(NULL)", which matches no rows.
+                If l_sb_sql.ToString().EndsWith(",") Then
+                    l_sb_sql.Length -= 1
+                Else
+                    l_sb_sql.Append("NULL")
+                End If
+                l_str_SQL = l_sb_sql.ToString() & ")"
             End If
 
             l_odat_Activity = New OleDbDataAdapter(l_str_SQL, CType(Session("cnGlobal"), OleDbConnection))
