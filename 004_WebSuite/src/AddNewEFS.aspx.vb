@@ -117,7 +117,7 @@ Public Class AddNewEFS
             Session("da_ExpSchedule") = oDataAdapter
 
         Catch ex As Exception
-
+            Throw
         End Try
 
 
@@ -237,6 +237,7 @@ Public Class AddNewEFS
             CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
