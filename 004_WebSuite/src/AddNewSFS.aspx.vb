@@ -180,6 +180,7 @@ Public Class AddNewSFS
             ODataAdapter.Update(DtTable)
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -214,7 +215,7 @@ Public Class AddNewSFS
             odatatadapter.Fill(dtTable)
             dRow = dtTable.NewRow()
 
-            dRow("FSID") = txtSFSID.Text 'Insert record
+            dRow("FSID") = txtSFSID.Text.Trim 'Insert record
             dRow("FSName") = txtSFSDesc.Text 'Insert record
 
             If SFSBasedOn.Checked = True Then
@@ -236,15 +237,14 @@ Public Class AddNewSFS
             Session("NewSFSID") = txtSFSID.Text.Trim
             Session("ShowNewInfo") = True
             Session("NoRecords") = False
+
+            ' The details are copied only after the schedule row is inserted.
+            If SFSBasedOn.Checked = True Then
+                IsertSFSDetail()
+            End If
         Catch Excep As Exception
             gp_ExceptionHandler(Excep, False, "")
         End Try
-
-
-        ' The details are copied after the Try block that inserts the schedule row.
-        If SFSBasedOn.Checked = True Then
-            IsertSFSDetail()
-        End If
 
     End Sub
 
