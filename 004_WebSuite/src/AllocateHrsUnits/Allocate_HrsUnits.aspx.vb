@@ -59,7 +59,7 @@ Partial Public Class Project_AllocateHrsUnits
             Next
             Return pDataTable
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Private Function fp_EarlyFinishDetailQueryBuild(pDataTable As DataTable) As DataTable
@@ -116,7 +116,7 @@ Partial Public Class Project_AllocateHrsUnits
             Next
             Return pDataTable
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Private Sub fp_NextSevenWeeks()
@@ -141,8 +141,8 @@ Partial Public Class Project_AllocateHrsUnits
         ldt_Date = CDate(txtPeriodIncluding.Text)
         ls_Date = gf_ConvertDateToString(ldt_Date.Day, ldt_Date.Month, ldt_Date.Year)
         ldt_UseDate = DateValue(ls_Date)
-        ' Moves back 49 days.
-        ldt_UseDate = DateAdd(DateInterval.Day, -7 * 7, ldt_UseDate)
+        ' Moves back 35 days, the five weeks that the grid shows.
+        ldt_UseDate = DateAdd(DateInterval.Day, -5 * 7, ldt_UseDate)
         txtPeriodIncluding.Text = ldt_UseDate
         fp_SaveCalViewUserSettings()
         fp_fillCalView()
@@ -155,8 +155,8 @@ Partial Public Class Project_AllocateHrsUnits
         Dim lvt_LineID As String
 
         If chk_Conflict.Checked = True Then
-            If pStartDate IsNot DBNull.Value Then
-                If pEmployeeID IsNot DBNull.Value Then
+            If Not String.IsNullOrEmpty(pStartDate) Then
+                If Not String.IsNullOrEmpty(pEmployeeID) Then
                     lvt_LineID = pLineID.ToString()
                     ls_SQLString = "SELECT COUNT(*) FROM EmployeeProjectData WHERE "
                     ls_SQLString += "(EmployeeID = '" & Replace(pEmployeeID.ToString(), "'", "''") & "') "
@@ -357,9 +357,9 @@ Partial Public Class Project_AllocateHrsUnits
                 End If
                 If pSubTable IsNot Nothing AndAlso pSubTable.Rows.Count > 0 Then
                     If pViewBy = "Project" Then
-                        rowCollection = pSubTable.Select("EID = '" & ls_ID & "'")
+                        rowCollection = pSubTable.Select("EID = '" & Replace(ls_ID, "'", "''") & "'")
                     Else
-                        rowCollection = pSubTable.Select("EID = '" & ls_ID & "'")
+                        rowCollection = pSubTable.Select("EID = '" & Replace(ls_ID, "'", "''") & "'")
                     End If
                     ldcm_Value = 0
                     ' An ID with no matching sub rows gets no "Other Tasks" row.
