@@ -185,6 +185,8 @@ Partial Public Class Project_AllocateHrsUnits
         Catch ex As Exception
             ' Rows inserted before a failure stay in the database.
             gp_ExceptionHandler(ex, False, "")
+        Finally
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
         End Try
     End Sub
 
