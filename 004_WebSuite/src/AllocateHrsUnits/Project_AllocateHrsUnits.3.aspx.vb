@@ -48,7 +48,7 @@ Partial Public Class Project_AllocateHrsUnits
         If hdnDelay.Value <> txtDelay.Text.Trim Then
             'Check if the delay has changed.
             'Check what the delay was.
-            If IsDBNull(hdnDelay.Value) Then
+            If hdnDelay.Value.Trim = "" Then
                 ln_nDelay = 0
             Else
                 ln_nDelay = hdnDelay.Value
@@ -68,7 +68,7 @@ Partial Public Class Project_AllocateHrsUnits
         End If
 
         If hdnPercentComplete.Value <> txtPercentComplete.Text.Trim Then
-            If IsDBNull(txtPercentComplete.Text.Trim) = False Then
+            If txtPercentComplete.Text.Trim <> "" Then
                 If CDbl(txtPercentComplete.Text.Trim) >= 100 Then
                     fb_TaskCompleted = True
                 End If
@@ -341,7 +341,7 @@ Partial Public Class Project_AllocateHrsUnits
                     Query = Query & " (ProjectID + ' | ' + EmployeeID+ ' | ' +ID+ ' | ' + REPLACE(str(units),' ','')) AS TaskID from EmployeeProjectData  e1 "
                     Query = Query & " INNER JOIN (SELECT PredecessorTask FROM EmployeeProjectData where " & filtercol & " ='" & pID & "' "
                     Query = Query & ")x ON x.predecessortask=e1.lineid "
-                    If lb_OnNew Then
+                    If lb_OnNew OrElse Selectedids = "" Then
                         Query = Query & ")A;"
                     Else
                         Query = Query & ")A WHERE A.lineid NOT IN(" & Selectedids & ");"
@@ -357,7 +357,7 @@ Partial Public Class Project_AllocateHrsUnits
                     Query = Query & " (ProjectID + ' | ' + EmployeeID+ ' | ' +ID+ ' | ' + str(units)) AS TaskID from EmployeeProjectData  e1 "
                     Query = Query & " INNER JOIN (SELECT PredecessorTask FROM EmployeeProjectData where " & filtercol & " ='" & pID & "' "
                     Query = Query & ")x ON x.predecessortask=e1.lineid "
-                    If lb_OnNew Then
+                    If lb_OnNew OrElse Selectedids = "" Then
                         Query = Query & ")A;"
                     Else
                         Query = Query & ")A WHERE A.lineid NOT IN(" & Selectedids & ");"
@@ -381,6 +381,7 @@ Partial Public Class Project_AllocateHrsUnits
             End If
 
         Catch ex As Exception
+            ddPredecessorTask.Items.Clear()
         Finally
             If Not dt Is Nothing Then
                 dt.Dispose()
