@@ -147,12 +147,12 @@ Partial Public Class Project_AllocateHrsUnits
                 ls_SQL = "SELECT EmployeeID,IsGroup,NotificationMethod,NotifyUpon FROM NotificationMembers "
                 ls_SQL = ls_SQL & "WHERE (EntryType = " & NotificationType.Allocation & ") "
                 ls_SQL = ls_SQL & "AND (LinkedRecordID = '" & Replace(pLineID, "'", "''") & "') "
-                ls_SQL = ls_SQL & " AND NotifyUpon=1"
+                ls_SQL = ls_SQL & " AND (NotifyUpon=1"
                 If fb_TaskCompleted Then
                     ls_SQL = ls_SQL & " OR NotifyUpon=2"
                     fb_TaskCompleted = False
                 End If
-                ls_SQL = ls_SQL & ";"
+                ls_SQL = ls_SQL & ");"
 
                 Dim oDt As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, True)
                 If oDt.Rows.Count > 0 Then
