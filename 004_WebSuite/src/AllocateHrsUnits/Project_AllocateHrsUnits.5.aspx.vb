@@ -24,6 +24,8 @@ Partial Class Project_AllocateHrsUnits
     ''' Every query is built as text in a SQL Server form or a Jet form, chosen by gs_DataProvider.
     ''' </summary>
     Private Sub fp_fillCalViewByProject()
+        Dim ls_PlanningTE As String = ""
+        Dim ls_EmployeeSection As String = ""
         Try
             fp_GetDefaults()
             Dim ls_Columns As String
@@ -40,8 +42,6 @@ Partial Class Project_AllocateHrsUnits
             Dim ls_ltable As String
             Dim ls_HourEntry1 As String
             Dim li_WeekL As Integer
-            Dim ls_PlanningTE As String
-            Dim ls_EmployeeSection As String
 
             Dim li_Col As Integer
 
@@ -77,8 +77,8 @@ Partial Class Project_AllocateHrsUnits
 
             ls_ltable = ""
             ' Naming the copy with Now.Ticks gives each request its own table. It is dropped at
-            ' the end of the Try. An exception before that point goes to the Catch and leaves this
-            ' table, and any ticks-named table made below, in place.
+            ' the end of the Try. An exception before that point goes to the Catch, which drops this
+            ' table and any ticks-named table made below.
             ls_PlanningTE = "FeeScheduleRates" & Now.Ticks
             gf_ExecuteQuery(Session.Item("cnGlobal"), "SELECT *  INTO " & ls_PlanningTE & "  FROM FeeScheduleRates")
 
@@ -441,12 +441,12 @@ Partial Class Project_AllocateHrsUnits
                 ls_HourEntry1 = ls_HourEntry1 & " ) TE "
                 ls_HourEntry1 = ls_HourEntry1 & "ON EmpProjData.ProjectID=TE.ProjectID "
                 ' The lower StartDate bound is one year before the first interval. The third
-                ' '/'-separated field of larrDate(1) is read as the year Y, and every occurrence
-                ' of that text is replaced by Y-1, so plan rows that start up to a year earlier
+                ' '/'-separated field of larrDate(1) is read as the year Y and replaced by Y-1,
+                ' with February 29 moved to February 28, so plan rows that start up to a year earlier
                 ' are still read and their spans can land in the range. larrDate(1) must hold the
                 ' year as its third '/' field; with fewer fields this line throws.
                 ls_HourEntry1 = ls_HourEntry1 & "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>='" & _
-                                larrDate(1).Replace(CStr(CInt(larrDate(1).Split("/")(2))), CStr(CInt(larrDate(1).Split("/")(2)) - 1)) & _
+                                fs_YearEarlier(larrDate(1)) & _
                 "' AND StartDate<='" & _
                                 larrTo(fi_NumberofIntervals) & "')"
                 ' Project is left-joined so plan rows whose project has no Project record are
@@ -634,7 +634,7 @@ Partial Class Project_AllocateHrsUnits
                 ls_HourEntry1 = ls_HourEntry1 & " ) TE "
                 ls_HourEntry1 = ls_HourEntry1 & "ON EmpProjData.ProjectID=TE.ProjectID "
                 ls_HourEntry1 = ls_HourEntry1 & "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>=#" & _
-                                larrDate(1).Replace(CStr(CInt(larrDate(1).Split("/")(2))), CStr(CInt(larrDate(1).Split("/")(2)) - 1)) & _
+                                fs_YearEarlier(larrDate(1)) & _
                                 "# AND StartDate<=#" & larrTo(fi_NumberofIntervals) & "#)"
                 ls_HourEntry1 = ls_HourEntry1 &
                                 " Group BY EmpProjData.ProjectID) ProjData   LEFT JOIN Project P ON P.ProjectID=Projdata.ProjectID)  "
@@ -778,7 +778,7 @@ Partial Class Project_AllocateHrsUnits
                 ' their members' time through the EGID part of the union.
                 ls_HourEntry1 = ls_HourEntry1 & "ON EmpProjData.ProjectID=TE.ProjectID AND te.ActivityID=EmpProjData.id AND EmpProjData.EmployeeID=TE.EmployeeID "
                 ls_HourEntry1 = ls_HourEntry1 & "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>='" & _
-               larrDate(1).Replace(CStr(CInt(larrDate(1).Split("/")(2))), CStr(CInt(larrDate(1).Split("/")(2)) - 1)) & _
+               fs_YearEarlier(larrDate(1)) & _
                "' AND StartDate<='" & _
                                 larrTo(fi_NumberofIntervals) & "')"
                 ls_HourEntry1 = ls_HourEntry1 &
@@ -866,7 +866,7 @@ Partial Class Project_AllocateHrsUnits
                 ls_HourEntry1 = ls_HourEntry1 & " ) TE "
                 ls_HourEntry1 = ls_HourEntry1 & "ON EmpProjData.ProjectID=TE.ProjectID AND te.ActivityID=EmpProjData.id  AND EmpProjData.EmployeeID=TE.EmployeeID "
                 ls_HourEntry1 = ls_HourEntry1 & "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>=#" & _
-               larrDate(1).Replace(CStr(CInt(larrDate(1).Split("/")(2))), CStr(CInt(larrDate(1).Split("/")(2)) - 1)) & _
+               fs_YearEarlier(larrDate(1)) & _
                "# AND StartDate<=#" & _
                                 larrTo(fi_NumberofIntervals) & "#)"
                 ls_HourEntry1 = ls_HourEntry1 &
@@ -908,9 +908,35 @@ Partial Class Project_AllocateHrsUnits
             End If
             gf_ExecuteQuery(Session.Item("cnGlobal"), "Drop Table " & ls_PlanningTE & ";")
         Catch ex As Exception
+            Try
+                If ls_EmployeeSection <> "" AndAlso ((Session.Item("gs_DataProvider").ToUpper = "JET" AndAlso ls_EmployeeSection <> "EmployeeProjectData") _
+                   OrElse ddMode.SelectedItem.Text = "Smart View") Then
+                    gf_ExecuteQuery(Session.Item("cnGlobal"), "Drop Table " & ls_EmployeeSection & ";")
+                End If
+            Catch
+            End Try
+            Try
+                If ls_PlanningTE <> "" Then
+                    gf_ExecuteQuery(Session.Item("cnGlobal"), "Drop Table " & ls_PlanningTE & ";")
+                End If
+            Catch
+            End Try
             gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Returns the M/D/YYYY date text (as MakeUSDATE writes it) one year earlier; February 29
+    ''' becomes February 28.
+    ''' </summary>
+    Private Function fs_YearEarlier(ByVal as_Date As String) As String
+        Dim larr_Parts() As String = as_Date.Split("/"c)
+        If Val(larr_Parts(0)) = 2 AndAlso Val(larr_Parts(1)) = 29 Then
+            larr_Parts(1) = "28"
+        End If
+        larr_Parts(2) = CStr(CInt(larr_Parts(2)) - 1)
+        Return String.Join("/", larr_Parts)
+    End Function
 #End Region
 
 End Class
