@@ -409,6 +409,7 @@ Public Class ProjectsSiteTests
         Dim lsPage As String = LoginSite.GetPage(lsUrl, mcSession)
         lsPage = LoginSite.PostBack(lsUrl, lsPage, "txtProject", mcSession, "txtProject=PSTP:01")
         Assert.Contains("cannot be after End Date", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE1", "txtActivity=PSTDES", "txtControlUnits=10", "txtStartDate=12/05/2026", "txtEndDate=12/01/2026"))
+        Assert.Contains("must be valid dates", LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE1", "txtActivity=PSTDES", "txtControlUnits=10", "txtStartDate=12/01/2026", "txtEndDate=12/32/2026"))
         lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE1", "txtActivity=PSTDES", "txtControlUnits=10", "txtStartDate=12/01/2026", "txtEndDate=12/10/2026")
         lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmployee=PSTE2", "txtActivity=PSTDES", "txtControlUnits=4", "txtStartDate=12/02/2026", "txtEndDate=12/03/2026")
         Assert.Equal("PSTE1|10.0|2026-12-01 00:00:00;PSTE2|4.0|2026-12-02 00:00:00", Row("SELECT group_concat(EmployeeID||'|'||Units||'|'||StartDate, ';') FROM (SELECT * FROM EmployeeProjectData WHERE ProjectID='PSTP:01' ORDER BY EmployeeID)"))

@@ -397,6 +397,10 @@ Namespace AllocateHrsUnits
             If lsapplyDate <> "" Then
                 If lseffectiveDate <> "" Then
                     If lsapplyDate <> lseffectiveDate Then
+                        If Not IsDate(lsapplyDate) OrElse Not IsDate(lseffectiveDate) Then
+                            Alert.Show("Start Date and End Date of the Task must be valid dates", "", False, "", Me.Page.Title)
+                            Exit Sub
+                        End If
                         If CDate(lsapplyDate) > CDate(lseffectiveDate) Then
                             Alert.Show("Start Date of the Task cannot be after End Date", "", False, "", Me.Page.Title)
                             Exit Sub
@@ -498,15 +502,14 @@ Namespace AllocateHrsUnits
                 lnkSave.Enabled = False
                 Call fp_SendNotificationsAndEmails("ALLOCATION", "", "", "", 0, "", 0.0, "")
                 fp_New()
+                ' This cleanup runs only after a successful insert. After a failed insert all
+                ' fields keep what the user entered.
+                txtActivity.Text = String.Empty
+                txtControlUnits.Text = String.Empty
+                hdnActivity.Value = String.Empty
+                hdnExpense.Value = String.Empty
+                hdnEmployee.Value = String.Empty
             End If
-            ' This cleanup runs after both a failed and a successful insert. After a failed insert
-            ' the activity, units and hidden type flags are still cleared, while the other fields
-            ' keep what the user entered.
-            txtActivity.Text = String.Empty
-            txtControlUnits.Text = String.Empty
-            hdnActivity.Value = String.Empty
-            hdnExpense.Value = String.Empty
-            hdnEmployee.Value = String.Empty
             ' The log is reached after either insert result, but not after the early exits for
             ' missing IDs or bad dates.
             Call WriteToEventLogFile(Session("gs_UserID").ToString(), "Project Control", "New", txtProject.Text)
