@@ -213,6 +213,7 @@ Partial Public Class Project_AllocateHrsUnits
         If ls_CustomerContact = "" And (ls_To1 <> "" Or ls_To2 <> "") Then
             If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
                 ClientScript.RegisterClientScriptBlock(GetType(SubmitForm), "Warning!", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','Your email address is blank in the Employee screen and therefore cannot send email.'); </script>")
+                Exit Sub
             Else
                 ClientScript.RegisterClientScriptBlock(GetType(SubmitForm), "Warning!", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','Please specify an Outgoing Email Address in Mail Settings.'); </script>")
                 Exit Sub
