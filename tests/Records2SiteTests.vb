@@ -41,6 +41,30 @@ Public Class Records2SiteTests
         End Try
     End Sub
 
+    ''' <summary>A calendar whose first week begins on Sunday February 29 (2032) still reads the
+    ''' allocations, under its project and under its employee (the lower bound a year earlier is
+    ''' February 28).</summary>
+    <Fact>
+    Public Sub TheCalendarViewReadsAWeekThatBeginsOnFebruary29()
+        Const Url As String = "Project/AllocateHrsUnits.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpBillRate) VALUES ('R2SE2', 'Ray', 'Leap', 'Active', 0, 100)")
+        Try
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('R2SP2:01', 'R2S Leap', 'Active', 'SUPERVISOR')")
+            LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'R2SP2:01'")
+            LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsExpense, IsItemGroup, IsEmployeeGroup, Units, StartDate, EndDate) " &
+                              "VALUES ('{52000000-0000-0000-0000-000000000002}', 'R2SE2', 'R2SP2:01', 'R2SA:', 0, 0, 0, 40, '2032-03-02 00:00:00', '2032-03-15 00:00:00')")
+            Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkCalView", lcSession)
+            lsPage = LoginSite.PostBack(Url, lsPage, "lnkRefresh", lcSession,
+                                        "ddViewByCalView=Project, Hours", "ddInterval=Week", "ddMode=Distributive View", "txtPeriodIncluding=3/2/2032")
+            Assert.Matches("R2SP2:01</td><td[^>]*>&nbsp;</td><td[^>]*>R2S Leap</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td>", lsPage)
+            lsPage = LoginSite.PostBack(Url, lsPage, "ddViewByCalView", lcSession, "ddViewByCalView=Employee, Hours")
+            Assert.Matches("R2SE2</td><td[^>]*>Ray Leap</td><td>R2SE2</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td>", lsPage)
+        Finally
+            LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'R2SP2:01'")
+        End Try
+    End Sub
+
     ''' <summary>A PO number typed in View Previous POs opens that order, not the one shown.</summary>
     <Fact>
     Public Sub ATypedPONumberOpensItsOrder()

@@ -24,6 +24,9 @@ Partial Class Project_AllocateHrsUnits
 
     Private Sub fp_fillCalViewByEmployee()
 
+        Dim strFSRData As String = ""
+        Dim strLineType As String = ""
+
         Try
 
 
@@ -43,8 +46,6 @@ Partial Class Project_AllocateHrsUnits
             Dim strInterval As String
             Dim strBeginDate() As String
             Dim strEndDate() As String
-            Dim strFSRData As String
-            Dim strLineType As String
             Dim strQuery As String
             Dim intCounter As Integer
             Dim intMaxCounter As Integer
@@ -363,10 +364,11 @@ Partial Class Project_AllocateHrsUnits
 
                 ' The lower bound for StartDate is the first interval's begin date with its year
                 ' text lowered by one: a begin date in year Y, written MM/DD/YYYY, becomes the
-                ' same month and day in Y-1. Allocations that start up to a year before the grid
+                ' same month and day in Y-1, with February 29 becoming February 28. Allocations
+                ' that start up to a year before the grid
                 ' but run into it are still read, so the spread columns can count their later
                 ' segments.
-                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>='" & strBeginDate(1).Replace(CStr(CInt(strBeginDate(1).Split("/")(2))), CStr(CInt(strBeginDate(1).Split("/")(2)) - 1)) & "' AND StartDate<='" & strEndDate(fi_NumberofIntervals) & "')"
+                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>='" & fs_YearEarlier(strBeginDate(1)) & "' AND StartDate<='" & strEndDate(fi_NumberofIntervals) & "')"
                 strQuery &= " Group BY EmpProjdata.EmployeeID) EmpData "
                 strQuery &= "Left JOIN Employee E ON E.EmployeeID=EmpData.EmployeeID  "
 
@@ -476,7 +478,7 @@ Partial Class Project_AllocateHrsUnits
                 strQuery &= "ON EmpProjData.EmployeeID=TE.EmployeeID "
 
 
-                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>=#" & strBeginDate(1).Replace(CStr(CInt(strBeginDate(1).Split("/")(2))), CStr(CInt(strBeginDate(1).Split("/")(2)) - 1)) & "#  AND StartDate<=#" & strEndDate(fi_NumberofIntervals) & "# )"
+                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>=#" & fs_YearEarlier(strBeginDate(1)) & "#  AND StartDate<=#" & strEndDate(fi_NumberofIntervals) & "# )"
                 strQuery &= "Group BY EmpProjData.EmployeeID) EmpData "
                 strQuery &= "LEFT JOIN Employee E ON E.EmployeeID=EmpData.EmployeeID  "
 
@@ -593,7 +595,7 @@ Partial Class Project_AllocateHrsUnits
                 ' time in the range.
                 strQuery &= "ON EmpProjdata.EmployeeID=TE.EmployeeID AND te.ActivityID=EmpProjdata.id  AND EmpProjdata.ProjectID=TE.ProjectID "
 
-                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>='" & strBeginDate(1).Replace(CStr(CInt(strBeginDate(1).Split("/")(2))), CStr(CInt(strBeginDate(1).Split("/")(2)) - 1)) & "'  AND StartDate<='" & strEndDate(fi_NumberofIntervals) & "' )"
+                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>='" & fs_YearEarlier(strBeginDate(1)) & "'  AND StartDate<='" & strEndDate(fi_NumberofIntervals) & "' )"
                 strQuery &= "Group BY EmpProjdata.EmployeeID,EmpProjdata.ProjectID,EmpProjdata.ID) EmpData "
                 strQuery &= "LEFT JOIN Activity A ON A.ActivityID=EmpData.ID)  "
                 If ddViewByCalView.SelectedItem.Text.EndsWith("Amounts") Then
@@ -691,7 +693,7 @@ Partial Class Project_AllocateHrsUnits
                 strQuery &= " ) TE "
                 strQuery &= "ON EmpProjData.EmployeeID=TE.EmployeeID AND te.ActivityID=EmpProjData.id  "
                 strQuery &= "AND EmpProjData.ProjectID=TE.ProjectID "
-                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>=#" & strBeginDate(1).Replace(CStr(CInt(strBeginDate(1).Split("/")(2))), CStr(CInt(strBeginDate(1).Split("/")(2)) - 1)) & "#  AND StartDate<=#" & strEndDate(fi_NumberofIntervals) & "# )"
+                strQuery &= "WHERE EmpProjdata.IsExpense = 0 AND (StartDate>=#" & fs_YearEarlier(strBeginDate(1)) & "#  AND StartDate<=#" & strEndDate(fi_NumberofIntervals) & "# )"
                 strQuery &= "Group BY EmpProjData.EmployeeID,EmpProjData.ProjectID,EmpProjData.ID)  EmpData  "
                 strQuery &= "LEFT JOIN Activity A ON A.ActivityID=EmpData.ID)   "
                 If ddViewByCalView.SelectedItem.Text.EndsWith("Amounts") Then
@@ -757,6 +759,19 @@ End_Sub:
             Exit Sub
 
         Catch ex As Exception
+            ' remove the per-request temporary tables, if they were created
+            If strLineType <> "" AndAlso strLineType <> "EmployeeProjectData" AndAlso strLineType <> "EPDWeekDetails" AndAlso strLineType <> "EPDMonthDetails" Then
+                Try
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "Drop Table " & strLineType & ";")
+                Catch
+                End Try
+            End If
+            If strFSRData <> "" Then
+                Try
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "Drop Table " & strFSRData & ";")
+                Catch
+                End Try
+            End If
             gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
