@@ -189,7 +189,7 @@ Public Class BL_Payments
     Public Property SkipEmployeeControl() As Boolean
         Get
             Dim lreturn As Boolean
-            Return lreturn
+            Return m_SkipEmployeeControl
         End Get
         Set(ByVal value As Boolean)
             m_SkipEmployeeControl = value
