@@ -481,7 +481,11 @@ Namespace BQENUMS
                 m_Query.Append(" FROM PaymentArchive INNER JOIN TransactionArchive ON PaymentArchive.PayID = TransactionArchive.PayID")
 
                 If m_ReferenceNum <> "" Then
-                    m_Query.Append(" WHERE TransactionArchive.ReferenceNum = '" & SqlText(m_ReferenceNum) & "'")
+                    If m_ReferenceField <> "" Then
+                        m_Query.Append(" WHERE TransactionArchive." & m_ReferenceField & " = '" & SqlText(m_ReferenceNum) & "'")
+                    Else
+                        m_Query.Append(" WHERE TransactionArchive.ReferenceNum = '" & SqlText(m_ReferenceNum) & "'")
+                    End If
                 End If
 
             End If
