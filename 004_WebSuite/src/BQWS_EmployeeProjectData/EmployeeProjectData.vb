@@ -83,7 +83,7 @@ Namespace BQWS_EmployeeProjectData
         ' Replaces the load query, so whichever of EmployeeID and ProjectID is set last decides
         ' the filter, and the other is not applied. The new query takes effect on the next load,
         ' not immediately.
-        _GetEmployeeProjectDataQuery = "SELECT * FROM EmployeeProjectData WHERE EmployeeProjectData.EMPLOYEEID='" & SqlQuote(_EmployeeID) & "';"
+        _GetEmployeeProjectDataQuery = "SELECT * FROM EmployeeProjectData WHERE EmployeeProjectData.EMPLOYEEID='" & SqlQuote(_EmployeeID) & "'"
       End Set
     End Property
 
@@ -529,8 +529,10 @@ Namespace BQWS_EmployeeProjectData
         rtnValue = True
         Return rtnValue
       Catch ex As Exception
-        ' The message is left unchanged on an exception. An activity row saved before the failure
-        ' stays saved.
+        ' On an exception, the provider's text becomes the message and unsaved rows are discarded.
+        ' An activity row saved before the failure stays saved.
+        _dt_EmployeeProjectData.RejectChanges()
+        _RtnMessage = ex.Message
         Return False
       End Try
     End Function
@@ -540,15 +542,16 @@ Namespace BQWS_EmployeeProjectData
     ''' </summary>
     Public Function DeleteRecord() As Boolean
       Dim lineIdValue As String = _LineID.ToString()
+      Dim lineDelQuery As String = _DelQuery
       Try
         If _DatabaseType = BQENUMS.BQWS_DataBaseType.MSAccess Then
-          ' Access takes the key as a brace-wrapped literal, SQL Server as quoted text. A LineID
+          ' Access takes the key as a guid literal, SQL Server as quoted text. A LineID
           ' that is not a GUID throws inside GuidText and is reported as a delete error.
-          _DelQuery += "{" + GuidText(lineIdValue) + "}"
+          lineDelQuery += "{guid {" + GuidText(lineIdValue) + "}}"
         Else
-          _DelQuery += "'{" + GuidText(lineIdValue) + "}'"
+          lineDelQuery += "'{" + GuidText(lineIdValue) + "}'"
         End If
-        mdlGDataAccess.gf_ExecuteQuery(_Connection, _DelQuery)
+        mdlGDataAccess.gf_ExecuteQuery(_Connection, lineDelQuery)
         _RtnMessage = "Data deleted successfully."
         Return True
       Catch ex As Exception
@@ -681,7 +684,7 @@ Namespace BQWS_EmployeeProjectData
             ldr_Rows(0)("Units") = _EUnits
 
             If lb_UpdateBasicData = True Then  'Cases where this call is from Basic Team Member Info & Skill
-              ldr_Rows(0)("IsItemGroup") = _IsGroup
+              ldr_Rows(0)("IsItemGroup") = _IsExpGroup
               ldr_Rows(0)("IsEmployeeGroup") = _IsEmpGroup  'AP2019
             End If
             If _Priority <> 0 Then
@@ -708,7 +711,7 @@ Namespace BQWS_EmployeeProjectData
               ldr_Rows(0)("EmployeeID") = _EmployeeID
               ldr_Rows(0)("ID") = _ExpenseID
               ldr_Rows(0)("IsExpense") = _IsExpense
-              ldr_Rows(0)("IsItemGroup") = _IsGroup
+              ldr_Rows(0)("IsItemGroup") = _IsExpGroup
               ldr_Rows(0)("IsEmployeeGroup") = _IsEmpGroup  'AP2019
             End If
             ldr_Rows(0)("Units") = _EUnits
@@ -779,9 +782,11 @@ Namespace BQWS_EmployeeProjectData
       Dim ldrEmployeeProjectData() As DataRow
       If Not CheckForDuplicateRecord(ID) Then
         ldrEmployeeProjectData = _dt_EmployeeProjectData.Select("ProjectID='" & SqlQuote(_ProjectID) & "' AND EmployeeID='" & SqlQuote(_EmployeeID) & "' AND ID='" & SqlQuote(ID) & "'")
-        _EUnits = ldrEmployeeProjectData(0)("Units")
-        _AUnits = ldrEmployeeProjectData(0)("Units")
-        Return ldrEmployeeProjectData(0)("Units")
+        If ldrEmployeeProjectData.Length > 0 Then
+          _EUnits = ldrEmployeeProjectData(0)("Units")
+          _AUnits = ldrEmployeeProjectData(0)("Units")
+          Return ldrEmployeeProjectData(0)("Units")
+        End If
       End If
     End Function
 
