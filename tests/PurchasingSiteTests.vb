@@ -275,4 +275,53 @@ Public Class PurchasingSiteTests
         Assert.Contains("<script language=Javascript>window.close();</script>", LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "txtRef=PST-R1"))
     End Sub
 
+    ' A credit memo of client PST-C52 applied to two invoices, each transaction with an AR detail row
+    ' as the accounting writes it; the page is left with the memo selected in its list (Cancel shows it).
+    Private Function SelectedMemoOnTwoInvoices(ByVal pcSession As System.Net.CookieContainer) As String
+        Const Url As String = "Payments/CreditMemo.aspx"
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('PST-C52', 'Pst Birch', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus, NoTax) VALUES ('PST-P52', 'Pst Shed', 'PST-C52', 'Hourly', 0, 'Active', 0)")
+        LoginSite.Execute("DELETE FROM ARTransactionDetails WHERE CreditAccountID = 'PST-52'")
+        For Each lsTable In {"TransactionTable", "TransactionArchive"}
+            LoginSite.Execute("DELETE FROM " & lsTable & " WHERE ProjectID = 'PST-P52'")
+        Next
+        LoginSite.Execute("DELETE FROM Payment WHERE ClientID = 'PST-C52'")
+        LoginSite.Execute("DELETE FROM PaymentArchive WHERE ClientID = 'PST-C52'")
+        For Each lsInvoice In {"PST-D1|300", "PST-D2|200"}
+            LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                              "VALUES (@p0, @p1, 'PST-P52', 'PST-C52', '2026-05-04 00:00:00', '2026-05-04 00:00:00', @p2, @p2, 0, 0, 0, 0, 0, 0, 1, '$|,|.')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsInvoice.Split("|"c)(0), lsInvoice.Split("|"c)(1))
+        Next
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, pcSession), "txtClientID", pcSession, "txtClientID=PST-C52")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtProjectID", pcSession, "txtProjectID=PST-P52")
+        Dim lsRow1 As String = Regex.Match(lsPage, ">PST-D1<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsRow2 As String = Regex.Match(lsPage, ">PST-D2<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        LoginSite.PostBack(Url, lsPage, "lnkSave", pcSession, "hdnSave=True", "txtAmount=150", lsRow1 & "$chkSel=on", lsRow1 & "$txtAmntApp=100", lsRow2 & "$chkSel=on", lsRow2 & "$txtAmntApp=50")
+        For Each lsTransaction In LoginSite.Scalar("SELECT group_concat(TransactionID) FROM TransactionTable WHERE ProjectID = 'PST-P52' AND PayID IS NOT NULL").Split(","c)
+            LoginSite.Execute("INSERT INTO ARTransactionDetails (TransactionDetailID, LinkedRecordID, CreditAccountID) VALUES (@p0, @p1, 'PST-52')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsTransaction)
+        Next
+        Assert.Equal("2", LoginSite.Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE CreditAccountID = 'PST-52'"))
+        lsPage = LoginSite.PostBack(Url, LoginSite.GetPage(Url, pcSession), "txtClientID", pcSession, "txtClientID=PST-C52")
+        lsPage = LoginSite.PostBack(Url, lsPage, "lnkCancel", pcSession)
+        Return LoginSite.PostBack(Url, lsPage, Regex.Match(lsPage, "__doPostBack\(&#39;(gridCmbCreditMemo\$ctl\d+\$ctl00)&#39;").Groups(1).Value, pcSession)
+    End Function
+
+    ' Deleting a credit memo applied to two invoices removes the AR details of both transactions.
+    <Fact>
+    Public Sub DeletingACreditMemoRemovesTheArDetailsOfEachInvoice()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.PostBack("Payments/CreditMemo.aspx", SelectedMemoOnTwoInvoices(lcSession), "lnkDelete", lcSession)
+        Assert.Equal("0|0", LoginSite.Scalar("SELECT (SELECT COUNT(*) FROM Payment WHERE ClientID = 'PST-C52') || '|' || COUNT(*) FROM ARTransactionDetails WHERE CreditAccountID = 'PST-52'"))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'PST-P52'")
+    End Sub
+
+    ' Voiding a credit memo moves it and its transactions to the archive and removes their AR details.
+    <Fact>
+    Public Sub VoidingACreditMemoArchivesItAndRemovesItsArDetails()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.PostBack("Payments/CreditMemo.aspx", SelectedMemoOnTwoInvoices(lcSession), "lnkVoid", lcSession)
+        Assert.Equal("PST-D1,PST-D2", LoginSite.Scalar("SELECT group_concat(TransactionInvNum) FROM (SELECT TransactionInvNum FROM TransactionArchive WHERE ProjectID = 'PST-P52' ORDER BY TransactionInvNum)"))
+        Assert.Equal("0|0", LoginSite.Scalar("SELECT (SELECT COUNT(*) FROM Payment WHERE ClientID = 'PST-C52') || '|' || COUNT(*) FROM ARTransactionDetails WHERE CreditAccountID = 'PST-52'"))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'PST-P52'")
+    End Sub
+
 End Class

@@ -482,14 +482,14 @@ Partial Public Class CreditMemo
 
         If psortExpression <> "" Then
             dv.Sort = ""
-            If blnToggle = True Then
+            If CBool(ViewState("blnToggle")) = True Then
                 dv.Sort = psortExpression & " ASC "
                 pLastSortOrder = psortExpression & " ASC " 'sort on the clicked column
             Else
                 dv.Sort = psortExpression & " DESC "
                 pLastSortOrder = psortExpression & " DESC " 'sort on the clicked column
             End If
-            blnToggle = Not blnToggle 'toggle direction
+            ViewState("blnToggle") = Not CBool(ViewState("blnToggle")) 'toggle direction
         End If
         pDtempToSort = dv.ToTable
         BindGrid(pGrid, pDtempToSort)
@@ -1064,7 +1064,7 @@ Partial Public Class CreditMemo
                                 Dr("EmployeeID") = Session("gs_UserID")
 
                                 Dim ConnObj As OleDbConnection = HttpContext.Current.Session("cnGlobal")
-                                Dim dtproject As DataTable = gf_GetDataTable2(ConnObj, "SELECT  ARAccountID,IncomeAccountID FROM PROJECT WHERE ProjectID='" & Dr("ProjectID") & "';", True)
+                                Dim dtproject As DataTable = gf_GetDataTable2(ConnObj, "SELECT  ARAccountID,IncomeAccountID FROM PROJECT WHERE ProjectID='" & Dr("ProjectID").ToString.Replace("'", "''") & "';", True)
                                 If dtproject IsNot Nothing AndAlso dtproject.Rows.Count > 0 Then
                                     If Not IsDBNull(dtproject(0)("ARAccountID")) Then Dr("ARAccountID") = dtproject(0)("ARAccountID")
                                     If Not IsDBNull(dtproject(0)("IncomeAccountID")) Then Dr("IncomeAccountID") = dtproject(0)("IncomeAccountID")
@@ -1074,8 +1074,8 @@ Partial Public Class CreditMemo
                                 End If
                                 dtproject = Nothing
                                 Try
-                                    Dr("ReferenceNum") = gf_ExecuteQueryScalar("SELECT MAX(ReferenceNum) FROM TransactionTable WHERE TransactionInvNum = '" & gridP.Items(iColCounter).Cells(3).Text.Trim & "';", HttpContext.Current.Session("cnGlobal"))
-                                    Dr("RFNumber") = gf_ExecuteQueryScalar("SELECT MAX(RFNumber) FROM TransactionTable WHERE TransactionInvNum = '" & gridP.Items(iColCounter).Cells(3).Text.Trim & "';", HttpContext.Current.Session("cnGlobal"))
+                                    Dr("ReferenceNum") = gf_ExecuteQueryScalar("SELECT MAX(ReferenceNum) FROM TransactionTable WHERE TransactionInvNum = '" & gridP.Items(iColCounter).Cells(3).Text.Trim.Replace("'", "''") & "';", HttpContext.Current.Session("cnGlobal"))
+                                    Dr("RFNumber") = gf_ExecuteQueryScalar("SELECT MAX(RFNumber) FROM TransactionTable WHERE TransactionInvNum = '" & gridP.Items(iColCounter).Cells(3).Text.Trim.Replace("'", "''") & "';", HttpContext.Current.Session("cnGlobal"))
                                 Catch ex2 As Exception
                                 End Try
 
@@ -1091,7 +1091,7 @@ Partial Public Class CreditMemo
                                         & "TransactionInvSendBillFlag = 'B' WHERE "
 
                                 strSQL = strSQL _
-                                    & "(TransactionInvNum = '" & gridP.Items(iColCounter).Cells(3).Text & "' AND " _
+                                    & "(TransactionInvNum = '" & gridP.Items(iColCounter).Cells(3).Text.Replace("'", "''") & "' AND " _
                                     & "PayID IS Null);"
                                 gf_ExecuteQuery(Session("cnGlobal"), strSQL)
                             End If
@@ -1165,6 +1165,7 @@ Partial Public Class CreditMemo
                 End If
             End If
         Catch ex As Exception
+            mdlGProc.gp_ExceptionHandler(ex, True, "")
         End Try
     End Sub
 
@@ -1307,7 +1308,7 @@ Partial Public Class CreditMemo
 
                 ViewState("fb_deleteRetPay") = True
                 fp_deleteRetainerPayment(True)
-                ff_CopyPayment()
+                If ff_CopyPayment() = False Then ViewState("fb_deleteRetPay") = False
                 If ViewState("fb_deleteRetPay") = True Then
 
                     'Adding methods to delete 
@@ -1332,15 +1333,14 @@ Partial Public Class CreditMemo
         Dim paymentID As String
         'Copy Payment and TransactionTable
         Dim tempSQL As String
-        Dim ret As String
 
         paymentID = gridCmbCreditMemo.SelectedItem.Cells(2).Text
         tempSQL = "DELETE FROM Payment "
-        tempSQL = tempSQL & "WHERE Payment.PayID ='" & paymentID.ToString & "';" 'GUID CHANGE
-        gf_ExecuteQuery(Session("cnGlobal"), tempSQL)
-
-        tempSQL = "DELETE FROM TransactionTable "
-        tempSQL = tempSQL & "WHERE TransactionTable.PayID ='" & paymentID.ToString & "';" 'GUID CHANGE
+        If UCase(Session("gs_DataProvider")) = "SQL" Then
+            tempSQL = tempSQL & "WHERE Payment.PayID ='" & paymentID.ToString & "';" 'GUID CHANGE
+        Else
+            tempSQL = tempSQL & "WHERE Payment.PayID ={guid {" & paymentID.ToString & "}};" 'GUID CHANGE
+        End If
         gf_ExecuteQuery(Session("cnGlobal"), tempSQL)
 
         'INS START 17669 (02/06/2008)
@@ -1350,11 +1350,23 @@ Partial Public Class CreditMemo
         If UCase(Session("gs_DataProvider")) = "SQL" Then   'INS 102205
             tempSQL = tempSQL & " PayID='" & paymentID.ToString & "'" 'GUID CHANGE
         Else
-            tempSQL = tempSQL & " PayID={ guid{" & paymentID.ToString & "}}" 'GUID CHANGE
+            tempSQL = tempSQL & " PayID={guid {" & paymentID.ToString & "}}" 'GUID CHANGE
         End If
-        ret = gf_ExecuteQueryScalar(tempSQL, Session("cnGlobal"))
-        mdlAP.gp_DeleteARTransactionDetail(ret)
+        Dim dtTrans As DataTable = gf_GetDataTable2(Session("cnGlobal"), tempSQL, True)
+        If dtTrans IsNot Nothing Then
+            For Each drTrans As DataRow In dtTrans.Rows
+                mdlAP.gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
+            Next
+        End If
         'INS END 17669
+
+        tempSQL = "DELETE FROM TransactionTable "
+        If UCase(Session("gs_DataProvider")) = "SQL" Then
+            tempSQL = tempSQL & "WHERE TransactionTable.PayID ='" & paymentID.ToString & "';" 'GUID CHANGE
+        Else
+            tempSQL = tempSQL & "WHERE TransactionTable.PayID ={guid {" & paymentID.ToString & "}};" 'GUID CHANGE
+        End If
+        gf_ExecuteQuery(Session("cnGlobal"), tempSQL)
 
     End Sub
 
@@ -1373,7 +1385,7 @@ Partial Public Class CreditMemo
             PaymentID = gridCmbCreditMemo.SelectedItem.Cells(2).Text
 
             'Copy Transaction Table
-            tempSQL = "SELECT * FROM TransactionTable WHERE TransactionTable.PayID ='" & PaymentID.ToString & "';" 'GUID CHANGE
+            If UCase(Session("gs_DataProvider")) = "SQL" Then tempSQL = "SELECT * FROM TransactionTable WHERE TransactionTable.PayID ='" & PaymentID.ToString & "';" Else tempSQL = "SELECT * FROM TransactionTable WHERE TransactionTable.PayID ={guid {" & PaymentID.ToString & "}};" 'GUID CHANGE
             rs_TransTable = New DataSet
             objSel = New OleDbDataAdapter(tempSQL, CType(Session("cnGlobal"), OleDbConnection))
             objSel.Fill(rs_TransTable, "TransactionTable")
@@ -1390,7 +1402,7 @@ Partial Public Class CreditMemo
             rs_TransTable.Clear()
             'Copy Payment
 
-            tempSQL = "SELECT * FROM Payment WHERE Payment.PayID ='" & PaymentID.ToString & "';" 'GUID CHANGE
+            If UCase(Session("gs_DataProvider")) = "SQL" Then tempSQL = "SELECT * FROM Payment WHERE Payment.PayID ='" & PaymentID.ToString & "';" Else tempSQL = "SELECT * FROM Payment WHERE Payment.PayID ={guid {" & PaymentID.ToString & "}};" 'GUID CHANGE
             objSel = New OleDbDataAdapter(tempSQL, CType(Session("cnGlobal"), OleDbConnection))
             objSel.Fill(rs_TransTable, "Payment")
 
@@ -1452,7 +1464,12 @@ Partial Public Class CreditMemo
             Else
                 tempSQL = tempSQL & " PayID={guid {" & PaymentID.ToString & "}}" 'GUID CHANGE
             End If
-            mdlAP.gp_DeleteARTransactionDetail(gf_ExecuteQueryScalar(tempSQL, Session("cnGlobal")))
+            Dim dtTrans As DataTable = gf_GetDataTable2(Session("cnGlobal"), tempSQL, True)
+            If dtTrans IsNot Nothing Then
+                For Each drTrans As DataRow In dtTrans.Rows
+                    mdlAP.gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
+                Next
+            End If
 
             tempSQL = "DELETE FROM TransactionTable "
             If UCase(Session("gs_DataProvider")) = "SQL" Then tempSQL = tempSQL + "WHERE TransactionTable.PayID ='{" & PaymentID.ToString & "}';" Else tempSQL = tempSQL + "WHERE TransactionTable.PayID ={guid {" & PaymentID.ToString & "}};" 'GUID CHANGE
