@@ -29,6 +29,7 @@ Namespace BQWS_Payments
 
                 chkShowActiveClientOnly.Enabled = True
                 txtInv_ClientID.Enabled = True
+                lstclient.Enabled = True
                 txtProjectID.Enabled = True
 
                 'Rebind the Client List
