@@ -40,7 +40,7 @@ Partial Public Class Payment
             ' Cell positions are 3 client, 5 project, 7 amount paid, 8 invoice amount, 16 apply
             ' and 17 amount applied, so moving a grid column changes what is read. Cell text
             ' converts implicitly to Double, and any exception below, including text that does not
-            ' convert, ends the method through the empty Catch with no message.
+            ' convert, ends the method through the Catch, which shows the message to the user.
             lo_CheckBox1 = e.Item.FindControl("chkSelInv")
             If lo_CheckBox1.Checked Then
                 Inv_ClientId = e.Item.Cells(3).Text.Trim
@@ -81,7 +81,7 @@ Partial Public Class Payment
                 End If
             End If
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "", False, "", Page.Title)
         End Try
 
     End Sub
@@ -383,7 +383,7 @@ Partial Public Class Payment
         s_SettingStr = s_SettingStr.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
         'Append Zeros ("1") to match new security loop up table
         If s_SettingStr.Length <= 22 Then
-            While s_SettingStr.Length <> 22
+            While s_SettingStr.Length < 22
                 s_SettingStr = s_SettingStr + "1|"
             End While
         End If
