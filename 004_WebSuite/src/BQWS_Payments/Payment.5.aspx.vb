@@ -234,10 +234,11 @@ Partial Public Class Payment
             mdlGProc.gp_ExceptionHandler(ex, False, "")
 
             ' DataGrid raises HttpException when CurrentPageIndex is past the last page, for
-            ' example after rows shrink. In that case it rebinds from page 0. If the failure came
-            ' before retrieval, dt is still Nothing and the grid binds empty.
-            If TypeOf (ex) Is HttpException AndAlso grdApplyPayments.CurrentPageIndex = grdApplyPayments.PageCount Then
+            ' example after rows shrink. In that case it retrieves page 0 again and rebinds it.
+            If TypeOf (ex) Is HttpException AndAlso grdApplyPayments.CurrentPageIndex >= grdApplyPayments.PageCount Then
                 grdApplyPayments.CurrentPageIndex = 0
+                Obj_BL_Payment.CurrentPage = 0
+                dt = Obj_BL_Payment.RetrievePaymentDetails()
                 grdApplyPayments.DataSource = dt
                 grdApplyPayments.DataBind()
             End If
