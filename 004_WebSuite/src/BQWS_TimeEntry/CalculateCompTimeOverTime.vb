@@ -463,6 +463,8 @@ Public Class CalculateCompTimeOverTime
         Dim CH As Double
         Dim ex As Double
         IsSplited = False
+        _IsOTEntry = False
+        _CompTime = False
 
 
         'Return value must be in _aHours 
@@ -487,8 +489,8 @@ Public Class CalculateCompTimeOverTime
 
                 _IsOTEntry = True
                 IsSplited = True
-                alOT = _aHours
-                eOT = 0
+                alOT = 0
+                eOT = _aHours
             Else
                 'aHours is splited in "regular" and OT hours
                 'example: worked 2 hours, logged 7, per day 8
