@@ -5,10 +5,10 @@ Namespace BQWS_TimeEntry
 Public Class GeneralTimeEntry
 
     ''' <summary>
-    ''' Shared, so ReqFieldValidator uses whatever connection the most recent New stored. It is
-    ''' Nothing until an instance exists.
+    ''' Shared per thread, so ReqFieldValidator uses whatever connection the most recent New on
+    ''' the same thread stored. It is Nothing until an instance exists on that thread.
     ''' </summary>
-    Private Shared _connection As OleDbConnection = Nothing
+    <System.ThreadStatic()> Private Shared _connection As OleDbConnection
 
     Public Sub New(ByVal connection As OleDbConnection)
         _connection = connection
