@@ -236,7 +236,7 @@ Public Class RatesForTimeEntry
             'Use BillRate from Activity if greater than zero. Otherwise use EmpBillRate from Employee
             'Use CostRate from Activity if greater than zero. Otherwise use Employee's EmpCostRate times OverHeadFactor
 
-            ls_TempRate = _ActivityTable.Rows(0).Item("AC_BillRate")
+            ls_TempRate = IIf(_ActivityTable.Rows(0).Item("AC_BillRate") Is DBNull.Value, 0, _ActivityTable.Rows(0).Item("AC_BillRate"))
             If ls_TempRate <> "" Then
                 ' A zero activity bill rate defers to the employee's regular bill rate.
                 If CDec(ls_TempRate) = 0 Then
@@ -246,7 +246,7 @@ Public Class RatesForTimeEntry
                 End If
             End If
 
-            ls_TempRate = _ActivityTable.Rows(0).Item("AC_CostRate")
+            ls_TempRate = IIf(_ActivityTable.Rows(0).Item("AC_CostRate") Is DBNull.Value, 0, _ActivityTable.Rows(0).Item("AC_CostRate"))
             If ls_TempRate <> "" Then
                 If CDec(ls_TempRate) = 0 Then
                     ' A zero activity cost rate defers to the employee cost times the overhead
