@@ -43,12 +43,13 @@ Public Class ToDoLists
   Private _cb_TODO As OleDbCommandBuilder = Nothing
 
   ''' <summary>
-  ''' Replaces the adapter and command builder. Fill adds to the rows already in _dt_TODO rather
-  ''' than clearing them, and UpdateExistingEntry edits Rows(0), so it relies on the table holding
-  ''' only the row loaded here.
+  ''' Replaces the adapter and command builder. The rows already in _dt_TODO are cleared before
+  ''' Fill, since UpdateExistingEntry edits Rows(0) and relies on the table holding only the row
+  ''' loaded here.
   ''' </summary>
   Private Sub Get_ToDoTable_Schema(ByVal sql As String)
     _da_TODO = New OleDbDataAdapter(sql, _Connection)
+    _dt_TODO.Clear()
     _da_TODO.Fill(_dt_TODO)
     ' The builder derives INSERT, UPDATE and DELETE from this SELECT. It needs a primary key or
     ' unique column among the selected ones to build UPDATE and DELETE.
@@ -306,7 +307,7 @@ Public Class ToDoLists
       _dt_TODO.Rows.Add(lr_ToDo)
       ' Update sends an INSERT for the Added row and, on success, accepts it, leaving it in
       ' _dt_TODO as Unchanged. If the INSERT fails, the row stays Added, and a later Update on
-      ' this instance sends it again.
+      ' this instance sends it again unless SaveRecord reloads the table first.
       _da_TODO.Update(_dt_TODO)
 
       Return True
