@@ -162,6 +162,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
         ElseIf ControlType = WebSuite.BQENUMS.BQWS_ProjectControlType.Expense Then
             SaveExpensesIntoProjectControl(SaveGridControl, UnAssignedItems)
         End If
+        Successful = True
         Return Successful
     End Function
     ''' <summary>
@@ -379,6 +380,7 @@ Public Class BL_ProjectControl : Inherits Variables_ProjectControl
                 ElseIf m_ShowActive = False Then
                     QueryAssigned += " AND (1=1) "
                 End If
+                QueryAssigned += strHaving
                 QueryNotAssigned = "SELECT Activity.ActivityID as ItemID,Activity.ActivityBillable as Billable, Activity.ActivityDescription as Item1, "
                 QueryNotAssigned += " IIf( ACTIVITY.IsInActive=0,false,False) AS IsAssigned,'0'as ControlBillable,IIf(Activity.IsInActive=0,-1,0) AS IsActive,'' as EClassification , "
                 QueryNotAssigned += " NULL as EcPcID  FROM  Activity where Activity.ActivityID  NOT IN (SELECT  ProjectControl.ControlID from ProjectControl "
