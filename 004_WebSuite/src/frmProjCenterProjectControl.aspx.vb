@@ -781,6 +781,7 @@ Partial Class ProjectCenter_frmProjCenterProjectControl
         Me.GridProjectControl.DataSource = ProjCtrl_Dt
         Me.GridProjectControl.DataBind()
         Dim Ictr As Integer = 0
+        Dim iOffset As Integer = Me.GridProjectControl.CurrentPageIndex * Me.GridProjectControl.PageSize
         If Not ProjCtrl_Dt Is Nothing Then
             For Ictr = 0 To Me.GridProjectControl.Items.Count - 1
                 If Me.GridProjectControl.Items.Count = Ictr Then
@@ -806,12 +807,12 @@ Partial Class ProjectCenter_frmProjCenterProjectControl
                 ddPCClassification.DataValueField = ("EClassification")
                 ddPCClassification.DataBind()
 
-                ' Row Ictr of ProjCtrl_Dt is read by the same index as grid item Ictr, so the two
-                ' must stay in step. When columns 5 and 6 and the text box are all empty, the text
+                ' Row iOffset + Ictr of ProjCtrl_Dt (the page's first row plus Ictr) is read with
+                ' grid item Ictr, so the two must stay in step. When columns 5 and 6 and the text box are all empty, the text
                 ' box defaults to the EmpTitle of the employee whose ID is in column 0.
-                If ProjCtrl_Dt.Rows(Ictr)(5).ToString = "" And ProjCtrl_Dt.Rows(Ictr)(6).ToString = "" AndAlso CType(Me.GridProjectControl.Items(Ictr).FindControl("txtPCClassification"), TextBox).Text = "" Then
+                If ProjCtrl_Dt.Rows(iOffset + Ictr)(5).ToString = "" And ProjCtrl_Dt.Rows(iOffset + Ictr)(6).ToString = "" AndAlso CType(Me.GridProjectControl.Items(Ictr).FindControl("txtPCClassification"), TextBox).Text = "" Then
 
-                    CType(Me.GridProjectControl.Items(Ictr).FindControl("txtPCClassification"), TextBox).Text = gf_ExecuteQueryScalar("SELECT EmpTitle FROM Employee WHERE EmployeeID='" & ProjCtrl_Dt.Rows(Ictr)(0).ToString.Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection))
+                    CType(Me.GridProjectControl.Items(Ictr).FindControl("txtPCClassification"), TextBox).Text = gf_ExecuteQueryScalar("SELECT EmpTitle FROM Employee WHERE EmployeeID='" & ProjCtrl_Dt.Rows(iOffset + Ictr)(0).ToString.Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection))
 
                 End If
 

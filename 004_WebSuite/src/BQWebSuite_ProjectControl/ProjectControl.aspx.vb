@@ -1059,6 +1059,7 @@ Partial Public Class ProjectControl : Inherits BasePage
         GridProjectControl.DataSource = ProjCtrl_Dt
         GridProjectControl.DataBind()
         i = 0
+        Dim iOffset As Integer = GridProjectControl.CurrentPageIndex * GridProjectControl.PageSize
         If Not ProjCtrl_Dt Is Nothing Then
             For i = 0 To GridProjectControl.Items.Count - 1
                 If GridProjectControl.Items.Count = i Then Exit For
@@ -1073,12 +1074,12 @@ Partial Public Class ProjectControl : Inherits BasePage
                 ddlPCClassification.DataTextField = "EClassification"
                 ddlPCClassification.DataValueField = "EClassification"
                 ddlPCClassification.DataBind()
-                ' Rows(i) is read alongside Items(i), so the table and the grid must line up row
-                ' for row. Columns 5 and 6 are addressed by position. When both are empty, the
+                ' Rows(iOffset + i) is read alongside Items(i), so the table from the page offset and
+                ' the grid must line up row for row. Columns 5 and 6 are addressed by position. When both are empty, the
                 ' classification defaults to the title of the employee in column 0.
-                If ProjCtrl_Dt.Rows(i)(5).ToString() = "" And ProjCtrl_Dt.Rows(i)(6).ToString() = "" Then
+                If ProjCtrl_Dt.Rows(iOffset + i)(5).ToString() = "" And ProjCtrl_Dt.Rows(iOffset + i)(6).ToString() = "" Then
                     If CType(GridProjectControl.Items(i).FindControl("txtPCClassification"), TextBox).Text = "" Then
-                        CType(GridProjectControl.Items(i).FindControl("txtPCClassification"), TextBox).Text = gf_ExecuteQueryScalar("SELECT EmpTitle FROM Employee WHERE EmployeeID='" & ProjCtrl_Dt.Rows(i)(0).ToString().Replace("'", "''") & "';", Session("cnGlobal"))
+                        CType(GridProjectControl.Items(i).FindControl("txtPCClassification"), TextBox).Text = gf_ExecuteQueryScalar("SELECT EmpTitle FROM Employee WHERE EmployeeID='" & ProjCtrl_Dt.Rows(iOffset + i)(0).ToString().Replace("'", "''") & "';", Session("cnGlobal"))
                     End If
                 End If
             Next
@@ -1623,7 +1624,7 @@ Partial Public Class ProjectControl : Inherits BasePage
     End Sub
 
     Private Sub txtFrom_TextChanged(sender As Object, e As EventArgs) Handles txtFrom.TextChanged
-        If chkFromTo.Checked And txtFrom.Text IsNot String.Empty And txtTo.Text IsNot String.Empty Then
+        If chkFromTo.Checked And txtFrom.Text <> String.Empty And txtTo.Text <> String.Empty Then
             Call fp_AdjustMoreFilterPanel()
         End If
     End Sub
