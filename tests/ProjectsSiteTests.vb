@@ -386,6 +386,24 @@ Public Class ProjectsSiteTests
         Assert.Equal("PSTDES|2|-1", Row("SELECT ControlID||'|'||ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTN:01'"))
     End Sub
 
+    ' A group that holds the source project as well: the copy goes to the other project only, and
+    ' no control row is written for an empty project ID.
+    <Fact>
+    Public Sub ACopyToAGroupHoldingTheSourceSkipsTheSource()
+        NewProject("PSTO", "Source")
+        NewProject("PSTP", "Target")
+        LoginSite.Execute("DELETE FROM ProjectControl WHERE IFNULL(ProjectID, '') = '' AND ControlID = 'PSTDES'")
+        LoginSite.Execute("INSERT INTO ProjectGroup (PGID, PGName) VALUES ('PSTH', 'Both')")
+        LoginSite.Execute("INSERT INTO ProjectGroupDetail (PGID, ProjectID) VALUES ('PSTH', 'PSTO:01'), ('PSTH', 'PSTP:01')")
+        Dim lsPage As String = ProjectControl("PSTP:01")
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "txtProject", mcSession, "txtProject=PSTO:01")
+        lsPage = LoginSite.PostBack(PCUrl, lsPage, "rbActivity", mcSession, "ShowWhat=rbActivity")
+        LoginSite.PostBack(PCUrl, lsPage, "lnkSave", mcSession, RowBox(lsPage, "GridProjectControl", "PSTDES", "chkProjCtrl") & "=on")
+        Const lsCopy As String = "Project/frmProjEmpCopyToDialog.aspx"
+        LoginSite.PostBack(lsCopy, LoginSite.GetPage(lsCopy, mcSession), "lnkOk", mcSession, "ddProjectGroup=PSTH |. Both")
+        Assert.Equal("PSTO:01|PSTP:01|0", Row("SELECT group_concat(ProjectID, '|') || '|' || (SELECT COUNT(*) FROM ProjectControl WHERE IFNULL(ProjectID, '') = '' AND ControlID = 'PSTDES') FROM (SELECT ProjectID FROM ProjectControl WHERE ControlID = 'PSTDES' AND ProjectID LIKE 'PST%' ORDER BY ProjectID)"))
+    End Sub
+
     <Fact>
     Public Sub TheScreensThatSkipAnEmployeesControlAreSaved()
         LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'PSTE1', '" & String.Concat(Enumerable.Repeat("1|", 24)) & "'), (16, 'PSTE1', '" & String.Concat(Enumerable.Repeat("1|", 16)) & "')")

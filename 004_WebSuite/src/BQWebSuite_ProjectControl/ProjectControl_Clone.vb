@@ -97,10 +97,11 @@ Public Class ProjectControl_Clone
                 While dr.Read()
                     If dr("ProjectID") <> _ProjectID Then
                         m_ProjectGroupItems(li_ProjectGroup) = dr("ProjectID")
+                        li_ProjectGroup = li_ProjectGroup + 1
                     End If
-                    li_ProjectGroup = li_ProjectGroup + 1
                 End While
-                Return li_Projects
+                ReDim Preserve m_ProjectGroupItems(li_ProjectGroup - 1)
+                Return li_ProjectGroup
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
             Finally
@@ -135,10 +136,13 @@ Public Class ProjectControl_Clone
             Try
                 dr = gf_ExecuteReader(m_Query, HttpContext.Current.Session("cnGlobal"))
                 While dr.Read()
-                    m_ProjectGroupItems(li_EmployeeGroup) = dr("EmployeeID")
-                    li_EmployeeGroup = li_EmployeeGroup + 1
+                    If dr("EmployeeID") <> _EmployeeID Then
+                        m_ProjectGroupItems(li_EmployeeGroup) = dr("EmployeeID")
+                        li_EmployeeGroup = li_EmployeeGroup + 1
+                    End If
                 End While
-                Return li_Employees
+                ReDim Preserve m_ProjectGroupItems(li_EmployeeGroup - 1)
+                Return li_EmployeeGroup
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
             Finally
@@ -357,7 +361,7 @@ Public Class ProjectControl_Clone
                 dr = gf_ExecuteReader(m_Query, HttpContext.Current.Session("cnGlobal"))
                 While dr.Read()
                     m_PcExpences(li_Expences, 0) = dr("ControlID")
-                    m_PcExpences(li_Expences, 1) = dr("Billable")
+                    m_PcExpences(li_Expences, 1) = dr("Billable") & ""
                     li_Expences = li_Expences + 1
                 End While
                 Return True
@@ -404,10 +408,9 @@ Public Class ProjectControl_Clone
         _ControlType = 1
         li_Exists = ProjectHasProjectControlItems()
 
-        ' Overwrite deletes happen only here, before any insert of any type. They also run only
-        ' when the source has employee controls, so a source without them leaves target entries in
-        ' place.
-        If li_Exists > 0 Then
+        ' Overwrite deletes happen only here, before any insert of any type. They also run when
+        ' the source has no employee controls, so target entries are always cleared on overwrite.
+        If li_Exists > 0 OrElse lb_IsOverwrite Then
             If lb_IsOverwrite Then
                 For li_ProjectGroup = 0 To m_ProjectGroupItems.Length - 1
                     DeletePCGroupItem(m_ProjectGroupItems(li_ProjectGroup))
@@ -565,7 +568,11 @@ Public Class ProjectControl_Clone
                     For li_Activities = 0 To li_PCVariable - 1
                         _EmployeeID = m_ProjectGroupItems(li_EmployeeGroup)
                         _ControlID = m_PcExpences(li_Activities, 0)
-                        _Billable = m_PcExpences(li_Activities, 1)
+                        If m_PcExpences(li_Activities, 1) = "" Then
+                            _Billable = 0
+                        Else
+                            _Billable = m_PcExpences(li_Activities, 1)
+                        End If
                         InsertECItem("")
                     Next
                 Next
