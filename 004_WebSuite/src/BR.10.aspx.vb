@@ -63,7 +63,7 @@ Partial Public Class br
             ' stripped before CDbl.
             Dim decGridContractAmountUnformatted As Double = FormatNumber(CDbl(gridBR.Rows(intRowPosition).Cells(16).Text.Replace("&#160;", "")), gs_BQNumberFormatInfo.NumberDecimalDigits)
             If decGridContractAmountUnformatted > 0 Then
-                CType(gridBR.Rows(intRowPosition).FindControl("txtPercentComplete"), TextBox).Text = FormatNumber(gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(intRowPosition).FindControl("txtPercentComplete"), TextBox).Text.Replace(System.Globalization.RegionInfo.CurrentRegion.CurrencySymbol, "")) / decGridContractAmountUnformatted * 100, gs_BQNumberFormatInfo.NumberDecimalDigits)
+                CType(gridBR.Rows(intRowPosition).FindControl("txtPercentComplete"), TextBox).Text = FormatNumber(gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(intRowPosition).FindControl("txtPercentComplete"), TextBox).Text.Replace(gs_decCurrSym, "")) / decGridContractAmountUnformatted * 100, gs_BQNumberFormatInfo.NumberDecimalDigits)
             Else
                 CType(gridBR.Rows(intRowPosition).FindControl("txtPercentComplete"), TextBox).Text = 0
             End If

@@ -229,7 +229,7 @@ Partial Public Class br
                     dblConval = FormatNumber(CDbl(gridBR.Rows(i).Cells(16).Text.Replace("&#160;", "")), gs_BQNumberFormatInfo.NumberDecimalDigits)
 
                     If dblConval > 0 Then
-                        fs_PercentCompleteValueWithoutRounding(i) = FormatNumber((gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(i).FindControl("txtPercentComplete"), System.Web.UI.WebControls.TextBox).Text.Replace(System.Globalization.RegionInfo.CurrentRegion.CurrencySymbol, "")) / dblConval) * 100, 10)
+                        fs_PercentCompleteValueWithoutRounding(i) = FormatNumber((gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(i).FindControl("txtPercentComplete"), System.Web.UI.WebControls.TextBox).Text.Replace(gs_decCurrSym, "")) / dblConval) * 100, 10)
                     Else
                         fs_PercentCompleteValueWithoutRounding(i) = 0
                     End If
