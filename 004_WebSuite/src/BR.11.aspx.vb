@@ -35,7 +35,7 @@ Partial Public Class br
 
             gridBR.FooterRow.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Hrs")).Text = FormatNumber(f_HrsTotal, gs_DecimalPlacesForUnits)
             gridBR.FooterRow.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "AmtBillable")).Text = FormatCurrency(f_billableTotal, gs_DecimalPlacesForAmounts)
-            gridBR.FooterRow.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Expenses")).Text = FormatCurrency(f_expenseTotal, gs_DecimalPlacesForUnits)
+            gridBR.FooterRow.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Expenses")).Text = FormatCurrency(f_expenseTotal, gs_DecimalPlacesForAmounts)
             gridBR.FooterRow.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Net Bill")).Text = FormatCurrency(f_netbillTotal, gs_DecimalPlacesForAmounts)
 
         Catch ex As Exception
@@ -58,6 +58,7 @@ Partial Public Class br
                 lClientRetAvail = gp_GetCellText(gridBR.Rows.Item(i), "ClientRetAvail")
 
                 lTxtRetainer = (CType(gridBR.Rows.Item(i).FindControl("txtRetainer"), TextBox)).Text
+                If lTxtRetainer.Trim = "" Then lTxtRetainer = "0"
                 If CDec(lTxtRetainer) > CDec(lProjRetAvail) Then
                     lTotalClientRetainerAmount = CDec(lTotalClientRetainerAmount) + (CDec(lTxtRetainer) - CDec(lProjRetAvail))
                     If CDec(lTotalClientRetainerAmount) > CDec(lClientRetAvail) Then
@@ -244,7 +245,7 @@ Partial Public Class br
                 If f_ExpAmount = "" Then f_ExpAmount = "0"
 
                 'JointInvoicing
-                CType(e.Row.FindControl("txtGrp"), TextBox).Attributes.Add("onblur", "javascript:ValidateJointInvoicing(this,'" & Server.HtmlDecode(e.Row.Cells(30).Text) & "','" & e.Row.RowIndex & "');")
+                CType(e.Row.FindControl("txtGrp"), TextBox).Attributes.Add("onblur", "javascript:ValidateJointInvoicing(this,'" & Server.HtmlDecode(e.Row.Cells(30).Text).Replace("\", "\\").Replace("'", "\'") & "','" & e.Row.RowIndex & "');")
 
                 ' Save expense original amounts
                 'to fix problem with the sum float compare
@@ -299,7 +300,7 @@ Partial Public Class br
             Case DataControlRowType.Footer
                 e.Row.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Hrs")).Text = FormatNumber(f_HrsTotal, gs_DecimalPlacesForUnits)
                 e.Row.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "AmtBillable")).Text = FormatCurrency(f_billableTotal, gs_DecimalPlacesForAmounts)
-                e.Row.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Expenses")).Text = FormatCurrency(f_expenseTotal, gs_DecimalPlacesForUnits)
+                e.Row.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Expenses")).Text = FormatCurrency(f_expenseTotal, gs_DecimalPlacesForAmounts)
                 e.Row.Cells(mdlWebUI.gp_GetCellIndex(gridBR, "Net Bill")).Text = FormatCurrency(f_netbillTotal, gs_DecimalPlacesForAmounts)
 
             Case DataControlRowType.Header
