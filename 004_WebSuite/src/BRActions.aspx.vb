@@ -67,6 +67,7 @@ Partial Public Class br
 
             If strServiceAmt = "" Then strServiceAmt = "0"
             If strServiceTaxAmt = "" Then strServiceTaxAmt = "0"
+            If strFFAmt = "" Then strFFAmt = "0"
             strLaborTimeTotal = ""
             strBilledELChargeAmount = ""
             strBilledELChargeTax = ""
@@ -346,17 +347,17 @@ Partial Public Class br
                 ' = 8, the tax column above gives 440 * 0.08 = 35.2.
                 colExpAmount = New DataColumn("ExpAmount", System.Type.GetType("System.Decimal"), "((TEHours * TECostRate) / (1 + WUD2 / 100))*(1 + (TEbillRate / 100))")
                 dtExpenseDetails.Columns.Add(colExpAmount)
-                ' Compute returns DBNull when no row matches the filter. Appending "" turns that
+                ' Compute returns DBNull when no row matches the filter. Convert.ToString turns that
                 ' into an empty string, which Val reads as 0. Only rows with TEBillStatus 'L' and
                 ' Billable -1 count.
-                dblExpTaxAmount = Val(dtExpenseDetails.Compute("SUM(ExpTaxAmt)", "TEBillStatus='L' AND Billable=-1") & "")
+                dblExpTaxAmount = Val(Convert.ToString(dtExpenseDetails.Compute("SUM(ExpTaxAmt)", "TEBillStatus='L' AND Billable=-1"), System.Globalization.CultureInfo.InvariantCulture))
                 ' dblExpAmount holds the gross figure including tax (440 + 35.2 = 475.2 in the
                 ' example above). The ExpAmt cell later subtracts the tax back out to show 440.
-                dblExpAmount = Val(dtExpenseDetails.Compute("SUM(ExpAmount)", "TEBillStatus='L' AND Billable=-1") & "") + dblExpTaxAmount
-                curExtraExpTaxAmount = Val(dtExpenseDetails.Compute("SUM(ExpTaxAmt)", "TEBillStatus='L' AND Billable=-1 AND TEOT=-1") & "")
+                dblExpAmount = Val(Convert.ToString(dtExpenseDetails.Compute("SUM(ExpAmount)", "TEBillStatus='L' AND Billable=-1"), System.Globalization.CultureInfo.InvariantCulture)) + dblExpTaxAmount
+                curExtraExpTaxAmount = Val(Convert.ToString(dtExpenseDetails.Compute("SUM(ExpTaxAmt)", "TEBillStatus='L' AND Billable=-1 AND TEOT=-1"), System.Globalization.CultureInfo.InvariantCulture))
                 ' Same gross-with-tax convention for the TEOT = -1 subset, and the ExtraExpAmount
                 ' cell subtracts the tax again.
-                curExtraExpAmount = Val(dtExpenseDetails.Compute("SUM(ExpAmount)", "TEBillStatus='L' AND Billable=-1 AND TEOT=-1") & "") + curExtraExpTaxAmount
+                curExtraExpAmount = Val(Convert.ToString(dtExpenseDetails.Compute("SUM(ExpAmount)", "TEBillStatus='L' AND Billable=-1 AND TEOT=-1"), System.Globalization.CultureInfo.InvariantCulture)) + curExtraExpTaxAmount
 
                 strAdvanceBilled = "0"
                 ' "0" defaults keep CBool and CDec below from failing on an empty string.
