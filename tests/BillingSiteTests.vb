@@ -174,8 +174,8 @@ Public Class BillingSiteTests
         Dim lsSecond As String = Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+)\$imgEdit&#39;[^<]*</a></td><td>BST-P2</td><td>2<").Groups(1).Value
         lsPage = LoginSite.PostBack(lsUrl, lsPage, lsSecond & "$imgEdit", lcSession)
         lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkUpdate", lcSession, "txtAmtEdtble=500", "txtBSNotesEdtble=Bst second")
-        ' The amount's header sorts (ascending twice, as the code keeps the order, then descending).
-        For i As Integer = 1 To 3
+        ' The amount's header sorts (ascending, then descending).
+        For i As Integer = 1 To 2
             lsPage = LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsPage, "__doPostBack\(&#39;(gridBS\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Amount<").Groups(1).Value, lcSession)
         Next
         Assert.Matches("(?s)<td>BST-P2</td><td>2</td><td>500</td>.*<td>BST-P2</td><td>1</td><td>250</td>", lsPage)

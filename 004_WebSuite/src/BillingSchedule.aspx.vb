@@ -310,7 +310,7 @@ Partial Public Class Billing_BillingSchedule
                     Dim dblClientRetainerBillings As Double
                     Dim dblClientRetainerRevAppliedAmt As Double
                     txtContractType.Text = drProjectValue("ProjectConType").ToString()
-                    txtContractAmt.Text = Decimal.Round(CDec(drProjectValue("projectConAmt").ToString()), gs_DecimalPlacesForAmounts)
+                    txtContractAmt.Text = Decimal.Round(CDec(If(drProjectValue("projectConAmt").ToString() = "", "0", drProjectValue("projectConAmt").ToString())), gs_DecimalPlacesForAmounts)
                     If txtContractAmt.Text = String.Empty Or txtContractAmt.Text = "" Then
                         txtContractAmt.Text = 0
                     End If
@@ -541,6 +541,7 @@ Partial Public Class Billing_BillingSchedule
                 gf_ExecuteQuery(Session("cnGlobal"), SQLString)
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
+                Return False
             End Try
         Finally
             ff_Bindgrid()
@@ -802,6 +803,7 @@ Partial Public Class Billing_BillingSchedule
             gf_ExecuteQuery(Session("cnGlobal"), SQLString)
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")
+            Exit Sub
         Finally
             ff_Bindgrid()
         End Try
@@ -847,7 +849,7 @@ Partial Public Class Billing_BillingSchedule
                 End If
             Else
                 strSortExpression = e.SortExpression.ToString & " ASC"
-
+                Session("LastSortOrder_BS") = "ASC"
             End If
             Session("LastSortField_BS") = e.SortExpression.ToString
             Dim strSQLString As String = "SELECT BSDAmount, BSDBillNum, BSDBillSchedAmtPerc, BSDCounter, BSDDate, BSDInclExp, BSDInclExtra, BSDNotes, "
