@@ -299,7 +299,7 @@ Partial Public Class br
                 fs_CliConID(iProjRow) = CStr(drTemp("CliConID") & "")
                 fs_ProjMgr(iProjRow) = CStr(drTemp("EmployeeID") & "")
                 fs_Row(iProjRow) = CStr(iProjRow)
-                fs_ProjectFixedFee(iProjRow) = CStr(drTemp("FixedFee"))
+                If Not IsDBNull(drTemp("FixedFee")) Then fs_ProjectFixedFee(iProjRow) = CStr(drTemp("FixedFee"))
                 fs_ClassID(iProjRow) = If(drTemp("ClassID") Is DBNull.Value, "", drTemp("ClassID").ToString)
                 fs_ARAccountID(iProjRow) = If(drTemp("ARAccountID") Is DBNull.Value, ccARAccount, drTemp("ARAccountID").ToString)
                 fs_IncomeAccountID(iProjRow) = If(drTemp("IncomeAccountID") Is DBNull.Value, ccDefaultIncomeAccount, drTemp("IncomeAccountID").ToString)
@@ -417,8 +417,8 @@ Partial Public Class br
                 fs_ClientRetAvail(iProjRow) = (gf_GetClientRetainerPaid(fs_ClientID(iProjRow)) - gf_GetClientRetainerApplied(fs_ClientID(iProjRow))).ToString
 
                 strTranSql = "SELECT Max(TransactionTable.InvoiceDate) AS TDate, TransactionTable.ProjectID"
-                strTranSql = strTranSql & " From TransactionTable Where (((TransactionTable.TransactionInvBillAmt) > 0))" 'Use a positive 0 because it can be . 0 or .00 or...
-                strTranSql = strTranSql & " OR (TransactionTable.InvRetainerAmtApplied > 0)"    'To add scheduled retainer amounts applied.
+                strTranSql = strTranSql & " From TransactionTable Where ((((TransactionTable.TransactionInvBillAmt) > 0))" 'Use a positive 0 because it can be . 0 or .00 or...
+                strTranSql = strTranSql & " OR (TransactionTable.InvRetainerAmtApplied > 0))"    'To add scheduled retainer amounts applied.
                 strTranSql = strTranSql & " AND (TransactionTable.IsLateFeeInvoice IS NULL OR TransactionTable.IsLateFeeInvoice = 0) "
                 strTranSql = strTranSql & " GROUP BY TransactionTable.ProjectID HAVING (((TransactionTable.ProjectID)='" & Replace(strProjID, "'", "''") & "'));"
 
