@@ -24,7 +24,7 @@ Partial Public Class Billing_frmPaymentDetail
             End If
         End If
 
-        If Request.Params("pPaidToday") <> Nothing Then
+        If Not Page.IsPostBack AndAlso Request.Params("pPaidToday") <> Nothing Then
             txtPayAmt.Text = Request.Params("pPaidToday").ToString
         End If
 
