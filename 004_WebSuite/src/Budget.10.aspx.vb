@@ -57,7 +57,7 @@ Partial Public Class Budget
         If Session("AllowAddNew_Budget") = True Then
             lnkNew.Attributes.Add("href", "JavaScript:var Nwnd= window.open('../Budget/NewBudget.aspx?CreatedBy=" + fp_HrefScriptText(txtCreatedby.Text) + "&SfsID=" + fp_HrefScriptText(ddSFS.SelectedValue) + "&EfsID=" + fp_HrefScriptText(ddEFS.SelectedValue) + "','AddNewBudget','status=0,top=300,left=250,toolbar=0,height=230,scrollbars=0,resizable=0,width=460');Nwnd.focus();")
         Else
-            lnkNew.Attributes.Remove("href)")
+            lnkNew.Attributes.Remove("href")
         End If
         ' Invoice and Assign are available only for a budget whose status is "Active". Assign is
         ' further limited by the AllowAssigntoProjects_Budget flag kept in view state.
@@ -67,11 +67,14 @@ Partial Public Class Budget
             lnkInvoice.Attributes.Add("href", "JavaScript:var Nwnd= window.open('../Billing/ManualInvoice.aspx?BudgetID=" + fp_HrefScriptText(ddBudgetId.SelectedValue.Trim()) + "&BgtCalledFrm=Estimate','CreateInvoice','status=0,top=100,left=50,toolbar=0,scrollbars=1,resizable=1,width=900');Nwnd.focus();")
             If lnkAssign.Enabled = True Then
                 lnkAssign.Attributes.Add("onclick", "goToAssign(); return false")
+            Else
+                lnkAssign.Attributes.Remove("onclick")
             End If
 
         Else
             lnkInvoice.Enabled = False
             lnkAssign.Enabled = False
+            lnkAssign.Attributes.Remove("onclick")
         End If
         lnkbtnshowEst.Attributes.Add("href", "javascript:OpenPageFrmBudget('../Estimate/Estimate.aspx?EstCalledFrm=Budget','Estimate')")
 
