@@ -220,6 +220,7 @@ Partial Public Class Budget
 
             End If
         Catch ex As Exception
+            Alert.Show(ex.Message, "", False, "", Me.Page.Title)
         End Try
     End Sub
 #End Region
@@ -230,16 +231,16 @@ Partial Public Class Budget
         End If
         Session("FROM_BUDGET") = True
         Dim lsSQL, lsSearchPerm As String
-        lsSQL = "..\TimeExpense\SubmitForm.aspx?budgetID=" & ddBudgetId.SelectedValue.ToString() & "&employeeID=" & txtCreatedby.Text.Trim()
+        lsSQL = "..\TimeExpense\SubmitForm.aspx?budgetID=" & HttpUtility.UrlEncode(ddBudgetId.SelectedValue.ToString()) & "&employeeID=" & HttpUtility.UrlEncode(txtCreatedby.Text.Trim())
         lsSearchPerm = ""
         If Not ViewState("ApprovalStatus") Is Nothing Then
-            lsSearchPerm = "&approvalstatus=" + ViewState("ApprovalStatus")
+            lsSearchPerm = "&approvalstatus=" + HttpUtility.UrlEncode(CStr(ViewState("ApprovalStatus")))
         End If
         If Not ViewState("SubmittedBy") Is Nothing Then
-            lsSearchPerm += "&submittedby=" + ViewState("SubmittedBy")
+            lsSearchPerm += "&submittedby=" + HttpUtility.UrlEncode(CStr(ViewState("SubmittedBy")))
         End If
         If Not ViewState("ApprovedBy") Is Nothing Then
-            lsSearchPerm += "&approvedBy=" + ViewState("ApprovedBy")
+            lsSearchPerm += "&approvedBy=" + HttpUtility.UrlEncode(CStr(ViewState("ApprovedBy")))
         End If
         lsSQL = lsSQL & lsSearchPerm
         Response.Redirect(lsSQL)
