@@ -265,6 +265,7 @@ Partial Public Class Budget
                 End Select
             End While
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
             gp_CloseReader(drReader)
             sSQL = Nothing
