@@ -42,7 +42,7 @@ Partial Public Class Budget
             If chkShowVendors.Checked = True Then
                 fs_SQL = fs_SQL & " FROM Employee WHERE Status ='Active'"
             Else
-                fs_SQL = fs_SQL & " FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & vbFalse & ")))"
+                fs_SQL = fs_SQL & " FROM Employee WHERE (Status = 'Active' AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & vbFalse & ")))"
             End If
 
             ' When chkShowVendors is checked, both Session tables come from the same query.
@@ -53,6 +53,7 @@ Partial Public Class Budget
             Session("BudgetVenEmpTableAJAX") = f_Dt
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -239,7 +240,7 @@ Partial Public Class Budget
             Session("BudgetExpTableAJAX") = f_Dt
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -269,6 +270,7 @@ Partial Public Class Budget
             ' ends up at index 0.
             budgetCombo.Items.Insert(0, New ListItem(String.Empty, String.Empty))
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 

@@ -71,13 +71,12 @@ Partial Public Class Estimate
         End If
 
         lstr_SELECT = lstr_sql & " FROM Employee WHERE Status ='Active'"
-        ' AND binds tighter than OR, so this takes active non-sub employees plus every row whose
-        ' VendorType is not 0, whatever its Status.
-        lstr_sql = lstr_sql & " FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CStr(0) & ")))"
+        ' This takes active non-sub employees plus active rows whose VendorType is not 0.
+        lstr_sql = lstr_sql & " FROM Employee WHERE (Status = 'Active' AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CStr(0) & ")))"
 
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_sql, 1, 10, CInt(Session("MaximumRecords")), True)
-        ' This session entry gets the wider list above; EstVenEmpTableAJAX below gets only active
-        ' employees.
+        ' This session entry gets the list above; EstVenEmpTableAJAX below gets every active
+        ' employee.
         Session("EstEmployeeTableAJAX") = dt
 
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lstr_SELECT, 1, 10, CInt(Session("MaximumRecords")), True)
