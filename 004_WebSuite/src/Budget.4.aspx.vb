@@ -224,6 +224,7 @@ Partial Public Class Budget
             fp_calctotalLabourAmount()
             fp_FillAmtGridColumn("Services")
         Catch ex As Exception
+            Call gp_ExceptionHandler(ex, False, "")
         Finally
             gp_CloseReader(f_Reader)
         End Try
@@ -254,8 +255,8 @@ Partial Public Class Budget
             f_Reader = gf_ExecuteReader(fs_SQL, Session("cnGlobal"))
 
             While f_Reader.Read
-                totalBudEmpHours = f_Reader("BAHours") & ""
-                totalBudEmpRate = f_Reader("BARate") & ""
+                totalBudEmpHours = IIf(IsDBNull(f_Reader("BAHours")), 0, f_Reader("BAHours"))
+                totalBudEmpRate = IIf(IsDBNull(f_Reader("BARate")), 0, f_Reader("BARate"))
                 totalBudEmpTax = IIf(IsDBNull(f_Reader("BATax1_Rate")), 0, f_Reader("BATax1_Rate") & "")
                 totalTax2 = IIf(IsDBNull(f_Reader("BATax2_Rate")), 0, f_Reader("BATax2_Rate") & "")
                 totalTax3 = IIf(IsDBNull(f_Reader("BATax3_Rate")), 0, f_Reader("BATax3_Rate") & "")
@@ -277,7 +278,9 @@ Partial Public Class Budget
 
 
         Catch ex As Exception
-
+            Call gp_ExceptionHandler(ex, False, "")
+        Finally
+            gp_CloseReader(f_Reader)
         End Try
     End Sub
 
@@ -317,9 +320,10 @@ Partial Public Class Budget
                     maintotalLab = 0
 
                     For tCount = 0 To gridService.Items.Count - 1
-                        ' rowfound(0) needs a matching row in the table; otherwise the exception
-                        ' ends the whole loop in the empty Catch, and later rows keep no amount.
+                        ' A grid row with no matching table row (the blank rows that gp_BindGrid
+                        ' pads the grid with) is skipped.
                         rowfound = TimeExpDt.Select("BAID='" & gridService.Items(tCount).Cells(0).Text & "'")
+                        If rowfound.Length = 0 Then Continue For
 
                         tax1perct = IIf(IsDBNull(rowfound(0).Item("BATax1_Rate")), 0, rowfound(0).Item("BATax1_Rate"))
                         tax2perct = IIf(IsDBNull(rowfound(0).Item("BATax2_Rate")), 0, rowfound(0).Item("BATax2_Rate"))
@@ -347,6 +351,7 @@ Partial Public Class Budget
 
                     For tCount2 = 0 To GridExpense.Items.Count - 1
                         rowfound = TimeExpDt.Select("BEID='" & GridExpense.Items(tCount2).Cells(0).Text & "'")
+                        If rowfound.Length = 0 Then Continue For
                         taxTotal = 0
                         taxTotal = rowfound(0).Item("BEUnits") * rowfound(0).Item("BEAmt")
 
@@ -369,6 +374,7 @@ Partial Public Class Budget
             End Select
 
         Catch ex As Exception
+            Call gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
