@@ -40,4 +40,15 @@ Public Class CompanyFileSiteTests
         Assert.Equal("CFE1|CFA1|10.0|50.0|0.0", LoginSite.Scalar("SELECT EmployeeID || '|' || ActivityID || '|' || BAHours || '|' || BARate || '|' || BACostRate FROM BudgetActivity WHERE BudgetID = 'CFB1'"))
     End Sub
 
+    ' An expense line with no markup stored (2 units at 50) counts in the budget's expense total.
+    <Fact>
+    Public Sub ABudgetExpenseLineWithNoMarkupCountsInTheTotal()
+        Const Url As String = "Budget/Budget.aspx"
+        LoginSite.Execute("INSERT OR REPLACE INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('CFB2', 'Cf expenses', 'Active', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO BudgetExpense (BEID, BudgetID, EmployeeID, ExpID, BEUnits, BEAmt, BETax1_Rate, BETax2_Rate, BETax3_Rate) VALUES ('{0CF00000-0000-0000-0000-0000000000E1}', 'CFB2', 'CFE1', 'CFX1', 2, 50, 0, 0, 0)")
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "ddBudgetId", lcSession, "ddBudgetId=CFB2")
+        Assert.Matches("value=""\$100\.00""[^>]*id=""txtExpTotal""", lsPage)
+    End Sub
+
 End Class

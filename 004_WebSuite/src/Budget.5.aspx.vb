@@ -164,12 +164,12 @@ Partial Public Class Budget
             f_Reader = gf_ExecuteReader(fs_SQL, Session("cnGlobal"))
 
             While f_Reader.Read
-                currentUnit = f_Reader("BEUnits") & ""
-                currentReg = f_Reader("BEAmt") & ""
-                currentmarkup = f_Reader("BEMarkup") & ""
-                currentTax1 = f_Reader("BETax1_Rate") & ""
-                currentTax2 = f_Reader("BETax2_Rate") & ""
-                currentTax3 = f_Reader("BETax3_Rate") & ""
+                currentUnit = IIf(IsDBNull(f_Reader("BEUnits")), 0, f_Reader("BEUnits"))
+                currentReg = IIf(IsDBNull(f_Reader("BEAmt")), 0, f_Reader("BEAmt"))
+                currentmarkup = IIf(IsDBNull(f_Reader("BEMarkup")), 0, f_Reader("BEMarkup"))
+                currentTax1 = IIf(IsDBNull(f_Reader("BETax1_Rate")), 0, f_Reader("BETax1_Rate"))
+                currentTax2 = IIf(IsDBNull(f_Reader("BETax2_Rate")), 0, f_Reader("BETax2_Rate"))
+                currentTax3 = IIf(IsDBNull(f_Reader("BETax3_Rate")), 0, f_Reader("BETax3_Rate"))
                 If Not IsDBNull(currentmarkup) Then
                     currentmarkup = currentmarkup / 100
                 End If
@@ -275,7 +275,7 @@ Partial Public Class Budget
                 CType(e.Item.FindControl("lnkAddNewExp"), System.Web.UI.WebControls.LinkButton).Enabled = True
                 CType(e.Item.FindControl("lnkAddNewExp"), System.Web.UI.WebControls.LinkButton).ToolTip = "Add new " & Session("EC_CustomLabel")
             Else
-                CType(e.Item.FindControl("lnkAddNewExp"), System.Web.UI.WebControls.LinkButton).Enabled = True
+                CType(e.Item.FindControl("lnkAddNewExp"), System.Web.UI.WebControls.LinkButton).Enabled = False
                 CType(e.Item.FindControl("lnkAddNewExp"), System.Web.UI.WebControls.LinkButton).ToolTip = "Add is disabled due to security reason"
             End If
             ' The add link in the edit panel follows the footer link's enabled state.
