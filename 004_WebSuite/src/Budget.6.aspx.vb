@@ -49,7 +49,7 @@ Partial Public Class Budget
                     CType(e.Item.FindControl("lnkAddNewAct"), LinkButton).Enabled = True
                     CType(e.Item.FindControl("lnkAddNewAct"), LinkButton).ToolTip = "Add new " & Session("Activity_CustomLabel")
                 Else
-                    CType(e.Item.FindControl("lnkAddNewAct"), LinkButton).Enabled = True
+                    CType(e.Item.FindControl("lnkAddNewAct"), LinkButton).Enabled = False
                     CType(e.Item.FindControl("lnkAddNewAct"), LinkButton).ToolTip = "Add is disabled due to security reason"
                 End If
                 ' The Add link in the edit panel follows the Enabled state of the grid footer's
@@ -76,7 +76,7 @@ Partial Public Class Budget
             fp_FillServiceGrid()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False)
         End Try
     End Sub
 
