@@ -123,6 +123,7 @@ Partial Public Class Budget
         Try
             gf_ExecuteQuery(Session("cnGlobal"), fs_SQL)
         Catch OleDbErr As Exception
+            gp_ExceptionHandler(OleDbErr, False, "")
         End Try
     End Sub
 #End Region
