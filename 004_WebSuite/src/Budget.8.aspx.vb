@@ -105,6 +105,9 @@ Partial Public Class Budget
                         End Try
 
                     Catch ex As Exception
+                        ls_msg = "The " & Session("Activity_CustomLabel") & " could not be saved. Please check the values entered."
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','" & ls_msg & "'); </script>")
+                        Exit Sub
                     Finally
                     End Try
                     Me.btnService.Enabled = True
@@ -180,6 +183,9 @@ Partial Public Class Budget
                         End Try
 
                     Catch ex As Exception
+                        ls_msg = "The " & Session("EC_CustomLabel") & " could not be saved. Please check the values entered."
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','" & ls_msg & "'); </script>")
+                        Exit Sub
                     Finally
                     End Try
 
