@@ -131,6 +131,7 @@ Partial Public Class Budget
 			' Saved under the upper-cased user ID, so the chosen sort is kept for that user.
 			gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "BUDGEXP_GRID_SORTFLD", ls_sortfld, True, Session("gs_UserID").ToUpper)
 		Catch ex As Exception
+			gp_ExceptionHandler(ex, False, "")
 		End Try
 	End Sub
 
@@ -185,6 +186,7 @@ Partial Public Class Budget
 			gridService.SelectedIndex = -1
 			gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "BUDGSERV_GRID_SORTFLD", ls_sortfld, True, Session("gs_UserID").ToUpper)
 		Catch ex As Exception
+			gp_ExceptionHandler(ex, False, "")
 		End Try
 	End Sub
 
