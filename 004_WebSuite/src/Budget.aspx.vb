@@ -158,10 +158,12 @@ Partial Public Class Budget
                         ddBudgetId.SelectedValue = CStr(Session("NewBudgetID"))
                         fp_SelectBudgetDetails()
                         ' This is cleared only after the budget loads. If an earlier step throws,
-                        ' the exception is swallowed and the ID stays for the next request.
+                        ' the error is traced and the ID is cleared in the handler below.
                         Session("NewBudgetID") = ""
 
                     Catch ex As Exception
+                        Session("NewBudgetID") = ""
+                        System.Diagnostics.Trace.TraceError(ex.ToString())
 
                     End Try
 
@@ -206,6 +208,8 @@ Partial Public Class Budget
                     fp_SelectBudgetDetails()
                     Session("NewBudgetID") = ""
                 Catch ex As Exception
+                    Session("NewBudgetID") = ""
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
 
                 End Try
 
