@@ -67,8 +67,8 @@ Partial Public Class Budget
                     txtDesc.Text = f_Reader.Item("ActivityDescription") & ""
                     If chkGetRatesFromActivity.Checked = True Then
                         txtHrs.Text = f_Reader.Item("AC_MinHours") & ""
-                        objdtlBillRate = f_Reader.Item("AC_BillRate") & ""
-                        objdtCostRate = f_Reader.Item("AC_CostRate") & ""
+                        objdtlBillRate = IIf(IsDBNull(f_Reader.Item("AC_BillRate")), 0, f_Reader.Item("AC_BillRate") & "")
+                        objdtCostRate = IIf(IsDBNull(f_Reader.Item("AC_CostRate")), 0, f_Reader.Item("AC_CostRate") & "")
                     End If
 
                     ' Taxes and memo always come from the activity, whether or not its rates are
@@ -214,7 +214,7 @@ Partial Public Class Budget
             ACRateSwitch = gf_ExecuteQueryScalar(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
 
             ' Employee or Activity rate can be used
-            If ACRateSwitch <> "" And CType(ACRateSwitch, Boolean) Then
+            If ACRateSwitch & "" <> "" And CType(ACRateSwitch, Boolean) Then
                 ' If(ActivityId, "") turns a Nothing ActivityId into a query for an empty ID
                 ' instead of an exception.
                 lsSQL = "SELECT AC_CostRate, AC_BillRate FROM Activity " & "WHERE ActivityID='" & If(ActivityId, "").Replace("'", "''") & "'"
