@@ -187,12 +187,12 @@ Public Class CalendarMainView
         Dim billActivityValue As String = ""
         Dim billProjectValue As String = ""
         Dim rowProject() As DataRow
-        rowProject = voObject1.ProjectTable.Select("ProjectID='" & pProjectID & "'")
+        rowProject = voObject1.ProjectTable.Select("ProjectID='" & Replace(pProjectID, "'", "''") & "'")
 
-        billProjectValue = rowProject(0).Item("ProjectControlOff") & ""
+        If rowProject.Length > 0 Then billProjectValue = rowProject(0).Item("ProjectControlOff") & ""
 
         If gf_GetSingleSecuritySetting(SecurityModuleID.TimeEntry, 22) = False Then
-            sqlActivBill = "SELECT Billable FROM EmployeeControl WHERE ControlType=2 AND EmployeeID ='" & Replace(HttpContext.Current.Session("gs_UserID") & "", "'", "''") & "' AND ControlID = '" & Replace(pActivityID, "'", "''") & "';"
+            sqlActivBill = "SELECT Billable FROM EmployeeControl WHERE ControlType=2 AND EmployeeID ='" & Replace(pEmployeeID.Trim, "'", "''") & "' AND ControlID = '" & Replace(pActivityID, "'", "''") & "';"
             billActivityValue = gf_ExecuteQueryScalar(sqlActivBill, HttpContext.Current.Session("cnGlobal"))
         Else
             If Not billProjectValue = "-1" Then
@@ -208,7 +208,7 @@ Public Class CalendarMainView
             Else
                 voObject1.Billable = "-1"
             End If
-        Else
+        ElseIf pBillable <> "" Then
             voObject1.Billable = IIf(pBillable = False, 0, -1)
         End If
 
@@ -230,7 +230,7 @@ Public Class CalendarMainView
                 strEndtime = CDate(pEndDate.ToShortDateString & " " & pEndTime)
             End If
             Dim difference As TimeSpan = strEndtime - strStartTime
-            Dim hours As Integer = difference.Hours
+            Dim hours As Integer = CInt(Math.Truncate(difference.TotalHours))
             Dim minutes As Integer = difference.Minutes
             Dim seconds As Integer = difference.Seconds
             aHoursTime = hours.ToString("00") & ":" & minutes.ToString("00") & ":" & seconds.ToString("00")
@@ -295,7 +295,7 @@ Public Class CalendarMainView
             voObject1.TEClassification = gf_GetClassification(voObject1.TEClassification, pProjectID, pEmployeeID)
         End If
 
-        If pApproved <> "" Then
+        If pApproved <> "" AndAlso HttpContext.Current.Session("giAllowToApproveTEs") = True Then
             If CBool(pApproved) = True Then
                 voObject1.IsApproved = True
                 voObject1.ApprovedBy = HttpContext.Current.Session("gs_UserID")
@@ -378,11 +378,13 @@ Public Class CalendarMainView
             HttpContext.Current.Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True
             voObject1.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
-            HttpContext.Current.Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
             voObject1.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
         End If
 
         voObject1.GetTimeEntryDetails("")
+        voObject1.EmployeeID = pEmployeeID.Trim
+        voObject1.ActivityID = pActivityID.Trim
+        voObject1.ProjectID = pProjectID.Trim
 
         voObject1.EvaluateTEBillableOnly = CBool(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "FRMTIMECARD_B_HOURS_ONLY", "0", False, ""))
 
@@ -478,7 +480,7 @@ Public Class CalendarMainView
                 strEndtime = CDate(pEndDate.ToShortDateString & " " & pEndTime)
             End If
             Dim difference As TimeSpan = strEndtime - strStartTime
-            Dim hours As Integer = difference.Hours
+            Dim hours As Integer = CInt(Math.Truncate(difference.TotalHours))
             Dim minutes As Integer = difference.Minutes
             Dim seconds As Integer = difference.Seconds
             aHoursTime = hours.ToString("00") & ":" & minutes.ToString("00") & ":" & seconds.ToString("00")
@@ -509,8 +511,8 @@ Public Class CalendarMainView
         voObject1.TEDate = "#" & pTEdate & "#"
         voObject1.FirstDayOfWeek = HttpContext.Current.Session("FirstDayOfWeek")
         voObject1.Memo = gf_CleanString(HttpUtility.HtmlDecode(pMemo.Trim()))
-        lbEditResult = CBool(pApproved)
-        If voObject1.IsApproved <> CInt(lbEditResult) Then
+        lbEditResult = If(pApproved <> "", CBool(pApproved), CBool(voObject1.IsApproved))
+        If voObject1.IsApproved <> CInt(lbEditResult) AndAlso HttpContext.Current.Session("giAllowToApproveTEs") = True Then
             voObject1.IsApproved = CInt(lbEditResult)
             voObject1.ApprovedBy = UCase(HttpContext.Current.Session("gs_UserID"))
             voObject1.ApprovalStatus = IIf(lbEditResult = False, 0, 2)
