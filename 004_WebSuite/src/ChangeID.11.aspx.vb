@@ -219,6 +219,7 @@ Partial Public Class ChangeID
                 l_SQLString = l_SQLString & "AND (ManInvItemType = 1);"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
             Else
+                If Not chkMerge.Checked Then
                 l_SQLString = "UPDATE ActivityGroup "
                 l_SQLString = l_SQLString & "SET AGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' ,"
 
@@ -230,6 +231,7 @@ Partial Public Class ChangeID
 
                 l_SQLString = l_SQLString & " WHERE AGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
+                End If
 
                 l_SQLString = "UPDATE BudgetActivity "
                 l_SQLString = l_SQLString & "SET AGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "',"
@@ -244,6 +246,18 @@ Partial Public Class ChangeID
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
 
                 l_SQLString = "UPDATE FeeScheduleDetail "
+                l_SQLString = l_SQLString & "SET AGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "',"
+
+                If UCase(Session("gs_DataProvider")) = "JET" Then
+                    l_SQLString = l_SQLString & " LastUpdated = #" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "# "
+                Else
+                    l_SQLString = l_SQLString & " LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
+                End If
+
+                l_SQLString = l_SQLString & " WHERE AGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
+
+                l_SQLString = "UPDATE ActivityGroupDetail "
                 l_SQLString = l_SQLString & "SET AGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "',"
 
                 If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -281,8 +295,13 @@ Partial Public Class ChangeID
             End If
 
             If chkMerge.Checked Then
+                If fb_IsGroup Then
+                    l_SQLString = "DELETE FROM ActivityGroup "
+                    l_SQLString = l_SQLString & " WHERE AGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
+                Else
                 l_SQLString = "DELETE FROM Activity "
                 l_SQLString = l_SQLString & " WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
+                End If
                 sBQTableName = "Activity"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
             End If
