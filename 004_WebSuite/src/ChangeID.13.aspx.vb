@@ -76,6 +76,7 @@ Partial Public Class ChangeID
                 Session("MergeToIDs") = ldt_CommonData
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -106,6 +107,7 @@ Partial Public Class ChangeID
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQL)
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
