@@ -237,7 +237,7 @@ Partial Public Class ChangeID
                     If Me.ViewState("giEmployee_SkipEmployeeControl") <> False Then
                         ' When setting 12 is on, employees whose manager is the current user are
                         ' added to the list.
-                        fs_SQL = fs_SQL & " OR EmpManager = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "'"
+                        fs_SQL = fs_SQL & " OR (EmpManager = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND (IsSub IS NULL OR IsSub = 0))"
                     End If
                     fs_SQL &= " UNION "
                     ' Only employee groups are listed, not vendor groups. IsVendorGroup fills the
@@ -263,6 +263,9 @@ Partial Public Class ChangeID
                         Session("SelectedID") = Nothing
                         imgListOld.Attributes.Remove("onclick")
                         Exit Sub
+                    End If
+                    If Not f_dsCommon.Tables("Emp") Is Nothing Then
+                        txtNewID.MaxLength = f_dsCommon.Tables("Emp").Columns("EmployeeID").MaxLength
                     End If
                     CmbMergeID.Text = ""
 
