@@ -39,6 +39,16 @@ Public Class Pages1Tests
         Assert.Equal("NEWCO", Scalar("SELECT ClientID FROM ClientContact WHERE CliConID = 'C1'"))
     End Sub
 
+    ''' <summary>ChangeID: a renamed client's to-do items (entry type 2, clients) follow it; an activity's
+    ''' to-do item (entry type 4) with the same ID stays.</summary>
+    <Fact>
+    Public Sub ChangeIDMovesTheClientsToDoItems()
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Client (ClientID, Status) VALUES ('OLDCO', 'Active')")
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO ToDoTable (ToDoID, LinkedRecordID, EntryType) VALUES ('T2', 'OLDCO', 2), ('T4', 'OLDCO', 4)")
+        ChangeClientID("OLDCO", "NEWCO")
+        Assert.Equal("NEWCO|OLDCO", Scalar("SELECT group_concat(LinkedRecordID, '|') FROM (SELECT LinkedRecordID FROM ToDoTable ORDER BY ToDoID)"))
+    End Sub
+
     <Fact>
     Public Sub ChangeIDWithoutANewIDChangesNothing()
         WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Client (ClientID, Status) VALUES ('OLDCO', 'Active')")

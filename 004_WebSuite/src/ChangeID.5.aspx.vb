@@ -175,7 +175,8 @@ Partial Public Class ChangeID
 					  MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
 				End If
 				lsSQL = lsSQL & " WHERE LinkedRecordID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
-				lsSQL = lsSQL & " AND EntryType = " & FileAttachmentEntryType.Client & ";"
+				lsSQL = lsSQL & " AND EntryType = " & enTables.Clients & ";"
+				gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSQL)
 			Else
 				sBQTableName = "ClientGroup"
 				lsSQL = "UPDATE ClientGroup "
