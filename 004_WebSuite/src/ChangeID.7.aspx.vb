@@ -49,6 +49,7 @@ Partial Public Class ChangeID
                     End If
                     s_Sql &= " WHERE EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql)
+                End If
 
                     sBQTableName = "Employee"
                     s_Sql = "UPDATE Employee "
@@ -61,6 +62,7 @@ Partial Public Class ChangeID
                     s_Sql &= " WHERE (EmpManager = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql)
 
+                If Not chkMerge.Checked Then
                     s_Sql = "UPDATE Employee "
                     s_Sql &= "SET LoginID = '" & gf_ValidateID("Employee", "LoginID", 50, Trim(txtNewID.Text) & "", HttpContext.Current.Session("cnGlobal"), False, "") & "', "
                     If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -688,7 +690,7 @@ Partial Public Class ChangeID
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql)
             End If
 
-            If chkMerge.Checked Then
+            If chkMerge.Checked And fb_IsGroup = False Then
                 s_Sql = "DELETE FROM Employee "
                 s_Sql &= " WHERE (EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql)
