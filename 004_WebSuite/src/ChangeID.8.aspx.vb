@@ -23,7 +23,9 @@ Partial Public Class ChangeID
                       "AND AD.ThisAccountID='" & gf_CleanString(pOldID) & "' " &
                       "AND AD1.ThisAccountID='" & gf_CleanString(pNewID) & "';"
                 If gf_ExecuteQueryScalar(vSQLStmt, Session("cnGlobal")) <> 0 Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(ChangeID), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','You cannot merge account " & pOldID & " into account " & pNewID & ". Please replace account " & pOldID & " manually where ever it is associated with account " & pNewID & " in a transaction.'); </script>")
+                    Dim sOldIDJs As String = HttpUtility.JavaScriptStringEncode(pOldID)
+                    Dim sNewIDJs As String = HttpUtility.JavaScriptStringEncode(pNewID)
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ChangeID), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','You cannot merge account " & sOldIDJs & " into account " & sNewIDJs & ". Please replace account " & sOldIDJs & " manually where ever it is associated with account " & sNewIDJs & " in a transaction.'); </script>")
                     Return False
                 End If
 
@@ -315,7 +317,7 @@ Partial Public Class ChangeID
             vSQLStmt &= " WHERE ServiceAccountID = '" & gf_CleanString(txtOldID.Text.Trim) & "';"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), vSQLStmt)
 
-            gp_ChangeIDHistoryAddRecord(0, sBQTableName.Trim, pOldID, pNewID, Session("gs_UserID"))
+            gp_ChangeIDHistoryAddRecord(0, sBQTableName.Trim, txtOldID.Text.Trim, txtNewID.Text.Trim, Session("gs_UserID"))
 
             Return True
         Catch ex As Exception
