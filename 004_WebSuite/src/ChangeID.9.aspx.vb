@@ -72,8 +72,8 @@ Partial Class ChangeID
                 ' Drops the separator that was added above by cutting the string to its length
                 ' minus one.
                 ldr("qFrom") = LSet(ldr("qFrom").ToString(), Len(ldr("qFrom").ToString) - 1)
-                ldr("qTo") = ldr("qTo").ToString().Replace(ls_OldID, ls_NewID)
-                ldr("EmployeeID") = ls_NewID
+                If ldr("qTo").ToString() = ls_OldID Then ldr("qTo") = ls_NewID
+                If ls_Filed = "EmployeeID" AndAlso ldr("EmployeeID").ToString() = ls_OldID Then ldr("EmployeeID") = ls_NewID
             Next
             da.Update(dataSet.Tables("Query"))
             ' Empty the table so the next Fill only holds rows for the next filter slot.
@@ -96,8 +96,8 @@ Partial Class ChangeID
                 ldr("qFrom") = ldr("qFrom").ToString().Replace("^" & ls_OldID & lsSepit, "^" & ls_NewID & lsSepit)
                 ldr("qFrom") = ldr("qFrom").ToString().Replace(lsSepit & ls_OldID & lsSepit, lsSepit & ls_NewID & lsSepit)
                 ldr("qFrom") = LSet(ldr("qFrom").ToString(), Len(ldr("qFrom").ToString) - 1)
-                ldr("qTo") = ldr("qTo").ToString().Replace(ls_OldID, ls_NewID)
-                ldr("EmployeeID") = ls_NewID
+                If ldr("qTo").ToString() = ls_OldID Then ldr("qTo") = ls_NewID
+                If ls_Filed = "EmployeeID" AndAlso ldr("EmployeeID").ToString() = ls_OldID Then ldr("EmployeeID") = ls_NewID
             Next
             da.Update(dataSet.Tables("Query"))
             dataSet.Tables("Query").Clear()
@@ -117,8 +117,8 @@ Partial Class ChangeID
                 ldr("qFrom") = ldr("qFrom").ToString().Replace("^" & ls_OldID & lsSepit, "^" & ls_NewID & lsSepit)
                 ldr("qFrom") = ldr("qFrom").ToString().Replace(lsSepit & ls_OldID & lsSepit, lsSepit & ls_NewID & lsSepit)
                 ldr("qFrom") = LSet(ldr("qFrom").ToString(), Len(ldr("qFrom").ToString) - 1)
-                ldr("qTo") = ldr("qTo").ToString().Replace(ls_OldID, ls_NewID)
-                ldr("EmployeeID") = ls_NewID
+                If ldr("qTo").ToString() = ls_OldID Then ldr("qTo") = ls_NewID
+                If ls_Filed = "EmployeeID" AndAlso ldr("EmployeeID").ToString() = ls_OldID Then ldr("EmployeeID") = ls_NewID
             Next
             da.Update(dataSet.Tables("Query"))
             dataSet.Tables("Query").Clear()
@@ -138,14 +138,14 @@ Partial Class ChangeID
                 ldr("qFrom") = ldr("qFrom").ToString().Replace("^" & ls_OldID & lsSepit, "^" & ls_NewID & lsSepit)
                 ldr("qFrom") = ldr("qFrom").ToString().Replace(lsSepit & ls_OldID & lsSepit, lsSepit & ls_NewID & lsSepit)
                 ldr("qFrom") = LSet(ldr("qFrom").ToString(), Len(ldr("qFrom").ToString) - 1)
-                ldr("qTo") = ldr("qTo").ToString().Replace(ls_OldID, ls_NewID)
-                ldr("EmployeeID") = ls_NewID
+                If ldr("qTo").ToString() = ls_OldID Then ldr("qTo") = ls_NewID
+                If ls_Filed = "EmployeeID" AndAlso ldr("EmployeeID").ToString() = ls_OldID Then ldr("EmployeeID") = ls_NewID
             Next
 
 
             da.Update(dataSet.Tables("Query"))
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
