@@ -30,24 +30,25 @@ Public Class Chart
         ls_Type = ""
 
         If li_approver = 0 And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
+            ls_ID = CStr(Session("gs_UserID"))
 
 
             If Session("gs_DataProvider").ToUpper = "JET" Then
-                ls_sql = "SELECT SUM(IIF(TimeEntry.TEBill=-1,aHours,0)) AS PTETOTAL, SUM(IIF(TimeEntry.TEBill=0,aHours,0)) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(IIF(ExpenseLog.ELBillable=-1,(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBillable=0,(ELUnits * ELCost),0)) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                ls_sql = "SELECT T.PTETOTAL, T.NTETOTAL, T.TEDate, E.PELCost, E.NELCost, E.ELDate FROM (SELECT SUM(IIF(TimeEntry.TEBill=-1,aHours,0)) AS PTETOTAL, SUM(IIF(TimeEntry.TEBill=0,aHours,0)) AS NTETOTAL, TEDate FROM TimeEntry "
 
             Else
-                ls_sql = "SELECT SUM(CASE WHEN TimeEntry.TEBill=-1 THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TimeEntry.TEBill=0 THEN aHours ELSE 0 END) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(CASE WHEN ExpenseLog.ELBillable=-1 THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBillable=0 THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                ls_sql = "SELECT T.PTETOTAL, T.NTETOTAL, T.TEDate, E.PELCost, E.NELCost, E.ELDate FROM (SELECT SUM(CASE WHEN TimeEntry.TEBill=-1 THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TimeEntry.TEBill=0 THEN aHours ELSE 0 END) AS NTETOTAL, TEDate FROM TimeEntry "
 
             End If
 
-            ls_sql = ls_sql & " LEFT JOIN ExpenseLog ON  ExpenseLog.EmployeeID = TimeEntry.EmployeeID where TimeEntry.EmployeeID='" & Replace(ls_ID, "'", "''") & "' "
+            ls_sql = ls_sql & " where TimeEntry.EmployeeID='" & Replace(ls_ID, "'", "''") & "' "
             If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#  OR " & " ELDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#)   "
+                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#) GROUP BY TEDate) AS T LEFT JOIN (SELECT SUM(IIF(ExpenseLog.ELBillable=-1,(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBillable=0,(ELUnits * ELCost),0)) as NELCost, ELDate FROM ExpenseLog WHERE ExpenseLog.EmployeeID='" & Replace(ls_ID, "'", "''") & "' AND (ELDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#) GROUP BY ELDate) AS E ON E.ELDate = T.TEDate "
             Else
-                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "' OR " & " ELDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "') "
+                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "') GROUP BY TEDate) AS T LEFT JOIN (SELECT SUM(CASE WHEN ExpenseLog.ELBillable=-1 THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBillable=0 THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, ELDate FROM ExpenseLog WHERE ExpenseLog.EmployeeID='" & Replace(ls_ID, "'", "''") & "' AND (ELDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "') GROUP BY ELDate) AS E ON E.ELDate = T.TEDate "
             End If
 
-            ls_sql = ls_sql & " GROUP BY TEDate, ELDate ;"
+            ls_sql = ls_sql & " ;"
             Chart2.Series("PTETOTAL").XValueMember = "TEDate"
             Chart2.Series("PTETOTAL").YValueMembers = "PTETOTAL"
             Chart2.Series("PTETOTAL").ToolTip = "Billable Time Entry Hours"
@@ -59,22 +60,22 @@ Public Class Chart
             Chart2.Series("NTETOTAL").Name = "Non-Billable Hours"
         Else
             If Session("gs_DataProvider").ToUpper = "JET" Then
-                ls_sql = "SELECT SUM(IIF(TimeEntry.TEBillStatus='P',aHours,0)) AS PTETOTAL, SUM(IIF(TimeEntry.TEBillStatus='N',aHours,0)) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(IIF(ExpenseLog.ELBilled='P',(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBilled='N',(ELUnits * ELCost),0)) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                ls_sql = "SELECT T.PTETOTAL, T.NTETOTAL, T.TEDate, E.PELCost, E.NELCost, E.ELDate FROM (SELECT SUM(IIF(TimeEntry.TEBillStatus='P',aHours,0)) AS PTETOTAL, SUM(IIF(TimeEntry.TEBillStatus='N',aHours,0)) AS NTETOTAL, TEDate FROM TimeEntry "
             Else
-                ls_sql = "SELECT SUM(CASE WHEN TimeEntry.TEBillStatus='P' THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TimeEntry.TEBillStatus='N' THEN aHours ELSE 0 END) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(CASE WHEN ExpenseLog.ELBilled='P' THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBilled='N' THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                ls_sql = "SELECT T.PTETOTAL, T.NTETOTAL, T.TEDate, E.PELCost, E.NELCost, E.ELDate FROM (SELECT SUM(CASE WHEN TimeEntry.TEBillStatus='P' THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TimeEntry.TEBillStatus='N' THEN aHours ELSE 0 END) AS NTETOTAL, TEDate FROM TimeEntry "
 
             End If
-            ls_sql = ls_sql & " LEFT JOIN ExpenseLog ON  ExpenseLog.EmployeeID = TimeEntry.EmployeeID where TimeEntry.EmployeeID='" & Replace(ls_ID, "'", "''") & "' "
+            ls_sql = ls_sql & " where TimeEntry.EmployeeID='" & Replace(ls_ID, "'", "''") & "' "
             If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
-                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#  OR " & " ELDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#)  "
+                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#) GROUP BY TEDate) AS T LEFT JOIN (SELECT SUM(IIF(ExpenseLog.ELBilled='P',(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBilled='N',(ELUnits * ELCost),0)) as NELCost, ELDate FROM ExpenseLog WHERE ExpenseLog.EmployeeID='" & Replace(ls_ID, "'", "''") & "' AND (ELDate BETWEEN #" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "# AND #" & MakeUSDATE(ldt_LastDateOfMonth, False) & "#) GROUP BY ELDate) AS E ON E.ELDate = T.TEDate "
             Else
-                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "' OR " & " ELDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "') "
+                ls_sql = ls_sql & "AND " & "(TEDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "') GROUP BY TEDate) AS T LEFT JOIN (SELECT SUM(CASE WHEN ExpenseLog.ELBilled='P' THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBilled='N' THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, ELDate FROM ExpenseLog WHERE ExpenseLog.EmployeeID='" & Replace(ls_ID, "'", "''") & "' AND (ELDate BETWEEN '" & MakeUSDATE(ldt_FirstDateOfMonth, False) & "' AND '" & MakeUSDATE(ldt_LastDateOfMonth, False) & "') GROUP BY ELDate) AS E ON E.ELDate = T.TEDate "
 
 
 
             End If
 
-            ls_sql = ls_sql & " GROUP BY TEDate, ELDate ;"
+            ls_sql = ls_sql & " ;"
             Chart2.Series("PTETOTAL").XValueMember = "TEDate"
             Chart2.Series("PTETOTAL").YValueMembers = "PTETOTAL"
             Chart2.Series("PTETOTAL").ToolTip = "Billed Time Entry Hours"
