@@ -58,6 +58,9 @@ Partial Class ClassList
         Dim strSQLQueryClass As String
 
         Try
+            If sortfield = "ORDER BY ClassName;" AndAlso Me.ViewState("SortField") IsNot Nothing Then
+                sortfield = CStr(Me.ViewState("SortField"))
+            End If
             strSQLQueryClass = "SELECT * FROM ClassList " & sortfield
             dtClassList = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQLQueryClass, pageIndex, 15, fs_MaxRecords, True)
             If Not dtClassList Is Nothing Then
@@ -133,6 +136,7 @@ Partial Class ClassList
             Me.ViewState("LastSort") = "ASC"
         End If
         Dim strSort As String = "ORDER BY " & e.SortExpression & " " & Me.ViewState("LastSort")
+        Me.ViewState("SortField") = strSort
         Call FillClassListGrid(strSort)
     End Sub
     Private Function IsGridSortExpression(ByVal expression As String) As Boolean
@@ -209,7 +213,7 @@ Partial Class ClassList
             Call FillClassListGrid()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -262,7 +266,7 @@ Partial Class ClassList
             Call FillClassListGrid()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -290,13 +294,13 @@ Partial Class ClassList
                 gridClassList.EditItemIndex = -1
                 gridClassList.ShowFooter = True
                 Call FillClassListGrid()
+                WriteToEventLogFile(Session("gs_UserID").ToString(), "Class", "Delete", CType(Session("ClassName"), String))
 
             End If
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
-        WriteToEventLogFile(Session("gs_UserID").ToString(), "Class", "Delete", CType(Session("ClassName"), String))
 
     End Sub
 
