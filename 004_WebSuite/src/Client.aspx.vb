@@ -316,6 +316,7 @@ Partial Public Class Client_Edit
 
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Load Error Message", "<script language=Javascript>BRINOMEXShowModalAlert('" & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("Client_CustomLabel") & "")) & "','Unable to load the selected " & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("Client_CustomLabel") & "")) & " details.');</script>")
         Finally
         End Try
 
@@ -350,9 +351,12 @@ Partial Public Class Client_Edit
             txtcProjectID.Text = ""
             txtProjCode.Text = ""
             txtProjPhase.Text = ""
-            fp_CalcClientTotals()
-            cmbsFS.SelectedItem.Selected = False
-            cmbFSExp.SelectedItem.Selected = False
+            Try
+                fp_CalcClientTotals()
+            Catch ex As Exception
+            End Try
+            If cmbsFS.SelectedItem IsNot Nothing Then cmbsFS.SelectedItem.Selected = False
+            If cmbFSExp.SelectedItem IsNot Nothing Then cmbFSExp.SelectedItem.Selected = False
             fp_EnableDisableControls()
             gridAdditionalContacts.DataBind()
             lblNoAdditionalContacts.Visible = True
@@ -430,9 +434,10 @@ Partial Public Class Client_Edit
                 End If
             End If
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Delete Error Message", "<script language=Javascript>BRINOMEXShowModalAlert('" & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("Client_CustomLabel") & "")) & "','Unable to delete this " & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("Client_CustomLabel") & "")) & ".');</script>")
         Finally
             ' Finally runs on every path: after a refused delete, after a delete, and after a
-            ' swallowed exception. The form always leaves edit mode.
+            ' failed delete. The form always leaves edit mode.
             l_i_Deleted = 0
             l_i_Query = 0
             fp_CancelCP()
