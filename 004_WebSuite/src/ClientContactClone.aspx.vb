@@ -99,7 +99,7 @@ Public Class ClientContactClone
             ' alert.
             dr.ItemArray = mDataset.Rows(0).ItemArray
             dr("ClientID") = Session("mClientID")
-            dr("CliConID") = txtCloneID.Text
+            dr("CliConID") = txtCloneID.Text.Trim
             ' The copy is never marked as the main contact, even when the source was.
             dr("CliConMain") = 0
             ' LastUpdated is stored as UTC.
