@@ -121,9 +121,10 @@ Public Class ClientHistory
             stsql = stsql & " FROM TransactionTable LEFT JOIN Payment ON TransactionTable.PayID = Payment.PayID "
             stsql = stsql & " WHERE (((TransactionTable.PayID) Is Not Null) " & sSQL1 & " ) AND  (Payment.PayMethod='4')"
 
-            ' The whole result is fetched only to count it. The count feeds VirtualItemCount,
+            ' The whole result is fetched to count it and to total it. The count feeds VirtualItemCount,
             ' which sets how many pages the pager offers, while gf_GetDataTable returns one page.
-            l_rows = gf_GetDataTable2(Session("cnGlobal"), stsql, True).Rows.Count
+            Dim l_allDt As DataTable = gf_GetDataTable2(Session("cnGlobal"), stsql, True)
+            l_rows = l_allDt.Rows.Count
 
 
             If Not IsNothing(l_rows) Or l_rows < 1 Then l_TotalRows = l_rows Else l_TotalRows = 1
@@ -138,12 +139,13 @@ Public Class ClientHistory
             If Not Page.IsPostBack Then
                 l_dt = gf_GetDataTable(Session("cnGlobal"), stsql, CShort(PageNumber), CShort(ddRows.SelectedValue), fs_MaxRecords, True)
 
-                ' TotAmt is added to only on first load, from the rows returned then. Postbacks
+                ' TotAmt is added to only on first load, from all rows of the history. Postbacks
                 ' show the stored value.
-                For i = 0 To l_dt.Rows.Count - 1
-                    Session("TotAmt") = Session("TotAmt") + l_dt.Rows(i).Item("Amount")
+                For i = 0 To l_allDt.Rows.Count - 1
+                    Session("TotAmt") = Session("TotAmt") + l_allDt.Rows(i).Item("Amount")
                 Next
             Else
+                fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False, "")
                 l_dt = gf_GetDataTable(Session("cnGlobal"), stsql, CShort(PageNumber), CShort(ddRows.SelectedValue), fs_MaxRecords, False)
             End If
 
@@ -152,14 +154,14 @@ Public Class ClientHistory
             tmpDV.Sort = "Invoice, TranDate"
 
             If sortField <> "" Then
-                ' toggle is Shared, so it keeps its value between requests. Each sort request
+                ' The flag is kept in this page's ViewState, so it keeps its value between requests. Each sort request
                 ' flips it, and repeated clicks alternate DESC and ASC.
-                If toggle Then
+                If CBool(ViewState("toggle")) Then
                     tmpDV.Sort = sortField & " DESC "
                 Else
                     tmpDV.Sort = sortField & " ASC "
                 End If
-                toggle = Not toggle
+                ViewState("toggle") = Not CBool(ViewState("toggle"))
             End If
 
             grdClientHistory.DataSource = tmpDV
@@ -182,7 +184,7 @@ Public Class ClientHistory
         Page.ClientScript.RegisterClientScriptBlock(GetType(ClientHistory), "Close Window", "<script language=Javascript> window.close(); </script>")
     End Sub
     Protected Sub grdClientHistory_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles grdClientHistory.ItemDataBound
-        If e.Item.Cells(0).Text = "Invoice" Then e.Item.BackColor = System.Drawing.Color.AliceBlue
+        If e.Item.Cells(0).Text.Trim() = "Invoice" Then e.Item.BackColor = System.Drawing.Color.AliceBlue
 
         ' A row whose third cell renders as "0" is shown as a retainer, with that cell blanked.
         If e.Item.Cells(2).Text = "0" Then
