@@ -170,6 +170,20 @@ Public Class ClientsSiteTests
         Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientID = 'C13CL4'"))
     End Sub
 
+    ''' <summary>The merge page refuses a merge into one of the checked clients: both clients and
+    ''' their projects stay.</summary>
+    <Fact>
+    Public Sub ClientMergeIntoACheckedClientIsRefused()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13MG1', 'Merge one', 'Active'), ('C13MG2', 'Merge two', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ClientID) VALUES ('C13MP1', 'C13MG1'), ('C13MP2', 'C13MG2')")
+        Dim lsPage As String = Open("Client/ClientMerge.aspx")
+        Post("Client/ClientMerge.aspx", lsPage, "lnkOK", RowControl(lsPage, "C13MG1", "chkselectRow") & "=on", RowControl(lsPage, "C13MG2", "chkselectRow") & "=on", "txtMergeWith=C13MG2")
+        Assert.Equal("C13MG1|C13MG2", Value("SELECT group_concat(ClientID, '|') FROM (SELECT ClientID FROM Client WHERE ClientID LIKE 'C13MG%' ORDER BY ClientID)"))
+        Assert.Equal("C13MG1|C13MG2", Value("SELECT group_concat(ClientID, '|') FROM (SELECT ClientID FROM Project WHERE ProjectID LIKE 'C13MP%' ORDER BY ProjectID)"))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'C13MP%'")
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID LIKE 'C13MG%'")
+    End Sub
+
     ''' <summary>Vendors: New opens the edit page without an error, Save stores two vendors and
     ''' refuses an ID in use; the list's row link opens a vendor whose Save updates it; Clone
     ''' copies it; the batch change sets two vendors'

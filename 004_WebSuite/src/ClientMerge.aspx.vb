@@ -13,7 +13,15 @@ Public Class ClientMerge
             fp_customLabels()
             fp_sortSessionsInitialize()
             fp_BindClientMerge()
-            Session("ActiveClients") = (CType(gridClientMerge.DataSource, DataTable).Select("Status <> 'InActive'")).CopyToDataTable()
+            Dim dtBound As DataTable = CType(gridClientMerge.DataSource, DataTable)
+            If dtBound IsNot Nothing Then
+                Dim activeRows As DataRow() = dtBound.Select("Status <> 'InActive'")
+                If activeRows.Length > 0 Then
+                    Session("ActiveClients") = activeRows.CopyToDataTable()
+                Else
+                    Session("ActiveClients") = dtBound.Clone()
+                End If
+            End If
         End If
 
     End Sub
@@ -60,6 +68,7 @@ Public Class ClientMerge
             gridClientMerge.DataBind()
 
         Catch ex As Exception
+            Page.ClientScript.RegisterStartupScript(GetType(ClientMerge), "BindClientMergeError", "alert('Unable to load the client list.');", True)
 
         End Try
     End Sub
@@ -72,7 +81,7 @@ Public Class ClientMerge
             Dim chkselectRow As CheckBox
             chkselectRow = e.Item.FindControl("chkselectRow")
             If Not e.Item.Cells(0).Text.Replace("&nbsp;", "").Trim() = "" Then
-                chkselectRow.Attributes.Add("onclick", "javascript:SaveSelectedIds('" + chkselectRow.ClientID + "','" + e.Item.Cells(0).Text + "',event,false);")
+                chkselectRow.Attributes.Add("onclick", "javascript:SaveSelectedIds('" + chkselectRow.ClientID + "','" + System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(0).Text) + "',event,false);")
                 chkselectRow.Style("cursor") = "hand"
                 chkselectRow.ToolTip = "Select this Client for Merge"
             Else
@@ -137,6 +146,14 @@ Public Class ClientMerge
             End If
             Dim strWith = txtMergeWith.Text.Trim()
             Dim strWithSql As String = strWith.Replace("'", "''")
+            Dim blnTargetSelected As Boolean = False
+            For Each selId As String In selectedIDS
+                If String.Equals(selId.Trim(), strWith, StringComparison.OrdinalIgnoreCase) Then blnTargetSelected = True
+            Next
+            If strWith = "" OrElse blnTargetSelected Then
+                Page.ClientScript.RegisterStartupScript(GetType(ClientMerge), "MergeTargetInvalid", "alert('Select a client to merge into that is not among the selected clients.');", True)
+                Exit Sub
+            End If
             Dim strSQL As String
             Dim arrTables As New ArrayList
 
@@ -152,7 +169,7 @@ Public Class ClientMerge
             arrTables.Add("TransactionTable")
             For Each tb In arrTables
                 If tb = "ClientGroupDetail" Then
-                    strSQL = "DELETE " & tb & " WHERE ClientID IN (" & strIds & ");"
+                    strSQL = "DELETE FROM " & tb & " WHERE ClientID IN (" & strIds & ");"
                 Else
                     strSQL = "UPDATE " & tb & " SET ClientID='" & strWithSql & "' WHERE ClientID IN (" & strIds & ");"
                 End If
