@@ -85,6 +85,16 @@ Public Class ClientsSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ClientID = 'C13AA1'")
     End Sub
 
+    ''' <summary>ChangeClientAddress on a client whose salutation is not in its list stores the
+    ''' typed street and keeps the client's city and salutation.</summary>
+    <Fact>
+    Public Sub ChangeAddressKeepsAnUnlistedSalutation()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status, ClientCity, ClientMainSalt) VALUES ('C13SA', 'Salco', 'Active', 'Bern', 'Prof.')")
+        Const Url As String = "Client/ChangeClientAddress.aspx?ClientID=C13SA"
+        Post(Url, Open(Url), "lnkSave", "txtCliSt1=3 Hill")
+        Assert.Equal("3 Hill|Bern|Prof.", Value("SELECT ClientStreet || '|' || ClientCity || '|' || ClientMainSalt FROM Client WHERE ClientID = 'C13SA'"))
+    End Sub
+
     ''' <summary>CopyTo gives an employee another's module rights and security template; copying
     ''' an employee to itself ends in the page's message.</summary>
     <Fact>

@@ -21,7 +21,7 @@ Public Class Client_ChangeClientAddress
             'fill the other fields
             fp_fillControls()
             'enables the permission to add or update a record to the database
-            lnkSave.Enabled = gf_GetSingleSecuritySetting(SecurityModuleID.Client, ModuleFuncParameter.Add)
+            lnkSave.Enabled = gf_GetSingleSecuritySetting(SecurityModuleID.Client, ModuleFuncParameter.Change)
 
         End If
     End Sub
@@ -49,15 +49,17 @@ Public Class Client_ChangeClientAddress
     End Sub
     Protected Sub fp_fillControls()
         Dim rdClientRead As IDataReader = Nothing
+        ViewState("LoadedClientID") = Nothing
 
         Try
+            If Not fp_IsClientAllowed(txtClientID.Text.Trim()) Then Exit Sub
             Dim ls_sql As String = ""
             ls_sql = "SELECT * FROM Client WHERE ClientID = '" & Replace(txtClientID.Text.Trim(), "'", "''") & "';"
 
             rdClientRead = gf_ExecuteReader(ls_sql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
 
-            rdClientRead.Read()
-            ddClientSalute.SelectedValue = rdClientRead.Item("ClientMainSalt").ToString
+            If Not rdClientRead.Read() Then Exit Sub
+            gf_HandleMissingComboItem(ddClientSalute, rdClientRead.Item("ClientMainSalt").ToString, False, True)
             txtFName.Text = CStr(rdClientRead.Item("ClientFName") & "")
             txtLastName.Text = CStr(rdClientRead.Item("ClientLName") & "")
             txtMI.Text = CStr(rdClientRead.Item("ClientMI") & "")
@@ -91,13 +93,19 @@ Public Class Client_ChangeClientAddress
             'Mobile and format it accordingly
             txtCliMobile.Text = gf_FormatPhoneNumber2(CStr(rdClientRead.Item("MobileNumber") & ""), CStr(ViewState("ClientDetMobileFrmt")), "Phone")
 
+            ViewState("LoadedClientID") = txtClientID.Text.Trim()
         Catch ex As Exception
+            fp_ShowMessage("The client details could not be loaded.")
         Finally
             gp_CloseReader(rdClientRead)
         End Try
     End Sub
 
     Protected Sub fp_UpdateClientAddress()
+        If ViewState("LoadedClientID") Is Nothing OrElse CStr(ViewState("LoadedClientID")) <> txtClientID.Text.Trim() OrElse Not fp_IsClientAllowed(txtClientID.Text.Trim()) Then
+            fp_ShowMessage("The client details were not loaded, so the changes were not saved.")
+            Exit Sub
+        End If
 
         Dim ls_sql As String = ""
         ls_sql = "UPDATE Client SET "
@@ -127,6 +135,24 @@ Public Class Client_ChangeClientAddress
 
         WriteToEventLogFile(Session("gs_UserID").ToString(), "Client", "Modify", txtClientID.Text.Trim())
 
+    End Sub
+
+    Private Function fp_IsClientAllowed(ByVal ls_ClientID As String) As Boolean
+        If Not (gf_GetSingleSecuritySetting(SecurityModuleID.Client, ModuleFuncParameter.ReadSelf) = False And Session("gb_SecurityOn") = True And Session("gs_UserID").ToUpper <> "SUPERVISOR") Then Return True
+        Dim rdAllowed As IDataReader = Nothing
+        Try
+            Dim ls_Sql As String = "SELECT Project.ClientID FROM Project INNER JOIN EmployeeControl ON Project.ProjectID = EmployeeControl.ControlID "
+            ls_Sql &= "WHERE EmployeeControl.ControlType = 1 AND EmployeeControl.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' "
+            ls_Sql &= "AND Project.ClientID = '" & Replace(ls_ClientID, "'", "''") & "';"
+            rdAllowed = gf_ExecuteReader(ls_Sql, CType(Session("cnGlobal"), OleDbConnection))
+            Return rdAllowed.Read()
+        Finally
+            gp_CloseReader(rdAllowed)
+        End Try
+    End Function
+
+    Private Sub fp_ShowMessage(ByVal ls_Msg As String)
+        Me.Page.ClientScript.RegisterStartupScript(GetType(Client_ChangeClientAddress), "MsgWin", "<script language=Javascript>alert('" & ls_Msg & "');</script>")
     End Sub
 
     Private Sub fp_FillClientID()
