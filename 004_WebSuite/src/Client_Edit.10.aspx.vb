@@ -53,6 +53,7 @@ Partial Public Class Client_Edit
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -98,6 +99,9 @@ Partial Public Class Client_Edit
             If txtClientSince.Text.Length < 1 Then
                 Session("ClientSinceDate") = DateAndTime.Today.Date
                 strDate = mdlGProc.gf_ConvertDateToString(System.DateTime.Today.Day, System.DateTime.Today.Month, System.DateTime.Today.Year)
+            ElseIf Not IsDate(txtClientSince.Text) Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','The " & Session("Client_CustomLabel") & " Since date is not a valid date.'); </script>")
+                Exit Sub
             Else
                 Session("ClientSinceDate") = txtClientSince.Text
                 strDate = mdlGProc.gf_ConvertDateToString(CDate(txtClientSince.Text).Day, CDate(txtClientSince.Text).Month, CDate(txtClientSince.Text).Year)
@@ -180,7 +184,9 @@ Partial Public Class Client_Edit
 
             If Not Session("Clie_TermID") Is Nothing Then
                 If Not IsDBNull(Session("Clie_TermID")) Then
-                    If UCase(Session("gs_DataProvider")) = "SQL" Then
+                    If Session("Clie_TermID").ToString = "" Then
+                        strSQL = strSQL & mdlGProc.gf_AppendSQLUpdateString("TermID", String.Empty, "guid", Session("gs_DataProvider")) & ", "
+                    ElseIf UCase(Session("gs_DataProvider")) = "SQL" Then
                         strSQL = strSQL & "TermID = '{" & Session("Clie_TermID").ToString & "}', "
                     Else
                         strSQL = strSQL & "TermID = {" & Session("Clie_TermID").ToString & "}, "
@@ -230,6 +236,8 @@ Partial Public Class Client_Edit
 
             If chkAutoAdd.Checked = True And txtProjCode.Text = "" Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','You have chosen to create a new Project for this client automatically. This operation can not be completed if the Project Code is blank.'); </script>")
+                fp_UpdateInactiveClientProjects(Hidden1.Value)
+                fp_UpdateClientProjectData()
                 Exit Sub
             ElseIf chkAutoAdd.Checked = True Then
                 If ChkNewProjValues(True) = True Then
