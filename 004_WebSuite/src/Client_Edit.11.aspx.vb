@@ -137,6 +137,8 @@ Partial Public Class Client_Edit
         If Session("AllowAddNew_ProjthroClient") = False Then
             Page.ClientScript.RegisterStartupScript(GetType(Client_Edit), "Alert Message", "<script language=Javascript>BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','You do not have Permission to Add new " & Session("gs_Project_CusLabels_0") & "'); </script>")
             chkAutoAdd.Checked = False
+            chkAutoAdd.Style.Add("top", "61px")
+            pnlAddNewProj.Visible = False
             Exit Sub
         End If
         Try
