@@ -24,7 +24,7 @@ Partial Public Class Client_Edit
             Session("LAST_FILTER_CLIENT_ACCOUNT") = lsLastFilter
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
