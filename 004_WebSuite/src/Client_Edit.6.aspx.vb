@@ -209,7 +209,7 @@ Partial Public Class Client_Edit
                     '----------------------------------------
                     '  TEXtraWork IS 0
                     '----------------------------------------
-                    If rtnDataReader.Item("TEXtraWork") = 0 Then
+                    If rtnDataReader.Item("TEXtraWork") = 0 AndAlso IsDBNull(rtnDataReader.Item("aHours")) = False Then
                         'Total Cost of Service Work
                         cur_BilledNetLbrAmt = cur_BilledNetLbrAmt + CDbl(rtnDataReader.Item("TECostRate")) * CDbl(rtnDataReader.Item("aHours"))
                     End If
@@ -324,7 +324,7 @@ Partial Public Class Client_Edit
                         ' A NULL ELUnits concatenates to "", so the multiplier defaults to 1.
                         ' Example: ELCost 25 with no units gives 25; with 4 units it gives 100.
                         If strTmpField = "" Then dw_UnitPrice = 1 Else dw_UnitPrice = rtnDataReader.Item("ELUnits")
-                        dw_ExpCost += CDbl(rtnDataReader.Item("ELCost")) * dw_UnitPrice
+                        If IsDBNull(rtnDataReader.Item("ELCost")) = False Then dw_ExpCost += CDbl(rtnDataReader.Item("ELCost")) * dw_UnitPrice
                     End If
                     strTmpField = ""
                     dw_UnitPrice = 0
