@@ -95,6 +95,20 @@ Public Class ClientsSiteTests
         Assert.Equal("3 Hill|Bern|Prof.", Value("SELECT ClientStreet || '|' || ClientCity || '|' || ClientMainSalt FROM Client WHERE ClientID = 'C13SA'"))
     End Sub
 
+    ''' <summary>A client stored without its joint-invoice flag opens whole: its own default
+    ''' group shows, and Update keeps it.</summary>
+    <Fact>
+    Public Sub ClientWithoutJointInvoiceFlagOpensWhole()
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13NF'")
+        LoginSite.Execute("INSERT INTO Client (ClientID, ClientCompany, Status, DefaultGroupID) VALUES ('C13NF', 'Noflag', 'Active', 'C13GRP')")
+        Const Url As String = "Client/Client_Edit.aspx?ClientID=C13NF&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1"
+        Open("Client/Client.aspx")
+        Dim lsPage As String = Open(Url)
+        Assert.Contains("C13GRP", lsPage)
+        Post(Url, lsPage, "lnkUpdate", "txtCliCity=Oslo")
+        Assert.Equal("Oslo|C13GRP", Value("SELECT ClientCity || '|' || DefaultGroupID FROM Client WHERE ClientID = 'C13NF'"))
+    End Sub
+
     ''' <summary>CopyTo gives an employee another's module rights and security template; copying
     ''' an employee to itself ends in the page's message.</summary>
     <Fact>

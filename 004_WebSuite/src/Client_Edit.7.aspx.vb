@@ -125,8 +125,8 @@ Partial Public Class Client_Edit
             lQryStr = String.Empty
             cDescription = String.Empty
             cMemo = String.Empty
-            ' The Catch below is empty. Any error stops the load where it happened, and fields not
-            ' yet reached keep their reset or earlier values.
+            ' The Catch below passes any error on to the caller. Any error stops the load where it
+            ' happened, and fields not yet reached keep their reset or earlier values.
             Try
                 If pID <> "" Then
                     ' Single quotes are doubled so an ID containing an apostrophe stays inside the
@@ -220,9 +220,17 @@ Partial Public Class Client_Edit
                         txtOther3.Text = lDataReader("ClientOther3") & ""
                         txtOther4.Text = lDataReader("ClientOther4") & ""
                         txtOther5.Text = lDataReader("ClientOther5") & ""
-                        ' These two columns are read without a null check.
-                        chkJointInvoice.Checked = lDataReader("Joint_Invoice")
-                        chkEmailInvoice.Checked = lDataReader("Email_Invoice")
+                        ' A null flag leaves the box unchecked.
+                        If Not IsDBNull(lDataReader("Joint_Invoice")) Then
+                            chkJointInvoice.Checked = lDataReader("Joint_Invoice")
+                        Else
+                            chkJointInvoice.Checked = False
+                        End If
+                        If Not IsDBNull(lDataReader("Email_Invoice")) Then
+                            chkEmailInvoice.Checked = lDataReader("Email_Invoice")
+                        Else
+                            chkEmailInvoice.Checked = False
+                        End If
 
                         ' The box is cleared first so that a client with no message does not keep
                         ' the company default set by the reset.
@@ -256,7 +264,7 @@ Partial Public Class Client_Edit
                     gp_CloseReader(lDataReader)
                     ' Only the session term is applied, after the reader loop. Index 0 is used
                     ' when no term is stored or it is the empty GUID.
-                    If Session("Clie_TermID") IsNot Nothing AndAlso CType(Session("Clie_TermID"), Guid) <> Guid.Empty Then
+                    If Session("Clie_TermID") IsNot Nothing AndAlso Not IsDBNull(Session("Clie_TermID")) AndAlso CType(Session("Clie_TermID"), Guid) <> Guid.Empty Then
                         ddClientTerm.SelectedValue = Session("Clie_TermID").ToString()
                     Else
                         ddClientTerm.SelectedIndex = 0
@@ -280,6 +288,7 @@ Partial Public Class Client_Edit
                 ' Additional contacts are refilled after the main record, even when pID is empty.
                 fp_fillAdditionalContacts()
             Catch ex As Exception
+                Throw
             Finally
                 gp_CloseReader(lDataReader)
                 lQryStr = Nothing
