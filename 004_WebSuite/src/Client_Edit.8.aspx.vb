@@ -158,6 +158,8 @@ Partial Public Class Client_Edit
                 l_strSQLStatement = "SELECT CurrencyID FROM CurrencyMultiplier WHERE Country = '" & Replace(CStr(Session("Clie_CurrencyCountry")), "'", "''") & "'"
                 l_CurrencyID = gf_ExecuteQueryScalar(l_strSQLStatement, Session("cnGlobal"))
                 Session("Clie_CurrencyID") = l_CurrencyID.ToString
+            Else
+                Session("Clie_CurrencyID") = DBNull.Value
             End If
 
             If (Not Session("Clie_TermID") Is Nothing) Then
