@@ -483,7 +483,7 @@ Partial Public Class Client_Edit
             fp_UpdateClientProjectData()
 
             'FW:477 Update group tables after updating Project table
-            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Trim(txtProjCode.Text) & ":" & Session("ProjPhase"), "Project", Session("gs_DataProvider"), "")
+            gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), sProjectIDOld, "Project", Session("gs_DataProvider"), "")
 
             'Warn the user that a new project has been created.
             ' except when number of available project ids has been exceeded
@@ -495,9 +495,9 @@ Partial Public Class Client_Edit
                 sProjectName = "While automatically adding a new  " & HttpUtility.JavaScriptStringEncode(Session("gs_Project_CusLabels_0") & "") & " for the " & HttpUtility.JavaScriptStringEncode(Session("Client_CustomLabel") & "") & ", System detected\n"
                 sProjectName = sProjectName & " that the Project ID you provided already exists. System has assigned a new\n"
                 sProjectName = sProjectName & " " & HttpUtility.JavaScriptStringEncode(Session("gs_Project_CusLabels_0") & "") & " ID " & HttpUtility.JavaScriptStringEncode(sProjectIDOld) & " to avoid duplicate IDs."
-                ' This uses the same type and key as the block registered in the loop.
+                ' This uses a different key from the block registered in the loop.
                 ' ClientScript emits only the first block registered under a given type and key.
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & HttpUtility.JavaScriptStringEncode(Session("Client_CustomLabel") & "") & "','" & sProjectName & "'); </script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message New ID", "<script language=Javascript> BRINOMEXShowModalAlert('" & HttpUtility.JavaScriptStringEncode(Session("Client_CustomLabel") & "") & "','" & sProjectName & "'); </script>")
             End If
 
         Catch ex As Exception
