@@ -528,6 +528,7 @@ Partial Public Class Client
             fp_BindGrid(Me.gridClient, f_dt)
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
             ls_SQLStr = Nothing
             ls_Sort = Nothing
@@ -787,8 +788,8 @@ Partial Public Class Client
 
             If e.Item.Cells(2).Text.Replace("&nbsp;", "").Trim() <> "" Then
 
-                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & e.Item.Cells(2).Text & "',event,false);")
-                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & e.Item.Cells(2).Text & "',event,true);")
+                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & HttpUtility.JavaScriptStringEncode(e.Item.Cells(2).Text) & "',event,false);")
+                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & HttpUtility.JavaScriptStringEncode(e.Item.Cells(2).Text) & "',event,true);")
                 e.Item.Style("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
 
@@ -883,7 +884,7 @@ Partial Public Class Client
         Try
 
             ' The direction toggles only when the same column is clicked again. A new column
-            ' always starts ASC, and fs_ClieLastSortOrder is left unchanged.
+            ' always starts ASC, and fs_ClieLastSortOrder is reset to ASC.
             If (Session("fs_ClieLastSortField") = e.SortExpression.ToString()) Then
                 'If the last sort was performed on the same field then toggle between Descending and Ascending order
                 If (Session("fs_ClieLastSortOrder") = "ASC") Then
@@ -896,6 +897,7 @@ Partial Public Class Client
             Else
                 'If the last sort was performed on a diferent field then do ascending sort
                 ls_Sort = "Client." + e.SortExpression.ToString() & " ASC"
+                Session("fs_ClieLastSortOrder") = "ASC"
             End If
 
             ' The sort column is also the column FindID searches, which is why the search box
@@ -1102,9 +1104,9 @@ Partial Public Class Client
                 Session("fs_ClieWhere") = ""
             End If
 
-            ' This count uses only the search condition on the whole Client table, and it alone
-            ' decides whether the grid is reloaded.
-            fi_Exists = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Client  " & "WHERE (" & Session("ClieSortField") & " LIKE '%" & fp_EscapeSql(txtFind.Text.Trim) & "%')", CType(Session("cnGlobal"), OleDbConnection), "Double")
+            ' This count uses the same select and search condition as the grid query, and it
+            ' alone decides whether the grid is reloaded.
+            fi_Exists = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM (" & Session("fs_ClieSelect") & Session("fs_ClieWhere") & ") CT", CType(Session("cnGlobal"), OleDbConnection), "Double")
 
             If fi_Exists > 0 Then
                 fi_RecCnt = 0
