@@ -199,6 +199,9 @@ Partial Public Class CollectionInvoices
                 lsPermissionList = Mid(lsPermissionList, 2, lsPermissionList.Length - 2)
             End If
 
+            For liPos = 0 To 19
+                lvAsciiArray(liPos) = CByte("1")
+            Next liPos
             liCol1 = 0
             For liCol2 = 0 To (Len(Trim(lsPermissionList)) - 1) Step 2
                 Try
@@ -306,7 +309,7 @@ Partial Public Class CollectionInvoices
         End If
 
         'enable/disable Calculate LateFee
-        lnkCalLateFee.Enabled = CBool(Session("Collection_AllowCreateLateFeeInvoices_IR"))
+        lnkCalLateFee.Enabled = CBool(Session("Collection_AllowUpdate_IR")) AndAlso CBool(Session("Collection_AllowCreateLateFeeInvoices_IR"))
 
         'Approve
         lnkApprove.Enabled = CBool(Session("Collection_AllowApprove_IR"))
