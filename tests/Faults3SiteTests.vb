@@ -47,6 +47,17 @@ Public Class Faults3SiteTests
         Assert.Equal("1/1/1970-1/1/2099", Box(lsPage, "txtDateFrom1") & "-" & Box(lsPage, "txtDateTo1"))
     End Sub
 
+    ''' <summary>Collections' Refresh with the Custom period and both date boxes left empty lists
+    ''' today's invoices instead of failing.</summary>
+    <Fact>
+    Public Sub CollectionsRefreshWithEmptyCustomDates()
+        Post("Company/frmlicense.aspx", Open("Company/frmlicense.aspx"), "lnkValidate", "txtCompName=K3 Works", "txtLicKey=K3-KEY", "txtRegKey=K3-REG")
+        Const Url As String = "Collection/CollectionInvoices.aspx"
+        Dim lsPage As String = Post(Url, Post(Url, Open(Url), "ddPTOPeriod", "ddPTOPeriod=Custom"), "lnkRefresh", "txtDateFrom1=", "txtDateTo1=")
+        Dim lsToday As String = Today.ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture)
+        Assert.Equal(lsToday & "-" & lsToday, Box(lsPage, "txtDateFrom1") & "-" & Box(lsPage, "txtDateTo1"))
+    End Sub
+
     ''' <summary>The allocation's activity list under project control (PC empty, read as on) lists
     ''' every active activity for a project that controls none, and only the controlled ones for a
     ''' project that does. Its rows go first in the lists (IDs 0K3...) and are removed after.</summary>

@@ -34,6 +34,9 @@ Partial Public Class CollectionInvoices
         'Set the number of transactions to bring back.
         MaxData = 30001
 
+        If txtDateFrom1.Text = "" AndAlso txtDateTo1.Text = "" Then
+            txtDateFrom1.Text = Date.Today.ToShortDateString()
+        End If
         If txtDateFrom1.Text = "" Then
             txtDateFrom1.Text = txtDateTo1.Text
         End If
