@@ -36,7 +36,7 @@ Partial Public Class CollectionInvoices
             End If
             ' Appending "" turns DBNull into an empty string so the comparison with "B" does not
             ' fail.
-            If drRows(0)("TransactionInvSendBill") & "" = "B" Then
+            If drRows.Length > 0 AndAlso drRows(0)("TransactionInvSendBill") & "" = "B" Then
                 gridIRCC.Items(lngIndex).ForeColor = gColor_BilledGridRowTextColor
                 If Session("Collection_AllowEditingOfPostedInvoice") = False Then
                     CType(gridIRCC.Items(lngIndex).FindControl("lstProjJournal"), LinkButton).Enabled = False
@@ -80,7 +80,7 @@ Partial Public Class CollectionInvoices
         Dim strColumnList As String
         strColumnList = ""
         strColumnList = gridIRCC.Columns(0).HeaderText & "|"
-        strColumnList = gridIRCC.Columns(2).HeaderText & "|"
+        strColumnList = strColumnList & gridIRCC.Columns(2).HeaderText & "|"
         strColumnList = strColumnList & gridIRCC.Columns(3).HeaderText & "|"
         strColumnList = strColumnList & gridIRCC.Columns(4).HeaderText & "|"
         strColumnList = strColumnList & gridIRCC.Columns(5).HeaderText & "|"
