@@ -52,10 +52,10 @@ Partial Public Class CollectionInvoices
 #End Region
 
     ''' <summary>
-    ''' The sender must be a DataGridItem, or this cast throws.
+    ''' Passes the grid's selected item on to the handler.
     ''' </summary>
     Private Sub gridIRCC_SelectedIndexChangedRelay(ByVal sender As Object, ByVal e As System.EventArgs) Handles gridIRCC.SelectedIndexChanged
-        gridIRCC_SelectedIndexChanged(CType(sender, DataGridItem), e)
+        gridIRCC_SelectedIndexChanged(gridIRCC.SelectedItem, e)
     End Sub
 
 End Class
