@@ -13,9 +13,30 @@ Public Class Collection_Journal
     Dim dt As New DataTable
     Dim fs_MaxRecords As Integer
     Dim sortField As String = String.Empty
-    Private Shared bToggle As Boolean 'Toggle variable so when user clicks twice on same link, it will toggle with asc and desc
-    Private Shared fb_isNew As Boolean
-    Private Shared fb_isNewUpdate As Boolean
+    Private Property bToggle As Boolean 'Toggle variable so when user clicks twice on same link, it will toggle with asc and desc
+        Get
+            Return CBool(ViewState("bToggle"))
+        End Get
+        Set(value As Boolean)
+            ViewState("bToggle") = value
+        End Set
+    End Property
+    Private Property fb_isNew As Boolean
+        Get
+            Return CBool(ViewState("fb_isNew"))
+        End Get
+        Set(value As Boolean)
+            ViewState("fb_isNew") = value
+        End Set
+    End Property
+    Private Property fb_isNewUpdate As Boolean
+        Get
+            Return CBool(ViewState("fb_isNewUpdate"))
+        End Get
+        Set(value As Boolean)
+            ViewState("fb_isNewUpdate") = value
+        End Set
+    End Property
     Dim ls_tempdatefrom As String
     Dim ls_tempdateto As String
 #Region " Web Form Designer Generated Code "
@@ -96,6 +117,7 @@ Public Class Collection_Journal
 
 
             If Request.QueryString.Item("JType") IsNot Nothing Then
+                fb_isNew = (Request.QueryString.Item("pOperation") = "New")
                 pnlProjJournal1.Visible = False
                 pnlNewProjJoornal.Visible = True
                 pnlNewProjJoornal.Style.Item("left") = pnlProjJournal1.Style.Item("left")
@@ -209,7 +231,7 @@ Public Class Collection_Journal
             Session("NewCProjectJournalTableAjax") = ldt
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
         End Try
@@ -424,7 +446,11 @@ Public Class Collection_Journal
 
             End If
         Catch ex As Exception
-
+            ViewState.Item("AllowToUse_ProjectJournal") = False
+            ViewState.Item("AllowUpdate_ProjectJournal") = False
+            ViewState.Item("AllowDelete_ProjectJournal") = False
+            ViewState.Item("AllowAddNew_ProjectJournal") = False
+            ViewState.Item("AllowPrint_ProjectJournal") = False
         End Try
 
     End Sub
@@ -477,7 +503,7 @@ Public Class Collection_Journal
             'Total Count Purpose
             Dim str As String = ""
             str = "SELECT COUNT(*) FROM ProjectJournal "
-            str &= "WHERE jTYPE=2 AND "
+            str &= "WHERE (jTYPE=2 OR jType=3) AND "
             str += "LinkID='" + Session("IR_InvNum") + "' "
 
             str &= ";"
@@ -533,7 +559,7 @@ Public Class Collection_Journal
             grdProjectJournal.DataBind()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
             ls_SQL = Nothing
@@ -954,6 +980,8 @@ Public Class Collection_Journal
                                 ls_sqlstring = String.Concat(ls_sqlstring, " WHERE JournalID = '{", ViewState.Item("ls_JournalID").ToString(), "}'")
                             End If
 
+                        Else
+                            Exit Sub
                         End If
                     Else
                         ls_sqlstring = String.Concat(ls_sqlstring, " WHERE  LinkID='", ls_Channel, "' AND JType=")
@@ -1011,7 +1039,7 @@ Public Class Collection_Journal
                         End If
 
 
-                        ls_sqlstring = String.Concat(ls_sqlstring, txtEmployee.Text.Trim, "','")
+                        ls_sqlstring = String.Concat(ls_sqlstring, txtEmployee.Text.Trim.Replace("'", "''"), "','")
                         ls_sqlstring = String.Concat(ls_sqlstring, gf_CleanString(txtNewJournalNote.Text), "',")
                         ls_sqlstring = String.Concat(ls_sqlstring, CType(chkNewJournalActive.Checked, Integer), ",")
                         ls_sqlstring = String.Concat(ls_sqlstring, CInt(ddJournalType.SelectedValue), ",'")
@@ -1056,7 +1084,7 @@ Public Class Collection_Journal
                     End If
 
 
-                    ls_sqlstring = String.Concat(ls_sqlstring, txtEmployee.Text.Trim, "','")
+                    ls_sqlstring = String.Concat(ls_sqlstring, txtEmployee.Text.Trim.Replace("'", "''"), "','")
                     ls_sqlstring = String.Concat(ls_sqlstring, gf_CleanString(txtNewJournalNote.Text), "',")
                     ls_sqlstring = String.Concat(ls_sqlstring, CType(chkNewJournalActive.Checked, Integer), ",")
                     ls_sqlstring = String.Concat(ls_sqlstring, CInt(ddJournalType.SelectedValue), ",'")
