@@ -79,4 +79,17 @@ Public Class Markup39aSiteTests
         Assert.Contains(".hiddenColumn { display: none; }", Open("Collection/CollectionInvoices.aspx"))
     End Sub
 
+    ' The column chooser keeps its columns per user: another user's chooser window, opened without a
+    ' column list, leaves this user's Save its own columns, the unticked Notes stored hidden.
+    <Fact>
+    Public Sub TheColumnChooserSavesItsOwnColumnsWhileAnotherUserOpensIt()
+        AfterTheLicencePage()
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_CCGRIDIRCCCOLLECTIONINVOICES'")
+        Post("Collection/CollectionInvoices.aspx", Open("Collection/CollectionInvoices.aspx"), "lnkColChooser")
+        Dim lsChooser As String = Open("ColumnChooser.aspx")
+        LoginSite.GetPage("ColumnChooser.aspx", LoginSite.LoggedIn("supervisor", "supervisor"))
+        Post("ColumnChooser.aspx", Regex.Replace(lsChooser, "checked=""checked"" (/></td><td>Notes<)", "$1"), "lnkReturn")
+        Assert.StartsWith("True,True,True,True,True,True,False,True,", LoginSite.Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_CCGRIDIRCCCOLLECTIONINVOICES'"))
+    End Sub
+
 End Class

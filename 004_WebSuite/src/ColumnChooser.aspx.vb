@@ -8,10 +8,10 @@ Partial Public Class ColumnChooser
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Shared means one table for all sessions. Saving and sorting read the rows from the latest
-    ''' first load.
+    ''' The table is kept in the user's session. Saving and sorting read the rows from that
+    ''' session's first load.
     ''' </summary>
-    Private Shared fdt As DataTable = New DataTable
+    Private fdt As DataTable = New DataTable
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
@@ -19,12 +19,14 @@ Partial Public Class ColumnChooser
         On Error GoTo ErrHand
 
 
+        If Page.IsPostBack Then fdt = CType(Session("ColumnChooserTable"), DataTable)
         If Page.IsPostBack = False Then
 
             fdt = Nothing
             fdt = New DataTable
             fdt.Columns.Add("IsVisible", Type.GetType("System.Boolean"))
             fdt.Columns.Add("FieldName")
+            Session("ColumnChooserTable") = fdt
 
             Dim lRow As DataRow = Nothing
 
@@ -126,7 +128,7 @@ ErrHand:
 
         Catch ex As Exception
             Session("ColumnChooserColumns") = Nothing
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ColumnChooser), "Alert Message", "<script language=Javascript> window.close(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ColumnChooser), "Alert Message", "<script language=Javascript> alert('The column settings could not be saved.'); </script>")
         End Try
 
 
