@@ -247,7 +247,7 @@ Public Class CoreEWS
         Try
             System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificateValidationCallBack
 
-            Dim liExchangeVersion As Integer = GetExchangeVersionUsed
+            Dim liExchangeVersion As Integer = MapExchangeVersion(lsExchangeVersion)
 
             Dim service As ExchangeService = New ExchangeService(liExchangeVersion)
             ' Set specific credentials.   
@@ -296,6 +296,27 @@ Public Class CoreEWS
         If URL = "" Then
             URL = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "EXCHANGE_WEB_SERVICE_URL", "", False, "")
         End If
+
+    End Function
+
+    Private Shared Function MapExchangeVersion(ByVal psExchangeVersion As String) As Integer
+
+        Select Case psExchangeVersion
+            Case "Exchange2007_SP1", "Exchange2007_SP2", "Exchange2007_SP3"
+                Return ExchangeVersion.Exchange2007_SP1
+            Case "Exchange2010"
+                Return ExchangeVersion.Exchange2010
+            Case "Exchange2010_SP1"
+                Return ExchangeVersion.Exchange2010_SP1
+            Case "Exchange2010_SP2", "Exchange2010_SP3"
+                Return ExchangeVersion.Exchange2010_SP2
+            Case "Exchange2013"
+                Return ExchangeVersion.Exchange2013
+            Case "Exchange2013_SP1"
+                Return ExchangeVersion.Exchange2013_SP1
+            Case Else
+                Return ExchangeVersion.Exchange2007_SP1
+        End Select
 
     End Function
 
@@ -373,8 +394,8 @@ Public Class CoreEWS
             If (Not (chain Is Nothing) AndAlso Not (chain.ChainStatus Is Nothing)) Then
                 For Each status As System.Security.Cryptography.X509Certificates.X509ChainStatus In chain.ChainStatus
                     If (certificate.Subject = certificate.Issuer) AndAlso (status.Status = System.Security.Cryptography.X509Certificates.X509ChainStatusFlags.UntrustedRoot) Then
-                        ' Self-signed certificates with an untrusted root are valid. 
-                        Continue For
+                        ' Self-signed certificates with an untrusted root are not trusted.
+                        Return False
                     Else
                         If status.Status <> System.Security.Cryptography.X509Certificates.X509ChainStatusFlags.NoError Then
                             ' If there are any other errors in the certificate chain, the certificate is invalid,
@@ -385,9 +406,8 @@ Public Class CoreEWS
                 Next
             End If
 
-            ' When processing reaches this line, the only errors in the certificate chain are 
-            ' untrusted root errors for self-signed certificates. These certificates are valid
-            ' for default Exchange server installations, so return true.
+            ' When processing reaches this line, no chain status reported an error,
+            ' so return true.
             Return True
         Else
             ' In all other cases, return false.
@@ -416,6 +436,8 @@ Public Class CoreEWS
 
         Catch ex As ServiceRequestException
             Alert.ShowDialog(ex.Message, "alertDialog")
+        Catch aex As ArgumentException
+            Alert.ShowDialog(aex.Message, "alertDialog")
         End Try
     End Sub
 
@@ -448,6 +470,8 @@ Public Class CoreEWS
 
         Catch ex As ServiceRequestException
             Alert.ShowDialog(ex.Message, "alertDialog")
+        Catch aex As ArgumentException
+            Alert.ShowDialog(aex.Message, "alertDialog")
         End Try
     End Sub
 
