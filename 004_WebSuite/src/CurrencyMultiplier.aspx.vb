@@ -447,7 +447,7 @@ Partial Public Class CurrencyMultiplier
             If tsCutID.ToString <> "" AndAlso Guid.TryParse(tsCutID.Trim, tsGuid) Then
                 If ff_CanBeDeleted(tsCutID.ToString.Trim) Then '' check if that currency type is being used or not
                     iRowsAffected = gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM CurrencyMultiplier WHERE " & _
-                                                                        "CurrencyID IN ('" & tsCutID & "');")
+                                                                        "CurrencyID IN (" & IIf(UCase(Session("gs_DataProvider")) = "JET", "{guid {" & tsCutID & "}}", "'" & tsCutID & "'") & ");")
                     If iRowsAffected > 0 Then
                         'Adding records to the change_id_history
                         If tsCutID <> "" Then
@@ -473,7 +473,7 @@ Partial Public Class CurrencyMultiplier
             Bindgrid(gridCM.CurrentPageIndex)
 
         Catch ex As Exception
-
+            Alert.Show(ex.Message.ToString, "", False, "", Page.Title)
         End Try
     End Sub
 
@@ -498,7 +498,11 @@ Partial Public Class CurrencyMultiplier
                 Return False
             End If
 
-            sSql = "SELECT COUNT(*) FROM Project WHERE CurrencyID='{" & strCurID & "}'"
+            If Session("gs_DataProvider").ToUpper = "JET" Then
+                sSql = "SELECT COUNT(*) FROM Project WHERE CurrencyID={guid {" & strCurID & "}}"
+            Else
+                sSql = "SELECT COUNT(*) FROM Project WHERE CurrencyID='{" & strCurID & "}'"
+            End If
             iNumberOfRecords = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"), "Double")
 
             If iNumberOfRecords > 0 Then
