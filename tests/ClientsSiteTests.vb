@@ -420,6 +420,21 @@ Public Class ClientsSiteTests
         Assert.Equal("C13 Westside", Value("SELECT group_concat(Description) FROM CustomddListDetail WHERE Description LIKE 'C13%'"))
     End Sub
 
+    ''' <summary>A value that another custom list holds is added to this list too.</summary>
+    <Fact>
+    Public Sub ACustomListTakesAValueThatAnotherListHolds()
+        LoginSite.Execute("DELETE FROM CustomddListDetail WHERE Description = 'C13 Shared'")
+        LoginSite.Execute("DELETE FROM CustomddList WHERE ListName IN ('C13 First', 'C13 Second')")
+        Const Lists As String = "CustomLabel/CustomList.aspx"
+        Dim lsPage As String = Open(Lists)
+        For Each lsName In {"C13 First", "C13 Second"}
+            lsPage = Post(Lists, Post(Lists, lsPage, "lnkNew"), "lnkSave", "txtItemName=" & lsName)
+            lsPage = Post(Lists, lsPage, "ddItemList", "ddItemList=" & Value("SELECT lower(substr(ListID, 2, 36)) FROM CustomddList WHERE ListName = @p0", lsName))
+            lsPage = Post(Lists, lsPage, LastControl(lsPage, "gridList", "lnkInsert"), LastControl(lsPage, "gridList", "txtNewDescription") & "=C13 Shared")
+        Next
+        Assert.Equal("2", Value("SELECT COUNT(DISTINCT ListID) FROM CustomddListDetail WHERE Description = 'C13 Shared'"))
+    End Sub
+
     ''' <summary>The project filter page, at the path the time card's and the lists' filter links
     ''' open, stores the checked projects as the user's project filter.</summary>
     <Fact>

@@ -93,7 +93,7 @@ Partial Public Class CustomLabel_CustomList
                 End If
             End If
         Catch ex As Exception
-
+            Alert.Show("The selected list could not be deleted.", "", False, "", Me.Page.Title)
         End Try
     End Sub
 
@@ -281,7 +281,9 @@ Partial Public Class CustomLabel_CustomList
             gridList.ShowFooter = True
             fp_FillGridList()
         Catch ex As Exception
-
+            gridList.EditItemIndex = -1
+            gridList.ShowFooter = True
+            Alert.Show("The selected value could not be deleted.", "", False, "", Me.Page.Title)
         End Try
     End Sub
 
@@ -307,7 +309,7 @@ Partial Public Class CustomLabel_CustomList
             If sText.Trim <> "" And sList <> "" Then
                 Try
                     ' Check for duplicate list detail
-                    adbRowCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM CustomddListDetail WHERE Description='" & Replace(Trim(sText), "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection), "Double")
+                    adbRowCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM CustomddListDetail WHERE ListID = " & gf_AppendSQLInsertString(sList, "GUID", Session("gs_DataProvider")) & " AND Description='" & Replace(Trim(sText), "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection), "Double")
                     If adbRowCount > 0 Then
                         Alert.Show(sText + " already exists.", "", False, "", Me.Page.Title)
                         Exit Sub
@@ -327,6 +329,7 @@ Partial Public Class CustomLabel_CustomList
                         WriteToEventLogFile(Session("gs_UserID").ToString, "Custom List", "Modify", ddItemList.SelectedItem.Text)
                     End If
                 Catch ex As Exception
+                    Alert.Show(sText + " could not be added.", "", False, "", Me.Page.Title)
                 End Try
             Else
                 Alert.Show("Description and List name are required fields.", "", False, "", Me.Page.Title)
@@ -337,6 +340,7 @@ Partial Public Class CustomLabel_CustomList
 
     Protected Sub ddItemList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddItemList.SelectedIndexChanged
         fp_FillGridList()
+        fp_AddAttributes()
     End Sub
 
     Protected Sub gridList_UpdateCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridList.UpdateCommand
@@ -353,7 +357,7 @@ Partial Public Class CustomLabel_CustomList
         If sText.Trim <> "" Then
             Try
                 ' Check to make sure there are no duplicates
-                strSQL = "SELECT COUNT(*) FROM CustomddListDetail WHERE Description='" & Replace(Trim(sText), "'", "''") & "' and ListDetailID <>"
+                strSQL = "SELECT COUNT(*) FROM CustomddListDetail WHERE ListID = " & gf_AppendSQLInsertString(ddItemList.SelectedValue.ToString, "GUID", Session("gs_DataProvider")) & " AND Description='" & Replace(Trim(sText), "'", "''") & "' and ListDetailID <>"
                 If UCase(Session("gs_DataProvider")) = "JET" Then
                     strSQL = strSQL + "{guid {" & strListDetailID & "}};"
                 Else
@@ -382,6 +386,7 @@ Partial Public Class CustomLabel_CustomList
                 fp_FillGridList()
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Custom List", "Modify", ddItemList.SelectedItem.Text)
             Catch ex As Exception
+                Alert.Show("The Description could not be updated.", "", False, "", Me.Page.Title)
             End Try
 
         Else
