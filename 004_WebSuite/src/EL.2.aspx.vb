@@ -231,9 +231,9 @@ Partial Public Class EL1
         ' counted.
         If Request.QueryString("ShowExpenseEntryDetails") IsNot Nothing AndAlso Request.QueryString("ShowExpenseEntryDetails") <> "" Then
             strSelectSQL = _
-           "SELECT COUNT(ExpenseLog.ExpID) FROM (ExpenseLog INNER JOIN Project ON  ExpenseLog.ProjectID = Project.ProjectID) INNER JOIN TransactionTable ON ExpenseLog.TransactionID=TransactionTable.TransactionID " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
+           "SELECT COUNT(ExpenseLog.ExpID) FROM (ExpenseLog INNER JOIN Project ON  ExpenseLog.ProjectID = Project.ProjectID) INNER JOIN TransactionTable ON ExpenseLog.TransactionID=TransactionTable.TransactionID " & Session("EL_Where") & Session("gs_EmpFilter") & Session("gs_ProjManagerFilter") & ";"
         Else
-            strSelectSQL = "SELECT COUNT(ExpID) FROM ExpenseLog INNER JOIN Project ON  ExpenseLog.ProjectID = Project.ProjectID " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
+            strSelectSQL = "SELECT COUNT(ExpID) FROM ExpenseLog INNER JOIN Project ON  ExpenseLog.ProjectID = Project.ProjectID " & Session("EL_Where") & Session("gs_EmpFilter") & Session("gs_ProjManagerFilter") & ";"
         End If
 
         ' The COUNT query below uses only EL_Where and the employee filter, so in the submitted
