@@ -281,6 +281,8 @@ Partial Public Class EL1
             imgVendorBill = gridEL.Items(DGCurrentRow).FindControl("imgVendorBill")
             If Not IsDBNull(dt.Rows(DGCurrentRow).Item("VendorBillID")) Then
                 VBID = dt.Rows(DGCurrentRow).Item("VendorBillID").ToString
+                BillNumber = ""
+                iRowCount = 0
                 If rsVB IsNot Nothing AndAlso rsVB.Rows.Count > 0 Then
                     Dim rvResults() As DataRow = rsVB.Select("VendorBillID='" & VBID & "'")
                     If rvResults IsNot Nothing AndAlso rvResults.Length > 0 Then
@@ -294,7 +296,7 @@ Partial Public Class EL1
                 If imgVendorBill IsNot Nothing AndAlso iRowCount <> -1 Then
                     imgVendorBill.ImageUrl = "~/Theme/CustomImages/vendorlink_14x14.png"
                     imgVendorBill.ToolTip = "Linked to a " & Session("gs_VendorCusLabels_0") & " Bill No: " & BillNumber
-                    imgVendorBill.Attributes.Add("ondblClick", "javascript:var Nwnd= window.open('../VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=" & HttpUtility.UrlEncode(dt.Rows(DGCurrentRow).Item("VendorBillID").ToString) & "&teVendorID=" & HttpUtility.UrlEncode(Me.txtEmpProj.Text) & "&VBcaldFrm=TEEL','EL','status=1,scrollbars=1,resizable=0,width=935, Height=580');Nwnd.focus();")
+                    imgVendorBill.Attributes.Add("ondblClick", "javascript:var Nwnd= window.open('../VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=" & HttpUtility.UrlEncode(dt.Rows(DGCurrentRow).Item("VendorBillID").ToString) & "&teVendorID=" & HttpUtility.UrlEncode(dt.Rows(DGCurrentRow).Item("EmployeeID").ToString) & "&VBcaldFrm=TEEL','EL','status=1,scrollbars=1,resizable=0,width=935, Height=580');Nwnd.focus();")
                 End If
             Else
                 If imgVendorBill IsNot Nothing Then
