@@ -177,6 +177,7 @@ Partial Public Class EL1
                 End If
             End If
         Catch ex As Exception
+            Alert.Show(ex.Message, "", False, "", Me.Page.Title)
         Finally
             ' This also runs when an exception is caught. Custom fields set before the failure
             ' keep their new values.
