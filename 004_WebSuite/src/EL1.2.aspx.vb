@@ -93,6 +93,7 @@ Partial Class EL1
             End If
 
         Catch exp As Exception
+            Throw
         Finally
             gp_CloseReader(rdoTemp)
         End Try
