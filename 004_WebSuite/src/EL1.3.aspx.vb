@@ -265,7 +265,7 @@ Partial Public Class EL1
                     lnkSave.Enabled = False
                     lnkApprove.Enabled = False
                 End If
-            ElseIf Session("gi_ELAllowBilledEdit") = True And Session("giELAllowUpdate") = True Then
+            ElseIf Not IsDBNull(dtTemp.Rows(0).Item("ELBilled")) AndAlso (Session("gi_ELAllowBilledEdit") = True And Session("giELAllowUpdate") = True) Then
                 lnkSave.Enabled = True
                 lnkApprove.Enabled = True
             End If
@@ -305,7 +305,7 @@ Partial Public Class EL1
 
         'Although, the field was converted to allow classifications (Various Presentations of Expenses,
         '       Labor by Employee, Material and Subs, etc) the label in the record was left as "Billable"
-        chkBillable.Checked = dtTemp.Rows(0).Item("ELBillable") & ""
+        If Not IsDBNull(dtTemp.Rows(0).Item("ELBillable")) Then chkBillable.Checked = dtTemp.Rows(0).Item("ELBillable") & ""
         txtClassification.Text = dtTemp.Rows(0).Item("Classification") & ""
 
         ' Billed status "L" locks the form. The checkbox and Approve disables come after
@@ -391,8 +391,8 @@ Partial Public Class EL1
         TxtCstm5.Text = dtTemp.Rows(0).Item("Other5") & ""
         TxtCstm6.Text = dtTemp.Rows(0).Item("Other6") & ""
 
-        ' Everything from here to the Catch shares one handler. A failure anywhere inside, such as
-        ' a currency with no CurrencyMultiplier row, is only traced. The remaining fields in the
+        ' Everything from here to the Catch shares one handler. A failure anywhere inside is only
+        ' traced. The remaining fields in the
         ' block stay as they were, and the permission checks below still run.
         Try
             ' Only the exact text "0" unchecks the box, so a null value ("" after concatenation)
@@ -438,11 +438,13 @@ Partial Public Class EL1
                 dtCMTemp = Nothing
                 dtCMTemp = gf_GetDataRows(sSQL)
                 sCurrID2 = dtTemp.Rows(0).Item("CurrencyID").ToString
-                ' With no CurrencyMultiplier row, dtCMTemp(0) throws and the rest of the block is
-                ' skipped.
-                sCurrMult2 = dtCMTemp(0).Item("CurrentMultiplier") & ""
-                sCurrSym2 = dtCMTemp(0).Item("CurrencySymbol") & ""
-                sCountry = dtCMTemp(0).Item("Country") & ""
+                ' With no CurrencyMultiplier row, the multiplier and symbol stay empty and the
+                ' selection below is cleared.
+                If dtCMTemp IsNot Nothing AndAlso dtCMTemp.Count > 0 Then
+                    sCurrMult2 = dtCMTemp(0).Item("CurrentMultiplier") & ""
+                    sCurrSym2 = dtCMTemp(0).Item("CurrencySymbol") & ""
+                    sCountry = dtCMTemp(0).Item("Country") & ""
+                End If
 
                 ' Items are matched on the exact text "CurrencyID|Multiplier|Symbol". If nothing
                 ' matches, IndexOf returns -1 and the selection is cleared.
