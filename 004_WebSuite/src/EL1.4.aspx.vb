@@ -165,6 +165,7 @@ Partial Public Class EL1
             Else
                 sSort = sSortFieldPrefix & sSortExp & " ASC"
             End If
+            Session("EL_LastSortOrder") = "ASC"
         End If
         If ViewState("CurrentList") Is Nothing Then
             Session("EL_OrderByEL") = "ORDER BY " & sSort
