@@ -93,14 +93,14 @@ Partial Public Class EL1
         ls_WorkFlowFilter = ls_WorkFlowFilter & " AND "
         If Session("SelectSubmittedFilter") = "Submitted" Then
             'Retrieve all EL with last EntryType = Submitted
-            ls_WorkFlowFilter = ls_WorkFlowFilter & " (WorkFlow.WorkFlowAction=1) "
+            ls_WorkFlowFilter = ls_WorkFlowFilter & " ((WorkFlow.WorkFlowAction=1) "
         End If
         If Session("SelectSubmittedFilter") = "Rejected" Then
             'Retrieve all EL with last EntryType = Rejected)
             ls_WorkFlowFilter = ls_WorkFlowFilter & " (WorkFlow.WorkFlowAction=4)) "
         Else
             'Retrieve all EL with last EntryType = Resubmitted) 
-            ls_WorkFlowFilter = ls_WorkFlowFilter & " OR (WorkFlow.WorkFlowAction=3)) "
+            ls_WorkFlowFilter = ls_WorkFlowFilter & " OR (WorkFlow.WorkFlowAction=3))) "
         End If
 
         ls_WorkFlowFilter = ls_WorkFlowFilter & " WorkFlow ON "
