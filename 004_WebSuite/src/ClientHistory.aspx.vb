@@ -9,7 +9,6 @@ Public Class ClientHistory
     Dim l_ds As New DataSet
     Dim fs_MaxRecords As Integer
     Dim sortField As String = String.Empty
-    Shared toggle As Boolean
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 

@@ -188,7 +188,6 @@ Public Class BL_Payments
     '**
     Public Property SkipEmployeeControl() As Boolean
         Get
-            Dim lreturn As Boolean
             Return m_SkipEmployeeControl
         End Get
         Set(ByVal value As Boolean)

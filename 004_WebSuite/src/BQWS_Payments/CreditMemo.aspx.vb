@@ -15,7 +15,6 @@ Partial Public Class CreditMemo
     Dim fbInNewMode As Boolean = False
     Private sortField As String = String.Empty
     Private sortField2 As String = String.Empty
-    Private Shared blnToggle As Boolean
     Private Shared bToggle As Boolean
     Dim Dtemp As DataTable = Nothing
     Protected WithEvents Form1 As System.Web.UI.HtmlControls.HtmlForm
@@ -1352,12 +1351,7 @@ Partial Public Class CreditMemo
         Else
             tempSQL = tempSQL & " PayID={guid {" & paymentID.ToString & "}}" 'GUID CHANGE
         End If
-        Dim dtTrans As DataTable = gf_GetDataTable2(Session("cnGlobal"), tempSQL, True)
-        If dtTrans IsNot Nothing Then
-            For Each drTrans As DataRow In dtTrans.Rows
-                mdlAP.gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
-            Next
-        End If
+        fp_DeleteARTransactionDetails(tempSQL)
         'INS END 17669
 
         tempSQL = "DELETE FROM TransactionTable "
@@ -1368,6 +1362,16 @@ Partial Public Class CreditMemo
         End If
         gf_ExecuteQuery(Session("cnGlobal"), tempSQL)
 
+    End Sub
+
+    ''' <summary>Deletes the AR transaction details of each transaction that the query lists.</summary>
+    Private Sub fp_DeleteARTransactionDetails(ByVal psSQL As String)
+        Dim dtTrans As DataTable = gf_GetDataTable2(Session("cnGlobal"), psSQL, True)
+        If dtTrans IsNot Nothing Then
+            For Each drTrans As DataRow In dtTrans.Rows
+                mdlAP.gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
+            Next
+        End If
     End Sub
 
     Private Function ff_CopyPayment() As Boolean
@@ -1464,12 +1468,7 @@ Partial Public Class CreditMemo
             Else
                 tempSQL = tempSQL & " PayID={guid {" & PaymentID.ToString & "}}" 'GUID CHANGE
             End If
-            Dim dtTrans As DataTable = gf_GetDataTable2(Session("cnGlobal"), tempSQL, True)
-            If dtTrans IsNot Nothing Then
-                For Each drTrans As DataRow In dtTrans.Rows
-                    mdlAP.gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
-                Next
-            End If
+            fp_DeleteARTransactionDetails(tempSQL)
 
             tempSQL = "DELETE FROM TransactionTable "
             If UCase(Session("gs_DataProvider")) = "SQL" Then tempSQL = tempSQL + "WHERE TransactionTable.PayID ='{" & PaymentID.ToString & "}';" Else tempSQL = tempSQL + "WHERE TransactionTable.PayID ={guid {" & PaymentID.ToString & "}};" 'GUID CHANGE
