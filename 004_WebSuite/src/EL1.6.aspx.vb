@@ -121,6 +121,11 @@ Partial Public Class EL1
         End If
 
         mID = txtELID.Text
+        Dim mParsedELID As Guid
+        If pIsExisting AndAlso mID.Trim() <> "" AndAlso Not Guid.TryParse(mID, mParsedELID) Then
+            Alert.Show("Lost pointer to record. Select data again from grid.", "", False, "", Me.Page.Title)
+            Return False
+        End If
         If mID.Trim() = "" And pIsExisting Then
             mAllowProcess = True
             strErrMessage += "Lost pointer to record. Select data again from grid." & vbCrLf
@@ -171,11 +176,11 @@ Partial Public Class EL1
 
         If Session("giELAccesBillCol") = False Then
             Try
-                mBillCode = gf_ExecuteQueryScalar("SELECT ExpBillable FROM Expense WHERE ExpID = '" & strExp & "';", Session("CnGlobal"))
+                mBillCode = gf_ExecuteQueryScalar("SELECT ExpBillable FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';", Session("CnGlobal"))
                 Dim mRecBFlag As String
                 mRecBFlag = ""
                 Dim mProjControl As String
-                mProjControl = gf_ExecuteQueryScalar("SELECT ProjectControlOff FROM Project WHERE ProjectID = '" & oldExpID & "';", Session("CnGlobal"))
+                mProjControl = gf_ExecuteQueryScalar("SELECT ProjectControlOff FROM Project WHERE ProjectID = '" & ff_SqlText(oldExpID) & "';", Session("CnGlobal"))
                 If Session("giTE_SkipEmployeeControl") = False Then
                     mRecBFlag = gf_GetControlBillableFlag("EMPLOYEECONTROL", mEmployeeID, strExp, 3)
                 ElseIf mProjControl <> "-1" Then
@@ -199,7 +204,7 @@ Partial Public Class EL1
             mDescription = gf_CleanString(mDescription)
         Else
             ' Expense Log - allow description line item to be editable
-            mSQL2 = "SELECT ExpDescription FROM Expense WHERE ExpID = '" & strExp & "';"
+            mSQL2 = "SELECT ExpDescription FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
             mDescription = gf_ExecuteQueryScalar(mSQL2, Session("CnGlobal"))
         End If
 
@@ -232,7 +237,7 @@ Partial Public Class EL1
             If mAssignedUnits > 0 Then
                 If mAssignedUnits - (mActualUnits + mNewELUnits) < 0 Then
                     Dim mStopUnitHours As String
-                    mStopUnitHours = gf_ExecuteQueryScalar("SELECT StopatCtrlExp FROM Project WHERE ProjectID = '" & oldExpID & "';", Session("cnGlobal"))
+                    mStopUnitHours = gf_ExecuteQueryScalar("SELECT StopatCtrlExp FROM Project WHERE ProjectID = '" & ff_SqlText(oldExpID) & "';", Session("cnGlobal"))
                     If mStopUnitHours = "-1" Then
                         sTempMsg = "By recording this expense you have exceeded the assigned " & _
                         mAssignedUnits.ToString & " units "
@@ -247,12 +252,12 @@ Partial Public Class EL1
         End If
 
         If pIsExisting = False Then
-            msPQL = "SELECT AutoApproveEL FROM Project WHERE ProjectID = '" & oldExpID & "';"
+            msPQL = "SELECT AutoApproveEL FROM Project WHERE ProjectID = '" & ff_SqlText(oldExpID) & "';"
             If CDbl(gf_ExecuteQueryScalar(msPQL, Session("CnGlobal"))) <> 0 Then
                 mApprovalStatus = -1
                 mStatus = True
             End If
-            msPQL = "SELECT AutoApproveExpense FROM Employee WHERE EmployeeID = '" & mEmployeeID & "';"
+            msPQL = "SELECT AutoApproveExpense FROM Employee WHERE EmployeeID = '" & ff_SqlText(mEmployeeID) & "';"
             strUserName = gf_ExecuteQueryScalar(msPQL, Session("CnGlobal"))
             If strUserName.Trim() <> "" Then
                 If Integer.Parse(strUserName.Trim()) <> 0 Then
@@ -342,7 +347,7 @@ Partial Public Class EL1
         If chkReimb.Enabled = False Then
             Dim mSQLReimb As String
             Dim mRes As String
-            mSQLReimb = "SELECT Reimbursable FROM Expense WHERE ExpID = '" & strExp & "';"
+            mSQLReimb = "SELECT Reimbursable FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
             mRes = gf_ExecuteQueryScalar(mSQLReimb, Session("cnGlobal"))
             If mRes <> "" Then
                 mReimbursable = mRes
@@ -362,7 +367,7 @@ Partial Public Class EL1
         mELTax1 = 0
         mELTax2 = 0
         mELTax3 = 0
-        mNotaxFlag = gf_ExecuteQueryScalar("SELECT NoTax FROM Project WHERE ProjectID='" & oldExpID & "';", Session("cnGlobal"))
+        mNotaxFlag = gf_ExecuteQueryScalar("SELECT NoTax FROM Project WHERE ProjectID='" & ff_SqlText(oldExpID) & "';", Session("cnGlobal"))
 
         Try
             'Check Taxflag and apply tax rate or not
@@ -443,7 +448,7 @@ Partial Public Class EL1
                     Dim mSQL As String
                     Dim mStrELMarkupExp As String
 
-                    mSQL = "SELECT ExpMarkup FROM Expense WHERE ExpID = '" & strExp & "';"
+                    mSQL = "SELECT ExpMarkup FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
                     mStrELMarkupExp = gf_ExecuteQueryScalar(mSQL, Session("cnGlobal"))
 
                     If mStrELMarkupExp = "" Then
@@ -464,7 +469,7 @@ Partial Public Class EL1
 
         'Checks whether project is fee schedule attached
         mFSExpID = String.Empty
-        mFSExpID = gf_ExecuteQueryScalar("SELECT FSExpID FROM Project WHERE ProjectID='" & oldExpID & "';", Session("cnGlobal"))
+        mFSExpID = gf_ExecuteQueryScalar("SELECT FSExpID FROM Project WHERE ProjectID='" & ff_SqlText(oldExpID) & "';", Session("cnGlobal"))
 
         strTotalAmtMsg = String.Empty
         mCostRate = ""
@@ -484,12 +489,13 @@ Partial Public Class EL1
             mFeeScheduleQuery += "fsd.EmployeeID = Employee_1.EmployeeID) ON "
             mFeeScheduleQuery += "Employee.EmployeeID = EmployeeGroupDetail.EmployeeID "
             mFeeScheduleQuery = mFeeScheduleQuery & " WHERE ((FSExpID = '" & mFSExpID & "') "
-            mFeeScheduleQuery = mFeeScheduleQuery & " AND ((fsd.ExpID = '" & Trim(strExp) & "' OR "
-            mFeeScheduleQuery = mFeeScheduleQuery & "ExpenseGroupDetail.ExpID = '" & Trim(strExp) & "') AND "
-            mFeeScheduleQuery = mFeeScheduleQuery & "(fsd.EmployeeID = '" & Trim(mEmployeeID) & "' OR "
-            mFeeScheduleQuery = mFeeScheduleQuery & "EmployeeGroupDetail.EmployeeID = '" & Trim(mEmployeeID) & "'))) ORDER BY PriorityNumber ASC;"
+            mFeeScheduleQuery = mFeeScheduleQuery & " AND ((fsd.ExpID = '" & ff_SqlText(Trim(strExp)) & "' OR "
+            mFeeScheduleQuery = mFeeScheduleQuery & "ExpenseGroupDetail.ExpID = '" & ff_SqlText(Trim(strExp)) & "') AND "
+            mFeeScheduleQuery = mFeeScheduleQuery & "(fsd.EmployeeID = '" & ff_SqlText(Trim(mEmployeeID)) & "' OR "
+            mFeeScheduleQuery = mFeeScheduleQuery & "EmployeeGroupDetail.EmployeeID = '" & ff_SqlText(Trim(mEmployeeID)) & "'))) ORDER BY PriorityNumber ASC;"
             gp_CloseReader(rsFS)
             rsFS = gf_ExecuteReader(mFeeScheduleQuery, Session("CnGlobal"))
+            Try
             mFoundRecord = False
             If rsFS.Read() Then
                 mFoundRecord = True
@@ -553,7 +559,7 @@ Partial Public Class EL1
                     txtMU.Text = 0
                 End If
                 If Session("PreviousMarkUP") Is Nothing AndAlso Not pIsExisting Then
-                    mStrExpMarkup = gf_ExecuteQueryScalar("SELECT ExpMarkup FROM Expense WHERE ExpID = '" & strExp & "';", Session("cnGlobal"))
+                    mStrExpMarkup = gf_ExecuteQueryScalar("SELECT ExpMarkup FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';", Session("cnGlobal"))
                     If mStrExpMarkup = "" Then
                         mStrExpMarkup = "0"
                     End If
@@ -647,7 +653,9 @@ Partial Public Class EL1
                     mBillCode = 0
                 End If
             End If
-            gp_CloseReader(rsFS)
+            Finally
+                gp_CloseReader(rsFS)
+            End Try
             If Not mFoundRecord Then
                 If mCostRate = "" Or mCostRate = "0" Then
                     mCostRate = "0"
@@ -682,7 +690,7 @@ Partial Public Class EL1
             If CDec(gf_ConvertUSNumToGlobalDecimal(mCostRate)) = 0 Or mCostRate = "" Then
                 Dim mSQLCost As String
                 Dim mExpCost As String
-                mSQLCost = "SELECT ExpCost FROM Expense WHERE ExpID = '" & strExp & "';"
+                mSQLCost = "SELECT ExpCost FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
                 mExpCost = gf_ExecuteQueryScalar(mSQLCost, Session("cnGlobal"))
                 If mExpCost = "" Then
                     mExpCost = "0"
@@ -696,7 +704,7 @@ Partial Public Class EL1
                     Else
                         Dim mSQLCost As String
                         Dim mExpCost As String
-                        mSQLCost = "SELECT ExpCost FROM Expense WHERE ExpID = '" & strExp & "';"
+                        mSQLCost = "SELECT ExpCost FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
                         mExpCost = gf_ExecuteQueryScalar(mSQLCost, Session("cnGlobal"))
                         If mExpCost = "" Then
                             mExpCost = "0"
@@ -718,7 +726,7 @@ Partial Public Class EL1
 
         'Marketing and overhead projects are never billable
         If mBillCode = -1 Then
-            strConTypeSQL = "SELECT ProjectConType FROM PROJECT WHERE ProjectID = '" & oldExpID & "';"
+            strConTypeSQL = "SELECT ProjectConType FROM PROJECT WHERE ProjectID = '" & ff_SqlText(oldExpID) & "';"
             mSQL2 = gf_ExecuteQueryScalar(strConTypeSQL, Session("cnGlobal"))
             Select Case mSQL2.ToLower()
                 Case "marketing", "overhead"
@@ -741,7 +749,7 @@ Partial Public Class EL1
             Else
                 mflag = True
                 mExp_Memo = ""
-                strSQL = "SELECT Exp_Memo FROM Expense WHERE ExpID = '" & strExp & "';"
+                strSQL = "SELECT Exp_Memo FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
                 mMemoRTF = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                 If mMemoRTF <> "" Then
                     mExp_Memo = gf_CleanString(CRTF2Text(mMemoRTF))
@@ -755,7 +763,7 @@ Partial Public Class EL1
             strHidden = Request.Form("Hidden1") & ""
             strHidden = "True"
             If strHidden = "True" Then
-                strSQL = "SELECT Exp_Memo FROM Expense WHERE ExpID = '" & strExp & "';"
+                strSQL = "SELECT Exp_Memo FROM Expense WHERE ExpID = '" & ff_SqlText(strExp) & "';"
                 mMemoRTF = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                 If Not mMemoRTF = "" And mELMemo = "" Then
                     mflag = True
@@ -778,7 +786,7 @@ Partial Public Class EL1
             End If
         End If
 
-        mMemoRequired = gf_ExecuteQueryScalar("SELECT ELMemoRequired FROM Project WHERE ProjectID = '" & oldExpID & "';", Session("cnGlobal"))
+        mMemoRequired = gf_ExecuteQueryScalar("SELECT ELMemoRequired FROM Project WHERE ProjectID = '" & ff_SqlText(oldExpID) & "';", Session("cnGlobal"))
         If mMemoRequired <> 0 And mExp_Memo = "" And strConCode <> "P" Then
             Alert.Show("Expense Log Memo is required.", "", False, "", Me.Page.Title)
             Return False
@@ -805,13 +813,13 @@ Partial Public Class EL1
         strOther5 = gf_CleanString(TxtCstm5.Text)
         strOther6 = gf_CleanString(TxtCstm6.Text)
         strClassification = gf_CleanString(txtClassification.Text)
-        ledgerAccID = gf_ExecuteQueryScalar("Select IncomeAccountID FROM Project WHERE ProjectID='" & oldExpID & "'", Session("cnGlobal"))
-        expenseAccID = gf_ExecuteQueryScalar("Select ExpenseAccountID FROM Project WHERE ProjectID='" & oldExpID & "'", Session("cnGlobal"))
+        ledgerAccID = gf_ExecuteQueryScalar("Select IncomeAccountID FROM Project WHERE ProjectID='" & ff_SqlText(oldExpID) & "'", Session("cnGlobal"))
+        expenseAccID = gf_ExecuteQueryScalar("Select ExpenseAccountID FROM Project WHERE ProjectID='" & ff_SqlText(oldExpID) & "'", Session("cnGlobal"))
         If Not String.IsNullOrWhiteSpace(txtIncomeAccount.Text) Then
-            ledgerAccID = Split(txtIncomeAccount.Text, " . ")(0)
+            ledgerAccID = Split(txtIncomeAccount.Text, " . ")(0).Replace("'", "''")
         End If
         If Not String.IsNullOrWhiteSpace(txtExpenseAccount.Text) Then
-            expenseAccID = Split(txtExpenseAccount.Text, " . ")(0)
+            expenseAccID = Split(txtExpenseAccount.Text, " . ")(0).Replace("'", "''")
         End If
         If txtClass.Text <> String.Empty Then
             classID = hdnClassID.Value.Trim()
@@ -826,7 +834,7 @@ Partial Public Class EL1
         If oldExpID <> "" Then
             Dim mSQLContract As String
             Dim mPartofContract As String
-            mSQLContract = "SELECT ExpPartofContract FROM Project WHERE ProjectID='" & oldExpID & "';"
+            mSQLContract = "SELECT ExpPartofContract FROM Project WHERE ProjectID='" & ff_SqlText(oldExpID) & "';"
             mPartofContract = gf_ExecuteQueryScalar(mSQLContract, Session("CnGlobal"))
             If mPartofContract = "-1" Then
                 Session("ExpPartofContract") = True
@@ -975,9 +983,9 @@ Partial Public Class EL1
                 End If
             End If
 
-            mSQL1 = mSQL1 & "EmployeeID = '" & mEmployeeID & "', "
-            mSQL1 = mSQL1 & "ProjectID = '" & oldExpID & "', "
-            mSQL1 = mSQL1 & "ExpID = '" & strExp & "', "
+            mSQL1 = mSQL1 & "EmployeeID = '" & ff_SqlText(mEmployeeID) & "', "
+            mSQL1 = mSQL1 & "ProjectID = '" & ff_SqlText(oldExpID) & "', "
+            mSQL1 = mSQL1 & "ExpID = '" & ff_SqlText(strExp) & "', "
             mSQL1 = mSQL1 & "ELDescription = '" & mDescription & "', "
             If mApprovedBy <> "" Then
                 mSQL1 = mSQL1 & "ApprovedBy = '" & mApprovedBy & "', "
@@ -1078,14 +1086,14 @@ Partial Public Class EL1
             Else
                 Dim SQL As String
                 Dim subID As String
-                SQL = "SELECT isSub FROM Employee WHERE EmployeeID = '" & mEmployeeID & "'"
+                SQL = "SELECT isSub FROM Employee WHERE EmployeeID = '" & ff_SqlText(mEmployeeID) & "'"
                 subID = gf_ExecuteQueryScalar(SQL, Session("cnGlobal"))
                 mSQL1 = mSQL1 & subID & ", "
             End If
 
             Dim SQLselection1, ExpType1 As String
-            SQLselection1 = "SELECT ExpType FROM Expense WHERE ExpID = '" + strExp + "'"
-            ExpType1 = gf_ExecuteQuery(Session("cnGlobal"), SQLselection1)
+            SQLselection1 = "SELECT ExpType FROM Expense WHERE ExpID = '" + ff_SqlText(strExp) + "'"
+            ExpType1 = gf_ExecuteQueryScalar(SQLselection1, Session("cnGlobal"))
             mSQL1 = mSQL1 + "ExpType =  '" + ExpType1 + "', "
 
             If txtCurrencyMultiplier.Text = "" OrElse txtCurrencyMultiplier.Text = "0" Then
@@ -1130,7 +1138,7 @@ Partial Public Class EL1
                 mSQL1 = mSQL1 & "ELDate,"
                 mSQL1a = mSQL1a & "#" & MakeUSDATE(CDate(mNewDate), False) & "#,"
 
-                If mPaid = -1 Then
+                If mPaid = -1 AndAlso IsDate(txtddMonthPaid.Text) Then
                     If System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern <> "M/d/yyyy" Then
                         strNewMonthPaid = txtddMonthPaid.Text
                     Else
@@ -1151,7 +1159,7 @@ Partial Public Class EL1
                 mSQL1 = mSQL1 & "ELDate,"
                 mSQL1a = mSQL1a & "'" & MakeUSDATE(CDate(mNewDate), False) & "',"
 
-                If mPaid = -1 Then
+                If mPaid = -1 AndAlso IsDate(txtddMonthPaid.Text) Then
                     strNewMonthPaid = gf_ConvertDateToString(CDate(txtddMonthPaid.Text).Day, CDate(txtddMonthPaid.Text).Month, CDate(txtddMonthPaid.Text).Year)
 
                     mSQL1 = mSQL1 + "DatePaid,"
@@ -1160,13 +1168,13 @@ Partial Public Class EL1
             End If
 
             mSQL1 = mSQL1 & "EmployeeID,"
-            mSQL1a = mSQL1a & "'" & mEmployeeID & "',"
+            mSQL1a = mSQL1a & "'" & ff_SqlText(mEmployeeID) & "',"
 
             mSQL1 = mSQL1 & "ProjectID,"
-            mSQL1a = mSQL1a & "'" & oldExpID & "',"
+            mSQL1a = mSQL1a & "'" & ff_SqlText(oldExpID) & "',"
 
             mSQL1 = mSQL1 & "ExpID,"
-            mSQL1a = mSQL1a & "'" & strExp & "',"
+            mSQL1a = mSQL1a & "'" & ff_SqlText(strExp) & "',"
 
             mSQL1 = mSQL1 & "ELDescription,"
             mSQL1a = mSQL1a & "'" & mDescription & "',"
@@ -1291,10 +1299,10 @@ Partial Public Class EL1
             Else
                 If UCase(Session("gs_DataProvider")) = "JET" Then
                     mSQL1 = mSQL1 & "ClassID,"
-                    mSQL1a = mSQL1a & "{guid {" & classID.ToString() & "}},"
+                    mSQL1a = mSQL1a & "{guid {" & gf_IsGuidMalformed(classID) & "}},"
                 Else
                     mSQL1 = mSQL1 & "ClassID,"
-                    mSQL1a = mSQL1a & "'" & classID.ToString() & "',"
+                    mSQL1a = mSQL1a & "'" & gf_IsGuidMalformed(classID) & "',"
                 End If
             End If
             mSQL1 = mSQL1 + "ELXtra,"
@@ -1339,13 +1347,13 @@ Partial Public Class EL1
             Else
                 Dim SQL As String
                 Dim subID As String
-                SQL = "SELECT isSub FROM Employee WHERE EmployeeID = '" & mEmployeeID & "'"
+                SQL = "SELECT isSub FROM Employee WHERE EmployeeID = '" & ff_SqlText(mEmployeeID) & "'"
                 subID = gf_ExecuteQueryScalar(SQL, Session("cnGlobal"))
                 mSQL1a = mSQL1a & subID & ", "
             End If
 
             mSQL1 = mSQL1 + "ExpType,"
-            Dim SQLselection As String = "SELECT ExpType FROM Expense WHERE ExpID = '" + strExp + "'"
+            Dim SQLselection As String = "SELECT ExpType FROM Expense WHERE ExpID = '" + ff_SqlText(strExp) + "'"
             Dim ExpType As String = gf_ExecuteQueryScalar(SQLselection, Session("cnGlobal"))
             If ExpType <> "" Then
                 mSQL1a = mSQL1a + ExpType + ", "
