@@ -197,6 +197,7 @@ Partial Public Class EL1
             dTotAmt = txtchgAmt.Text
             If bTaxableFlag = 0 Then
                 dTax1Amt = CDbl(0)
+                dChgAmt = dTotAmt
             Else
                 ' The three tax rates are added and applied once to the marked-up amount. With
                 ' taxes 5 and 3: 109.09 * 0.08 = 8.7272, and 109.09 + 8.7272 = 117.8172, which
@@ -664,6 +665,9 @@ Partial Public Class EL1
                         gp_InsertReimbursableVB(ELIDs, True)
 
                         errcode = gf_DeleteRecord(sTranID, "GUID", "ELID", "ExpenseLog", Session("gs_DataProvider"), Session("cnGlobal"))
+                        If errcode = 0 Then
+                            gp_ChangeIDHistoryAddRecord(1, "ExpenseLog", sTranID, sTranID, Session("gs_UserID").ToString) ' Generate Event
+                        End If
                         gf_DeleteFromWorkFlow(sTranID, True, Nothing, CStr(7))
                     End If
                     dr = Nothing
@@ -707,7 +711,6 @@ Partial Public Class EL1
         ' errcode holds the result of the last gf_DeleteRecord call, or 1 after an exception. The
         ' grid is refreshed only when it is 0.
         If errcode = 0 Then
-            gp_ChangeIDHistoryAddRecord(1, "ExpenseLog", sTranID, sTranID, Session("gs_UserID").ToString) ' Generate Event
             fp_Refresh(gridEL.CurrentPageIndex)
 
             gridEL.SelectedIndex = -1
