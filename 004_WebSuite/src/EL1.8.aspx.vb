@@ -611,7 +611,7 @@ Partial Class EL1
                 lstExpenseAccount.Style.Add("display", "none")
             Else
                 txtExpenseAccount.Style.Add("display", "block")
-                txtIncomeAccount.Style.Add("visibility", "visible")
+                txtExpenseAccount.Style.Add("visibility", "visible")
                 lblExpenseAccount.Style.Add("display", "block")
                 lstExpenseAccount.Style.Add("display", "block")
             End If
