@@ -102,7 +102,7 @@ Partial Public Class EL1
         ' sends the user to the submit form.
         If Session("gi_ELShowSubmitoptionswhensubmitingExpense") = False Then
             sSubmitTo = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(sEmployeeID, "'", "''") & "';", Session("cnGlobal"))
-            If Not sSubmitTo = "" And Not sSubmitTo = "0" Then
+            If Not sSubmitTo = "" Then
                 Select Case sSubmitTo
                     Case "1"
                         sSubmitTo = "CM"
@@ -238,7 +238,7 @@ Partial Public Class EL1
                 drELs(0).Item("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now)
                 drELs(0).EndEdit()
             Else
-                strGMessage = "Some of the Entries were skipped because they were already Approved"
+                strGMessage = "Some of the Entries were skipped because they do not match the current filter"
             End If
             arrSubmittedIDs(iIDCtr) = sSubmitToIDs
             iIDCtr = iIDCtr + 1
@@ -254,6 +254,7 @@ Partial Public Class EL1
             End If
         End If
         drELs = Nothing
+        Alert.Show(strGMessage, "", False, "", Page.Title)
 
     End Sub
 
