@@ -543,12 +543,19 @@ Partial Public Class Employee_Employee
         Dim RecordCnt As Integer
         Dim sOrderBy As String
 
-        ' The count uses only the active-only and search filters, not the per-user restrictions
+        ' The count uses the active-only and search filters and the same per-user restrictions
         ' applied to the list query below.
         If chk_Status.Checked = True Then
             sSQL = "SELECT COUNT(EmployeeID) FROM Employee WHERE IsSub <> -1 AND Status='Active'"
         Else
             sSQL = "SELECT COUNT(EmployeeID) FROM Employee WHERE IsSub <> -1"
+        End If
+        If UCase(Session("gs_UserID")) <> "SUPERVISOR" And Session("AllowReadUpdateDeleteAll_Emp") = False Then
+            If Session("AllowReadUpdate_Emp_whomIManage") = True Then
+                sSQL = sSQL & " AND ( EmpManager='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' OR Employee.EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' ) "
+            Else
+                sSQL = sSQL & " AND Employee.EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' "
+            End If
         End If
 
         Try
@@ -647,7 +654,7 @@ Partial Public Class Employee_Employee
             fp_BindGrid(gridEmp, dt)
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
             sSQL = Nothing
             sOrderBy = Nothing
@@ -697,6 +704,10 @@ Partial Public Class Employee_Employee
 
 
     End Sub
+    Private Function fp_JsEscape(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("'", "\'").Replace("<", "\x3C").Replace(">", "\x3E")
+    End Function
+
     Protected Sub gridEmp_ItemDataBound(ByVal sender As System.Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridEmp.ItemDataBound
         'Add onclick to Row
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
@@ -718,8 +729,8 @@ Partial Public Class Employee_Employee
         'Add onclick to Line number Column
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
             If e.Item.Cells(1).Text.Replace("&nbsp;", "").Trim <> "" Then
-                e.Item.Attributes("onclick") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & e.Item.Cells(1).Text & "',event,false);"
-                e.Item.Attributes("onmouseover") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & e.Item.Cells(1).Text & "',event,true);"
+                e.Item.Attributes("onclick") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & fp_JsEscape(e.Item.Cells(1).Text) & "',event,false);"
+                e.Item.Attributes("onmouseover") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & fp_JsEscape(e.Item.Cells(1).Text) & "',event,true);"
                 e.Item.Style("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
             Else
@@ -806,7 +817,7 @@ Partial Public Class Employee_Employee
             End If
 
             ' The grid is reloaded only when the Employee delete returns 0. The related deletes
-            ' that follow run whatever it returned.
+            ' that follow run only in that case.
             iReturn = gf_DeleteRecord(Session("txtEmpID"), "EmployeeID", "Employee", Session("gs_DataProvider"), Session("cnGlobal"))
 
             If iReturn = 0 Then
@@ -814,6 +825,8 @@ Partial Public Class Employee_Employee
                 dt = gf_GetDataTable(Session("cnGlobal"), Session("fs_EmpsSQL"), gridEmp.CurrentPageIndex, CType(ddRows.SelectedValue, Int16), Session("MaximumRecords"), False)
                 fp_RefreshGrid(dt, False, gridEmp.CurrentPageIndex)
                 gridEmp.SelectedIndex = -1
+            Else
+                Exit Sub
             End If
             '-- remove from webusers table
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), "DELETE FROM WebUsers WHERE EmployeeID = '" & Replace(Session("txtEmpID").Trim, "'", "''") & "' AND ProductID='" & Replace(Session("ProdCode").Trim, "'", "''") & "'")
@@ -841,7 +854,7 @@ Partial Public Class Employee_Employee
 
             End Try
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
             iReturn = Nothing
         End Try
@@ -922,7 +935,7 @@ Partial Public Class Employee_Employee
             End If
         Else
             sSortOrder = e.SortExpression.ToString & " ASC"
-
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
 
         Session("EmpSortField") = e.SortExpression.ToString
@@ -1047,7 +1060,7 @@ Partial Public Class Employee_Employee
             dt = gf_GetDataTable(Session("cnGlobal"), sSQL, 0, 100, Session("MaximumRecords"), False)
             Session("EmployeeGroupDataTable") = dt
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
         End Try

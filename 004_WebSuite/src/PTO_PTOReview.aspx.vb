@@ -956,6 +956,7 @@ Public Class PTO_PTOReview
             End If
         Else
             ls_SortField = e.SortExpression.ToString & " ASC"
+            Me.ViewState("fs_LastSortOrder_PTO") = "ASC"
         End If
         Me.ViewState("fs_LastSortField_PTO") = e.SortExpression.ToString
 

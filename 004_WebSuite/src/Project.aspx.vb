@@ -536,6 +536,7 @@ Partial Public Class Project
         Else
             'Default Sort order with new Column
             sOrderBy = e.SortExpression.ToString() & " ASC"
+            Session("pfs_LastSortOrder") = "ASC"
         End If
         Session("ProjectSortField") = e.SortExpression.ToString()
 

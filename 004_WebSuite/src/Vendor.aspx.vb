@@ -905,7 +905,7 @@ Partial Class Vendor_Vendor
             End If
         Else
             ls_NewSortOrder = e.SortExpression.ToString + " ASC"
-
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
 
         Session("EmpSortField") = e.SortExpression.ToString
