@@ -311,7 +311,7 @@ Partial Public Class EmployeeBatchChange
                         fp_SecuritySave(ldt_Emp.Rows(liLoopCounter)("EmployeeID").ToString.Trim)
                         ldt_Emp.Rows(liLoopCounter)("EmpNSS") = ddEmpSecurity.SelectedItem.Text.Trim
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
                 If chkEmpCostRate.Checked = True And txtCostRate.Text <> "" Then
@@ -452,9 +452,9 @@ Partial Public Class EmployeeBatchChange
 
                     Next
                 Catch ex As Exception
-
+                    Throw
                 Finally
-                    lda_NSSTemplate.Dispose()
+                    If lda_NSSTemplate IsNot Nothing Then lda_NSSTemplate.Dispose()
                     lda_NSSTemplate = Nothing
 
                     ldt_NSSTemplate.Dispose()
