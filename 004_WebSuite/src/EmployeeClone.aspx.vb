@@ -91,7 +91,7 @@ Public Class EmployeeClone
                 txtCloneID.Focus()
                 Exit Sub
             End If
-            If Me.txtCloneID.Text.ToUpper() = "SUPERVISOR" Then
+            If Me.txtCloneID.Text.Trim().ToUpper() = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "", False, "", Me.Page.Title)
                 txtCloneID.Focus()
                 Exit Sub
@@ -117,7 +117,7 @@ Public Class EmployeeClone
             da.Fill(dt)
             Dim NewRow As DataRow = dt.NewRow
             NewRow.ItemArray = dt.Rows(0).ItemArray
-            NewRow("EmployeeID") = Me.txtCloneID.Text
+            NewRow("EmployeeID") = Me.txtCloneID.Text.Trim()
             NewRow("LoginID") = gf_ValidateID("Employee", "LoginID", 50, String.Concat(Me.txtCloneID.Text.Trim(), ""), Session("cnGlobal"), True, Me.txtCloneID.Text.Trim())
             NewRow("BQUser") = False
             'When cloning the new employeee added in host cannot have online account,corresponding to its linkID               
@@ -140,7 +140,7 @@ Public Class EmployeeClone
             NewRow = Nothing
             gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Me.txtCloneID.Text.Trim(), "Employee", Session("gs_DataProvider"), "")
             '--------------------- Security Setup
-            fp_SecuritySave(True, Me.txtCloneID.Text)
+            fp_SecuritySave(True, Me.txtCloneID.Text.Trim())
             Page.ClientScript.RegisterClientScriptBlock(GetType(EmployeeClone), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
             Session("NewECloneID") = Me.txtCloneID.Text.Trim()
 
@@ -170,7 +170,7 @@ Public Class EmployeeClone
         Me.imgList.Attributes.Add("onclick", "javascript:GetFullList('txtBx=1&ReqObj=0&CRul=True&reqtextbxName=txtEmpClone&flts=False','divFullList','txtEmpClone');")
         Me.txtCloneID.Attributes.Add("onblur", "javascript:CleanString(this)")
         Me.txtCloneID.Attributes.Add("onkeypress", "javascript:return AlphaNumericMemoOnly(event)")
-        Me.txtCloneID.Attributes.Add("onblur", "javascript:gf_HideListBox('lstMatch',this.id,'EmployeeClone.aspx',' |. ')")
+        Me.txtCloneID.Attributes.Add("onblur", "javascript:gf_HideListBox('lstMatch',this.id,'EmployeeClone.aspx',' |. ');CleanString(this)")
         Me.lnkCancel.Attributes.Add("onclick", "javascript:window.close()")
     End Sub
 
@@ -184,7 +184,7 @@ Public Class EmployeeClone
 
         Do
             data = gf_getDefaultSecuritySettings(DoEncrypt(ls_EmpID), "H", counter)
-            Call ff_setSecuritySettings(counter, ls_EmpID, data, errMsg)
+            If ff_setSecuritySettings(counter, ls_EmpID, data, errMsg) <> 0 Then Throw New Exception(errMsg)
             counter = counter + 1
         Loop Until counter > 74
 
@@ -259,9 +259,9 @@ Public Class EmployeeClone
                     stgSource = gf_GetSecuritySettings(enumSecurityModules.Header, Me.txtEmpClone.Text(), Session("cnGlobal"), False, False)
                     If stgSource.Trim() <> "" Then
                         stgSource = stgSource.Remove(0, stgSource.IndexOf("|"))
-                        stgDestination = DoEncrypt(Me.txtCloneID.Text()) & stgSource
+                        stgDestination = DoEncrypt(Me.txtCloneID.Text.Trim()) & stgSource
                     End If
-                    stgUpdate = "Insert into SecurityTable(ModuleID,EmployeeID,Settings) values(" & enumSecurityModules.Header & ",'" & Replace(Me.txtCloneID.Text(), "'", "''") & "','" & Replace(stgDestination, "'", "''") & "')"
+                    stgUpdate = "Insert into SecurityTable(ModuleID,EmployeeID,Settings) values(" & enumSecurityModules.Header & ",'" & Replace(Me.txtCloneID.Text.Trim(), "'", "''") & "','" & Replace(stgDestination, "'", "''") & "')"
                     gf_ExecuteQuery(Session("cnGlobal"), stgUpdate)
                 Catch Exp As Exception
                     gp_ExceptionHandler(Exp, True, "")
@@ -308,9 +308,9 @@ Public Class EmployeeClone
                         ff_setSecuritySettings(dt.Rows(lnCount)(0), EmpID, stgModuleSecurity, strMsg)
                     Next
                 Catch ex As Exception
-
+                    Throw
                 Finally
-                    da.Dispose()
+                    If da IsNot Nothing Then da.Dispose()
                     da = Nothing
                     dt.Dispose()
                     dt = Nothing
