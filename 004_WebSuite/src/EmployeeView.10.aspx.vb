@@ -141,6 +141,7 @@ Partial Public Class Employee_EmployeeView
                 Case Else
                     Dim MySettingsObjEncrypted As String = String.Empty
                     Dim MySettingsObj_Temp As String = String.Empty
+                    Dim lb_Failed As Boolean = False
                     Try
                         ls_strErrMsg = ""
                         Dim MySettingsObjDefault As String
@@ -187,14 +188,17 @@ Partial Public Class Employee_EmployeeView
                             Me.ff_setSecuritySettings(dt.Rows(ll_rows).Item(0), EmpID, MySettingsObj_Temp, ls_strErrMsg)
                         Next
                     Catch ex As Exception
+                        lb_Failed = True
+                        ls_strErrMsg = ls_strErrMsg & ex.Message
+                        Alert.Show(ex.Message, "", False, "", Me.Page.Title)
                     Finally
-                        adp_GData.Dispose()
+                        If adp_GData IsNot Nothing Then adp_GData.Dispose()
                         adp_GData = Nothing
-                        dt.Dispose()
+                        If dt IsNot Nothing Then dt.Dispose()
                         dt = Nothing
-                        ' This runs even when applying the template failed, so the same
-                        ' selection is not retried unless the save is forced.
-                        fsLastNSS = ddEmpSecurity.Text.Trim()
+                        ' This runs only when applying the template did not fail, so a
+                        ' failed selection is retried on the next save.
+                        If Not lb_Failed Then fsLastNSS = ddEmpSecurity.Text.Trim()
                     End Try
             End Select
         End If
@@ -305,6 +309,7 @@ Partial Public Class Employee_EmployeeView
             ' for debugging only
             strErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
             lboolInsert = 1
+            Return 1    ' error
         Finally
             gp_CloseReader(rd)
         End Try
