@@ -313,6 +313,7 @@ Partial Public Class Employee_EmployeeView
 
                 Try
                     rdrData = gf_ExecuteReader(strSQL, CType(Session("cnGlobal"), OleDbConnection))
+                    strSQL = ""
 
                     Do While rdrData.Read()
                         If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -345,10 +346,13 @@ Partial Public Class Employee_EmployeeView
                         End If
                     Loop
                 Catch ex As Exception
+                    strSQL = ""
                     gp_ExceptionHandler(ex, False, "")
                 Finally
                     gp_CloseReader(rdrData)
                 End Try
+
+                If strSQL = "" Then Exit Sub
 
                 dtEmployee = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 1, 10, CInt(Session("MaximumRecords")), True)
 
