@@ -127,7 +127,7 @@ Partial Public Class Employee_EmployeeView
         txtEmpCity.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         txtEmpState.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         txtEmpCountry.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
-        txtEmpEmail.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
+        txtEmpEmail.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event) && OpenDefaultEmailClient(this,event)")
         txtEmpOther1.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         txtEmpOther2.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         txtEmpStreet.Attributes.Add("onblur", "javascript:CleanString(this)")
@@ -276,11 +276,12 @@ Partial Public Class Employee_EmployeeView
         txtEmpOther4.Attributes.Add("onblur", "javascript:CleanString(this)")
         txtEmpOther5.Attributes.Add("onblur", "javascript:CleanString(this)")
         If ViewState("SFSUpdateSecurity") = True Then
-            lnkSave.Attributes.Add("onclick", "javascript:GiveConfirmation('true');")
+            lnkSave.Attributes.Add("onclick", "javascript:GiveConfirmation('true');ConfirmUnmarkingWebUser();")
         ElseIf ViewState("SFSUpdateSecurity") = False Then
-            lnkSave.Attributes.Add("onclick", "javascript:GiveConfirmation('false');")
+            lnkSave.Attributes.Add("onclick", "javascript:GiveConfirmation('false');ConfirmUnmarkingWebUser();")
+        Else
+            lnkSave.Attributes.Add("onclick", "javascript:ConfirmUnmarkingWebUser();")
         End If
-        lnkSave.Attributes.Add("onclick", "javascript:ConfirmUnmarkingWebUser();")
         ' The session date-time pattern is placed inside a single-quoted script string, so the
         ' timestamp inserted into the memo follows the user's short date-time format.
         memoTimeStamp.Attributes.Add("OnClick", "javascript:insertTimeStamp('txtEmpMemo','" & Session("ShortDateTimePattern") & "');")

@@ -652,7 +652,7 @@ function GiveConfirmation(psMayUpdate) {
 function ConfirmUnmarkingWebUser() {
     var lo_Box = fC_El('chkWebUser'), lo = fC_El('hdnConfirmUnmarkingWebUser');
     if (lo_Box && lo) lo.value = lo_Box.checked ? 'false' : (lo_Box.defaultChecked && confirm('Would you like to remove the web user access of this employee?') ? 'true' : '');
-    return GiveConfirmation('true');
+    return true;
 }
 
 function getFeeScheduleDetail() {
