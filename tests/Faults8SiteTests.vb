@@ -25,6 +25,16 @@ Public Class Faults8SiteTests
         Assert.Equal("W2-F8|WH-F8", LoginSite.Scalar("SELECT EPStateW2ID || '|' || EPStatesWH FROM Employee WHERE EmployeeID = 'F8EMP'"))
     End Sub
 
+    ''' <summary>An employee saved with the federal and state extra withholding left blank stores the
+    ''' other changes and 0 for both.</summary>
+    <Fact>
+    Public Sub BlankExtraWithholdingSavesTheEmployee()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('F8BLANK', 'Bo', 'Blank', 'Active', 0, 100, 50)")
+        Const View As String = EmployeeView & "?EmployeeID=F8BLANK"
+        LoginSite.PostBack(View, LoginSite.GetPage(View, mcSession), "lnkSave", mcSession, "txtEmpFedExtra=", "txtEmpStateExtra=", "txtEmpCity=Riga")
+        Assert.Equal("Riga|0|0", LoginSite.Scalar("SELECT EmpCity || '|' || EPFedExtra || '|' || EPStateExtra FROM Employee WHERE EmployeeID = 'F8BLANK'"))
+    End Sub
+
     ''' <summary>A profile's module unticked and saved is still unticked when the profile is opened
     ''' again.</summary>
     <Fact>

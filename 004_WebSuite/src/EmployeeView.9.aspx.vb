@@ -262,7 +262,7 @@ Partial Public Class Employee_EmployeeView
             lsql = lsql & gf_AppendSQLUpdateString("EPFedAllow", _
                    txtEmpFedAllow.Text, "String", "JET") & ","
 
-            lsql = lsql & "EPFedExtra = " & gf_ConvertNumToUSDecimal(CStr(Math.Abs(CDbl(txtEmpFedExtra.Text)))) & ", "
+            lsql = lsql & "EPFedExtra = " & gf_ConvertNumToUSDecimal(CStr(Math.Abs(CDbl(IIf(txtEmpFedExtra.Text.Trim.Equals(String.Empty), 0, txtEmpFedExtra.Text.Trim))))) & ", "
             lsql = lsql & "EPDeferred = " & CInt(chkEmpDeffered.Checked) & ", "
             lsql = lsql & "EPFuta = " & CInt(chkEmpFuta.Checked) & ", "
             lsql = lsql & "EPFedTax = " & CInt(chkEmpIncTax.Checked) & ", "
@@ -274,7 +274,7 @@ Partial Public Class Employee_EmployeeView
             lsql = lsql & gf_AppendSQLUpdateString("EPStateAllow", _
                     txtEmpStateAllow.Text, "String", "JET") & ","
 
-            lsql = lsql & "EPStateExtra = " & gf_ConvertNumToUSDecimal(CStr(Math.Abs(CDbl(txtEmpStateExtra.Text)))) & ", "
+            lsql = lsql & "EPStateExtra = " & gf_ConvertNumToUSDecimal(CStr(Math.Abs(CDbl(IIf(txtEmpStateExtra.Text.Trim.Equals(String.Empty), 0, txtEmpStateExtra.Text.Trim))))) & ", "
 
             lsql = lsql & gf_AppendSQLUpdateString("EPStateDI", gf_CleanString(txtEmpStateDI.Text), "String", "JET") & ","
 
