@@ -232,7 +232,7 @@ Partial Public Class Employee_EmployeeView
             lblBilledHrs.Text = FormatNumber(CDec(dblBilledHrs), gs_DecimalPlacesForAmounts)
             lblBilledAmt.Text = FormatCurrency(CDec(dblBilledAmt), gs_DecimalPlacesForAmounts)
             'Realization = Billed Amt/ Total Hrs (Rate);Rate can never be 0 it will always be company default or user configured rate
-            If dblBillableHrs <> 0 Then
+            If dblTotalHrs <> 0 Then
                 lblRealizationRate.Text = FormatCurrency(CDec(dblBilledAmt) / CDec(dblTotalHrs), gs_DecimalPlacesForAmounts)
             Else
                 'Until we fix the text color for this make it '-' but ideally it should be infinity
