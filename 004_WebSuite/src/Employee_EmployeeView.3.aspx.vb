@@ -215,7 +215,7 @@ Partial Public Class Employee_EmployeeView
         End If
 
         lnkClone.Enabled = Session("AllowAddNew_Emp")
-        lnkClone.Enabled = Session("AllowReadUpdateDeleteAll_Emp")
+        lnkClone.Enabled = lnkClone.Enabled AndAlso CBool(Session("AllowReadUpdateDeleteAll_Emp"))
 
         td_cost.Visible = Session("showCostOnPerformanceTab")
         td_billablecost.Visible = Session("showCostOnPerformanceTab")
