@@ -287,6 +287,7 @@ Partial Public Class Employee_EmployeeView
         intNumCopies = 0
         strSelectionFormula = "({Employee.EmployeeID} = '" & Replace(txtEmpID.Text, "'", "''") & "')"
 
+        Try
         If cmbDateShortCuts.SelectedItem.Text.ToUpper <> "ALL DATES" Then
             ' Whenever a range other than all dates is chosen, both date boxes must hold text that
             ' CDate can parse. The yyyy,MM,dd format matches the Date(year,month,day) arguments in
@@ -297,7 +298,6 @@ Partial Public Class Employee_EmployeeView
             strSelectionFormula = strSelectionFormula & " AND {TimeEntry.TEDate} <=Date(" & Format(CDate(txtEndDate.Text.Trim), "yyyy,MM,dd") & ") )"
         End If
 
-        Try
             strReportPath = Session("ReportsPath") & "\Employee" & "\" & "Employee Performance Tab.rpt"
 
             Call gp_PrintReportNET("PV", strReportPath, strSelectionFormula, intNumCopies, _
@@ -347,7 +347,7 @@ Partial Public Class Employee_EmployeeView
             Call fp_Save()
             fp_HideShowControls()
             ' The ID stays editable if it is empty, so the user can still enter one.
-            If txtEmpID.Text.Trim <> "" Then
+            If txtEmpID.Text.Trim <> "" AndAlso Not txtEmpID.Enabled Then
                 txtEmpID.Enabled = False
             End If
 
@@ -411,7 +411,7 @@ Partial Public Class Employee_EmployeeView
                     btnEmpRate.Attributes.Add("onclick", "javascript: showRateAllowancePanel();document.getElementById('PanelToShow').value=2;return false;")
                 Else
                     btnEmpRate.Attributes.Remove("onclick")
-                    Page.ClientScript.RegisterStartupScript(GetType(Employee_EmployeeView), "ShowGenTab", "<script language=Javascript>showGeneralPanel();document.getElementById('PanelToShow').value=1;return false; </script>")
+                    Page.ClientScript.RegisterStartupScript(GetType(Employee_EmployeeView), "ShowGenTab", "<script language=Javascript>showGeneralPanel();document.getElementById('PanelToShow').value=1; </script>")
                 End If
             End If
         End If
