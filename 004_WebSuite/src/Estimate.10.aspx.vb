@@ -49,8 +49,8 @@ Partial Public Class Estimate
             Sel_Formula = Sel_Formula.Replace(")And ", ") AND ")
             Sel_Formula = Sel_Formula.Replace(" or ", " OR ")
             Sel_Formula = Sel_Formula.Replace(" Or ", " OR ")
-            Sel_Formula = Sel_Formula.Replace(")or ", ") AND ")
-            Sel_Formula = Sel_Formula.Replace(")Or ", ") AND ")
+            Sel_Formula = Sel_Formula.Replace(")or ", ") OR ")
+            Sel_Formula = Sel_Formula.Replace(")Or ", ") OR ")
             Sel_Formula = Sel_Formula.Replace(" in ", " IN ")
             Sel_Formula = Sel_Formula.Replace(" In ", " IN ")
             Sel_Formula = Sel_Formula.Replace(")in ", " IN ")
@@ -209,7 +209,8 @@ Partial Public Class Estimate
             Do Until Start >= Sel_Formula.Length - 1
                 If Sel_Formula.Substring(Start, 2) = ">=" Or Sel_Formula.Substring(Start, 2) = "<=" Then
                     If Sel_Formula.Substring(Start - 1, 1) <> " " Then
-                        Sel_Formula.Insert(Start, " ")
+                        Sel_Formula = Sel_Formula.Insert(Start, " ")
+                        Start = Start + 1
                     End If
                     If Sel_Formula.Substring(Start + 2, 1) <> " " Then
                         Sel_Formula = Sel_Formula.Insert(Start + 2, " ")
@@ -268,7 +269,7 @@ Partial Public Class Estimate
                         If (G(Start).IndexOf(" AND ") - G(Start).IndexOf(" DATE ") - 6) > 0 Then
                             Date_From = CDate(G(Start).Substring(G(Start).IndexOf(" DATE ") + 6, G(Start).IndexOf(" AND ") - G(Start).IndexOf(" DATE ") - 6))
                         End If
-                        If G(Start).Length - G(Start).IndexOf(" <= DATE ") - 9 <> 0 Then
+                        If G(Start).IndexOf(" <= DATE ") >= 0 AndAlso G(Start).Length - G(Start).IndexOf(" <= DATE ") - 9 <> 0 Then
                             Date_To = CDate(G(Start).Substring(G(Start).IndexOf(" <= DATE ") + 9, G(Start).Length - G(Start).IndexOf(" <= DATE ") - 9))
                         End If
                         ' Date_From and Date_To are not reset per clause. A bound missing here
@@ -280,7 +281,7 @@ Partial Public Class Estimate
                         If G(Start).IndexOf(" AND ") - G(Start).IndexOf(">=") - 3 > 0 Then
                             X1(V) = G(Start).Substring(G(Start).IndexOf(">=") + 3, G(Start).IndexOf(" AND ") - G(Start).IndexOf(">=") - 3)
                         End If
-                        If G(Start).Length - G(Start).IndexOf("<=") - 3 > 0 Then
+                        If G(Start).IndexOf("<=") >= 0 AndAlso G(Start).Length - G(Start).IndexOf("<=") - 3 > 0 Then
                             X2(V) = G(Start).Substring(G(Start).IndexOf("<=") + 3, G(Start).Length - G(Start).IndexOf("<=") - 3)
                         End If
                     End If

@@ -84,8 +84,8 @@ Partial Module mdlReports
             Sel_Formula = Sel_Formula.Replace(")And ", ") AND ")
             Sel_Formula = Sel_Formula.Replace(" or ", " OR ")
             Sel_Formula = Sel_Formula.Replace(" Or ", " OR ")
-            Sel_Formula = Sel_Formula.Replace(")or ", ") AND ")
-            Sel_Formula = Sel_Formula.Replace(")Or ", ") AND ")
+            Sel_Formula = Sel_Formula.Replace(")or ", ") OR ")
+            Sel_Formula = Sel_Formula.Replace(")Or ", ") OR ")
 
             Sel_Formula = Sel_Formula.Replace(" in ", " IN ")
             Sel_Formula = Sel_Formula.Replace(" In ", " IN ")
@@ -322,7 +322,7 @@ Partial Module mdlReports
                                     lvDateFrom = lvTempFilters(lvi).Substring(lvTempFilters(lvi).IndexOf(" DATE ") + 6, lvTempFilters(lvi).IndexOf(" AND ") - lvTempFilters(lvi).IndexOf(" DATE ") - 6)
                                 End If
 
-                                If lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf(" <= DATE ") - 9 <> 0 Then
+                                If lvTempFilters(lvi).IndexOf(" <= DATE ") >= 0 AndAlso lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf(" <= DATE ") - 9 <> 0 Then
                                     lvDateTo = lvTempFilters(lvi).Substring(lvTempFilters(lvi).IndexOf(" <= DATE ") + 9, lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf(" <= DATE ") - 9)
                                 End If
 
@@ -333,7 +333,7 @@ Partial Module mdlReports
                                     lvFieldFrom_String(lvn) = lvTempFilters(lvi).Substring(lvTempFilters(lvi).IndexOf(">=") + 3, lvTempFilters(lvi).IndexOf(" AND ") - lvTempFilters(lvi).IndexOf(">=") - 3)
                                 End If
 
-                                If lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf("<=") - 3 > 0 Then
+                                If lvTempFilters(lvi).IndexOf("<=") >= 0 AndAlso lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf("<=") - 3 > 0 Then
                                     lvFieldTo_String(lvn) = lvTempFilters(lvi).Substring(lvTempFilters(lvi).IndexOf("<=") + 3, lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf("<=") - 3)
                                 End If
                             End If

@@ -803,8 +803,8 @@ Partial Class Report_View
 
             Sel_Formula = Sel_Formula.Replace(" or ", " OR ")
             Sel_Formula = Sel_Formula.Replace(" Or ", " OR ")
-            Sel_Formula = Sel_Formula.Replace(")or ", ") AND ")
-            Sel_Formula = Sel_Formula.Replace(")Or ", ") AND ")
+            Sel_Formula = Sel_Formula.Replace(")or ", ") OR ")
+            Sel_Formula = Sel_Formula.Replace(")Or ", ") OR ")
 
             Sel_Formula = Sel_Formula.Replace(" in ", " IN ")
             Sel_Formula = Sel_Formula.Replace(" In ", " IN ")
@@ -941,7 +941,8 @@ Partial Class Report_View
             Do While iPosto < Sel_Formula.Length - 1
                 If (Sel_Formula.Substring(iPosto, 2) = ">=" Or Sel_Formula.Substring(iPosto, 2) = "<=") Then
                     If Sel_Formula.Substring(iPosto - 1, 1) <> " " Then
-                        Sel_Formula.Insert(iPosto, " ")
+                        Sel_Formula = Sel_Formula.Insert(iPosto, " ")
+                        iPosto = iPosto + 1
                     End If
                     If Sel_Formula.Substring(iPosto + 2, 1) <> " " Then
                         Sel_Formula = Sel_Formula.Insert(iPosto + 2, " ")
@@ -993,7 +994,7 @@ Partial Class Report_View
                             dDateF = CType((sArr(iPosto).Substring(sArr(iPosto).IndexOf(" DATE ") + 6 _
                                                      , sArr(iPosto).IndexOf(" AND ") - sArr(iPosto).IndexOf(" DATE ") - 6)), Date)
                         End If
-                        If sArr(iPosto).Length - sArr(iPosto).IndexOf(" <= DATE ") - 9 <> 0 Then
+                        If sArr(iPosto).IndexOf(" <= DATE ") >= 0 AndAlso sArr(iPosto).Length - sArr(iPosto).IndexOf(" <= DATE ") - 9 <> 0 Then
                             dDateT = CType((sArr(iPosto).Substring(sArr(iPosto).IndexOf(" <= DATE ") + 9 _
                                                                  , sArr(iPosto).Length - sArr(iPosto).IndexOf(" <= DATE ") - 9)), Date)
                         End If
@@ -1006,7 +1007,7 @@ Partial Class Report_View
 
 
                         End If
-                        If sArr(iPosto).Length - sArr(iPosto).IndexOf("<=") - 3 > 0 Then
+                        If sArr(iPosto).IndexOf("<=") >= 0 AndAlso sArr(iPosto).Length - sArr(iPosto).IndexOf("<=") - 3 > 0 Then
                             sArrTo(ii) = sArr(iPosto).Substring(sArr(iPosto).IndexOf("<=") + 3 _
                                                                 , sArr(iPosto).Length - sArr(iPosto).IndexOf("<=") - 3)
                         End If
