@@ -162,13 +162,13 @@ Partial Public Class Estimate
                 Case Is = "ParentProjectID".ToUpper
                     sFilterName = "Parent Project ID"
                 Case Is = "EmpOther1".ToUpper, Is = "EmpOther2".ToUpper, Is = "EmpOther3".ToUpper, Is = "EmpOther4".ToUpper, Is = "EmpOther5".ToUpper
-                    ' The digit is taken from the last character of FilterName as passed in, not
-                    ' from the trimmed copy. "EmpOther3" gives "Employee Other 3".
-                    sFilterName = "Employee Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    ' The digit is taken from the last character of the trimmed FilterName, so
+                    ' surrounding blanks are ignored. "EmpOther3" gives "Employee Other 3".
+                    sFilterName = "Employee Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case Is = "ClientOther1".ToUpper, Is = "ClientOther2".ToUpper, Is = "ClientOther3".ToUpper, Is = "ClientOther4".ToUpper, Is = "ClientOther5".ToUpper
-                    sFilterName = "Client Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    sFilterName = "Client Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case Is = "ProjectOther1".ToUpper, Is = "ProjectOther2".ToUpper, Is = "ProjectOther3".ToUpper, Is = "ProjectOther4".ToUpper, Is = "ProjectOther5".ToUpper, Is = "ProjectOther6".ToUpper, Is = "ProjectOther7".ToUpper
-                    sFilterName = "Project Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    sFilterName = "Project Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case Is = "PayMethod".ToUpper
                     sFilterName = "Payment Method"
                 Case Is = "IsInActive".ToUpper

@@ -1254,16 +1254,16 @@ Partial Class Report_View
                 Case "EmpOther1".ToUpper, "EmpOther2".ToUpper, _
                     "EmpOther3".ToUpper, "EmpOther4".ToUpper, _
                         "EmpOther5".ToUpper
-                    Return "Employee Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    Return "Employee Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "ClientOther1".ToUpper, "ClientOther2".ToUpper, _
                     "ClientOther3".ToUpper, "ClientOther4".ToUpper, _
                         "ClientOther5".ToUpper
-                    Return "Client Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    Return "Client Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "ProjectOther1".ToUpper, "ProjectOther2".ToUpper, _
                     "ProjectOther3".ToUpper, "ProjectOther4".ToUpper, _
                      "ProjectOther5".ToUpper, "ProjectOther6".ToUpper, _
                        "ProjectOther7".ToUpper
-                    Return "Project Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    Return "Project Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "PayMethod".ToUpper
                     Return "Payment Method"
                 Case "IsInActive".ToUpper
