@@ -190,16 +190,16 @@ Partial Public Class Estimate
         Dim lsQueryString As String
         Dim lsSubmittingStatus As String
         Session("FROM_ESTIMATE") = True
-        lsQueryString = "..\TimeExpense\SubmitForm.aspx?estimateID=" & ddEstimateId.SelectedValue.ToString & "&employeeID=" & txtcreatedby.Text.Trim
+        lsQueryString = "..\TimeExpense\SubmitForm.aspx?estimateID=" & HttpUtility.UrlEncode(ddEstimateId.SelectedValue.ToString) & "&employeeID=" & HttpUtility.UrlEncode(txtcreatedby.Text.Trim)
         lsSubmittingStatus = ""
         If ViewState("estApprovalStatus") IsNot Nothing Then
-            lsSubmittingStatus = "&approvalstatus=" + ViewState("estApprovalStatus")
+            lsSubmittingStatus = "&approvalstatus=" + HttpUtility.UrlEncode(CStr(ViewState("estApprovalStatus")))
         End If
         If ViewState("estSubmittedBy") IsNot Nothing Then
-            lsSubmittingStatus += "&submittedby=" + ViewState("estSubmittedBy")
+            lsSubmittingStatus += "&submittedby=" + HttpUtility.UrlEncode(CStr(ViewState("estSubmittedBy")))
         End If
         If ViewState("estApprovedBy") IsNot Nothing Then
-            lsSubmittingStatus += "&approvedBy=" + ViewState("estApprovedBy")
+            lsSubmittingStatus += "&approvedBy=" + HttpUtility.UrlEncode(CStr(ViewState("estApprovedBy")))
         End If
         lsQueryString += lsSubmittingStatus
         Response.Redirect(lsQueryString)
@@ -218,9 +218,10 @@ Partial Public Class Estimate
                 While lrdActMst.Read()
                     txtDesc.Text = lrdActMst.Item("AGDesc") & ""
                 End While
-                gp_CloseReader(lrdActMst)
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
+            Finally
+                If lrdActMst IsNot Nothing Then gp_CloseReader(lrdActMst)
             End Try
         End If
     End Sub
@@ -238,9 +239,10 @@ Partial Public Class Estimate
                 While lrdActMst.Read()
                     txtDesc.Text = lrdActMst.Item("XGName") & ""
                 End While
-                gp_CloseReader(lrdActMst)
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
+            Finally
+                If lrdActMst IsNot Nothing Then gp_CloseReader(lrdActMst)
             End Try
         End If
     End Sub
