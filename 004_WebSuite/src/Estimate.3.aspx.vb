@@ -350,7 +350,7 @@ Partial Public Class Estimate
             GridExpense.Columns(2).HeaderText = Session("EC_CustomLabel")
             Label2.Text = Session("EC_CustomLabel") & " Total:"
             lnkExpenses.Text = IIf(Session("EC_CustomLabel") = "Expense", "Expenses", Session("EC_CustomLabel") & "") 'show the Expense Control name if client changed it.
-            lnkExpenses.Text = Left(Session("EC_CustomLabel"), 11)
+            lnkExpenses.Text = Left(lnkExpenses.Text, 11)
             lnkExpenses.ToolTip = Session("EC_CustomLabel")
         End If
         If Session("Activity_CustomLabel") & "" <> "" And Session("EC_CustomLabel") & "" <> "" Then
