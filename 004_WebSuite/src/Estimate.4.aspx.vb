@@ -396,7 +396,7 @@ Partial Public Class Estimate
             txtMiscAmt.Text = FormatCurrency(txtMiscAmt.Text, gs_DecimalPlacesForAmounts)
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
             gp_CloseReader(f_Reader)
 
