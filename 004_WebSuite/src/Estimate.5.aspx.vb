@@ -17,6 +17,14 @@ Partial Public Class Estimate
         Return value.Replace("'", "''")
     End Function
 
+    Private Function fp_Num(ByVal value As Object) As Double
+        ' A null or missing value counts as zero.
+        If value Is Nothing OrElse IsDBNull(value) Then
+            Return 0
+        End If
+        Return CDbl(value)
+    End Function
+
     Private Sub fp_FillServiceGrid()
         If Not Request.QueryString("pType") Is Nothing Then
             ' The main-project view shows no line grids, so nothing is loaded.
@@ -151,8 +159,8 @@ Partial Public Class Estimate
         f_Reader = gf_ExecuteReader(strSql, Session("cnGlobal"))
 
         While f_Reader.Read
-            lHours = f_Reader("BAHours") & ""
-            lRate = f_Reader("BARate") & ""
+            lHours = fp_Num(f_Reader("BAHours"))
+            lRate = fp_Num(f_Reader("BARate"))
             lLaborAmt = lHours * lRate
 
 
@@ -217,8 +225,8 @@ Partial Public Class Estimate
                         ' to find the data row.
                         ldr_foundRow = ldt_searchResults.Select("BAID='" & gridService.Items(i).Cells(0).Text & "'")
                         If ldr_foundRow.Length > 0 Then
-                            maintotalLab = maintotalLab + ldr_foundRow(0)("BARate") * ldr_foundRow(0)("BAHours")
-                            fp_SetTemplateCellValue("gridService", i, "txtAmtSer", ldr_foundRow(0)("BARate") * ldr_foundRow(0)("BAHours"))
+                            maintotalLab = maintotalLab + fp_Num(ldr_foundRow(0)("BARate")) * fp_Num(ldr_foundRow(0)("BAHours"))
+                            fp_SetTemplateCellValue("gridService", i, "txtAmtSer", fp_Num(ldr_foundRow(0)("BARate")) * fp_Num(ldr_foundRow(0)("BAHours")))
                         End If
                     Next
 
@@ -232,6 +240,7 @@ Partial Public Class Estimate
 
                     For j = 0 To GridExpense.Items.Count - 1
                         ldr_foundRow = ldt_searchResults.Select("BEID='" & GridExpense.Items(j).Cells(0).Text & "'")
+                        If ldr_foundRow.Length = 0 Then Continue For
                         expAmount = 0
 
                         'Step 1: Calculate budget expense amount
@@ -239,24 +248,24 @@ Partial Public Class Estimate
                         '        budget expense charge = cost + cost * markup
                         '        budget expense amount = charge + charge * tax1 + charge * tax2 + charge * tax3
 
-                        expAmount = ldr_foundRow(0)("BEUnits") * ldr_foundRow(0)("BEAmt")
+                        expAmount = fp_Num(ldr_foundRow(0)("BEUnits")) * fp_Num(ldr_foundRow(0)("BEAmt"))
                         ' Markup is applied first and taxes are then charged on the marked-up
                         ' amount. For example, 4 units at 25 is 100, 10% markup makes it 110, and
                         ' taxes of 5% and 2% add 5.5 and 2.2, giving 117.7.
-                        If ldr_foundRow(0)("BEMarkup") <> 0 Then
-                            expAmount = expAmount + expAmount * ldr_foundRow(0)("BEMarkup") / 100
+                        If fp_Num(ldr_foundRow(0)("BEMarkup")) <> 0 Then
+                            expAmount = expAmount + expAmount * fp_Num(ldr_foundRow(0)("BEMarkup")) / 100
                         End If
 
-                        expAmount = expAmount + expAmount * ldr_foundRow(0)("BETax1_Rate") / 100 + _
-                         expAmount * ldr_foundRow(0)("BETax2_Rate") / 100 + _
-                         expAmount * ldr_foundRow(0)("BETax3_Rate") / 100
+                        expAmount = expAmount + expAmount * fp_Num(ldr_foundRow(0)("BETax1_Rate")) / 100 + _
+                         expAmount * fp_Num(ldr_foundRow(0)("BETax2_Rate")) / 100 + _
+                         expAmount * fp_Num(ldr_foundRow(0)("BETax3_Rate")) / 100
                         maintotalExp = maintotalExp + expAmount
                         fp_SetTemplateCellValue("GridExpense", j, "txtAmtExp", expAmount)
                     Next
 
             End Select
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -385,12 +394,12 @@ Partial Public Class Estimate
 
 
         While f_Reader.Read
-            EEXQty = f_Reader("BEUnits") & ""
-            EEXAmt = f_Reader("BEAmt") & ""
-            EEXMarkup = f_Reader("BEMarkup") & ""
-            EEXTax1 = f_Reader("BETax1_Rate") & ""
-            EEXTax2 = f_Reader("BETax2_Rate") & ""
-            EEXTax3 = f_Reader("BETax3_Rate") & ""
+            EEXQty = fp_Num(f_Reader("BEUnits"))
+            EEXAmt = fp_Num(f_Reader("BEAmt"))
+            EEXMarkup = fp_Num(f_Reader("BEMarkup"))
+            EEXTax1 = fp_Num(f_Reader("BETax1_Rate"))
+            EEXTax2 = fp_Num(f_Reader("BETax2_Rate"))
+            EEXTax3 = fp_Num(f_Reader("BETax3_Rate"))
 
             If Not IsDBNull(EEXMarkup) Then
                 Tax0 = EEXMarkup / 100
