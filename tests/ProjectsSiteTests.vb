@@ -270,6 +270,23 @@ Public Class ProjectsSiteTests
         Assert.Contains("already exists", LoginSite.PostBack(lsUrl, lsPage, "lnkNewOk", mcSession, "txtBudgetID=PSTB3"))
     End Sub
 
+    ' A new estimate line saved before its activity is typed gets the message and stays open: the
+    ' user types the activity and saves it.
+    <Fact>
+    Public Sub AnEstimateLineSavedWithoutItsActivityIsSavedOnTheRetry()
+        LoginSite.GetPage("Estimate/Estimate.aspx", mcSession)
+        Dim lsPage As String = LoginSite.GetPage("Estimate/NewEstimate.aspx?CreatedBy=Estimate", mcSession)
+        LoginSite.PostBack("Estimate/NewEstimate.aspx?CreatedBy=Estimate", lsPage, "lnkNewOk", mcSession, "txtID=PSTE2", "txtDesc=Estimate two")
+        lsPage = LoginSite.GetPage("Estimate/Estimate.aspx", mcSession)
+        lsPage = LoginSite.PostBack("Estimate/Estimate.aspx", lsPage, "ddEstimateId", mcSession, "ddEstimateId=PSTE2")
+        lsPage = LoginSite.PostBack("Estimate/Estimate.aspx", lsPage, Regex.Match(lsPage, "gridService\$ctl\d+\$lnkAddNewAct").Value, mcSession)
+        lsPage = LoginSite.PostBack("Estimate/Estimate.aspx", lsPage, "lnkSave", mcSession, "txtHrs=20", "txtRate=100")
+        Assert.Contains("You must enter a value for", lsPage)
+        lsPage = LoginSite.PostBack("Estimate/Estimate.aspx", lsPage, "-", mcSession, "txtact=PSTDES")
+        LoginSite.PostBack("Estimate/Estimate.aspx", lsPage, "lnkSave", mcSession, "txtHrs=20", "txtRate=100")
+        Assert.Equal("PSTDES|20.0", Row("SELECT ActivityID||'|'||BAHours FROM BudgetActivity WHERE BudgetID='PSTE2'"))
+    End Sub
+
     <Fact>
     Public Sub JournalCategoriesAreAddedRenamedAndDeleted()
         LoginSite.Execute("INSERT OR IGNORE INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{00000000-0000-0000-0000-0000000014A9}', 1, 'PST system type', 0, -1)")

@@ -158,10 +158,12 @@ Partial Public Class Estimate
     End Sub
 
     Private Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
+        Dim strMode As String = Session("EstimateMode")
         fp_SaveActivityExpense()
+        If Session("EstimateMode") <> "" Then Exit Sub
         lnkSave.Enabled = False
         lnkUpdate.Enabled = Session("AllowUpdate_Estimate")
-        If Session("EstimateMode") = "New Activity" Then
+        If strMode = "New Activity" Then
             Session("EstimateMode") = "Edit Activity"
         Else
             Session("EstimateMode") = "Edit Expense"
@@ -282,6 +284,9 @@ Partial Public Class Estimate
 
                     WriteToEventLogFile(Session("gs_UserID").ToString(), "Estimate", "New", ddEstimateId.SelectedValue)
                 Catch ex As Exception
+                    strMessage = "Unable to save " & Session("Activity_CustomLabel") & "."
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Estimate_CustomLabel") & "','" & strMessage & "'); </script>")
+                    Exit Sub
                 Finally
                 End Try
             ElseIf Session("EstimateMode") = "New Expense" Then
@@ -394,6 +399,9 @@ Partial Public Class Estimate
 
                     WriteToEventLogFile(Session("gs_UserID").ToString(), "Estimate", "New", ddEstimateId.SelectedValue)
                 Catch ex As Exception
+                    strMessage = "Unable to save " & Session("EC_CustomLabel") & "."
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Estimate_CustomLabel") & "','" & strMessage & "'); </script>")
+                    Exit Sub
                 Finally
 
                 End Try
