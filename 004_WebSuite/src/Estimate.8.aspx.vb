@@ -46,7 +46,7 @@ Partial Public Class Estimate
 
             If Session("EstimateMode") = "Edit Expense" Then
                 ' Cell 0 holds the row's ID. If no row is selected, SelectedItem is Nothing, and
-                ' the exception ends this method in the empty Catch without a message.
+                ' the exception ends this method in the Catch, which reports it.
                 If GridExpense.SelectedItem.Cells(0).Text <> "" Then
                     ls_ID = GridExpense.SelectedItem.Cells(0).Text
                     Dim ls_SQLString As String
@@ -99,7 +99,7 @@ Partial Public Class Estimate
             End If
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
             ls_ID = Nothing
         End Try
@@ -110,7 +110,7 @@ Partial Public Class Estimate
     ''' Deletes the selected estimate in this order: the budget row, the combo refill, then its
     ''' BudgetActivity and BudgetExpense rows, the grid refresh, the details reload, and finally the
     ''' Project references. Each statement runs on its own, so if a later step throws, the earlier
-    ''' deletes stay done and the empty Catch discards the error.
+    ''' deletes stay done and the Catch reports the error.
     ''' </summary>
     Private Sub fp_DeleteEstimate()
         Dim ls_ID As String
@@ -129,7 +129,7 @@ Partial Public Class Estimate
             ' The row count from gf_ExecuteQuery is used as a Boolean here, so any nonzero count
             ' records the history entry.
             If gf_ExecuteQuery(Session("cnGlobal"), ls_SQLString) Then
-                gp_ChangeIDHistoryAddRecord(1, "BudgetExpense", ls_ID, ls_ID, Session("gs_UserID").ToString)
+                gp_ChangeIDHistoryAddRecord(1, "Budget", ls_ID, ls_ID, Session("gs_UserID").ToString)
             End If
 
             '//THIS SECTION IS REQUIRED TO REMOVE THE DELETED ITEM FROM THE COMBO
@@ -167,7 +167,7 @@ Partial Public Class Estimate
             End If
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
         End Try
 
@@ -211,6 +211,7 @@ Partial Public Class Estimate
             End If
         Else
             ls_SortOrder = e.SortExpression.ToString & " ASC"
+            Session("EstGridExp_LastSortOrder") = "ASC"
         End If
 
         ' The ORDER BY is kept in session so it can be appended to ls_EstExpSql, for example
@@ -248,6 +249,7 @@ Partial Public Class Estimate
             End If
         Else
             ls_SortOrder = e.SortExpression.ToString & " ASC"
+            Session("EstGridServ_LastSortOrder") = "ASC"
         End If
         Session("fs_EstServOrderBy") = " ORDER BY " & ls_SortOrder
 
@@ -386,7 +388,7 @@ Partial Public Class Estimate
                 ' The group list is reset to its first entry for the new line.
                 ddAGID.SelectedIndex = 0
 
-                gp_HandleInheritedCustomValuesAndTypes("SELECT Activity.Other1,Activity.Other2,Activity.Other3 FROM Activity WHERE ActivityID = '" & Replace(txtact.Text, "'", "''") & "';", TxtOther1, ViewState("Other1TypeEstimateActivity"), TxtOther2, ViewState("Other2TypeEstimateActivity"), TxtOther3, ViewState("Other3TypeEstimateActivity"), "Activity Code")
+                gp_HandleInheritedCustomValuesAndTypes("SELECT Activity.Other1,Activity.Other2,Activity.Other3 FROM Activity WHERE ActivityID = '" & Replace(txtact.Text.Trim, "'", "''") & "';", TxtOther1, ViewState("Other1TypeEstimateActivity"), TxtOther2, ViewState("Other2TypeEstimateActivity"), TxtOther3, ViewState("Other3TypeEstimateActivity"), "Activity Code")
 
                 ' Focus moves to hours, the next field to enter after the code fills the rest.
                 txtHrs.Focus()
