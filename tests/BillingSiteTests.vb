@@ -120,6 +120,31 @@ Public Class BillingSiteTests
         Assert.Equal("P", LoginSite.Scalar("SELECT ELBilled FROM ExpenseLog WHERE ELID = '{B5E00000-0000-0000-0000-000000000002}'"))
     End Sub
 
+    ' A memo typed for one expense entry stays with it when the user sorts the grid (twice on
+    ' Date, latest first) and picks another row; the save writes each entry's foreign cost.
+    <Fact>
+    Public Sub ExpenseDetailsKeepEachMemoWithItsEntryAfterASort()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM ExpenseLog WHERE ProjectID = 'BST-P1'")
+        For Each lsEL In {"1|2026-04-02|1.25", "2|2026-04-03|1"}
+            Dim la() As String = lsEL.Split("|"c)
+            LoginSite.Execute("INSERT INTO ExpenseLog (ELID, ProjectID, EmployeeID, ExpID, ELDate, ELUnits, ELCost, ELMarkup, ELChgAmt, ELTax1, ELTax2, ELTax3, ELBillable, ELBilled, ELPosted, CurrencyMultiplier, CreatedOn, ELMemo) " &
+                              "VALUES (@p0, 'BST-P1', 'SUPERVISOR', 'X1', @p1, 2, 50, 10, 110, 0, 0, 0, -1, 'N', -1, @p2, @p1, @p3)", "{B5E10000-0000-0000-0000-00000000000" & la(0) & "}", la(1) & " 00:00:00", la(2), "Memo " & la(0))
+        Next
+        Dim lsPage As String = LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "txtProjectID", lcSession, "txtProjectID=BST-P1")
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkExpDetails", lcSession, "txtBuildDateFrom=4/1/2026", "txtBuildDateTo=4/30/2026")
+        Dim lsDetails As String = LoginSite.GetPage("Billing/ExpDetails.aspx", lcSession)
+        lsDetails = LoginSite.PostBack("Billing/ExpDetails.aspx", lsDetails, "gridED$ctl02$ctl00", lcSession)
+        lsDetails = LoginSite.PostBack("Billing/ExpDetails.aspx", lsDetails, "gridED$ctl01$ctl00", lcSession, "txtELMemo=Parking")
+        lsDetails = LoginSite.PostBack("Billing/ExpDetails.aspx", lsDetails, "gridED$ctl01$ctl00", lcSession)
+        lsDetails = LoginSite.PostBack("Billing/ExpDetails.aspx", lsDetails, "gridED$ctl02$ctl00", lcSession)
+        LoginSite.PostBack("Billing/ExpDetails.aspx", lsDetails, "lnkSave", lcSession)
+        Dim lsSaved As String = LoginSite.Scalar("SELECT group_concat(ELMemo || '|' || ELCostForeign, ';') FROM (SELECT * FROM ExpenseLog WHERE ProjectID = 'BST-P1' ORDER BY ELDate)")
+        LoginSite.Execute("DELETE FROM ExpenseLog WHERE ProjectID = 'BST-P1'")
+        Assert.Equal("Parking|62.5;Memo 2|50.0", lsSaved)
+    End Sub
+
     ' The pages opened from the menu and from their links open without an error page, and the ones
     ' with a harmless mistake to check answer with their own message.
     <Fact>

@@ -149,7 +149,7 @@ Partial Public Class ExpDetails
 
         Finally
             strSQL = Nothing
-            daExpenseLog.Dispose()
+            If daExpenseLog IsNot Nothing Then daExpenseLog.Dispose()
             dtExpenseDetails.Dispose()
 
         End Try
@@ -206,7 +206,7 @@ Partial Public Class ExpDetails
             strSQL.Append("ELBilled, ELTax1, ELTax2, ELTax3, ELMemo, ELMemoFlag ")
             '12/03/2010 added for billing split enhancement
             strSQL.Append(", BRID ")
-            strSQL.Append(", CurrencyMultiplier ")
+            strSQL.Append(", CurrencyMultiplier, ELCostForeign ")
 
             strSQL.Append("FROM ExpenseLog;")
 
@@ -330,6 +330,8 @@ Partial Public Class ExpDetails
             fp_PopulateGrid()
 
         Catch ex As Exception
+            Me.MaintainScrollPositionOnPostBack = False
+            Me.Page.ClientScript.RegisterStartupScript(GetType(ExpDetails), "Save Error", "<script language=Javascript> alert('The expense entries could not be saved. Please check the values entered and try again.'); </script>")
 
         Finally
             datExpenseLog.Dispose()
@@ -465,6 +467,7 @@ Partial Public Class ExpDetails
                 'If this is the first time that this column is sorted, then
                 'set it to ascending order ("ASC")
                 sSort = e.SortExpression.ToString & " " & "ASC"
+                Session("EDLastSortOrder") = "ASC"
             End If
 
             ' The view is built on the cached table, so sorting shows cached values and does not
@@ -508,10 +511,13 @@ Partial Public Class ExpDetails
 
             drEntry = Nothing
             If Not Session.Item("PreviousEL") Is Nothing Then
-                ' PreviousEL holds the grid item index of the row selected last. Its memo is
+                ' PreviousEL holds the ELID of the row selected last. Its memo is
                 ' written back from the text box before the box is refilled for the newly selected
                 ' row.
-                drEntry = datEntries.Select("ELID='" & gridED.Items(CInt(Session.Item("PreviousEL").ToString)).Cells(1).Text & "'")(0)
+                Dim drPrevious() As DataRow = datEntries.Select("ELID='" & Session.Item("PreviousEL").ToString & "'")
+                If drPrevious.Length > 0 Then
+                    drEntry = drPrevious(0)
+                End If
                 If Not drEntry Is Nothing Then
                     drEntry.BeginEdit()
                     'Ensure memo is saved on navigation to next record in grid
@@ -530,7 +536,7 @@ Partial Public Class ExpDetails
             'Populate only for a selected item
             If Not gridED.SelectedItem Is Nothing Then
                 'Save the previously selected EL entry's ID
-                Session.Item("PreviousEL") = gridED.SelectedItem.ItemIndex
+                Session.Item("PreviousEL") = gridED.SelectedItem.Cells(1).Text
 
                 'Select the appropriate row based on the item
                 'selected in the grid
