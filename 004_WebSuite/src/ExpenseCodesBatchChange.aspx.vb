@@ -64,7 +64,8 @@ Public Class ExpenseCodesBatchChange
             cmbChangeExpAccID.DataBind()
 
         Catch ex As Exception
-            'Do Nothing
+            gp_ExceptionHandler(ex, False, String.Empty)
+            Alert.Show("An Unknown Error Occurred while loading the account list.Please Contact Technical Support for Assistance", "", False, "", Me.Page.Title)
         Finally
             dt_Accounts = Nothing
         End Try
