@@ -202,6 +202,28 @@ Public Class ProjectsSiteTests
         Assert.Equal("1", Row("SELECT COUNT(*) FROM FeeScheduleDetailExp WHERE FSExpID='PSTEFS1'"))
     End Sub
 
+    ' After two clicks on the Cost header the grid shows the dearest row first: Delete on that row
+    ' removes it, not the row that was first before the sort.
+    <Fact>
+    Public Sub TheExpenseFeeScheduleRowDeletedAfterASortIsTheOneShown()
+        LoginSite.GetPage("FeeSchedule/ExpenseFeeSchedule.aspx", mcSession)
+        Dim lsPage As String = LoginSite.GetPage("FeeSchedule/AddNewEFS.aspx", mcSession)
+        LoginSite.PostBack("FeeSchedule/AddNewEFS.aspx", lsPage, "lnk_Nsave", mcSession, "txtNewScheduleID=PSTEFS2", "txtNewScheduleDesc=Sorted")
+        Const lsUrl As String = "FeeSchedule/ExpenseFeeSchedule.aspx?FSExpID=PSTEFS2"
+        lsPage = LoginSite.GetPage(lsUrl, mcSession)
+        For Each lsCost As String In {"0.65", "100"}
+            lsPage = LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsPage, "grdExpenseFeeSchedule\$ctl\d+\$lnkNew").Value, mcSession)
+            lsPage = LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession, "txtEmp=SUPERVISOR", "txtExp=PSTMIL", "txtMarkup=10", "txtcost=" & lsCost, "txtTax1=0", "txtTax2=0", "txtTax3=0")
+        Next
+        For liClick As Integer = 1 To 2
+            lsPage = LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsPage, "(grdExpenseFeeSchedule\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Cost<").Groups(1).Value, mcSession)
+        Next
+        LoginSite.PostBack(lsUrl, lsPage, Regex.Match(lsPage, "grdExpenseFeeSchedule\$ctl\d+\$imgDeleteButton").Value, mcSession)
+        ' The sort the grid saved for the user is taken back for the other cases.
+        LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName LIKE '%GRIDSORTFIELD_EFS'")
+        Assert.Equal("0.65", Row("SELECT group_concat(ExpCost, '|') FROM FeeScheduleDetailExp WHERE FSExpID='PSTEFS2'"))
+    End Sub
+
     <Fact>
     Public Sub AScheduleIsAssignedToTheTickedProjectsAndTakenFromTheUnticked()
         NewProject("PSTE", "Assign one")

@@ -4,7 +4,6 @@ Imports System.Web.HttpContext
 
 Public Class ExpenseFeeSchedule
     Inherits BasePage
-    Private Shared num As Short
 
 #Region " Web Form Designer Generated Code "
 
@@ -225,7 +224,7 @@ Public Class ExpenseFeeSchedule
             End If
 
             ' Response.End stops the request. The ThreadAbortException it raises is re-raised
-            ' after the empty Catch, so the page does not render.
+            ' after the Catch, so the page does not render.
             If Session("b_AllowRead") = False Then
                 MaintainScrollPositionOnPostBack = False
                 Response.Write(gs_SecurityPermissionMessage)
@@ -262,7 +261,14 @@ Public Class ExpenseFeeSchedule
             End If
 
         Catch ex As Exception
-
+            Session("b_AllowUpdate") = False
+            Session("b_AllowDeleteEFS") = False
+            Session("b_AllowDeleteEFS_Row") = False
+            Session("b_AllowAddNew") = False
+            lnkNewScheduleID.Enabled = False
+            lnkUpdate.Enabled = False
+            lnkdelsched.Enabled = False
+            lnkDelete.Enabled = False
         End Try
 
     End Sub
@@ -309,7 +315,7 @@ Public Class ExpenseFeeSchedule
         txtEmployee.Attributes.Add("onkeyup", "javascript:GetItemsFS(this,'Emp',event)")
         txtEmployee.Attributes.Add("autocomplete", "off")
         txtEmployee.Attributes.Add("onblur", "javascript:hideListboxFS('lstMatch','txtEmployee')")
-        lnklistExpense.Attributes.Add("onclick", "javascript:GetFullList(SetList('txtFExpense','" & Session("giSFS_SkipEmployeeControl") & "'),'divFullList','txtFExpense');swapDivFullList('#lnklistExpense');return false;")
+        lnklistExpense.Attributes.Add("onclick", "javascript:GetFullList(SetList('txtFExpense','" & Session("giEFS_SkipEmployeeControl") & "'),'divFullList','txtFExpense');swapDivFullList('#lnklistExpense');return false;")
         txtFExpense.Attributes.Add("onkeyup", "javascript:GetItemsFS(this,'Exp',event)")
         txtFExpense.Attributes.Add("autocomplete", "off")
         txtFExpense.Attributes.Add("onblur", "javascript:hideListboxFS('lstMatch','txtFExpense')")
@@ -724,7 +730,7 @@ Public Class ExpenseFeeSchedule
                 dtRow.Item("EGID") = IIf(ddEGID.SelectedItem.Text.Trim() <> "", ddEGID.SelectedItem.Text.Trim(), DBNull.Value)
                 dtRow.Item("XGID") = IIf(ddXGID.SelectedItem.Text.Trim() <> "", ddXGID.SelectedItem.Text.Trim(), DBNull.Value)
                 If txtcost.Text.Trim() <> "" Then
-                    dtRow.Item("ExpCost") = CDbl(txtcost.Text.Trim())
+                    dtRow.Item("ExpCost") = gf_ConvertUSNumToGlobalDecimal(txtcost.Text.Trim())
                 Else
                     dtRow.Item("ExpCost") = dtRowCopy(0).Item("ExpCost")
                 End If
@@ -1135,10 +1141,9 @@ Public Class ExpenseFeeSchedule
 
         Try
             selectedIndex = grdExpenseFeeSchedule.SelectedIndex
-            ' Uses the grid's selected index as the row position in the cached detail table. This
-            ' holds only while the grid was bound from that table in the same order, as
-            ' fp_floodGrid does.
-            CType(Session("dt_ExpScheduleDetails"), DataTable).Rows(selectedIndex).Delete()
+            ' Finds the selected row in the cached detail table by the FSCounter in grid column
+            ' 12, so the grid's current sort order does not matter.
+            CType(Session("dt_ExpScheduleDetails"), DataTable).Select("FSCounter='" & grdExpenseFeeSchedule.SelectedItem.Cells(12).Text.Trim().Replace("'", "''") & "'")(0).Delete()
             CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
 
             Try
@@ -1153,7 +1158,7 @@ Public Class ExpenseFeeSchedule
                     For idx = 1 To .Rows.Count
 
                         ' Each changed row is written as soon as it is renumbered. Failures in
-                        ' this inner block are ignored, so the deletion itself still stands.
+                        ' this inner block are reported, and the deletion itself still stands.
                         If idx <> .Rows(idx - 1).Item("PriorityNumber") Then
                             .Rows(idx - 1).Item("PriorityNumber") = idx
                             objDataAdapter.Update(objDataCommandorig)
@@ -1161,6 +1166,7 @@ Public Class ExpenseFeeSchedule
                     Next
                 End With
             Catch e1 As Exception
+                gp_ExceptionHandler(e1, False, "")
             Finally
                 objDataCommandBuilder.Dispose()
                 objDataCommandBuilder = Nothing
@@ -1175,7 +1181,7 @@ Public Class ExpenseFeeSchedule
             fp_Selectchange()
 
         Catch e1 As Exception
-
+            gp_ExceptionHandler(e1, False, "")
         End Try
 
     End Sub
@@ -1434,17 +1440,18 @@ Public Class ExpenseFeeSchedule
             dataView = New DataView(dataTable)
             Session("SortField") = e.SortExpression
 
-            ' num is Shared, so the direction alternates with every sort in the application
-            ' domain: an even count gives ASC and an odd count gives DESC. For example, the first
-            ' sort is ascending and the next is descending.
-            If num Mod 2 = 0 Then
+            ' The count is kept per page in ViewState, so the direction alternates with each sort
+            ' on this page: an even count gives ASC and an odd count gives DESC. For example, the
+            ' first sort is ascending and the next is descending.
+            Dim sortCount As Integer = If(ViewState("EFS_SortCount") Is Nothing, 0, CInt(ViewState("EFS_SortCount")))
+            If sortCount Mod 2 = 0 Then
                 dataView.Sort = (e.SortExpression + (" " & "ASC"))
                 l_StrSort = e.SortExpression & " ASC"
             Else
                 dataView.Sort = (e.SortExpression + (" " & "DESC"))
                 l_StrSort = e.SortExpression & " DESC"
             End If
-            num = num + 1
+            ViewState("EFS_SortCount") = sortCount + 1
 
             grdExpenseFeeSchedule.DataSource = dataView
             grdExpenseFeeSchedule.DataBind()
@@ -1454,7 +1461,7 @@ Public Class ExpenseFeeSchedule
             gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "GRIDSORTFIELD_EFS", l_StrSort, True, Session("gs_UserID").ToUpper)
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -1722,7 +1729,7 @@ Public Class ExpenseFeeSchedule
                 If Not (ff_CheckInActiveScheduleID()) Then
                     LnkAssign.Enabled = ViewState("b_AllowAssign")
                     If LnkAssign.Enabled Then
-                        LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=EFS&SchdlID=" + ddScheduleID.SelectedItem.Text + "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                        LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=EFS&SchdlID=" + System.Web.HttpUtility.JavaScriptStringEncode(Uri.EscapeDataString(ddScheduleID.SelectedItem.Text)) + "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
                     End If
                 Else
                     LnkAssign.Attributes.Remove("onclick")

@@ -107,7 +107,7 @@ Partial Public Class ServiceFeeSchedule
             If ff_CheckInActiveScheduleID() = False Then
                 LnkAssign.Enabled = CBool(ViewState("SFS_Assign"))
                 ' The Assign window receives the selected item's Text as SchdlID, not its Value.
-                If LnkAssign.Enabled = True Then LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & FSID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                If LnkAssign.Enabled = True Then LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & System.Web.HttpUtility.JavaScriptStringEncode(Uri.EscapeDataString(FSID.SelectedItem.Text)) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
 
             Else
                 LnkAssign.Attributes.Remove("onclick")
