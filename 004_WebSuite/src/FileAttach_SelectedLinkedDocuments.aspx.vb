@@ -92,7 +92,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
                         If ls_URL.Length > 25 Then
                             ls_URL = ls_URL.Substring(0, 25) & ".."
                         End If
-                        ls_DES = Path.GetFileName(ldt_Tmp.Rows(i)("Description"))
+                        ls_DES = Convert.ToString(ldt_Tmp.Rows(i)("Description"))
                         If ls_DES.Length > 55 Then
                             ls_DES = ls_DES.Substring(0, 55) & ".."
                         End If
@@ -127,7 +127,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
             End If
             ldt_Tmp = Nothing
         Catch ex As Exception
-
+            fp_ShowError("Err_Invoice", "Unable to load the invoice attachments.")
         End Try
 
         Try
@@ -167,7 +167,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
                         If ls_URL.Length > 25 Then
                             ls_URL = ls_URL.Substring(0, 25) & ".."
                         End If
-                        ls_DES = Path.GetFileName(ldt_Tmp.Rows(i)("Description"))
+                        ls_DES = Convert.ToString(ldt_Tmp.Rows(i)("Description"))
                         If ls_DES.Length > 55 Then
                             ls_DES = ls_DES.Substring(0, 55) & ".."
                         End If
@@ -199,7 +199,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
             End If
             ldt_Tmp = Nothing
         Catch ex As Exception
-
+            fp_ShowError("Err_TimeEntry", "Unable to load the time entry attachments.")
         End Try
 
         Try
@@ -239,7 +239,7 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
                         If ls_URL.Length > 25 Then
                             ls_URL = ls_URL.Substring(0, 25) & ".."
                         End If
-                        ls_DES = Path.GetFileName(ldt_Tmp.Rows(i)("Description"))
+                        ls_DES = Convert.ToString(ldt_Tmp.Rows(i)("Description"))
                         If ls_DES.Length > 55 Then
                             ls_DES = ls_DES.Substring(0, 55) & ".."
                         End If
@@ -272,7 +272,8 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
             ldt_Tmp = Nothing
             TreeView1.ExpandAll()
         Catch ex As Exception
-
+            TreeView1.ExpandAll()
+            fp_ShowError("Err_Expense", "Unable to load the expense attachments.")
         End Try
     End Sub
 
@@ -292,6 +293,10 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
         End If
         Return HttpUtility.HtmlAttributeEncode(as_URL)
     End Function
+
+    Private Sub fp_ShowError(ByVal as_Key As String, ByVal as_Message As String)
+        Page.ClientScript.RegisterStartupScript(GetType(FileAttach_SelectedLinkedDocuments), as_Key, "alert('" & as_Message & "');", True)
+    End Sub
 
     Protected Sub lnkSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkSave.Click
         fp_Save()
@@ -338,7 +343,8 @@ Partial Public Class FileAttach_SelectedLinkedDocuments
             lda_Attach.Update(lds_Attach)
 
         Catch ex As Exception
-
+            fp_ShowError("Err_Save", "Unable to save the selected attachments.")
+            Exit Sub
         End Try
         fp_FillTreeNode()
     End Sub
