@@ -196,7 +196,9 @@ Partial Public Class FileAttach_UploadFile
                     lsMessage = "Unable to save the selected file\n"
                     lsMessage += "\nEither the folder does not exist or you do not have proper permissions\n"
                     lsMessage += "to access this folder.\n"
+                    lblWaitStatus.Style.Item("display") = "none"
                     Alert.Show(lsMessage, "", False, "", Me.Page.Title)
+                    Exit Sub
                 End Try
                 lblWaitStatus.Style.Item("display") = "none"
                 Dim lsShowFileName As String
@@ -501,7 +503,9 @@ Partial Public Class FileAttach_UploadFile
     Protected Sub btnSaveLink_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveLink.Click
 
         fp_SaveURLLink()
-        btnCloseLink_Click(Nothing, Nothing)
+        If txtAddLink.Text.Trim <> "" AndAlso Len(txtAddLink.Text.Trim) <= 255 Then
+            btnCloseLink_Click(Nothing, Nothing)
+        End If
 
     End Sub
 
