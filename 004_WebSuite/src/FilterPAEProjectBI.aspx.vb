@@ -384,6 +384,7 @@ Public Class FilterPaeProjectBI
             End If
         Else
             ls_sort = e.SortExpression.ToString & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
 
         Session("fs_LastSortField") = e.SortExpression.ToString()

@@ -85,6 +85,7 @@ Public Class FilterPageExpense
             End If
         Else
             fs_SortOrder = e.SortExpression.ToString & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
         'Set Session Values
         Session("fs_LastSortField") = e.SortExpression.ToString

@@ -263,6 +263,7 @@ Public Class filterPageClient
             End If
         Else
             sSortField = e.SortExpression.ToString() & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
         Session("fs_LastSortField") = e.SortExpression.ToString()
 

@@ -196,6 +196,7 @@ Public Class filterpageemployee
             End If
         Else
             strSortExpression = e.SortExpression.ToString & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
 
         Session("fs_LastSortField") = e.SortExpression.ToString
