@@ -92,7 +92,7 @@ Public Class FolderList
                 nd.ChildNodes.Add(subnd)
             Next
         Catch ex As Exception
-
+            AddErrorNode(nd)
         End Try
         If Session("srcForm") = "Statements" Then
             Session("pRootFolder") = Session("ReportsPath")
@@ -147,7 +147,7 @@ Public Class FolderList
             Node = e.Node
             If Session("pSelMode") = "File" Then
                 If Session("pIsAbsolutePath") = False Then
-                    strpath = Session("pRootFolder") & "\" & e.Node.Value
+                    strpath = Session("pRootFolder") & "\" & e.Node.ValuePath.Substring(e.Node.ValuePath.IndexOf("/") + 1).Replace("/", "\")
                 Else
                     strpath = e.Node.ValuePath
                     strpath = strpath.Replace("/", "\")
@@ -191,7 +191,13 @@ Public Class FolderList
             End If
 
         Catch x As Exception
-
+            AddErrorNode(Node)
         End Try
+    End Sub
+
+    Private Sub AddErrorNode(ByVal parent As TreeNode)
+        Dim errNode As New TreeNode("Folder could not be read.")
+        errNode.SelectAction = TreeNodeSelectAction.None
+        parent.ChildNodes.Add(errNode)
     End Sub
 End Class
