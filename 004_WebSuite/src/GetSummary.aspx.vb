@@ -34,6 +34,7 @@ Public Class GetSummary
 
         pintNDayOfWeek = -Weekday(strDate)
         pdatFromDate = DateAdd("d", pintNDayOfWeek + gf_ConvertWeekDayToNumber(gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, "")), strDate)
+        If pdatFromDate > strDate Then pdatFromDate = pdatFromDate.AddDays(-7)
 
         pdatToDate = pdatFromDate.AddDays(6)
 

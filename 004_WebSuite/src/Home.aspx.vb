@@ -417,6 +417,7 @@ Public Class Home
                 ' With the date stored for a particular year as 01-jan-2010, the value returned by DatePart("ww", b) was '1' i.e. 'week number of the year is 1'
                 'Taking a cue from the 'week begin day' setting specified in the current session, we need to return the date of the appropriate week
                 b = DateAdd("d", (CDbl(-1 * Weekday(b, Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))), b)
+                If b > a Then b = b.AddDays(-7)
                 c = b.AddDays(6)
                 'GET THE START OF THE WEEK FROM SYSTEM SETTINGS..ENDING
 
@@ -491,6 +492,7 @@ Public Class Home
                 ' With the date stored for a particular year as 01-jan-2010, the value returned by DatePart("ww", b) was '1' i.e. 'week number of the year is 1'
                 'Taking a cue from the 'week begin day' setting specified in the current session, we need to return the date of the appropriate week
                 b = DateAdd("d", (CDbl(-1 * Weekday(b, Microsoft.VisualBasic.FirstDayOfWeek.Sunday)) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, ""))), b)
+                If b > a Then b = b.AddDays(-7)
                 c = b.AddDays(6)
                 lsTmp = lsTmp + "<tr><td >Weekly</td><td class='Billed' align='center'>" + ff_GetQuickSummaryData(b, c, ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") + "</td>"
                 lsTmp = lsTmp + "<td class='UnBilled' align='center'>" + ff_GetQuickSummaryData(b, c, ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") + "</td>"
