@@ -190,7 +190,8 @@ Partial Public Class GlobalSettings : Inherits BasePage
             Else
                 txtLogPath.Text = txtLogPath.Text
             End If
-            chkLogPath.Checked = CType(TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogEvents", CType(Session("gs_SettingPath"), String)), Boolean)
+            Dim ls_LogEvents As String = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogEvents", CType(Session("gs_SettingPath"), String))
+            chkLogPath.Checked = (ls_LogEvents <> "" AndAlso CType(ls_LogEvents, Boolean))
 
             Dim li_i As Integer
             Dim ls_localPath As String = ""
