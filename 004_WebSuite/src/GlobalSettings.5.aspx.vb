@@ -693,8 +693,8 @@ Partial Public Class GlobalSettings
         If ddCulture.SelectedValue <> System.Globalization.CultureInfo.CurrentCulture.Name Then
             ' Compared with the culture of the running thread, not a stored value. So web.config
             ' is written only when the selection differs from the culture this request runs under.
-            ' Any failure, such as no write access to the file, is swallowed by the empty Catch,
-            ' and the rest of the settings still save with no message.
+            ' Any failure, such as no write access to the file, raises an alert in the Catch,
+            ' and the rest of the settings still save.
             Try
                 'Code to update the web.config file
                 objConfiguration = System.Web.Configuration.WebConfigurationManager.OpenWebConfiguration("~")
@@ -715,6 +715,7 @@ Partial Public Class GlobalSettings
                 End If
 
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalSettings), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','The culture setting could not be saved.'); </script>")
             End Try
 
         End If
@@ -970,6 +971,7 @@ Partial Public Class GlobalSettings
         ' The project code gets only the brace order checks. Unlike the other numbers, it is not
         ' wrapped in braces automatically and its digits are not parsed.
         If chkAutoIncrProjCode.Checked = True Then
+            lstrInvNum = txtAutoIncrProjCode.Text
 
             If txtAutoIncrProjCode.Text <> "" Then
                 ' lstrInvNum is reused from the invoice block. From here on it holds the project
