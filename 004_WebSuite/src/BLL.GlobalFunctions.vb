@@ -118,7 +118,6 @@ Partial Public Module mdlGProc
                                 If sValue <> "" Then
                                     SMTPCredential.Password = DoDecrypt(sValue)
                                 End If
-                                smtpEmail.Credentials.GetCredential(sHost, CInt(sPort), "NTLM")
                             Case Else
                                 smtpEmail.UseDefaultCredentials = False
                                 sValue = gf_GetSettings(cnGlobal, "smtpLoginID", "", False, "")

@@ -41,7 +41,7 @@ Partial Public Class GlobalSettings
 
 
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "", False, "", Me.Page.Title)
         Finally
 
 
@@ -208,8 +208,6 @@ Partial Public Class GlobalSettings
                                 objCred.Password = DoDecrypt(lssmtpServer)
                             End If
 
-                            smtp.Credentials.GetCredential(lssmtpServerIP, CInt(lssmtpServerPort), "NTLM")
-
                         Case Else
                             smtp.UseDefaultCredentials = False
                             lssmtpServer = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpLoginID", "", False, "")
@@ -276,7 +274,7 @@ Partial Public Class GlobalSettings
 
             Catch ex As Exception
 
-                strReturnValue = lsMessage
+                strReturnValue = "Test Connection Failed <br>" & lsMessage & "\n\nError Message:\n" & ex.Message
                 Exit Try
 
             End Try
@@ -287,6 +285,8 @@ Partial Public Class GlobalSettings
             Exit Try
         End Try
 
+        msg.Dispose()
+        smtp.Dispose()
         Return strReturnValue
 
     End Function

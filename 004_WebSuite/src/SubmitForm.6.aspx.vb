@@ -83,7 +83,6 @@ Partial Public Class SubmitForm
                                 If ls_SettingValue <> "" Then
                                     lo_networkCredentials.Password = DoDecrypt(ls_SettingValue)
                                 End If
-                                lo_SmtpMail.Credentials.GetCredential(ls_Server, CInt(ls_port), "NTLM")
                             Case Else
                                 lo_SmtpMail.UseDefaultCredentials = False
                                 ls_SettingValue = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpLoginID", "", False, "")

@@ -465,8 +465,6 @@ Partial Public Module mdlReports
                                 End If
 
 
-                                lSMTPClient.Credentials.GetCredential(lstrSMTPHost, CInt(lstrSMTPPort), "NTLM")
-
                             Case Else
 
                                 lSMTPClient.UseDefaultCredentials = False

@@ -587,7 +587,6 @@ AnotherEmail:
                             If lstrSQL <> "" Then
                                 DBsmtpUserInfo.Password = DoDecrypt(lstrSQL)
                             End If
-                            DB_Smtp.Credentials.GetCredential(lstrServerAddress, CInt(lstrPortNumber), "NTLM")
                         Case Else 'Plain Text Authentication
                             DB_Smtp.UseDefaultCredentials = False
                             lstrSQL = gf_GetSettings(Session("cnGlobal"), "smtpLoginID", "", False, "")
