@@ -26,13 +26,22 @@ Partial Public Class GlobalSettings
             BothSwitch = 3
         End If
 
+        If BothSwitch <> 2 Then
+            Try
+                CInt(txtIntrestDays.Text).ToString()
+            Catch ex As Exception
+                Alert.Show("Grace days must be a whole number", "", False, "", Page.Title)
+                Exit Sub
+            End Try
+        End If
+
         If rdbApplyBlank.Checked = True Then
             SQLStmnt = "UPDATE Project SET "
             Select Case BothSwitch
                 Case 1
                     SQLStmnt = SQLStmnt & "Project.ProjectIRate = " & gf_ConvertNumToUSDecimal(txtInterestRate.Text) & ", "
-                    ' CInt throws on text that is not a whole number, and this handler has no Try
-                    ' block.
+                    ' The grace days text was already converted once above, so CInt does not
+                    ' throw here.
                     SQLStmnt = SQLStmnt & "Project.ProjectIRateDays = " & CInt(txtIntrestDays.Text)
                 Case 2
                     SQLStmnt = SQLStmnt & "Project.ProjectIRate = " & gf_ConvertNumToUSDecimal(txtInterestRate.Text)
