@@ -358,6 +358,23 @@ Public Class ClientsSiteTests
         Assert.Equal("0", Value("SELECT COUNT(*) FROM ClientGroup WHERE CGID = 'C13G2'"))
     End Sub
 
+    ''' <summary>Groups: a client whose ID holds an apostrophe (O'Brien) goes into a group under its
+    ''' own ID, and Remove takes it out again.</summary>
+    <Fact>
+    Public Sub ClientGroupsTakeAnIDWithAnApostrophe()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13GO''BRIEN', 'Grouped', 'Active')")
+        LoginSite.Execute("DELETE FROM ClientGroupDetail WHERE CGID = 'C13G3'")
+        LoginSite.Execute("INSERT OR REPLACE INTO ClientGroup (CGID, CGName, IncludesAll, IsInActive) VALUES ('C13G3', 'Third', 0, 0)")
+        Const Main As String = "Groups/GroupingMain.aspx?VWBY=Client"
+        Dim lsPage As String = Post(Main, Post(Main, Open(Main), "txtGrpID", "txtGrpID=C13G3"), "-", "txtFind=C13GO", "cmdFind.x=1", "cmdFind.y=1")
+        lsPage = Post(Main, lsPage, "!cmdAdd", RowControl(lsPage, "C13GO&#39;BRIEN", "chkSelIttem") & "=on")
+        Assert.Equal("C13GO'BRIEN", Value("SELECT group_concat(ClientID) FROM ClientGroupDetail WHERE CGID = 'C13G3'"))
+        Post(Main, lsPage, "!cmdRemove", RowControl(lsPage, "C13GO&#39;BRIEN", "chkSelAssignedItem") & "=on")
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM ClientGroupDetail WHERE CGID = 'C13G3'"))
+        LoginSite.Execute("DELETE FROM ClientGroup WHERE CGID = 'C13G3'")
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13GO''BRIEN'")
+    End Sub
+
     ''' <summary>The class list and the currency list: the footer adds two rows, Edit/Update
     ''' changes one, Delete removes the other; an empty name ends in the page's message.</summary>
     <Fact>

@@ -1060,7 +1060,7 @@ Public Class GroupingMain
         Try
             For i = 0 To gridAvailableItems.Rows.Count - 1
                 If (CType(gridAvailableItems.Rows(i).Cells(0).FindControl("chkSelIttem"), CheckBox).Checked = True) Then
-                    sSelectedIDs = sSelectedIDs & gridAvailableItems.Rows(i).Cells(2).Text.Trim().Replace("&amp;", "&") & ";"
+                    sSelectedIDs = sSelectedIDs & System.Web.HttpUtility.HtmlDecode(gridAvailableItems.Rows(i).Cells(2).Text.Trim()) & ";"
                     iRowCnt += 1
                 End If
             Next
@@ -1128,7 +1128,7 @@ Public Class GroupingMain
             sSelectedIDs = String.Empty
             For i = 0 To gridAssignedItems.Rows.Count - 1
                 If (CType(gridAssignedItems.Rows(i).Cells(0).FindControl("chkSelAssignedItem"), CheckBox).Checked = True) Then
-                    sSelectedIDs = sSelectedIDs & gridAssignedItems.Rows(i).Cells(2).Text.Trim().Replace("&amp;", "&") & ";"
+                    sSelectedIDs = sSelectedIDs & System.Web.HttpUtility.HtmlDecode(gridAssignedItems.Rows(i).Cells(2).Text.Trim()) & ";"
                     iRowCnt += 1
                 End If
             Next
@@ -1147,8 +1147,8 @@ Public Class GroupingMain
 
             strArr = sSelectedIDs.Split(";")
             For i = 0 To iRowCnt - 1
-                drs = tbl.Select(fs_field1 & "='" & strArr(i).Trim() & "'")
-                drs(0).Delete()
+                drs = tbl.Select(fs_field1 & "='" & strArr(i).Trim().Replace("'", "''") & "'")
+                If drs.Length > 0 Then drs(0).Delete()
             Next
             f_dAdapter.Update(tbl)
 
@@ -1162,6 +1162,7 @@ Public Class GroupingMain
             fp_GetDetails()
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
         End Try
@@ -1360,7 +1361,7 @@ Public Class GroupingMain
 
             WriteToEventLogFile(Session("gs_UserID").ToString(), Request.QueryString("VWBY") & " Group", "Modify", txtGrpID.Text.Trim())
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
