@@ -99,6 +99,7 @@ Partial Public Class Groups
             ddBasedOnPrevGrps.DataSource = dt
             ddBasedOnPrevGrps.DataBind()
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
         End Try
     End Sub
@@ -368,6 +369,7 @@ Partial Public Class Groups
             WriteToEventLogFile(Session("gs_UserID").ToString, Request.QueryString("VWBY") & " Group", "New", txtGrpID.Text.Trim)
             fp_NewGroups()
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
             Session("New GrpCreated") = "False"
             Session("CGID") = ""
             Session("CGNAME") = ""
@@ -430,8 +432,11 @@ Partial Public Class Groups
 
         'To check if any value is entered in the Grp ID textBox
         If txtGrpID.Text.Trim <> "" Then
+            Session("New GrpCreated") = "False"
             fp_ChkAndSaveRec()
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            If Session("New GrpCreated") = "True" Then
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            End If
         ElseIf txtGrpID.Text.Trim = "" Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Grouping','Blank GroupID can not be saved.'); </script>")
         End If
