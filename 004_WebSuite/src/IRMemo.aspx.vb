@@ -169,6 +169,8 @@ Partial Public Class IRMemo
             End Using
             Page.ClientScript.RegisterClientScriptBlock(GetType(IRMemo), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Memo Saved Successfully','MID'); </script>")
         Catch ex As Exception
+            lblTop.Text = "An Error Occurred while saving Memo. Error Details: " & ex.Message
+            lblTop.ForeColor = Color.Red
         End Try
     End Sub
 
@@ -195,7 +197,7 @@ Partial Public Class IRMemo
                     Memo = dt.Rows(0).Item("TransactionMemo") & ""
                     txtMemo.Text = CRTF2Text(Memo)
                 Catch ex As Exception
-                    txtMemo.Text = CRTF2Text(Memo)
+                    txtMemo.Text = dt.Rows(0).Item("TransactionMemo") & ""
                 End Try
                 Try
                     Memo = dt.Rows(0).Item("TransactionMemo2") & ""
@@ -204,8 +206,13 @@ Partial Public Class IRMemo
                     txtMemo2.Text = dt.Rows(0).Item("TransactionMemo2") & ""
                 End Try
             End If
+            lnkSave.Enabled = Not (Session("IsVoidInv") Is Nothing = False AndAlso Session("IsVoidInv") = True)
         Catch ex As Exception
-
+            txtMemo.Text = ""
+            txtMemo2.Text = ""
+            lnkSave.Enabled = False
+            lblTop.Text = "An Error Occurred while loading Memo. Error Details: " & ex.Message
+            lblTop.ForeColor = Color.Red
         End Try
         fp_ShowHideControls()
     End Sub
