@@ -146,6 +146,7 @@ Partial Public Class InvReview
                                         lstrSQL = "SELECT ClientEmail FROM Client WHERE ClientID='" & Replace(lstrClientId, "'", "''") & "'"
                                     End If
                                 Catch ex As Exception
+                                    lstrSQL = "SELECT ClientEmail FROM Client WHERE ClientID='" & Replace(lstrClientId, "'", "''") & "'"
                                 Finally
                                     gp_CloseReader(lrdTemp)
                                 End Try
@@ -209,25 +210,25 @@ FillToEmail:
                     llstReportSettings.Add("ls_REPORTS_HOURLYINV", gf_GetSettings(lcnGlobal, "REPORTS_HOURLYINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
                     llstReportSettings.Add("ls_REPORTS_HNTEINV", gf_GetSettings(lcnGlobal, "REPORTS_HNTEINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
                     llstReportSettings.Add("ls_REPORTS_MARKETINGINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_OVERHEADINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_PERCENTAGEINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_RECURRINGINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_RNTEINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_MANUALINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_JOINTINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_COSTPLUSINV", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_OVERHEADINV", gf_GetSettings(lcnGlobal, "REPORTS_OVERHEADINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_PERCENTAGEINV", gf_GetSettings(lcnGlobal, "REPORTS_PERCENTAGEINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_RECURRINGINV", gf_GetSettings(lcnGlobal, "REPORTS_RECURRINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_RNTEINV", gf_GetSettings(lcnGlobal, "REPORTS_RNTEINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_MANUALINV", gf_GetSettings(lcnGlobal, "REPORTS_MANUALINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_JOINTINV", gf_GetSettings(lcnGlobal, "REPORTS_JOINTINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_COSTPLUSINV", gf_GetSettings(lcnGlobal, "REPORTS_COSTPLUSINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
 
-                    llstReportSettings.Add("ls_REPORTS_FIXEDST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_HOURLYST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_HNTEST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_MARKETINGST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_OVERHEADST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_PERCENTAGEST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_RECURRINGST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
-                    llstReportSettings.Add("ls_REPORTS_RNTEST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_FIXEDST", gf_GetSettings(lcnGlobal, "REPORTS_FIXEDST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_HOURLYST", gf_GetSettings(lcnGlobal, "REPORTS_HOURLYST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_HNTEST", gf_GetSettings(lcnGlobal, "REPORTS_HNTEST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_MARKETINGST", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_OVERHEADST", gf_GetSettings(lcnGlobal, "REPORTS_OVERHEADST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_PERCENTAGEST", gf_GetSettings(lcnGlobal, "REPORTS_PERCENTAGEST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_RECURRINGST", gf_GetSettings(lcnGlobal, "REPORTS_RECURRINGST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_RNTEST", gf_GetSettings(lcnGlobal, "REPORTS_RNTEST", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
                     llstReportSettings.Add("ls_REPORTS_MANUALST", gf_GetSettings(lcnGlobal, "REPORTS_MANUALST", "Billing\Statement(by project).rpt", False, ""))
 
-                    llstReportSettings.Add("ls_REPORTS_RETAINERINVOICE", gf_GetSettings(lcnGlobal, "REPORTS_MARKETINGINV", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
+                    llstReportSettings.Add("ls_REPORTS_RETAINERINVOICE", gf_GetSettings(lcnGlobal, "REPORTS_RETAINERINVOICE", "Hourly Invoices\Hourly Invoice.rpc", False, ""))
                 End If
 
                 Select Case UCase(lstrInvType)
