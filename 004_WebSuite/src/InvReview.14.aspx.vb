@@ -96,7 +96,7 @@ Partial Public Class InvReview
                 End If 'endif chkSelected.Checked
             Next
         Catch ex As Exception
-
+            Alert.Show("Unable to apply changes: " & ex.Message, "", False, "", Page.Title)
         Finally
 
         End Try
@@ -114,7 +114,7 @@ Partial Public Class InvReview
         If (pldr(0).Item("TransactionInvSendBill") & "") <> "B" Then
 
             If Session("gs_ClosingDate").ToString <> "" Then
-                If CDate(txtInvoiceDate.Text) <= CDate(Session("gs_ClosingDate")) Then
+                If CDate(txtInvoiceDate.Text) <= CDate(Session("gs_ClosingDate")) OrElse dt_Changedate <= CDate(Session("gs_ClosingDate")) Then
                     Exit Sub
                 End If
             End If
@@ -155,7 +155,7 @@ Partial Public Class InvReview
 
         lstrInvNo = CType(row.FindControl("txtInvoiceNo"), TextBox).Text
         ' non-showing estimates icon
-        If lstrInvNo.Substring(0, 1) = "<" Then
+        If lstrInvNo.StartsWith("<") Then
             Exit Sub
         End If
         Dim lbEstimate As Boolean
@@ -195,7 +195,7 @@ Partial Public Class InvReview
 
         Dim lbAllowEditingOfPostedInvoice As Boolean
 
-        If lstrInvNo.Substring(0, 1) = "<" Then
+        If lstrInvNo.StartsWith("<") Then
             lbAllowEditingOfPostedInvoice = True
         Else
             lbAllowEditingOfPostedInvoice = False
@@ -282,6 +282,7 @@ Partial Public Class InvReview
             End If
             gf_ExecuteQuery(Session("cnGlobal"), lstrSql)
         Catch ex As Exception
+            Alert.Show("Unable to change the invoice template: " & ex.Message, "", False, "", Page.Title)
 
         End Try
     End Sub
@@ -306,6 +307,7 @@ Partial Public Class InvReview
             lstrSql = lstrSql & "WHERE TransactionTable.TransactionInvNum='" & strInvNos.Replace("'", "''") & "';"
             gf_ExecuteQuery(Session("cnGlobal"), lstrSql)
         Catch ex As Exception
+            Alert.Show("Unable to change the memo: " & ex.Message, "", False, "", Page.Title)
 
         End Try
     End Sub

@@ -321,7 +321,7 @@ Partial Public Class InvReview
                 txtTID = sRow(0).Item("TransactionID") & ""
                 Joint = sRow(0).Item("TransactionJointInv") & ""
 
-                If (Inv1.Substring(0, 1) = "<") Then
+                If (Inv1.StartsWith("<")) Then
                     bConvertDraft = True
                 Else
                     bConvertDraft = False
