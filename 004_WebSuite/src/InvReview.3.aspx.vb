@@ -692,6 +692,7 @@ Partial Public Class InvReview
 SkipItem:
                     End While
                 Catch Ex As Exception
+                    gp_ExceptionHandler(Ex, False, "")
                 Finally
                     gp_CloseReader(lo_Reader)
                 End Try
