@@ -45,7 +45,7 @@ Partial Public Class InvReview
         CType(gridIR.Items(i).FindControl("lstProjJournal"), LinkButton).Attributes.Add("onclick", "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" & Server.UrlEncode(gridIR.Items(i).Cells(4).Text) & "&jLinkID=" & Server.UrlEncode(InvNo) & "&JType=2','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=980,height=650,scrollbars=0,resizable=0');Nwnd.focus();")
       End If
       ' "B" marks a posted invoice.
-      If foundRows(0)("TransactionInvSendBill") & "" = "B" Then
+      If Not foundRows Is Nothing AndAlso foundRows.Length > 0 AndAlso foundRows(0)("TransactionInvSendBill") & "" = "B" Then
         gridIR.Items(i).ForeColor = gColor_BilledGridRowTextColor
 
         If Session("AllowEditingOfPostedInvoice") = False Then
@@ -230,7 +230,7 @@ Partial Public Class InvReview
       Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> " + "BRINOMEXShowModalAlert('" + Page.Title + "','You don\'t have " + Session("gs_MyProductName") + " Permission to Reverse Invoice(s).'); </script>")
       Exit Sub
     End If
-    If gridIR.Items.Count < 0 Then
+    If fp_getGridSelectedItemsCount() = 0 Then
       Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Invoice Review','Nothing selected.'); </script>")
       Exit Sub
     End If
@@ -285,6 +285,8 @@ Partial Public Class InvReview
           If Me.ViewState("AllowToReverseDraftedInv_IR") = False AndAlso foundRows(0)("IsDraft") & "" = "-1" Then
             Continue For
           End If
+        Else
+          Continue For
         End If
 
         strSQL = "SELECT COUNT(TransactionID) FROM TransactionTable "
@@ -310,7 +312,7 @@ Partial Public Class InvReview
             ChkPayment = False
           End If
         Catch ex As Exception
-
+          ChkPayment = True
         End Try
 
         If ChkPayment = False AndAlso SelInvNo <> "" Then
@@ -350,9 +352,9 @@ Partial Public Class InvReview
     If void_Invcount > 0 Then
       Msgvoid = void_Invcount & " of Selected Invoice(s) are void." & "\nThey cannot be reversed."
     End If
-    ' The success alert uses IsReversed from the last invoice passed to ff_Reverse, while
+    ' The success alert is shown when any invoice was reversed, and
     ' ir_datagridRow holds the total number reversed.
-    If IsReversed = True Then
+    If ir_datagridRow > 0 Then
       If msg = "" Then
         If IsVoid = True Then
           Alert.Show(ir_datagridRow & " Selected Invoice(s) were Voided  Successfully!", "", False, "", Page.Title)
