@@ -31,7 +31,7 @@ Partial Public Class InvReview
                 sSQL += " WHERE ((TransactionTable.PayID <> '')" & _
                         " AND (TransactionTable.PayID Is Not Null) "
             End If
-            sSQL += " AND (TransactionTable.TransactionInvNum = '" & InvNum.Trim() & "'));"
+            sSQL += " AND (TransactionTable.TransactionInvNum = '" & InvNum.Trim().Replace("'", "''") & "'));"
             Dim IsPaymentFound As Boolean = False
             Try
                 reader = gf_ExecuteReader(sSQL, _
@@ -73,7 +73,7 @@ Partial Public Class InvReview
                 If strUsedWUD <> "" Then boolUsedWUD = CBool(strUsedWUD)
             Else
                 If Joint = True Then
-                    sSQL = "SELECT TransactionTable.TransactionID, UsedWUD FROM TransactionTable WHERE TransactionInvNum = '" & InvNum.Trim & "';"
+                    sSQL = "SELECT TransactionTable.TransactionID, UsedWUD FROM TransactionTable WHERE TransactionInvNum = '" & InvNum.Trim.Replace("'", "''") & "';"
                     Try
                         reader = gf_ExecuteReader(sSQL, _
                                                   CType(Session("cnGlobal"), OleDbConnection))
@@ -96,7 +96,7 @@ Partial Public Class InvReview
                         gp_CloseReader(reader)
                     End Try
 
-                    TID = " WHERE (TransactionTable.TransactionInvNum = '" & Trim(InvNum) & "' "
+                    TID = " WHERE (TransactionTable.TransactionInvNum = '" & Trim(InvNum).Replace("'", "''") & "' "
                     TID += " AND (TransactionTable.PayID is Null))"
 
 
@@ -106,11 +106,11 @@ Partial Public Class InvReview
             'Void
             If (IsVoid = True) Then
                 If Not CType(gridIR.SelectedItem.FindControl("chkIsVoid"), CheckBox).Checked Then
-                    ff_CopyInvoice(TID)
+                    If Not ff_CopyInvoice(TID) Then Exit Try
                     If Session("gs_DataProvider").ToString().ToUpper() = "SQL" Then
-                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE TransactionArchive SET LastUpdated='" & gf_ConvertDateToISOFormat(Date.UtcNow) & "' WHERE TransactionInvNum = '" & InvNum.Trim & "';")
+                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE TransactionArchive SET LastUpdated='" & gf_ConvertDateToISOFormat(Date.UtcNow) & "' WHERE TransactionInvNum = '" & InvNum.Trim.Replace("'", "''") & "';")
                     Else
-                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE TransactionArchive SET LastUpdated=" & gf_GetDecimalDate(Date.UtcNow) & " WHERE TransactionInvNum = '" & InvNum.Trim & "';")
+                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE TransactionArchive SET LastUpdated=" & gf_GetDecimalDate(Date.UtcNow) & " WHERE TransactionInvNum = '" & InvNum.Trim.Replace("'", "''") & "';")
                     End If
                 Else
                     Exit Try
@@ -135,12 +135,14 @@ Partial Public Class InvReview
                     gp_ChangeIDHistoryAddRecord(1, "TransactionArchive", TransactionID.Trim, TransactionID.Trim, CStr(Session("gs_Userid")))
                 End If
             Else
+                Dim dtJointInv As DataTable = Nothing
+                If (Joint = True) Then
+                    Dim strSQLJointInv As String = "SELECT TransactionID FROM TransactionTable WHERE TransactionInvNum ='" & InvNum.Replace("'", "''") & "' AND PayID IS NULL;"
+                    dtJointInv = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strSQLJointInv, True)
+                End If
                 gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sSQL)
                 'delete the associated ARTranasctionDetail records also
                 If (Joint = True) Then
-                    Dim dtJointInv As DataTable
-                    Dim strSQLJointInv As String = "SELECT TransactionID FROM TransactionTable WHERE TransactionInvNum ='" & InvNum & "' AND PayID IS NULL;"
-                    dtJointInv = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), strSQLJointInv, True)
                     If dtJointInv.Rows.Count > 0 Then
                         For Each row As DataRow In dtJointInv.Rows
                             gp_DeleteARTransactionDetail(Convert.ToString(row.Item("TransactionID")))
@@ -205,7 +207,7 @@ Partial Public Class InvReview
 
             ' Link entries in the Project Notes section to null associated transaction
             'when transaction reversed
-            sSQL = "UPDATE ProjectJournal Set LinkID='REV-" & InvNum.Trim() & "' WHERE LinkID='" & InvNum & "'"
+            sSQL = "UPDATE ProjectJournal Set LinkID='REV-" & InvNum.Trim().Replace("'", "''") & "' WHERE LinkID='" & InvNum.Replace("'", "''") & "'"
 
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sSQL)
 
@@ -216,7 +218,7 @@ Partial Public Class InvReview
                 Else
                     sSQL += "IIF(InvPrefix = NULL ,'',InvPrefix) & IIF(InvNum = NULL ,'',InvNum) & IIF(InvPostFix = NULL ,'',InvPostFix)"
                 End If
-                sSQL += ")='" & InvNum & "'"
+                sSQL += ")='" & InvNum.Replace("'", "''") & "'"
                 ProjectID = gf_ExecuteQueryScalar(sSQL, CType(Session("cnGlobal"), OleDbConnection))
             End If
 
@@ -265,6 +267,7 @@ Partial Public Class InvReview
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sSQL)
             Return True
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
             Return False
         End Try
     End Function
@@ -442,6 +445,7 @@ Partial Public Class InvReview
                 Next
                 LinksUpdate.Clear()
                 LinksUpdate = Nothing
+                nslbIR.Clear()
 
                 If (iIsDraft > 0 AndAlso HttpContext.Current.Session("Mode") & "" <> "HOST") AndAlso Hdn_ConvertToPdfFlag.Value = "true" Then
                     fp_EmailInvoices_OrCreatePDF(True, "No Preview", "PDF")
