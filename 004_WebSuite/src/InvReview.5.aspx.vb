@@ -238,7 +238,7 @@ Partial Public Class InvReview
                 'Adjust NextInvoice Number 
                 If bycustom Then
                     gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), _
-                                  "UPDATE Project SET InvNum = '" & CLng(rProject.Rows(0)("InvNum")) - 1 & "' WHERE ProjectID = '" & ProjectID.Trim & "';")
+                                  "UPDATE Project SET InvNum = '" & Format(CLng(rProject.Rows(0)("InvNum")) - 1, New String("0"c, rProject.Rows(0)("InvNum").ToString.Trim.Length)) & "' WHERE ProjectID = '" & ProjectID.Trim & "';")
                 Else
                     Dim strLastInvNum As String = Replace(Replace(Session("LastInvNum").ToString(), "{", ""), "}", "")
                     If strLastInvNum.ToUpper = InvNum.ToUpper Then

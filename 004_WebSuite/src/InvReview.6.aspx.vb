@@ -207,7 +207,7 @@ Partial Public Class InvReview
         If Session("IR_InvNum") <> "" Then
             lnkWorkFlow.Attributes.Add("href", _
                                         "javascript:var Nwnd= window.open('../Workflow/frmWorkflow.aspx?pFromScreen=fromTEScreen&pTEID=" & _
-                                        Session("IR_InvNum").ToString & "','Workflow','status=0,top=200,left=50,toolbar=0,width=955,height=740,scrollbars=1,resizable=0');Nwnd.focus();")
+                                        System.Web.HttpUtility.JavaScriptStringEncode(Session("IR_InvNum").ToString) & "','Workflow','status=0,top=200,left=50,toolbar=0,width=955,height=740,scrollbars=1,resizable=0');Nwnd.focus();")
         End If
     End Sub
 
@@ -375,17 +375,18 @@ Partial Public Class InvReview
                 End If
             Loop While llUpdateOk = True
 
-            ' Only custom-numbered projects save their counter here. It is saved without the zero
+            ' Only custom-numbered projects save their counter here. It is saved with the zero
             ' padding, so the next call pads to the saved length.
             If dtProject.Rows.Count > 0 Then
                 'Update last invoice number field
-                lsSql = "UPDATE Project SET InvNum = '" & lsNum & "' WHERE ProjectID = '" & ProjectID.Trim.Replace("'", "''") & "';"
+                lsSql = "UPDATE Project SET InvNum = '" & lsOutInvNo & lsNum & "' WHERE ProjectID = '" & ProjectID.Trim.Replace("'", "''") & "';"
                 gf_ExecuteQuery(Session("cnGlobal"), lsSql)
             End If
             dtProject.Dispose()
             daProject.Dispose()
 
         Catch ex As Exception
+            lsNextInvNo = String.Empty
         End Try
 
         ' Returns "" when the number cannot be parsed or any query fails; otherwise it returns the
