@@ -183,9 +183,10 @@ Partial Public Class InvReview
             Exit Sub
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Invoice Review','" + System.Web.HttpUtility.JavaScriptStringEncode("Invoice update failed: " & ex.Message) + "'); </script>")
             Exit Sub
         Finally
-            dt.Dispose()
+            If dt IsNot Nothing Then dt.Dispose()
             ldr = Nothing
         End Try
     End Sub
@@ -266,7 +267,7 @@ Partial Public Class InvReview
             End If
 
         Catch ex As Exception
-            Exit Sub
+            Throw
         End Try
     End Sub
 
