@@ -352,9 +352,9 @@ Partial Public Class InvReview
                     ' ApprovalStatus takes the same value (2) that is written to the workflow.
                     l_sbUpdate = "UPDATE TransactionTable SET ApprovalStatus=" & workflowAction & ",SubmittedBy='" & gridIR.Items(iRow).Cells(23).Text.Replace("&nbsp;", "").Replace("'", "''") & "', ApprovedBy='" & Session("gs_UserID").ToString.Trim.Replace("'", "''") & "' WHERE TransactionInvNum= '" & CType(gridIR.Items(iRow).FindControl("txtInvoiceNo"), TextBox).Text.Replace("'", "''") & "' AND (PayID IS NULL);"
                     gf_ExecuteQueryScalar(l_sbUpdate, Session("cnGlobal"))
-                    WriteToEventLogFile(Session("gs_UserID").ToString, "Invoice Review", "Modify", txtInvNo.Text.Trim)
+                    WriteToEventLogFile(Session("gs_UserID").ToString, "Invoice Review", "Modify", CType(gridIR.Items(iRow).FindControl("txtInvoiceNo"), TextBox).Text.Trim)
                     ' This needs a matching dtIR row. With none, the update above has already run
-                    ' and the Catch below ends the loop silently.
+                    ' and the Catch below ends the loop and reports the error.
                     InvNum = rowHistory(0)("Inv#")
                     mdlGProc.gf_WriteToWorkFlow(InvNum, entryType, workflowAction, CStr(Session("gs_UserID")), CStr(rowHistory(0)("Emp ID") & ""), "", "Billing and Payroll", Nothing, Nothing, "", -1)
                 End If
@@ -364,10 +364,11 @@ Partial Public Class InvReview
                 gf_SendNotification(Me.Page, EmailList, CStr(Session("gs_UserID")), submittedBy, Session("cnGlobal"), "", Nothing)
             End If
 
-            ' This runs only if the whole loop succeeds. Any error skips the message without
-            ' notice.
+            ' This runs only if the whole loop succeeds. Any error skips the message and is
+            ' reported instead.
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Invoice Review','Invoices approved successfully.'); </script>")
         Catch ex As Exception
+            mdlGProc.gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
