@@ -270,6 +270,11 @@ Partial Public Class InvReview
                                     Else
                                         lstrVoidFilterArchive = lstrVoidFilterArchive & " or ({TransactionArchive.TransactionInvNum} = '" & lstrProjectNumber & "' AND IsNull({TransactionArchive.PayID}))"
                                     End If
+                                    If CDbl(lstrIsLateFeeInvoice) = 0 Then
+                                        lstrVoidInvoiceFile = "Manual Invoices\Manual Void Invoice.rpc"
+                                    Else
+                                        lstrVoidInvoiceFile = "Manual Invoices\Finance Charge Void Invoice.rpc"
+                                    End If
                                 Else
 
                                     Select Case lstrIsVoid
@@ -350,7 +355,7 @@ Partial Public Class InvReview
                                         lstrVoidFilterArchive = lstrVoidFilterArchive & " or ({TransactionArchive.TransactionInvNum} = '" & lstrProjectNumber & "' AND IsNull({TransactionArchive.PayID}))"
                                     End If
                                     ' lstrVoidInvoiceFile is a single value, so the last manual
-                                    ' custom void processed picks the template for every invoice
+                                    ' void processed picks the template for every invoice
                                     ' in lstrVoidFilterArchive. IsLateFeeInvoice must be numeric,
                                     ' or CDbl throws.
                                     If CDbl(lstrIsLateFeeInvoice) = 0 Then
@@ -543,7 +548,7 @@ Partial Public Class InvReview
                     fp_PrintBillsActual("VOID", lstrVoidFilter, "PV", "\Hourly Invoices\Hourly Void Invoice.rpc")
                 End If
 
-                ' This group uses the template chosen for manual voids in the CUSTOM branch.
+                ' This group uses the template chosen for manual voids in the void branches.
                 If lstrVoidFilterArchive <> "" Then
                     fp_PrintBillsActual("VOID", lstrVoidFilterArchive, "PV", lstrVoidInvoiceFile)
 
