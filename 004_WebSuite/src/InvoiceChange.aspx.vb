@@ -61,7 +61,7 @@ Partial Public Class InvoiceChange
         End If
 
         ' This block runs last and sets every field again, so its result replaces the three checks
-        ' above; only the memo rule is reapplied inside it.
+        ' above; the memo, posted-invoice and date rules are reapplied inside it.
         If Session("AllowUpdate_IR") = False Then ' Allow to update
             rbtnPostSatus.Enabled = False
             chkPostSatus.Enabled = False
@@ -85,6 +85,14 @@ Partial Public Class InvoiceChange
                 txtChange2ndMemoTo.Enabled = False
                 chkChangMemo.Enabled = False
                 txtChangeMemoTo.Enabled = False
+            End If
+            If Session("AllowEditingOfPostedInvoice") = False Then ' Allow to edit posted funds/gl
+                rbtnPostSatus.Enabled = False
+                chkPostSatus.Enabled = False
+            End If
+            If Session("AllowChangeInvoiceDate_IR") = False Then ' Allow to change date
+                chkChangeDateTo.Enabled = False
+                txt_DateTo.Enabled = False
             End If
         End If
     End Sub
