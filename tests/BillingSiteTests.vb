@@ -56,6 +56,18 @@ Public Class BillingSiteTests
         Assert.DoesNotContain("Exception", lsPage)
     End Sub
 
+    ' Invoice Details shows the totals of an invoice whose transactions carry no tax amounts.
+    <Fact>
+    Public Sub InvoiceDetailsShowsTheTotalsOfAnInvoiceWithoutTaxes()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        NewInvoice("BST-905", "120")
+        Dim lsPage As String = LoginSite.GetPage("Billing/InvReview.aspx", lcSession)
+        Dim lsRow As String = ReviewRow(lsPage, "BST-905")
+        lsPage = LoginSite.PostBack("Billing/InvReview.aspx", lsPage, lsRow & "$chkSelected", lcSession, lsRow & "$chkSelected=on")
+        LoginSite.PostBack("Billing/InvReview.aspx", lsPage, "LinkInvoiceDetails", lcSession)
+        Assert.Contains("value=""$0.00"" name=""lblPayRec""", LoginSite.GetPage("Billing/InvoiceDetails.aspx?InvoiceNo=BST-905", lcSession))
+    End Sub
+
     ' The review's Memorize link opens the schedule form; an empty name is refused with the page's
     ' message, a named schedule is saved for the invoice, then renamed and deleted from the schedule list.
     <Fact>

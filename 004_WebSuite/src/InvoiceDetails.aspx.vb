@@ -36,8 +36,8 @@ Partial Public Class Billing_InvoiceDetails
 
     ''' <summary>
     ''' Fills the page from the invoice row cached in session, then recomputes totals from
-    ''' TransactionTable. Any exception ends the fill where it occurs, with nothing reported, and
-    ''' fields not yet set keep their markup values.
+    ''' TransactionTable. Any exception ends the fill where it occurs and goes to the exception
+    ''' handler, and fields not yet set keep their markup values.
     ''' </summary>
     Private Sub fp_GetInvoiceDetails()
         Dim IR_SelectedRow() As DataRow = Nothing
@@ -109,12 +109,12 @@ Partial Public Class Billing_InvoiceDetails
                 Else
                     chkPosted.Checked = False
                 End If
-                If IR_SelectedRow(0).Item("LastPrintedOn") <> "" Then
+                If IR_SelectedRow(0).Item("LastPrintedOn") & "" <> "" Then
                     chkPrinted.Checked = True
                 Else
                     chkPrinted.Checked = False
                 End If
-                If IR_SelectedRow(0).Item("LastEmailedOn") <> "" Then
+                If IR_SelectedRow(0).Item("LastEmailedOn") & "" <> "" Then
                     chkEmailed.Checked = True
                 Else
                     chkEmailed.Checked = False
@@ -167,19 +167,19 @@ Partial Public Class Billing_InvoiceDetails
             objReader = gf_GetDataRows(l_strsql)
             ' Previous balance is billed-to-date minus paid-to-date over the invoice's
             ' transactions, e.g. 1500 - 900 = 600.
-            lblPreBal.Text = (objReader(0)(0) - objReader(0)(1))
+            lblPreBal.Text = (If(IsDBNull(objReader(0)(0)), 0, objReader(0)(0)) - If(IsDBNull(objReader(0)(1)), 0, objReader(0)(1)))
             lblPreBal.Text = FormatCurrency(lblPreBal.Text, gs_DecimalPlaces)
 
             l_strsql = "SELECT sum(ServiceTaxAmt) FROM TransactionTable WHERE TransactionInvNum='" & fp_SqlSafe(IR_SelectedRow(0).Item("Inv#")) & "';"
             objReader = Nothing
             objReader = gf_GetDataRows(l_strsql)
-            lblServiceTax.Text = objReader(0)(0) & ""
+            lblServiceTax.Text = IIf(objReader(0)(0).ToString = "", "0", objReader(0)(0))
             lblServiceTax.Text = FormatCurrency(lblServiceTax.Text, gs_DecimalPlaces)
 
             l_strsql = "SELECT sum(ExpTaxAmt) FROM TransactionTable WHERE TransactionInvNum='" & fp_SqlSafe(IR_SelectedRow(0).Item("Inv#")) & "';"
             objReader = Nothing
             objReader = gf_GetDataRows(l_strsql)
-            lblExpTax.Text = objReader(0)(0) & ""
+            lblExpTax.Text = IIf(objReader(0)(0).ToString = "", "0", objReader(0)(0))
             lblExpTax.Text = FormatCurrency(lblExpTax.Text, gs_DecimalPlaces)
 
             l_strsql = "SELECT sum(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '" & fp_SqlSafe(IR_SelectedRow(0).Item("Inv#")) & "';"
@@ -215,6 +215,7 @@ Partial Public Class Billing_InvoiceDetails
             lblDiscount.Text = FormatCurrency(lblDiscount.Text, gs_DecimalPlaces)
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
 
         End Try
@@ -451,9 +452,9 @@ Partial Public Class Billing_InvoiceDetails
             Exit Sub
         Else
             Session("InvoiceDetailsURLPart1") = "../TimeExpense/TC1_AJAX.aspx?ShowTimeEntryDetails="
-            ' Only the project ID is URL-encoded. The dates and the invoice number go in as their
+            ' The project ID and the invoice number are URL-encoded. The dates go in as their
             ' current-culture text. Response.Redirect ends the request here.
-            Response.Redirect(Session("InvoiceDetailsURLPart1") & Server.UrlEncode(f_Proj) & "&DateFrom=" & f_DateFrom & "&DateTo=" & f_DateTo & "&InvoiceNo=" & f_InvoiceNo & " ")
+            Response.Redirect(Session("InvoiceDetailsURLPart1") & Server.UrlEncode(f_Proj) & "&DateFrom=" & f_DateFrom & "&DateTo=" & f_DateTo & "&InvoiceNo=" & Server.UrlEncode(f_InvoiceNo) & " ")
         End If
 
     End Sub
