@@ -240,6 +240,22 @@ Public Class BillingSiteTests
         Assert.Contains("value=""$800.00"" name=""txtservicebilled""", lsEdit)
         LoginSite.PostBack(lsUrl, lsEdit, "lnkProcess", lcSession, "txtservicebilled=900", "txtexpensebilled=50")
         Assert.Equal("950.0|900.0|50.0", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || ServiceAmt || '|' || ExpAmt FROM TransactionTable WHERE ProjectID = @p0", lsProject))
+        ' The expense line added by the edit belongs to the stored invoice.
+        Assert.Equal("2", LoginSite.Scalar("SELECT COUNT(*) FROM ManInvDetail m JOIN TransactionTable t ON m.TransactionID = t.TransactionID WHERE t.ProjectID = @p0", lsProject))
+    End Sub
+
+    ' Opened with a number (the retainer's "0") for a project that has no opening balance yet, the
+    ' form still stores the invoice.
+    <Fact>
+    Public Sub AnOpeningBalanceOpenedWithANumberIsStoredForAProjectWithoutOne()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM4", lcSession)
+        Const Url As String = "Billing/CreateManualInvoice.aspx?fBBFInvNum=0"
+        LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkProcess", lcSession, "txtDateAsof=3/31/2026", "txtservicebilled=700")
+        Assert.Equal("700", LoginSite.Scalar("SELECT CAST(TransactionInvBillAmt AS INTEGER) FROM TransactionTable WHERE ProjectID = @p0 AND PayID IS NULL", lsProject))
+        LoginSite.Execute("DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0)", lsProject)
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = @p0", lsProject)
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
     End Sub
 
     ' A manual invoice with a service line and an expense line is processed and stored.

@@ -85,6 +85,7 @@ Public Class CreateManualInvoice
     Private fb_HasManInvServiceDetail As Boolean
     Private fb_HasManInvExpDetail As Boolean
     Private fb_IsRetainerOnlyBBF As Boolean
+    Private fb_UpdateFailed As Boolean
 
 #End Region ' Local Variables
 
@@ -545,6 +546,9 @@ Public Class CreateManualInvoice
                     End If
                 End If
 
+            Else
+                ' no BBF rows yet, so build the adapters for new rows
+                fp_CreateDataSchemaOnly(True)
             End If 'If there is a Project Transaction
 
         Else
@@ -732,8 +736,8 @@ Public Class CreateManualInvoice
                 ' recalc the BBF on existing data
                 fp_RecalcBBF()
             Else
-                ' load the defaults
-                fp_DefaultValues()
+                ' load the defaults and build the empty schema
+                fp_CreateDataSchemaOnly(False)
             End If 'If there is a Project Transaction
 
         End If
@@ -1137,10 +1141,13 @@ Public Class CreateManualInvoice
             Dim fs_InvNumTrans As String = ""
             Dim fs_InvNumTag As String = ""
 
-            ' A number is drawn on every save. For an existing invoice the stored
-            ' TransactionInvNum replaces it, but the reference and RF numbers below are still
-            ' derived from the drawn number.
-            GetNewInvNumberMI(fs_InvNumTrans, fs_InvNumTag)
+            ' A new number is drawn only for a new invoice. An existing invoice keeps its stored
+            ' TransactionInvNum, and the reference and RF numbers below are derived from it.
+            If fb_IsExistingInv AndAlso Not fdr_TransactionInvoice Is Nothing AndAlso fdr_TransactionInvoice.Length > 0 Then
+                fs_InvNumTrans = fdr_TransactionInvoice(0)("TransactionInvNum") & ""
+            Else
+                GetNewInvNumberMI(fs_InvNumTrans, fs_InvNumTag)
+            End If
 
             Dim pReferenceNumberRefNumber = mdlGProc.gf_GETReferenceNum(Trim(fs_InvNumTrans) & "")
             Dim pReferenceNumberRFNumber = mdlGProc.gf_GetRFNumber(Trim(fs_InvNumTrans) & "")
@@ -1150,6 +1157,15 @@ Public Class CreateManualInvoice
             Dim InvoiceTransactionId As Guid = Guid.NewGuid
             Dim InvoicePaymentTransactionID As Guid = Guid.NewGuid
             Dim RetainerPaymentTransactionId As Guid = Guid.NewGuid
+            If pIsUpdate = True AndAlso Not fdr_TransactionInvoice Is Nothing AndAlso fdr_TransactionInvoice.Length > 0 Then
+                InvoiceTransactionId = New Guid(fdr_TransactionInvoice(0)("TransactionID").ToString())
+            End If
+            If fb_HasOldInvoicePayment AndAlso fb_HasInvoicePayment Then
+                InvoicePaymentTransactionID = New Guid(fdr_TransactionPayment(0)("TransactionID").ToString())
+            End If
+            If fb_HasOldRetainerPayment AndAlso fb_HasRetainerPayment Then
+                RetainerPaymentTransactionId = New Guid(fdr_TransactionRetainer(0)("TransactionID").ToString())
+            End If
 
             '----------------------------------------------------
             '  Default Values
@@ -1627,8 +1643,8 @@ Public Class CreateManualInvoice
 
                 With f_RowTransaction
                     .Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
-                    ' A new detail line is linked to InvoiceTransactionId, the key given to a
-                    ' newly created invoice row.
+                    ' A new detail line is linked to InvoiceTransactionId, the key of the
+                    ' invoice row.
                     If Not fb_HasOldServiceLine Then
                         .Item("ManInvDetailID") = Guid.NewGuid
                         .Item("TransactionID") = InvoiceTransactionId
@@ -1726,7 +1742,11 @@ Public Class CreateManualInvoice
             End If 'end if for EXPENSE
 
             ' update the data in the db
+            fb_UpdateFailed = False
             fp_UpdataData(pIsUpdate)
+            If fb_UpdateFailed Then
+                Exit Try
+            End If
 
             '-----------------------------------------------
             ' Update the existing or create new invoices
@@ -2005,6 +2025,7 @@ ErrorHandler_Exit:
 
             Exit Try
         Catch ex As Exception
+            fb_UpdateFailed = True
             gp_ExceptionHandler(ex, False, "")
             ' Reject the changes in case of an Error in the Saving the Page
             Dim i As Integer
