@@ -64,12 +64,11 @@ Partial Public Class ListHandler
                     pGridSorting = gf_GetSettings(CType(context.Session("cnGlobal"), OleDbConnection), "FrmList_GRID_SORTFLD", "ID ASC", True, context.Session("gs_UserID").ToUpper)
                     If Not strVal = "Project" Then
                         If ((pGridSorting = context.Session("Client_CustomLabel") & "ID ASC") Or (pGridSorting = context.Session("Client_CustomLabel") & "ID DESC")) Then
-                            pGridSorting = "ID"
+                            pGridSorting = If(pGridSorting.EndsWith("DESC"), "ID DESC", "ID ASC")
                         End If
                     End If
 
-                    ' Any sort string without ASC, including a bare "ID" from above, is recorded
-                    ' as DESC.
+                    ' Any sort string without ASC is recorded as DESC.
                     context.Session("TLIST_LastSortOrder") = IIf(pGridSorting.Contains("ASC"), "ASC", "DESC")
 
 
@@ -162,12 +161,13 @@ Partial Public Class ListHandler
     Private Function ff_GetNextPage(pPageNumber) As DataTable
         ff_GetNextPage = Nothing
         Try
-            ' The page size of 30 matches PageSize. Any failure returns Nothing, and the handler
-            ' then writes no output.
+            ' The page size of 30 matches PageSize. Any failure is passed on to the handler's
+            ' caller.
             ff_GetNextPage = gf_GetDataTable(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection),
                                                 HttpContext.Current.Session("lstsSQL"), pPageNumber, 30,
                                                 HttpContext.Current.Session("MaximumRecords"), True)
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
@@ -210,14 +210,15 @@ Partial Public Class ListHandler
                     wSQL = wSQL & " ORDER BY " & pSortByField & " DESC;"
                 End If
             End If
-            ' Saved back so later PageNumber requests page through the same order.
-            HttpContext.Current.Session("lstsSQL") = wSQL
         End If
         Try
             ff_SortTable = gf_GetDataTable(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection),
-                                           HttpContext.Current.Session("lstsSQL"), pPageNumber, 30,
+                                           wSQL, pPageNumber, 30,
                                            HttpContext.Current.Session("MaximumRecords"), True)
+            ' Saved back so later PageNumber requests page through the same order.
+            HttpContext.Current.Session("lstsSQL") = wSQL
         Catch ex As Exception
+            Throw
         End Try
     End Function
 

@@ -498,7 +498,7 @@ Partial Public Class frmList : Inherits System.Web.UI.Page
 			Dim SortOrder As String = ""
 			SortOrder = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FrmList_GRID_SORTFLD", "ID ASC", True, Session("gs_UserID").ToUpper)
 			If Not strVal = "Project" AndAlso (SortOrder = Session("Client_CustomLabel") & "ID ASC" Or SortOrder = Session("Client_CustomLabel") & "ID DESC") Then
-				SortOrder = "ID"
+				SortOrder = If(SortOrder.EndsWith("DESC"), "ID DESC", "ID ASC")
 			End If
 			Session("TLIST_LastSortOrder") = IIf(SortOrder.Contains("ASC"), "ASC", "DESC")
 			Dim dv As New DataView
