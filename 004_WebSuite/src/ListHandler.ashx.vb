@@ -11,8 +11,8 @@ Partial Public Class ListHandler
 
     ''' <summary>
     ''' Builds the dropdown table chosen by the txtBx and ReqObj query values and records its label
-    ''' in strVal. The result is never Nothing: an unknown key, or any exception raised while a list
-    ''' is built, returns the empty table created before the Try.
+    ''' in strVal. The result is never Nothing: an unknown key returns the empty table created
+    ''' before the Try, and any exception raised while a list is built is passed on to the caller.
     ''' </summary>
     Private Function ff_ParseRequest(ByVal context As System.Web.HttpContext) As DataTable
 
@@ -71,13 +71,13 @@ Partial Public Class ListHandler
         If context.Request.QueryString("showemponly") IsNot Nothing Then ShowEmployeeOnly = context.Request.QueryString("showemponly")
 
 
-        ' Starting from an empty table means an unmatched key or a failed build returns an empty
+        ' Starting from an empty table means an unmatched key returns an empty
         ' result.
         dt_SQLTable = New Data.DataTable
         sViewBy = String.Empty
         sID = String.Empty
-        ' Without ReqObj, sViewBy is an empty string. Keys "1" and "2" then select nothing, and
-        ' key "29" fails the numeric conversion, so the result is empty in each case.
+        ' Without ReqObj, sViewBy is an empty string. Keys "1" and "2" then select nothing and
+        ' return the empty table, and key "29" fails the numeric conversion and raises an exception.
         If context.Request.QueryString("ReqObj") IsNot Nothing Then sViewBy = context.Request.QueryString("ReqObj")
         ' Without txtBx, sID is an empty string, which matches no Case, so the empty table is
         ' returned.
@@ -408,8 +408,8 @@ Partial Public Class ListHandler
                         ' sViewBy is a String but these labels are Integer literals, so Visual
                         ' Basic converts sViewBy to a number before comparing. "0" and "0.0" both
                         ' pick the employee-and-groups list. A non-numeric or empty value such as
-                        ' "A" or "" raises an InvalidCastException that the Catch below swallows,
-                        ' which leaves the empty table.
+                        ' "A" or "" raises an InvalidCastException, which the Catch below passes
+                        ' on to the caller.
                         Case 0 'View by Employee and groups
                             dt_SQLTable = ff_Build_ddTables("Employee and Groups", filtersON, _
                                                             UCase(context.Session("gs_UserID")), _
@@ -580,11 +580,11 @@ Partial Public Class ListHandler
             End Select
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         ' The returned table is either the one built by the matching case or the empty table from
-        ' before the Try. The second applies when no case matched or the build threw.
+        ' before the Try. The second applies when no case matched.
         ff_ParseRequest = dt_SQLTable
 
     End Function
