@@ -29,11 +29,18 @@ Public Class Logviewer
     ''' </summary>
     Dim sortfield As String = "DateTime"    'default
     ''' <summary>
-    ''' Shared, so one value lives in the application and is common to every user and request, and
-    ''' each sort click flips it. It starts False, so until the first click DateTime sorts DESC
-    ''' (newest first); the first click gives ASC.
+    ''' Kept in ViewState, so each user and page has its own, and each sort click flips it. It
+    ''' starts False, so until the first click DateTime sorts DESC (newest first); the first click
+    ''' gives ASC.
     ''' </summary>
-    Shared toggle As Boolean
+    Private Property toggle As Boolean
+        Get
+            Return CBool(ViewState("toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("toggle") = value
+        End Set
+    End Property
 
     'Required by the Web Form Designer.
     Private designerPlaceholderDeclaration As System.Object
@@ -144,7 +151,9 @@ Public Class Logviewer
             gridLogviewer.DataSource = dv
             gridLogviewer.DataBind()
 
-        Catch : End Try
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
+            gp_ExceptionHandler(ex, True, "")
+        End Try
     End Sub
 
     ''' <summary>
@@ -185,6 +194,7 @@ Public Class Logviewer
                         cmbAction.DataTextField = "EmployeeID"
                         cmbAction.DataBind()
                     Catch ex As Exception
+                        gp_ExceptionHandler(ex, True, "")
                     End Try
 
                 Case 2
@@ -607,6 +617,7 @@ Public Class Logviewer
                     If File.Exists(logFile) Then
                         SR = New StreamReader(logFile, System.Text.Encoding.Default)
                         slLogContent = slLogContent & SR.ReadToEnd
+                        SR.Close()
                     End If
 
                     fromMonth = fromMonth + 1
@@ -621,6 +632,7 @@ Public Class Logviewer
                     If File.Exists(logFile) Then
                         SR = New StreamReader(logFile, System.Text.Encoding.Default)
                         slLogContent = slLogContent & SR.ReadToEnd
+                        SR.Close()
                     End If
                 Next
                 If slLogContent.Trim = "" Then Exit Sub
@@ -857,7 +869,7 @@ Public Class Logviewer
             Case Else
                 j = 1
         End Select
-        weekdayStart = DateAdd("d", (-Weekday(dateIs) + j), dateIs)
+        weekdayStart = DateAdd("d", -((Weekday(dateIs) - j + 7) Mod 7), dateIs)
 
         Select Case weekArray
             Case "2"
@@ -865,7 +877,7 @@ Public Class Logviewer
             Case Else
                 j = 1
         End Select
-        weekdayEnd = DateAdd(DateInterval.Day, (Weekday(dateIs) - j), dateIs)
+        weekdayEnd = DateAdd(DateInterval.Second, -1, DateAdd(DateInterval.Day, 7, weekdayStart))
 
     End Sub
 
@@ -881,11 +893,11 @@ Public Class Logviewer
         row("User") = myDataArray(i + 1)
         ' Replacements run in order on the result so far and are case-sensitive. A name that
         ' contains another must therefore come first to be replaced whole, which is why "Expense
-        ' Log" precedes "Expense". "Client Contact" comes after "Client", so by then it reads as
-        ' the client label followed by " Contact".
+        ' Log" precedes "Expense" and "Client Contact" precedes "Client".
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Employee", Session("gs_Employee_CusLabels_0"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Vendor", Session("VNDRCustonLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Project", Session("gs_Project_CusLabels_0"))
+        myDataArray(i + 2) = Replace(myDataArray(i + 2), "Client Contact", Session("ClientCon_CustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Client", Session("Client_CustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Time Entry", Session("TECustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Expense Log", Session("ELCustomLabel"))
@@ -893,7 +905,6 @@ Public Class Logviewer
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Estimate", Session("Estimate_CustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Activity", Session("Activity_CustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Expense", Session("EC_CustomLabel"))
-        myDataArray(i + 2) = Replace(myDataArray(i + 2), "Client Contact", Session("ClientCon_CustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Company", Session("CompanyCustomLabel"))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Purchase Order", Session("PurchaseOrder_CustomLabel"))
 
@@ -1136,6 +1147,7 @@ Public Class Logviewer
 
                     For ctr1 = 0 To (rowCheck.Length - 1)
                         aaLogRows = Split(rowCheck(ctr1), "~ö~")
+                        Try
                         For ctr2 = 0 To 0
                             ' Kept lines are written back as five trimmed fields, each followed by
                             ' "~ö~", which is the layout lp_ReadFromFile splits on.
@@ -1147,6 +1159,9 @@ Public Class Logviewer
                                 End Try
                             End If
                         Next ctr2
+                        Catch
+                            If rowCheck(ctr1).Trim <> "" Then SW.WriteLine(rowCheck(ctr1).TrimEnd(ControlChars.Cr))
+                        End Try
                     Next ctr1
 
                     SW.Close()
