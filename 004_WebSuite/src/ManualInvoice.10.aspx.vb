@@ -161,7 +161,8 @@ Partial Public Class ManualInvoice
                 txtMET.Text = FormatCurrency(dtInv.Rows(0)("MainexpenseTaxamt") & "", gs_DecimalPlacesForAmounts)
 
                 txtInv.Text = dtInv.Rows(0)("TransactionInvNum") & ""
-                Dim dtTemp As Date = dtInv.Rows(0)("InvoiceDate") & ""
+                Dim dtTemp As String = dtInv.Rows(0)("InvoiceDate") & ""
+                If dtTemp <> "" Then dtTemp = CDate(dtTemp)
                 txtDateFrom.Text = dtInv.Rows(0)("TransactionInvDateFrom") & ""
                 txtDateTo.Text = dtInv.Rows(0)("TransactionInvDateTo") & ""
                 txtInvDate.Text = dtTemp
@@ -188,7 +189,7 @@ Partial Public Class ManualInvoice
             fs_getSelProjectDetail(True)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Load Error Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','The selected invoice could not be loaded completely.'); </script>")
         Finally
             drRow = Nothing
             drRows = Nothing
@@ -298,7 +299,7 @@ Partial Public Class ManualInvoice
             End Select
             gf_ExecuteQuery(Session("cnGlobal"), sSQL)
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -334,7 +335,7 @@ Partial Public Class ManualInvoice
             End Select
             gf_ExecuteQuery(Session("cnGlobal"), sSQL)
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
