@@ -51,7 +51,7 @@ Partial Public Class ManualInvoice : Inherits BasePage
                 If Session("gs_DataProvider").ToString.Trim.ToUpper = "SQL" Then
                     ls_SqlDynamic = ls_SqlDynamic & "COALESCE(TETax1, 0) + COALESCE(TETax2, 0) + COALESCE(TETax3, 0)"
                 Else
-                    ls_SqlDynamic = ls_SqlDynamic & "IIF(TETax1 = NULL ,0,TETax1) + IIF(TETax2 = NULL ,0,TETax2) + IIF(TETax3 = NULL ,0,TETax3)"
+                    ls_SqlDynamic = ls_SqlDynamic & "IIF(IsNull(TETax1),0,TETax1) + IIF(IsNull(TETax2),0,TETax2) + IIF(IsNull(TETax3),0,TETax3)"
                 End If
                 ls_SqlDynamic = ls_SqlDynamic & ")/100))*WUD AS pChargeAmount "
                 ls_SqlDynamic = ls_SqlDynamic & "FROM TimeEntry WHERE TEBillStatus='L' AND ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "' AND TEPosted=-1 AND (TEDate BETWEEN "
@@ -91,17 +91,17 @@ Partial Public Class ManualInvoice : Inherits BasePage
                     ' 70.
                     ls_SqlDynamic = "SELECT MAX(TEDate) as pTEDate, TEBill as pTEBill, SUM(TEHours*WUD) as pTEHours, MAX(TEDescription) as pTEDescription,ActivityID as pActivityID, "
                     ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TEBillRate*TEHours)/SUM(TEHours)) END as pTEBillRate, "
-                    ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax1, "
-                    ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax2, "
-                    ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax3, "
+                    ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours*TEBillRate)=0 THEN 0 ELSE (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax1, "
+                    ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours*TEBillRate)=0 THEN 0 ELSE (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax2, "
+                    ls_SqlDynamic = ls_SqlDynamic & "CASE WHEN SUM(TEHours*TEBillRate)=0 THEN 0 ELSE (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax3, "
                     ls_SqlDynamic &= "1 as pWUD "
                     ls_SqlDynamic &= ",MAX(TimeEntry.IncomeAccountID) as IncomeAccountID,MAX(TimeEntry.ExpenseAccountID) As ExpenseAccountID "
                 Else
                     ls_SqlDynamic = "SELECT MAX(TEDate) as pTEDate, TEBill as pTEBill, SUM(TEHours*WUD) as pTEHours, MAX(TEDescription) as pTEDescription,ActivityID as pActivityID, "
                     ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours)=0, 0, (SUM(TEBillRate*TEHours)/SUM(TEHours))) as pTEBillRate, "
-                    ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours)=0, 0, (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax1, "
-                    ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours)=0, 0, (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax2, "
-                    ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours)=0, 0, (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax3, "
+                    ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours*TEBillRate)=0, 0, (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax1, "
+                    ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours*TEBillRate)=0, 0, (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax2, "
+                    ls_SqlDynamic = ls_SqlDynamic & "IIF(SUM(TEHours*TEBillRate)=0, 0, (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax3, "
                     ls_SqlDynamic &= "1 as pWUD "
                     ls_SqlDynamic &= ",MAX(TimeEntry.IncomeAccountID) as IncomeAccountID,MAX(TimeEntry.ExpenseAccountID) As ExpenseAccountID "
                 End If
@@ -113,7 +113,7 @@ Partial Public Class ManualInvoice : Inherits BasePage
                 If Session("gs_DataProvider").ToString.Trim.ToUpper = "SQL" Then
                     ls_SqlDynamic = ls_SqlDynamic & "COALESCE(TETax1, 0) + COALESCE(TETax2, 0) + COALESCE(TETax3, 0)"
                 Else
-                    ls_SqlDynamic = ls_SqlDynamic & "IIF(TETax1 = NULL ,0,TETax1) + IIF(TETax2 = NULL ,0,TETax2) + IIF(TETax3 = NULL ,0,TETax3)"
+                    ls_SqlDynamic = ls_SqlDynamic & "IIF(IsNull(TETax1),0,TETax1) + IIF(IsNull(TETax2),0,TETax2) + IIF(IsNull(TETax3),0,TETax3)"
                 End If
                 ls_SqlDynamic = ls_SqlDynamic & ")/100))*WUD) AS pChargeAmount "
                 ls_SqlDynamic = ls_SqlDynamic & "FROM TimeEntry WHERE TEBillStatus='L' AND ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "' AND TEPosted=-1 AND (TEDate BETWEEN "
