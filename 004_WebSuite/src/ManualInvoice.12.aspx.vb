@@ -213,7 +213,7 @@ Partial Public Class ManualInvoice
                     ' on amount 110 gives 10%. Single rows sum the three tax rates instead, e.g. 5
                     ' + 7 = 12%.
                     If chkGroupbyItem.Checked = True Then
-                        ld_Markup = (mydr("pELChgAmt") - ld_AmtItemWUD) / ld_AmtItemWUD * 100
+                        If ld_AmtItemWUD <> 0 Then ld_Markup = (mydr("pELChgAmt") - ld_AmtItemWUD) / ld_AmtItemWUD * 100 Else ld_Markup = 0
                     Else
                         ld_Markup = 0.0
                         If mydr("pElTax1").ToString <> "" Then ld_Markup = ld_Markup + mydr("pElTax1")
@@ -408,7 +408,7 @@ Partial Public Class ManualInvoice
             End If
             lblsubtotal.Focus()
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
         End Try
@@ -430,7 +430,7 @@ Partial Public Class ManualInvoice
 
         Try
             ' A zero count shows the alert and returns False. If the query throws, the function
-            ' also returns False but shows no alert.
+            ' also returns False and hands the error to gp_ExceptionHandler.
             If CInt(gf_ExecuteQueryScalar(lsql_Chk, CType(Session("cnGlobal"), OleDbConnection))) > 0 Then
                 fp_TimeEntriesExist = True
             Else
@@ -438,7 +438,7 @@ Partial Public Class ManualInvoice
                 fp_TimeEntriesExist = False
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Function
 
@@ -457,8 +457,8 @@ Partial Public Class ManualInvoice
                             "AND ELPosted = -1 "
 
         Try
-            ' Same rule as the time-entry check: False on zero count with an alert, False without
-            ' one on error.
+            ' Same rule as the time-entry check: False on zero count with an alert, False through
+            ' gp_ExceptionHandler on error.
             If CInt(gf_ExecuteQueryScalar(lsql_Chk, CType(Session("cnGlobal"), OleDbConnection))) > 0 Then
                 fp_ExpenseEntriesExist = True
             Else
@@ -466,7 +466,7 @@ Partial Public Class ManualInvoice
                 fp_ExpenseEntriesExist = False
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Function
 #End Region
