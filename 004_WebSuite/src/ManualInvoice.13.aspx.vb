@@ -46,6 +46,12 @@ Partial Public Class ManualInvoice
             Exit Sub
         End If
 
+        ' CDate throws on an empty or unparsable date box and parses by the current culture,
+        ' so both build dates must be filled before the details screens open.
+        If Not IsDate(txtBuildDateFrom.Text) OrElse Not IsDate(txtBuildDateTo.Text) Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','Please enter valid build dates to view the Details'); </script>")
+            Exit Sub
+        End If
         Session("BR_TEDProjectID") = Trim(Me.txtProjectID.Text)
         ' A value of -1 means the pending time entries were already handled, so
         ' fp_CurrTEProcessedForL runs at most once until something sets the counter back.
@@ -62,8 +68,6 @@ Partial Public Class ManualInvoice
             Session("TEInvNO") = Me.txtInv.Text.Trim()
             Session("TEInvNoBraces") = Me.txtInv.Attributes("InvNoWithBraces")
 
-            ' CDate throws on an empty or unparsable date box and parses by the current culture,
-            ' so both build dates must be filled before the details screens open.
             Dim TEidt As String = gf_ConvertDateToString(CDate(txtBuildDateFrom.Text).Day, CDate(txtBuildDateFrom.Text).Month, CDate(txtBuildDateFrom.Text).Year)
             Dim TEidt1 As String = gf_ConvertDateToString(CDate(txtBuildDateTo.Text).Day, CDate(txtBuildDateTo.Text).Month, CDate(txtBuildDateTo.Text).Year)
 
@@ -93,6 +97,10 @@ Partial Public Class ManualInvoice
             Exit Sub
         End If
 
+        If Not IsDate(txtBuildDateFrom.Text) OrElse Not IsDate(txtBuildDateTo.Text) Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','Please enter valid build dates to view the Details'); </script>")
+            Exit Sub
+        End If
         Session("BR_TEDProjectID") = Trim(Me.txtProjectID.Text)
         ' The expense path calls fp_CurrExpProcessedForL before setting -1, while the time path
         ' sets -1 first; keep this in mind if either routine reads the counter.
@@ -290,7 +298,7 @@ Partial Public Class ManualInvoice
                 End If
             End If
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "", False, "", Me.Page.Title)
         Finally
             ' The flag is cleared on every exit path, so each click must set it again before
             ' entries are moved.
