@@ -83,7 +83,7 @@ Partial Public Class ManualInvoice
             ldec_SubTotal = 0
         End If
 
-        If lblTax.Text <> "" Then
+        If IsNumeric(lblTaxTot.Text) Then
             ldec_TaxTots = FormatNumber(CDec(lblTaxTot.Text), gs_DecimalPlacesForAmounts)
         Else
             ldec_TaxTots = 0
@@ -120,7 +120,7 @@ Partial Public Class ManualInvoice
         End If
 
         'build total amount due
-        ldec_AmountDue = ldec_SubTotal + ldec_TaxTots + ldec_MiscTot - ldec_DiscTot - ldec_RetainerTot + CDbl(txtFixedFee.Text) + CDbl(txtMET.Text) + CDbl(txtMST.Text)
+        ldec_AmountDue = ldec_SubTotal + ldec_TaxTots + ldec_MiscTot - ldec_DiscTot - ldec_RetainerTot + If(IsNumeric(txtFixedFee.Text), CDbl(txtFixedFee.Text), 0) + If(IsNumeric(txtMET.Text), CDbl(txtMET.Text), 0) + If(IsNumeric(txtMST.Text), CDbl(txtMST.Text), 0)
 
         ldec_BalDue = ldec_AmountDue - ldec_PaidTodayTot
 
