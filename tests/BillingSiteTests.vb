@@ -280,6 +280,22 @@ Public Class BillingSiteTests
         Assert.Contains("value=""$460.00"" name=""lblBalDue""", lsPage)
     End Sub
 
+    ' A manual invoice whose date box holds no date is refused with a message (it was stored with
+    ' the least date, or the page failed); with the date put right it is processed with that date.
+    <Fact>
+    Public Sub AManualInvoiceWithoutADateIsNotProcessed()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM5", lcSession)
+        Dim lsPage As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession, "grdManualInv$ctl02$txtNewDescription=Bst survey", "grdManualInv$ctl02$txtNewAmount=400")
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession, "txtDateFrom=4/1/2026", "txtDateTo=4/30/2026")
+        Assert.Contains("Please enter a valid Invoice date.", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "!btnNo", lcSession, "txtInvDate=4/31/2026"))
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM TransactionTable WHERE ProjectID = @p0", lsProject))
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "!btnNo", lcSession, "txtInvDate=4/30/2026")
+        Assert.Equal("400.0|2026-04-30", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || substr(InvoiceDate, 1, 10) FROM TransactionTable WHERE ProjectID = @p0", lsProject))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
+    End Sub
+
     ' Retainer invoices of a project, opened from the retainer history: an amount of 0 and a used
     ' number are refused, one is saved, edited from its row and deleted.
     <Fact>

@@ -151,6 +151,12 @@ Partial Public Class ManualInvoice
         fs_DupMsg += "leave the " & Session("Invoice_CustomLabel") & " number blank and " + Session("gs_MyProductName") + " will\n"
         fs_DupMsg += "pick one for you automatically.\n\n"
 
+        ' fp_AddNewInv stores the invoice date, so a box that holds no date stops the process.
+        If Not IsDate(txtInvDate.Text) Then
+            Alert.Show("Please enter a valid " & Session("Invoice_CustomLabel") & " date.", "", False, "", Me.Page.Title)
+            Exit Function
+        End If
+
         ' The duplicate check runs before the project check, and ff_DupeInv may assign a number
         ' when the box is blank.
         If (ff_DupeInv() = True) Then

@@ -58,11 +58,13 @@ Partial Public Class ManualInvoice
         End If
 
 
-        ' A date that cannot be converted is ignored, and ldValidInvDate keeps its default value,
-        ' which is later stored as InvoiceDate.
+        ' A date that cannot be converted is reported, and the save stops before any row is
+        ' written.
         Try
             ldValidInvDate = gf_ConvertDateToString(CDate(txtInvDate.Text).Day, CDate(txtInvDate.Text).Month, CDate(txtInvDate.Text).Year)
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
+            Exit Sub
         End Try
         '---------------------------------------------------------------------
         Try
@@ -76,8 +78,8 @@ Partial Public Class ManualInvoice
             lshMainBillDone = -1
             lshExpOnlyBillDone = -1
             ' Blank amount boxes are set to the formatted zero so the CDec calls below get a
-            ' number. This also makes the paid-today checks, which compare against that same
-            ' formatted text, treat a blank box as no payment.
+            ' number. This also makes the paid-today checks, which compare the amount with zero,
+            ' treat a blank box as no payment.
             If mskPaidToday.Text = "" Then
                 mskPaidToday.Text = FormatCurrency("0", gs_DecimalPlacesForAmounts)
             End If
@@ -230,9 +232,8 @@ Partial Public Class ManualInvoice
                 lrow.Item("MessageOnInvoice") = DBNull.Value
             End If
 
-            ' Only text exactly equal to the formatted zero counts as no payment. Any other text,
-            ' including "0", marks the bill "B".
-            If mskPaidToday.Text <> FormatCurrency("0", gs_DecimalPlacesForAmounts) Then
+            ' Only an amount of zero counts as no payment. Any other amount marks the bill "B".
+            If CDec(mskPaidToday.Text) <> 0 Then
                 lrow.Item("TransactionInvSendBillFlag") = "B"
             Else
                 lrow.Item("TransactionInvSendBillFlag") = "Y"
@@ -393,7 +394,7 @@ Partial Public Class ManualInvoice
 
 
             'On payment process it
-            If (mskPaidToday.Text <> FormatCurrency("0", gs_DecimalPlacesForAmounts)) Then
+            If (CDec(mskPaidToday.Text) <> 0) Then
 
                 lstrSQL1 = "SELECT Payment.* FROM Payment;"
                 lSelCmd.CommandText = lstrSQL1
@@ -475,7 +476,7 @@ Partial Public Class ManualInvoice
                 ' Payment methods 6, 4 and 3 post to the project income account, "A" posts to the
                 ' project liability account, and any other method posts to
                 ' cUnDepositedFundAccount.
-                If lrow.Item("PaymentMethod") = 6 Or lrow.Item("PaymentMethod") = 4 Or lrow.Item("PaymentMethod") = 3 Then
+                If IsNumeric(lrow.Item("PaymentMethod")) AndAlso (lrow.Item("PaymentMethod") = 6 Or lrow.Item("PaymentMethod") = 4 Or lrow.Item("PaymentMethod") = 3) Then
                     Dim lsIncAccn As String
                     lsIncAccn = gf_ExecuteQueryScalar("SELECT IncomeAccountID FROM PROJECT WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
                     If lsIncAccn <> "" Then

@@ -228,7 +228,7 @@ Partial Public Class ManualInvoice
         Try
 
             ls_Sql = "UPDATE TransactionTable "
-            If mskPaidToday.Text <> FormatCurrency("0", gs_DecimalPlacesForAmounts) Then
+            If CDec(mskPaidToday.Text) <> 0 Then
                 ls_Sql = ls_Sql & "SET TransactionTable.TransactionInvSendBillFlag = 'B' "
             Else
                 ls_Sql = ls_Sql & "SET TransactionTable.TransactionInvSendBillFlag = 'Y' "
