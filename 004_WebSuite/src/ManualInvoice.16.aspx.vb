@@ -53,6 +53,7 @@ Partial Public Class ManualInvoice
                 End If
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex, True, "")
         Finally
 
         End Try
@@ -266,7 +267,7 @@ Partial Public Class ManualInvoice
             strSQL = strSQL & "WHERE (((TimeEntry.TransactionID)= '" & transaction.ToString() & _
                 "') AND "
             strSQL = strSQL & "((TimeEntry.TEBillStatus)='P'));"
-            Dim int_Amt As Long = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"), "Double")
+            Dim int_Amt As Double = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"), "Double")
             dblHoursWorked = 0
             If Not IsDBNull(int_Amt) Then
                 dblHoursWorked = int_Amt
