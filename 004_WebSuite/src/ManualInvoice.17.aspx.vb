@@ -72,6 +72,7 @@ Partial Public Class ManualInvoice
             ' TEBill<>0 sum.
             sNewQuery += " AND TEXtraWork<>0"
             lstr_ExtraWorkAmt = gf_ExecuteQueryScalar(sNewQuery, Session("cnGlobal"))
+            If lstr_ExtraWorkAmt Is Nothing OrElse lstr_ExtraWorkAmt.Trim = "" Then lstr_ExtraWorkAmt = "0"
             ld_WUDMultiplier = 1.0
 
             ' If either amount is empty or zero, the multiplier stays 1 and WUD values are not
@@ -121,7 +122,7 @@ Partial Public Class ManualInvoice
                 If ViewState("skipWUDXtraTE") = False OrElse Val(ldt_TimeEntry.Rows(li_line)("TEXtraWork") & "") = 0.0 Then
                     ' An empty WUD counts as 1 before scaling, so unset rows still get the
                     ' multiplier.
-                    ld_TimeEntryRow("WUD") = ld_WUDMultiplier * IIf(ldt_TimeEntry.Rows(li_line)("WUD").ToString = "", 1, CDbl(ldt_TimeEntry.Rows(li_line)("WUD")))
+                    ld_TimeEntryRow("WUD") = ld_WUDMultiplier * If(ldt_TimeEntry.Rows(li_line)("WUD").ToString = "", 1.0, CDbl(ldt_TimeEntry.Rows(li_line)("WUD")))
                 End If
                 li_line = li_line + 1
             Next
@@ -275,7 +276,7 @@ Partial Public Class ManualInvoice
 
             ' When no cached project matches, client, security and totals are left as they were,
             ' and the exempt-item tax stays "0".
-            ldr_Row = ldt.Select("ProjectID = '" & Trim(Me.txtProjectID.Text) & "'")
+            ldr_Row = ldt.Select("ProjectID = '" & Replace(Trim(Me.txtProjectID.Text), "'", "''") & "'")
 
             Me.txtExemptItemTax.Text = "0"
 
