@@ -240,7 +240,7 @@ Partial Public Class ManualInvoice
             gf_ExecuteQuery(Session("cnGlobal"), ls_Sql)
 
         Catch ex As Exception
-            'Do NOTHING                                              
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
 
@@ -405,7 +405,7 @@ Partial Public Class ManualInvoice
             End If
 
         Catch ex As Exception
-            'Do NOTHING
+            gp_ExceptionHandler(ex, False, "")
 
         End Try
     End Sub
@@ -483,7 +483,7 @@ Partial Public Class ManualInvoice
         tro = gf_ExecuteReader(ls_Sql, Session("cnGlobal"))
         If tro.Read Then
             ls_SQl1 = " "
-            ls_SQl1 &= Session("Invoice_CustomLabel") & " #:" & InvNum.Trim() & " can not be edited because there are payments "
+            ls_SQl1 &= Session("Invoice_CustomLabel") & " #:" & System.Web.HttpUtility.JavaScriptStringEncode(InvNum.Trim()) & " can not be edited because there are payments "
             ls_SQl1 &= "associated with this " & Session("Invoice_CustomLabel") & "."
             Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','" & ls_SQl1 & "'); </script>")
             gp_CloseReader(tro)
