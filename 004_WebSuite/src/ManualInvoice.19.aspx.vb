@@ -104,7 +104,7 @@ Partial Public Class ManualInvoice
             dRowManInv = f_dtManInv.NewRow
 
             dRowManInv.Item("Description") = "Services"
-            If drBS(0)("BSDInclExp") = "0" Then
+            If IsDBNull(drBS(0)("BSDInclExp")) OrElse drBS(0)("BSDInclExp") = "0" Then
                 dRowManInv.Item("ExpFlag") = False
                 ' fb_ExpFlag(0) must match the ExpFlag of row 0.
                 fb_ExpFlag(0) = False
@@ -338,8 +338,9 @@ Partial Public Class ManualInvoice
             l_sBalDueTemp = CDbl(lblBalDue.Text) - CDbl(fs_GotFocusAmt)
 
             ' Unlike txtMST, the typed value is run through FormatNumber before being added.
-            lsRetainer = FormatNumber(txtMET.Text & "", gs_DecimalPlacesForAmounts)
+            lsRetainer = txtMET.Text & ""
             If lsRetainer = "" Then lsRetainer = "0"
+            lsRetainer = FormatNumber(lsRetainer, gs_DecimalPlacesForAmounts)
 
             l_sDueAfterRetTemp = CDbl(l_sDueAfterRetTemp) + CDbl(lsRetainer)
             l_sBalDueTemp = CDbl(l_sBalDueTemp) + CDbl(lsRetainer)
