@@ -48,10 +48,11 @@ Partial Public Class ManualInvoice
             lsSQL = lsSQL & "FROM AccountTypeList INNER JOIN AccountList ON (AccountTypeList.AccountTypeID = AccountList.AccountTypeID AND AccountList.IsInActive <>-1)"
             lsSQL = lsSQL & "ORDER BY AccountTypeList.AccountTypeName, AccountList.AccountName;"
             ' Rows carry ID and ActName ("ID  -  Name |. Type"), sorted by type then name. Errors
-            ' are swallowed, leaving any earlier ViewState value in place.
+            ' are reported.
             Me.ViewState("AccountIDs") = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSQL, 0, 10, CInt(Session("MaximumRecords")), True)
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
 
         End Try
 
@@ -159,6 +160,7 @@ Partial Public Class ManualInvoice
                 ' Cached only on success; after an error the next call queries again.
                 Session("MInvdtBudget") = dtBudget
             Catch ex As Exception
+                gp_ExceptionHandler(ex, False, "")
 
             End Try
 
@@ -237,12 +239,13 @@ Partial Public Class ManualInvoice
                 ' queries again.
                 If dtProject.Rows.Count = 0 Then
                     Dim strMessage As String = "It seems there are no " & Session("gs_Project_CusLabels_0") & " in your company file. Please add at least one " & Session("gs_Project_CusLabels_0") & " prior to using Manual " & Session("Invoice_CustomLabel") & "."
-                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','" & strMessage & "'); </script>")
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','" & System.Web.HttpUtility.JavaScriptStringEncode(strMessage) & "'); </script>")
                     Exit Sub
                 End If
 
                 Session("MInvdtProject") = dtProject
             Catch ex As Exception
+                gp_ExceptionHandler(ex, False, "")
 
             End Try
 
