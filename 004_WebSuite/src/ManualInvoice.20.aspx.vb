@@ -141,6 +141,7 @@ Partial Public Class ManualInvoice
                             Session("MInvmyTable") = f_dtManInv
                         End If
                     Catch ex As Exception
+                        gp_ExceptionHandler(ex, False, "")
                     End Try
                 Next
             Else  'else checks for edit mode
