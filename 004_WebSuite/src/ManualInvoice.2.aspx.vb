@@ -135,9 +135,8 @@ Partial Public Class ManualInvoice
         If Session("MInvdtBudget") Is Nothing Then
             Try
 
-                ' AND binds before OR: budgets with NULL status are listed whatever isEstimate
-                ' holds; only Active ones must also have isEstimate = 0.
-                lsSQL = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active' and isEstimate = 0) ORDER BY BudgetID;"
+                ' Budgets (isEstimate = 0) whose status is NULL or Active.
+                lsSQL = "SELECT BudgetID FROM Budget WHERE ((status IS NULL OR status = 'Active') and isEstimate = 0) ORDER BY BudgetID;"
                 dtRead = gf_ExecuteReader(lsSQL, Session("cnGlobal"))
 
 

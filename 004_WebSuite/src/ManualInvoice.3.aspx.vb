@@ -183,7 +183,7 @@ Partial Public Class ManualInvoice
         If Session("MInvdtEstimate") Is Nothing Then
             Try
                 sSQL = "SELECT BudgetID,BudgetGroupDesc FROM Budget " &
-                              "WHERE (status IS NULL OR status = 'Active' AND isEstimate = -1) ORDER BY BudgetID;"
+                              "WHERE ((status IS NULL OR status = 'Active') AND isEstimate = -1) ORDER BY BudgetID;"
                 iReader = gf_ExecuteReader(sSQL, Session("cnGlobal"))
                 dtEstimate.Clear()
                 dtEstimate.Load(iReader)
