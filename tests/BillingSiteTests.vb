@@ -258,6 +258,26 @@ Public Class BillingSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
     End Sub
 
+    ' A budget picked on the manual invoice gives each activity its own tax: one without rates
+    ' after a taxed one has none. The budget, whose status is empty, is no estimate.
+    <Fact>
+    Public Sub AManualInvoiceFromABudgetTaxesEachActivityByItsOwnRates()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM5", lcSession)
+        LoginSite.Execute("DELETE FROM BudgetActivity WHERE BudgetID = 'BST-B1'")
+        LoginSite.Execute("INSERT OR REPLACE INTO Budget (BudgetID, BudgetGroupDesc, IsEstimate) VALUES ('BST-B1', 'Bst budget', 0)")
+        LoginSite.Execute("INSERT INTO BudgetActivity (BAID, BudgetID, BADescription, BAHours, BARate, BATax1_Rate, BATax2_Rate, BATax3_Rate) VALUES (@p0, 'BST-B1', 'Bst taxed', 2, 100, 5, 7, 0)", "{" & Guid.NewGuid().ToString().ToUpper() & "}")
+        LoginSite.Execute("INSERT INTO BudgetActivity (BAID, BudgetID, BADescription, BAHours, BARate) VALUES (@p0, 'BST-B1', 'Bst untaxed', 1, 50)", "{" & Guid.NewGuid().ToString().ToUpper() & "}")
+        Dim lsPage As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        Assert.DoesNotContain(">BST-B1<", Regex.Match(lsPage, "(?s)<select name=""ddEstimate"".*?</select>").Value)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "ddBudget", lcSession, "ddBudget=BST-B1")
+        Assert.Contains("value=""Bst untaxed"" name=""grdManualInv$ctl03$txtNewDescription""", lsPage)
+        Assert.Contains("value=""0"" name=""grdManualInv$ctl03$txtNewTaxPerc""", lsPage)
+        LoginSite.Execute("DELETE FROM BudgetActivity WHERE BudgetID = 'BST-B1'")
+        LoginSite.Execute("DELETE FROM Budget WHERE BudgetID = 'BST-B1'")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
+    End Sub
+
     ' A manual invoice with a service line and an expense line is processed and stored.
     <Fact>
     Public Sub AManualInvoiceIsProcessedWithItsLines()

@@ -193,7 +193,10 @@ Partial Public Class ManualInvoice
                 End If
 
                 ' The activity tax percent is the sum of the three rates, e.g. 5 + 7 + 0 = 12.
-                dblTax = CDbl(rdoNew("BATax1_Rate")) + CDbl(rdoNew("BATax2_Rate")) + CDbl(rdoNew("BATax3_Rate"))
+                dblTax = 0
+                If Not IsDBNull(rdoNew("BATax1_Rate")) Then dblTax = dblTax + CDbl(rdoNew("BATax1_Rate"))
+                If Not IsDBNull(rdoNew("BATax2_Rate")) Then dblTax = dblTax + CDbl(rdoNew("BATax2_Rate"))
+                If Not IsDBNull(rdoNew("BATax3_Rate")) Then dblTax = dblTax + CDbl(rdoNew("BATax3_Rate"))
                 fd_MITax(lngRowNum) = dblTax
                 drInvFoot("Taxpercent") = dblTax
                 ' Activity tax is charged on the percent-complete total, not the full amount.
