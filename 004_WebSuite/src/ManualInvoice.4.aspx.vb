@@ -117,7 +117,7 @@ Partial Public Class ManualInvoice
             'Get of the count of the total number of rows
             lngRowNum = 0
 
-            While .Read
+            While rdoNew IsNot Nothing AndAlso .Read
 
                 dblAmount = 0
                 dblItemPercCompTot = 0
@@ -245,7 +245,7 @@ Partial Public Class ManualInvoice
             'Get the count of the total number of rows
             lngRowCount = 0
 
-            While .Read
+            While rdo IsNot Nothing AndAlso .Read
                 dblAmount = 0
                 dblItemTaxAmt = 0
                 dblMarkup = 0

@@ -63,7 +63,7 @@ Partial Public Class ManualInvoice
         ' mIndex runs on through the labour loop, the expense loop and the billed row. This keeps
         ' each row's ArrayNum equal to its index in the shared lists.
         mIndex = 0
-        While rstOldInv.Read
+        While rstOldInv IsNot Nothing AndAlso rstOldInv.Read
 
             dblAmt = 0
             dblPercentComplete = 0
@@ -116,7 +116,7 @@ Partial Public Class ManualInvoice
 
             fb_ExpFlag(mIndex) = False
             fb_Memo(mIndex) = ""
-            fs_ItemID(mIndex) = CStr(rstOldInv.Item("ActivityID") & "'")
+            fs_ItemID(mIndex) = CStr(rstOldInv.Item("ActivityID") & "")
             fs_ItemType(mIndex) = "1"
 
             mrowNEW = f_dtManInv.NewRow
@@ -165,7 +165,7 @@ Partial Public Class ManualInvoice
         Dim mintIndex As Integer
         mintIndex = 0
 
-        While rstOldExp.Read
+        While rstOldExp IsNot Nothing AndAlso rstOldExp.Read
             dblAmt = 0
             dblTotalTax = 0
             dblTax = 0
