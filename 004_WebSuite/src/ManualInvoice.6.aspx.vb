@@ -93,7 +93,7 @@ Partial Public Class ManualInvoice
                         If CType(e.Item.FindControl("txtNewDescription"), TextBox).Text <> "" Then
                             For i = 0 To DirectCast(Me.grdManualInv.DataSource, DataView).Table.Rows.Count - 1
                                 If DirectCast(Me.grdManualInv.DataSource, DataView).Table.Rows(i)(0).ToString <> "" Then
-                                    If DirectCast(Me.grdManualInv.DataSource, DataView).Table.Rows.Count < 10 Then
+                                    If i + 3 < 10 Then
                                         Session("gs_MIFocusID") = "grdManualInv_ctl0" & i + 3 & "_txtNewItemID"
                                     Else
                                         Session("gs_MIFocusID") = "grdManualInv_ctl" & i + 3 & "_txtNewItemID"
@@ -133,11 +133,11 @@ Partial Public Class ManualInvoice
                 ddClassID.DataSource = Me.ViewState("ClassIDTableMI")
                 ddClassID.DataBind()
 
-                If IsDBNull(DirectCast(Session("MInvmyTable"), DataTable).Rows(e.Item.ItemIndex)("ClassID")) = False Then
+                If IsDBNull(DirectCast(e.Item.DataItem, DataRowView)("ClassID")) = False Then
                     If ViewState("ProjectClassID") IsNot Nothing AndAlso (ViewState("ProjectClassID") & "") <> "" Then
                         ddClassID.SelectedValue = ViewState("ProjectClassID").ToString()
                     Else
-                        ddClassID.SelectedValue = DirectCast(Session("MInvmyTable"), DataTable).Rows(e.Item.ItemIndex)("ClassID").ToString
+                        ddClassID.SelectedValue = DirectCast(e.Item.DataItem, DataRowView)("ClassID").ToString
                     End If
 
                     ddClassID.ToolTip = ddClassID.SelectedItem.Text
@@ -305,6 +305,7 @@ Partial Public Class ManualInvoice
             grdManualInv.DataSource = DVManualInv
             grdManualInv.DataBind()
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 #End Region
