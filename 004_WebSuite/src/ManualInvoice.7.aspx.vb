@@ -15,8 +15,8 @@ Partial Public Class ManualInvoice
     ''' text back to the page. Later steps parse earlier fields, so the order matters.
     ''' </summary>
     Private Sub fp_CalcArrayTotsLoop()
-        ' An error at any step ends the work silently, and fields keep what was written up to that
-        ' point.
+        ' An error at any step ends the work and is reported, and fields keep what was written up
+        ' to that point.
         Try
 
             Dim i As String
@@ -57,8 +57,8 @@ Partial Public Class ManualInvoice
                 End If
             Next counter
             ' Line taxes come out here and go back in at 195, so the total carries statictot3 and
-            ' statictotaltax2 as they stand after the ceiling block. If that block fails, both are
-            ' zeroed and drop out of the total.
+            ' statictotaltax2 as they stand after the ceiling block. If that block fails, the error
+            ' is reported and both are kept.
             statictotal = statictotal - statictot3
             statictotal = statictotal - statictotaltax2
 
@@ -165,7 +165,7 @@ Partial Public Class ManualInvoice
                                 If statictot4 > CDbl(mskDisc.Text) Then
                                     txtMET.Text = FormatNumber(((statictot2) * CDbl(MET) / 100), gs_DecimalPlacesForAmounts)
                                 Else
-                                    txtMET.Text = FormatNumber((statictot4 + statictot2 - CDbl(mskDisc.Text)) * CDbl(MET) / 100, gs_DecimalPlacesForAmounts)
+                                    txtMET.Text = FormatNumber(Math.Max(0.0, (statictot4 + statictot2 - CDbl(mskDisc.Text)) * CDbl(MET) / 100), gs_DecimalPlacesForAmounts)
                                 End If
                             Else
                                 txtMET.Text = statictot2 * CDbl(MET) / 100
@@ -175,7 +175,7 @@ Partial Public Class ManualInvoice
                                 If statictot4 + statictot3 > CDbl(mskDisc.Text) Then
                                     txtMET.Text = FormatNumber(((statictot2 + statictotaltax2) * CDbl(MET) / 100), gs_DecimalPlacesForAmounts)
                                 Else
-                                    txtMET.Text = FormatNumber(((statictot4 + statictot3 + statictot2 + statictotaltax2 - CDbl(mskDisc.Text)) * CDbl(MET) / 100), gs_DecimalPlacesForAmounts)
+                                    txtMET.Text = FormatNumber(Math.Max(0.0, (statictot4 + statictot3 + statictot2 + statictotaltax2 - CDbl(mskDisc.Text)) * CDbl(MET) / 100), gs_DecimalPlacesForAmounts)
                                 End If
                             Else
                                 txtMET.Text = FormatNumber(CDbl(((statictot2 + statictotaltax2) * CDbl(MET) / 100)), gs_DecimalPlacesForAmounts)
@@ -197,7 +197,7 @@ Partial Public Class ManualInvoice
                     End If
                     ' A ceiling of 0 means none. Otherwise the tax is held to the ceiling.
                     If msalias <> 0 Then
-                        If Val(txtMST.Text) > msalias Then
+                        If CDbl(txtMST.Text) > msalias Then
                             txtMST.Text = msalias
                         End If
                     End If
@@ -207,13 +207,12 @@ Partial Public Class ManualInvoice
                         msalias = 0
                     End If
                     If msalias <> 0 Then
-                        If Val(txtMET.Text) > msalias Then
+                        If CDbl(txtMET.Text) > msalias Then
                             txtMET.Text = msalias
                         End If
                     End If
                 Catch ex As Exception
-                    statictot3 = 0
-                    statictotaltax2 = 0
+                    gp_ExceptionHandler(ex, False, "")
                 End Try
 
             End If
@@ -337,14 +336,14 @@ Partial Public Class ManualInvoice
                     ' 10% of 2,000 gives 200.
                     decRetAmt = Decimal.Parse(CDbl(Decimal.Parse(RetainagePercent, System.Globalization.NumberStyles.Currency) / 100) * lblTotal.Text, System.Globalization.NumberStyles.Currency)
 
-                    ' A max of 0 means uncapped. Above the max, retainage is the max less the
-                    ' RetainageAmount already held on this project. Example: max 1,000, held 900,
-                    ' so 100.
-                    If Decimal.Parse(RetMaxRetAmt, System.Globalization.NumberStyles.Currency) = 0 OrElse decRetAmt <= Decimal.Parse(RetMaxRetAmt, System.Globalization.NumberStyles.Currency) Then
+                    ' A max of 0 means uncapped. When held plus new retainage passes the max,
+                    ' retainage is the max less the RetainageAmount already held on this project,
+                    ' never below 0. Example: max 1,000, held 900, so 100.
+                    If Decimal.Parse(RetMaxRetAmt, System.Globalization.NumberStyles.Currency) = 0 OrElse decRetAmt + Decimal.Parse(RetAmt, System.Globalization.NumberStyles.Currency) <= Decimal.Parse(RetMaxRetAmt, System.Globalization.NumberStyles.Currency) Then
 
                         txtRetainage.Text = FormatCurrency(decRetAmt, gs_DecimalPlacesForAmounts)
                     Else
-                        txtRetainage.Text = FormatCurrency(CDec(RetMaxRetAmt) - CDec(RetAmt), gs_DecimalPlacesForAmounts)
+                        txtRetainage.Text = FormatCurrency(Math.Max(0D, CDec(RetMaxRetAmt) - CDec(RetAmt)), gs_DecimalPlacesForAmounts)
 
                     End If
                 End If
@@ -364,6 +363,7 @@ Partial Public Class ManualInvoice
             lblBalDue.Text = FormatCurrency(CDbl(lblTotal.Text) - CDbl(mskPaidToday.Text) - CDbl(txtRetainage.Text), CInt(Session("DecimalPlacesForAmounts")))
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
