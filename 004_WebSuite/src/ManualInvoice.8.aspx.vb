@@ -31,8 +31,8 @@ Partial Public Class ManualInvoice
             Dim lsProjectID As String = txtProjectID.Text.Trim
 
             Dim rows1() As DataRow = CType(Session("MInvdtProject"), DataTable).Select("ProjectID='" & Replace(lsProjectID, "'", "''") & "'")
-            ' Throws if the project is not in the cached project table. The empty Catch then
-            ' leaves the boxes unchanged.
+            ' Throws if the project is not in the cached project table. The Catch then
+            ' reports the error and clears the boxes.
             Dim lsClientID As String = rows1(0).Item("ClientID")
 
             'Get available retainer to apply for the project
@@ -80,6 +80,9 @@ Partial Public Class ManualInvoice
             txtClientRetainer.Text = FormatCurrency(CStr(liClientRetPaid - riClientRetAmtApplied), gs_DecimalPlacesForAmounts)
 
         Catch ex As Exception
+            txtRetAva.Text = ""
+            txtClientRetainer.Text = ""
+            gp_ExceptionHandler(ex, False, "")
         Finally
         End Try
     End Sub
@@ -170,6 +173,7 @@ Partial Public Class ManualInvoice
     Private Sub fp_AddListEntry()
         fs_MIDescription.Add("")
         fs_MIAmt.Add("")
+        fs_MITotalAmt.Add("")
 
         fs_PercentComplete.Add("")
         fd_MITax.Add(0)
@@ -330,11 +334,11 @@ Partial Public Class ManualInvoice
       txtMemo.Text = ""
       txtMST.Text = ""
       txtMET.Text = ""
+      fp_ProcessTEELforN()
       'Clearing datagrid
       f_dtManInv = Session("MInvmyTable")
-      ' If Session("MInvmyTable") is Nothing this throws. The Catch then skips every remaining
-      ' step up to the link visibility lines.
-      f_dtManInv.Clear()
+      ' If Session("MInvmyTable") is Nothing the clear is skipped.
+      If f_dtManInv IsNot Nothing Then f_dtManInv.Clear()
       fp_ResetGlobalVariables()
       fp_PopulateManualInvoiceGrid(0, False)
       grdManualInv.SelectedIndex = -1
@@ -355,8 +359,6 @@ Partial Public Class ManualInvoice
       lnkExpDetails.Enabled = Session("ViewExpDetails_BR")
       lnkRefreshTE.Enabled = True
 
-      fp_ProcessTEELforN()
-
       If fb_DeleteJournalEntries = True Then
         'Clean all the Projectjournal entries made for this invoice
         Dim lst_sqlString As String = "DELETE FROM ProjectJournal " &
@@ -369,6 +371,7 @@ Partial Public Class ManualInvoice
 
 
     Catch ex As Exception
+      gp_ExceptionHandler(ex, False, "")
     Finally
     End Try
 
@@ -472,7 +475,8 @@ Partial Public Class ManualInvoice
         bFino = True
         Session("MInvdtInvoice") = dtInvoice
       Catch ex As Exception
-
+        gp_ExceptionHandler(ex, False, "")
+        Exit Sub
       End Try
 
     End If
@@ -525,7 +529,7 @@ Partial Public Class ManualInvoice
       Session("MInvdtBS") = dtBS
 
     Catch ex As Exception
-
+      gp_ExceptionHandler(ex, False, "")
     End Try
   End Sub
 
