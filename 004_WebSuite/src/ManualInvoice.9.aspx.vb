@@ -13,7 +13,15 @@ Partial Public Class ManualInvoice
     Private Shared fs_CurrTaxAmt As String
     Private Shared fs_CurrTotal As String
 
-    Private Shared fb_WarningDisplayed As Boolean
+    Private Property fb_WarningDisplayed As Boolean
+        Get
+            Dim oValue As Object = ViewState("fb_WarningDisplayed")
+            Return oValue IsNot Nothing AndAlso CBool(oValue)
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_WarningDisplayed") = value
+        End Set
+    End Property
 
 #Region "Declarations"
 
@@ -71,7 +79,7 @@ Partial Public Class ManualInvoice
             End Try
 
             ' CDate(Nothing) gives the default date rather than throwing. A non-date string throws
-            ' to the outer Catch, and then none of the resets below run.
+            ' to the outer Catch, and the totals and amount fields are still reset in Finally.
             Dim dBillDFrom As Date = CDate(Session("TEdtFrom"))
             Dim dBillDTo As Date = CDate(Session("TEdtTo"))
 
@@ -88,6 +96,8 @@ Partial Public Class ManualInvoice
             ddPrevInvoice.SelectedValue = ""
             ''populate controls
 
+        Catch ex As Exception
+        Finally
             lblTotal.Text = FormatCurrency("0", gs_DecimalPlacesForAmounts)
             ' Totals start at zero with gs_DecimalPlacesForAmounts decimal places. For example, 2
             ' places under en-US culture gives $0.00.
@@ -104,9 +114,6 @@ Partial Public Class ManualInvoice
             lblBalDue.Text = ""
             fs_CurrTaxAmt = "0"
             fs_CurrTotal = "0"
-
-        Catch ex As Exception
-        Finally
         End Try
     End Sub
 
