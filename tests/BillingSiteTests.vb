@@ -91,6 +91,20 @@ Public Class BillingSiteTests
         Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Bst quarterly'"))
     End Sub
 
+    ' An annual schedule memorized to repeat once shows one repetition when it is opened again.
+    <Fact>
+    Public Sub AnAnnualScheduleShowsItsRepetitions()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsID As String = NewInvoice("BST-906", "300").Trim("{"c, "}"c)
+        LoginSite.Execute("DELETE FROM RecurringSchedules WHERE RecurringName LIKE 'Bst%'")
+        Dim lsUrl As String = "Billing/MemorizedInvoicesMain.aspx?TransactionID=" & lsID & "&TransactionInvNum=BST-906&TransactionInvBillAmt=300&CalledFrom=IR"
+        LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, lcSession), "lnkSave", lcSession, "txtName=Bst yearly", "txtProcessedByEmp=SUPERVISOR", "txtStartDate=5/1/2026", "ddFrequency=Annually", "Expire=optRepeat", "txtRepeat=1")
+        Dim lsPage As String = LoginSite.GetPage("Billing/MemorizedInvoicesMain.aspx", lcSession)
+        Dim lsEdit As String = Regex.Match(lsPage, ">Bst yearly<.*?__doPostBack\(&#39;(gridMI\$ctl\d+\$imgEdit)", RegexOptions.Singleline).Groups(1).Value
+        Assert.Contains("value=""1"" name=""txtRepeat""", LoginSite.PostBack("Billing/MemorizedInvoicesMain.aspx", lsPage, lsEdit, lcSession))
+        LoginSite.Execute("DELETE FROM RecurringSchedules WHERE RecurringName LIKE 'Bst%'")
+    End Sub
+
     ' Retainer History lists the clients; a client's row shows the invoices that used its retainer.
     <Fact>
     Public Sub RetainerHistoryShowsAClientsInvoices()

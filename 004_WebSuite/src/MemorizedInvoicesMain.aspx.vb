@@ -134,9 +134,9 @@ Partial Class Billing_MemorizedInvoicesMain
                 Case "QUARTERLY"
                     iRepeat = DateDiff(DateInterval.Month, arrStartDate, arrStartDate.AddDays(CInt(iRepeat))) / 3
                 Case "SEMI-ANNUALLY"
-                    iRepeat = DateDiff(DateInterval.Year, arrStartDate, arrStartDate.AddDays(CInt(iRepeat))) * 2
+                    iRepeat = DateDiff(DateInterval.Month, arrStartDate, arrStartDate.AddDays(CInt(iRepeat))) / 6
                 Case "ANNUALLY"
-                    iRepeat = DateDiff(DateInterval.Year, arrStartDate, arrStartDate.AddYears(CInt(iRepeat)))
+                    iRepeat = DateDiff(DateInterval.Year, arrStartDate, arrStartDate.AddDays(CInt(iRepeat)))
             End Select
             txtRepeat.Text = iRepeat
         End If
@@ -219,6 +219,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 fp_FillGrid()
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
 
         End Try
     End Sub
@@ -540,6 +541,8 @@ Partial Class Billing_MemorizedInvoicesMain
             ' Retainer related Description
             If txtDescription.Text <> "" Then
                 ls_FieldList = ls_FieldList & "Description = '" & txtDescription.Text.Trim.Replace("'", "''") & "', "
+            Else
+                ls_FieldList = ls_FieldList & "Description = '', "
             End If
             'Retainer Related Frequency Schedule
             ls_FieldList = ls_FieldList & "Frequency = '" & ddFrequency.SelectedValue & "', "
@@ -579,6 +582,7 @@ Partial Class Billing_MemorizedInvoicesMain
             gf_ExecuteQuery(Session("cnGlobal"), ls_FieldList)
             Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_MemorizedInvoicesMain), "Conformation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Invoice updated successfully!'); </script>")
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
     Private Sub fp_SaveSchedule()
@@ -782,7 +786,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 ls_FieldValue = ls_FieldValue & "{guid {" & ls_RecurringID & "}} , "
 
                 ls_FieldList = ls_FieldList & "TransactionID, "
-                ls_FieldValue = ls_FieldValue & "{guid {" & Replace(Request.QueryString("TransactionID"), "'", "''") & "}} , "
+                ls_FieldValue = ls_FieldValue & "{guid {" & New System.Guid(CStr(Request.QueryString("TransactionID"))).ToString & "}} , "
 
                 ls_FieldList = ls_FieldList & "LastUpdated "
                 ls_FieldValue = ls_FieldValue & "#" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "#"
@@ -806,6 +810,7 @@ Partial Class Billing_MemorizedInvoicesMain
             Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_MemorizedInvoicesMain), "Conformation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Invoice memorized successfully!'); </script>")
             lnkSave.Enabled = False 'Save is disabled after one click
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
