@@ -66,7 +66,9 @@ Partial Class Message_MessageList
             End If
         End If
 
-        Call gp_DeleteAttachedFiles(MessageID, "Messaging", FileAttachmentEntryType.Messaging)
+        If e.Item.Cells(11).Text.Trim <> "0" Then
+            Call gp_DeleteAttachedFiles(MessageID, "Messaging", FileAttachmentEntryType.Messaging)
+        End If
         Call gp_ChangeIDHistoryAddRecord(1, "MessageTable", MessageID, MessageID, Session("gs_UserID").ToString)
         Page.ClientScript.RegisterClientScriptBlock(GetType(Message_MessageList), "Alert Message",
                                             ("<script language=Javascript> gf_DisplayUpdateAddMessage('Message deleted successfully.'); </script>"))
@@ -98,7 +100,7 @@ Partial Class Message_MessageList
                     If gf_GetLinkFilesCount(FileAttachmentEntryType.Messaging, DataBinder.Eval(e.Item.DataItem, "MessageID").ToString, 0) <> "No file attached to this record." Then
                         CType(e.Item.FindControl("imgLinkFile"), LinkButton).ToolTip = gf_GetLinkFilesCount(FileAttachmentEntryType.Messaging, DataBinder.Eval(e.Item.DataItem, "MessageID").ToString, 0)
                         CType(e.Item.FindControl("imgLinkFile"), LinkButton).CssClass = "icon-paper-clip"
-                        CType(e.Item.FindControl("imgLinkFile"), LinkButton).Attributes.Add("onclick", "javascript:var Nwnd= window.open('../FileAttach/FileAttach.aspx" & "?ID=" & DataBinder.Eval(e.Item.DataItem, "MessageID").ToString & "&Type=" & CStr(FileAttachmentEntryType.Messaging) & "','','" & Session("FileLinkingWindowsOpenParams") & ");Nwnd.focus(); return false;")
+                        CType(e.Item.FindControl("imgLinkFile"), LinkButton).Attributes.Add("onclick", "javascript:var Nwnd= window.open('../FileAttach/FileAttach.aspx" & "?ID=" & DataBinder.Eval(e.Item.DataItem, "MessageID").ToString & "&Type=" & CStr(FileAttachmentEntryType.Messaging) & "',''," & Session("FileLinkingWindowsOpenParams") & ");Nwnd.focus(); return false;")
                     End If
                 End If
         End Select
@@ -126,7 +128,11 @@ Partial Class Message_MessageList
         Try
             ' Any error while changing page is swallowed and leaves the grid as it was rendered.
             gridMessage.CurrentPageIndex = e.NewPageIndex
-            fp_BindGrid(CShort(e.NewPageIndex))
+            If ViewState("SortExpr_Msg") Is Nothing Then
+                fp_BindGrid(CShort(e.NewPageIndex))
+            Else
+                fp_BindGrid(CShort(e.NewPageIndex), 15, CStr(ViewState("SortExpr_Msg")))
+            End If
             gridMessage.SelectedIndex = -1
         Catch
         End Try
@@ -307,6 +313,7 @@ Partial Class Message_MessageList
             Session("LastSortOrder_Msg") = "ASC"
         End If
         Session("LastSortField_Msg") = strSortField
+        ViewState("SortExpr_Msg") = strSQLSort
 
         ' The page size is passed as 15 here to match the default of fp_BindGrid.
         fp_BindGrid(gridMessage.CurrentPageIndex, 15, strSQLSort)
@@ -333,7 +340,9 @@ Partial Class Message_MessageList
                     End If
                 End If
                 intCount = intCount + 1
-                Call gp_DeleteAttachedFiles(gridMessage.Items(lngRecordIndex).Cells(0).Text.Trim, "Messaging", FileAttachmentEntryType.Messaging)
+                If gridMessage.Items(lngRecordIndex).Cells(11).Text.Trim <> "0" Then
+                    Call gp_DeleteAttachedFiles(gridMessage.Items(lngRecordIndex).Cells(0).Text.Trim, "Messaging", FileAttachmentEntryType.Messaging)
+                End If
                 Call gp_ChangeIDHistoryAddRecord(1, "MessageTable", gridMessage.Items(lngRecordIndex).Cells(0).Text.Trim, gridMessage.Items(lngRecordIndex).Cells(0).Text.Trim, Session("gs_UserID").ToString)
             End If
         Next
