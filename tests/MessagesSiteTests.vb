@@ -38,4 +38,33 @@ Public Class MessagesSiteTests
         Assert.Contains(vbLf & "MST survey done</textarea>", lsForward)
     End Sub
 
+    ''' <summary>The view shows a message only to its sender or recipient, and its Delete leaves
+    ''' another user's message alone; an inbox message deleted from the view or from the list only
+    ''' goes to the trash (its sender still has it), so its attached files stay.</summary>
+    <Fact>
+    Public Sub OthersMessagesStayHiddenAndTrashedMessagesKeepTheirFiles()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM MessageTable WHERE MessageFrom = 'MSTE2'")
+        LoginSite.Execute("DELETE FROM LinkedFiles WHERE EmployeeID = 'MSTE2'")
+        For Each lsRow As String() In {New String() {"1", "MSTE3", "MST for someone else"}, New String() {"2", "SUPERVISOR", "MST plans attached"}, New String() {"3", "SUPERVISOR", "MST photos attached"}}
+            LoginSite.Execute("INSERT INTO MessageTable (MessageID, DeleteStatus, HasLinkedFiles, MessageDate, MessageReaded, MessageFrom, MessageTo, Message) VALUES (@p0, 0, -1, '2026-05-01 10:00:00', 0, 'MSTE2', @p1, @p2)",
+                              "{0A540F00-0000-4000-8000-00000000000" & lsRow(0) & "}", lsRow(1), lsRow(2))
+            LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID) VALUES (@p0, @p1, 16, 'mst.txt', 'MST file', 'MSTE2')",
+                              "{0A540F00-0000-4000-8000-0000000000F" & lsRow(0) & "}", "{0A540F00-0000-4000-8000-00000000000" & lsRow(0) & "}")
+        Next
+        Const lsOthers As String = "Message/MessageView.aspx?MessageID=0a540f00-0000-4000-8000-000000000001&DeleteStatus=2"
+        Dim lsView As String = LoginSite.GetPage(lsOthers, lcSession)
+        Assert.DoesNotContain("MST for someone else", lsView)
+        LoginSite.PostBack(lsOthers, lsView, "lnkDelete", lcSession)
+        Assert.Equal("0|1", LoginSite.Scalar("SELECT DeleteStatus || '|' || (SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = MessageID) FROM MessageTable WHERE Message = 'MST for someone else'"))
+
+        Const lsMine As String = "Message/MessageView.aspx?MessageID=0a540f00-0000-4000-8000-000000000002&DeleteStatus=2"
+        LoginSite.PostBack(lsMine, LoginSite.GetPage(lsMine, lcSession), "lnkDelete", lcSession)
+        Dim lsList As String = LoginSite.GetPage("Message/MessageList.aspx", lcSession)
+        Dim lsRowName As String = Regex.Match(lsList, "(gridMessage\$ctl\d+)\$chkSelect""[^<]*(?:<[^<]*){0,12}MST photos attached").Groups(1).Value
+        Assert.NotEqual("", lsRowName)
+        LoginSite.PostBack("Message/MessageList.aspx", lsList, "lnkDelete", lcSession, lsRowName & "$chkSelect=on")
+        Assert.Equal("MST photos attached|2|1;MST plans attached|2|1", LoginSite.Scalar("SELECT group_concat(Message || '|' || DeleteStatus || '|' || (SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = MessageID), ';') FROM (SELECT * FROM MessageTable WHERE MessageTo = 'SUPERVISOR' AND MessageFrom = 'MSTE2' ORDER BY Message)"))
+    End Sub
+
 End Class

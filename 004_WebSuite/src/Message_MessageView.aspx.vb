@@ -40,9 +40,9 @@ Public Class Message_MessageView
 
         'get message info and display in the textbox
         If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
-            ls_Sql = "SELECT * FROM MessageTable WHERE (MessageID = '{" & fs_MessageId & "}')"
+            ls_Sql = "SELECT * FROM MessageTable WHERE (MessageID = '{" & fs_MessageId & "}')" & fs_getUserFilter()
         Else
-            ls_Sql = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}})"
+            ls_Sql = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}})" & fs_getUserFilter()
         End If
 
         Try
@@ -65,7 +65,6 @@ Public Class Message_MessageView
                 End If
                 txtMessage.Text += (Environment.NewLine & "Date : " & lo_Datareader("MessageDate"))
                 txtMessage.Text += (Environment.NewLine & Environment.NewLine & lo_Datareader("Message"))
-            End If
 
             'SET Message to readed 
             If Session("gs_UserID").ToString.ToUpper = lo_Datareader("MessageTo").ToString.ToUpper Then
@@ -78,10 +77,11 @@ Public Class Message_MessageView
 
                 gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_Sql)
             End If
+            End If
 
             lo_Count = gf_ExecuteQueryScalar("SELECT count(*) FROM MessageTable where MessageTo='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' and MessageReaded=0 AND DeleteStatus <> 2;", CType(Session("cnGlobal"), OleDbConnection))
 
-            lnkInbox.Text = "Inbox" & IIf(lo_Count = "" Or lo_Count = 0, "", " (" & lo_Count & ")")
+            lnkInbox.Text = "Inbox" & IIf(Convert.ToString(lo_Count) = "" OrElse Convert.ToString(lo_Count) = "0", "", " (" & lo_Count & ")")
 
 
         Catch ex As Exception
@@ -91,6 +91,11 @@ Public Class Message_MessageView
             gp_CloseReader(lo_Datareader)
         End Try
     End Sub
+
+    Private Function fs_getUserFilter() As String
+        Dim ls_User As String = Replace(CStr(Session("gs_UserID")), "'", "''")
+        Return " AND (MessageFrom = '" & ls_User & "' OR MessageTo = '" & ls_User & "')"
+    End Function
 
     Private Sub fp_ImplementSecurities()
         If Session("giMS_AllowRead") = False Then
@@ -174,8 +179,12 @@ Public Class Message_MessageView
         Dim lo_MessageGuid As Guid
 
         If Request("MessageID") <> Nothing AndAlso Guid.TryParse(Request("MessageID"), lo_MessageGuid) Then
+            If Session("giMS_AllowDelete") = False OrElse CInt(gf_ExecuteQueryScalar("SELECT COUNT(*) FROM MessageTable WHERE MessageID =" & gf_AppendSQLInsertString(Request("MessageID"), "GUID", Session("gs_DataProvider")) & fs_getUserFilter() & ";", CType(Session("cnGlobal"), OleDbConnection))) = 0 Then
+                Exit Sub
+            End If
             If Me.ViewState("DeleteStatus") <> "0" Then
                 gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "DELETE FROM MessageTable WHERE MessageID IN('" & Request("MessageID") & "')")
+                gp_DeleteAttachedFiles(Request("MessageID"), "Messaging", FileAttachmentEntryType.Messaging)
             Else
 
                 If Request.QueryString("DeleteStatus") IsNot Nothing Then
@@ -188,7 +197,6 @@ Public Class Message_MessageView
 
             End If
 
-            gp_DeleteAttachedFiles(Request("MessageID"), "Messaging", FileAttachmentEntryType.Messaging)
             Response.Redirect("MessageList.aspx")
         End If
     End Sub
