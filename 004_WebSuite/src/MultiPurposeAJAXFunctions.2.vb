@@ -116,7 +116,7 @@ Partial Public Class MultiPurposeAJAXFunctions
                 ' On 15 Mar: 15 Feb, then 1 Feb, then 1 Mar, then 28 Feb. The start stays at the
                 ' session start date.
                 ld_ToDate = DateAdd(DateInterval.Month, -1, Today)
-                ld_ToDate = DateAdd(DateInterval.Day, (-Today.Day + 1), ld_ToDate)
+                ld_ToDate = DateAdd(DateInterval.Day, (-ld_ToDate.Day + 1), ld_ToDate)
                 ld_ToDate = DateAdd(DateInterval.Month, 1, ld_ToDate)
                 ld_ToDate = DateAdd(DateInterval.Day, -1, ld_ToDate)
 
@@ -283,11 +283,11 @@ Partial Public Class MultiPurposeAJAXFunctions
             Case "LAST YEAR"
                 ld_FromDate = DateAdd(DateInterval.Year, -1, Today)
                 ls_Year = ld_FromDate.Year
-                ' "1/1/" reads the same in day-first and month-first cultures. The end date uses
-                ' the month name for the same reason.
+                ' "1/1/" reads the same in day-first and month-first cultures. The end date is
+                ' built from its year, month and day.
                 ld_FromDate = "1/1/" + ls_Year
                 ld_FromDate = FormatDateTime(ld_FromDate, DateFormat.ShortDate)
-                ld_ToDate = "December 31 " + ls_Year
+                ld_ToDate = New Date(CInt(ls_Year), 12, 31)
                 ld_ToDate = FormatDateTime(ld_ToDate, DateFormat.ShortDate)
 
             Case "TODAY"
@@ -298,14 +298,17 @@ Partial Public Class MultiPurposeAJAXFunctions
                 ld_FromDate = HttpContext.Current.Session.Item("gd_FromDate")
                 ld_ToDate = DateAdd(DateInterval.Year, -1, Today)
                 ls_Year = ld_ToDate.Year
-                ld_ToDate = "December 31 " + ls_Year
+                ld_ToDate = New Date(CInt(ls_Year), 12, 31)
                 ld_ToDate = FormatDateTime(ld_ToDate, DateFormat.ShortDate)
 
             Case "CUSTOM"
                 If (Not Request.QueryString("dateFrom") Is Nothing AndAlso Request.QueryString("dateFrom") <> "") Then
-                    ' This dateFrom conversion sits outside a Try, so text that cannot convert
-                    ' raises instead of falling back to today.
-                    ld_FromDate = Request.QueryString("dateFrom")
+                    ' Text that cannot convert falls back to today, as for dateTo.
+                    Try
+                        ld_FromDate = Request.QueryString("dateFrom")
+                    Catch ex As Exception
+                        ld_FromDate = DateTime.Now.ToShortDateString()
+                    End Try
                 Else
                     ld_FromDate = Today
                 End If

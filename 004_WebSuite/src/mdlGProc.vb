@@ -190,7 +190,7 @@ Proc_1:
                 ' This builds Jan 1 of the previous calendar year.
                 ld_StaticStartDate = CDate("1/1/" & ls_YearEnd)
                 ld_StaticStartDate = FormatDateTime(ld_StaticStartDate, DateFormat.ShortDate)
-                ld_StaticEndDate = CDate("December 31 " & ls_YearEnd)
+                ld_StaticEndDate = New Date(CInt(ls_YearEnd), 12, 31)
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
 
             Case "TODAY'S DATE", "TODAY"
@@ -205,7 +205,7 @@ Proc_1:
             Case "AS OF LAST MONTH"
                 ld_StaticStartDate = CDate(HttpContext.Current.Session("gd_FromDate"))
                 ld_StaticEndDate = DateAdd(DateInterval.Month, -1, Today)
-                ld_StaticEndDate = DateAdd(DateInterval.Day, -Today.Day + 1, ld_StaticEndDate)
+                ld_StaticEndDate = DateAdd(DateInterval.Day, -ld_StaticEndDate.Day + 1, ld_StaticEndDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Month, 1, ld_StaticEndDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Day, -1, ld_StaticEndDate)
 
@@ -213,7 +213,7 @@ Proc_1:
                 ld_StaticStartDate = CDate(HttpContext.Current.Session("gd_FromDate"))
                 ld_StaticEndDate = DateAdd(DateInterval.Year, -1, Today)
                 ls_YearEnd = CStr(ld_StaticEndDate.Year)
-                ld_StaticEndDate = CDate("December 31 " & ls_YearEnd)
+                ld_StaticEndDate = New Date(CInt(ls_YearEnd), 12, 31)
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
 
             Case "LAST FISCAL YEAR"
