@@ -47,9 +47,9 @@ Partial Public Class MultiPurposeAJAXFunctions
         ' with nothing written.
         Try
             ls_sql = ""
-            ' This is a format pattern for JET's FORMAT. It uses the current culture's decimal
-            ' separator, so it becomes "0,00" where a comma is used.
-            ls_ZeroAmt = "0.00".Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator)
+            ' This is a format pattern for JET's FORMAT. Its "." is the decimal placeholder, which
+            ' FORMAT shows with the current culture's decimal separator.
+            ls_ZeroAmt = "0.00"
 
             ls_InvDate = Request.Params("InvDate")
             ls_TransactionID = Request.Params("TransactionID")
@@ -149,7 +149,7 @@ Partial Public Class MultiPurposeAJAXFunctions
                     ls_sql = ls_sql & "SELECT PayID FROM " _
                         & " TransactionTable " _
                         & " WHERE TransactionTable.TransactionInvNum = '" & Replace(ls_InvNum, "'", "''") & "' " _
-                        & " AND PayID<>Null)"
+                        & " AND PayID IS NOT Null)"
                 Case Else 'SQL
                     ls_sql = ls_sql & "SELECT PayID FROM " _
                         & " TransactionTable " _
