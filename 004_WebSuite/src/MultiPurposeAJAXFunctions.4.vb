@@ -285,7 +285,7 @@ Partial Public Class MultiPurposeAJAXFunctions
             Session("Security_UpdateValues") = Nothing
             Response.Write("false")
         Catch Excep As Exception
-            Response.Write("false")
+            Response.Write("0")
         End Try
     End Sub
 
