@@ -256,11 +256,11 @@ Partial Public Class MultiPurposeAJAXFunctions
                     If TasksProjectTable.Columns.Contains("ProjectID") Then
                         ' the project data table is created with these columns and rows
                         ' SelectionFlag ProjectID ProjectName ProjectServiceCode ClientName	Category	Subcategory
-                        validProjectIDForSelectedEmployee = CBool(TasksProjectTable.Select("ProjectID = '" + currentProjectID.Trim() + "'").Length)
+                        validProjectIDForSelectedEmployee = CBool(TasksProjectTable.Select("ProjectID = '" + currentProjectID.Trim().Replace("'", "''") + "'").Length)
                     Else
                         ' the project data table is created with these columns and rows
                         ' ID		Description SelectionFlag
-                        validProjectIDForSelectedEmployee = CBool(TasksProjectTable.Select("ID LIKE '" + Split(currentProjectID, "|.")(0).Trim() + "%'").Length)
+                        validProjectIDForSelectedEmployee = CBool(TasksProjectTable.Select("ID LIKE '" + Split(currentProjectID, "|.")(0).Trim().Replace("'", "''") + "%'").Length)
                     End If
                 Catch ex As Exception
                     validProjectIDForSelectedEmployee = True ' so that it does not block the user
@@ -297,8 +297,8 @@ Partial Public Class MultiPurposeAJAXFunctions
             UncheckedProjectIdList = Uri.UnescapeDataString(Request.QueryString("UncheckedProjectIds"))
         End If
 
-        ProjectIdList = ProjectIdList.Replace(Chr(254), ",")
-        UncheckedProjectIdList = UncheckedProjectIdList.Replace(Chr(254), ",")
+        ProjectIdList = ProjectIdList.Replace("'", "''").Replace(Chr(254), ",")
+        UncheckedProjectIdList = UncheckedProjectIdList.Replace("'", "''").Replace(Chr(254), ",")
 
         Select Case action
             Case "ADD"
