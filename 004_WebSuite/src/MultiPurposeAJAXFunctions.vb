@@ -206,7 +206,7 @@ Partial Public Class MultiPurposeAJAXFunctions
             Session("ActivityExpenseTableAjx") = ldt
 
         Catch ex As Exception
-
+            Throw
         Finally
             If ldt IsNot Nothing Then
                 ldt.Dispose()
