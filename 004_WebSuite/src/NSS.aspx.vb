@@ -219,14 +219,14 @@ Public Class NSS
         If f_user.ToString.ToUpper = "SUPERVISOR" Then
             Page.MaintainScrollPositionOnPostBack = False
             Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('Security Profile','SUPERVISOR security cannot be changed.'); </script>")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Logout Script", "<script language=Javascript> LogoutNavigator(); </script>")
             Exit Sub
         End If
         ' In HOST mode an owner cannot apply a profile to their own account.
         If System.Web.HttpContext.Current.Session("Mode") = "HOST" AndAlso System.Web.HttpContext.Current.Session("IsOwner") = "-1" AndAlso f_user.ToString().ToUpper().ToUpper() = Session("gs_UserID").ToString().ToUpper() Then
             Page.MaintainScrollPositionOnPostBack = False
             Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript>BRINOMEXShowModalAlert('Security Profile','Owner account security cannot be changed.'); </script>")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Logout Script", "<script language=Javascript> LogoutNavigator(); </script>")
             Exit Sub
         End If
         Dim l_security As String = String.Empty
@@ -368,7 +368,7 @@ Public Class NSS
                 selectSettings = "SELECT Settings FROM SecurityTable WHERE ModuleID=0 AND EmployeeID = '" & fp_SqlText(emp(0)) & "'"
                 empSettings = gf_ExecuteQueryScalar(selectSettings, CType(Session("cnGlobal"), OleDbConnection))
                 If empSettings.Trim = "" Then
-                    empSettings = DoEncrypt(f_user) & "|"
+                    empSettings = DoEncrypt(emp(0).ToString()) & "|"
                 Else
                     'we need to split the item
                     Split1 = Split(empSettings, "|")
@@ -435,12 +435,12 @@ Public Class NSS
             ' "Custom" is always the first entry, ahead of the stored profile names.
             dtTable.Rows.InsertAt(drRow, 0)
             cmdTemplate.DataSource = dtTable
-            cmdTemplate.DataBind()
             cmdTemplate.DataTextField = "myText"
             cmdTemplate.DataValueField = "myText"
+            cmdTemplate.DataBind()
 
         Catch exc As Exception
-
+            gp_ExceptionHandler(exc, False, "")
         End Try
 
         Try
