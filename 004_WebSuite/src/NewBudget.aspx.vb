@@ -125,9 +125,11 @@ Partial Public Class NewBudget
                     f_SQL = "INSERT INTO Budget(BudgetID,BudgetGroupDesc,Status,EmployeeID,FSID,FSExpID,LastUpdated,CreatedOn, HasLinkedFiles, ApprovalStatus)"
                     f_SQL += " VALUES('" & Replace(txtNewID.Text, "'", "''") & "','" & Replace(txtNewDesc.Text, "'", "''") & "','Active','" & Replace(lrst_Budget.Item("EmployeeID") & "", "'", "''") & "','" & Replace(lrst_Budget.Item("FSID") & "", "'", "''") & "','" & Replace(lrst_Budget.Item("FSExpID") & "", "'", "''") & "'," & fs_LastUpdated & "," & fs_LastUpdated & ","
                     f_SQL += " NULL, NULL );"
-                    gf_ExecuteQuery(Session("cnGlobal"), f_SQL)
+                    If gf_ExecuteQuery(Session("cnGlobal"), f_SQL) < 1 Then Throw New Exception("Unable to add " & txtNewID.Text)
                 Loop
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(NewBudget), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','Status: The " & Session("Budget_CustomLabel") & " could not be saved.'); </script>")
+                Exit Sub
             Finally
                 gp_CloseReader(lrst_Budget)
             End Try
@@ -162,6 +164,7 @@ Partial Public Class NewBudget
             Session("NewBudgetID") = txtNewID.Text.Trim
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NewBudget), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','Status: The " & Session("Budget_CustomLabel") & " could not be saved completely.'); </script>")
         Finally
             txtNewID.Text = ""
             txtNewDesc.Text = ""
