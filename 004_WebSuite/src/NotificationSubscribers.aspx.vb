@@ -29,6 +29,11 @@ Partial Class frmNotificationSubscribers
         Else
             obj_GetDataTable = New WebSuite.AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQENUMS.BQWS_DataBaseType.SQL)
         End If
+        If Session("MaximumRecords") IsNot Nothing Then
+            obj_GetDataTable.MaximumRecords = CInt(Session("MaximumRecords"))
+        Else
+            obj_GetDataTable.MaximumRecords = 1000
+        End If
 
         Dim blnActive As Boolean = False
         If chkActive.Checked Then
@@ -48,11 +53,6 @@ Partial Class frmNotificationSubscribers
             ViewState("orderby") = "EmployeeID  ASC"
             chkShowVendors.Text = "Show " & Session("VNDRCustonLabel")
 
-            If Session("MaximumRecords") IsNot Nothing Then
-                obj_GetDataTable.MaximumRecords = CInt(Session("MaximumRecords"))
-            Else
-                obj_GetDataTable.MaximumRecords = 1000
-            End If
             fp_GetData(fi_EntryType, fs_LinkedRecordID)
         End If
         lnkHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/notifications_list.htm',false);return false;")
@@ -94,7 +94,7 @@ Partial Class frmNotificationSubscribers
             grdNotification.PageIndex = e.NewPageIndex
             fp_GetData(fi_EntryType, fs_LinkedRecordID)
         Catch
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmNotificationSubscribers), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','The data could not be loaded.') ; </script>")
         End Try
     End Sub
     Private Sub grdNotification_RowCancelingEdit(ByVal sender As Object, ByVal e As GridViewCancelEditEventArgs) Handles grdNotification.RowCancelingEdit
@@ -211,6 +211,7 @@ Partial Class frmNotificationSubscribers
             lo_dt.Rows.Add(loNewRow)
             lo_da.Update(lo_dt)
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmNotificationSubscribers), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','The record could not be saved.') ; </script>")
         End Try
 
         grdNotification.EditIndex = -1
@@ -304,6 +305,7 @@ Partial Class frmNotificationSubscribers
 
             End If
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmNotificationSubscribers), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','The changes could not be saved.') ; </script>")
         End Try
     End Sub
     Protected Sub lnkClose_Click(sender As Object, e As EventArgs) Handles lnkClose.Click
