@@ -73,7 +73,7 @@ Public Class PTO_PTOEmail
         Dim s_Response As String
         If s_fromEmail = "" Then s_fromEmail = gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "SMTP_EMAIL_FROM", "", False, "")
 
-        s_Response = gf_SendEmail(txtTo.Text, "", "", s_fromEmail, "Approver:- " & Request.QueryString("to").Replace("$$", "&") & " has a Personal Time off request waiting for approval", txtAreaBody.Value)
+        s_Response = gf_SendEmail(txtTo.Text, "", "", s_fromEmail, "Approver:- " & If(Request.QueryString("to"), "").Replace("$$", "&") & " has a Personal Time off request waiting for approval", txtAreaBody.Value)
         Page.ClientScript.RegisterClientScriptBlock(GetType(PTO_PTOEmail), "Alert Message", "<script language=Javascript>  LogoutNavigator(true); </script>")
 
     End Sub
