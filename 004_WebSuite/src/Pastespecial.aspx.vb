@@ -26,6 +26,7 @@ Public Class Pastespecial
             fp_AttachJavaScriptAttributes()
             chkPasteDate.Focus()
         ElseIf Request.Form(postEventSourceID).Equals("txt_PasteProjID") Then
+            txt_PasteEmpID.Text = String.Empty
             fp_PasteSpecialGetEmployeeVendorTable()
         End If
     End Sub
@@ -45,7 +46,6 @@ Public Class Pastespecial
     End Sub
 
     Private Sub fp_PasteSpecialGetEmployeeVendorTable()
-        txt_PasteEmpID.Text = String.Empty
         Dim dtClass As AJAXEngine.GetDataTables
         ' Only "JET" selects Access. Any other provider value is treated as SQL.
         If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
@@ -53,7 +53,7 @@ Public Class Pastespecial
         Else
             dtClass = New AJAXEngine.GetDataTables(Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.SQL)
         End If
-        dtClass.CurrentEmployeeID = txt_PasteEmpID.Text
+        dtClass.CurrentEmployeeID = String.Empty
         dtClass.CurrentProjectID = txt_PasteProjID.Text
         dtClass.CurrentUserLoggedIn = Session("gs_UserID")
         dtClass.EmpFilter = Session("gs_EmpFilter")
