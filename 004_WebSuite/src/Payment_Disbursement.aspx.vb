@@ -52,8 +52,8 @@ Partial Public Class PaymentDisbursement
         Else
             If IIf(Request.UrlReferrer.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails) IsNot Nothing AndAlso IIf(Request.UrlReferrer.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails).Rows.Count > 0 Then
                 'when url is Payment.aspx
-                IIf(Request.UrlReferrer.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails).DefaultView.RowFilter = "[Inv #] = '" & "" & "' AND [ProjectID] = '" & "" & "'"
-                dtTotalServiceExpense = CType(IIf(Request.UrlReferrer.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable)
+                IIf(Request.UrlReferrer.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails).DefaultView.RowFilter = "[Inv #] = '" & CStr(Me.ViewState("fs_InvNo")).Trim.Replace("'", "''") & "' AND [ProjectID] = '" & CStr(Me.ViewState("fs_ProjectID")).Trim.Replace("'", "''") & "'"
+                dtTotalServiceExpense = CType(IIf(Request.UrlReferrer.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable).DefaultView.ToTable()
 
             Else
                 'Coming from Credit memo
@@ -91,7 +91,7 @@ Partial Public Class PaymentDisbursement
         End If
         Me.ViewState("fs_ProjectID") = IIf(Request.QueryString("pProjectId") = "", "", Request.QueryString("pProjectId").Trim())
         Me.ViewState("fs_InvNo") = IIf(Request.QueryString("pInvNum") = "", "", Request.QueryString("pInvNum").Trim())
-        lblIvoiceNoDisplay.Text = Me.ViewState("fs_InvNo")
+        lblIvoiceNoDisplay.Text = Server.HtmlEncode(CStr(Me.ViewState("fs_InvNo")))
         Dim ls_Replace As String = String.Empty
         If hdnPaymentMethod.Value = "NSF" Or hdnPaymentMethod.Value = "Debit" Then
             ls_Replace = CDbl(CType(PreviousPage.FindControl("hdnAmountAvailable"), HiddenField).Value) * -1
@@ -221,7 +221,7 @@ Partial Public Class PaymentDisbursement
                         Continue For
                     End If
                 End If
-                li_Rows = CI + 1
+                li_Rows += 1
             Next
             If CType(IIf(Me.ViewState("UrlReferrer").ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable) IsNot Nothing Then
                 gs_JsonString = objJS.Serialize(JSONHelper.DataTableToJson(CType(IIf(Me.ViewState("UrlReferrer").ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails), DataTable)))
