@@ -44,6 +44,7 @@ Public Class ProjectAddNewClient
             ls_Sql += " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "'"
         End If
         ls_Filters = gf_GetSettings(Session("cnGlobal"), "EMP_FILTERS", "", True, UCase(Session("gs_UserID")))
+        If ls_Filters.EndsWith(",") = True Then ls_Filters = ls_Filters.Substring(0, ls_Filters.Length - 1)
         If ls_Filters <> "" Then
             ls_Sql = ls_Sql & "AND EmployeeID IN(" & ls_Filters & ") "
         End If
@@ -91,6 +92,7 @@ Public Class ProjectAddNewClient
 
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
         End Try
     End Sub ' fp_FillClientManager
