@@ -54,6 +54,28 @@ Public Class ProjectCenterSiteTests
         Assert.DoesNotContain(">PC15TP1<", lsPage)
     End Sub
 
+    ' Paging while Find holds text goes on through the found projects, phases included, as the
+    ' first page lists them: fifteen projects and a phase make two pages of fifteen rows.
+    <Fact>
+    Public Sub FindPagesThroughTheFoundProjectsAndPhases()
+        Dim lcSession As System.Net.CookieContainer = fc_LoggedIn()
+        Const lsList As String = "ProjectCenter/frmProjectCenterListView.aspx"
+        Try
+            For i As Integer = 0 To 15
+                LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus, ParentProjectID, ProjectIsPhase, PercentComplete, NoTax, AutoApproveTE, ACRateSwitch, TEMemoRequired, ELMemoRequired, ProjectConType, ProjectConAmt, LastUpdated) " &
+                                  "VALUES (@p0, @p0, 'PC15TCLI', 'SUPERVISOR', 'Active', @p1, @p2, 10, 0, 0, 0, 0, 0, 'Hourly', 0, '2026-01-01 00:00:00')",
+                                  If(i = 0, "PC15F01:PH", "PC15F" & i.ToString("00")), If(i = 0, "PC15F01", ""), If(i = 0, "-1", "0"))
+            Next
+            Dim lsPage As String = LoginSite.PostBack(lsList, LoginSite.GetPage(lsList, lcSession), "", lcSession, "txtFind=PC15F", "cmdFind.x=1", "cmdFind.y=1")
+            Dim lfIDs = Function(psPage As String) Regex.Matches(psPage, ">(PC15F[^<]*)<").Cast(Of Match).Select(Function(m) m.Groups(1).Value)
+            Dim laFirst As String() = lfIDs(lsPage).ToArray()
+            lsPage = LoginSite.PostBack(lsList, lsPage, Regex.Match(lsPage, "gridProject\$ctl\d+\$ctl01(?=&#39;,&#39;&#39;\)"">&gt;<)").Value, lcSession, "txtFind=PC15F")
+            Assert.Equal(16, laFirst.Concat(lfIDs(lsPage)).Distinct().Count())
+        Finally
+            LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'PC15F%'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheJournalSavesListsUpdatesAndDeletesANote()
         Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP1")

@@ -36,7 +36,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             fs_sSQL = fs_sSQL.Replace("Project.ProjectIsPhase <> -1", "")
         End If
 
-        fdt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("pfs_sSQL"), _
+        fdt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), fs_sSQL, _
            gridProject.CurrentPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
         gp_BindGrid(gridProject, fdt)
 
@@ -69,6 +69,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             End If
         Else
             ' For the first time
+            Session("projectcenterlist_LastSortOrder") = "ASC"
             fs_OrderBy = e.SortExpression.ToString() & " ASC"
         End If
         Session("projcenter_OrderBy") = " ORDER BY " & fs_OrderBy
