@@ -108,10 +108,11 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
       End If
 
       ' The result is paged with the project grid's page index and row count. Any failure is
-      ' swallowed, leaving fdt_ProjectFlags as it was.
+      ' reported, leaving fdt_ProjectFlags as it was.
       fdt_ProjectFlags = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQLProjects, gridProject.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
 
     Catch ex As Exception
+      gp_ExceptionHandler(ex, False, "")
     End Try
 
   End Sub
@@ -185,7 +186,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
     Finally
 
-      lda_EmpMgrInfo.Dispose()
+      If lda_EmpMgrInfo IsNot Nothing Then lda_EmpMgrInfo.Dispose()
       fds_EmpMgr.Dispose()
 
     End Try
@@ -369,7 +370,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
       'Disabling the Linkbutton Project Id colmn if there are no linked projects
       If e.Item.Cells(3).Text.Replace("&nbsp;", "").Trim() <> "" Then
         'This sets the column back to blue and allows rowclick
-        e.Item.Cells(3).Attributes.Add("onclick", "javascript:window.location.href='../ToDo/Tasks.aspx?ProjectID=" & e.Item.Cells(3).Text & "&pParticularLinkedRecordID=" & Server.UrlEncode(e.Item.Cells(3).Text) & "&EntryType=" & CStr(3) & "' ")
+        e.Item.Cells(3).Attributes.Add("onclick", "javascript:window.location.href='../ToDo/Tasks.aspx?ProjectID=" & HttpUtility.JavaScriptStringEncode(Server.UrlEncode(e.Item.Cells(3).Text)) & "&pParticularLinkedRecordID=" & HttpUtility.JavaScriptStringEncode(Server.UrlEncode(e.Item.Cells(3).Text)) & "&EntryType=" & CStr(3) & "' ")
         e.Item.Cells(3).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
         e.Item.Cells(3).ToolTip = "Select Item"
       Else
