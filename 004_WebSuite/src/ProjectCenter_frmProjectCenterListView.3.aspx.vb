@@ -80,7 +80,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView : Inherits BasePage
                 ' Without " WHERE ", it is appended as is, so the SQL passed in must already end
                 ' where a condition can follow.
                 If pstrSQL.ToUpper().Contains(" WHERE ") Then
-                    pstrSQL = pstrSQL.Replace(" WHERE ", " WHERE " & lstrSQL & " AND ")
+                    pstrSQL = Replace(pstrSQL, " WHERE ", " WHERE " & lstrSQL & " AND ", 1, -1, CompareMethod.Text)
                 Else
                     pstrSQL = pstrSQL & lstrSQL
                 End If
@@ -88,7 +88,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView : Inherits BasePage
                 If Session("gs_UserID").ToUpper() <> "SUPERVISOR" Then
                     lstrSQL = " Project.EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "'"
                     If pstrSQL.ToUpper().Contains(" WHERE ") Then
-                        pstrSQL = pstrSQL.Replace(" WHERE ", " WHERE " & lstrSQL & " AND ")
+                        pstrSQL = Replace(pstrSQL, " WHERE ", " WHERE " & lstrSQL & " AND ", 1, -1, CompareMethod.Text)
                     Else
                         pstrSQL = pstrSQL & lstrSQL
                     End If
