@@ -294,7 +294,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             End If
 
             Select Case cmbViewBy.SelectedItem.Text
-                Case Session("gs_Project_CusLabels_0") & "s"
+                Case Session("gs_Project_CusLabels_0") & "s", Session("gs_Project_CusLabels_0") & " Groups"
                     blnEmployees = True
                     If txtFrom.Text = "" Or txtTo.Text = "" Then
                         vSQL = "SELECT ProjectID "
@@ -319,6 +319,10 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                         End If
 
                         vSQL &= "WHERE ProjectID BETWEEN '" & txtFrom.Text.Replace("'", "''") & "' AND '" & txtTo.Text.Replace("'", "''") & "' "
+                    End If
+                Case Else
+                    If txtFrom.Text <> "" And txtTo.Text <> "" Then
+                        vSQL &= " WHERE EmployeeID BETWEEN '" & txtFrom.Text.Replace("'", "''") & "' AND '" & txtTo.Text.Replace("'", "''") & "' "
                     End If
             End Select
 
