@@ -179,6 +179,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             fp_PopulateTEReviewerGrid(grdReviewer.CurrentPageIndex, False)
             grdReviewer.SelectedIndex = -1
         Catch Exc As Exception
+            gp_ExceptionHandler(Exc, False, "")
         End Try
     End Sub
 
@@ -198,6 +199,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             txtFrom.Focus()
 
         Catch Exc As Exception
+            gp_ExceptionHandler(Exc, False, "")
         End Try
     End Sub
 
@@ -338,13 +340,13 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             If Not String.IsNullOrEmpty(strUnAppStatInEL) Then
                 strUnAppStatInEL = Mid(strUnAppStatInEL, 1, strUnAppStatInEL.LastIndexOf(",")) & " )"
             End If
-            gf_ExecuteQuery(Session("cnGlobal"), strAppStatIn)
-            gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatIn)
-            gf_ExecuteQuery(Session("cnGlobal"), strAppStatInEL)
-            gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatInEL)
+            If Not String.IsNullOrEmpty(strAppStatIn) Then gf_ExecuteQuery(Session("cnGlobal"), strAppStatIn)
+            If Not String.IsNullOrEmpty(strUnAppStatIn) Then gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatIn)
+            If Not String.IsNullOrEmpty(strAppStatInEL) Then gf_ExecuteQuery(Session("cnGlobal"), strAppStatInEL)
+            If Not String.IsNullOrEmpty(strUnAppStatInEL) Then gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatInEL)
 
         Catch ex As Exception
-
+            Alert.Show("The approval could not be saved.\n" & ex.Message, "", False, "", Me.Page.Title)
         End Try
         fp_PopulateTEReviewerGrid(grdReviewer.CurrentPageIndex, True)
 

@@ -271,7 +271,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
 
             
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
