@@ -234,7 +234,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             End If
 
         Catch ex As Exception
-
+            Alert.Show("The billed status could not be updated.\n" & ex.Message, "", False, "", Me.Page.Title)
         End Try
         fp_PopulateTEReviewerGrid(grdReviewer.CurrentPageIndex, True)
     End Sub
