@@ -121,8 +121,8 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
     End Sub
 
     ''' <summary>
-    ''' Any exception here is swallowed, so a failed lookup leaves the pickers as they were without
-    ''' any message.
+    ''' Any exception here is traced and reported to the user with a message; the pickers are left
+    ''' as they were.
     ''' </summary>
     Private Sub fp_FillFromToCombos()
         Try
@@ -178,6 +178,8 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 End If
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            ClientScript.RegisterStartupScript(Me.GetType(), "FillFromToCombosError", "alert('The project list could not be loaded.');", True)
         End Try
     End Sub
 
