@@ -126,6 +126,19 @@ Public Class ProjectsSiteTests
         Assert.Contains("Project code cannot be left blank", LoginSite.PostBack("Project/ProjectClone.aspx", lsPage, "lnkSave", mcSession, "txtCloneCode="))
     End Sub
 
+    ' A clone whose new code holds an apostrophe gets the source's phases too (the check for a
+    ' free phase ID put the code unescaped into a filter, which threw and ended the clone).
+    <Fact>
+    Public Sub AProjectClonedToACodeWithAnApostropheGetsItsPhases()
+        NewProject("PST12", "To clone")
+        LoginSite.Execute("INSERT INTO Project (ProjectID, ProjectName, ParentProjectID, ProjectIsPhase, ClientID, EmployeeID, ProjectStatus, ProjectPhase) VALUES ('PST12:B', 'Phase B', 'PST12:01', -1, 'PSTC1', 'SUPERVISOR', 'Active', 'B')")
+        LoginSite.GetPage("Project/ProjectEdit.aspx?ProjectID=PST12%3a01&ProjectLevel=1", mcSession)
+        Dim lsPage As String = LoginSite.GetPage("Project/ProjectClone.aspx", mcSession)
+        LoginSite.PostBack("Project/ProjectClone.aspx", lsPage, "lnkSave", mcSession, "txtCloneCode=PSTO'Brien", "txtClonePhase=01")
+        Assert.Equal("1", Row("SELECT COUNT(*) FROM Project WHERE ParentProjectID='PSTO''Brien:01' AND ProjectIsPhase=-1"))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'PST12%' OR ProjectID LIKE 'PSTO''Brien%'")
+    End Sub
+
     <Fact>
     Public Sub TheHistoryTotalsTheProjectsInvoices()
         NewProject("PSTH", "With invoices")

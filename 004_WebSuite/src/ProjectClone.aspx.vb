@@ -344,7 +344,7 @@ Public Class ProjectClone
                 drNewItem("ParentProjectID") = DBNull.Value
                 drNewItem("QBLinkID") = DBNull.Value
 
-                If chklistProjectCloneSetting.Items(7).Selected = True Then
+                If chklistProjectCloneSetting.Items(8).Selected = True Then
                     'PRPC 110 Add Account ID to fields linked on the Project Copy page
                     If ldsProject.Rows(0).Item("IncomeAccountID") & "" <> "" Then
                         drNewItem("IncomeAccountID") = ldsProject.Rows(0).Item("IncomeAccountID")
@@ -363,7 +363,7 @@ Public Class ProjectClone
                     End If
 
                 End If
-                If chklistProjectCloneSetting.Items(8).Selected = True Then
+                If chklistProjectCloneSetting.Items(9).Selected = True Then
                     If IsDBNull(ldsProject.Rows(0).Item("ClassID")) = False AndAlso CType(ldsProject.Rows(0).Item("ClassID"), Guid) <> Guid.Empty Then
                         drNewItem("ClassID") = ldsProject.Rows(0).Item("ClassID")
                     Else
@@ -460,7 +460,7 @@ Public Class ProjectClone
 
 
             Catch ex As Exception
-
+                Throw
             End Try
 
             Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
@@ -564,22 +564,11 @@ Public Class ProjectClone
                     ql.Add(drChildNode("ProjectID"))
                     strBuilder.Append("'" & drChildNode("ProjectID") & "',")
 
-                    strQuery = " SELECT ProjectID from Project WHERE ParentProjectID = '" & Replace(drChildNode("ProjectID") & "", "'", "''") & "';"
-                    drChildNode2 = gf_ExecuteReader(strQuery, CType(Session("cnGlobal"), OleDbConnection))
-
-                    While drChildNode2.Read
-                        ql.Add(drChildNode2("ProjectID"))
-                        strBuilder.Append("'" & drChildNode2("ProjectID") & "',")
-                    End While
-
-                    gp_CloseReader(drChildNode2)
-
                 End While
 
-                DepthCount = 1
+                DepthCount += 1
 
                 gp_CloseReader(drChildNode)
-                ql.Clear()
 
             End While
 
@@ -651,7 +640,7 @@ Public Class ProjectClone
                 'Clone project children
                 Do
                     If CInt(gf_ExecuteQueryScalar("SELECT COUNT(ProjectID) FROM Project WHERE ProjectID='" & Replace(strNewID, "'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection))) <= 0 Then
-                        If CType(Session("ProjCloneData"), DataTable).Select("ProjectID='" & strNewID & "'").Length <= 0 Then
+                        If CType(Session("ProjCloneData"), DataTable).Select("ProjectID='" & Replace(strNewID, "'", "''") & "'").Length <= 0 Then
                             gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), strNewID, "Project", CType(Session("gs_DataProvider"), String), "")
                             Exit Do
                         End If
@@ -685,7 +674,7 @@ Public Class ProjectClone
 
         'Clone parent project
         If strParentProjID <> "" Then
-            fp_ClonePhase(strProjectID, strNewCode, strNewPhase, Desc, -1, strParentProjID)
+            If Not fp_ClonePhase(strProjectID, strNewCode, strNewPhase, Desc, -1, strParentProjID) Then Throw New Exception("Unable to clone phase " & strNewCode & ":" & strNewPhase)
             Try
 
                 'Copy control
@@ -711,7 +700,7 @@ Public Class ProjectClone
                 End If
 
             Catch ex As Exception
-
+                Throw
             End Try
         End If
 
@@ -749,7 +738,7 @@ Public Class ProjectClone
 
             If dsChild.Tables("TempClone").Rows.Count > 0 Then
 
-                Dim dr() = dsChild.Tables("TempClone").Select("ProjectID='" & cloneFrom & "'")
+                Dim dr() = dsChild.Tables("TempClone").Select("ProjectID='" & Replace(cloneFrom, "'", "''") & "'")
                 If dr.Length > 0 Then
                     Dim drCopy As DataRow
 
@@ -850,7 +839,7 @@ Public Class ProjectClone
 
 
                     dsChild.Tables("TempClone").Rows.Add(drCopy)
-                    WriteToEventLogFile(Session("gs_UserID").ToString, "Project", "New", CStr(Session("ProjectID") & " "))
+                    WriteToEventLogFile(Session("gs_UserID").ToString, "Project", "New", CStr(ls_NewProjectID & " "))
 
                 End If
 
@@ -936,7 +925,8 @@ Public Class ProjectClone
             End If
 
         Catch ex As Exception
-            'We don't want to exit the procedure; perhaps just display an error
+            'Pass the error on so that the caller can display it
+            Throw
         Finally
             dtTblCTRL = Nothing
             strCTRL_Table = ""
@@ -981,7 +971,7 @@ Public Class ProjectClone
             End If
 
         Catch ex As Exception
-
+            Throw
         Finally
 
         End Try
