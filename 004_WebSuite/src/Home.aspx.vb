@@ -87,7 +87,7 @@ Public Class Home
                 lstrSQL = "SELECT Count(ProjectID) "
                 lstrSQL &= " FROM Project "
                 ' Count the Projects based on the security settings
-                If Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" _
+                If (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" _
                   AndAlso (Session("gb_SecurityOn") = True And gf_GetSingleSecuritySetting(SecurityModuleID.Project, ProjectModuleIDs.MiscExpensesEmployeeControl) = 0) Then
                     lstrSQL += " INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE ControlType = 1 AND EmployeeID = '" & Session("gs_UserID") & "') EC "
                     lstrSQL &= " ON Project.ProjectID = EC.ControlID "
@@ -813,12 +813,12 @@ Public Class Home
                 lbytPosition += 1
             Next liCounter
 
-            If Session("gb_SecurityOn") = True And Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If Session("gb_SecurityOn") = True And (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 If lbytAccessType(ReminderModuleIDs.Reminder_Read - 1) = 0 Then Session("giReminder_AllowRead") = False
                 If lbytAccessType(ReminderModuleIDs.Reminder_Delete - 1) = 0 Then Session("giReminder_AllowDelete") = False
             End If
 
-            If Session("gb_SecurityOn") = True And Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If Session("gb_SecurityOn") = True And (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 Dim liIsSub As Integer
                 'For employee
                 liIsSub = CInt(gf_ExecuteQueryScalar("select IsSub from Employee where EmployeeID='" & Session("gs_UserID") & "'", Session("cnGlobal")))
@@ -905,7 +905,7 @@ Public Class Home
                 End Try
                 lbytPosition += 1
             Next liCounter
-            If Session("gb_SecurityOn") = True And Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If Session("gb_SecurityOn") = True And (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 If lbytAccessType(MessageModuleIDs.Message_Read - 1) = 0 Then Session("giMS_AllowRead") = False
                 If lbytAccessType(MessageModuleIDs.Message_Send - 1) = 0 Then Session("giMS_AllowSend") = False
                 If lbytAccessType(MessageModuleIDs.Message_Delete - 1) = 0 Then Session("giMS_AllowDelete") = False
@@ -984,7 +984,7 @@ Public Class Home
         lsVariableSQL = lsVariableSQL & " ON (WorkFlow.LinkedRecordID = LastWFItems.LinkedRecordID AND WorkFlow.WorkFlowType = LastWFItems.WorkFlowType AND WorkFlow.LastUpdated ="
         lsVariableSQL = lsVariableSQL & " LastWFItems.MaxofLastUpdated)"
         lsVariableSQL = lsVariableSQL & " WHERE (WorkFlow.EntryType = 8) AND (WorkFlow.WorkFlowAction=1 OR WorkFlow.WorkFlowAction=3) "
-        If Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+        If (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL += " AND (WorkFlow.SentTo='" & Session("gs_UserID") & "')"
         End If
         lsVariableSQL = lsVariableSQL & " ) WorkFlow "
@@ -1120,7 +1120,7 @@ Public Class Home
 
 #Region "Construction of SQL for Rejected Time"
 
-        If Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+        If (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL = "SELECT TimeEntry.EmployeeID, Employee.EmpFName, Employee.EmpLName, "
             lsVariableSQL = lsVariableSQL & "TimeEntry.ProjectID, Max(TimeEntry.ProjectName) AS MaxOfProjectName, "
             lsVariableSQL = lsVariableSQL & "Sum(TimeEntry.TEHours) AS SumOfTEHours, MAX(TimeEntry.TEDate) as MaxofTEDate, MIN(TimeEntry.TEDate) as MinofTEDate "
@@ -1195,7 +1195,7 @@ Public Class Home
         lsVariableSQL = lsVariableSQL & " ON (WorkFlow.LinkedRecordID = LastWFItems.LinkedRecordID AND WorkFlow.WorkFlowType = LastWFItems.WorkFlowType AND WorkFlow.LastUpdated ="
         lsVariableSQL = lsVariableSQL & " LastWFItems.MaxofLastUpdated)"
         lsVariableSQL = lsVariableSQL & " WHERE (WorkFlow.EntryType = 7) AND (WorkFlow.WorkFlowAction=1 OR WorkFlow.WorkFlowAction=3) "
-        If Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+        If (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL += " AND (WorkFlow.SentTo='" & Session("gs_UserID") & "')"
         End If
         lsVariableSQL = lsVariableSQL & " ) WorkFlow "
@@ -1309,7 +1309,7 @@ Public Class Home
 
 #Region "Construction of SQL for Rejected Expenses"
 
-        If Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+        If (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL = "SELECT Expenselog.EmployeeID, Employee.EmpFName, Employee.EmpLName, "
             lsVariableSQL = lsVariableSQL & "Project.ProjectID, Max(Project.ProjectName) AS MaxOfProjectName, "
             lsVariableSQL = lsVariableSQL & "Sum(Expenselog.ELChgAmt) AS SumofAmount, MAX(Expenselog.ELDate) as MaxofELDate, MIN(Expenselog.ELDate) as MinofELDate "
@@ -1433,7 +1433,7 @@ Public Class Home
         lsVariableSQL = lsVariableSQL & " ) LastWFItems"
         lsVariableSQL = lsVariableSQL & " ON (WorkFlow.LinkedRecordID = LastWFItems.LinkedRecordID AND WorkFlow.WorkFlowType = LastWFItems.WorkFlowType AND WorkFlow.LastUpdated = LastWFItems.MaxofLastUpdated)"
         lsVariableSQL = lsVariableSQL & " WHERE (WorkFlow.EntryType = 9) AND (WorkFlow.WorkFlowAction=1 OR WorkFlow.WorkFlowAction=3) "
-        If Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+        If (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
             lsVariableSQL += " AND (WorkFlow.SentTo='" & Session("gs_UserID") & "".ToUpper & "')"
         End If
         lsVariableSQL = lsVariableSQL & " ) WorkFlow "

@@ -20,7 +20,7 @@ Partial Public Class Project_ProjectEdit
             ' Supervisor, and everyone when security is off or employee control is skipped, sees
             ' every client. Others only see clients that own at least one project linked to them
             ' in EmployeeControl with ControlType 1.
-            If Session("giProject_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If Session("giProject_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And (Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 lsSQL &= "INNER JOIN (SELECT DISTINCT Project.CLIENTID FROM Project INNER JOIN "
                 lsSQL &= "(SELECT ControlID FROM EmployeeControl WHERE ControlType =1 AND "
                 ' Single quotes are doubled so the user ID stays inside its SQL string literal.
@@ -49,9 +49,10 @@ Partial Public Class Project_ProjectEdit
             Dim newRow As DataRow = myTable.NewRow()
             newRow(0) = ""
             myTable.Rows.InsertAt(newRow, 0)
-            DirectCast(Session("ClientData"), System.Data.DataTable).Clear()
+            If Session("ClientData") IsNot Nothing Then DirectCast(Session("ClientData"), System.Data.DataTable).Clear()
             Session("ClientData") = myTable
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
         ' With FloodClientOnly, only the client list is rebuilt. The manager and project lists are
         ' left as they were.
@@ -81,6 +82,7 @@ Partial Public Class Project_ProjectEdit
             Session("ManagerData") = myTableEmp
             myTableEmp.Dispose()
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
         'PROJECT PHASES
@@ -113,6 +115,7 @@ Partial Public Class Project_ProjectEdit
             Session("ProjPhaseData") = myTableProjPhase
             myTableProjPhase.Dispose()
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
 Cleanup:
