@@ -324,7 +324,7 @@ Partial Public Class Project_ProjectEdit
             sRet = sb.ToString
             Return sRet
         Catch ex As Exception
-            Return sb.ToString = ""
+            Return sb.ToString.TrimEnd(","c)
         Finally
             gp_CloseReader(rdr)
         End Try

@@ -50,7 +50,7 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
 
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")
-            Return vParentProjectId.ToString = ""
+            Return vParentProjectId.ToString.TrimEnd(","c)
         Finally
             gp_CloseReader(vReader)
         End Try
