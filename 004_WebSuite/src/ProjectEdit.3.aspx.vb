@@ -84,11 +84,11 @@ Partial Public Class Project_ProjectEdit
         End If
         If Session("AllowAddNew_Proj") = True Then
             lnkClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/ProjectClone.aspx','ProjectClone','status=0,top=300,left=200,toolbar=0,height=550,scrollbars=0,resizable=0, width=550');Nwnd.focus();return false;")
+            lnkClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/ProjectClone.aspx','ProjectClone','status=0,top=300,left=200,toolbar=0,height=530,scrollbars=0,resizable=0, width=530');Nwnd.focus();return false;")
 
         ElseIf Session("AllowAddNew_Proj") = False Then
             lnkClone.Attributes.Remove("onclick")
         End If
-        lnkClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/ProjectClone.aspx','ProjectClone','status=0,top=300,left=200,toolbar=0,height=530,scrollbars=0,resizable=0, width=530');Nwnd.focus();return false;")
         'CR#31
         Session("Pro_Zip") = gf_chkMask("Project", "Zip")
         ' When no input mask can be applied for the zip field, a keypress filter is attached
