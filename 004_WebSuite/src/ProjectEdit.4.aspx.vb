@@ -145,7 +145,7 @@ Partial Public Class Project_ProjectEdit
             lnkAssign.Attributes.Add("onclick", "Javascript:window.location='../Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject';return false;")
         End If
         txtRetainage.Attributes.Add("onkeyup", "javascript:IsNumeric2(txtRetainage)")
-        txtRetainageMaxAmt.Attributes.Add("onkeyup", "javascript:IsNumeric2(txtRetainage)")
+        txtRetainageMaxAmt.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         txtFixedFee.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         txtFixedFee.Attributes.Add("onblur", "javascript:RatesEdited('txtFixedFee','" & gs_DecimalPlacesForRates & "');")
         txtFixedFeePercentage.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
