@@ -52,6 +52,17 @@ Public Class ProjectsSiteTests
         Assert.Equal("First renamed|Boston", Row("SELECT ProjectName||'|'||ProjectCity FROM Project WHERE ProjectID='PST1:01'"))
     End Sub
 
+    ' A new project's custom invoice number, left empty, starts from the company's last invoice
+    ' number, the digits inside its braces (the save took the length from the closing brace's place,
+    ' so "{1000}" gave "100").
+    <Fact>
+    Public Sub ACustomInvoiceNumberLeftEmptyTakesTheCompanysLastNumberWhole()
+        NewProject("PST11", "Own numbers", "chkCustInvoiceNo=on", "txtLastInvNo=")
+        Dim lsLast As String = Row("SELECT substr(LastInvNum, instr(LastInvNum, '{') + 1, instr(LastInvNum, '}') - instr(LastInvNum, '{') - 1) FROM Miscellaneous")
+        Assert.Equal("-1|" & lsLast, Row("SELECT UseCustomInvNum||'|'||InvNum FROM Project WHERE ProjectID='PST11:01'"))
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID='PST11:01'")
+    End Sub
+
     <Fact>
     Public Sub AProjectWithoutAManagerOrWithAnIDInUseIsRefused()
         Assert.Contains("The following fields are required", NewProject("PST3", "No manager", "txtMangr="))

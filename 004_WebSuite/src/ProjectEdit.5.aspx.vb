@@ -136,7 +136,7 @@ Partial Public Class Project_ProjectEdit
                 strLastInvNbr = String.Empty
                 strLastInvNbr = Session("LastInvNum").ToString().Trim()
                 If (Session("LastInvNum").ToString().Trim() <> "") Then
-                    txtLastInvNo.Text = (strLastInvNbr.Substring(strLastInvNbr.LastIndexOf("{") + 1, strLastInvNbr.LastIndexOf("}") - 2))
+                    txtLastInvNo.Text = (strLastInvNbr.Substring(strLastInvNbr.LastIndexOf("{") + 1, strLastInvNbr.LastIndexOf("}") - strLastInvNbr.LastIndexOf("{") - 1))
                 End If
 
             End If
