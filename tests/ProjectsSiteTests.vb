@@ -63,6 +63,17 @@ Public Class ProjectsSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID='PST11:01'")
     End Sub
 
+    ' The project's totals refreshed with the From date box cleared tell the error on the page (the
+    ' date was read outside the totals' error handling, and the request ended in an error page).
+    <Fact>
+    Public Sub TheTotalsRefreshedWithoutAFromDateKeepThePage()
+        NewProject("PST13", "Dates")
+        Dim lsUrl As String = "Project/ProjectEdit.aspx?ProjectID=PST13%3a01&ProjectLevel=1"
+        Dim lsPage As String = LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, mcSession), "lnkRefresh", mcSession, "txtFromDate=")
+        Assert.Contains("value=""Dates""", lsPage)
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID='PST13:01'")
+    End Sub
+
     <Fact>
     Public Sub AProjectWithoutAManagerOrWithAnIDInUseIsRefused()
         Assert.Contains("The following fields are required", NewProject("PST3", "No manager", "txtMangr="))

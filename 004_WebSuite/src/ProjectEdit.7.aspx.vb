@@ -52,8 +52,8 @@ Partial Public Class Project_ProjectEdit
         Dim CliRetainerAvl As Double
         Dim Decimal_Places As Short
 
-        Dim MinDate As String = MakeUSDATE(CDate(txtFromDate.Text), False)
-        Dim MaxDate As String = MakeUSDATE(CDate(txtToDate.Text), False)
+        Dim MinDate As String
+        Dim MaxDate As String
         ProjID = lblID.Text
         'Check if Decimal_Places set for this module
         Decimal_Places = CShort(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MODULE_MISC_DECIMAL_PLACES", "2", False, ""))
@@ -71,6 +71,8 @@ Partial Public Class Project_ProjectEdit
         Dim strProjList As String = String.Empty
 
         Try
+            MinDate = MakeUSDATE(CDate(txtFromDate.Text), False)
+            MaxDate = MakeUSDATE(CDate(txtToDate.Text), False)
             If chkCumulativeData.Checked Then
                 strProjList = ff_GetAllChildNodes(ProjID)
             Else
@@ -112,6 +114,7 @@ Partial Public Class Project_ProjectEdit
                 gp_CloseReader(dr)
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
+                Throw
             Finally
                 gp_CloseReader(dr)
             End Try
@@ -340,7 +343,7 @@ Partial Public Class Project_ProjectEdit
                 Case Else
                     sql = sql & "AND (Payment.PayDate >= #" & MinDate & "# AND Payment.PayDate <=#" & MaxDate & "#)"
             End Select
-            sql = sql & " GROUP BY TransactionTable.ProjectID;"
+            sql = sql & ";"
             dblScalarResult = gf_ExecuteQueryScalar(sql, CType(Session("cnGlobal"), OleDbConnection), "Double")
             If dblScalarResult <> 0 Then
                 dblRetainerPaidAmtApplied = dblScalarResult

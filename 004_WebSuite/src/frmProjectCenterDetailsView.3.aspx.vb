@@ -84,10 +84,8 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
         Dim sng_Total_Exp_Billed As Decimal 'holds calculated value of total expense billed
         Dim sng_Total_Exp_Billable As Decimal 'holds calculated value of total expense billable
 
-        ' These lines are outside the Try. Text that CDate cannot read as a date throws to the
-        ' caller, not to gp_ExceptionHandler.
-        Dim strFmtDtFromDate As String = MakeUSDATE(CDate(txtFromDate.Text), False)
-        Dim strFmtDtToDate As String = MakeUSDATE(CDate(txtToDate.Text), False)
+        Dim strFmtDtFromDate As String
+        Dim strFmtDtToDate As String
 
         strCPrID = hdnprojid.Value
 
@@ -115,6 +113,8 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
         ' Workaround: check if NULL and assign zero if true
 
         Try
+            strFmtDtFromDate = MakeUSDATE(CDate(txtFromDate.Text), False)
+            strFmtDtToDate = MakeUSDATE(CDate(txtToDate.Text), False)
             ' ff_GetAllChildNodes must return a ready-made list of quoted IDs, because its result
             ' goes directly into every IN (...) below.
             If chkCumulativeData.Checked = True Then
@@ -175,7 +175,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                     End If
                 End If
             Catch ex As Exception
-
+                Throw
             Finally
                 gp_CloseReader(rsLocalLaborBudget_Reader)
             End Try
@@ -467,9 +467,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 strSQL = strSQL & " AND (Payment.PayDate >= #" & strFmtDtFromDate & "# AND Payment.PayDate <=#" & strFmtDtToDate & "#)"
             End If
 
-            ' With GROUP BY the query returns one row per project that has matching rows. It
-            ' returns no row at all when nothing matches, and several rows in cumulative mode.
-            strSQL = strSQL & " GROUP BY TransactionTable.ProjectID;"
+            strSQL = strSQL & ";"
             dTotUnBilledLabBillAmt = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"), "Double")
 
             If dTotUnBilledLabBillAmt <> 0 Then
