@@ -48,6 +48,18 @@ Public Class BillingSiteTests
         Assert.Equal("Bst net 30|Bst second", LoginSite.Scalar("SELECT TransactionMemo || '|' || TransactionMemo2 FROM TransactionTable WHERE TransactionInvNum = 'BST-901'"))
     End Sub
 
+    ' Update Invoice No. renames the checked invoice and stores the printed-on date typed in its row.
+    <Fact>
+    Public Sub UpdateInvoiceNoRenamesTheCheckedInvoice()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        NewInvoice("BST-907", "80")
+        Dim lsPage As String = LoginSite.GetPage("Billing/InvReview.aspx", lcSession)
+        Dim lsRow As String = ReviewRow(lsPage, "BST-907")
+        lsPage = LoginSite.PostBack("Billing/InvReview.aspx", lsPage, lsRow & "$chkSelected", lcSession, lsRow & "$chkSelected=on")
+        LoginSite.PostBack("Billing/InvReview.aspx", lsPage, "lnkUpdateInvNo", lcSession, lsRow & "$chkSelected=on", lsRow & "$txtInvoiceNo=BST-908", lsRow & "$txtPrintedOn=5/6/2026")
+        Assert.Equal("2026-05-06", LoginSite.Scalar("SELECT substr(LastPrintedOn, 1, 10) FROM TransactionTable WHERE TransactionInvNum = 'BST-908'"))
+    End Sub
+
     ' Opened bare, as nothing but the review links it, Invoice Details is an empty form.
     <Fact>
     Public Sub InvoiceDetailsWithoutAnInvoiceIsAnEmptyForm()

@@ -159,8 +159,8 @@ Partial Public Class InvReview
             '----  update updateInvoicenumber
             strSQLString = "UPDATE TransactionTable "
             strSQLString = strSQLString & " SET TransactionTable.TransactionInvNum = '" & varTemp.Trim.Replace("'", "''") & "' "
-            strSQLString += ", TransactionTable.ReferenceNum = '" & Replace(gf_GETReferenceNum(varTemp.Trim), "'", "''") & "' "
-            strSQLString += ", TransactionTable.RFNumber = '" & Replace(gf_GetRFNumber(varTemp.Trim), "'", "''") & "' "
+            strSQLString += ", TransactionTable.ReferenceNum = '" & Replace(gf_GETReferenceNum(varTemp.Trim) & "", "'", "''") & "' "
+            strSQLString += ", TransactionTable.RFNumber = '" & Replace(gf_GetRFNumber(varTemp.Trim) & "", "'", "''") & "' "
             strSQLString += " WHERE TransactionTable.TransactionInvNum = '" & ldr(0)("Inv#").ToString().Replace("'", "''") & "';"
 
             gf_ExecuteQuery(Session("cnGlobal"), strSQLString)

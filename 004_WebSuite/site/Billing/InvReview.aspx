@@ -121,8 +121,8 @@
         <asp:BoundColumn DataField="ApprovalStatus" HeaderText="Status" SortExpression="ApprovalStatus" />
         <asp:TemplateColumn HeaderText="Template"><ItemTemplate><asp:TextBox ID="txtInvoiceTemplate" runat="server" Text='<%# Eval("InvFile") %>' /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" AlternateText="..." /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="Row" HeaderText="Row" SortExpression="Row" />
-        <asp:BoundColumn DataField="LastPrintedOn" HeaderText="Printed On" SortExpression="LastPrintedOn" />
-        <asp:BoundColumn DataField="LastEmailedOn" HeaderText="Emailed On" SortExpression="LastEmailedOn" />
+        <asp:TemplateColumn HeaderText="Printed On" SortExpression="LastPrintedOn"><ItemTemplate><asp:TextBox ID="txtPrintedOn" runat="server" Text='<%# Eval("LastPrintedOn") %>' /></ItemTemplate></asp:TemplateColumn>
+        <asp:TemplateColumn HeaderText="Emailed On" SortExpression="LastEmailedOn"><ItemTemplate><asp:TextBox ID="txtEmailedOn" runat="server" Text='<%# Eval("LastEmailedOn") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="ReferenceNum" HeaderText="Reference" SortExpression="ReferenceNum" />
         <asp:BoundColumn DataField="RFNumber" HeaderText="RF Number" SortExpression="RFNumber" />
         <asp:BoundColumn DataField="TransactionJointInv" HeaderText="Joint" SortExpression="TransactionJointInv" />
