@@ -60,6 +60,24 @@ Public Class BillingSiteTests
         Assert.Equal("2026-05-06", LoginSite.Scalar("SELECT substr(LastPrintedOn, 1, 10) FROM TransactionTable WHERE TransactionInvNum = 'BST-908'"))
     End Sub
 
+    ' Post turns a checked draft that has no custom number into an invoice with the next number.
+    <Fact>
+    Public Sub PostingADraftWithoutACustomNumberGivesItTheNextNumber()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsID As String = NewInvoice("BST-909", "90")
+        LoginSite.Execute("UPDATE TransactionTable SET TransactionInvNum = '<BST-909>', IsDraft = -1 WHERE TransactionID = @p0", lsID)
+        Try
+            Dim lsPage As String = LoginSite.GetPage("Billing/InvReview.aspx", lcSession)
+            lsPage = LoginSite.PostBack("Billing/InvReview.aspx", lsPage, "chkDraftInv", lcSession, "chkDraftInv=on")
+            Dim lsRow As String = ReviewRow(lsPage, "&lt;BST-909>")
+            lsPage = LoginSite.PostBack("Billing/InvReview.aspx", lsPage, lsRow & "$chkSelected", lcSession, "chkDraftInv=on", lsRow & "$chkSelected=on")
+            LoginSite.PostBack("Billing/InvReview.aspx", lsPage, "lnkMarkPrinted", lcSession, "chkDraftInv=on", lsRow & "$chkSelected=on")
+            Assert.Matches("^\d+\|0$", LoginSite.Scalar("SELECT TransactionInvNum || '|' || IsDraft FROM TransactionTable WHERE TransactionID = @p0", lsID))
+        Finally
+            LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionID = @p0", lsID)
+        End Try
+    End Sub
+
     ' Opened bare, as nothing but the review links it, Invoice Details is an empty form.
     <Fact>
     Public Sub InvoiceDetailsWithoutAnInvoiceIsAnEmptyForm()

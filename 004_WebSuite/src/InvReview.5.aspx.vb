@@ -366,7 +366,7 @@ Partial Public Class InvReview
                     Dim bCustomDraftInvNum As Boolean = False
 
                     If CType(gridIR.Items(row).FindControl("chkSelected"), CheckBox).Checked Then
-                        If (gridIR.Items(row).Cells(40).Text <> "") Then
+                        If (gridIR.Items(row).Cells(40).Text.Replace("&nbsp;", "") <> "") Then
                             bDO = gridIR.Items(row).Cells(40).Text
                             If Not bDO.Contains("<") Then bDO = "<" & bDO
                             If Not bDO.Contains(">") Then bDO = bDO & ">"
