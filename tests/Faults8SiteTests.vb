@@ -35,6 +35,15 @@ Public Class Faults8SiteTests
         Assert.Equal("Riga|0|0", LoginSite.Scalar("SELECT EmpCity || '|' || EPFedExtra || '|' || EPStateExtra FROM Employee WHERE EmployeeID = 'F8BLANK'"))
     End Sub
 
+    ''' <summary>An employee whose ID holds an apostrophe is saved.</summary>
+    <Fact>
+    Public Sub AnEmployeeWhoseIDHoldsAnApostropheIsSaved()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('F8O''BRIEN', 'Pat', 'O''Brien', 'Active', 0, 100, 50)")
+        Const View As String = EmployeeView & "?EmployeeID=F8O%27BRIEN"
+        LoginSite.PostBack(View, LoginSite.GetPage(View, mcSession), "lnkSave", mcSession, "txtEmpCity=Cork")
+        Assert.Equal("Cork", LoginSite.Scalar("SELECT EmpCity FROM Employee WHERE EmployeeID = 'F8O''BRIEN'"))
+    End Sub
+
     ''' <summary>A profile's module unticked and saved is still unticked when the profile is opened
     ''' again.</summary>
     <Fact>

@@ -464,7 +464,7 @@ Partial Public Class Employee_EmployeeView
                 lsql = lsql & gf_AppendSQLUpdateString("ReminderFor", txtMangr.Text, "String", "JET") & ""
             End If
 
-            lsql += " WHERE EmployeeID = '" & Session.Item("txtEmpID") & "';"
+            lsql += " WHERE EmployeeID = '" & Replace(Session.Item("txtEmpID"), "'", "''") & "';"
 
             '''''
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsql)
@@ -495,7 +495,7 @@ Partial Public Class Employee_EmployeeView
                 ''''''
                 lsql = "SELECT EmployeeID FROM WebUsers WHERE " & _
                                      " WebUsers.ProductID = '" & Session("ProdCode") & _
-                                     "' AND EmployeeID='" & Session.Item("txtEmpID") & "';"
+                                     "' AND EmployeeID='" & Replace(Session.Item("txtEmpID"), "'", "''") & "';"
                 ErrString = gf_ExecuteQueryScalar(lsql, Session.Item("cnGlobal"))
 
                 If ErrString = "" Then
@@ -511,7 +511,7 @@ Partial Public Class Employee_EmployeeView
                         If HttpContext.Current.Session("gs_DataProvider") = "SQL" Then
                             lsql = "INSERT INTO WebUsers (EmployeeID,Misc1,Misc2,LastUpdated,ProductID)"
 
-                            lsql += " VALUES('" & UCase(Session.Item("txtEmpID")) & "','" & Session("ProdCode") & "', '" & _
+                            lsql += " VALUES('" & Replace(UCase(Session.Item("txtEmpID")), "'", "''") & "','" & Session("ProdCode") & "', '" & _
                                 HttpContext.Current.Session("gs_ClientIPAddress") & "','" & _
                                  MakeUSDATE(DateTime.UtcNow, True) & "','" & _
                                 Session("ProdCode") & "');"
@@ -519,7 +519,7 @@ Partial Public Class Employee_EmployeeView
 
                             lsql = "INSERT INTO WebUsers (EmployeeID,Misc1,Misc2,LastUpdated,ProductID)"
 
-                            lsql += " VALUES('" & UCase(Session.Item("txtEmpID")) & "','" & Session("ProdCode") & "', '" & _
+                            lsql += " VALUES('" & Replace(UCase(Session.Item("txtEmpID")), "'", "''") & "','" & Session("ProdCode") & "', '" & _
                                 HttpContext.Current.Session("gs_ClientIPAddress") & "',#" & _
                                   MakeUSDATE(DateTime.UtcNow, True) & "#,'" & _
                                  Session("ProdCode") & "');"
@@ -530,7 +530,7 @@ Partial Public Class Employee_EmployeeView
                 End If
             Else
                 lsql = "SELECT EmployeeID FROM WebUsers WHERE " & _
-                                    " WebUsers.ProductID = '" & Session("ProdCode") & "' AND EmployeeID='" & Session.Item("txtEmpID") & "';"
+                                    " WebUsers.ProductID = '" & Session("ProdCode") & "' AND EmployeeID='" & Replace(Session.Item("txtEmpID"), "'", "''") & "';"
                 If gf_ExecuteQueryScalar(lsql, Session.Item("cnGlobal")) <> "" Then
                     gf_DeleteRecord(Session.Item("txtEmpID"), "EmployeeID", "WebUsers", Session("gs_DataProvider"), Session.Item("cnGlobal"))
                 End If
