@@ -305,7 +305,7 @@ Public Class EmployeeClone
                                 stgModuleSecurity = dt.Rows(lnCount)(1) & ""
                             End If
                         End If
-                        ff_setSecuritySettings(dt.Rows(lnCount)(0), EmpID, stgModuleSecurity, strMsg)
+                        If ff_setSecuritySettings(dt.Rows(lnCount)(0), EmpID, stgModuleSecurity, strMsg) <> 0 Then Throw New Exception(strMsg)
                     Next
                 Catch ex As Exception
                     Throw

@@ -183,9 +183,7 @@ Partial Public Class Employee_EmployeeView
                                     MySettingsObj_Temp = dt.Rows(ll_rows).Item(1) & ""
                                 End If
                             End If
-                            ' A failed write for one module is recorded in ls_strErrMsg but
-                            ' does not stop the loop, so a template can end up partly applied.
-                            Me.ff_setSecuritySettings(dt.Rows(ll_rows).Item(0), EmpID, MySettingsObj_Temp, ls_strErrMsg)
+                            If Me.ff_setSecuritySettings(dt.Rows(ll_rows).Item(0), EmpID, MySettingsObj_Temp, ls_strErrMsg) <> 0 Then Throw New Exception(ls_strErrMsg)
                         Next
                     Catch ex As Exception
                         lb_Failed = True
