@@ -166,6 +166,7 @@ Partial Public Class ListHandler
             ff_GetNextPage = gf_GetDataTable(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection),
                                                 HttpContext.Current.Session("lstsSQL"), pPageNumber, 30,
                                                 HttpContext.Current.Session("MaximumRecords"), True)
+            If ff_GetNextPage Is Nothing AndAlso (HttpContext.Current.Session("lstsSQL") & "").Trim() <> "" Then Throw New Exception("The list page could not be read.")
         Catch ex As Exception
             Throw
         End Try
@@ -215,6 +216,7 @@ Partial Public Class ListHandler
             ff_SortTable = gf_GetDataTable(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection),
                                            wSQL, pPageNumber, 30,
                                            HttpContext.Current.Session("MaximumRecords"), True)
+            If ff_SortTable Is Nothing AndAlso wSQL.Trim() <> "" Then Throw New Exception("The sorted list could not be read.")
             ' Saved back so later PageNumber requests page through the same order.
             HttpContext.Current.Session("lstsSQL") = wSQL
         Catch ex As Exception

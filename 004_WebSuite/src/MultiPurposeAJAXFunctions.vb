@@ -201,6 +201,7 @@ Partial Public Class MultiPurposeAJAXFunctions
             End Select
 
             ldt = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsSql, 1, 50, 1000, True) '12.02.2018 #4145 - Memory protection
+            If ldt Is Nothing Then Throw New Exception("The item list could not be read.")
 
             Session("VBActivityExpense") = ldt
             Session("ActivityExpenseTableAjx") = ldt

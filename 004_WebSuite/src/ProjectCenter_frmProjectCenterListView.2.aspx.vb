@@ -107,8 +107,8 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
       End If
 
-      ' The result is paged with the project grid's page index and row count. Any failure is
-      ' reported, leaving fdt_ProjectFlags as it was.
+      ' The result is paged with the project grid's page index and row count. A failed query
+      ' leaves fdt_ProjectFlags Nothing; other failures are reported and leave it as it was.
       fdt_ProjectFlags = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQLProjects, gridProject.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
 
     Catch ex As Exception

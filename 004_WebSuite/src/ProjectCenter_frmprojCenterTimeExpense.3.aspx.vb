@@ -340,10 +340,10 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             If Not String.IsNullOrEmpty(strUnAppStatInEL) Then
                 strUnAppStatInEL = Mid(strUnAppStatInEL, 1, strUnAppStatInEL.LastIndexOf(",")) & " )"
             End If
-            If Not String.IsNullOrEmpty(strAppStatIn) Then gf_ExecuteQuery(Session("cnGlobal"), strAppStatIn)
-            If Not String.IsNullOrEmpty(strUnAppStatIn) Then gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatIn)
-            If Not String.IsNullOrEmpty(strAppStatInEL) Then gf_ExecuteQuery(Session("cnGlobal"), strAppStatInEL)
-            If Not String.IsNullOrEmpty(strUnAppStatInEL) Then gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatInEL)
+            If Not String.IsNullOrEmpty(strAppStatIn) AndAlso gf_ExecuteQuery(Session("cnGlobal"), strAppStatIn) < 0 Then Throw New Exception("An approval update failed.")
+            If Not String.IsNullOrEmpty(strUnAppStatIn) AndAlso gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatIn) < 0 Then Throw New Exception("An approval update failed.")
+            If Not String.IsNullOrEmpty(strAppStatInEL) AndAlso gf_ExecuteQuery(Session("cnGlobal"), strAppStatInEL) < 0 Then Throw New Exception("An approval update failed.")
+            If Not String.IsNullOrEmpty(strUnAppStatInEL) AndAlso gf_ExecuteQuery(Session("cnGlobal"), strUnAppStatInEL) < 0 Then Throw New Exception("An approval update failed.")
 
         Catch ex As Exception
             Alert.Show("The approval could not be saved.\n" & ex.Message, "", False, "", Me.Page.Title)

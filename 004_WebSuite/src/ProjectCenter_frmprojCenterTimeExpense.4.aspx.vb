@@ -215,17 +215,17 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 str_ELSQL_UB = Mid(str_ELSQL_UB, 1, str_ELSQL_UB.LastIndexOf(",")) & " )"
             End If
 
-            If Not String.IsNullOrEmpty(str_TESQL) Then
-                gf_ExecuteQuery(Session("cnGlobal"), str_TESQL)
+            If Not String.IsNullOrEmpty(str_TESQL) AndAlso gf_ExecuteQuery(Session("cnGlobal"), str_TESQL) < 0 Then
+                Throw New Exception("A billed-status update failed.")
             End If
-            If Not String.IsNullOrEmpty(str_TESQL_UB) Then
-                gf_ExecuteQuery(Session("cnGlobal"), str_TESQL_UB)
+            If Not String.IsNullOrEmpty(str_TESQL_UB) AndAlso gf_ExecuteQuery(Session("cnGlobal"), str_TESQL_UB) < 0 Then
+                Throw New Exception("A billed-status update failed.")
             End If
-            If Not String.IsNullOrEmpty(str_ELSQL) Then
-                gf_ExecuteQuery(Session("cnGlobal"), str_ELSQL)
+            If Not String.IsNullOrEmpty(str_ELSQL) AndAlso gf_ExecuteQuery(Session("cnGlobal"), str_ELSQL) < 0 Then
+                Throw New Exception("A billed-status update failed.")
             End If
-            If Not String.IsNullOrEmpty(str_ELSQL_UB) Then
-                gf_ExecuteQuery(Session("cnGlobal"), str_ELSQL_UB)
+            If Not String.IsNullOrEmpty(str_ELSQL_UB) AndAlso gf_ExecuteQuery(Session("cnGlobal"), str_ELSQL_UB) < 0 Then
+                Throw New Exception("A billed-status update failed.")
             End If
 
 

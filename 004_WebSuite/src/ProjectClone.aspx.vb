@@ -918,7 +918,7 @@ Public Class ProjectClone
 
                         strCTRL_Table = strCTRL_Table & ");"
 
-                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strCTRL_Table)
+                        If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strCTRL_Table) < 0 Then Throw New Exception("A project control could not be copied.")
 
                     Next
                 End If
