@@ -130,11 +130,13 @@ Partial Public Class ManualInvoice
                             End If
                             f_dtManInv.Rows(i).Item("ArrayNum") = i
                             f_dtManInv.Rows(i).Item("ExpFlag") = fb_ExpFlag.Item(i)
-                            f_dtManInv.Rows(i).Item("ItemUnits") = fd_Units.Item(i)
-                            f_dtManInv.Rows(i).Item("ItemRate") = fd_Rate.Item(i)
+                            ' Empty units and rate are stored as 0, and a blank class as DBNull,
+                            ' as in the rebuild below.
+                            f_dtManInv.Rows(i).Item("ItemUnits") = If(fd_Units.Item(i) & "" = "", 0, fd_Units.Item(i))
+                            f_dtManInv.Rows(i).Item("ItemRate") = If(fd_Rate.Item(i) & "" = "", 0, fd_Rate.Item(i))
                             f_dtManInv.Rows(i).Item("IncomeAccountID") = f_AL_IncomeAccountID.Item(i)
                             f_dtManInv.Rows(i).Item("ExpenseAccountID") = f_AL_ExpenseAccountID.Item(i)
-                            f_dtManInv.Rows(i).Item("ClassID") = f_AL_ClassID.Item(i)
+                            f_dtManInv.Rows(i).Item("ClassID") = If(f_AL_ClassID.Item(i) & "" = "", CObj(DBNull.Value), f_AL_ClassID.Item(i))
 
                             ' The session copy is refreshed after every row, so rows processed
                             ' before a failure are kept.
@@ -263,8 +265,7 @@ Partial Public Class ManualInvoice
                         ' the table, so ArrayNum matches the index after empty rows are removed.
                         NewRow.Item("ArrayNum") = i
                         NewRow.Item("ExpFlag") = fb_ExpFlag.Item(i)
-                        ' Empty units and rate are stored as 0 here, while the in-place path
-                        ' stores the text as it is.
+                        ' Empty units and rate are stored as 0, as in the in-place path above.
                         If fd_Units.Item(i) <> "" Then
                             NewRow.Item("ItemUnits") = fd_Units.Item(i)
                         Else
