@@ -360,6 +360,28 @@ Public Class BillingSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
     End Sub
 
+    ' A stored manual invoice picked again from the invoice list shows the retainage it was stored
+    ' with: its own retainage is not counted a second time against the project's max (it showed
+    ' $400.00). A line added to it without units or class is taken without an error alert.
+    <Fact>
+    Public Sub AReopenedManualInvoiceKeepsItsRetainage()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM6", lcSession)
+        LoginSite.Execute("UPDATE Project SET RetainagePercent = 10, MaxRetainageAmt = 1000 WHERE ProjectID = @p0", lsProject)
+        Dim lsPage As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession, "grdManualInv$ctl02$txtNewDescription=Bst frame", "grdManualInv$ctl02$txtNewAmount=6000")
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession, "txtDateFrom=4/1/2026", "txtDateTo=4/30/2026"), "!btnNo", lcSession)
+        Assert.Equal("600", LoginSite.Scalar("SELECT CAST(RetainageAmount AS INTEGER) FROM TransactionTable WHERE ProjectID = @p0", lsProject))
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "ddInvNum", lcSession, "ddInvNum=" & LoginSite.Scalar("SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0", lsProject).Trim("{"c, "}"c).ToLower())
+        Assert.Contains("value=""$600.00"" name=""txtRetainage""", lsPage)
+        Assert.Contains("value=""$5,400.00"" name=""lblBalDue""", lsPage)
+        Assert.DoesNotContain("Expected type is", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession, "grdManualInv$ctl03$txtNewDescription=Bst trim", "grdManualInv$ctl03$txtNewAmount=1000"))
+        LoginSite.Execute("DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0)", lsProject)
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = @p0", lsProject)
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
+    End Sub
+
     ' Retainer invoices of a project, opened from the retainer history: an amount of 0 and a used
     ' number are refused, one is saved, edited from its row and deleted.
     <Fact>

@@ -329,6 +329,10 @@ Partial Public Class ManualInvoice
                     If RetAmt.Trim = "" Then
                         RetAmt = "0"
                     End If
+                    ' A stored invoice that is open has its own retainage in that sum: it is taken
+                    ' out, so only the project's other invoices count as held.
+                    Dim loOwnRet As Object = fp_RunWithParameters(True, Nothing, "SELECT SUM(RetainageAmount) FROM TransactionTable WHERE ProjectID = ? AND TransactionInvNum = ?", Me.txtProjectID.Text.Trim, Me.txtInv.Text.Trim)
+                    If loOwnRet IsNot Nothing AndAlso Not IsDBNull(loOwnRet) Then RetAmt = CDec(RetAmt) - CDec(loOwnRet)
                     If RetainagePercent.Trim = "" Then
                         RetainagePercent = "0"
                     End If
@@ -336,9 +340,9 @@ Partial Public Class ManualInvoice
                     ' 10% of 2,000 gives 200.
                     decRetAmt = Decimal.Parse(CDbl(Decimal.Parse(RetainagePercent, System.Globalization.NumberStyles.Currency) / 100) * lblTotal.Text, System.Globalization.NumberStyles.Currency)
 
-                    ' A max of 0 means uncapped. When held plus new retainage passes the max,
-                    ' retainage is the max less the RetainageAmount already held on this project,
-                    ' never below 0. Example: max 1,000, held 900, so 100.
+                    ' A max of 0 means uncapped. When held plus this invoice's retainage passes the
+                    ' max, retainage is the max less the RetainageAmount already held on this
+                    ' project's other invoices, never below 0. Example: max 1,000, held 900, so 100.
                     If Decimal.Parse(RetMaxRetAmt, System.Globalization.NumberStyles.Currency) = 0 OrElse decRetAmt + Decimal.Parse(RetAmt, System.Globalization.NumberStyles.Currency) <= Decimal.Parse(RetMaxRetAmt, System.Globalization.NumberStyles.Currency) Then
 
                         txtRetainage.Text = FormatCurrency(decRetAmt, gs_DecimalPlacesForAmounts)
