@@ -704,10 +704,6 @@ Partial Public Class Employee_Employee
 
 
     End Sub
-    Private Function fp_JsEscape(ByVal s As String) As String
-        Return s.Replace("\", "\\").Replace("'", "\'").Replace("<", "\x3C").Replace(">", "\x3E")
-    End Function
-
     Protected Sub gridEmp_ItemDataBound(ByVal sender As System.Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridEmp.ItemDataBound
         'Add onclick to Row
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
@@ -729,8 +725,8 @@ Partial Public Class Employee_Employee
         'Add onclick to Line number Column
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
             If e.Item.Cells(1).Text.Replace("&nbsp;", "").Trim <> "" Then
-                e.Item.Attributes("onclick") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & fp_JsEscape(e.Item.Cells(1).Text) & "',event,false);"
-                e.Item.Attributes("onmouseover") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & fp_JsEscape(e.Item.Cells(1).Text) & "',event,true);"
+                e.Item.Attributes("onclick") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(1).Text) & "',event,false);"
+                e.Item.Attributes("onmouseover") = "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(1).Text) & "',event,true);"
                 e.Item.Style("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
             Else
