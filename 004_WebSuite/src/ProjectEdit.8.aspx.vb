@@ -380,7 +380,7 @@ Partial Public Class Project_ProjectEdit
 
                     fp_MarkTEBillableStatus(True)
                 End If
-                If Session("ls_ConType") <> cmbContractType.SelectedValue And (Session("ls_ConType") = "Fixed" And cmbContractType.SelectedValue = "Overhead" Or cmbContractType.SelectedValue = "Marketing") Then
+                If Session("ls_ConType") <> cmbContractType.SelectedValue And (cmbContractType.SelectedValue = "Overhead" Or cmbContractType.SelectedValue = "Marketing") Then
                     Dim ls_msg1 As String
                     ls_msg1 = "Change detected to a marketing / overhead type " & Session("gs_Project_CusLabels_0") & ". "
                     ls_msg1 = ls_msg1 & " Time entries will automatically marked as NonBillable for this " & Session("gs_Project_CusLabels_0") & ""

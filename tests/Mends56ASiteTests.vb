@@ -1,0 +1,41 @@
+Imports Xunit
+
+' Issue 56 (helper A) through the running site, behind the login: the project screen and the
+' project notes. The rows this file makes have IDs that start with M56A; its projects are removed
+' after each test (the project lists' first page holds 30).
+<Collection("Site")>
+Public Class Mends56ASiteTests
+    Implements IDisposable
+
+    Private Const Edit As String = "Project/ProjectEdit.aspx?ProjectID=M56AP%3a01&ProjectLevel=1"
+    Private ReadOnly LoginSite As LoginSite
+    Private ReadOnly mcSession As System.Net.CookieContainer
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+        mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('M56AC', 'Fifty Six Co', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectCode, ProjectPhase, ProjectName, ClientID, EmployeeID, ProjectConType, ProjectConAmt, ProjectStatus, NoTax, ProjectIRate, ProjectIRateDays) " &
+                          "VALUES ('M56AP:01', 'M56AP', '01', 'Fifty six works', 'M56AC', 'SUPERVISOR', 'Hourly', 0, 'Active', 0, 0, 0)")
+        LoginSite.Execute("DELETE FROM ProjectJournal WHERE ProjectID LIKE 'M56A%'")
+    End Sub
+
+    ''' <summary>A project turned from Hourly to Overhead has its billable time entries marked
+    ''' non-billable, as one turned to Marketing has.</summary>
+    <Fact>
+    Public Sub AProjectTurnedOverheadMarksItsTimeNonBillable()
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, TEDate, EmployeeID, ProjectID, ActivityID, TEDescription, TEHours, TEBillRate, TEBill) " &
+                          "VALUES ('{0A56A000-0000-4000-8000-0000000000E1}', '2026-05-01 00:00:00', 'SUPERVISOR', 'M56AP:01', 'M56AA', 'M56A survey', 2, 50, -1)")
+        Dim lsPage As String = LoginSite.PostBack(Edit, LoginSite.GetPage(Edit, mcSession), "cmbContractType", mcSession, "cmbContractType=Overhead")
+        LoginSite.PostBack(Edit, lsPage, "lnkSave", mcSession, "cmbContractType=Overhead")
+        Assert.Equal("Overhead", LoginSite.Scalar("SELECT ProjectConType FROM Project WHERE ProjectID = 'M56AP:01'"))
+        Assert.Equal("0", LoginSite.Scalar("SELECT TEBill FROM TimeEntry WHERE TEID = '{0A56A000-0000-4000-8000-0000000000E1}'"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LoginSite.Execute("DELETE FROM ProjectJournal WHERE ProjectID LIKE 'M56A%'")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE TEID = '{0A56A000-0000-4000-8000-0000000000E1}'")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'M56AP:01'")
+    End Sub
+
+End Class
