@@ -47,7 +47,7 @@ Partial Public Class Project_ProjectEdit
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
                     strSQL = "SELECT * FROM Project where ParentProjectID = '" & strProject.Replace("'", "''") & "' and PhasePercent IS NOT NULL"
                 Else
-                    strSQL = "SELECT * FROM Project where ParentProjectID = '" & strProject.Replace("'", "''") & "' and PhasePercent <> NULL"
+                    strSQL = "SELECT * FROM Project where ParentProjectID = '" & strProject.Replace("'", "''") & "' and PhasePercent IS NOT NULL"
                 End If
                 Dim dt As New DataTable
                 Dim da As New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
