@@ -127,6 +127,7 @@ Partial Class Project_ProjectEdit
             Session("AllowRead_Class") = gf_GetSingleSecuritySetting(SecurityModuleID.Classes, ModuleFuncParameter.ReadSelf)
 
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then Throw
         End Try
 
 	End Sub
