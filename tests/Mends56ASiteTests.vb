@@ -32,6 +32,16 @@ Public Class Mends56ASiteTests
         Assert.Equal("0", LoginSite.Scalar("SELECT TEBill FROM TimeEntry WHERE TEID = '{0A56A000-0000-4000-8000-0000000000E1}'"))
     End Sub
 
+    ''' <summary>A project whose contract type, status and yes/no columns are empty opens with the
+    ''' whole form filled (the fill stopped at the first empty one, so a save wrote the rest back
+    ''' blank).</summary>
+    <Fact>
+    Public Sub AProjectWithEmptyTypeStatusAndFlagsOpensWhole()
+        LoginSite.Execute("UPDATE Project SET ProjectConType = NULL, ProjectStatus = NULL, MSTNoItemTax = NULL, METNoItemTax = NULL, ExpPartofContract = NULL, UseCustomInvNum = NULL, " &
+                          "ProjectControlOff = NULL, MaxRetainageAmt = NULL, NoTax = NULL, ProjectOther7 = 'M56A seventh' WHERE ProjectID = 'M56AP:01'")
+        Assert.Matches("value=""M56A seventh""[^>]*name=""txtOther7""", LoginSite.GetPage(Edit, mcSession))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM ProjectJournal WHERE ProjectID LIKE 'M56A%'")
         LoginSite.Execute("DELETE FROM TimeEntry WHERE TEID = '{0A56A000-0000-4000-8000-0000000000E1}'")

@@ -158,6 +158,7 @@ Partial Public Class Project_ProjectEdit
                 ' the default for this checkbox.
                 chkExpensePartOfContract.Checked = gf_GetSettings(Session("cnGlobal"), "FRMPROJECT_EXPENSE_PART_OF_CONTRACT", "0", False, "")
             Catch ex As Exception
+                gp_ExceptionHandler(ex, False, "")
             End Try
         End If
 
@@ -215,7 +216,7 @@ Partial Public Class Project_ProjectEdit
                     hdnOldClient.Value = txtClientAjax.Text.Trim
                     ' Session("ls_ConType") is written only for a non-empty contract type. For an
                     ' empty one it keeps the value from an earlier project.
-                    If lo_Read("ProjectConType") <> "" Then
+                    If lo_Read("ProjectConType") & "" <> "" Then
                         gf_HandleMissingComboItem(cmbContractType, lo_Read("ProjectConType"), False, True)
                         Session("ls_ConType") = lo_Read("ProjectConType")
                     End If
@@ -255,34 +256,34 @@ Partial Public Class Project_ProjectEdit
                     End If
 
                     txtMangr.Text = lo_Read("EmployeeID") & ""
-                    If lo_Read("ProjectStatus") <> "" Then
+                    If lo_Read("ProjectStatus") & "" <> "" Then
                         gf_HandleMissingComboItem(cmbStatus, lo_Read("ProjectStatus"), False, True)
                     End If
                     ' hiddenProjPhase receives the status, not the phase.
-                    hiddenProjPhase.Value = lo_Read("ProjectStatus")
+                    hiddenProjPhase.Value = lo_Read("ProjectStatus") & ""
                     txtProjPercentComplete.Text = lo_Read("PercentComplete") & ""
                     txtPONumber.Text = lo_Read("ProjectPONum") & ""
                     ' The "Main" status drives both this checkbox and the binding of ddHddAddLst
                     ' below.
-                    If lo_Read("ProjectStatus") = "Main" Then
+                    If lo_Read("ProjectStatus") & "" = "Main" Then
                         chkCumulativeData.Checked = True
                     Else
                         chkCumulativeData.Checked = False
                     End If
-                    chkMSTExcServiceTax.Checked = lo_Read("MSTNoItemTax") & ""
+                    chkMSTExcServiceTax.Checked = Not IsDBNull(lo_Read("MSTNoItemTax")) AndAlso CBool(lo_Read("MSTNoItemTax"))
 
-                    chkMETExcExpenseTax.Checked = lo_Read("METNoItemTax") & ""
+                    chkMETExcExpenseTax.Checked = Not IsDBNull(lo_Read("METNoItemTax")) AndAlso CBool(lo_Read("METNoItemTax"))
 
-                    chkExpensePartOfContract.Checked = lo_Read("ExpPartofContract") & ""
+                    chkExpensePartOfContract.Checked = Not IsDBNull(lo_Read("ExpPartofContract")) AndAlso CBool(lo_Read("ExpPartofContract"))
 
-                    chkCustInvoiceNo.Checked = lo_Read("UseCustomInvNum") & ""
-                    ChkPCOff.Checked = lo_Read("ProjectControlOff") & ""
+                    chkCustInvoiceNo.Checked = Not IsDBNull(lo_Read("UseCustomInvNum")) AndAlso CBool(lo_Read("UseCustomInvNum"))
+                    ChkPCOff.Checked = Not IsDBNull(lo_Read("ProjectControlOff")) AndAlso CBool(lo_Read("ProjectControlOff"))
 
                     txtLastInvNo.Text = lo_Read("InvNum") & ""
                     txtLastInvNoPrefix.Text = lo_Read("InvPrefix") & ""
                     txtLastInvNoSuffix.Text = lo_Read("InvPostFix") & ""
                     txtRetainage.Text = lo_Read("RetainagePercent") & ""
-                    txtRetainageMaxAmt.Text = FormatCurrency(lo_Read("MaxRetainageAmt") & "", gs_DecimalPlacesForAmounts)
+                    txtRetainageMaxAmt.Text = If(IsDBNull(lo_Read("MaxRetainageAmt")), "", FormatCurrency(lo_Read("MaxRetainageAmt") & "", gs_DecimalPlacesForAmounts))
                     ' When the minimum retainer is empty, txtMinRetainer is not assigned and keeps
                     ' its current text.
                     If lo_Read("MinimumRetainer") & "" <> "" Then
@@ -619,7 +620,7 @@ Partial Public Class Project_ProjectEdit
                         FSChildNodes.Add(lo_Read("ProjectIRate"))
                     End If
 
-                    txtInterestMonthly.Text = gf_ConvertUSNumToGlobalDecimal(lo_Read("ProjectIRate")) & ""
+                    txtInterestMonthly.Text = gf_ConvertUSNumToGlobalDecimal(lo_Read("ProjectIRate") & "")
                     txtInterestDays.Text = lo_Read("ProjectIRateDays") & ""
                     If Not IsDBNull(lo_Read("ProjectIRateDays")) Then
                         FSChildNodes.Add(lo_Read("ProjectIRateDays"))
@@ -692,14 +693,14 @@ Partial Public Class Project_ProjectEdit
                     Else
                         chkCtrlUnits.Checked = False
                     End If
-                    chkTaxExempted.Checked = lo_Read("NoTax") & ""
+                    chkTaxExempted.Checked = Not IsDBNull(lo_Read("NoTax")) AndAlso CBool(lo_Read("NoTax"))
                     ' Reset to "0" for every loaded project.
                     Session("CheckSameAsClient") = "0"
 
                     ' Only a "Main" project binds the collected address, account and tax values to
                     ' ddHddAddLst. Any other status empties FSChildNodes, so ddHddAddLst keeps
                     ' whatever it was bound to before.
-                    If lo_Read("ProjectStatus") = "Main" Then
+                    If lo_Read("ProjectStatus") & "" = "Main" Then
                         ddHddAddLst.DataSource = FSChildNodes
                         ddHddAddLst.DataBind()
                     Else
