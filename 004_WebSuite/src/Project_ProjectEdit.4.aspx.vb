@@ -28,8 +28,9 @@ Partial Public Class Project_ProjectEdit
 
         ' mAmt is a String, so the decimal from CDec is stored back as text and parsed again for
         ' the sign check.
-        mAmt = CDec(gf_ConvertUSNumToGlobalDecimal(txtContractAmt.Text))
+        mAmt = gf_ConvertUSNumToGlobalDecimal(txtContractAmt.Text)
         If IsNumeric(mAmt) = True Then
+            mAmt = CDec(mAmt)
             txtContractAmt.Text = FormatCurrency(mAmt, gs_DecimalPlacesForAmounts)
         Else
             txtContractAmt.Text = FormatCurrency(0, gs_DecimalPlacesForAmounts)
@@ -125,8 +126,8 @@ Partial Public Class Project_ProjectEdit
 
         'Check the phase setup of the project
         If (Not (fp_CheckPhasedProject())) Then
-            ' When the phase check fails, the client and manager lookups are skipped.
-            Exit Function
+            ' When the phase check fails, the entry is rejected before the client and manager lookups.
+            Return True
         End If
 
         '*    Validate Client and Manager 
