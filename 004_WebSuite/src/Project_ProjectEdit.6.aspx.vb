@@ -44,7 +44,7 @@ Partial Public Class Project_ProjectEdit
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 pSQL2 = "SELECT * FROM Project WHERE ParentProjectID = '" & lblID.Text.Trim.Replace("'", "''") & "' AND PhasePercent IS NOT NULL" 'Bug 231
             Else
-                pSQL2 = "SELECT * FROM Project WHERE ParentProjectID = '" & lblID.Text.Trim.Replace("'", "''") & "' AND PhasePercent <> NULL" 'Bug 231
+                pSQL2 = "SELECT * FROM Project WHERE ParentProjectID = '" & lblID.Text.Trim.Replace("'", "''") & "' AND PhasePercent IS NOT NULL" 'Bug 231
             End If
 
             dt = New DataTable
@@ -128,12 +128,12 @@ Partial Public Class Project_ProjectEdit
             End If
             'End Update Billing Address Info .......
 
-            If Not CDbl(Me.txtContractAmt.Text) = 0.0 And Not txtContractAmt.Text = "Infinity" Then
+            If txtContractAmt.Text <> "" AndAlso Not CDbl(Me.txtContractAmt.Text) = 0.0 And Not txtContractAmt.Text = "Infinity" Then
                 If IsNumeric(CDec(txtContractAmt.Text)) Then
-                    pSQL = pSQL & "ProjectConAmt = " & FormatNumber(CDec(txtContractAmt.Text), gs_DecimalPlacesForAmounts, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & " "
+                    pSQL = pSQL & "ProjectConAmt = " & CDec(txtContractAmt.Text).ToString("F" & gs_DecimalPlacesForAmounts, System.Globalization.CultureInfo.InvariantCulture) & " "
 
                 End If
-            ElseIf CDbl(txtContractAmt.Text) = 0.0 Or txtContractAmt.Text = "" Then
+            ElseIf txtContractAmt.Text = "" OrElse CDbl(txtContractAmt.Text) = 0.0 Then
                 pSQL = pSQL & "ProjectConAmt = 0  "
             End If
 
@@ -146,6 +146,8 @@ Partial Public Class Project_ProjectEdit
             Try
                 gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), pSQL)
             Catch ex As Exception
+                gp_ExceptionHandler(ex, False, "")
+                Return
             End Try
             'Write to log file
             Try
@@ -243,7 +245,7 @@ Partial Public Class Project_ProjectEdit
         Dim pHArr() As String
         Dim pDTSubPrj As DataTable
         Dim pIntPrjCnt As Integer
-        Dim pIntCntPercent As Integer
+        Dim pIntCntPercent As Double
 
         Try
             pSql = "SELECT * FROM Project WHERE ProjectID = '" & Session("ProjectID").ToString & "'"
@@ -296,7 +298,7 @@ Partial Public Class Project_ProjectEdit
             End If
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
