@@ -29,13 +29,13 @@ Partial Public Class Project_ProjectEdit
             strSQL = "SELECT  PGID & "" |. ""  & PGNAME& "" |. ""  & IsInActive AS ID, PGNAME AS NAME from ProjectGroup ;"
         End If
 
-        ' On failure the exception is swallowed and Session keeps any earlier ProjGroupData.
+        ' On failure the exception is reported and Session keeps any earlier ProjGroupData.
         Try
             dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 100, Session("MaximumRecords"), False)
 
             Session("ProjGroupData") = dt
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
 
         End Try
@@ -56,8 +56,8 @@ Partial Public Class Project_ProjectEdit
 
         ' A fresh transaction ID is generated on each click. The invoice number, amount and name
         ' are taken from the form as currently shown.
-        strParams = "TransactionID=" & Guid.NewGuid.ToString & "&TransactionInvNum=" & lblID.Text & "&TransactionInvBillAmt=" & txtContractAmt.Text _
-        & "&CalledFrom=Project&pName=" & txtName.Text.Trim
+        strParams = "TransactionID=" & Guid.NewGuid.ToString & "&TransactionInvNum=" & Server.UrlEncode(lblID.Text) & "&TransactionInvBillAmt=" & Server.UrlEncode(txtContractAmt.Text) _
+        & "&CalledFrom=Project&pName=" & Server.UrlEncode(txtName.Text.Trim)
 
         Response.Redirect("../Billing/MemorizedInvoicesMain.aspx?" & strParams)
     End Sub
@@ -80,8 +80,8 @@ Partial Public Class Project_ProjectEdit
         Try
             Dim lcmdQuery As String
             lcmdQuery = "SELECT COUNT(*) FROM PROJECT WHERE Project.ParentProjectID='" & Replace(lblID.Text, "'", "''") & "'"
-            ' A non-numeric count makes Integer.Parse throw. The empty Catch then skips printing,
-            ' but any history row saved above remains.
+            ' A non-numeric count makes Integer.Parse throw. The Catch then reports the error and
+            ' skips printing, but any history row saved above remains.
             Dim lcmd As Integer = Integer.Parse(gf_ExecuteQueryScalar(lcmdQuery, Session("cnGlobal")))
             ' If other projects name this one as their parent, the report selects those child
             ' phases. Otherwise it selects the project itself. Equal lower and upper bounds make
@@ -103,6 +103,7 @@ Partial Public Class Project_ProjectEdit
             gp_PrintReportNET("PV", pReportPath, sCriteria, pPage, sFormulaName, sFormulaValue, "", False, "", False, Nothing, "", False, False, "", Nothing, "", "")
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -127,6 +128,7 @@ Partial Public Class Project_ProjectEdit
             pReportPath = Session("ReportsPath") & "\Payment\Retainer Invoice with memo.rpt"
             gp_PrintReportNET("PV", pReportPath, sCriteria, pPage, sFormulaName, sFormulaValue, "", False, "", False, Nothing, "", False, False, "", Nothing, "", "")
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
         ' This runs after printing, whether or not the print succeeded.
         If hiddenconfirmRetainerInvoice.Value = "True" Then
@@ -154,6 +156,7 @@ Partial Public Class Project_ProjectEdit
             pReportPath = Session("ReportsPath") & "\Payment\Retainer Invoice (Template-2).rpt"
             gp_PrintReportNET("PV", pReportPath, sCriteria, pPage, sFormulaName, sFormulaValue, "", False, "", False, Nothing, "", False, False, "", Nothing, "", "")
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
         If hiddenconfirmRetainerInvoice.Value = "True" Then
             fp_saveRetainerHistory(lblID.Text.Trim, txtClientAjax.Text.Trim)
