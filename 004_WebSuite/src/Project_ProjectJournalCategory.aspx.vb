@@ -6,6 +6,8 @@ Imports System.Web.UI.WebControls
 Partial Class Project_ProjectJournalCategory
     Inherits System.Web.UI.Page
 
+    Friend Shared ReadOnly fo_JTypeLock As New Object
+
 
 #Region "Page Load Code"
 
@@ -56,7 +58,7 @@ Partial Class Project_ProjectJournalCategory
         gridJournalCategory.EditItemIndex = -1
         gridJournalCategory.ShowFooter = Session("giPJG_AllowAdd")
 
-        fp_FillGridJournal(gridJournalCategory.CurrentPageIndex)
+        fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, ViewState("OrderBy"))
     End Sub
 
 
@@ -81,7 +83,11 @@ Partial Class Project_ProjectJournalCategory
             If Not Guid.TryParse(ls_guid, lg_JTypeID) Then
                 Return
             End If
-            gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM ProjectJournaltype WHERE JTypeID IN('" & ls_guid & "')")
+            If UCase(Session("gs_DataProvider")) = "JET" Then
+                gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM ProjectJournaltype WHERE JTypeID IN({guid {" & lg_JTypeID.ToString("D") & "}})")
+            Else
+                gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM ProjectJournaltype WHERE JTypeID IN('" & ls_guid & "')")
+            End If
             Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Conformation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry deleted successfully.'); </script>")
             gridJournalCategory.EditItemIndex = -1
             gridJournalCategory.ShowFooter = Session("giPJG_AllowAdd")
@@ -94,6 +100,7 @@ Partial Class Project_ProjectJournalCategory
             fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, ViewState("OrderBy"))
 
         Catch ex As Exception
+            Alert.Show(ex.Message, "", False, "", Page.Title)
         End Try
 
     End Sub
@@ -165,6 +172,7 @@ Partial Class Project_ProjectJournalCategory
                         Return
                     End If
 
+                    SyncLock fo_JTypeLock
                     lds_JType = gf_ExecuteQueryScalar("SELECT MAX(JType) FROM ProjectJournaltype;", Session("cnGlobal"))
 
                     ls_sql = "INSERT INTO ProjectJournaltype (JTypeID,JType,Description,isInActive,isSystemType,LastUpdated)"
@@ -185,6 +193,7 @@ Partial Class Project_ProjectJournalCategory
                     End If
 
                     gf_ExecuteQuery(Session("cnGlobal"), ls_sql)
+                    End SyncLock
                     gridJournalCategory.EditItemIndex = -1
                     fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, ViewState("OrderBy"))
 
@@ -192,7 +201,7 @@ Partial Class Project_ProjectJournalCategory
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry saved successfully.','MID'); </script>")
 
                 Catch ex As Exception
-
+                    Alert.Show(ex.Message, "", False, "", Page.Title)
                 End Try
 
             Else
@@ -290,6 +299,7 @@ Partial Class Project_ProjectJournalCategory
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Journal Category List", "Modify", gf_CleanString(ls_Description))
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data Updated successfully.'); </script>")
             Catch ex As Exception
+                Alert.Show(ex.Message, "", False, "", Page.Title)
             End Try
         Else
             Alert.Show("Please enter Description.", "", False, "", Page.Title)
