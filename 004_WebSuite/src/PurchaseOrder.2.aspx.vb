@@ -222,7 +222,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
     ''' </summary>
     Private Function ff_getPONum() As String
         OldPNum = mdlGProc.gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "LASTPONUM", " ", False, "")
-        If OldPNum Is String.Empty Then
+        If Trim(CStr(OldPNum)) = "" Then
             ' With no stored value, 1000 is saved as the base and numbering starts at 1001.
             OldPNum = 1000
             mdlGProc.gf_WriteSettings(CType(Session("cnGlobal"), OleDbConnection), "LASTPONUM", OldPNum, False, "")
@@ -281,6 +281,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
         dt.Rows.Add(dr)
 
         cmbShipTo.DataValueField = "Val"
+        cmbShipTo.DataTextField = "ShipTo"
         cmbShipTo.DataSource = dt
         cmbShipTo.DataBind()
 
