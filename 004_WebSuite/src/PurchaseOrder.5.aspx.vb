@@ -86,7 +86,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             ' earlier list.
             Session("cProjectTableAjaxForPoDetails") = dt
         Catch ex As Exception
-
+            Session("cProjectTableAjaxForPoDetails") = Nothing
         Finally
             dt = Nothing
         End Try
