@@ -39,7 +39,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             End If
 
             ' guidPOID is always set, to an empty string when no order is selected.
-            If Not String.IsNullOrEmpty(Session.Item("POID")) Then
+            If Not String.IsNullOrEmpty(Convert.ToString(Session.Item("POID"))) Then
                 ViewState.Item("guidPOID") = Session.Item("POID")
             Else
                 Session.Item("POID") = ""
@@ -69,13 +69,14 @@ Partial Public Class PurchaseOrder_PurchaseOrder
                 End If
                 TxtMemmo.Text = ls_str
 
-                ' When PODate is null, ls_PODate keeps whatever value it held before.
+                ' When PODate is null, ls_PODate takes the date that a blank box gives.
                 If Not IsDBNull(dtrPurchaseOrder.Item("PODate")) Then
                     dtPODate = CDate(dtrPurchaseOrder.Item("PODate"))
                     Session.Item("ls_PODate") = dtPODate
                     txtPODate.Text = CStr(dtPODate)
                 Else
                     txtPODate.Text = ""
+                    Session.Item("ls_PODate") = ff_PODate()
                 End If
 
                 txtDueDate.Text = CStr(dtrPurchaseOrder("DueDate") & "")
