@@ -14,7 +14,7 @@ Partial Class PurchaseOrder_PurchaseOrder
         Dim blnUpdateValue As Boolean = True
         Dim ls_briefly As String
         Try
-            If Session("ls_PODate") <= Session("gs_ClosingDate") Then
+            If Session("ls_PODate") <= Session("gs_ClosingDate") Or ff_PODate() <= Session("gs_ClosingDate") Then
                 Me.Page.ClientScript.RegisterStartupScript   _
                 (GetType(PurchaseOrder_PurchaseOrder), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" + Page.Title + "','" & Session("PurchaseOrder_CustomLabel") & " date cannot be older than the closing date.'); </script>")
 
@@ -73,11 +73,11 @@ Partial Class PurchaseOrder_PurchaseOrder
             strQry = strQry & "ShipToType = '" & CStr(cmbShipTo.SelectedIndex) & "', "
             strQry = strQry & "ShipToAddress = '" & gf_CleanString(txtShipAddress.Text) & "', "
 
-            strQry = strQry & "POMemo = '" & gf_CleanString(TxtMemmo.Text) & "', "
+            strQry = strQry & "POMemo = '" & gf_CleanString(TxtMemmo.Text) & "' "
             If CDbl(Request.Form("HiddenInActivePO")) = 1 And Not ChkIsActive.Checked Then
-                strQry = strQry & "IsInActive = '" & If(ChkIsActive.Checked = True, 0, -1) & "' "
+                strQry = strQry & ", IsInActive = '" & If(ChkIsActive.Checked = True, 0, -1) & "' "
             ElseIf CDbl(Request.Form("HiddenInActivePO")) = 0 Then
-                strQry = strQry & "IsInActive = '" & If(ChkIsActive.Checked = True, 0, -1) & "' "
+                strQry = strQry & ", IsInActive = '" & If(ChkIsActive.Checked = True, 0, -1) & "' "
             End If
 
             ls_briefly = gf_GetBackendCompatibleGuidString(cmbPaymentTerm.SelectedValue.ToString())
@@ -259,6 +259,7 @@ Partial Class PurchaseOrder_PurchaseOrder
                 If UCase(Session("gs_DataProvider")) = "JET" Then   ' converting DataProvider name to Uppercase for comparing
                     'for MS Access
                     lc_Querry = lc_Querry & "WHERE POID={guid {" & lcPOID & "}};"
+                    fp_DeletePODetail(lcPOID, CBool(ViewState("DeleteWholePO")))
                 Else
                     'for Sql Server
                     lc_Querry = lc_Querry & "WHERE POID='{" & lcPOID & "}';"

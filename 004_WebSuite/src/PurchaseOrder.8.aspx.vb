@@ -8,7 +8,7 @@ Imports System.Web
 
 Partial Public Class PurchaseOrder_PurchaseOrder : Inherits BasePage
     ''' <summary>
-    ''' With pDeleteWholePO and the SQL provider and a non-empty POID, this deletes every line of
+    ''' With pDeleteWholePO and a non-empty POID, this deletes every line of
     ''' the order and exits. In every other case it deletes only the line selected in the grid, even
     ''' when pDeleteWholePO is True.
     ''' </summary>
@@ -20,21 +20,21 @@ Partial Public Class PurchaseOrder_PurchaseOrder : Inherits BasePage
 
                 ' String.Concat(pPOID, "") turns Nothing into "", so a null POID fails this test
                 ' instead of throwing.
-                If UCase(Session("gs_DataProvider")) = "SQL" AndAlso String.Concat(pPOID, "") <> "" Then
+                If String.Concat(pPOID, "") <> "" Then
 
                     Dim ldbCon As OleDbConnection = Session("cnGlobal")
                     Dim ldt As DataTable
-                    ldt = gf_GetDataTable2(ldbCon, "SELECT PurchaseOrderDetail.PODetailID FROM PurchaseOrderDetail WHERE POID='{" & fp_GuidText(pPOID) & "}';", True)
+                    ldt = gf_GetDataTable2(ldbCon, "SELECT PurchaseOrderDetail.PODetailID FROM PurchaseOrderDetail WHERE POID=" & gf_GetBackendCompatibleGuidString(fp_GuidText(pPOID)) & ";", True)
                     For Each row As Object In ldt.Rows
 
                         ' Received rows point at a detail line by PODetailID, so they are deleted
                         ' before their detail line. Reversing the order would leave received rows
                         ' whose PODetailID matches no line.
-                        lsSQLQuery = "DELETE FROM PurchaseOrderReceived WHERE PODetailID='{" & row(0).ToString & "}';"
+                        lsSQLQuery = "DELETE FROM PurchaseOrderReceived WHERE PODetailID=" & gf_GetBackendCompatibleGuidString(row(0).ToString) & ";"
 
                         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSQLQuery)
 
-                        lsSQLQuery = "DELETE FROM PurchaseOrderDetail WHERE PODetailID='{" & row(0).ToString & "}';"
+                        lsSQLQuery = "DELETE FROM PurchaseOrderDetail WHERE PODetailID=" & gf_GetBackendCompatibleGuidString(row(0).ToString) & ";"
 
                         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSQLQuery)
                     Next
