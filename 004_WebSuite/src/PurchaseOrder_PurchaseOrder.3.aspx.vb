@@ -210,7 +210,7 @@ Partial Class PurchaseOrder_PurchaseOrder
             If e.Item.ItemType = ListItemType.Item _
     Or e.Item.ItemType = ListItemType.EditItem _
     Or e.Item.ItemType = ListItemType.AlternatingItem Then
-                If Not IsNothing(e.Item.Cells(10).Text.Trim) Then
+                If e.Item.Cells(10).Text.Replace("&nbsp;", "").Trim <> "" Then
                     e.Item.Cells(10).Text = FormatCurrency(e.Item.Cells(10).Text.Trim, Session("No_Decimals"))
                 End If
 
