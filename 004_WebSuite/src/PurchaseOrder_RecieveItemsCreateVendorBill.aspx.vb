@@ -22,7 +22,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
     Dim daExpenseLog As OleDbDataAdapter
     Dim daTimeEntry As OleDbDataAdapter
     Dim daVendorBill As OleDbDataAdapter
-    Shared VendorGuid As Guid
+    Dim VendorGuid As Guid
     Dim OldVBNum
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -114,7 +114,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
     Sub fp_SetControlAttributes()
         Dim pAllowReceiveUnapprovedPO As Boolean = gf_GetSettings(Session("cnGlobal"), "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, "")
-        ImgListPONOS.Attributes.Add("OnClick", "javascript:GetFullList('txtBx=PONumbersWithID&ReqObj=0&reqtextbxName=TxtBxAjxListPON&flts=false&ReceivePOS=true&ReceivePOSAll=" & Session("Preserved_ChkAllState_RI") & "&pblnAllowApprovedPOSonly=" & pAllowReceiveUnapprovedPO & "','divFullList','TxtBxAjxListPON',true,'HiddenFieldPOID',1);")
+        ImgListPONOS.Attributes.Add("OnClick", "javascript:GetFullList('txtBx=PONumbersWithID&ReqObj=0&reqtextbxName=TxtBxAjxListPON&flts=false&ReceivePOS=true&ReceivePOSAll=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Session("Preserved_ChkAllState_RI") & "")) & "&pblnAllowApprovedPOSonly=" & pAllowReceiveUnapprovedPO & "','divFullList','TxtBxAjxListPON',true,'HiddenFieldPOID',1);")
         TxtBxAjxListPON.Attributes.Add("onfocus", "if(document.getElementById('HiddnDoPostBkPONO').value==1) __doPostBack('TxtBxAjxListPON','');")
         lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/receive_items_and_create_bill.htm',false);")
     End Sub
@@ -278,7 +278,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
             Dim dv As DataView = dtPoDet.DefaultView
             If Session("sortfield_PODetailRecieveItems") <> "" Then
-                If toggle Then
+                If CBool(Session("toggle_PODetailRecieveItems")) Then
                     dv.Sort = Session("sortfield_PODetailRecieveItems") & " ASC"
                 Else
                     dv.Sort = Session("sortfield_PODetailRecieveItems") & " DESC"
@@ -500,7 +500,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 ElseIf rsCust.Item("ShipToType") = 2 Then
                     txtShipToAjx.Text = rsCust.Item("ProjectID") & ""
                     lblShipTo.Text = Session("gs_Project_CusLabels_0") & " ID:"
-                ElseIf cmbShipTo.SelectedIndex = 4 Then
+                ElseIf rsCust.Item("ShipToType") = 3 Then
                     txtShipToAjx.Text = ""
                     lblShipTo.Text = ""
 
@@ -673,6 +673,10 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 daVendorBill.Update(dsVendorBill.Tables("VendorBill"))
                 daExpenseLog.Update(dsVendorBill.Tables("EL"))
                 daTimeEntry.Update(dsVendorBill.Tables("TE"))
+                mdlAP.gp_InsertVBIntoAPTables(VendorGuid.ToString(), mdlAP.PayeeType.VENDOR)
+                If Me.ViewState("LastVenBillNoCreatedThroRI") & "" <> "" Then
+                    gf_WriteSettings(Session("cnGlobal"), "VB_LASTVBNUM", Me.ViewState("LastVenBillNoCreatedThroRI"), False, "")
+                End If
             End If
 
             dutPODRDet.Rows.Add(drCurRow)
@@ -912,6 +916,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         Try
             If Trim(pLastInvNum) = "" Then
                 ff_AddCurlyBrackets = "{1000}"
+                Exit Function
             End If
             lsTemp = Trim(pLastInvNum)
 
@@ -1144,7 +1149,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             dsVendorBill.Tables("TE").Rows.Add(drCurRow)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -1371,7 +1376,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             dsVendorBill.Tables("EL").Rows.Add(drCurRow)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -1590,7 +1595,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         Try
             sortfield = e.SortExpression()
             Session("sortfield_PODetailRecieveItems") = sortfield
-            toggle = Not toggle
+            Session("toggle_PODetailRecieveItems") = Not CBool(Session("toggle_PODetailRecieveItems"))
             fp_BindGrid(gf_ExecuteQueryScalar("select POID from PurchaseOrder where PONumber='" & Me.TxtBxAjxListPON.Text.Replace("'", "''") & "'", Session("cnGlobal")).ToString(), Me.GridPODetail.CurrentPageIndex)
 
         Catch ex As Exception
@@ -1847,7 +1852,8 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
 
             VendorGuid = New Guid
         Catch ex As Exception
-
+            pSaveStatus = False
+            gp_ExceptionHandler(ex, False, "")
         Finally
         End Try
     End Sub
@@ -1856,7 +1862,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
         Session("FrmSubmitShowtheSubmitedOneRI") = Me.TxtBxAjxListPON.Text
         Session("FROM_PO") = True
 
-        Response.Redirect("../TimeExpense/SubmitForm.aspx?pPOID=" & Me.ViewState("POID_RI") & "&pPO_ApprovalStatus=" & Me.ViewState("ApprovalStatus_RI") & "&pPO_ApprovedBy=" & Me.ViewState("ApprovedBy_RI") & "&pShipToAdres_ProjCliOrCliCon=" & Me.ViewState("ShipToAdres_ProjCliOrCliCon_RI") & "&pCalledFrmRI=RI")
+        Response.Redirect("../TimeExpense/SubmitForm.aspx?pPOID=" & System.Web.HttpUtility.UrlEncode(Me.ViewState("POID_RI") & "") & "&pPO_ApprovalStatus=" & System.Web.HttpUtility.UrlEncode(Me.ViewState("ApprovalStatus_RI") & "") & "&pPO_ApprovedBy=" & System.Web.HttpUtility.UrlEncode(Me.ViewState("ApprovedBy_RI") & "") & "&pShipToAdres_ProjCliOrCliCon=" & System.Web.HttpUtility.UrlEncode(Me.ViewState("ShipToAdres_ProjCliOrCliCon_RI") & "") & "&pCalledFrmRI=RI")
 
     End Sub
 
