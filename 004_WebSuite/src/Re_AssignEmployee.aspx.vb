@@ -39,11 +39,11 @@ Partial Class Project_Re_AssignEmployee
                 ViewState("CalledFrom_ProjEmp_Control") = prjempctrl
             End If
 
-            ' If the security setup throws, the page returns without filling either list.
+            ' If the security setup throws, the exception is passed on and the page is not rendered.
             Try
                 Call fp_SetSecurityForReassignment()
             Catch ex As Exception
-                Return
+                Throw
             End Try
 
             Call control_Attributes()
@@ -185,7 +185,8 @@ Partial Class Project_Re_AssignEmployee
 
 
         Catch ex As Exception
-
+            Alert.Show("The " & Session("gs_Employee_CusLabels_0") & " could not be re-assigned.", "", False, "", Me.Page.Title)
+            Exit Sub
         End Try
 
         ' '--Update ProjectControl table replacing Employee StringID
@@ -207,7 +208,8 @@ Partial Class Project_Re_AssignEmployee
 
 
         Catch ex As Exception
-
+            Alert.Show("The " & Session("gs_Employee_CusLabels_0") & " could not be re-assigned.", "", False, "", Me.Page.Title)
+            Exit Sub
         End Try
 
         ' Reassigning can give the new employee a control it already held, so duplicate
@@ -271,7 +273,8 @@ Partial Class Project_Re_AssignEmployee
             Call WriteToEventLogFile(Session("gs_UserID").ToString(), Session("gs_Employee_CusLabels_0"), Session("gs_Employee_CusLabels_0") & "Re-Assign updated", cmbReassignWith.Text.Trim & " for " & cmbEmpToReassign.Text.Trim & CStr(Date.Now))
 
         Catch ex As Exception
-
+            Alert.Show("The " & Session("gs_Employee_CusLabels_0") & " could not be re-assigned.", "", False, "", Me.Page.Title)
+            Exit Sub
         End Try
 
         'Display Confirmation Message after Successfull Add 
