@@ -71,6 +71,8 @@ Partial Public Class ClientBatchChange
             If Session("AllowUpdate_Client") = False Then
                 lnkSave.Enabled = False
             End If
+        Else
+            lnkSave.Enabled = False
         End If
     End Sub
 
@@ -229,7 +231,8 @@ Partial Public Class ClientBatchChange
             loNewRow = Nothing
 
         Catch ex As Exception
-            loView.Dispose()
+            gp_ExceptionHandler(ex, False, "")
+            If loView IsNot Nothing Then loView.Dispose()
             loView = Nothing
             loNewRow = Nothing
         Finally
@@ -288,6 +291,11 @@ Partial Public Class ClientBatchChange
                             loParams.Add(gridClient.Items(li_RowCount).Cells(1).Text.Trim)
                         End If
                     Next
+                    If loParams.Count = 0 Then
+                        Alert.Show("Please select " & _
+                            Session("Client_CustomLabel") & "(s) to be changed", "", False, "", Page.Title)
+                        Exit Sub
+                    End If
                     ls_SQL = loSqlBuilder.ToString.Substring(0, (loSqlBuilder.ToString.Length - 1)) & ")"
                 Else
                     .Append("SELECT ClientGroupDetail.ClientID")
@@ -344,7 +352,7 @@ Partial Public Class ClientBatchChange
                     Session("ClientSince") = gf_ConvertDateToString(CDate(CStr(txtDateSince.Text)).Day, CDate(CStr(txtDateSince.Text)).Month, CDate(CStr(txtDateSince.Text)).Year)
                     ls_ClientSince = Session("ClientSince")
                 Else
-                    Session("AccountBlncDate") = gf_ConvertDateToString(Date.Today.Day, Date.Today.Month, Date.Today.Year)
+                    Session("ClientSince") = gf_ConvertDateToString(Date.Today.Day, Date.Today.Month, Date.Today.Year)
                     ls_ClientSince = Session("ClientSince")
                 End If
                 If chkClientSince.Checked And ls_ClientSince <> "" Then
