@@ -116,7 +116,7 @@ Public Class ReportList
 
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -181,7 +181,7 @@ Public Class ReportList
 
 
                 Catch ex As Exception
-
+                    gp_ExceptionHandler(ex, False, "")
                 Finally
                     sSQL = Nothing
                     gp_CloseReader(dr)
@@ -291,7 +291,7 @@ Public Class ReportList
                                 "'"
 
                 If (gf_ExecuteQueryScalar(QueryString, Session("cnGlobal")) <> "0") Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList), "Alert", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','" & "Either the Uploaded file Alraedy exists or" & "\n" & " Cannot Upload " & Textbox1.Text & "');</script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList), "Alert", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','" & "Either the Uploaded file Alraedy exists or" & "\n" & " Cannot Upload " & HttpUtility.JavaScriptStringEncode(Textbox1.Text) & "');</script>")
                     ff_IsDuplicate = True
                     Exit Function
                 Else
@@ -450,7 +450,7 @@ Public Class ReportList
             Exit Sub
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
             lnretcode = Nothing
         End Try
@@ -469,6 +469,7 @@ Public Class ReportList
                 End If
             Else
                 fs_SortByDesc = e.SortExpression.ToString & " ASC"
+                Session("fs_ReportListLastSortOrder") = "ASC"
             End If
             Session("fs_ReportListOrderBy") = " ORDER BY " & fs_SortByDesc
             Session("fs_ReportListSQL") = Session("fs_ReportSelect") & Session("fs_ReportListWhere") & Session("fs_ReportListOrderBy") & ";"
