@@ -24,7 +24,7 @@ Partial Class ReportList_ReportSecurity
             fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
             Session("fs_LastSortOrder_RepSecurity") = "ASC"
             If Request.QueryString("VWBY") IsNot Nothing Then 'View By Parameter
-                Label1.Text = Request.QueryString("Label").Trim & " : "
+                Label1.Text = Server.HtmlEncode(Request.QueryString("Label").Trim) & " : "
                 txtEmpID.Text = Request.QueryString("VWBY").Trim()
                 fp_PopulateGrid(gridReportSecurity.CurrentPageIndex, False)
                 fp_SetControlAttributes()
@@ -91,20 +91,22 @@ Partial Class ReportList_ReportSecurity
                 End If
             Else
                 fs_OrderBy = e.SortExpression.ToString + " ASC"
+                Session("fs_LastSortOrder_RepSecurity") = "ASC"
             End If
             'For View by Form
             Session("SortField_RepSecurity") = e.SortExpression.ToString
 
             sSQL = "SELECT 0 AS Allow ,ReportID, ReportName,ReportGroup,ReportFileName,isSystemReport,LastUpdated FROM ReportList "
             sSQL += " WHERE ReportID IN(Select ReportID FROM ReportControl WHERE EmployeeID='"
-            sSQL += txtEmpID.Text.Trim.Replace("'", "''") + "') "
+            sSQL += txtEmpID.Text.Trim.Replace("'", "''") + "' OR SettingName='" + txtEmpID.Text.Trim.Replace("'", "''") + "') "
             sSQL += "UNION SELECT -1 AS Allow ,ReportID, ReportName,ReportGroup,ReportFileName,isSystemReport,LastUpdated FROM ReportList "
             sSQL += " WHERE ReportID NOT IN(Select ReportID FROM ReportControl WHERE EmployeeID='"
-            sSQL += txtEmpID.Text.Trim.Replace("'", "''") + "') "
+            sSQL += txtEmpID.Text.Trim.Replace("'", "''") + "' OR SettingName='" + txtEmpID.Text.Trim.Replace("'", "''") + "') "
 
             Session("fs_OrderBy_RepSecurity") = "ORDER BY " + fs_OrderBy
             Session("fs_sSQL_RepSecurity") = sSQL
             Session("fs_sSQL_RepSecurity") = Session("fs_sSQL_RepSecurity") & " " & Session("fs_OrderBy_RepSecurity") & ";"
+            Session("fs_AssignFS_RepSecurity") = Session("fs_sSQL_RepSecurity")
             'Fill the Datagrid.
             dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_sSQL_RepSecurity"), gridReportSecurity.CurrentPageIndex, CInt(Session("MaximumRecords_AC")), 0, False)
             gridReportSecurity.DataSource = dt
@@ -113,6 +115,7 @@ Partial Class ReportList_ReportSecurity
             Session("fs_LastSortField_RepSecurity") = e.SortExpression.ToString
             gridReportSecurity.SelectedIndex = 0
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Sort Error Message", "<script language=Javascript> alert('Unable to load the report list.'); </script>")
         End Try
     End Sub
 
@@ -184,6 +187,7 @@ Partial Class ReportList_ReportSecurity
                 dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_AssignFS_RepSecurity"), PageNumber, ddRows.SelectedValue, Session("MaximumRecords"), False)
                 fp_BindReportGrid(gridReportSecurity, dt)
             Catch Ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Load Error Message", "<script language=Javascript> alert('Unable to load the report list.'); </script>")
             Finally
                 fs_sSQL = Nothing
                 li_NumOfRows = 0

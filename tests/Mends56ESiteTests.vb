@@ -1,0 +1,30 @@
+Imports Xunit
+
+' Issue 56 (helper E) through the running site, behind the login: report security and the
+' security page. The rows this file makes have IDs that start with M56E (reports 056E...).
+<Collection("Site")>
+Public Class Mends56ESiteTests
+
+    Private ReadOnly LoginSite As LoginSite
+    Private ReadOnly mcSession As System.Net.CookieContainer
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+        mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
+    End Sub
+
+    ''' <summary>A profile's report list, sorted, shows the profile's denied report unticked, so a
+    ''' Save after the sort keeps it denied.</summary>
+    <Fact>
+    Public Sub ReportSecuritySortedForAProfileKeepsItsDeniedReport()
+        LoginSite.Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('{056E0000-0000-4000-8000-0000000000A1}', 'AAA M56E Report', 'm56e.rpt', 'M56EG', 0)")
+        LoginSite.Execute("DELETE FROM ReportControl WHERE SettingName = 'M56E Profile'")
+        LoginSite.Execute("INSERT INTO ReportControl (ReportControlID, ReportID, SettingName) VALUES ('{056E0000-0000-4000-8000-0000000000C1}', '{056E0000-0000-4000-8000-0000000000A1}', 'M56E Profile')")
+        LoginSite.GetPage("Security/FrmSecurity.aspx", mcSession)
+        Const lsUrl As String = "ReportList/ReportSecurity.aspx?VWBY=M56E%20Profile&Label=Security%20Profiles"
+        Dim lsPage As String = LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, mcSession), "gridReportSecurity$ctl01$ctl00", mcSession)
+        LoginSite.PostBack(lsUrl, lsPage, "lnkSave", mcSession)
+        Assert.Equal("M56E Profile", LoginSite.Scalar("SELECT group_concat(SettingName) FROM ReportControl WHERE ReportID = '{056E0000-0000-4000-8000-0000000000A1}'"))
+    End Sub
+
+End Class
