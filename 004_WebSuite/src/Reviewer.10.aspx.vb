@@ -54,12 +54,12 @@ Partial Public Class Reviewer
                     If lTEType = "Time" Then
                         If Session("gi_TEAllowBilledEdit") = False Then
                             lblnTimeItemSkipped = True
-                            Exit For
+                            Continue For
                         End If
                     Else
                         If Session("gi_ELAllowBilledEdit") = False Then
                             lblnExpItemSkipped = True
-                            Exit For
+                            Continue For
                         End If
                     End If
                 End If
@@ -140,6 +140,7 @@ Partial Public Class Reviewer
                 Alert.Show("Some entries were skipped,due to your settings\nor they were found unapproved.", "", False, "", Page.Title)
             End If
         Catch ex As Exception
+            Alert.Show("The selected entries could not be updated.", "", False, "", Page.Title)
         End Try
 
         fp_PopulateTEReviewerGrid(grdReviewer.CurrentPageIndex, True)
