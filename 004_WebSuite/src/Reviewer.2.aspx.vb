@@ -228,6 +228,8 @@ Partial Public Class Reviewer : Inherits BasePage
             sSQL = sSQL.Replace("||", "|1|")
             sSQL = sSQL.Replace("||", "|1|")
             sSQL = sSQL.Replace("||", "|1|")
+            'remove leading pipe
+            If Left(sSQL, 1) = "|" Then sSQL = Mid(sSQL, 2, sSQL.Length - 2)
 
             ' Reads every second character, which assumes single-character flags separated by
             ' single pipes. For example, "1|0|1" yields flags 1, 0, 1. Flags past index 9 throw,
