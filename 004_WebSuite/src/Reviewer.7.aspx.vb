@@ -55,6 +55,8 @@ Partial Public Class Reviewer
         ' "1|||0" into "1|1||0", and the second pass gives "1|1|1|0". Three passes are kept for
         ' longer runs of empty fields.
         ls_Security = ls_Security.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+        'remove leading pipe
+        If Left(ls_Security, 1) = "|" Then ls_Security = Mid(ls_Security, 2, ls_Security.Length - 2)
 
         ' Decode the Expense Log Security (Used by Page through Local Variable lab_Settings)
         For li_This = 0 To Len(Trim(ls_Security)) - 1 Step 2
@@ -246,7 +248,7 @@ Partial Public Class Reviewer
 
         ElseIf Session("TEAllowRead") = False Then      'user cannot access TE info
             ' With time-entry read denied, ticking time-only yields an empty query.
-            If Chck_ShowTEntryOnly.Checked = False Then
+            If Chck_ShowTEntryOnly.Checked = False And Session("ELAllowRead") = True Then
                 ls_TempSql = ff_getELQuery(False) 'only show el data
             End If
         ElseIf Session("ELAllowRead") = False Then      'user cannot access Expense log info.
