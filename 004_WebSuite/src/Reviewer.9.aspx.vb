@@ -129,7 +129,7 @@ Partial Public Class Reviewer
                 Case Session("gs_Employee_CusLabels_0") & " Groups"
                     If cmbFrom.Text = "" Or cmbTo.Text = "" Then
                         ls_simplsel = "SELECT EmployeeID " &
-                                        " FROM Employee"
+                                        " FROM Employee where isSub=0"
                     Else
                         ' Group combo items hold the group ID before the " |. " separator, and
                         ' only that part is compared. DISTINCT removes duplicates when an employee
