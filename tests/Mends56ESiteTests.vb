@@ -27,4 +27,17 @@ Public Class Mends56ESiteTests
         Assert.Equal("M56E Profile", LoginSite.Scalar("SELECT group_concat(SettingName) FROM ReportControl WHERE ReportID = '{056E0000-0000-4000-8000-0000000000A1}'"))
     End Sub
 
+    ''' <summary>A password change writes the employee's stored rights back whole, those after an
+    ''' empty field too.</summary>
+    <Fact>
+    Public Sub APasswordChangeKeepsTheRightsAfterAnEmptyField()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub) VALUES ('M56ESEC', 'M56ESEC', 'Tess', 'M56ESEC', 'Active', 0)")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'M56ESEC'")
+        LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'M56ESEC', @p0)", WebSuite.mdlEncryption.DoEncrypt("sec56") & "|1||0|1|")
+        Const lsUrl As String = "Security/FrmSecurity.aspx?FromEmployee=True&EmployeeID=M56ESEC"
+        LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, mcSession), "lnkChange", mcSession, "txtPassword=sec57", "txtReType=sec57", "HiddenField3=true")
+        Assert.Equal("|1||0|1|", LoginSite.Scalar("SELECT substr(Settings, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'M56ESEC' AND ModuleID = 0"))
+        LoginSite.LoggedIn("M56ESEC", "sec57")
+    End Sub
+
 End Class

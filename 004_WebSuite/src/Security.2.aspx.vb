@@ -269,11 +269,11 @@ Partial Public Class Security
 
                         Dim intCnt As Integer
                         ' Split on a string that ends in "|" leaves a final empty element, and the
-                        ' loop stops at the first empty element. For example, "A|1|0|" gives
+                        ' loop skips that final empty element. For example, "A|1|0|" gives
                         ' {"A","1","0",""} and is rebuilt as "X|1|0|" with the new encrypted
-                        ' password X. Any fields after an empty one are not written back.
+                        ' password X. Empty fields before the end are written back as they are.
                         For intCnt = 0 To larrSettings.Length - 1
-                            If larrSettings(intCnt) = "" Then
+                            If intCnt = larrSettings.Length - 1 AndAlso larrSettings(intCnt) = "" Then
                                 Exit For
                             End If
                             lsSettings += larrSettings(intCnt) & "|"
@@ -304,8 +304,10 @@ Partial Public Class Security
                 End If
             End If
 
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Security), "Confirmation Message", _
+            If ldrUser.Length > 0 Then
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Security), "Confirmation Message", _
 "<script language=Javascript> gf_DisplayUpdateAddMessage('Password changed successfully','MID'); </script>")
+            End If
 
         Catch ex As Exception
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Alert1Message", "<script language=Javascript>alert('ERROR.'); </script>")
@@ -421,6 +423,9 @@ Partial Public Class Security
 
 
         If ddShowList.SelectedValue = "Security Profiles" Then
+            If GrdModule.SelectedIndex = -1 Then
+                GrdModule.SelectedIndex = 0
+            End If
             lsSettings = gf_GetSecuritySettings(GrdModule.SelectedItem.Cells(1).Text, txtEmployee.Text.Trim, Session("cnGlobal"), False, True)
         Else
             ' When the page is opened from an employee's security link, the first module row is
