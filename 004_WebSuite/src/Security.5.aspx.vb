@@ -125,10 +125,10 @@ Partial Class Security
                 fs_pSettings = fs_DataViewString
 
                 If fs_pSettings.Length < fs_Settings.Length Then
-                    ' Each pass adds two characters, so this loop ends only when the two lengths
-                    ' differ by an even number. Modules missing from the grid are padded as
+                    ' Each pass adds two characters, so this loop ends once the new string is at
+                    ' least as long as the stored one. Modules missing from the grid are padded as
                     ' allowed.
-                    Do Until fs_pSettings.Length = fs_Settings.Length
+                    Do While fs_pSettings.Length < fs_Settings.Length
                         fs_pSettings &= "1|"
                     Loop
                 End If
@@ -171,6 +171,7 @@ Partial Class Security
             End If
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -405,6 +406,10 @@ Partial Class Security
                 End If
             End If
         Catch ex As Exception
+            Session("AllowRead_Sec") = False
+            Session("AllowUpdate_Sec") = False
+            Session("AllowChangePwd_Sec") = False
+            Session("AllowTurnSecOnOff_Sec") = False
         End Try
 
         lnkSave.Enabled = CBool(Session("AllowUpdate_Sec"))
@@ -459,7 +464,9 @@ Partial Class Security
         End If
 
 
-        fs_Settings = fs_Settings.Replace("||", "|1|").Replace("| |", "|1|").Replace("|  |", "|1|")
+        Do While fs_Settings.Contains("||") OrElse fs_Settings.Contains("| |") OrElse fs_Settings.Contains("|  |")
+            fs_Settings = fs_Settings.Replace("||", "|1|").Replace("| |", "|1|").Replace("|  |", "|1|")
+        Loop
         If fs_Settings <> "" Then
             fs_Pwd = fs_Settings.Substring(0, fs_Settings.IndexOf("|"))
         End If
