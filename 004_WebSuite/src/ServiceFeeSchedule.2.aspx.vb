@@ -98,7 +98,7 @@ Partial Public Class ServiceFeeSchedule
             'fill the combo box of the priority numbers once and on page load
             fp_PopulatePriorityNoDropdown("")
             '#4103
-            If Not Request.QueryString("FSID") Is Nothing AndAlso Request.QueryString("FSID") <> "" Then
+            If Not Request.QueryString("FSID") Is Nothing AndAlso Request.QueryString("FSID") <> "" AndAlso FSID.Items.FindByValue(Request.QueryString("FSID")) IsNot Nothing Then
                 ' The query-string value must exist in the list, or setting SelectedValue throws.
                 ' A programmatic selection raises no change event, so the handler is called
                 ' directly.
@@ -164,7 +164,7 @@ Partial Public Class ServiceFeeSchedule
             End If
 
             'Checking if the ListBox is clicked then calling the PrintReport mode.
-            If Request.Form(postEventSourceID).Equals("LstReports") Then
+            If Request.Form(postEventSourceID) IsNot Nothing AndAlso Request.Form(postEventSourceID).Equals("LstReports") Then
                 ' The argument is the selected value passed by the list's ondblclick script.
                 fp_PrintReport(Request.Form(postEventArgumentID))
             End If
