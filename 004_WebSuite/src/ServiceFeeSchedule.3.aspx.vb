@@ -191,6 +191,7 @@ Partial Public Class ServiceFeeSchedule
                 Else
                     SFSStatus.SelectedIndex = 1
                 End If
+                tbl = tbl.Copy()
                 tbl.Rows.InsertAt(tbl.NewRow, 0)
                 FSID.DataSource = tbl
                 FSID.DataBind()
