@@ -466,7 +466,7 @@ Partial Public Class ServiceFeeSchedule
     Private Function ff_OnChangePayRateMultiplier() As String
         ' Returns the bill rate derived from the employee cost rate, overhead factor and cost
         ' multiplier, or "-999" when the multiplier box is blank, no employee or group is set, or
-        ' the employee row or its cost rate is missing.
+        ' the employee row or its cost rate is missing, or its overhead factor is missing or zero.
         If Trim(txtNewCostRateMult.Text) = "" Then
             Return ("-999")
             Exit Function
@@ -511,7 +511,7 @@ Partial Public Class ServiceFeeSchedule
 
                 dblEmpOverHeadFactor = CType(IIf(IsDBNull(dcolQueryData(0)("OverheadFactor")) = True, -999, dcolQueryData(0)("OverheadFactor")), Double)
                 dblEmpCostRate = CType(IIf(IsDBNull(dcolQueryData(0)("EmpCostRate")) = True, -999, dcolQueryData(0)("EmpCostRate")), Double)
-                If dblEmpCostRate <> -999 Then
+                If dblEmpCostRate <> -999 AndAlso dblEmpOverHeadFactor <> -999 AndAlso dblEmpOverHeadFactor <> 0 Then
 
                     ' For example, an EmpCostRate of 50, an OverheadFactor of 2 and a multiplier
                     ' of 3 give (50 / 2) * 3 = 75.
