@@ -135,7 +135,7 @@ Partial Public Class ServiceFeeSchedule
         FSID.DataBind()
         FSID.SelectedIndex = position
 
-        keys(0) = FSID.SelectedItem
+        keys(0) = FSID.SelectedValue
         row = dt.Rows.Find(keys)
 
         TxtSFSName.Text = row("FSName").ToString
