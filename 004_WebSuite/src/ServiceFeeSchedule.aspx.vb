@@ -56,25 +56,24 @@ Partial Public Class ServiceFeeSchedule
     Protected WithEvents lnklistFActivityGrp As Global.System.Web.UI.WebControls.Image
 
     ''' <summary>
-    ''' Shared fields hold one value per application domain, not one per page instance, so every
-    ''' request and every user of this page reads and writes the same seven flags. A value set while
-    ''' serving one request stays in place for later requests until code sets it again, and requests
-    ''' running at the same time see each other's writes.
+    ''' Instance fields hold one value per page instance, so each request and each user of this
+    ''' page has its own seven flags. They start as False on every request and carry nothing from
+    ''' one request to the next, and requests running at the same time do not see each other's writes.
     ''' </summary>
-    Private Shared b_AllowRead As Boolean
-    Private Shared b_AllowUpdate As Boolean
-    Private Shared b_AllowDeleteSFS As Boolean
-    Private Shared b_AllowDeleteSFS_Row As Boolean
-    Private Shared b_AllowAddNew As Boolean
-    Private Shared b_AllowPrint As Boolean
-    Private Shared b_AllowAssign As Boolean
+    Private b_AllowRead As Boolean
+    Private b_AllowUpdate As Boolean
+    Private b_AllowDeleteSFS As Boolean
+    Private b_AllowDeleteSFS_Row As Boolean
+    Private b_AllowAddNew As Boolean
+    Private b_AllowPrint As Boolean
+    Private b_AllowAssign As Boolean
     ''' <summary>
     ''' Protected, so it can be reached from the page's own markup expressions and from derived
     ''' classes. Like any instance field, it starts as Nothing on every request.
     ''' </summary>
     Protected UserResponse As String
     ''' <summary>
-    ''' Unlike the Shared flags above, this is an instance field. A new page object is built for
+    ''' Like the flags above, this is an instance field. A new page object is built for
     ''' each request, postbacks included, so it starts as an empty string every time and carries
     ''' nothing from one request to the next.
     ''' </summary>
