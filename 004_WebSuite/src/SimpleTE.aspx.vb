@@ -184,10 +184,9 @@ Partial Class TimeExpense_SimpleTE
             Session.Item("PreviousRow") = 0
 
 
-            ' From here to the end of the procedure, any runtime error moves on to the next
-            ' statement. For example, with an empty grid, Rows.Count - 1 is -1 and the lookup
-            ' below throws; that error is passed over silently.
-            On Error Resume Next
+            ' From here to the end of the procedure, runtime errors are not passed over. With an
+            ' empty grid there is no last row to look up, so no focus is set.
+            On Error GoTo 0
 
             If Session("SessionExpired") = "False" Then
                 If txtEmpProj.Text <> "" Then
@@ -200,7 +199,7 @@ Partial Class TimeExpense_SimpleTE
             End If
             ' No focus is set when the last row has no project ID and no employee/project text is
             ' entered.
-            If CType(gridTESimple.Rows(gridTESimple.Rows.Count - 1).FindControl("txtProjectID"), TextBox).Text = "" And txtEmpProj.Text = "" Then
+            If gridTESimple.Rows.Count = 0 OrElse (CType(gridTESimple.Rows(gridTESimple.Rows.Count - 1).FindControl("txtProjectID"), TextBox).Text = "" And txtEmpProj.Text = "") Then
                 Session.Item("gs_STFocusID") = ""
             ElseIf txtEmpProj.Text <> "" AndAlso chkMatchByName.Checked = False Then
                 ' ctl02 is the client ID of the first data row, since the header row takes ctl01.
