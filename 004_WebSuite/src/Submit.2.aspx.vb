@@ -100,6 +100,8 @@ Partial Public Class SubmitForm
                     If gbOK = True Then
                         pnStatus = 2
                         employeeID = Session("gs_UserID")
+                    Else
+                        Return
                     End If
 
                     pcSubmittedBy = mdlGProc.gf_GetBudgetSubmittedID(pcTempVar)
@@ -114,6 +116,8 @@ Partial Public Class SubmitForm
                         pnStatus = 4
                         employeeID = Session("gs_UserID")
                         Reject = True
+                    Else
+                        Return
                     End If
 
                     pcSubmittedBy = mdlGProc.gf_GetBudgetSubmittedID(pcTempVar)
@@ -232,6 +236,7 @@ Partial Public Class SubmitForm
 
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
@@ -309,6 +314,7 @@ Partial Public Class SubmitForm
                         End If
                     End If
                 End If
+                If dataIR.Length = 0 Then Continue For
                 If dataIR(0).Item("ApprovalStatus") <> 2 Then
                     If rbUnSubmit.Checked = True Then
                         If IsDBNull(dataIR(0).Item("ApprovalStatus")) Or dataIR(0).Item("ApprovalStatus") = 1 Then
@@ -403,7 +409,7 @@ Partial Public Class SubmitForm
                                 ApprovedBy = ManEmp
 
                             ElseIf dataIR(0).Item("ApprovalStatus") = 1 Then
-                                If ManEmp.Trim <> dataIR(0).Item("ApprovedBy") Then
+                                If (ManEmp & "").Trim <> dataIR(0).Item("ApprovedBy") & "" Then
                                     dataIR(0).Item("SubmittedBy") = Session("gs_UserID")
                                     dataIR(0).Item("ApprovalStatus") = 3 ' Alt
                                 End If
@@ -424,10 +430,12 @@ Partial Public Class SubmitForm
                             End If
                         End If
 
-                        If mdlGProc.gf_BuildListOfUsersForEmailAndNotification(psMessage, CType(ManEmp, String)) = True Then
-                            pcLoginUserID = "Submit Invoice"
-                        Else
-                            pcLoginUserID = ""
+                        If rbSubmitTo.Checked = True Then
+                            If mdlGProc.gf_BuildListOfUsersForEmailAndNotification(psMessage, CType(ManEmp, String)) = True Then
+                                pcLoginUserID = "Submit Invoice"
+                            Else
+                                pcLoginUserID = ""
+                            End If
                         End If
                     End If
 
@@ -450,6 +458,7 @@ Partial Public Class SubmitForm
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
