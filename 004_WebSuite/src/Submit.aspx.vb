@@ -99,7 +99,7 @@ Partial Public Class SubmitForm
                         '..so, if someelse already had approved the time and am trying submit this time, Generating a message
                         If .Item("TEPosted") = 0 Then
                             If rbUnSubmit.Checked Then
-                                If IsDBNull(.Item("ApprovalStatus")) Or .Item("ApprovalStatus") = 1 Then
+                                If IsDBNull(.Item("ApprovalStatus")) OrElse .Item("ApprovalStatus") = 1 Then
                                     .BeginEdit()
                                     .Item("ApprovalStatus") = 0
                                     sEmpEntryBelongTo = .Item("EmployeeID") & ""
@@ -212,7 +212,7 @@ Partial Public Class SubmitForm
                                         ElseIf .Item("ApprovalStatus") = 1 Then
                                             ' With status 1 and the same approver, nothing changes
                                             ' except Other1 and LastUpdated.
-                                            If sEmpId <> .Item("ApprovedBy") Then
+                                            If sEmpId <> .Item("ApprovedBy") & "" Then
                                                 .Item("ApprovalStatus") = 3
                                                 .Item("ApprovedBy") = sEmpId
                                                 sEmpEntryBelongTo = sEmpId
