@@ -369,7 +369,7 @@ Partial Public Class SubmitForm
             ' Active or null.
             sql = sql & " WHERE (Status='Active' OR Status IS NULL) "
         Else
-            sql = sql & " WHERE (Status='Active' OR Status IS NULL) AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & 0 & " OR VendorType IS NULL) "
+            sql = sql & " WHERE (Status='Active' OR Status IS NULL) AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & 0 & " OR VendorType IS NULL)) "
         End If
 
 
