@@ -33,7 +33,7 @@ Inherits System.Web.UI.Page
     strSQLString = ""
 
     strSQLString = "SELECT ExpenseLog.ELID, ExpenseLog.EmployeeID, ExpenseLog.ProjectID, ExpenseLog.ExpID, ExpenseLog.ELDescription, ExpenseLog.ELCost,"
-    strSQLString += " ExpenseLog.ELMarkup, ExpenseLog.ELBillable, ExpenseLog.ELChgAmt, ExpenseLog.ELMemo, ExpenseLog.ELBilled, ExpenseLog.ELBilled, ExpenseLog.ELDate, ExpenseLog.TransactionID,"
+    strSQLString += " ExpenseLog.ELMarkup, ExpenseLog.ELBillable, ExpenseLog.ELChgAmt, ExpenseLog.ELMemo, ExpenseLog.ELBilled, ExpenseLog.ELDate, ExpenseLog.TransactionID,"
     strSQLString += " ExpenseLog.ELUnits, ExpenseLog.TransNumOld, ExpenseLog.ELMemoFlag, ExpenseLog.ELPosted, ExpenseLog.ELFlag1, ExpenseLog.ELFlag2, ExpenseLog.ELFlag3,"
     strSQLString += " ExpenseLog.ELTax1, ExpenseLog.ELTax2, ExpenseLog.ELTax3, ExpenseLog.ELTaxFlag, ExpenseLog.Reimbursable, ExpenseLog.ELPaid, ExpenseLog.IsProduct, ExpenseLog.isSub,"
     strSQLString += " ExpenseLog.LastUpdated, ExpenseLog.ApprovedBy, ExpenseLog.ApprovalStatus"
@@ -71,7 +71,7 @@ Inherits System.Web.UI.Page
           If oRow(0).Item("ELPosted") = 0 Then
             If Me.rbUnSubmit.Checked Then
 
-              If IsDBNull(oRow(0).Item("ApprovalStatus")) Or oRow(0).Item("ApprovalStatus") = 1 Then
+              If IsDBNull(oRow(0).Item("ApprovalStatus")) OrElse oRow(0).Item("ApprovalStatus") = 1 Then
                 oRow(0).BeginEdit()
                 oRow(0).Item("ApprovalStatus") = 0
                 Specified_Approver_ID = oRow(0).Item("EmployeeID")
@@ -171,7 +171,7 @@ Inherits System.Web.UI.Page
                   ' Moving a submitted entry to a different approver sets status 3. Resubmitting
                   ' to the same approver leaves it at 1. Entries at status 2 or 3 are left
                   ' unchanged by this chain.
-                  If Specified_ID <> oRow(0).Item("ApprovedBy") Then oRow(0).Item("ApprovalStatus") = 3
+                  If Specified_ID <> oRow(0).Item("ApprovedBy") & "" Then oRow(0).Item("ApprovalStatus") = 3
                   oRow(0).Item("ApprovedBy") = Specified_ID
                   Specified_Approver_ID = Specified_ID
                 ElseIf oRow(0).Item("ApprovalStatus") = 4 Then
