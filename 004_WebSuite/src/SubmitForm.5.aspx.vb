@@ -106,6 +106,8 @@ Partial Public Class SubmitForm
                         strUserName = Session("gs_UserID")
                         strNextMan = ""
                         boolNotapp = True
+                    Else
+                        flagsubmitted = True
                     End If
                 ElseIf rbApprove.Checked = True Then
                     If boolOKToContinue = True Then
@@ -134,7 +136,11 @@ Partial Public Class SubmitForm
                                 AppRejStr = ""
                             End If
 
+                        Else
+                            flagsubmitted = True
                         End If
+                    Else
+                        flagsubmitted = True
                     End If
                 Else
                     If Not rbSubmitTo.Checked Then
@@ -217,10 +223,12 @@ Partial Public Class SubmitForm
                         End If
                     End If
                     'SUBMIT - CHECK IF ALERTS ARE TO BE GENERATED
-                    If gf_BuildListOfUsersForEmailAndNotification(strWFData, strEmp) = True Then
-                        AppRejStr = "Submit"
-                    Else
-                        AppRejStr = ""
+                    If rbSubmitTo.Checked Then
+                        If gf_BuildListOfUsersForEmailAndNotification(strWFData, strEmp) = True Then
+                            AppRejStr = "Submit"
+                        Else
+                            AppRejStr = ""
+                        End If
                     End If
                 End If
             End If
@@ -259,6 +267,7 @@ Partial Public Class SubmitForm
                 mdlGProc.gf_SendNotification(Me.Page, strWFData, Session("gs_UserID"), "Submit PO", conn, "Submit", Nothing)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Sub fp_SubmitVB(ByVal conn As OleDbConnection)
@@ -316,6 +325,8 @@ Partial Public Class SubmitForm
                         strUserName = Session("gs_UserID")
                         strNextMan = ""
                         boolNotapp = True
+                    Else
+                        flagsubmitted = True
                     End If
                 ElseIf rbApprove.Checked = True Then
                     If boolOKToContinue = True Then
@@ -344,7 +355,11 @@ Partial Public Class SubmitForm
                             Else
                                 AppRejStr = ""
                             End If
+                        Else
+                            flagsubmitted = True
                         End If
+                    Else
+                        flagsubmitted = True
                     End If
                 Else
                     If Not rbSubmitTo.Checked Then
@@ -419,12 +434,14 @@ Partial Public Class SubmitForm
                             flagsubmitted = True
                         End If
                     End If
-                    If gf_BuildListOfUsersForEmailAndNotification(strWFData, strEmp) = True Then
+                    If rbSubmitTo.Checked Then
+                        If gf_BuildListOfUsersForEmailAndNotification(strWFData, strEmp) = True Then
 
 
-                        AppRejStr = "Submit"
-                    Else
-                        AppRejStr = ""
+                            AppRejStr = "Submit"
+                        Else
+                            AppRejStr = ""
+                        End If
                     End If
                 End If
             End If
@@ -457,6 +474,7 @@ Partial Public Class SubmitForm
 
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
