@@ -37,7 +37,7 @@ Partial Public Class TC1_AJAX
         End If
 
         'set Employee Project controls readonly based on logins 
-        If Session("gs_UserID") <> "" And Session("gs_UserID").ToString().ToUpper() <> "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Session("gs_UserID").ToString().ToUpper() <> "SUPERVISOR" Then
 
 
             If Session("giTERUDNUrTEs") = False Then
@@ -308,6 +308,7 @@ Partial Public Class TC1_AJAX
         lstcmbEmp2.Attributes.Add("onclick", "javascript:return false;")
         lstActivity.Attributes.Add("onclick", "javascript:return false;")
         lstClassification.Attributes.Add("onclick", "javascript:return false;")
+        lstClass.Attributes.Add("onclick", "javascript:return false;")
         pnlMain.Enabled = False
     End Sub
 End Class
