@@ -66,6 +66,7 @@ Partial Public Class TC1_AJAX
 
             If IsDBNull(f_dt.Rows(c).Item("VendorBillID")) = False Then
                 StrVendorBillID = f_dt.Rows(c).Item("VendorBillID").ToString()
+                StrVendorBill = ""
 
                 If dtVendorBill IsNot Nothing AndAlso dtVendorBill.Rows.Count > 0 Then
                     drvatb = dtVendorBill.Select("VendorBillID='" & StrVendorBillID & "'")
