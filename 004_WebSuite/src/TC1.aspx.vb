@@ -319,7 +319,7 @@ Partial Class TC1_AJAX
         If (Session("TCViewMode") & "".ToString).ToUpper = "NEW" Then
             '#7172: permission missing to approve self timesheet
             If Session("gb_SecurityOn") = True Then
-                If txtEmpProj.Text.ToUpper = Session("gs_UserID").ToString.ToUpper And Session("gi_TEAllowApproveOwnTime") = CBool(False) Then
+                If ls_CurrentEmployeeID.ToUpper = Session("gs_UserID").ToString.ToUpper And Session("gi_TEAllowApproveOwnTime") = CBool(False) Then
                     chkApproved.Checked = False
                     chkApproved.Enabled = False
                 End If
