@@ -33,9 +33,8 @@ Partial Public Class TC1_AJAX
         If work = "" Then work = "0"
 
         Dim ldd_StandardDayHours As Single
-        ' CInt rounds to a whole number with halves going to even, so 7.5 becomes 8 and 8.5
-        ' becomes 8.
-        Dim ldd_StandardHours As Single = CInt(work)
+        ' CSng keeps fractional hours, so 37.5 stays 37.5.
+        Dim ldd_StandardHours As Single = CSng(work)
         Dim ldb_TotalHours As Single, ldb_OldTotalHours As Single
 
         'existed O.T. calculator
@@ -43,7 +42,7 @@ Partial Public Class TC1_AJAX
             lsSQL = "SELECT StandardDayHours FROM Employee WHERE EmployeeID = '" & lsEmployeeID & "';"
             work = gf_ExecuteQueryScalar(lsSQL, Session("cnGlobal"))
             If work = "" Then work = "0"
-            ldd_StandardDayHours = CInt(work)
+            ldd_StandardDayHours = CSng(work)
 
             If ldd_StandardDayHours > 0.0 Then      ' If Standard daily Hours.
                 ldd_BeginDate = pTEDate
