@@ -153,10 +153,12 @@ Partial Class TC1_AJAX
             Case "THIS FISCAL QUARTER"
                 ldActualFromDate = System.Web.HttpContext.Current.Session("gs_CoFYBeginDate")
                 ldFromDate = ldActualFromDate
-                ' DateDiff by month counts calendar month boundaries, not whole months. With a
-                ' year starting 15 Jan and today on 2 Apr, the result is 3, which is the second
+                ' DateDiff by month counts calendar month boundaries, not whole months, so one is
+                ' taken off while today's day of the month is before the start day. With a year
+                ' starting 15 Jan and today on 2 Apr, the result is 2, which is the first
                 ' quarter. Values of 12 or more match no branch and keep the default end date.
                 iDifference = DateDiff(DateInterval.Month, CDate(ldActualFromDate), System.DateTime.Today)
+                If System.DateTime.Today.Day < CDate(ldActualFromDate).Day Then iDifference = iDifference - 1
 
                 If iDifference < 3 Then
                     ldFromDate = ldActualFromDate
@@ -184,6 +186,7 @@ Partial Class TC1_AJAX
                 ldActualFromDate = System.Web.HttpContext.Current.Session("gs_CoFYBeginDate")
                 ldFromDate = ldActualFromDate
                 iDifference = DateDiff(DateInterval.Month, CDate(ldActualFromDate), System.DateTime.Today)
+                If System.DateTime.Today.Day < CDate(ldActualFromDate).Day Then iDifference = iDifference - 1
                 ' In the first quarter, the last quarter is the three months before the fiscal
                 ' year began.
                 If iDifference < 3 Then
