@@ -321,7 +321,7 @@ Partial Class TC1_AJAX
     Private Sub fp_HideEditPanel(ByVal bln_HideEditPanel As Boolean)
 
         If bln_HideEditPanel = True Then
-            divLink.Style("visibility") = "block"
+            divLink.Style("visibility") = "visible"
             hdnIsInEditMode.Value = "false"
             lnkApprove.Visible = True
             Session("TCViewMode") = "View"
