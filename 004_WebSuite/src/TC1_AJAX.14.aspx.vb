@@ -142,7 +142,7 @@ Partial Public Class TC1_AJAX
                             For n = 0 To gridTE.Items.Count() - 1
                                 strStatus = gf_ExecuteQueryScalar("select ProjectStatus from project where projectid='" & gridTE.Items(n).Cells(5).Text.Trim().Replace("'", "''") & "'", Session("CnGlobal"))
 
-                                If CType(gridTE.Items(n).FindControl("chkSelected"), CheckBox).Checked = False AndAlso strStatus.ToLower <> "active" Then
+                                If CType(gridTE.Items(n).FindControl("chkSelected"), CheckBox).Checked = False OrElse strStatus.ToLower <> "active" Then
                                     Continue For
                                 End If
                                 'Check only the Selected Rows
@@ -181,7 +181,7 @@ Partial Public Class TC1_AJAX
 
                                 ' Under DCAA or self-editing, only rows whose target employee is
                                 ' the current user are pasted.
-                                If ((ViewState("DCAA_Compliant") = True) Or (Session("giTE_SelfEditingOnly") = True)) AndAlso (Session("gs_UserID") <> sUser) Then
+                                If ((ViewState("DCAA_Compliant") = True) Or (Session("giTE_SelfEditingOnly") = True)) AndAlso (Session("gs_UserID") <> Trim(dRdr("EmployeeID"))) Then
                                     Continue For
                                 End If
                                 '#############################################################################################################
@@ -196,7 +196,7 @@ Partial Public Class TC1_AJAX
                                         sOKdtails = "Cannot paste entries, because Prevent TE Rule is ON for the selected " & Session("gs_Project_CusLabels_0")
                                         GoTo finall
                                     Else
-                                        StrProjHrMemoRequired = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & gridTE.Items(n).Cells(5).Text.Trim().Replace("'", "''") & "'", Session("CnGlobal"))
+                                        StrProjHrMemoRequired = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & ProjWBS1.Replace("'", "''") & "'", Session("CnGlobal"))
 
                                         ' In the group path a required memo is checked against the
                                         ' memo textbox. A missing memo for the chosen target
@@ -475,11 +475,11 @@ Partial Public Class TC1_AJAX
                                         End If
 
                                         ' The check runs after the row is added, so the loop stops
-                                        ' once 31 rows are queued. In the group path, Exit For
-                                        ' leaves only the row loop, and the reader goes on to the
-                                        ' next employee with the same counter.
+                                        ' once 31 rows are queued. In the group path, Exit Do
+                                        ' leaves both the row loop and the reader loop, so no
+                                        ' further employee is read.
                                         If iAddedVieCnt > 30 Then
-                                            Exit For
+                                            Exit Do
                                         End If
                                     End If
                                 End If
@@ -832,13 +832,7 @@ finall:
             gridTE.SelectedIndex = -1
 
         Catch ex As Exception
-            ' The error is matched by its message text, so any index-out-of-range raised inside
-            ' the Try is dropped without a report. The match depends on the runtime's message
-            ' language; under another language the error goes to gp_ExceptionHandler instead.
-            If ex.Message = "Index was outside the bounds of the array." Then
-            Else
-                gp_ExceptionHandler(ex, False, "")
-            End If
+            gp_ExceptionHandler(ex, False, "")
         Finally
             ' This runs on success and on error, so the next paste never reuses these settings or
             ' the cloned table. The permission exit above runs before the Try, so on that path the
