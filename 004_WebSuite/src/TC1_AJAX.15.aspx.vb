@@ -93,6 +93,7 @@ Partial Public Class TC1_AJAX
 
     '######################## NEW PASTE FUNCTIONS- End
     Private Sub btnQEAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnQEAdd.Click
+        Dim ls_OrigQETEID As String = txtQETEID.Value
         Try
             ' Assign the hours to be = to the Aprroved Hours if the text box is disabled ie
             ' the hours have been locked to a certain value
@@ -147,6 +148,8 @@ Partial Public Class TC1_AJAX
             txtQEAHrs.Text = ""
             chkQEApprove.Checked = False
         Catch ex As Exception
+            txtQETEID.Value = ls_OrigQETEID
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
