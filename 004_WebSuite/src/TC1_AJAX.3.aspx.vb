@@ -181,16 +181,16 @@ Partial Public Class TC1_AJAX
                         drArr(0)("ApprovalStatus") = 1
                         drArr(0)("ApprovedBy") = approver
                     End If
+
+                    ' Stored in UTC. This is set on every found row, so each one is marked Modified
+                    ' even when its status did not change.
+                    drArr(0)("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
+
+                    drArr(0).EndEdit()
+
+                Else
+                    Msg = "Some of the Entries were skipped because they were already Approved"
                 End If
-
-                ' Stored in UTC. This is set on every found row, so each one is marked Modified
-                ' even when its status did not change.
-                drArr(0)("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
-
-                drArr(0).EndEdit()
-
-            Else
-                Msg = "Some of the Entries were skipped because they were already Approved"
             End If
 
 
@@ -369,9 +369,10 @@ Partial Public Class TC1_AJAX
         Dim oTextBoxes() As TextBox = {txtOther1, txtOther2, txtOther3, txtOther4, txtOther5, txtOther6}
         Dim clsVPColumns() As String = {Session("Other1TypeAct").ToString, Session("Other2TypeAct").ToString, Session("Other3TypeAct").ToString, Session("Other4TypeAct").ToString, Session("Other5TypeAct").ToString, Session("Other6TypeAct").ToString}
 
-        ' A failed custom-field check only moves focus, and the save continues.
+        ' A failed custom-field check moves focus and ends the save.
         If fp_ValidateActivity_CustomFields(oTextBoxes, clsVPColumns) = False Then
             txtOther1.Focus()
+            Exit Function
         End If
 
         ' Whichever hours box is hidden copies the visible one, so both hold the same value before
@@ -395,9 +396,9 @@ Partial Public Class TC1_AJAX
                 lnkSave.Enabled = False
                 lnkAttachFiles.Visible = True
                 lnkWorkFlow.Visible = True
-                Exit Function
+                Return True
             End If
-            Exit Function
+            Return True
         End If
         If saveTimeEntry(pIsQuickAdd) = False Then
             Return False
@@ -472,18 +473,18 @@ Partial Public Class TC1_AJAX
 
         ' Worked example: FSID "F1" and employee "E7" give FSID = 'F1' AND ((EmployeeID = 'E7') OR
         ' (EGEmployeeID = 'E7')). An empty argument adds no condition.
-        strFilter = "FSID = '" & Microsoft.VisualBasic.Trim(pFSID) & "'"
+        strFilter = "FSID = '" & Replace(Microsoft.VisualBasic.Trim(pFSID), "'", "''") & "'"
         If pEmpID <> "" Then
-            strFilter = strFilter & " AND ((EmployeeID = '" & Microsoft.VisualBasic.Trim(pEmpID) & "') OR (EGEmployeeID = '" & Microsoft.VisualBasic.Trim(pEmpID) & "'))"
+            strFilter = strFilter & " AND ((EmployeeID = '" & Replace(Microsoft.VisualBasic.Trim(pEmpID), "'", "''") & "') OR (EGEmployeeID = '" & Replace(Microsoft.VisualBasic.Trim(pEmpID), "'", "''") & "'))"
         End If
         If pEmpGroup <> "" Then
-            strFilter = strFilter & " AND EGID = '" & Microsoft.VisualBasic.Trim(pEmpGroup) & "'"
+            strFilter = strFilter & " AND EGID = '" & Replace(Microsoft.VisualBasic.Trim(pEmpGroup), "'", "''") & "'"
         End If
         If pActID <> "" Then
-            strFilter = strFilter & " AND ((ActivityID = '" & Microsoft.VisualBasic.Trim(pActID) & "') OR (AGActivityID = '" & Microsoft.VisualBasic.Trim(pActID) & "'))"
+            strFilter = strFilter & " AND ((ActivityID = '" & Replace(Microsoft.VisualBasic.Trim(pActID), "'", "''") & "') OR (AGActivityID = '" & Replace(Microsoft.VisualBasic.Trim(pActID), "'", "''") & "'))"
         End If
         If pActivityGroup <> "" Then
-            strFilter = strFilter & " AND AGID = '" & Microsoft.VisualBasic.Trim(pActivityGroup) & "'"
+            strFilter = strFilter & " AND AGID = '" & Replace(Microsoft.VisualBasic.Trim(pActivityGroup), "'", "''") & "'"
         End If
 
         dv.RowFilter = strFilter
