@@ -125,7 +125,6 @@ Partial Public Class TC1_AJAX
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
         End If
 
         If chkOT.Checked = True Then IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
@@ -166,7 +165,7 @@ Partial Public Class TC1_AJAX
 
         'Check to see if a Memo is required for this time entry
         '1) Check for a Memo Requirement for the selected project
-        intMemoReq = Val(myTEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & strEmpID2 & "'") & "")
+        intMemoReq = Val(myTEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & Replace(strEmpID2, "'", "''") & "'") & "")
         If intMemoReq Then
             If txtTEMemo.Text.Trim = "" Then
                 '2)  If none then check the activity for a default text memo
@@ -212,7 +211,8 @@ Partial Public Class TC1_AJAX
                         gp_CloseReader(dataReader)
                         strSQLEmp = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                         strSQLEmp &= "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                        strSQLEmp &= "((BudgetActivity.BudgetID = '" & Replace(strBudgetID, "'", "''") & "'));"
+                        strSQLEmp &= "((BudgetActivity.BudgetID = '" & Replace(strBudgetID, "'", "''") & "') AND "
+                        strSQLEmp &= "(EmployeeGroupDetail.EmployeeID = '" & Replace(myTEntry.EmployeeID, "'", "''") & "'));"
                         dataReader = gf_ExecuteReader(strSQLEmp, Session("cnGlobal"))
 
                         If dataReader.Read Then
@@ -252,7 +252,7 @@ Partial Public Class TC1_AJAX
             If Not (myTEntry.ActivityTable Is Nothing) Then
                 myTEntry.Billable = CInt(myTEntry.ActivityTable.Rows(0).Item("ActivityBillable"))
             End If
-            Dim strControlNotBillProjectControl As String = (myTEntry.ProjectTable.Select("ProjectID='" & strEmpID2 & "'")(0).Item("ProjectControlOff") & "")
+            Dim strControlNotBillProjectControl As String = (myTEntry.ProjectTable.Select("ProjectID='" & Replace(strEmpID2, "'", "''") & "'")(0).Item("ProjectControlOff") & "")
 
             If Session("giTE_SkipEmployeeControl") = False Then
                 strControlBillableFlag = gf_GetControlBillableFlag("EMPLOYEECONTROL", strEmpID, strActivityG, 2)
@@ -410,7 +410,7 @@ Partial Public Class TC1_AJAX
         Else
             myTEntry.ShowMemoOnInvoice = True
         End If
-        IIf(chkSubmit.Checked, myTEntry.ApprovalStatus = 1, myTEntry.ApprovalStatus = 0)
+        myTEntry.ApprovalStatus = IIf(chkSubmit.Checked, 1, 0)
 
         If Session("HasCustomField1") = "True" Then myTEntry.TEOther1 = txtTEOther1.Text
 
