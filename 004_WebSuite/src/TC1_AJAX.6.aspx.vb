@@ -56,6 +56,7 @@ Partial Public Class TC1_AJAX
         If pIsQuickEntry = False Then
             If fp_ValidateActivity_CustomFields(aCustomFieldTypes, lsTxtbxControlsTypeList) = False Then
                 txtOther1.Focus()
+                Return False
             End If
         End If
 
@@ -113,7 +114,6 @@ Partial Public Class TC1_AJAX
             Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
         End If
 
@@ -234,7 +234,7 @@ Partial Public Class TC1_AJAX
             If lo_TimeEntry.ActivityTable IsNot Nothing Then
                 lo_TimeEntry.Billable = lo_TimeEntry.ActivityTable.Rows(0).Item("ActivityBillable")
             End If
-            lsProjBillFlg = lo_TimeEntry.ProjectTable.Select("ProjectID='" & strprojectid & "'")(0).Item("ProjectControlOff") & ""
+            lsProjBillFlg = lo_TimeEntry.ProjectTable.Select("ProjectID='" & Replace(strprojectid, "'", "''") & "'")(0).Item("ProjectControlOff") & ""
             If Session("giTE_SkipEmployeeControl") = False Then
                 lsBillableFlg = gf_GetControlBillableFlag("EMPLOYEECONTROL", stempid, sActivity, BQENUMS.BQWS_EmployeeControlType.Activity)
             Else
@@ -336,7 +336,7 @@ Partial Public Class TC1_AJAX
             lo_TimeEntry.Memo = txtTEMemo.Text
         End If
 
-        bhasmemo = Val(lo_TimeEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & strprojectid & "'") & "")
+        bhasmemo = Val(lo_TimeEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & Replace(strprojectid, "'", "''") & "'") & "")
 
         If bhasmemo <> 0 AndAlso txtTEMemo.Text.Trim = "" Then
             If lo_TimeEntry.ActivityTable.Rows(0).Item("AC_Memo") & "" <> "" Then 'load memo
