@@ -88,6 +88,8 @@ Partial Class TC1_AJAX
 
         ' If the entry cannot be read, the form keeps whatever values it already showed.
         If Not TE.GetTimeEntryDetails("") Then
+            lnkUpdate.Enabled = False
+            lnkDelete.Enabled = False
             Exit Sub
         End If
 
@@ -130,7 +132,7 @@ Partial Class TC1_AJAX
         If TE.StopTime.HasValue Then
             ltime = TE.StopTime.Value
             SearchString = ltime.ToString("h:mm tt", DateTimeFormatInfo.InvariantInfo)
-            SelectedValue = ddStartTime.Items.FindByValue(SearchString)
+            SelectedValue = ddStopTime.Items.FindByValue(SearchString)
             If Not (SelectedValue Is Nothing) Then
                 ddStopTime.SelectedValue = SelectedValue.ToString
             End If
@@ -472,7 +474,7 @@ Partial Class TC1_AJAX
         ' An entry linked to AP takes precedence over one with a TransactionID. All three scripts
         ' share the key "Alert1Message", so only one is registered per request. On the AP branch,
         ' hdnisBilledSelected keeps its previous value.
-        ViewState("TELinkedToAP") = gf_TEELLinkedToAP(txtTEID.Text, "")
+        ViewState("TELinkedToAP") = gf_TEELLinkedToAP(TE.TEID, "")
         If ViewState("TELinkedToAP") = True Then
             Page.ClientScript.RegisterStartupScript(GetType(TC1_AJAX), _
                                 "Alert1Message", _
