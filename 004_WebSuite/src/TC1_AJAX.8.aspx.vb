@@ -37,8 +37,7 @@ Partial Public Class TC1_AJAX
         'Handle invalid dates
         '***********************************************************
         If txtPeriodIncludeDate.Text.Trim = "" OrElse Not IsDate(txtPeriodIncludeDate.Text.Trim) Then
-            txtPeriodIncludeDate.Text = Today
-            gf_ConvertDateToString(Today.Day, Today.Month, Today.Year)
+            txtPeriodIncludeDate.Text = gf_ConvertDateToString(Today.Day, Today.Month, Today.Year)
         End If
         'Need to save display settings now for view by
         '***********************************************************
@@ -349,6 +348,7 @@ Partial Public Class TC1_AJAX
             lblBillableHours.Visible = False
             pnlTotal.Visible = False
         End If
+        On Error GoTo 0
         setSecurity()
 
         'Hide cancel/copied button when clicked on refresh.
