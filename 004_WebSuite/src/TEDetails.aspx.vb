@@ -93,7 +93,7 @@ Public Class TEDetails
         If Session("AllowUpdate_BR") = False Then
             lnkSave.Enabled = False
         Else
-            lnkSave.Enabled = True
+            lnkSave.Enabled = CBool(Session("giTEAllowUpdate"))
         End If
     End Sub
 
@@ -247,7 +247,7 @@ Public Class TEDetails
             Session("TimeDetails") = dtbSelectedBills
 
         Catch Exp As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(TEDetails), "Load Error", "<script language=Javascript> alert('Unable to load the time entries.'); </script>")
         Finally
             'Release all the allocated resources.
             dtbSelectedBills.Dispose()
@@ -412,10 +412,11 @@ Public Class TEDetails
             ' with the saved state.
             fp_PopulateGrid()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(TEDetails), "Save Error", "<script language=Javascript> alert('Unable to save the time entries.'); </script>")
         Finally
-            dtSourceTemp.Dispose()
-            drBR.Dispose()
-            __oclbCommandBuilder.Dispose()
+            If dtSourceTemp IsNot Nothing Then dtSourceTemp.Dispose()
+            If drBR IsNot Nothing Then drBR.Dispose()
+            If __oclbCommandBuilder IsNot Nothing Then __oclbCommandBuilder.Dispose()
             sql = Nothing
 
         End Try
