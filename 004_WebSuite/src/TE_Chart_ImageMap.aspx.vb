@@ -17,10 +17,10 @@ Public Class TE_Chart_ImageMap
         If fs_ID IsNot Nothing AndAlso fs_ID <> String.Empty Then
             ' The image URL repeats this page's query values so the streaming page draws the same
             ' chart this map describes.
-            cht_TE.ImageLocation = "TE_Chart_BinaryStreaming.aspx?ReportName=" & fs_ReportName & "&Year=" & fs_year & "&ID=" & fs_ID & "&"
+            cht_TE.ImageLocation = "TE_Chart_BinaryStreaming.aspx?ReportName=" & HttpUtility.UrlEncode(fs_ReportName) & "&Year=" & HttpUtility.UrlEncode(fs_year) & "&ID=" & HttpUtility.UrlEncode(fs_ID) & "&"
             gf_BuildChart(cht_TE, fs_ReportName, fs_year, "TE", fs_ID)
         Else
-            cht_TE.ImageLocation = "TE_Chart_BinaryStreaming.aspx?ReportName=" & fs_ReportName & "&Year=" & fs_year & "&"
+            cht_TE.ImageLocation = "TE_Chart_BinaryStreaming.aspx?ReportName=" & HttpUtility.UrlEncode(fs_ReportName) & "&Year=" & HttpUtility.UrlEncode(fs_year) & "&"
             gf_BuildChart(cht_TE, fs_ReportName, fs_year, "TE", "")
         End If
     End Sub
