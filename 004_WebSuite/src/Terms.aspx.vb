@@ -23,11 +23,11 @@ Partial Public Class Terms
             Response.Write(gs_SecurityPermissionMessageRoot)
             Response.End()
         End If
+        fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False, "")
         If Page.IsPostBack = False Then
             fp_getUserSecurityTerms(Session("gs_UserID"))
             fp_ImplementSecurities()
             lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/terms.htm',1)")
-            fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False, "")
             BindGrid("ORDER BY Name;")
             Me.ViewState.Item("SearchTerms") = False
             Me.ViewState.Item("SearchCriteria") = Nothing
@@ -138,7 +138,7 @@ Partial Public Class Terms
             gridTerm.DataBind()
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "') ; </script>")
         Finally
 
         End Try
@@ -264,6 +264,8 @@ Partial Public Class Terms
 
             lobjAdp.Update(ldt)
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "') ; </script>")
+            Exit Sub
         End Try
 
         Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Saved Successfully.' ; </script>")
@@ -326,7 +328,7 @@ Partial Public Class Terms
             Session("TermID") = ""
             Session("TermName") = ""
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "') ; </script>")
         End Try
     End Sub
     Private Sub fp_termDelete()
@@ -346,11 +348,11 @@ Partial Public Class Terms
                 gridTerm.EditItemIndex = -1
                 gridTerm.ShowFooter = Session("giTR_AllowAddNew")
                 BindGrid("ORDER BY Name;")
+                WriteToEventLogFile(Session("gs_UserID").ToString, "Terms", "Delete", Session("TermName"))
             End If
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "') ; </script>")
         End Try
-        WriteToEventLogFile(Session("gs_UserID").ToString, "Terms", "Delete", Session("TermName"))
         Session("TermID") = ""
         fp_clearTextBoxes()
     End Sub
