@@ -372,7 +372,7 @@ Public Class TimeEntryBatchChange
         txtInvoiceNo.Attributes.Add("autocomplete", "off")
         txtInvoiceNo.Attributes.Add("onkeyup", "javascript:GetItemsGeneral(this,event,'../TimeExpense/Script/Proj_Engine.aspx?','InvoiceList',false);skipWarning=true;")
         txtInvoiceNo.Attributes.Add("onblur", "javascript:hideListbox('lstMatch','txtInvoiceNo');")
-        imgListInvoiceNo.Attributes.Add("onclick", "javascript:GetFullList('txtBx=35&ReqObj=PROJECTINVOICES&reqtextbxName=txtInvoiceNo&cPID=" & ViewState("fs_PrevPageProjectID") & "&flts=True&ShowSupervisor=False','divFullList','txtInvoiceNo');")
+        imgListInvoiceNo.Attributes.Add("onclick", "javascript:GetFullList('txtBx=35&ReqObj=PROJECTINVOICES&reqtextbxName=txtInvoiceNo&cPID=" & HttpUtility.UrlEncode(fs_PrevPageProjectID) & "&flts=True&ShowSupervisor=False','divFullList','txtInvoiceNo');")
         txtCostRate.Attributes.Add("onblur", "javascript:validateNumbers(this);EnforceNumberOfGlobalDecimals(this,'Rate')")
         txtBillRateTo.Attributes.Add("onblur", "javascript:validateNumbers(this);EnforceNumberOfGlobalDecimals(this,'Rate')")
         txtTax1To.Attributes.Add("onfocus", "javascript:FocusedTEandEL(this)")
@@ -401,6 +401,7 @@ Public Class TimeEntryBatchChange
     Private Sub fp_SaveClick()
         Dim l_sSQL As String
         Dim bUpdated As Boolean
+        Dim lb_AllUpdated As Boolean = True
         Dim SortedTypeField As String
         Dim l_TransactionID As String
         Dim wud_PercentageFactor As Double
@@ -442,9 +443,9 @@ Public Class TimeEntryBatchChange
                 If arrTEIDs(l_iLoop).ToString.Trim = "" Then
                     Continue For
                 ElseIf l_sTEIDString = "" Then
-                    l_sTEIDString += "TEID={guid {" & arrTEIDs(l_iLoop) & "}}"
+                    l_sTEIDString += "TEID={guid {" & Guid.Parse(arrTEIDs(l_iLoop).ToString).ToString & "}}"
                 Else
-                    l_sTEIDString += " OR TEID={guid {" & arrTEIDs(l_iLoop) & "}}"
+                    l_sTEIDString += " OR TEID={guid {" & Guid.Parse(arrTEIDs(l_iLoop).ToString).ToString & "}}"
                 End If
             Next l_iLoop
         End If
@@ -473,6 +474,8 @@ Public Class TimeEntryBatchChange
             l_TransactionInvNum = gf_ExecuteQueryScalar("SELECT TransactionID FROM TransactionTable WHERE PayID IS NULL AND ProjectID='" & CStr(ViewState("fs_PrevPageProjectID")).Replace("'", "''") & "' AND TransactionInvNum='" & txtInvoiceNo.Text.Trim.Replace("'", "''") & "';", Session("cnGlobal")) & ""
         End If
         For l_iLoop = 0 To arrTEIDs.Length - 2
+            If l_iLoop > 0 AndAlso bUpdated = False Then lb_AllUpdated = False
+            bUpdated = False
 
             Dim objTimeEntry As BQWS_TimeEntry.TimeEntry = Nothing
             If Session("gs_DataProvider").ToString().ToUpper() = "JET" Then
@@ -490,7 +493,7 @@ Public Class TimeEntryBatchChange
                     If HttpContext.Current.Session("gs_DataProvider") = "SQL" Then
                         l_sTEIDString = "SELECT ProjectID FROM TimeEntry WHERE TEID = '{" & objTimeEntry.TEID.Replace("'", "''") & "}';"
                     Else
-                        l_sTEIDString = "SELECT ProjectID FROM TimeEntry WHERE TEID = {guid {" & objTimeEntry.TEID & "}};"
+                        l_sTEIDString = "SELECT ProjectID FROM TimeEntry WHERE TEID = {guid {" & Guid.Parse(objTimeEntry.TEID).ToString & "}};"
                     End If
                     SortedTypeField = gf_ExecuteQueryScalar(l_sTEIDString, System.Web.HttpContext.Current.Session("cnGlobal"))
                 Else
@@ -515,16 +518,17 @@ Public Class TimeEntryBatchChange
                 If chkMemo.Checked = True AndAlso txtTEMEMO.Text <> "" Then objTimeEntry.Memo = gf_CleanString(ls_TEMemoTo)
             Else
 
-                If String.IsNullOrWhiteSpace(ls_TEMemoTo) Then
+                Dim ls_TEMemoRule As String = ls_TEMemoTo
+                If String.IsNullOrWhiteSpace(ls_TEMemoRule) Then
 
-                    ls_TEMemoTo = objTimeEntry.Memo
+                    ls_TEMemoRule = objTimeEntry.Memo
                 End If
                 If objCustomUITimeEntry.ValidateOtherFieldsForTypes(Page) = False Then
                     Exit Sub
                 End If
                 Dim objTimeEntryRules As BQWS_TimeEntry.TimeEntry = Nothing
 
-                l_sSQL = gf_CheckTimeEntryRules(objTimeEntryRules, ls_TEDateTo, ls_TEEmployeeTo, ls_TEActivityTo, objTimeEntry.aHours, ls_TEProjectTo, ls_TEDescriptionTo, ls_TEMemoTo, "")
+                l_sSQL = gf_CheckTimeEntryRules(objTimeEntryRules, ls_TEDateTo, ls_TEEmployeeTo, ls_TEActivityTo, objTimeEntry.aHours, ls_TEProjectTo, ls_TEDescriptionTo, ls_TEMemoRule, "")
                 If l_sSQL <> "" Then
                     Continue For
                 End If
@@ -737,14 +741,15 @@ Public Class TimeEntryBatchChange
             bUpdated = objTimeEntry.UpdateTimeEntry(l_HoursTe)
             If bUpdated = False Then
                 If objTimeEntry.ErrorMessage = "" Then
-                    strTEList = objTimeEntry.ReturnMessage
+                    If objTimeEntry.ReturnMessage <> "" Then strTEList &= If(strTEList = "", "", "\n") & objTimeEntry.ReturnMessage
                 Else
-                    strTEList = objTimeEntry.ErrorMessage
+                    strTEList &= If(strTEList = "", "", "\n") & objTimeEntry.ErrorMessage
                 End If
-            Else
+            ElseIf strTEList = "" Then
                 strTEList = objTimeEntry.ReturnMessage
             End If
         Next l_iLoop
+        If lb_AllUpdated = False Then bUpdated = False
         If boolMemoExists = True AndAlso l_TransactionInvNum <> "" Then
             fp_Update_WUD(Guid.Parse(l_TransactionInvNum), txtInvoiceNo.Text, chkRecalWUD.Checked)
         End If
@@ -860,7 +865,7 @@ Public Class TimeEntryBatchChange
                     gf_ExecuteQuery(Session("cnGlobal"), l_sSql)
                     l_UpdateLineNumber = l_UpdateLineNumber + 1
                 Catch ex As Exception
-
+                    Throw
                 End Try
             Next
         End If
