@@ -88,8 +88,8 @@ Partial Public Class Reviewer
                     ELWhere = ELWhere & "'" & mdlGProc.MakeUSDATE(sInitialDate, False) & "' AND '" & mdlGProc.MakeUSDATE(sFinalDate, False) & "')"
                 End If
 
-                If chkBilledOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.Billed = 'P') "
-                If chkUnBilledOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.Billed IS NULL OR TEEL.Billed <> 'P') "
+                If chkBilledOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.BillStatus = 'P') "
+                If chkUnBilledOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.BillStatus IS NULL OR TEEL.BillStatus <> 'P') "
                 If chkApprovedOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.Approved = -1) "
                 If chkUnApprovedOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.Approved <> -1) "
                 If chkSubmittedOnly.Checked Then ELWhere = ELWhere & " AND (TEEL.ApprovalStatus = 1) "
@@ -187,7 +187,7 @@ Partial Public Class Reviewer
             sPostArgs = IIf(Request.Form(postEventArgumentID) Is Nothing, String.Empty, Request.Form(postEventArgumentID))
             If sPostArgs <> String.Empty Then
                 If sPostArgs.Contains("UID:") Then
-                    ELWhere += " AND ELID = '" & sPostArgs.Split(New String() {"UID:"}, StringSplitOptions.None)(1).Replace("'", "''") & "'"
+                    ELWhere += " AND " & IIf(pGetSearchQuery, "TEEL.ID", "ELID") & " = '" & sPostArgs.Split(New String() {"UID:"}, StringSplitOptions.None)(1).Replace("'", "''") & "'"
                 Else
                     Dim oSearch As New clsSearch.WSSearch(clsSearch.enModule.ExpenseLog)
                     ELWhere = oSearch.AddWhereClause(ELWhere, sPostArgs, True)
