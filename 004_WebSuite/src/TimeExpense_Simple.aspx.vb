@@ -25,6 +25,7 @@ Partial Public Class TimeExpense_SimpleTE
         Dim fs_Status As String
         Dim fb_Posted As Boolean
         Dim fs_TEPosted As String
+        Dim fb_RowBillLocked As Boolean = False
 
         ' Only rows holding the txtProjectID template control are set up. Every FindControl cast
         ' below assumes the same row also has the name, activity, description, H0-H6 and TEMemo0-6
@@ -218,6 +219,7 @@ Partial Public Class TimeExpense_SimpleTE
                             CType(e.Row.FindControl("H" & i), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'L');")
                             ' An "L" bill status on any one day locks the project ID and name for
                             ' the whole row, not just that day.
+                            fb_RowBillLocked = True
                             CType(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = True
                             CType(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = True
                         Else
@@ -245,7 +247,7 @@ Partial Public Class TimeExpense_SimpleTE
                                             ' Project fields are reopened only outside DCAA and
                                             ' self-edit mode; in that mode their lock comes from
                                             ' the employee check above.
-                                            If ViewState("DCAA_Compliant") = False AndAlso Session("giTE_SelfEditingOnly") = False Then
+                                            If ViewState("DCAA_Compliant") = False AndAlso Session("giTE_SelfEditingOnly") = False AndAlso fb_RowBillLocked = False Then
                                                 CType(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = False
                                                 CType(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = False
                                             End If
@@ -308,7 +310,7 @@ Partial Public Class TimeExpense_SimpleTE
                                 fb_ReadOnlyProjCodeTE = True
                                 lnkAttachFiles.Enabled = False
                             Else
-                                If fb_Posted = False Then
+                                If fb_Posted = False OrElse fb_HourStatus = False OrElse fs_Status = "L" Then
                                     fb_ReadOnlyProjCodeTE = True
                                 Else
                                     fb_ReadOnlyProjCodeTE = False
