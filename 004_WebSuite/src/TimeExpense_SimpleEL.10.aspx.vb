@@ -137,18 +137,18 @@ Partial Public Class TimeExpense_SimpleEL
         Dim i As Integer
         Dim dataRowCount As Integer
 
-        ' Only rows with a non-empty RowTotal are counted, and the loop below keeps the first
-        ' dataRowCount rows as they stand, so filled rows have to come before blank ones.
+        ' Only rows with a non-empty RowTotal are counted. Blank rows are removed wherever they
+        ' stand, and the same number of new rows is appended at the end.
         dataRowCount = CInt(dtNew.Compute("COUNT(RowTotal)", "RowTotal<>''"))
         iRows = dtNew.Rows.Count - dataRowCount
 
+        For i = dtNew.Rows.Count - 1 To 0 Step -1
+            If dtNew.Rows.Item(i)("RowTotal").ToString() = "" Then dtNew.Rows.RemoveAt(i)
+        Next
+
         For i = 0 To iRows - 1
-            ' The index i + dataRowCount stays fixed because dataRowCount drops as i rises, so
-            ' every pass removes the row at the first position past the counted ones. With 10 rows
-            ' and 6 totals, the row at index 6 is removed four times and four new rows are
+            ' With 10 rows and 6 totals, four blank rows are removed and four new rows are
             ' appended, leaving the count at 10.
-            dtNew.Rows.Remove(dtNew.Rows.Item(i + dataRowCount))
-            dataRowCount = dataRowCount - 1
             dtrNew = dtNew.NewRow
             dtNew.Rows.Add(dtrNew)
         Next
