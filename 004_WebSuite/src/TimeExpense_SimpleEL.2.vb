@@ -26,8 +26,6 @@ Partial Public Class TimeExpense_SimpleEL
 
         Dim blnOkToUpdate As Boolean = False
 
-        pUnsavedCopiedExpenseEntry = True
-
         Dim strCurrentlyDisplayedProject As String = ""
         Dim strProjectID As String
 
@@ -146,6 +144,8 @@ Partial Public Class TimeExpense_SimpleEL
 
                 End If
             Else
+                CType(gridELSimple.Rows(intRowNumber).FindControl("H" & intColumnNumber), TextBox).Attributes.Remove("style")
+                CType(gridELSimple.Rows(intRowNumber).FindControl("A" & intColumnNumber), TextBox).Attributes.Remove("style")
                 CType(gridELSimple.Rows(intRowNumber).FindControl("H" & intColumnNumber), TextBox).BackColor = Color.Empty
                 CType(gridELSimple.Rows(intRowNumber).FindControl("A" & intColumnNumber), TextBox).BackColor = Color.Empty
 
@@ -178,6 +178,8 @@ Partial Public Class TimeExpense_SimpleEL
 
                 End If
             Else
+                CType(gridELSimple.Rows(intRowNumber).FindControl("H" & intColumnNumber), TextBox).Attributes.Remove("style")
+                CType(gridELSimple.Rows(intRowNumber).FindControl("A" & intColumnNumber), TextBox).Attributes.Remove("style")
                 CType(gridELSimple.Rows(intRowNumber).FindControl("H" & intColumnNumber), TextBox).BackColor = Color.Empty
                 CType(gridELSimple.Rows(intRowNumber).FindControl("A" & intColumnNumber), TextBox).BackColor = Color.Empty
 
