@@ -78,9 +78,9 @@ Partial Public Class TimeExpense_SimpleEL
 
         fp_bindGrid(dt)
 
-        ' Focus is set only when the grid has more than one row. With a single row the stored
+        ' Focus is set only when the grid has at least one row. With no rows the stored
         ' focus ID is left as it was.
-        If gridELSimple.Rows.Count > 1 Then
+        If gridELSimple.Rows.Count > 0 Then
             If txtEmpProj.Text <> "" AndAlso chkMatchByName.Checked Then
                 ' The last row is the blank row just added.
                 Session("gs_STFocusID") = CType(gridELSimple.Rows(gridELSimple.Rows.Count - 1).FindControl("txtProjectName"), TextBox).ClientID
