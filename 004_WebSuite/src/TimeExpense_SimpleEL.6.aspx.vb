@@ -135,8 +135,8 @@ Partial Class TimeExpense_SimpleEL
                 lsSQLstring = lsSQLstring & "BudgetID = '" & Replace(lsBudgetID, "'", "''") & "' AND "
                 lsSQLstring = lsSQLstring & "EmployeeID = '" & Replace(loELData.EmployeeID, "'", "''") & "';"
                 Dim loDRTemp As IDataReader = Nothing
-                ' Any exception in either lookup falls into the empty Catch, so the save
-                ' carries on. The Finally closes the reader on every path, including the
+                ' Any exception in either lookup is reported through rtnMessage and stops
+                ' the save. The Finally closes the reader on every path, including the
                 ' Return False below.
                 Try
 
@@ -162,7 +162,8 @@ Partial Class TimeExpense_SimpleEL
                     End If
 
                 Catch FNFExcep As Exception
-
+                    rtnMessage = FNFExcep.Message
+                    Return False
                 Finally
                     gp_CloseReader(loDRTemp)
                 End Try
@@ -270,13 +271,14 @@ Partial Class TimeExpense_SimpleEL
                 loELData.Units = 1
             End If
             ' Unit mode is refused only when the item's ExpCost is null or not positive and
-            ' ff_GetEfsCost is also negative. Otherwise ExpCost is used as the unit cost.
+            ' ff_GetEfsCost is also negative. Otherwise ExpCost, or 0 when it is null, is used
+            ' as the unit cost.
             If (IsDBNull(loELData.ExpenseTable.Rows(0)("ExpCost")) OrElse loELData.ExpenseTable.Rows(0)("ExpCost") <= 0) And ff_GetEfsCost(pEmployee, pProject, pExpense) < 0 Then
                 rtnMessage = "The highlighted items have zero cost value. Please enter the approporiate cost value by switching to amount mode"
                 loELData.ELCost = 0
                 Return False
             Else
-                loELData.ELCost = loELData.ExpenseTable.Rows(0)("ExpCost")
+                loELData.ELCost = If(IsDBNull(loELData.ExpenseTable.Rows(0)("ExpCost")), 0, loELData.ExpenseTable.Rows(0)("ExpCost"))
             End If
         ElseIf optAmount.Checked Then
             ' Amount mode stores the entered amount as the cost and forces Units to 1. For
