@@ -63,7 +63,7 @@ Partial Public Class TimeExpense_SimpleEL
             End Select
         End If
 
-        If Session("AllowNegTE") = False And ((pUnits < 0) Or (pUnits < 0)) Then
+        If Session("AllowNegTE") = False And ((pUnits < 0) Or (pCost < 0)) Then
             Return False
         End If
 
@@ -316,7 +316,7 @@ Partial Public Class TimeExpense_SimpleEL
             If Session("gs_DataProvider") = "SQL" Then
                 ls_Sql = ls_Sql & "ELID = '{" & Replace(pELID, "'", "''") & "}';"
             Else
-                ls_Sql = ls_Sql & "ELID = {guid {" & pELID & "}};"
+                ls_Sql = ls_Sql & "ELID = {guid {" & New Guid(pELID).ToString("D") & "}};"
             End If
 
             ls_closedate = gf_ExecuteQueryScalar(ls_Sql, CType(Session("cnGlobal"), OleDbConnection))
@@ -341,7 +341,7 @@ Partial Public Class TimeExpense_SimpleEL
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 ls_Sql = "SELECT VendorBillID FROM ExpenseLog WHERE ELID =  '{" & Replace(pELID, "'", "''") & "}';"
             Else
-                ls_Sql = "SELECT VendorBillID FROM ExpenseLog WHERE ELID = {guid {" & pELID & "}};"
+                ls_Sql = "SELECT VendorBillID FROM ExpenseLog WHERE ELID = {guid {" & New Guid(pELID).ToString("D") & "}};"
             End If
 
             ls_vendorBiLL = ""
