@@ -226,10 +226,10 @@ Partial Public Class TimeExpense_SimpleEL
                     End If
 
 
+                    ' LastUpdated is stored in UTC.
+                    foundRows(0).Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
+                    Call foundRows(0).EndEdit()
                 End If
-                ' LastUpdated is stored in UTC.
-                foundRows(0).Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
-                Call foundRows(0).EndEdit()
             Else
 
                 lstrMessage = "Some of the Entries were skipped because they were already Approved"
