@@ -216,11 +216,11 @@ Partial Public Class TimeExpense_SimpleTE
             Dim billablelevel As String = ""
             Dim UseLowestLVL As String = ""
             ''Checks the  ProjectControlOff flag for the particular project
-            ls_ProjectControl = lt_TimeEntry.ProjectTable.Select("ProjectID='" & pProject & "'")(0)("ProjectControlOff") & ""
+            ls_ProjectControl = lt_TimeEntry.ProjectTable.Select("ProjectID='" & Replace(pProject, "'", "''") & "'")(0)("ProjectControlOff") & ""
 
             'Sets the billstatus at the Employeecontrol level
             If Session("giTE_SkipEmployeeControl") = False Then
-                billablelevel = "SELECT Billable FROM EmployeeControl WHERE ControlType=2 AND EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND ControlID = '" & Replace(pActivity, "'", "''") & "';"
+                billablelevel = "SELECT Billable FROM EmployeeControl WHERE ControlType=2 AND EmployeeID ='" & Replace(pEmployee, "'", "''") & "' AND ControlID = '" & Replace(pActivity, "'", "''") & "';"
                 UseLowestLVL = mdlGDataAccess.gf_ExecuteQueryScalar(billablelevel, Session("cnGlobal"))
 
             ' Sets the billstatus at the projectcontrol level
@@ -316,7 +316,7 @@ Partial Public Class TimeExpense_SimpleTE
             End If
             ' Only entries dated strictly after the closing date are saved. Otherwise a client
             ' alert is registered and False is returned with rtnMessage unchanged.
-            If CDate(pDate) > Session("gs_ClosingDate") Then
+            If Session("gs_ClosingDate") Is Nothing OrElse Session("gs_ClosingDate").ToString.Trim = "" OrElse CDate(pDate) > CDate(Session("gs_ClosingDate")) Then
                 'Call Method to update the time entry
                 Dim lBoolret As Boolean
                 lBoolret = lt_TimeEntry.UpdateTimeEntry(ld_OldHours)
