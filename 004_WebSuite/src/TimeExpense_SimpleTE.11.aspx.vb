@@ -184,11 +184,11 @@ Partial Public Class TimeExpense_SimpleTE
                         drNewRows(0)("ApprovalStatus") = 1
                         drNewRows(0)("ApprovedBy") = l_lstrWFEmpID
                     End If
-                End If
 
-                ' Stamped in UTC, converted from the server's local time.
-                drNewRows(0)("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now)
-                drNewRows(0).EndEdit()
+                    ' Stamped in UTC, converted from the server's local time.
+                    drNewRows(0)("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now)
+                    drNewRows(0).EndEdit()
+                End If
 
             Else
                 lstrMessage = "Some of the Entries were skipped because they were already Approved"
@@ -441,7 +441,7 @@ Partial Public Class TimeExpense_SimpleTE
             Session.Remove("DATE_ENT_OLDER")
             Session.Remove("DATE_ENT_GREATER")
             Session.Remove("SHOW_START_STOP")
-            Session.Remove("gi_allow_RUD_EmpMNGR")
+            Session.Remove("gi_TEAllow_RUD_EmpMNGR")
             Session.Remove("gi_TEAllow_OT")
             Session.Remove("giAllowEditSubmittedTE")
         End If
