@@ -148,17 +148,15 @@ Partial Public Class TimeExpense_SimpleTE
 
         'Delete blank rows from datatable
         li_blankctr = CInt(f_dtNew.Compute("COUNT(RowTotal)", "RowTotal > " & strZero))
+        Dim ldr_Blank As DataRow() = f_dtNew.Select("NOT (ISNULL(RowTotal, " & strZero & ") > " & strZero & ")")
 
         li_threshold = f_dtNew.Rows.Count - li_blankctr
 
-        For li_loopctr = 0 To li_threshold - 1
-            ' Each pass removes the row at the original non-blank count (the index rises by one as
-            ' the counter falls by one) and adds a new empty row at the end, so the row count
-            ' stays the same. This assumes rows with a total above zero come first. With 10 rows
-            ' and 3 non-blank, index 3 is removed 7 times, leaving the 3 kept rows plus 7 new
-            ' ones.
-            f_dtNew.Rows.Remove(f_dtNew.Rows(li_blankctr + li_loopctr))
-            li_blankctr = li_blankctr - 1
+        For li_loopctr = 0 To ldr_Blank.Length - 1
+            ' Each pass removes one row whose total is not above zero, wherever it sits, and adds
+            ' a new empty row at the end, so the row count stays the same. With 10 rows and 3
+            ' non-blank, the 7 blank rows are removed, leaving the 3 kept rows plus 7 new ones.
+            f_dtNew.Rows.Remove(ldr_Blank(li_loopctr))
             ldr = f_dtNew.NewRow
             f_dtNew.Rows.Add(ldr)
         Next
