@@ -290,7 +290,7 @@ Partial Public Class TimeExpense_SimpleTE
                                         If IsActivityIDValid(lrow("ActivityID").ToString) And IsProjectIDValid(lrow("ProjectID").ToString) Then
                                             Dim rows() As DataRow
 
-                                            rows = f_dtNew.Select("ProjectID = '" & lrow("ProjectID") & "' AND ActivityID = '" & lrow("ActivityID") & "' AND TEDescription = '" & gf_CleanString(lrow("TEDescription")) & "'")
+                                            rows = f_dtNew.Select("ProjectID = '" & Replace(lrow("ProjectID").ToString, "'", "''") & "' AND ActivityID = '" & Replace(lrow("ActivityID").ToString, "'", "''") & "' AND TEDescription = '" & gf_CleanString(lrow("TEDescription")) & "'")
                                             If rows.Length = 0 Then
                                                 f_dtNew.Rows.Add(lrow)
                                                 lintInputRowCount = lintInputRowCount - ltbRecentActivities.Rows.Count - 1
@@ -299,7 +299,7 @@ Partial Public Class TimeExpense_SimpleTE
                                         End If
                                     Next lintIndex
                                 Else
-                                    For lintIndex = 1 To lintInputRowCount
+                                    For lintIndex = lintRowCount + 1 To CInt(Session("AUTOFILL_SIMPLE_ROWCOUNT"))
                                         lrow = f_dtNew.NewRow
                                         f_dtNew.Rows.Add(lrow)
                                         lintInputRowCount -= 1
