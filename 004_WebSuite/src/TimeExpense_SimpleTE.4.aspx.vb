@@ -80,10 +80,10 @@ Partial Public Class TimeExpense_SimpleTE
         P = ""
         P = CType(gridTESimple.Rows(e).FindControl("H" & C), TextBox).Text
         If e > f_dtNew.Rows.Count - 1 Then
-            ' And binds tighter than Or, so a copied, unsaved entry goes to the activity check
-            ' even when a memo is typed or the hours are blank.
-            If pUnsavedCopiedTimeEntry Or _
-                (Not ProjectMemoRequired = "0") And A = "" And P <> "" Then
+            ' A copied, unsaved entry goes to the activity check only when no memo is typed
+            ' and the hours are filled in.
+            If (pUnsavedCopiedTimeEntry Or _
+                (Not ProjectMemoRequired = "0")) And A = "" And P <> "" Then
                 If Not v Then
                     strPJMemo = gf_ExecuteQueryScalar("SELECT AC_Memo FROM Activity " &
                         "WHERE ActivityID = '" & U_ActivityID.Replace("'", "''") & "';", Session("cnGlobal"))
@@ -98,6 +98,7 @@ Partial Public Class TimeExpense_SimpleTE
                 End If
             Else
                 CType(gridTESimple.Rows(e).FindControl("H" & C), TextBox).BackColor = Nothing
+                CType(gridTESimple.Rows(e).FindControl("H" & C), TextBox).Attributes.Remove("style")
                 v = False
             End If
 
@@ -126,6 +127,7 @@ Partial Public Class TimeExpense_SimpleTE
                     End If
                 Else
                     CType(gridTESimple.Rows(e).FindControl("H" & C), TextBox).BackColor = Nothing
+                    CType(gridTESimple.Rows(e).FindControl("H" & C), TextBox).Attributes.Remove("style")
                     v = False
                 End If
 
@@ -183,6 +185,7 @@ Partial Public Class TimeExpense_SimpleTE
                                 RSet = vbTrue
                             Else
                                 CType(gridTESimple.Rows(j).FindControl("H" & K), TextBox).BackColor = Nothing
+                                CType(gridTESimple.Rows(j).FindControl("H" & K), TextBox).Attributes.Remove("style")
                             End If
                         End If
                     Next
