@@ -339,13 +339,14 @@ Partial Public Class TimeExpense_SimpleTE
                             'Delete time entry if nothing is entered and STCxxx is active
                             Try
                                 ' Clearing the hours of an existing entry deletes it. Delete
-                                ' failures are swallowed and do not affect v_success.
+                                ' failures are reported and mark the save as failed.
                                 If TE_Save_Value = "" And s_TempTEID <> "" Then
                                     fp_Delete(s_TempTEID, s_TempProjectID, s_TempTaskID)
                                     GoTo Skip_InsertStdTimeEntries
                                 End If
                             Catch exDel As Exception
-
+                                v_success = "failed"
+                                Alert.Show("Some of your time entry(s) could not be deleted.", "DeleteAlert", False, "", Me.Page.Title)
                             End Try
                         End If
 
@@ -366,7 +367,8 @@ Partial Public Class TimeExpense_SimpleTE
                                             End If
                                         End If
                                     Catch ex As Exception
-
+                                        v_success = "failed"
+                                        Alert.Show("Some of your time entry(s) could not be saved.", "InsertAlert", False, "", Me.Page.Title)
                                     End Try
                                 Else
                                     Alert.Show("Your security settings do not allow to add new time entries.", "InsertAlert", False, "", Me.Page.Title)
@@ -391,7 +393,8 @@ Partial Public Class TimeExpense_SimpleTE
                                             End If
                                         End If
                                     Catch ex As Exception
-
+                                        v_success = "failed"
+                                        Alert.Show("Some of your time entry(s) could not be updated.", "UpdateAlert", False, "", Me.Page.Title)
                                     End Try
                                 Else
                                     Alert.Show("Your security settings do not allow to update existing time entries.", "UpdateAlert", False, "", Me.Page.Title)
@@ -416,7 +419,7 @@ Skip_InsertStdTimeEntries:
 
         'Save Event Log
         If v_success = "success" Then
-            ' Logged even when deletes failed or some cells were skipped.
+            ' Logged even when some cells were skipped.
             mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Time Entry", "New", txtEmpProj.Text.Trim)
         End If
 
