@@ -89,7 +89,7 @@ Partial Class TimeExpense_SimpleTE
 
         fp_bindGrid(dtNew)
 
-        If gridTESimple.Rows.Count > 1 Then
+        If gridTESimple.Rows.Count > 0 Then
             If txtEmpProj.Text <> "" AndAlso chkMatchByName.Checked = False Then
                 Session("gs_STFocusID") = CType(gridTESimple.Rows(gridTESimple.Rows.Count - 1).FindControl("txtProjectID"), TextBox).ClientID
             Else
@@ -118,7 +118,7 @@ Partial Class TimeExpense_SimpleTE
                 'IAO-367-Use system settings to control date limits on time entry screens
                 Try
                     If Session("DATE_ENT_OLDER") <> 0 Then
-                        If ilResult > CInt(Session("DATE_ENT_OLDER")) Then
+                        If -ilResult > CInt(Session("DATE_ENT_OLDER")) Then
                             Return "You are not allowed to record more than " & Session("DATE_ENT_OLDER") & " days past."
                         End If
                     End If
