@@ -54,12 +54,14 @@ Partial Class TimeExpense_SimpleTE
         If Not lb_AllowZeroHourTimeEntry And CDbl(pHours) = 0 Then
             rtnMessage = " Zero hour Time Entry is not allowed."
             Return False
-        ElseIf CDate(pDate) <= Session("gs_ClosingDate") Then
+        ElseIf Session("gs_ClosingDate") & "" <> "" AndAlso CDate(pDate) <= Session("gs_ClosingDate") Then
             rtnMessage = "Time Entries with date prior to the closing date are not permitted."
             Return False
         ElseIf (Session("AllowNegTE") = False And (CDbl(pHours) < 0 OrElse CDbl(pBHours) < 0)) Then
+            rtnMessage = "Negative hours are not allowed."
             Return False
         ElseIf mdlTimeExpense.IsProjectOrItemID_Active(pProject, pActivity, True) <> "" Then
+            rtnMessage = mdlTimeExpense.IsProjectOrItemID_Active(pProject, pActivity, True)
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
@@ -117,7 +119,8 @@ Partial Class TimeExpense_SimpleTE
                             'Employeeid is NOT listed on a budget.  Does Employee belong to an EmployeeGroup that is listed?
                             ls_SQL = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                             ls_SQL += "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                            ls_SQL = ls_SQL & "((BudgetActivity.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "'));"
+                            ls_SQL = ls_SQL & "((BudgetActivity.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "') AND "
+                            ls_SQL = ls_SQL & "(EmployeeGroupDetail.EmployeeID = '" & Replace(l_TE.EmployeeID, "'", "''") & "'));"
 
                             dr = gf_ExecuteReader(ls_SQL, Session("cnGlobal"))
 
@@ -195,11 +198,14 @@ Partial Class TimeExpense_SimpleTE
                 Dim ls_EmpControl As String = ""
                 Dim ls_ProjControl As String = ""
 
-                ls_ProjControl = l_TE.ProjectTable.Select("ProjectID='" & pProject & "'")(0)("ProjectControlOff") & ""
+                Dim l_ProjRows() As DataRow = l_TE.ProjectTable.Select("ProjectID='" & Replace(pProject, "'", "''") & "'")
+                If l_ProjRows.Length > 0 Then
+                    ls_ProjControl = l_ProjRows(0)("ProjectControlOff") & ""
+                End If
 
                 If Session("giTE_SkipEmployeeControl") = False Then
                     ls_SQL = "SELECT Billable FROM EmployeeControl " _
-                     & "WHERE ControlType=2 AND EmployeeID ='" & Replace(Session("gs_UserID"), "'", "''") _
+                     & "WHERE ControlType=2 AND EmployeeID ='" & Replace(pEmployee, "'", "''") _
                      & "' AND ControlID = '" & Replace(pActivity, "'", "''") _
                      & "';"
                     ls_EmpControl = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
