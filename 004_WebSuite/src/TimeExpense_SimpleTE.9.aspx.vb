@@ -17,7 +17,7 @@ Partial Public Class TimeExpense_SimpleTE
         ' Applies only to a non-empty user that is not SUPERVISOR (compared case-insensitively)
         ' while giTERUDNUrTEs is False. Without employee-manager rights, the field is locked to
         ' the user's own ID.
-        If Session("gs_UserID") <> "" And UCase(Session("gs_UserID").ToString) <> "SUPERVISOR" AndAlso Session("giTERUDNUrTEs") = False Then
+        If Session("gs_UserID") <> "" AndAlso UCase(Session("gs_UserID").ToString) <> "SUPERVISOR" AndAlso Session("giTERUDNUrTEs") = False Then
             If Session("gi_TEAllow_RUD_EmpMNGR") = True Then
                 txtEmpProj.Enabled = True
                 lstcmbEmp1.Visible = True
@@ -35,7 +35,7 @@ Partial Public Class TimeExpense_SimpleTE
         txtEmp = txtEmpProj.Text
         txtProj = ""
 
-        If Session("gs_UserID") <> "" And UCase(Session("gs_UserID").ToString) <> "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso UCase(Session("gs_UserID").ToString) <> "SUPERVISOR" Then
             ' Single quotes are doubled for the SQL literal, e.g. a'b becomes a''b.
             Dim gs_SQL As String = "SELECT isSub FROM Employee WHERE EmployeeID='" & txtEmpProj.Text.Replace("'", "''") & "';"
             Dim isSub As String = gf_ExecuteQueryScalar(gs_SQL, CType(Session("cnGlobal"), OleDbConnection))
