@@ -437,7 +437,7 @@ Partial Public Class ToDo_TasksNew
             End If
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
