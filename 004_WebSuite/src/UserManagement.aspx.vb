@@ -720,8 +720,8 @@ Partial Public Class UserManagement
         Return True
     End Function
     ''' <summary>
-    ''' Targets the selected row by LoginID (cell 4), or by EmployeeID (cell 1) when LoginID is
-    ''' empty. SelectedItem must be set, which only row selection does.
+    ''' Targets the selected row by EmployeeID (cell 1). SelectedItem must be set, which only row
+    ''' selection does.
     ''' </summary>
     Private Sub lp_ChangePassword()
         Dim strSql As String = ""
@@ -732,11 +732,7 @@ Partial Public Class UserManagement
         Dim strTemp As String = ""
         Dim strEmpId As String = ""
 
-        If (Not igridWebUsers.SelectedItem.Cells(4).Text = "" And Not igridWebUsers.SelectedItem.Cells(4).Text = "&nbsp;") Then
-            strEmpId = igridWebUsers.SelectedItem.Cells(4).Text
-        Else
-            strEmpId = igridWebUsers.SelectedItem.Cells(1).Text
-        End If
+        strEmpId = igridWebUsers.SelectedItem.Cells(1).Text
 
         Try
             strPwd = gf_GetSecuritySettings(0, strEmpId, CType(Session("cnGlobal"), OleDbConnection), False, False)
