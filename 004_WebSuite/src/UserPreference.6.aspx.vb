@@ -221,8 +221,9 @@ Partial Class UserPreference
 
             End While
         Catch ex As Exception
+            Throw
         Finally
-            ' Errors are swallowed, and the reader is closed in every case. Rows renamed before a
+            ' Errors are passed on to the caller, and the reader is closed in every case. Rows renamed before a
             ' failure stay renamed.
             gp_CloseReader(lr_reader)
         End Try
@@ -234,7 +235,7 @@ Partial Class UserPreference
 
         If lsErrorMessage <> String.Empty Then
             ' Both branches register under the same key, so only one alert is added per request.
-            Page.ClientScript.RegisterStartupScript(GetType(UserPreference), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','Connection failed : " & lsErrorMessage & "'); </script>")
+            Page.ClientScript.RegisterStartupScript(GetType(UserPreference), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','Connection failed : " & HttpUtility.JavaScriptStringEncode(lsErrorMessage) & "'); </script>")
         Else
             Page.ClientScript.RegisterStartupScript(GetType(UserPreference), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "',' Connection was successfully established with the exchange server.'); </script>")
         End If
@@ -278,6 +279,9 @@ Partial Class UserPreference
             End If
         Catch ex As Exception
 
+        Finally
+            If ReaderPath IsNot Nothing Then ReaderPath.Close()
+            If cmdPath IsNot Nothing Then cmdPath.Dispose()
         End Try
 
     End Sub
