@@ -354,8 +354,7 @@ Partial Public Class frmVendorBills
             ' leaves the row unattached.
             blnIsService = fp_ExpenseOrService(CStr(dt.Rows(intCount).Item("ItemID").ToString))
             If blnIsService = 0 Then
-                ' JET quotes the braced entry ID in the WHERE clause; the other provider leaves it
-                ' unquoted.
+                ' Both providers take the braced entry ID quoted in the WHERE clause.
                 If UCase(Session("gs_DataProvider")) = "JET" Then
                     strSQL = "UPDATE ExpenseLog SET "
                     strSQL = strSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' "
@@ -364,7 +363,7 @@ Partial Public Class frmVendorBills
                 Else
                     strSQL = "UPDATE ExpenseLog SET "
                     strSQL = strSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' "
-                    strSQL = strSQL & " WHERE ELID ={" & dt.Rows(intCount).Item("gID").ToString & "};"
+                    strSQL = strSQL & " WHERE ELID ='{" & dt.Rows(intCount).Item("gID").ToString & "}';"
                 End If
                 Try
                     gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQL)
@@ -379,7 +378,7 @@ Partial Public Class frmVendorBills
                 Else
                     strSQL = "UPDATE TimeEntry SET "
                     strSQL = strSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' "
-                    strSQL = strSQL & " WHERE TEID ={" & dt.Rows(intCount).Item("gID").ToString & "};"
+                    strSQL = strSQL & " WHERE TEID ='{" & dt.Rows(intCount).Item("gID").ToString & "}';"
                 End If
 
                 Try
@@ -407,7 +406,7 @@ Partial Public Class frmVendorBills
             sSQL = "SELECT ACRateSwitch FROM project WHERE ProjectID='" & txtProj.Text.Trim().Replace("'", "''") & "'"
             ACRateSwitch = gf_ExecuteQueryScalar(sSQL, CType(Session("cnGlobal"), OleDbConnection))
             ' An empty switch value falls through to employee rates.
-            If ACRateSwitch <> "" And CBool(ACRateSwitch) Then
+            If ACRateSwitch <> "" AndAlso CBool(ACRateSwitch) Then
                 sSQL = "SELECT AC_CostRate, AC_BillRate FROM Activity WHERE ActivityID='" & ActivityId.Replace("'", "''") & "'"
                 oDRSet = gf_ExecuteReader(sSQL, CType(Session("cnGlobal"), OleDbConnection))
                 ' If no row is found, pRate keeps the value the caller passed in.
