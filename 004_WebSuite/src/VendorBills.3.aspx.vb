@@ -97,10 +97,10 @@ Partial Public Class frmVendorBills
             ls_QBstr = ls_QBstr & "BillDate= " & ls_VBdate & ""
             ls_QBstr = ls_QBstr & "BillDueDate =" & ls_VBduedate & ""
             ls_QBstr = ls_QBstr & "BillMemo = '" & gf_CleanString(txtMemo.Text) & "',"
-            ls_QBstr = ls_QBstr & "LastUpdated = " & ls_now & ""
+            ls_QBstr = ls_QBstr & "LastUpdated = " & ls_now.TrimEnd(" "c, ","c) & ""
 
             If ddVBTerm.SelectedValue <> String.Empty Then
-                ls_QBstr = ls_QBstr & "TermID = " & ls_Termstr & ""
+                ls_QBstr = ls_QBstr & ", TermID = " & ls_Termstr & ""
 
             End If
 
