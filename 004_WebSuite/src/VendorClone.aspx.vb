@@ -98,7 +98,7 @@ Public Class VendorClone
                 Exit Sub
             End If
             ' ToUpper makes the reserved-name check ignore case.
-            If txtCloneID.Text.ToUpper() = "SUPERVISOR" Then
+            If txtCloneID.Text.Trim().ToUpper() = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "", False, "", Me.Page.Title)
                 txtCloneID.Focus()
                 Exit Sub
