@@ -143,7 +143,7 @@ Partial Public Class Vendor_VendorEdit
             sSql = String.Empty
 
             ' Existing group rows for the ID are removed before gp_UpdateGroupTables runs for it.
-            sSql = "DELETE FROM EmployeeGroupDetail WHERE EmployeeID = '" & Replace(CStr(Session("txtEmpID")), "'", "''") & " ' ;"
+            sSql = "DELETE FROM EmployeeGroupDetail WHERE EmployeeID = '" & Replace(CStr(Session("txtEmpID")), "'", "''") & "';"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSql)
 
             gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Session("txtEmpID").ToString, "Employee", Session("gs_DataProvider"), "")
