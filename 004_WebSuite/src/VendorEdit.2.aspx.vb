@@ -202,9 +202,9 @@ Partial Public Class Vendor_VendorEdit
         Next
 
         ddEmpRole.DataSource = lobjDataTable
-        ddEmpRole.DataBind()
         ddEmpRole.DataTextField = "VenRole"
         ddEmpRole.DataValueField = "VenRoleIndex"
+        ddEmpRole.DataBind()
         lobjDataTable = Nothing
 
 
