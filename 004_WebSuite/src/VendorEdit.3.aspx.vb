@@ -135,7 +135,7 @@ Partial Public Class Vendor_VendorEdit
         txtEmpState.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         txtEmpCountry.Attributes.Add("onblur", "javascript:CleanString(this)")
         txtEmpCountry.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
-        txtEmpEmail.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
+        txtEmpEmail.Attributes.Add("onkeypress", "javascript:return OpenDefaultEmailClient(this,event)")
 
         txtEmpOther1.Attributes.Add("onblur", "javascript:CleanString(this)")
         txtEmpOther2.Attributes.Add("onblur", "javascript:CleanString(this)")
