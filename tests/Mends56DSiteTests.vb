@@ -33,4 +33,15 @@ Public Class Mends56DSiteTests
         Assert.EndsWith("|1|", lsSettings)
     End Sub
 
+    ''' <summary>A vendor whose role and submit-to are not set opens with everything it holds:
+    ''' the fields that come after the role are filled as well.</summary>
+    <Fact>
+    Public Sub AVendorWithoutARoleOpensWithItsLaterFields()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpLName, EmpFName, IsSub, Status, EmpRole, SubmitTo, EmpContact) VALUES ('M56DV', 'M56DV', 'Vane', 'Iris', -1, 'Active', NULL, NULL, 'Noor Vane')")
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsPage As String = LoginSite.GetPage("Vendor/VendorEdit.aspx?EmployeeID=M56DV", lcSession)
+        Assert.Contains("value=""Noor Vane"" name=""txtEmpDetFName""", lsPage)
+        Assert.Contains("value=""M56DV"" name=""txtLogin""", lsPage)
+    End Sub
+
 End Class

@@ -172,13 +172,12 @@ Partial Public Class Vendor_VendorEdit
                         End If
                         ddEmpSecurity.Text = rsTemp("EmpNSS") & ""
                         Session("ddEmpSecurity") = ddEmpSecurity.Text
-                        ' EmpRole holds a list position, not a value. A null column becomes an
-                        ' empty string, which cannot convert to an index, so the load stops in the
-                        ' Catch and every later field keeps its reset value.
-                        ddEmpRole.SelectedIndex = rsTemp("EmpRole") & ""
+                        ' EmpRole holds a list position, not a value. A null or empty column is
+                        ' skipped, and the list keeps its current selection.
+                        If rsTemp("EmpRole") & "" <> "" Then ddEmpRole.SelectedIndex = rsTemp("EmpRole") & ""
                         ' SubmitTo is also applied by position, with the same null behaviour as
                         ' EmpRole.
-                        ddSubmitTo.SelectedIndex = rsTemp("SubmitTo") & ""
+                        If rsTemp("SubmitTo") & "" <> "" Then ddSubmitTo.SelectedIndex = rsTemp("SubmitTo") & ""
                         If Not IsDBNull(rsTemp("BQUser")) Then
                             ' CBool followed by & "" yields "True" or "False", which converts back
                             ' to Boolean on assignment.
