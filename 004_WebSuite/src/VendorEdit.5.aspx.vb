@@ -325,15 +325,14 @@ Partial Class Vendor_VendorEdit
         strParamValue = cmbDateShortCuts.SelectedItem.Text
         ' The comparison is case-insensitive. Any choice other than "All Dates" limits TEDate to
         ' the start and end dates, both inclusive.
+        Try
         If strParamValue.ToUpper <> "ALL DATES" Then
             ' The date text is parsed with CDate, so it depends on the current culture. It is
             ' written as yyyy,MM,dd to fill the formula's Date(year,month,day). This parsing
-            ' happens before the Try, so its errors are not handled by the catch below.
+            ' happens inside the Try, so its errors are handled by the catch below.
             strWhereClause = strWhereClause + " AND ({TimeExpense.TEDate} >=Date(" + Format(CDate(txtStartDate.Text.Trim), "yyyy,MM,dd") + ") "
             strWhereClause = strWhereClause + " AND {TimeExpense.TEDate} <=Date(" + Format(CDate(txtEndDate.Text.Trim), "yyyy,MM,dd") + ") )"
         End If
-
-        Try
 
             strReportName = Session("ReportsPath") & "\Employee" & "\" & "Vendor Account Tab.rpt"
 
@@ -473,6 +472,8 @@ Partial Class Vendor_VendorEdit
                         strSQLstring = strSQLstring & "ORDER BY IsGroup;"
 
                     End If
+                Else
+                    Exit Sub
                 End If
 
 
@@ -480,6 +481,7 @@ Partial Class Vendor_VendorEdit
 
             Catch ex As Exception
                 gp_ExceptionHandler(ex, False, "")
+                Exit Sub
             Finally
                 Call gp_CloseReader(drReader)
             End Try
