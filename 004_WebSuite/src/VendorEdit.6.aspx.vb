@@ -95,8 +95,9 @@ Partial Public Class Vendor_VendorEdit
             End If
           Else
             ' Access SQL has no COUNT(DISTINCT), so the project count comes from a DISTINCT
-            ' subquery. This count has no date condition.
-            dblTemp = gf_ExecuteQueryScalar("SELECT  COUNT(*) FROM  (SELECT DISTINCT(ProjectID) FROM TimeExpense WHERE EmployeeID='" & txtEmpID.Text.Trim.Replace("'", "''") & "')", Session("cnGlobal"))
+            ' subquery. This count uses the same date condition as the totals.
+            dblTemp = gf_ExecuteQueryScalar("SELECT  COUNT(*) FROM  (SELECT DISTINCT(ProjectID) FROM TimeExpense WHERE EmployeeID='" & txtEmpID.Text.Trim.Replace("'", "''") & "'" & _
+              If(bAddDate, " AND TEDate >= #" & MakeUSDATE(d_StartDate, False) & "# AND TEDate <=#" & MakeUSDATE(d_EndDate, False) & "#", "") & ")", Session("cnGlobal"))
           End If
 
           If l_rs("VENDORBILLTIME") IsNot System.DBNull.Value Then
