@@ -44,7 +44,7 @@ Partial Public Class Vendor_VendorEdit
         ' Any error in the login check is swallowed, and the save goes on with the login as typed.
         Try
             ' The comparison is case-insensitive because the text is upper-cased.
-            If txtLogin.Text.ToUpper = "SUPERVISOR" Then
+            If txtLogin.Text.Trim().ToUpper = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "", False, "", Me.Page.Title)
                 txtLogin.Focus()
                 Exit Function
@@ -71,7 +71,7 @@ Partial Public Class Vendor_VendorEdit
             Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("VNDRCustonLabel") & "','" & Session("VNDRCustonLabel") & " ID cannot be Current User, It is reserved .'); </script>")
             fp_ClickNew()
             Exit Function
-        ElseIf txtEmpID.Text.ToUpper = "SUPERVISOR" Then
+        ElseIf txtEmpID.Text.Trim().ToUpper = "SUPERVISOR" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("VNDRCustonLabel") & "','" & Session("VNDRCustonLabel") & " ID cannot be Supervisor, It is reserved .'); </script>")
             fp_ClickNew()
             Exit Function
@@ -271,11 +271,13 @@ Partial Public Class Vendor_VendorEdit
                     End If
                 Next
 
-                FieldValue = "þû" & FieldValue
-                ls_strRemindersFor = "þ" & ls_strRemindersFor & FieldValue
+                If ls_strRemindersFor <> "" Or FieldValue <> "" Then
+                    FieldValue = "þû" & FieldValue
+                    ls_strRemindersFor = "þ" & ls_strRemindersFor & FieldValue
+                End If
                 If ls_strRemindersFor <> "" Then
                     ' Replace collapses the doubled separator from the joins, e.g. with no plain
-                    ' entries "þ" + "þû" becomes "þþû" and is stored as "þû".
+                    ' entries "þ" + "þûBþû" becomes "þþûBþû" and is stored as "þûBþû".
                     MyRow("ReminderFor") = ls_strRemindersFor.Replace("þþ", "þ").ToString()
                 Else : MyRow("ReminderFor") = Me.txtMangr.Text
                 End If
@@ -352,6 +354,7 @@ Partial Public Class Vendor_VendorEdit
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data saved successfully','MID'); </script>")
 
                 Session("EmpMode") = "Edit"
+                fp_SaveRecord = True
                 Session("NewECloneID") = Session("txtEmpID")
 
                 'Write Event in Audit Log
