@@ -85,7 +85,9 @@ Partial Public Class Vendor_VendorEdit
                         strExistingSettings = dtSecurityRecord.Rows(nRow)(1) & ""
                     End If
 
-                    ff_setSecuritySettings(CInt(dtSecurityRecord.Rows(nRow)(0)), Session("txtEmpID").ToString, strExistingSettings, AlteredString)
+                    If ff_setSecuritySettings(CInt(dtSecurityRecord.Rows(nRow)(0)), Session("txtEmpID").ToString, strExistingSettings, AlteredString) <> 0 Then
+                        Throw New Exception(AlteredString)
+                    End If
                 Next
 
             Catch ex As Exception
@@ -108,14 +110,16 @@ Partial Public Class Vendor_VendorEdit
         Dim strDefaultSettings As String = String.Empty
         Dim strErrMsg As String = String.Empty
         Dim nModuleID As Integer = 0
+        Dim bFailed As Boolean = False
 
         ' Covers modules 0 through 74 inclusive, 75 writes. Each module is written whether or not
         ' the previous one succeeded.
         Do
             strDefaultSettings = gf_getDefaultSecuritySettings(DoEncrypt(ls_EmpID), "H", nModuleID)
-            ff_setSecuritySettings(nModuleID, ls_EmpID, strDefaultSettings, strErrMsg)
+            If ff_setSecuritySettings(nModuleID, ls_EmpID, strDefaultSettings, strErrMsg) <> 0 Then bFailed = True
             nModuleID = nModuleID + 1
         Loop Until nModuleID > 74
+        If bFailed Then gp_ExceptionHandler(New Exception(strErrMsg), False, "")
     End Sub
 
     ''' <summary>
