@@ -28,7 +28,7 @@ Partial Class Vendor_VendorEdit
         End If
 
         Try
-            If txtLogin.Text.ToUpper() = "SUPERVISOR" Then
+            If txtLogin.Text.Trim().ToUpper() = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", , , , Me.Page.Title)
                 txtLogin.Focus()
                 Exit Sub
@@ -185,7 +185,7 @@ Partial Class Vendor_VendorEdit
             strEmplyeesNotID = "þû" + strEmplyeesNotID
             ls_strRemindersFor = "þ" & ls_strRemindersFor & strEmplyeesNotID 'strEmplyeesNotID will have þû appended to it hence add(&)
 
-            If ls_strRemindersFor <> "" Then
+            If ls_strRemindersFor.Trim("þ"c, "û"c) <> "" Then
                 lsSQL = lsSQL & gf_AppendSQLUpdateString("ReminderFor", ls_strRemindersFor.Replace("þþ", "þ").ToString(), "String", "JET") & ""
             Else
                 lsSQL = lsSQL & gf_AppendSQLUpdateString("ReminderFor", gf_CleanString(txtMangr.Text), "String", "JET") & ""
@@ -197,7 +197,7 @@ Partial Class Vendor_VendorEdit
             If hdnPreviousCostRateValue.Value <> "" AndAlso hdnPreviousCostRateValue.Value <> txtEmpCR.Text.Trim AndAlso hdnFSDirectMulti.Value = "true" Then
                 'TO update fs direct multi
                 If ViewState("SFSUpdateSecurity") = True Then
-                    gf_ExecuteQuery(Session("cnGlobal"), "UPDATE FeeScheduleDetail SET FSCostRate=" & CType(txtEmpCR.Text, Decimal) & ", FSBillRate=FSDirectMulti*" & CType(txtEmpCR.Text, Decimal) & " WHERE EmployeeID='" & txtEmpID.Text.Trim.Replace("'", "''") & "' AND FSDirectMulti IS NOT NULL")
+                    gf_ExecuteQuery(Session("cnGlobal"), "UPDATE FeeScheduleDetail SET FSCostRate=" & gf_ConvertNumToUSDecimal(CDbl(txtEmpCR.Text)) & ", FSBillRate=FSDirectMulti*" & gf_ConvertNumToUSDecimal(CDbl(txtEmpCR.Text)) & " WHERE EmployeeID='" & txtEmpID.Text.Trim.Replace("'", "''") & "' AND FSDirectMulti IS NOT NULL")
                     hdnFSDirectMulti.Value = "false"
                 End If
             End If
