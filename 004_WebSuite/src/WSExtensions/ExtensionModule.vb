@@ -162,7 +162,7 @@ Public Module ExtensionModule
         Dim vPropertyString As List(Of String) = New List(Of String)()
 
         For i As Integer = 0 To parameters.Count - 1
-            Dim vPropertyValues As String() = parameters.GetValues(i)
+            Dim vPropertyValues As String() = If(parameters.GetValues(i), New String() {Nothing})
 
             For Each vPropertyValue As String In vPropertyValues
                 Dim vInclude = If(omitEmpty, Not String.IsNullOrWhiteSpace(vPropertyValue), True)
