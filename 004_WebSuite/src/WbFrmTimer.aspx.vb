@@ -47,6 +47,11 @@ Partial Public Class WebiTimer
 
     Dim fb_EvaluateTEBillableOnly As Boolean = False
 
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        ' The view state holds the user's password (UserPwd), so it is always sent encrypted.
+        ViewStateEncryptionMode = ViewStateEncryptionMode.Always
+    End Sub
+
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         gp_HandleSessionTimeout(ViewState)
         If Session("MainSecurity_TIMER") = False Then
@@ -332,7 +337,6 @@ Partial Public Class WebiTimer
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
         End If
 
         Dim TE As BQWS_TimeEntry.TimeEntry
@@ -365,8 +369,9 @@ Partial Public Class WebiTimer
             Dim ls_BillableFromControlSettings As String = ""
             Dim ls_ProjectControlOFF As String = ""
 
-            If Not TE.ActivityTable Is Nothing Then TE.Billable = TE.ActivityTable.Rows(0)("ActivityBillable")
-            ls_ProjectControlOFF = TE.ProjectTable.Select("ProjectID='" & txtempProj.Text.Trim() & "'")(0)("ProjectControlOff") & ""
+            If Not TE.ActivityTable Is Nothing AndAlso TE.ActivityTable.Rows.Count > 0 Then TE.Billable = TE.ActivityTable.Rows(0)("ActivityBillable")
+            Dim lr_ProjRows As System.Data.DataRow() = TE.ProjectTable.Select("ProjectID='" & Replace(txtempProj.Text.Trim(), "'", "''") & "'")
+            If lr_ProjRows.Length > 0 Then ls_ProjectControlOFF = lr_ProjRows(0)("ProjectControlOff") & ""
             If Session("giTE_SkipEmployeeControl") = False Then ''NOTE: Money uses EMPLOYEE_CONTROL setting, not PROJECT_CONTROL. Its Skip Employee Control that differentiates EMPLOYEE_CONTROL from PROJECT_CONTROL. 
                 ''We need to pass the project ID provided by the tex box provided it belongs to the employee 
                 ls_BillableFromControlSettings = gf_GetControlBillableFlag("EMPLOYEECONTROL", txtempproj2.Text.Trim(), ls_Activity, 2)
@@ -393,7 +398,7 @@ Partial Public Class WebiTimer
         If TxtTax2.Text <> "" Then
             TE.Tax2 = gf_ConvertUSNumToGlobalDecimal(TxtTax2.Text)
         Else
-            If Session("ShowTax1FieldforTE") = False Then
+            If Session("ShowTax2FieldforTE") = False Then
                 TE.Tax2 = 0
             Else
                 TE.Tax2 = 1234567890 ''use control level setting if taxdesc2&taxrate2 were null in PROJ tbl
@@ -402,7 +407,7 @@ Partial Public Class WebiTimer
         If TxtTax3.Text <> "" Then
             TE.Tax3 = gf_ConvertUSNumToGlobalDecimal(TxtTax3.Text)
         Else
-            If Session("ShowTax1FieldforTE") = False Then
+            If Session("ShowTax3FieldforTE") = False Then
                 TE.Tax3 = 0
             Else
                 TE.Tax3 = 1234567890 ''use control level setting if taxdesc3&taxrate3 were null in PROJ tbl
@@ -421,7 +426,7 @@ Partial Public Class WebiTimer
             TE.CostRate = gf_ConvertUSNumToGlobalDecimal(txtCR.Text)
         End If
 
-        TE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL")
+        TE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = IGNORE_OTRatesFor_COMP_VAC_SICK_HOL
 
         TE.aHours = gf_ConvertUSNumToGlobalDecimal(txtTime.Text)
 
@@ -592,6 +597,7 @@ Partial Public Class WebiTimer
     Function gf_CleanString(ByVal sInput As String) As String
         Dim sOutput As String = String.Empty
         Dim i As Integer
+        sInput = Trim(sInput)
 
         For i = 1 To Len(Trim(sInput)) Step 1
             If Mid(sInput, i, 1) = "'" Then

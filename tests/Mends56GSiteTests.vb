@@ -1,0 +1,27 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+' Issue 56 (helper G) through the running site, behind the login: the timer and Find. The tests
+' make no rows.
+<Collection("Site")>
+Public Class Mends56GSiteTests
+
+    Private ReadOnly LoginSite As LoginSite
+    Private ReadOnly mcSession As System.Net.CookieContainer
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+        mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
+    End Sub
+
+    ''' <summary>The timer's page state, which holds the user's password, reaches the browser
+    ''' unreadable, and the page still posts back.</summary>
+    <Fact>
+    Public Sub TheTimersPageStateIsNotReadable()
+        Dim lsPage As String = LoginSite.GetPage("TimeExpense/WbfrmTimer.aspx", mcSession)
+        Dim lsState As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Match(lsPage, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value))
+        Assert.DoesNotContain("UserPwd", lsState)
+        Assert.Contains("All Fields are Required.", LoginSite.PostBack("TimeExpense/WbfrmTimer.aspx", lsPage, "lnkLog", mcSession, "txtempProj=M56GP", "txtempproj2=M56GE", "txtTime=1"))
+    End Sub
+
+End Class
