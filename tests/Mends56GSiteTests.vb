@@ -24,4 +24,14 @@ Public Class Mends56GSiteTests
         Assert.Contains("All Fields are Required.", LoginSite.PostBack("TimeExpense/WbfrmTimer.aspx", lsPage, "lnkLog", mcSession, "txtempProj=M56GP", "txtempproj2=M56GE", "txtTime=1"))
     End Sub
 
+    ''' <summary>Find with no keyword lists only the vendors for Vendor, not the employees (the
+    ''' company's first, SUPERVISOR, among them).</summary>
+    <Fact>
+    Public Sub FindWithNoKeywordListsOnlyTheVendors()
+        Dim lsPage As String = LoginSite.PostBack("Wbfrm_Find.aspx", LoginSite.GetPage("Wbfrm_Find.aspx", mcSession), "lb_DataTables", mcSession, "lb_DataTables=Vendor")
+        lsPage = LoginSite.PostBack("Wbfrm_Find.aspx", lsPage, "cmdSearch", mcSession)
+        Assert.Contains("Find Results", lsPage)
+        Assert.DoesNotContain("SUPERVISOR", lsPage)
+    End Sub
+
 End Class

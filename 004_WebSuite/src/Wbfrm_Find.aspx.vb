@@ -805,7 +805,7 @@ Partial Public Class Wbfrm_Find
         'if the user enters a *
         'change the * to % and ? to _ for search through SQL
         If f_criteria = "" And chk_optall.Items(1).Selected = True Then
-            f_criteria = " WHERE " & Trim(ddl_values.SelectedItem.Text) & " LIKE '%'"
+            f_criteria = " WHERE " & Trim(ddl_values.SelectedItem.Text) & " LIKE '%'" & wherestringtype & wherestring
             Session("sSQl") = sSQL
             Session("ls_criteria") = f_criteria
             Response.Redirect("Wbfrm_result.aspx")
@@ -817,7 +817,7 @@ Partial Public Class Wbfrm_Find
                 lblStatus.InnerText = "Please make sure you have entered the keyword to search for in the above search criteria panel."
                 Exit Sub
             End If
-            f_criteria = f_criteria & wherestringtype & wherestring
+            f_criteria = " WHERE (" & f_criteria.Substring(" WHERE ".Length) & ")" & wherestringtype & wherestring
             If f_criteria.Contains("*") Or f_criteria.Contains("?") Then
                 f_criteria = f_criteria.Replace("%", "")
                 f_criteria = f_criteria.Replace("*", "%")
@@ -1262,6 +1262,17 @@ SkipNumbersInTransactions:
                 If Len(n_criteria) > 1149 Then Exit For
             End If
         Next
+
+        If n_criteria = "" Then
+            Select Case matchtype
+                Case "Any Part of Field"
+                    n_criteria = Trim(FieldName) & " LIKE '%" & ValToFind & "%'"
+                Case "Whole Field"
+                    n_criteria = Trim(FieldName) & " = '" & ValToFind & "'"
+                Case "Start of Field"
+                    n_criteria = Trim(FieldName) & " LIKE '" & ValToFind & "%'"
+            End Select
+        End If
 
         ff_MakeSQLCompatible = n_criteria
 
