@@ -94,9 +94,9 @@ Partial Public Class br
                 Dim ls_SQL As String
                 'Save the sel formula
                 If Session("gs_DataProvider").ToString().ToUpper() = "JET" Then
-                    ls_SQL = "SELECT TOP 1 ParamValue FROM BQSTable WHERE ParamName LIKE 'BR_SELFOR_" & Replace(CStr(Session("gs_UserID")), "'", "''") & "_%' ORDER BY ParamValue DESC"
+                    ls_SQL = "SELECT TOP 1 ParamName FROM BQSTable WHERE ParamName LIKE 'BR_SELFOR_" & Replace(CStr(Session("gs_UserID")), "'", "''") & "_%' ORDER BY ParamName DESC"
                 Else
-                    ls_SQL = "SELECT TOP 1 ParamValue FROM BQSTable WHERE ParamName LIKE 'BR_SELFOR_" & Replace(CStr(Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+                    ls_SQL = "SELECT TOP 1 ParamName FROM BQSTable WHERE ParamName LIKE 'BR_SELFOR_" & Replace(CStr(Session("gs_UserID")), "'", "''") & "_%' ORDER BY ParamName DESC"
                 End If
 
                 ls_SQL = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
