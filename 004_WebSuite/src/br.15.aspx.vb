@@ -37,6 +37,9 @@ Partial Public Class br
         Dim ServTaxAmt As String = gp_GetCellText(gridBR.Rows(pRowIndex), "ServiceTaxAmt")
         If ServAmt = "" Then ServAmt = "0"
         If ServTaxAmt = "" Then ServTaxAmt = "0"
+        If ExpAmt = "" Then ExpAmt = "0"
+        If ExpTaxAmt = "" Then ExpTaxAmt = "0"
+        If mainExpenseTaxAmt = "" Then mainExpenseTaxAmt = "0"
 
         Dim MainServiceTaxAmt As String = gp_GetCellText(gridBR.Rows(pRowIndex), "MainServiceTaxAmt")
 
