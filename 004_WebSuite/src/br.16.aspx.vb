@@ -63,11 +63,13 @@ Partial Public Class br
                 lstr_FixedFee = "0"
             End If
 
-            If lrows_TaxInfo(0)("ProjectConType") = "Cost + Fixed Fee" Then
+            If (lrows_TaxInfo(0)("ProjectConType") & "") = "Cost + Fixed Fee" Then
                 ' Ratio of fee to contract amount, e.g. FixedFee 5000 over ProjectConAmt 50000
                 ' gives 0.1.
-                FixedFeeRatio = lrows_TaxInfo(0)("FixedFee") / lrows_TaxInfo(0)("ProjectConAmt")
-            ElseIf lrows_TaxInfo(0)("ProjectConType") = "Cost + Percentage" Then
+                If IsDBNull(lrows_TaxInfo(0)("ProjectConAmt")) = False AndAlso lrows_TaxInfo(0)("ProjectConAmt") <> 0 Then
+                    FixedFeeRatio = CDec(lstr_FixedFee) / lrows_TaxInfo(0)("ProjectConAmt")
+                End If
+            ElseIf (lrows_TaxInfo(0)("ProjectConType") & "") = "Cost + Percentage" Then
                 ' A percentage of 15 becomes 0.15. The flat fee is zeroed so percentage projects
                 ' report no fixed fee. Any other contract type leaves FixedFeeRatio as the caller
                 ' passed it.
