@@ -76,7 +76,7 @@ Partial Public Class br
             ViewState("skipWUDXtraTE") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMBILLREV_WUD_XTRATIME", "0", False, ""))
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
