@@ -247,9 +247,9 @@ L_ERROR:
             ldb_final = CDbl(fs_ServiceAmt(i)) * CDec(strMainServiceTax) / 100
         End If
         Try
-        Catch ex As Exception
             fs_AmtNextDue(i) = CDbl(fs_AmtNextDue(i)) - CDbl(fs_MainServiceTaxAmt(i)) + ldb_final
             fs_MainServiceTaxAmt(i) = ldb_final
+        Catch ex As Exception
         End Try
     End Sub
 
