@@ -165,9 +165,10 @@ Already:
                         cmdSchedule.Parameters.AddWithValue("?", Me.fs_BSDCounter(i).ToString)
                         Dim daSchedule As New OleDbDataAdapter(cmdSchedule)
                         Dim Schedcmd As OleDbCommandBuilder = New OleDbCommandBuilder(daSchedule)
-                        ' ds is shared by every row of the loop and Fill appends to the same
-                        ' BillSched table, so rows from earlier projects stay in it; the schedule
+                        ' ds is shared by every row of the loop, so the BillSched table is cleared
+                        ' before each Fill and holds only this project's rows; the schedule
                         ' number is taken from the last row.
+                        If ds.Tables.Contains("BillSched") Then ds.Tables("BillSched").Clear()
                         daSchedule.Fill(ds, "BillSched")
                         With ds.Tables("BillSched")
                             If .Rows.Count = 0 Then
@@ -369,11 +370,14 @@ Already:
 
                     'Update the database using the data adapter and command builder
                     On Error Resume Next
-                    ' If saving the invoice fails, nothing after it runs for this row: entries are
-                    ' not linked and the invoice is not added to the print or receivables lists.
+                    ' If saving the invoice fails, the error is reported and nothing after it runs for
+                    ' this row: entries are not linked and the invoice is not added to the print or
+                    ' receivables lists.
                     f_daTransaction.Update(f_dsTransaction.Tables("Transaction"))
                     If Err.Number <> 0 Then
+                        Dim ex_Save As Exception = Err.GetException()
                         On Error GoTo Err_Renamed
+                        gp_ExceptionHandler(ex_Save, False, "")
                     Else
                         WriteToEventLogFile(Session("gs_UserID"), "Billing Review", "Bill", ls_CustomInvNum)
                         'Get auto generated transactionid from transaction dataset
@@ -416,7 +420,7 @@ Already:
                         ' RowsWithModifiedExp holds row ids wrapped in pipes, such as "|3|7|";
                         ' only rows listed there get the markup factor applied to their expenses.
                         If Session("RowsWithModifiedExp").ToString.Contains("|" & fs_Row(i) & "|") Then
-                            Session("RowsWithModifiedExp").ToString.Replace("|" & fs_Row(i) & "|", "")
+                            Session("RowsWithModifiedExp") = Session("RowsWithModifiedExp").ToString.Replace("|" & fs_Row(i) & "|", "|")
 
                             ' Applies the markup factor to the existing markup percent: new = ((1
                             ' + old/100) * factor - 1) * 100. With old 10 and factor 1.2 this
