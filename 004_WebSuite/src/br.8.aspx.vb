@@ -234,7 +234,7 @@ Partial Public Class br
                         End If
 
                         'Checks to see if the PayDate of the current payment is on or after the Last Bill Pay Date
-                        If CDate(strLastBillPayDate) <= CDate(strPayDate) Then
+                        If strPayDate <> "" AndAlso CDate(strLastBillPayDate) <= CDate(strPayDate) Then
 
                             ' Dates that tie still replace the held payment, so the last row read
                             ' with the latest date sets the last payment amount.
@@ -447,6 +447,7 @@ Partial Public Class br
                     ' rounds to even, so length 4 gives a middle of 2 and length 6 gives 2. Worked
                     ' example "INV123A": the middle is 3, and 'V' at index 2 is found, so the
                     ' digits start at 3.
+                    int_x = -1
                     For int_k = BeginNum To 0 Step -1
                         intAsc = Asc(strInv(int_i).Substring(int_k, 1))
 
@@ -459,10 +460,10 @@ Partial Public Class br
                     Next int_k
 
                     int_NumLen = 0
-                    ' Scan forward from the middle for the first non-digit. int_NumLen holds its
+                    ' Scan forward from the start of the digits for the first non-digit. int_NumLen holds its
                     ' index, an end position rather than a length. For "INV123A" it stops at 'A'
                     ' (index 6), so Substring(3, 3) gives "123".
-                    For int_l = BeginNum To strInv(int_i).Length - 1
+                    For int_l = int_x + 1 To strInv(int_i).Length - 1
                         intAsc = Asc(strInv(int_i).Substring(int_l, 1))
                         If intAsc < 48 Or intAsc > 57 Then
                             int_NumLen = int_l
