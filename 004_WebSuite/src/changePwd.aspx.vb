@@ -179,6 +179,7 @@ Public Class changePwd
 
             WriteToEventLogFile(Session("gs_UserID").ToString, "Settings", "Modify", "Password Change")
             Session("EnforcePasswordChange") = False
+            Session("gs_UserPassword") = txtNewPwd.Text
 
             If Request.QueryString("PasswordExpired") IsNot Nothing AndAlso CBool(Request.QueryString("PasswordExpired")) = True Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(changePwd), "Redirect", "<script language=Javascript>parent.location.href = '../wbFrmMain.aspx?PasswordResetSuccessfull=True'; </script>")
