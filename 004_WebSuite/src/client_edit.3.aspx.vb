@@ -237,7 +237,7 @@ Partial Public Class Client_Edit
             cmbsFS.DataBind()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
         Try
@@ -260,7 +260,7 @@ Partial Public Class Client_Edit
             cmbFSExp.DataBind()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
