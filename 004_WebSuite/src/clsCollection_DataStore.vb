@@ -43,9 +43,9 @@ Public Class clsCollection_DataStore
             ls_SQL = ls_SQL & "TransactionTable.TransactionPayAmtApplied AS Amount, TransactionTable.ProjectID AS ProjectID, "
             ls_SQL = ls_SQL & "TransactionTable.PayID AS TranID "
             ls_SQL = ls_SQL & "FROM TransactionTable LEFT JOIN Payment ON TransactionTable.PayID = Payment.PayID "
-            ' Methods 3, 6 and 4 are left out here because the Credit, Debit and Writeoff branches
-            ' list them under their own type.
-            ls_SQL = ls_SQL & "WHERE (TransactionTable.PayID IS NOT NULL) AND (TransactionTable.TransactionInvNum = '" & ls_InvNumSql & "') AND (Payment.PayMethod<>'3') AND (Payment.PayMethod<>'6') AND (Payment.PayMethod<>'4')"
+            ' Methods 3, 6, 4 and A are left out here because the Credit, Debit, Writeoff and
+            ' Retainer Used branches list them under their own type.
+            ls_SQL = ls_SQL & "WHERE (TransactionTable.PayID IS NOT NULL) AND (TransactionTable.TransactionInvNum = '" & ls_InvNumSql & "') AND (Payment.PayMethod<>'3') AND (Payment.PayMethod<>'6') AND (Payment.PayMethod<>'4') AND (Payment.PayMethod<>'A')"
 
             ls_SQL = ls_SQL & "UNION "
             ' Rows with no PayID have no Payment match, so the invoice date stands in as the
