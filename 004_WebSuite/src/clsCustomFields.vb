@@ -217,8 +217,8 @@ Public Class clsCustomFields
 
 
         ' The database is read on the first load, or whenever the cached UI types are missing, as
-        ' after CreateCustomList clears them.
-        If Not _bIsPagePostBack Or IsNothing(System.Web.HttpContext.Current.Session.Item("_arrCustomUITypes")) Then
+        ' after CreateCustomList clears them, or were read for another module.
+        If Not _bIsPagePostBack Or IsNothing(System.Web.HttpContext.Current.Session.Item("_arrCustomUITypes")) Or CStr(System.Web.HttpContext.Current.Session.Item("_arrCustomModuleID")) <> _CustomModuleID Then
             GetCustomLabelUIAndFieldTypes()
         Else
             _arrCustomUITypes = CType(System.Web.HttpContext.Current.Session.Item("_arrCustomUITypes"), String())
@@ -408,9 +408,9 @@ Public Class clsCustomFields
 
 
                         ' Both tables are read on the first load or when missing, then kept in
-                        ' session for later postbacks; the cache does not record which module ID
-                        ' it was loaded for.
-                        If Not _CurrentIsPagePostBack Or IsNothing(System.Web.HttpContext.Current.Session.Item("dtCustomLabel")) Then
+                        ' session for later postbacks along with the module ID they were loaded
+                        ' for; a different module ID reloads them.
+                        If Not _CurrentIsPagePostBack Or IsNothing(System.Web.HttpContext.Current.Session.Item("dtCustomLabel")) Or CStr(System.Web.HttpContext.Current.Session.Item("dtCustomLabelModuleID")) <> _CurrentCustomModuleID Then
                             ' Single quotes in the module ID are doubled to keep the SQL string
                             ' literal intact.
                             strSQLQuery = "SELECT cFieldName,ListID FROM Customlabel WHERE cTableName='" & (_CurrentCustomModuleID & "").Replace("'", "''") & "' ORDER BY cFieldName"
@@ -419,6 +419,7 @@ Public Class clsCustomFields
                             _dtCustomListDetail = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection), strSQLQuery, True)
 
                             System.Web.HttpContext.Current.Session.Item("dtCustomLabel") = _dtCustomLabel
+                            System.Web.HttpContext.Current.Session.Item("dtCustomLabelModuleID") = _CurrentCustomModuleID
                             ' This key spelling must match the read below, or the list detail
                             ' table comes back Nothing.
                             System.Web.HttpContext.Current.Session.Item("dtCusttomListDet") = _dtCustomListDetail
@@ -480,10 +481,11 @@ Public Class clsCustomFields
         Dim dbReader As IDataReader = Nothing
         Dim strSQLQuery As String
 
-        ' The arrays are sized to the text box count; index i holds the settings for OTHER(i+1).
-        Dim UITypes As String() = New String(_arrCustomTextBoxes.Length - 1) {}
-        Dim sFieldTypes As String() = New String(_arrCustomTextBoxes.Length - 1) {}
-        Dim iSize As String() = New String(_arrCustomTextBoxes.Length - 1) {}
+        ' The arrays hold at least the text box count and the seven mapped fields; index i holds
+        ' the settings for OTHER(i+1).
+        Dim UITypes As String() = New String(Math.Max(_arrCustomTextBoxes.Length, 7) - 1) {}
+        Dim sFieldTypes As String() = New String(Math.Max(_arrCustomTextBoxes.Length, 7) - 1) {}
+        Dim iSize As String() = New String(Math.Max(_arrCustomTextBoxes.Length, 7) - 1) {}
         strSQLQuery = ""
 
         strSQLQuery = "SELECT cFieldName,cFieldType,UIType, FieldSize FROM CustomLabel WHERE cTableName = " & "'" & (_CustomModuleID & "").Replace("'", "''") & "'"
@@ -535,6 +537,7 @@ Public Class clsCustomFields
             System.Web.HttpContext.Current.Session.Item("_arrCustomUITypes") = _arrCustomUITypes
             System.Web.HttpContext.Current.Session.Item("_arrCustomFieldTypes") = _arrCustomFieldTypes
             System.Web.HttpContext.Current.Session.Item("_arrCustomFieldSize") = _arrCustomFieldSize
+            System.Web.HttpContext.Current.Session.Item("_arrCustomModuleID") = _CustomModuleID
 
         Catch e As Exception
             gp_ExceptionHandler(e, False, "")
@@ -556,8 +559,9 @@ Public Class clsCustomFields
     Public Function ValidateOtherFieldsForTypes(ByVal pPage As Page) As Boolean
         Dim intCtr As Integer
         Try
-            ' The types are loaded when the session lacks them, as after CreateCustomList.
-            If IsNothing(System.Web.HttpContext.Current.Session.Item("_arrCustomFieldTypes")) Then
+            ' The types are loaded when the session lacks them, as after CreateCustomList, or holds
+            ' another module's.
+            If IsNothing(System.Web.HttpContext.Current.Session.Item("_arrCustomFieldTypes")) Or CStr(System.Web.HttpContext.Current.Session.Item("_arrCustomModuleID")) <> _CustomModuleID Then
                 GetCustomLabelUIAndFieldTypes()
             End If
             _arrCustomFieldTypes = CType(System.Web.HttpContext.Current.Session.Item("_arrCustomFieldTypes"), String())
