@@ -90,11 +90,11 @@ Module clsSearch
                     If IsBackendSQL = True Then
                         strSQL = "SELECT TOP 50 Employee.EmployeeID As UID, Employee.EmployeeID  AS ID, " & _
                             "ISNULL(Employee.EmpLName, '') + ' ' + ISNULL(Employee.EmpFName, '')  AS Name, " & _
-                            " ISNULL(Employee.EmpTitle, '') AS EmpTitle, ISNULL(Employee.EmpManager, '') as EmpManager FROM Employee WHERE Employee.isSub IS NULL OR Employee.isSub = 0 "
+                            " ISNULL(Employee.EmpTitle, '') AS EmpTitle, ISNULL(Employee.EmpManager, '') as EmpManager FROM Employee WHERE (Employee.isSub IS NULL OR Employee.isSub = 0) "
                     Else
                         strSQL = "SELECT TOP 50 Employee.EmployeeID As UID, Employee.EmployeeID  AS ID, " & _
                             "IIF(Employee.EmpLName IS NULL,'',Employee.EmpLName) + ' ' + IIF(Employee.EmpFName IS NULL,'',Employee.EmpFName)  AS Name, " & _
-                            " IIF(Employee.EmpTitle IS NULL,'',Employee.EmpTitle) AS Title, IIF(Employee.EmpManager IS NULL,'',Employee.EmpManager) as Manager FROM Employee WHERE Employee.isSub IS NULL OR Employee.isSub = 0"
+                            " IIF(Employee.EmpTitle IS NULL,'',Employee.EmpTitle) AS Title, IIF(Employee.EmpManager IS NULL,'',Employee.EmpManager) as Manager FROM Employee WHERE (Employee.isSub IS NULL OR Employee.isSub = 0)"
                     End If
                     If HttpContext.Current.Session("AllowReadUpdateDeleteAll_Emp") = False Then
                         strSQL = strSQL & " AND Employee.EmployeeID= '" & UserID & "'"
@@ -240,7 +240,10 @@ Module clsSearch
                         strSQL = "SELECT TOP 50 TRANSACTIONTABLE.TRANSACTIONID As UID, IIF(TRANSACTIONTABLE.TransactionInvNum IS NULL,'',TRANSACTIONTABLE.TransactionInvNum) as Num, IIF(TRANSACTIONTABLE.ProjectID IS NULL,'',TRANSACTIONTABLE.ProjectID) as ProjID, TransactionInvNum FROM Project INNER JOIN (Payment RIGHT JOIN TransactionTable ON Payment.PayID = TransactionTable.PayID) ON Project.ProjectID = TransactionTable.ProjectID WHERE ((TransactionTable.IsDraft = 0 OR TransactionTable.IsDraft Is Null)  AND (TransactionTable.IsLateFeeInvoice = 0 OR TransactionTable.IsLateFeeInvoice is null)  AND (TransactionTable.TransactionInvNum<>'0'))  GROUP BY TransactionTable.TransactionInvNum"
                     End If
                 Case enModule.Reviewer
-                    strSQL = "SELECT * FROM (" & (New WSSearch(enModule.TimeEntry)).GetSearchSQL() & " UNION ALL " & (New WSSearch(enModule.ExpenseLog)).GetSearchSQL() & ") TEEL"
+                    Dim strTE As String = (New WSSearch(enModule.TimeEntry)).GetSearchSQL()
+                    Dim strEL As String = (New WSSearch(enModule.ExpenseLog)).GetSearchSQL()
+                    Dim strUnion As String = IIf(strTE = String.Empty Or strEL = String.Empty, strTE & strEL, strTE & " UNION ALL " & strEL)
+                    strSQL = IIf(strUnion = String.Empty, String.Empty, "SELECT * FROM (" & strUnion & ") TEEL")
                 Case enModule.PTORequests
                     If IsBackendSQL = True Then
                         strSQL = "SELECT TOP 50 PTORequests.PTOID AS UID, ISNULL(PTORequests.EmployeeID, '') AS EmpID, ISNULL(PTORequests.ApprovedBy, '') AS ApprID FROM PTORequests"
@@ -275,14 +278,13 @@ Module clsSearch
                 ElseIf WSModule = enModule.Reviewer Then
                     WSModule = enModule.TimeEntry
                     FillFieldList()
-                    strSQL = (GetSearchSQL() & IIf(.Session("TERevSqlWhere") = Nothing, String.Empty, .Session("TERevSqlWhere")))
-                    strSQL = AddWhereClause(strSQL, pSearchString)
-                    strSQL = strSQL & " UNION ALL "
+                    strSQL = GetSearchSQL()
+                    If strSQL <> String.Empty Then strSQL = AddWhereClause(strSQL & IIf(.Session("TERevSqlWhere") = Nothing, String.Empty, .Session("TERevSqlWhere")), pSearchString)
                     WSModule = enModule.ExpenseLog
                     FillFieldList()
-                    strSQLEL += ((New WSSearch(enModule.ExpenseLog)).GetSearchSQL() & IIf(.Session("ELRevSqlWhere") = Nothing, String.Empty, .Session("ELRevSqlWhere")))
-                    strSQLEL = AddWhereClause(strSQLEL, pSearchString)
-                    strSQL = strSQL + strSQLEL
+                    strSQLEL = (New WSSearch(enModule.ExpenseLog)).GetSearchSQL()
+                    If strSQLEL <> String.Empty Then strSQLEL = AddWhereClause(strSQLEL & IIf(.Session("ELRevSqlWhere") = Nothing, String.Empty, .Session("ELRevSqlWhere")), pSearchString)
+                    strSQL = IIf(strSQL = String.Empty Or strSQLEL = String.Empty, strSQL & strSQLEL, strSQL & " UNION ALL " & strSQLEL)
 
                 ElseIf WSModule = enModule.PTORequests Then
                     strSQL = (GetSearchSQL() & IIf(.Session("PTOReview_SQL_WHERE") = Nothing, String.Empty, .Session("PTOReview_SQL_WHERE")))
@@ -292,7 +294,7 @@ Module clsSearch
                     strSQL = AddWhereClause(strSQL, pSearchString)
                 Else
                     strSQL = GetSearchSQL()
-                    If strSQL = String.Empty Or pSearchString = String.Empty Then Return strSQL
+                    If strSQL = String.Empty Or pSearchString = String.Empty Or FieldList.Count = 0 Then Return strSQL
                     strSQL = AddWhereClause(strSQL, pSearchString)
                     If Not pExcludeOrder Then
                         strSQL = strSQL & " ORDER BY " & WSModule.ToString() & "." & FieldList(0)
