@@ -105,7 +105,7 @@ Public Class CompanySiteTests
     End Sub
 
     ' The closing date takes the closing-date password that Global Settings sets: a wrong one keeps
-    ' the stored date and says so.
+    ' the stored date and says so, and so does a Save that skips the password.
     <Fact>
     Public Sub TheClosingDateNeedsThePasswordGlobalSettingsSets()
         LoginSite.Execute("DELETE FROM Company")
@@ -117,6 +117,11 @@ Public Class CompanySiteTests
         LoginSite.PostBack("ApplicationSettings/GlobalSettings.aspx", lsPage, "lnkChangePassOk", mcSession, "txtNewPass=close18", "txtConfirmPass=close18")
         lsPage = LoginSite.PostBack("Company/frmComp.aspx", LoginSite.GetPage("Company/frmComp.aspx", mcSession), "!btnClosingDateOk", mcSession, "txtClosingDate=6/30/2026", "txtClosingDatePassword=wrong")
         Assert.Contains("Invalid Password!", lsPage)
+        Assert.Equal("1900-01-01", LoginSite.Scalar("SELECT substr(ClosingDate, 1, 10) FROM Company"))
+        ' With the password asked for (Global Settings' box), the plain Save keeps the stored date too.
+        LoginSite.Execute("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('GENERAL_CLOSINGDATEPWD', '-1')")
+        LoginSite.PostBack("Company/frmComp.aspx", LoginSite.GetPage("Company/frmComp.aspx", mcSession), "lnkSave", mcSession, "txtClosingDate=6/30/2026")
+        LoginSite.Execute("UPDATE BQSTable SET ParamValue = '0' WHERE ParamName = 'GENERAL_CLOSINGDATEPWD'")
         Assert.Equal("1900-01-01", LoginSite.Scalar("SELECT substr(ClosingDate, 1, 10) FROM Company"))
         LoginSite.PostBack("Company/frmComp.aspx", LoginSite.GetPage("Company/frmComp.aspx", mcSession), "!btnClosingDateOk", mcSession, "txtClosingDate=6/30/2026", "txtClosingDatePassword=close18")
         Assert.Equal("2026-06-30", LoginSite.Scalar("SELECT substr(ClosingDate, 1, 10) FROM Company"))

@@ -135,7 +135,9 @@ Partial Class frmComp
                         Dim logoDatas() As Byte = dt.Rows(0)("CompanyLogo")
                         Dim LogoMemoryStream As New System.IO.MemoryStream(logoDatas)
                         Dim LogoImage As System.Drawing.Image = System.Drawing.Image.FromStream(LogoMemoryStream)
-                        LogoImage = ff_ShrinkLogoImage(System.Drawing.Image.FromStream(LogoMemoryStream), 96, 96)
+                        Dim ShrunkLogoImage As System.Drawing.Image = ff_ShrinkLogoImage(LogoImage, 96, 96)
+                        ShrunkLogoImage.Dispose()
+                        LogoImage.Dispose()
 
                         LogoPic.ImageAlign = ImageAlign.Middle
                         LogoPic.ImageUrl = "~/Company/frmCompanyLogo.aspx"
@@ -152,7 +154,7 @@ Partial Class frmComp
                 End If
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -332,8 +334,8 @@ Partial Class frmComp
     Private Sub fp_ImplementCompanySecurity()
         lnkSave.Enabled = CBool(Session("AllowUpdate_Company"))
         btnImgApply.Enabled = CBool(Session("AllowUpdate_Company"))
-        lnkAdd.Enabled = CBool(Session("AllowUpdate_Company"))
-        lnkRemove.Enabled = CBool(Session("AllowUpdate_Company"))
+        lnkAdd.Enabled = lnkAdd.Enabled AndAlso CBool(Session("AllowUpdate_Company"))
+        lnkRemove.Enabled = lnkRemove.Enabled AndAlso CBool(Session("AllowUpdate_Company"))
     End Sub
 
     Private Sub fp_GetCompanySecurity(ByVal UID As String)
@@ -455,6 +457,7 @@ Partial Class frmComp
                         sSql = sSql & "ClosingDate = '" & MakeUSDATE(CDate(sClosingDate), False) & "',"
                     End If
                 End If
+                sClosingDateUnformatted = sClosingDate
 
 
                 If txtCompName.Text <> "" Then
@@ -556,7 +559,7 @@ Partial Class frmComp
                     If DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "d/MM/yyyy" Or DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "dd/MM/yyyy" Then
                         sClosingDate = CStr(CDate(CDate(txtClosingDate.Text).Day & "/" & CDate(txtClosingDate.Text).Month & "/" & CDate(txtClosingDate.Text).Year))
                     Else
-                        sClosingDate = CStr(CDate(CDate(txtClosingDate.Text).Month & "/" & CDate(txtClosingDate.Text).Day & "/" & CDate(txtClosingDate.Text).Year))
+                        sClosingDate = CStr(CDate(txtClosingDate.Text))
                     End If
 
                     If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -653,7 +656,7 @@ Partial Class frmComp
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Company", "New", txtCompName.Text.Trim)
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -663,6 +666,9 @@ Partial Class frmComp
     End Function
 
     Private Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSave.Click
+        If CBool(Session("GENERAL_CLOSINGDATEPWD")) AndAlso txtClosingDate.Text.Trim <> ff_GetStoredClosingDate() AndAlso Not fp_ValidateClosingDatePassWord() Then
+            txtClosingDate.Text = ff_GetStoredClosingDate()
+        End If
         fp_SaveCompanyInfo()
     End Sub
 
@@ -863,11 +869,13 @@ Partial Class frmComp
         Try
             sExt = Mid(sFilePath, sFilePath.LastIndexOf(".") + 2)
             If Not sExt.ToUpper = "BMP" And Not sExt.ToUpper = "JPG" Then
+                System.IO.File.Delete(sFilePath)
                 Alert.Show("Please select either .bmp or .jpg file.", "", False, "", Page.Title)
                 Exit Sub
             End If
             ' Opened through System.IO, which maps the path's backslashes (MONO_IOMAP); GDI+ would take them as they stand.
-            Dim ImageObj As System.Drawing.Image = System.Drawing.Image.FromStream(System.IO.File.OpenRead(sFilePath))
+            Dim LogoFileStream As System.IO.FileStream = System.IO.File.OpenRead(sFilePath)
+            Dim ImageObj As System.Drawing.Image = System.Drawing.Image.FromStream(LogoFileStream)
             ' A picture that names no resolution reads 0 dpi here, where Windows reads the screen's 96.
             If ImageObj.HorizontalResolution = 0 Then CType(ImageObj, Bitmap).SetResolution(96, 96)
             NewImageHeight = ImageObj.Height
@@ -885,7 +893,10 @@ Partial Class frmComp
                     dwdthOfHeight = ImageObj.Height - ImageObj.VerticalResolution
                 End If
             End If
-            ImageObj = ff_ShrinkLogoImage(ImageObj, ImageObj.HorizontalResolution + dwdthOfImage, ImageObj.VerticalResolution + dwdthOfHeight)
+            Dim ShrunkImageObj As System.Drawing.Image = ff_ShrinkLogoImage(ImageObj, NewImageWidth, NewImageHeight)
+            ImageObj.Dispose()
+            LogoFileStream.Close()
+            ImageObj = ShrunkImageObj
 
             Dim MStream As New System.IO.MemoryStream()
             LogoPic.ImageUrl = "~/Company/frmCompanyLogo.aspx"
@@ -895,8 +906,9 @@ Partial Class frmComp
                 ImageObj.Save(MStream, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
             Dim MStreamImageData As Byte() = _
-                        MStream.GetBuffer()
+                        MStream.ToArray()
             MStream.Close()
+            ImageObj.Dispose()
 
             Try
                 da = New OleDbDataAdapter("SELECT * FROM Company;", CType(Session("cnGlobal"), OleDbConnection))
@@ -911,6 +923,8 @@ Partial Class frmComp
                 End With
                 da.Update(dt)
             Catch exu As Exception
+                gp_ExceptionHandler(exu, False, "")
+                Exit Sub
             End Try
             lnkRemove.Enabled = True
             lnkAdd.Enabled = False
@@ -1019,7 +1033,7 @@ Partial Class frmComp
         Dim sOldClosingDate As String = hdnSaveClosingDate.Value
         Dim sSplitHdDate() As String = sOldClosingDate.Split(CType(":", Char))
         txtClosingDate.Text = ff_GetStoredClosingDate()
-        txtClosingDate.Visible = CBool(hdnSaveClosingDate.Value)
+        txtClosingDate.Visible = CBool(sSplitHdDate(sSplitHdDate.Length - 1))
     End Sub
 
     Private Function ff_GetStoredClosingDate() As String
