@@ -89,8 +89,8 @@ Public Class CompanySiteTests
         Assert.Equal("Net 30|Net 30", LoginSite.Scalar("SELECT group_concat(MessageOnInvoice, '|') FROM (SELECT MessageOnInvoice FROM Client WHERE ClientID IN ('T18C1', 'T18C2') ORDER BY ClientID)"))
     End Sub
 
-    ' The logo: a .bmp is stored and served by frmCompanyLogo, another file type gets the page's
-    ' message, and Remove clears it.
+    ' The logo: a .bmp is stored and frmCompanyLogo serves it shrunk, as a JPEG; another file type
+    ' gets the page's message, and Remove clears it.
     <Fact>
     Public Sub TheCompanyLogoIsAddedShownAndRemoved()
         LoginSite.Execute("DELETE FROM Company")
@@ -99,7 +99,7 @@ Public Class CompanySiteTests
         Assert.Contains("Please select either .bmp or .jpg file.", lsPage)
         PostFile("Company/frmComp.aspx", LoginSite.GetPage("Company/frmComp.aspx", mcSession), "cmdAddLogo", "myFile", "t18logo.bmp", BmpBytes())
         Assert.Equal("blob", LoginSite.Scalar("SELECT typeof(CompanyLogo) FROM Company"))
-        Assert.StartsWith("BM", LoginSite.GetPage("Company/frmCompanyLogo.aspx", mcSession))
+        Assert.Contains("JFIF", LoginSite.GetPage("Company/frmCompanyLogo.aspx", mcSession))
         LoginSite.PostBack("Company/frmComp.aspx", LoginSite.GetPage("Company/frmComp.aspx", mcSession), "lnkRemove", mcSession)
         Assert.Equal("null", LoginSite.Scalar("SELECT typeof(CompanyLogo) FROM Company"))
     End Sub

@@ -21,7 +21,13 @@ Public Class frmCompanyLogo
                 lvay_Photo = CType(lvdt_Company.Rows(0)("CompanyLogo"), Byte())
                 lvm_Map = New IO.MemoryStream(lvay_Photo)
                 lvi_Photo = Drawing.Image.FromStream(lvm_Map)
-                lvi_Photo = ff_ShrinkLogoImage(Drawing.Image.FromStream(lvm_Map), 96, 96)
+                Dim lvi_Small As Drawing.Image = ff_ShrinkLogoImage(lvi_Photo, 96, 96)
+                lvi_Photo.Dispose()
+                Dim lvm_Out As New IO.MemoryStream()
+                lvi_Small.Save(lvm_Out, Drawing.Imaging.ImageFormat.Jpeg)
+                lvi_Small.Dispose()
+                lvay_Photo = lvm_Out.ToArray()
+                lvm_Out.Close()
 
                 Response.Buffer = True
                 Response.ContentType = "Image/JPEG"
