@@ -40,6 +40,7 @@ Partial Public Class frmList
 
             End If
         Catch ex As Exception
+            Throw
 
         End Try
 
