@@ -32,6 +32,20 @@ Public Class Mends56ASiteTests
         Assert.Equal("0", LoginSite.Scalar("SELECT TEBill FROM TimeEntry WHERE TEID = '{0A56A000-0000-4000-8000-0000000000E1}'"))
     End Sub
 
+    ''' <summary>A note that one user adds while another saves his own is added: it overwrites no
+    ''' other note.</summary>
+    <Fact>
+    Public Sub ANoteAddedWhileAnotherUserSavesTouchesNoOtherNote()
+        Const lsJournal As String = "ProjectCenter/frmProjCenterJournal.aspx?projID=M56AP:01"
+        Dim lcOther As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsOther As String = LoginSite.PostBack(lsJournal, LoginSite.GetPage(lsJournal, lcOther), "lnkNew", lcOther)
+        lsOther = LoginSite.PostBack(lsJournal, lsOther, "lnkNewJournalSave", lcOther, "txtNewJournalNote=M56A first", "txtProjID=M56AP:01")
+        Dim lsPage As String = LoginSite.PostBack(lsJournal, LoginSite.GetPage(lsJournal, mcSession), "lnkNew", mcSession)
+        LoginSite.PostBack(lsJournal, lsOther, "lnkNewJournalSave", lcOther, "txtNewJournalNote=M56A second", "txtProjID=M56AP:01")
+        LoginSite.PostBack(lsJournal, lsPage, "lnkNewJournalSave", mcSession, "txtNewJournalNote=M56A mine", "txtProjID=M56AP:01")
+        Assert.Equal("M56A mine|M56A second", LoginSite.Scalar("SELECT group_concat(Notes, '|') FROM (SELECT Notes FROM ProjectJournal WHERE ProjectID = 'M56AP:01' ORDER BY Notes)"))
+    End Sub
+
     ''' <summary>A project whose contract type, status and yes/no columns are empty opens with the
     ''' whole form filled (the fill stopped at the first empty one, so a save wrote the rest back
     ''' blank).</summary>

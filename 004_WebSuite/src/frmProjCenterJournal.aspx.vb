@@ -16,9 +16,30 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
     Dim dt As New DataTable
     Dim fs_MaxRecords As Integer
     Dim sortField As String = String.Empty
-    Shared bToggle As Boolean
-    Shared fb_isNew As Boolean
-    Shared fb_isNewUpdate As Boolean
+    Private Property bToggle As Boolean
+        Get
+            Return CBool(If(ViewState("bToggle"), False))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("bToggle") = value
+        End Set
+    End Property
+    Private Property fb_isNew As Boolean
+        Get
+            Return CBool(If(ViewState("fb_isNew"), False))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNew") = value
+        End Set
+    End Property
+    Private Property fb_isNewUpdate As Boolean
+        Get
+            Return CBool(If(ViewState("fb_isNewUpdate"), False))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNewUpdate") = value
+        End Set
+    End Property
     Dim ls_tempdatefrom As String
     Dim ls_tempdateto As String
 
@@ -1338,6 +1359,8 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                                 ls_query = ls_query & " WHERE JournalID = '{" & Session("ls_JournalID").ToString & "}'"
 
                             End If
+                        Else
+                            Exit Sub
                         End If
                     Else
                         ls_query = ls_query & " WHERE  LinkID='" & ls_LinkID & "' AND JType="
