@@ -76,8 +76,7 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
         gridJournalCategory.EditItemIndex = -1
         ' The footer comes back only when the user may add.
         gridJournalCategory.ShowFooter = CType(Session("giPJG_AllowAdd"), Boolean)
-        ' Cancel reloads in JType order, not the order saved in ViewState.
-        fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, "JType")
+        fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, CStr(ViewState("OrderBy")))
     End Sub
 
     Protected Sub gridJournalCategory_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridJournalCategory.DeleteCommand
@@ -95,7 +94,11 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
                 Dim parsedID As Guid
                 ' An id that is not a GUID ends the delete without any message.
                 If Not Guid.TryParse(sID, parsedID) Then Exit Sub
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "DELETE FROM ProjectJournaltype WHERE JTypeID IN('" & sID & "')")
+                If UCase(Session("gs_DataProvider")) = "JET" Then
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "DELETE FROM ProjectJournaltype WHERE JTypeID IN({guid {" & parsedID.ToString("D") & "}})")
+                Else
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "DELETE FROM ProjectJournaltype WHERE JTypeID IN('" & sID & "')")
+                End If
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Conformation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry deleted successfully.'); </script>")
 
                 gridJournalCategory.EditItemIndex = -1
@@ -110,7 +113,7 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
                 fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, CStr(ViewState("OrderBy")))
             End If
         Catch ex As Exception
-
+            Alert.Show("The entry could not be deleted.", "", False, "", Page.Title)
         End Try
     End Sub
 
@@ -176,6 +179,7 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
                         Alert.Show(jtype & " already exists.", "", False, "", Page.Title)
                         Exit Sub
                     End If
+                    SyncLock Project_ProjectJournalCategory.fo_JTypeLock
                     lastServiceID = gf_ExecuteQueryScalar("SELECT MAX(JType) FROM ProjectJournaltype;", CType(Session("cnGlobal"), OleDbConnection))
                     sql = "INSERT INTO ProjectJournaltype (JTypeID,JType,Description,isInActive,isSystemType,LastUpdated)"
                     sql = sql & " VALUES("
@@ -202,11 +206,13 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
                         sql = sql & "#" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#)"
                     End If
                     gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sql)
+                    End SyncLock
                     gridJournalCategory.EditItemIndex = -1
                     fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, CStr(ViewState("OrderBy")))
                     WriteToEventLogFile(Session("gs_UserID").ToString, "Journal Category List", "New", gf_CleanString(jtype))
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry saved successfully.','MID'); </script>")
                 Catch ex As Exception
+                    Alert.Show("The entry could not be saved.", "", False, "", Page.Title)
                 End Try
             Else
                 Alert.Show("Please enter Description.", "", False, "", Page.Title)
@@ -254,9 +260,9 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
         If strDescription.Trim() <> "" Then
             Try
                 Dim tmp As Object
-                ' A malformed id makes New Guid throw. The empty Catch then skips the update
-                ' without a message. ToString("D") gives the bare hyphenated form, which the
-                ' braces below wrap.
+                ' A malformed id makes New Guid throw. The Catch then skips the update with a
+                ' message. ToString("D") gives the bare hyphenated form, which the braces below
+                ' wrap.
                 ID = New Guid(ID).ToString("D")
                 ' Excludes the row itself, so saving an unchanged description is not reported as a
                 ' duplicate.
@@ -286,6 +292,7 @@ Public Class ProjectCenter_frmProjCenterProjectJournalCategory
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Journal Category List", "Modify", gf_CleanString(strDescription))
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data Updated successfully.'); </script>")
             Catch ex As Exception
+                Alert.Show("The entry could not be saved.", "", False, "", Page.Title)
             End Try
         Else
             Alert.Show("Please enter Description.", "", False, "", Page.Title)
