@@ -131,8 +131,8 @@ Partial Class Project_frmProjEmpCopyToDialog
                     dv_Grid.BeginEdit()
                     dv_Grid(0) = ""
                     dv_Grid.EndEdit()
+                    dt_Table.Rows.InsertAt(dv_Grid, 0)
                 End If
-                dt_Table.Rows.InsertAt(dv_Grid, 0)
                 Me.ddProjectGroup.DataSource = dt_Table
                 ddProjectGroup.DataBind()
             End If
@@ -240,6 +240,7 @@ Partial Class Project_frmProjEmpCopyToDialog
             ElseIf Session("ChkGroup") = "Project" Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Alert1Message", "<script language=Javascript>BRINOMEXShowModalAlert('" & Me.Page.Title & "','Please select Project/Group ID.'); </script>")
             End If
+            Exit Sub
         End If
         Dim _ProjectControl_Clone As ProjectControl_Clone = New ProjectControl_Clone(Session("gs_ConnectString"))
         If Session("gs_DataProvider").ToUpper = "JET" Then
