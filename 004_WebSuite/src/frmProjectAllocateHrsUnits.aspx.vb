@@ -78,6 +78,9 @@ Public Partial Class ProjectCenter_frmProjCenterAllocateHrsUnits
         If txtEmployee.Text = "" Or txtProject.Text = "" Then
             Exit Sub
         End If
+        If (TxtStartDate.Text.Trim <> "" AndAlso Not IsDate(TxtStartDate.Text)) OrElse (TxtEndDate.Text.Trim <> "" AndAlso Not IsDate(TxtEndDate.Text)) Then
+            Exit Sub
+        End If
         'Convert Dates
         If TxtStartDate.Text.Trim = "" Then
             strStartDate = ""
@@ -693,7 +696,7 @@ Public Partial Class ProjectCenter_frmProjCenterAllocateHrsUnits
             End If
         ElseIf chk_Vendor.Checked = "False" Then
             If UCase(Session("gs_DataProvider")) = "JET" Then
-                strSql = "SELECT EmployeeID + ' |. ' +iif(isnull(EmpFName),'',EmpFName) + ' ' + iif(isnull(EmpLName),'',EmpLName) + ' |. ' + IIf(Employee.IsSub=-1,'VEN','EMP') as ID FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & 0 & " OR VendorType IS NULL))) "
+                strSql = "SELECT EmployeeID + ' |. ' +iif(isnull(EmpFName),'',EmpFName) + ' ' + iif(isnull(EmpLName),'',EmpLName) + ' |. ' + IIf(Employee.IsSub=-1,'VEN','EMP') as ID FROM Employee WHERE ((Status = 'Active' AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & 0 & " OR VendorType IS NULL)))) "
 
                 If strcount <> "0" Then
                     strSql = strSql & " AND EmployeeID IN("
@@ -704,7 +707,7 @@ Public Partial Class ProjectCenter_frmProjCenterAllocateHrsUnits
                 strSql = strSql & " UNION SELECT   EGID + ' |. ' + EGName  + ' |. ' + 'IsGroup' AS ID FROM EmployeeGroup WHERE IsVendorGroup <> -1   "
 
             ElseIf UCase(Session("gs_DataProvider")) = "SQL" Then
-                strSql = "SELECT EmployeeID + ' |. ' + ISNULL(EmpFName,'') + ' ' + ISNULL(EmpLName,'')  + ' |. ' + (CASE WHEN (Employee.IsSub=-1) THEN 'VEN' ELSE 'EMP' END) as ID FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & 0 & " OR VendorType IS NULL))) "
+                strSql = "SELECT EmployeeID + ' |. ' + ISNULL(EmpFName,'') + ' ' + ISNULL(EmpLName,'')  + ' |. ' + (CASE WHEN (Employee.IsSub=-1) THEN 'VEN' ELSE 'EMP' END) as ID FROM Employee WHERE ((Status = 'Active' AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & 0 & " OR VendorType IS NULL)))) "
                 If strcount <> "0" Then
                     strSql = strSql & " AND EmployeeID IN("
                     strSql = strSql & " SELECT ControlID FROM ProjectControl WHERE ControlType= 1 AND ProjectID='" & txtProject.Text.Trim.Replace("'", "''") & "'"
