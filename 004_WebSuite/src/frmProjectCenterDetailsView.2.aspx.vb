@@ -133,7 +133,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 						Session("ProjectID_projcenter") = pID
 						Session("ProjectName_projcenter") = rsTemp("ProjectName")
 						lbl_id.Text = (Session("gs_Project_CusLabels_0") & " " & "ID:" & pID)
-						lbl_name.Text = (Session("gs_Project_CusLabels_0") & " " & "Name:" & Session("ProjectName_projcenter"))
+						lbl_name.Text = (Session("gs_Project_CusLabels_0") & " " & "Name:" & HttpUtility.HtmlEncode(Session("ProjectName_projcenter") & ""))
 
 						' Appending "" turns a database null into an empty string.
 						txtClientAjax.Value = rsTemp("ClientID") & ""
