@@ -490,7 +490,7 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
             End If
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
 
 
