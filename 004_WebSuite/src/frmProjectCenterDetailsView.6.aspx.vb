@@ -182,6 +182,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
@@ -196,7 +197,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                     If gf_IsProjectOfMainStatus(strProjectID(intRecord)) Then Continue For
                     string_ProjectID &= pProjectIDField & "='" & strProjectID(intRecord).Replace("'", "''") & "' OR "
                 Next
-                string_ProjectID = string_ProjectID.Remove(string_ProjectID.LastIndexOf(" OR "))
+                string_ProjectID = "(" & string_ProjectID.Remove(string_ProjectID.LastIndexOf(" OR ")) & ")"
             Else
                 string_ProjectID &= pProjectIDField & "='" & hdnprojid.Value.Trim().Replace("'", "''") & "'"
             End If
@@ -251,6 +252,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             'optimized here Dec 03,09:
             fp_RefreshComparisonTotals()
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -285,6 +287,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
