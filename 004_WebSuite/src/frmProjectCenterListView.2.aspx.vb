@@ -43,10 +43,10 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                 lsCount += "INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & lsUserID & "') EC " ':S
                 lsCount += "ON Project.ProjectID = EC.ControlID " ':S
             End If
-            lsCount += " WHERE EmployeeID= '" & lsUserID & "' " ':S
+            lsCount += " WHERE 1=1 " ':S
         End If
 
-        If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then ':S
+        If Session("PROJECTMANAGERS_filters") = Nothing AndAlso Session("gs_UserID").ToUpper <> "SUPERVISOR" Then ':S
 
             If Session("giProject_SkipEmployeeControl") = False Then ':S
                 If Session("AllowReadUpdateDeleteAll_Proj") = False Then ':S
@@ -59,6 +59,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             End If ':S
 
         End If ':S
+        If Session("PROJECTMANAGERS_filters") <> Nothing AndAlso (Session("giProject_SkipEmployeeControl") <> False Or Session("AllowReadUpdateDeleteAll_Proj") = False) Then lsCount += " AND project.EmployeeID in (" & CStr(Session("PROJECTMANAGERS_filters")).TrimEnd(","c) & ") AND Project.ProjectIsPhase <> -1 " ':S
 
         ' The same search text is applied to both the count and the list query, so both filter
         ' alike.
@@ -138,7 +139,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                 If Session("AllowUpdate_FilterManagers") = False Then ':S
                     lsSQL += IIf(lsSQL.Contains("WHERE"), " AND project.EmployeeID ='" & lsUserID & "'", " WHERE project.EmployeeID ='" & lsUserID & "'") ':S
                 End If ':S
-                lsSQL = lsSQL + " AND Project.ProjectIsPhase <> -1 " 'Adding this filter to avoid displaying certain records on the grid for admin missing data
+                lsSQL = lsSQL & IIf(lsSQL.Contains("WHERE"), " AND", " WHERE") & " Project.ProjectIsPhase <> -1 " 'Adding this filter to avoid displaying certain records on the grid for admin missing data
             End If ':S
         End If
 
@@ -162,7 +163,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         ' The slice keeps everything from the last "WHERE" onward. The ORDER BY trim only applies
         ' if the search clause added one. Note the session key starts with a space, so readers
         ' must use exactly " fs_GridWhereClause".
-        fs_GridWhereClause = lsSQL.Substring(lsSQL.LastIndexOf("WHERE"))
+        fs_GridWhereClause = If(lsSQL.LastIndexOf("WHERE") >= 0, lsSQL.Substring(lsSQL.LastIndexOf("WHERE")), "WHERE 1=1 ")
         If (fs_GridWhereClause.Contains("ORDER BY")) Then
             fs_GridWhereClause = fs_GridWhereClause.Remove(fs_GridWhereClause.LastIndexOf("ORDER BY"))
             Session(" fs_GridWhereClause") = fs_GridWhereClause
@@ -193,14 +194,13 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             lsSelect = fp_GetProjectGridSQL(gridProject.CurrentPageIndex) ':S
             fdt = mdlGDataAccess.gf_GetDataTable(Session("cnGlobal"), lsSelect, 0, ddRows.SelectedValue, Session("MaximumRecords"), False) ':S
             mdlWebUI.gp_BindGrid(gridProject, fdt) ':S
+            Try ': Begin eventlogging ':S
+                mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Projectcenter", "Updated percentcomplete", Session("ProjectCenter_projID").ToString.Trim + " ") ': End eventlogging ':S
+            Catch ex ':S
+                'fail silently ':S
+            End Try ':S
             Return True
         End If
-
-        Try ': Begin eventlogging ':S
-            mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Projectcenter", "Updated percentcomplete", Session("ProjectCenter_projID").ToString.Trim + " ") ': End eventlogging ':S
-        Catch ex ':S
-            'fail silently ':S
-        End Try ':S
 
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         End If
         ' This depends on pfs_sSQL having been set by fp_GetProjectGridSQL. That string ends in an
         ' ORDER BY clause and ";", which are cut off again here.
-        fs_GridWhereClause = Session("pfs_sSQL").Substring(Session("pfs_sSQL").LastIndexOf("WHERE"))
+        fs_GridWhereClause = If(CStr(Session("pfs_sSQL")).LastIndexOf("WHERE") >= 0, CStr(Session("pfs_sSQL")).Substring(CStr(Session("pfs_sSQL")).LastIndexOf("WHERE")), "WHERE 1=1 ")
 
         If (fs_GridWhereClause.Contains("ORDER BY")) Then
             fs_GridWhereClause = fs_GridWhereClause.Remove(fs_GridWhereClause.LastIndexOf("ORDER BY"))
