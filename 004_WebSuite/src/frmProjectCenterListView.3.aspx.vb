@@ -317,6 +317,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
             'add client filters
             ls_FilterSubQry = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "CLIENT_FILTERS", "", True, UCase(Session("gs_UserID")))
+            If ls_FilterSubQry <> "" Then ls_SQL += " AND Client.ClientID IN (" & ls_FilterSubQry & ") "
             ls_SQL += " ORDER BY Client.ClientID;"
 
             lo_DtSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQL, 0, 10, Session("MaximumRecords"), True)
@@ -351,6 +352,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             ''get employee filters
             ls_FilterSubQry = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "EMP_FILTERS", "", True, UCase(Session("gs_UserID")))
             If ls_FilterSubQry.EndsWith(",") Then ls_FilterSubQry = ls_FilterSubQry.Substring(0, ls_FilterSubQry.Length - 1)
+            If ls_FilterSubQry <> "" Then ls_SQL += " AND EmployeeID IN (" & ls_FilterSubQry & ") "
 
             ls_SQL += " ORDER BY EmployeeID;"
 
