@@ -151,10 +151,12 @@ Partial Public Class EL1
                 Dim iMonths As Integer
                 Dim l_FiscalYearStart As Date = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 ldFrom = CDate(l_FiscalYearStart)
-                ' DateDiff counts month boundaries crossed. A negative count falls into the first
-                ' quarter. A count above 11 matches no case, which leaves the fiscal year start
-                ' and the 01/01/2099 default.
+                ' DateDiff counts month boundaries crossed, less one while today's day of the month
+                ' is before the start day. A negative count falls into the first quarter. A count
+                ' above 11 matches no case, which leaves the fiscal year start and the 01/01/2099
+                ' default.
                 iMonths = DateDiff(DateInterval.Month, l_FiscalYearStart, Date.Today)
+                If Date.Today.Day < l_FiscalYearStart.Day Then iMonths = iMonths - 1
                 Select Case iMonths
                     Case Is < 3
                         ldFrom = CDate(l_FiscalYearStart)
@@ -184,6 +186,7 @@ Partial Public Class EL1
                 Dim l_FiscalYearStart As Date = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 ldFrom = CDate(l_FiscalYearStart)
                 iMonths = DateDiff(DateInterval.Month, l_FiscalYearStart, Date.Today)
+                If Date.Today.Day < l_FiscalYearStart.Day Then iMonths = iMonths - 1
                 Select Case iMonths
                     Case Is < 3
                         ' In the first quarter, the previous quarter is the three months before
