@@ -229,10 +229,12 @@ Proc_1:
                 Dim ld_currentFY As Date = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 Dim li_diffMonths As Integer
                 ld_StaticStartDate = ld_currentFY
-                ' DateDiff by month counts calendar-month boundaries crossed, not whole months. A
-                ' fiscal start of Apr 15 and a today of Jul 1 give 3. A today before the fiscal
+                ' DateDiff by month counts calendar-month boundaries crossed, not whole months, so
+                ' one is taken off while today's day of the month is before the start day. A
+                ' fiscal start of Apr 15 and a today of Jul 1 give 2. A today before the fiscal
                 ' start gives a negative value, which falls into the first case.
                 li_diffMonths = CInt(DateDiff(DateInterval.Month, ld_currentFY, Today))
+                If Today.Day < ld_currentFY.Day Then li_diffMonths = li_diffMonths - 1
                 ' When the difference is 12 or more, no case matches. The start stays at the
                 ' fiscal year begin, and the end keeps whatever value the caller passed in.
                 Select Case li_diffMonths
@@ -257,6 +259,7 @@ Proc_1:
                 Dim li_diffMonths As Integer
                 ld_StaticStartDate = ld_currentFY
                 li_diffMonths = CInt(DateDiff(DateInterval.Month, ld_currentFY, Today))
+                If Today.Day < ld_currentFY.Day Then li_diffMonths = li_diffMonths - 1
                 ' When the difference is 12 or more, no case matches. The start stays at the
                 ' fiscal year begin, and the end keeps whatever value the caller passed in, since
                 ' both outputs are ByRef.
