@@ -400,7 +400,8 @@ Partial Public Module mdlTimeExpense
                     gp_CloseReader(dr)
                     sQuery = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                     sQuery = sQuery & "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                    sQuery = sQuery & "((BudgetActivity.BudgetID = '" & sSqlBudgetID & "'));"
+                    sQuery = sQuery & "((BudgetActivity.BudgetID = '" & sSqlBudgetID & "') AND "
+                    sQuery = sQuery & "(EmployeeGroupDetail.EmployeeID = '" & sSqlEmployeeID & "'));"
                     dr = gf_ExecuteReader(sQuery, Current.Session("cnGlobal"))
 
                     If Not dr.Read() Then
