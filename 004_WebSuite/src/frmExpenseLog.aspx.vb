@@ -236,7 +236,7 @@ Partial Public Class EL1
             pnlTotal.Style.Item("visibility") = "hidden"
             divLink.Style.Item("visibility") = "hidden"
         Else
-            divLink.Style.Item("visibility") = "block"
+            divLink.Style.Item("visibility") = "visible"
         End If
 
         objCustomUIExpenseLog.CreateCustomList(False)
