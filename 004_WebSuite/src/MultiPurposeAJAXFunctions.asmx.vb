@@ -51,9 +51,9 @@ Partial Public Class MultiPurposeAJAXFunctions
         '** Security for Activity only
         If gf_GetSingleSecuritySetting(SecurityModuleID.TimeEntry, 22) = False Then
             ' When security setting 22 is off, the billable override comes from the employee
-            ' control row for the session user, not for pEmployeeID. Otherwise it comes from the
+            ' control row for pEmployeeID. Otherwise it comes from the
             ' project control row, but only when the project's control is not switched off ("-1").
-            strSQL = "SELECT Billable FROM EmployeeControl WHERE ControlType=2 AND EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND ControlID = '" & Replace(pActivityID, "'", "''") & "';"
+            strSQL = "SELECT Billable FROM EmployeeControl WHERE ControlType=2 AND EmployeeID ='" & Replace(pEmployeeID, "'", "''") & "' AND ControlID = '" & Replace(pActivityID, "'", "''") & "';"
             strBillable = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
 
         ElseIf strProjectControlOff <> "-1" Then '** No projects are set to off
