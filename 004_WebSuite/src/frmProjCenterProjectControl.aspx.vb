@@ -256,10 +256,10 @@ Partial Class ProjectCenter_frmProjCenterProjectControl
 
 
             If Session("ViewbyReturn") = Session("gs_Project_CusLabels_0") Then
-                Me.ddViewBy.Text = "Project"
+                Me.ddViewBy.Text = Session("gs_Project_CusLabels_0")
 
             ElseIf Session("ViewbyReturn") = Session("gs_Employee_CusLabels_0") Then
-                Me.ddViewBy.Text = "Employee"
+                Me.ddViewBy.Text = Session("gs_Employee_CusLabels_0")
                 lnkFromBudget.Visible = False
                 Me.lnkSkipECFor.Visible = True
 
@@ -990,7 +990,7 @@ Quit_Grid_load:
             Session("PCSecurity") = SPCSecurity
 
             If SPCSecurity(4) = 0 Then
-                obj = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQWS_DataBaseType.MSAccess)
+                If obj Is Nothing Then obj = New AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), If(Session("gs_DataProvider").ToUpper = "JET", BQWS_DataBaseType.MSAccess, BQWS_DataBaseType.SQL))
                 obj.Allow_View_all_proj = "False"
                 obj.CurrentUserLoggedIn = Session("gs_UserID")
             End If
