@@ -204,7 +204,7 @@ Partial Public Class Project
                 If tmpBoolean(15) = 0 Then Session("Show_ContractAmount") = False
             End If
         Catch ex As Exception
-            'Ignore errors
+            If Session("gb_SecurityOn") = True Then Throw
         End Try
     End Sub
     Private Sub fp_ImplementProjectSecurity()
