@@ -274,6 +274,7 @@ Partial Public Class Client
             End If
 
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then Throw
         End Try
 
     End Sub
