@@ -1180,7 +1180,7 @@ Public Class Collection_Journal
                 End If
             End If
         Catch ex As Exception
-
+            If Session("gb_SecurityOn") = True Then Throw
         End Try
 
     End Sub
