@@ -544,6 +544,7 @@ Public Class FilterPaeProjectBI
             End If
 
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then Throw
         End Try
 
     End Sub
