@@ -124,6 +124,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
                 End If
             End If
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then Throw
         End Try
     End Sub
     Private Sub fp_ImplementProjectSecurity()
