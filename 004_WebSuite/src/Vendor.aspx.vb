@@ -244,7 +244,7 @@ Partial Class Vendor_Vendor
     End Sub
     Private Sub fp_ImplementVendorSecurity()
         lnkNew.Enabled = Session("AllowAddNew_Vendor")
-        lnkGroup.Enabled = Session("AllowGroupToUse_Emp")
+        lnkGroup.Enabled = Session("AllowGroupToUse_Vendor")
 
     End Sub
     Private Sub fp_GetEmployeeSettings()
@@ -441,7 +441,8 @@ Partial Class Vendor_Vendor
 
 
             fp_BindGrid(CType(gridEmp, DataGrid), CType(f_dt, DataTable))
-        Catch
+        Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
             ls_SQLStringCount = Nothing
             ls_Filter = Nothing
@@ -548,8 +549,8 @@ Partial Class Vendor_Vendor
                 deleteButton.ToolTip = "Delete disabled due to security reason"
             End If
             If e.Item.Cells(1).Text.Replace("&nbsp;", "").Trim() <> "" Then
-                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & e.Item.Cells(1).Text & "',event,false);")
-                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & e.Item.Cells(1).Text & "',event,true);")
+                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(e.Item.Cells(1).Text)) & "',event,false);")
+                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), LinkButton).ClientID & "','" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(e.Item.Cells(1).Text)) & "',event,true);")
                 e.Item.Style("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
             Else
@@ -809,6 +810,8 @@ Partial Class Vendor_Vendor
                 f_dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_EmpsSQL"), gridEmp.CurrentPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
                 fp_RefreshGrid(f_dt, False, gridEmp.CurrentPageIndex, True)
                 gridEmp.SelectedIndex = -1
+            Else
+                Exit Sub
             End If
 
             'Delete user from web user table when employee is deleted from application end
@@ -839,7 +842,7 @@ Partial Class Vendor_Vendor
             End Try
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         Finally
             li_RetVal = Nothing
             Session("txtEmpID") = ""
