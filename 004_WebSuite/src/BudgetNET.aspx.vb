@@ -214,7 +214,7 @@ Partial Public Class Budget
             ACRateSwitch = gf_ExecuteQueryScalar(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
 
             ' Employee or Activity rate can be used
-            If ACRateSwitch & "" <> "" And CType(ACRateSwitch, Boolean) Then
+            If ACRateSwitch & "" <> "" AndAlso CType(ACRateSwitch, Boolean) Then
                 ' If(ActivityId, "") turns a Nothing ActivityId into a query for an empty ID
                 ' instead of an exception.
                 lsSQL = "SELECT AC_CostRate, AC_BillRate FROM Activity " & "WHERE ActivityID='" & If(ActivityId, "").Replace("'", "''") & "'"
