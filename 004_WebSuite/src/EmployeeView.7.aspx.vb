@@ -53,8 +53,8 @@ Partial Public Class Employee_EmployeeView
             Return False
         End If
 
-        ' Case-insensitive, but spaces are kept, unlike the CURRENTUSER test above.
-        If Session("txtEmpID").ToUpper() = "SUPERVISOR" Then
+        ' Case-insensitive, and surrounding spaces are ignored, as the saved ID is trimmed.
+        If Session("txtEmpID").Trim().ToUpper() = "SUPERVISOR" Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("gs_Employee_CusLabels_0") & "','" & Session("gs_Employee_CusLabels_0") & " ID cannot be Supervisor, It is reserved .'); </script>")
             fp_ClickNew()
             Return False
@@ -91,8 +91,8 @@ Partial Public Class Employee_EmployeeView
         ' returns for this employee ID. Any error in this block is ignored, and the save goes on
         ' with the login as it stands.
         Try
-            ' Case-insensitive match on the untrimmed text.
-            If txtLogin.Text.ToUpper() = "SUPERVISOR" Then
+            ' Case-insensitive match on the trimmed text, as the login is saved trimmed.
+            If txtLogin.Text.Trim().ToUpper() = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "", False, "", Me.Page.Title)
                 txtLogin.Focus()
                 Exit Function
@@ -359,12 +359,14 @@ Partial Public Class Employee_EmployeeView
                     End If
                 End If
             Next
-            ls_RemindText = "þû" & ls_RemindText
             ' Reminder text layout, assuming ls_strRemindersFor starts empty: checked rows whose
             ' cell 6 is "0" come first, then a "þû" marker, then the other checked rows. With A
             ' (cell 6 "0") and B (cell 6 "1") checked, this builds "þAþþûBþû", and the Replace
-            ' below turns it into "þAþûBþû". With nothing checked the result is "þû".
-            ls_strRemindersFor = "þ" & ls_strRemindersFor & ls_RemindText
+            ' below turns it into "þAþûBþû". With nothing checked the manager is stored instead.
+            If ls_strRemindersFor <> "" Or ls_RemindText <> "" Then
+                ls_RemindText = "þû" & ls_RemindText
+                ls_strRemindersFor = "þ" & ls_strRemindersFor & ls_RemindText
+            End If
 
             If ls_strRemindersFor <> "" Then
                 dr_EmpInfo("ReminderFor") = ls_strRemindersFor.Replace("þþ", "þ").ToString()
