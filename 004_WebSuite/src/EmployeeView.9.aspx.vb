@@ -69,7 +69,7 @@ Partial Public Class Employee_EmployeeView
         ''  'To check if login already exists
         Dim lswhereClause As String
         Try
-            If txtLogin.Text.ToUpper = "SUPERVISOR" Then
+            If txtLogin.Text.Trim().ToUpper = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.",
                             "", False, "", Page.Title)
                 txtLogin.Focus()
@@ -458,7 +458,7 @@ Partial Public Class Employee_EmployeeView
             ''''''''''''''''
             ls_strRemindersFor = "þ" & ls_strRemindersFor & ls_temp
             ''''''''''''''''''''''
-            If Not ls_strRemindersFor = "" Then
+            If Not ls_strRemindersFor.Trim("þ"c, "û"c) = "" Then
                 lsql = lsql & gf_AppendSQLUpdateString("ReminderFor", ls_strRemindersFor.Replace("þþ", "þ").ToString, "String", "JET") & ""
             Else
                 lsql = lsql & gf_AppendSQLUpdateString("ReminderFor", txtMangr.Text, "String", "JET") & ""
