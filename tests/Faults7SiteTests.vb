@@ -15,17 +15,19 @@ Public Class Faults7SiteTests
         mcSession = LoginSite.LoggedIn("supervisor", "supervisor")
     End Sub
 
-    ''' <summary>Manage Web Users changes the password of ALICE, whose login is alice (the code takes
-    ''' the login as her ID), and she logs in with the new one.</summary>
+    ''' <summary>Manage Web Users changes the password of ALICE, whose login is alice, and of
+    ''' M56DA, whose login is another name, and each logs in with the new one.</summary>
     <Fact>
     Public Sub APasswordChangeReachesTheEmployeeWhoseLoginDiffersInCase()
         Const Users As String = "UserManagement.aspx"
-        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub) VALUES ('F7ALICE', 'f7alice', 'Alice', 'Archer', 'Active', 0)")
-        LoginSite.Execute("INSERT OR REPLACE INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'F7ALICE', @p0)", WebSuite.mdlEncryption.DoEncrypt("old") & "|1|")
-        Dim lsPage As String = LoginSite.PostBack(Users, LoginSite.GetPage(Users, mcSession), "ddRows", mcSession, "ddRows=100")
-        lsPage = LoginSite.PostBack(Users, lsPage, Regex.Match(lsPage, ">F7ALICE<.*?__doPostBack\(&#39;([^&]*)&#39;", RegexOptions.Singleline).Groups(1).Value, mcSession)
-        Assert.Contains("Password changed successfully.", LoginSite.PostBack(Users, lsPage, "!btnSavePassword", mcSession, "txtNewPwd=Tulip7", "txtConfirmPwd=Tulip7"))
-        LoginSite.LoggedIn("f7alice", "Tulip7")
+        For Each lsUser As String() In {New String() {"F7ALICE", "f7alice"}, New String() {"M56DA", "M56DLOGIN"}}
+            LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub) VALUES (@p0, @p1, 'Alice', 'Archer', 'Active', 0)", lsUser(0), lsUser(1))
+            LoginSite.Execute("INSERT OR REPLACE INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, @p0, @p1)", lsUser(0), WebSuite.mdlEncryption.DoEncrypt("old") & "|1|")
+            Dim lsPage As String = LoginSite.PostBack(Users, LoginSite.GetPage(Users, mcSession), "ddRows", mcSession, "ddRows=100")
+            lsPage = LoginSite.PostBack(Users, lsPage, Regex.Match(lsPage, ">" & lsUser(0) & "<.*?__doPostBack\(&#39;([^&]*)&#39;", RegexOptions.Singleline).Groups(1).Value, mcSession)
+            Assert.Contains("Password changed successfully.", LoginSite.PostBack(Users, lsPage, "!btnSavePassword", mcSession, "txtNewPwd=Tulip7", "txtConfirmPwd=Tulip7"))
+            LoginSite.LoggedIn(lsUser(1), "Tulip7")
+        Next
     End Sub
 
     ''' <summary>The details of a manual invoice, which has no time or expense entries, open without
