@@ -298,7 +298,7 @@ Partial Public Module mdlGProc
                 Alert.Show(strCustomMsg, "alert", False, "MID", "Alert Panel")
             Else
                 'Ver8.0- Added Error Handler
-                msg = ex.Message.ToString() & vbCrLf & Convert.ToString(ex.TargetSite) & vbCrLf & ex.StackTrace.ToString
+                msg = ex.Message.ToString() & vbCrLf & Convert.ToString(ex.TargetSite) & vbCrLf & Convert.ToString(ex.StackTrace)
 
                 'Ver2.31 ~ ZFIX secure message handle
                 msg = System.Web.HttpUtility.JavaScriptStringEncode(msg)
