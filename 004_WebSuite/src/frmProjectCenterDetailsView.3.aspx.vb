@@ -729,7 +729,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             strSQL = "SELECT SUM( (ELCost*ELUnits) / (1+(PurchaseTaxRate/100)) ) AS qResult " & _
                 "From ExpenseLog " & _
                 "WHERE (((ExpenseLog.ProjectID) IN(" & strProjID & ")) " & _
-                "AND ((ExpenseLog.ELBillable)=-1) AND (ELXtra = 0)) "
+                "AND ((ExpenseLog.ELBillable)=-1) AND (ELXtra = -1)) "
             If Session("gs_DataProvider").ToUpper = "SQL" Then
                 strSQL = strSQL & "AND (ExpenseLog.ELDate >= '" & strFmtDtFromDate & "' AND ExpenseLog.ELDate <='" & strFmtDtToDate & "')"
             Else
