@@ -93,8 +93,8 @@ Public Class filterPageClient
             For i = 0 To iRowCount - 1
                 sID = gridClient.Items(i).Cells(1).Text
                 ' The saved setting is a quoted list such as 'C1','C2', and a row is checked when
-                ' its ID appears anywhere in that text.
-                If sFilters.IndexOf(sID) >= 0 Then
+                ' its quoted ID appears in that text.
+                If sFilters.IndexOf("'" & sID & "'") >= 0 Then
 
                     ' Row i's checkbox is looked up by its UniqueID as ctl(i+2), zero-padded to
                     ' two digits. Row 0 is ctl02, row 7 is ctl09 and row 8 is ctl10. This must
@@ -184,7 +184,7 @@ Public Class filterPageClient
         Catch ex As Exception
             Label2.Visible = True
             Label2.Text = " " & "Error Saving Data!" & ex.Message.ToString
-            Page.ClientScript.RegisterClientScriptBlock(GetType(filterPageClient), "Alert Message", "<script language=Javascript> window.status= 'Error Saving Data!; </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(filterPageClient), "Alert Message", "<script language=Javascript> window.status= 'Error Saving Data!'; </script>")
         End Try
 
         ' Set on both success and failure, so the status always reflects the last save attempt.
