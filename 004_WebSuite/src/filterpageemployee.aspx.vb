@@ -71,7 +71,7 @@ Public Class filterpageemployee
         If sSetting <> "" Then
             For i = 0 To iGridItemCount - 1
                 sID = gridEmployee.Items(i).Cells(1).Text
-                If sSetting.IndexOf(sID) >= 0 Then
+                If sSetting.IndexOf("'" & sID & "'") >= 0 Then
                     ' Row i's checkbox sits under naming container ctl(i+2), padded to two digits
                     ' below 10. For example, i=0 gives "gridemployee$ctl02$chkEmp" and i=8 gives
                     ' "gridemployee$ctl10$chkEmp".
@@ -297,7 +297,7 @@ Public Class filterpageemployee
             If aTimeCardSecurity(9) = 0 Then Session("giTEAccesTopEval") = False ' top Evalutaion
             If aTimeCardSecurity(10) = 0 Then Session("giTEAllowPrint") = False
 
-            If aTimeCardSecurity(13) <> 0 Then Session("gi_TEAllowBilledEdit") = True  ''13 Edit allowed For billed [Transactions]
+            If aTimeCardSecurity(13) = 0 Then Session("gi_TEAllowBilledEdit") = False  ''13 Edit allowed For billed [Transactions]
             If aTimeCardSecurity(14) = 0 Then Session("giTEAllowMemo") = False
             If aTimeCardSecurity(15) = 0 Then Session("gi_TEShowBill_CostRates") = False
 
