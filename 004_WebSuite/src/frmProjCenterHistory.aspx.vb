@@ -128,7 +128,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
 
                 ' Displays the Project Name in the Project History page 
                 If Session("ProjectName_projcenter") & "" <> "" Then
-                    lblProjName.Text = Session("gs_Project_CusLabels_0") & " Name : " & Session("ProjectName_projcenter")
+                    lblProjName.Text = Session("gs_Project_CusLabels_0") & " Name : " & HttpUtility.HtmlEncode(Session("ProjectName_projcenter") & "")
                 End If
 
             End If
