@@ -59,7 +59,7 @@ Partial Public Class Project_AllocateHrsUnits
         ElseIf chk_Vendor.Checked = CBool("False") Then
 
             If UCase(Session("gs_DataProvider")) = "JET" Then
-                ls_SQL = "SELECT EmployeeID + ' |. ' +iif(isnull(EmpFName),'',EmpFName) + ' ' + iif(isnull(EmpLName),'',EmpLName) + ' |. ' + IIf(Employee.IsSub=-1,'VEN','EMP') as ID FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CInt(False) & " OR VendorType IS NULL))) "
+                ls_SQL = "SELECT EmployeeID + ' |. ' +iif(isnull(EmpFName),'',EmpFName) + ' ' + iif(isnull(EmpLName),'',EmpLName) + ' |. ' + IIf(Employee.IsSub=-1,'VEN','EMP') as ID FROM Employee WHERE ((Status = 'Active' AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CInt(False) & " OR VendorType IS NULL)))) "
                 If ls_IsProjectControlON <> "0" Then   'resources created on the fly cannot be viewed from time ,so they are deducted
                     ls_SQL = ls_SQL & " AND EmployeeID IN("
                     ls_SQL = ls_SQL & " SELECT ControlID FROM ProjectControl WHERE ControlType= 1 AND ProjectID='" & Replace(txtProject.Text.Trim, "'", "''") & "'"
@@ -67,7 +67,7 @@ Partial Public Class Project_AllocateHrsUnits
                 End If
                 ls_SQL = ls_SQL & " UNION SELECT   EGID + ' |. ' + EGName  + ' |. ' + 'IsGroup' AS ID FROM EmployeeGroup WHERE IsVendorGroup <> -1   "
             ElseIf UCase(Session("gs_DataProvider")) = "SQL" Then
-                ls_SQL = "SELECT EmployeeID + ' |. ' + ISNULL(EmpFName,'') + ' ' + ISNULL(EmpLName,'')  + ' |. ' + (CASE WHEN (Employee.IsSub=-1) THEN 'VEN' ELSE 'EMP' END) as ID FROM Employee WHERE ((Status = 'Active' AND (IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CInt(False) & " OR VendorType IS NULL))) "
+                ls_SQL = "SELECT EmployeeID + ' |. ' + ISNULL(EmpFName,'') + ' ' + ISNULL(EmpLName,'')  + ' |. ' + (CASE WHEN (Employee.IsSub=-1) THEN 'VEN' ELSE 'EMP' END) as ID FROM Employee WHERE ((Status = 'Active' AND ((IsSub = 0 OR IsSub IS NULL) OR (VendorType <>" & CInt(False) & " OR VendorType IS NULL)))) "
                 If ls_IsProjectControlON <> "0" Then   'resources created on the fly cannot be viewed from time ,so they are deducted
                     ls_SQL = ls_SQL & " AND EmployeeID IN("
                     ls_SQL = ls_SQL & " SELECT ControlID FROM ProjectControl WHERE ControlType= 1 AND ProjectID='" & Replace(txtProject.Text.Trim, "'", "''") & "'"
