@@ -127,9 +127,12 @@ Partial Public Class SubmitForm
                 fp_SendEmail = ex.Message
             End Try
         Catch ex As Exception
+            fp_SendEmail = ex.Message
         End Try
 
 ExitFunction:
+        lo_MailMessage.Dispose()
+        lo_SmtpMail.Dispose()
     End Function
 #End Region
 #End Region
@@ -255,7 +258,7 @@ ExitFunction:
                     gf_WriteToWorkFlow(Request.Params("pLinkedRecordID"), 11, 3, Session("gs_UserID"), ls_SUP, txtMemo.Text, Request.Params("pWorkFlowType"), Nothing, Nothing, "", -1)
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
         Finally
         End Try
