@@ -44,6 +44,7 @@ Partial Public Class Vendor_VendorEdit
             AlteredString = String.Empty
             sSQL = String.Empty
             strExistingEmpSecurity = String.Empty
+            Dim bFailed As Boolean = False
             dtSecurityRecord = New DataTable
             rdoFrom = Nothing
 
@@ -85,10 +86,9 @@ Partial Public Class Vendor_VendorEdit
                         strExistingSettings = dtSecurityRecord.Rows(nRow)(1) & ""
                     End If
 
-                    If ff_setSecuritySettings(CInt(dtSecurityRecord.Rows(nRow)(0)), Session("txtEmpID").ToString, strExistingSettings, AlteredString) <> 0 Then
-                        Throw New Exception(AlteredString)
-                    End If
+                    If ff_setSecuritySettings(CInt(dtSecurityRecord.Rows(nRow)(0)), Session("txtEmpID").ToString, strExistingSettings, AlteredString) <> 0 Then bFailed = True
                 Next
+                If bFailed Then gp_ExceptionHandler(New Exception(AlteredString), False, "")
 
             Catch ex As Exception
                 ' Modules saved before the failure stay written. The rest are skipped.
