@@ -436,8 +436,8 @@ Partial Public Class SubmitForm
 
         If Session("FROM_PO") = True Then
             'PO gets submitted from trans so need to route back to trans else will land in the apps page and PO is in else part of the if loop
-            fp_SubmitPO(conn)
             Session("FROM_PO") = False
+            fp_SubmitPO(conn)
             Session("POID") = Request.Params("pPOID")
             ' Without pCalledFrmPO = "PO" or pCalledFrmRI = "RI", no redirect happens after the PO
             ' submit.
@@ -457,8 +457,8 @@ Partial Public Class SubmitForm
             End If
         Else
             If Session("FROM_VB") = True Then
-                fp_SubmitVB(conn)
                 Session("FROM_VB") = False
+                fp_SubmitVB(conn)
                 If Request.Form("HiddenShowReminder") = "1" Then
                     Response.Write("<SCRIPT LANGUAGE=JAVASCRIPT>javascript:parent.location.href='../wbFrmMain.aspx?pageLink=Message/MessageCompose.aspx?CalledFrm=VB&currentTabStrip=ts_home&pagetitle=Message&currentBtn=btnhome&currentTabButton=tab_message';</SCRIPT>")
                     Session("pSubmittedBy") = Request.Params("pVB_SubmittedBy")
@@ -467,8 +467,8 @@ Partial Public Class SubmitForm
                 End If
             Else
                 If Session("SubmitFromIR") = True Then
-                    fp_SubmitIR(conn)
                     Session("SubmitFromIR") = False
+                    fp_SubmitIR(conn)
                     Response.Redirect("..\Billing\InvReview.aspx")
                 Else
                     ' This path does not redirect, so the workflow, budget and estimate checks
@@ -490,18 +490,18 @@ Partial Public Class SubmitForm
                     ' These checks follow the TC/EL block because that block may not redirect. The
                     ' second argument to fp_AddBudgetToWorkflow is True only for estimates.
                     If Session("FROM_Workflow") = True Then
-                        fp_ForwardWorkFlow()
                         Session("FROM_Workflow") = False
+                        fp_ForwardWorkFlow()
                         Response.Redirect("..\Workflow\frmWorkflow.aspx?pReturnFromSubmitScreen=True&pFromScreen=fromTEScreen&pTEID=" & Request.Params("pLinkedRecordID") & "")
                     Else
                         If Session("FROM_BUDGET") = True Then
-                            fp_AddBudgetToWorkflow(conn, False)
                             Session("FROM_BUDGET") = False
+                            fp_AddBudgetToWorkflow(conn, False)
                             Response.Redirect("..\Budget\Budget.aspx")
                         Else
                             If Session("FROM_ESTIMATE") = True Then
-                                fp_AddBudgetToWorkflow(conn, True)
                                 Session("FROM_ESTIMATE") = False
+                                fp_AddBudgetToWorkflow(conn, True)
                                 Response.Redirect("..\Estimate\Estimate.aspx")
                             End If
                         End If
