@@ -668,6 +668,7 @@ Partial Class frmComp
     Private Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSave.Click
         If CBool(Session("GENERAL_CLOSINGDATEPWD")) AndAlso txtClosingDate.Text.Trim <> ff_GetStoredClosingDate() AndAlso Not fp_ValidateClosingDatePassWord() Then
             txtClosingDate.Text = ff_GetStoredClosingDate()
+            Alert.Show("Invalid Password!\nClosing date cannot be changed.", "", False, "", Page.Title)
         End If
         fp_SaveCompanyInfo()
     End Sub
@@ -875,7 +876,15 @@ Partial Class frmComp
             End If
             ' Opened through System.IO, which maps the path's backslashes (MONO_IOMAP); GDI+ would take them as they stand.
             Dim LogoFileStream As System.IO.FileStream = System.IO.File.OpenRead(sFilePath)
-            Dim ImageObj As System.Drawing.Image = System.Drawing.Image.FromStream(LogoFileStream)
+            Dim ImageObj As System.Drawing.Image
+            Try
+                ImageObj = System.Drawing.Image.FromStream(LogoFileStream)
+            Catch exImg As ArgumentException
+                ' Not a picture: the upload is removed, as one of another extension is.
+                LogoFileStream.Close()
+                System.IO.File.Delete(sFilePath)
+                Throw
+            End Try
             ' A picture that names no resolution reads 0 dpi here, where Windows reads the screen's 96.
             If ImageObj.HorizontalResolution = 0 Then CType(ImageObj, Bitmap).SetResolution(96, 96)
             NewImageHeight = ImageObj.Height
