@@ -745,8 +745,6 @@ Public Class TimeEntryBatchChange
                 Else
                     strTEList &= If(strTEList = "", "", "\n") & objTimeEntry.ErrorMessage
                 End If
-            ElseIf strTEList = "" Then
-                strTEList = objTimeEntry.ReturnMessage
             End If
         Next l_iLoop
         If lb_AllUpdated = False Then bUpdated = False
