@@ -140,7 +140,11 @@ Partial Public Class TC1_AJAX
 
                             'Check for Inactive projects
                             For n = 0 To gridTE.Items.Count() - 1
-                                strStatus = gf_ExecuteQueryScalar("select ProjectStatus from project where projectid='" & gridTE.Items(n).Cells(5).Text.Trim().Replace("'", "''") & "'", Session("CnGlobal"))
+                                If bPasteproj = True Then
+                                    strStatus = gf_ExecuteQueryScalar("select ProjectStatus from project where projectid='" & ProjWBS1.Replace("'", "''") & "'", Session("CnGlobal"))
+                                Else
+                                    strStatus = gf_ExecuteQueryScalar("select ProjectStatus from project where projectid='" & gridTE.Items(n).Cells(5).Text.Trim().Replace("'", "''") & "'", Session("CnGlobal"))
+                                End If
 
                                 If CType(gridTE.Items(n).FindControl("chkSelected"), CheckBox).Checked = False OrElse strStatus.ToLower <> "active" Then
                                     Continue For
