@@ -156,7 +156,7 @@ Partial Public Class TimeExpense_SimpleTE
                         ' "NB" marks the activity non-billable. For example, "X |. Desc |. NB"
                         ' splits into three parts and sets Billable to 0, while any other third
                         ' field sets it to -1.
-                        tabRows = tabActivityChoices.Select("ID Like '" & lt_TimeEntry.ActivityID & " |. %'")
+                        tabRows = tabActivityChoices.Select("ID Like '" & mdlGProc.EscapeFilter(lt_TimeEntry.ActivityID) & " |. %'")
                         If Not tabRows Is Nothing AndAlso tabRows.Length > 0 Then
                             If tabRows(0).ItemArray.Length = 2 Then 'modified to handle three columns: ID, Desc1 & Desc2
                                 tmpTabColumn = Split(CStr(tabRows(0).Item(1)), " |. ")

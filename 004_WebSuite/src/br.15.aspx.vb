@@ -40,6 +40,8 @@ Partial Public Class br
         If ExpAmt = "" Then ExpAmt = "0"
         If ExpTaxAmt = "" Then ExpTaxAmt = "0"
         If mainExpenseTaxAmt = "" Then mainExpenseTaxAmt = "0"
+        If ExtraExpAmount = "" Then ExtraExpAmount = "0"
+        If ExtraExpTaxAmount = "" Then ExtraExpTaxAmount = "0"
 
         Dim MainServiceTaxAmt As String = gp_GetCellText(gridBR.Rows(pRowIndex), "MainServiceTaxAmt")
 

@@ -73,7 +73,7 @@ Partial Public Class br
                 ' A percentage of 15 becomes 0.15. The flat fee is zeroed so percentage projects
                 ' report no fixed fee. Any other contract type leaves FixedFeeRatio as the caller
                 ' passed it.
-                FixedFeeRatio = lrows_TaxInfo(0)("FixedFeePercentage") / 100
+                FixedFeeRatio = If(IsDBNull(lrows_TaxInfo(0)("FixedFeePercentage")), 0, lrows_TaxInfo(0)("FixedFeePercentage")) / 100
                 lstr_FixedFee = "0"
             End If
 
