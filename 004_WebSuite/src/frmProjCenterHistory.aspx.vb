@@ -123,7 +123,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
 
                 ' Display the Project ID in the Project History page
                 If Session("ProjectID_projcenter") & "" <> "" Then
-                    lblProjID.Text = Session("gs_Project_CusLabels_0") & " ID : " & Session("ProjectID_projcenter")
+                    lblProjID.Text = Session("gs_Project_CusLabels_0") & " ID : " & HttpUtility.HtmlEncode(Session("ProjectID_projcenter") & "")
                 End If
 
                 ' Displays the Project Name in the Project History page 

@@ -387,6 +387,7 @@ Public Partial Class ProjectCenter_frmProjCenterAllocateHrsUnits
         If lineid.Value.Length = 0 Then Exit Sub
 
         If txtEmployee.Text.Trim.Equals(String.Empty) Or txtProject.Text.Trim.Equals(String.Empty) Then Exit Sub
+        If (TxtStartDate.Text.Trim <> "" AndAlso Not IsDate(TxtStartDate.Text)) OrElse (TxtEndDate.Text.Trim <> "" AndAlso Not IsDate(TxtEndDate.Text)) Then Exit Sub
 
         Obj_ProjCtrl2.EmployeeID = txtEmployee.Text
         Obj_ProjCtrl2.ProjectID = txtProject.Text

@@ -132,7 +132,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 						Session("ProjectMode") = "Edit"
 						Session("ProjectID_projcenter") = pID
 						Session("ProjectName_projcenter") = rsTemp("ProjectName")
-						lbl_id.Text = (Session("gs_Project_CusLabels_0") & " " & "ID:" & pID)
+						lbl_id.Text = (Session("gs_Project_CusLabels_0") & " " & "ID:" & HttpUtility.HtmlEncode(pID & ""))
 						lbl_name.Text = (Session("gs_Project_CusLabels_0") & " " & "Name:" & HttpUtility.HtmlEncode(Session("ProjectName_projcenter") & ""))
 
 						' Appending "" turns a database null into an empty string.

@@ -56,6 +56,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                 If Session("AllowUpdate_FilterManagers") = False Then ':S
                     lsCount += IIf(lsCount.Contains("WHERE"), " AND project.EmployeeID ='" & lsUserID & "'", " WHERE project.EmployeeID ='" & lsUserID & "' ") ':S remove AND add where needed
                 End If ':S
+                lsCount += IIf(lsCount.Contains("WHERE"), " AND", " WHERE") & " Project.ProjectIsPhase <> -1 " ':S as the list
             End If ':S
 
         End If ':S
