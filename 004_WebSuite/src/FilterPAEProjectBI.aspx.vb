@@ -438,8 +438,8 @@ Public Class FilterPaeProjectBI
 
     ''' <summary>
     ''' Sets every project permission to allowed, then, for users other than SUPERVISOR with
-    ''' security on, turns off each one whose token for security area 16 is 0. Any failure leaves
-    ''' the values as they stand.
+    ''' security on, turns off each one whose token for security area 16 is 0. A failure is passed
+    ''' on while security is on; otherwise it leaves the values as they stand.
     ''' </summary>
     Private Sub fp_GetProjectSecurity(ByVal UID As String)
         Dim li_i As Short

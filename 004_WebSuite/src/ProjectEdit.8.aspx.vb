@@ -370,9 +370,9 @@ Partial Public Class Project_ProjectEdit
 
 
                 ' Session("ls_ConType") is compared as the contract type in effect before this
-                ' edit. Leaving Marketing or Overhead marks time entries billable. This happens
-                ' before the UPDATE executes, so entries are re-marked even if the write fails.
-                If Session("ls_ConType") <> cmbContractType.SelectedValue And (Session("ls_ConType") = "Marketing" Or Session("ls_ConType") = "Overhead") Then
+                ' edit. Leaving Marketing or Overhead for another type marks time entries billable. This
+                ' happens before the UPDATE executes, so entries are re-marked even if the write fails.
+                If Session("ls_ConType") <> cmbContractType.SelectedValue And (Session("ls_ConType") = "Marketing" Or Session("ls_ConType") = "Overhead") And Not (cmbContractType.SelectedValue = "Overhead" Or cmbContractType.SelectedValue = "Marketing") Then
                     Dim ls_msg1 As String
                     ls_msg1 = "Change detected to a marketing / overhead type " & Session("gs_Project_CusLabels_0") & ". "
                     ls_msg1 = ls_msg1 & " Time entries will automatically marked as Billable for this " & Session("gs_Project_CusLabels_0") & ""
