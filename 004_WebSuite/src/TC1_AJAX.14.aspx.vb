@@ -429,11 +429,11 @@ Partial Public Class TC1_AJAX
                                     'StrProjHrMemoRequired gets whether the memo is mandatory for the project
                                     'SDP-5211  
                                     '#############################################################################################################
-                                    StrProjHrMemoRequired = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & gridTE.Items(n).Cells(5).Text.Trim().Replace("'", "''") & "'", Session("CnGlobal"))
+                                    StrProjHrMemoRequired = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & drtwp("ProjectID").ToString().Replace("'", "''") & "'", Session("CnGlobal"))
 
                                     ' This memo check reads the memo copied from the source row,
-                                    ' and the requirement comes from the source row's project in
-                                    ' grid cell 5.
+                                    ' and the requirement comes from the project the row is pasted
+                                    ' to.
                                     If Not (StrProjHrMemoRequired = "0") Then
                                         If (drtwp("TEmemo") & "" = "") Then
                                             Alert.Show("Memo is requried field, Incomplete Entry", "", False, "", Me.Page.Title)
@@ -751,7 +751,7 @@ finall:
                         'StrProjHrMemoRequired gets whether the memo is mandatory for the project
                         'SDP-5211  
                         '#############################################################################################################
-                        StrProjHrMemoRequired = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & gridTE.Items(n).Cells(5).Text.Trim().Replace("'", "''") & "'", Session("CnGlobal"))
+                        StrProjHrMemoRequired = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & drtwp("ProjectID").ToString().Replace("'", "''") & "'", Session("CnGlobal"))
 
                         If Not (StrProjHrMemoRequired = "0") Then
                             If (drtwp("TEmemo") & "" = "") Then
