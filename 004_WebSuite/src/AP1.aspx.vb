@@ -155,8 +155,7 @@ Partial Public Class EL1
                 ' is before the start day. A negative count falls into the first quarter. A count
                 ' above 11 matches no case, which leaves the fiscal year start and the 01/01/2099
                 ' default.
-                iMonths = DateDiff(DateInterval.Month, l_FiscalYearStart, Date.Today)
-                If Date.Today.Day < l_FiscalYearStart.Day Then iMonths = iMonths - 1
+                iMonths = gf_WholeMonthsSince(l_FiscalYearStart)
                 Select Case iMonths
                     Case Is < 3
                         ldFrom = CDate(l_FiscalYearStart)
@@ -185,8 +184,7 @@ Partial Public Class EL1
                 Dim iMonths As Integer
                 Dim l_FiscalYearStart As Date = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 ldFrom = CDate(l_FiscalYearStart)
-                iMonths = DateDiff(DateInterval.Month, l_FiscalYearStart, Date.Today)
-                If Date.Today.Day < l_FiscalYearStart.Day Then iMonths = iMonths - 1
+                iMonths = gf_WholeMonthsSince(l_FiscalYearStart)
                 Select Case iMonths
                     Case Is < 3
                         ' In the first quarter, the previous quarter is the three months before

@@ -161,8 +161,7 @@ Partial Public Class MultiPurposeAJAXFunctions
                 ' of 1 Apr and today 20 Aug this gives 4. A count below 0 takes the first branch.
                 ' At 12 or more no branch matches, so the start stays at the fiscal start and the
                 ' end keeps the value set before the Select.
-                li_CurrentQuarter = DateDiff(DateInterval.Month, ld_TempDate, Today)
-                If Today.Day < ld_TempDate.Day Then li_CurrentQuarter = li_CurrentQuarter - 1
+                li_CurrentQuarter = gf_WholeMonthsSince(ld_TempDate)
                 If li_CurrentQuarter < 3 Then
                     ' In the first three fiscal months the previous quarter lies before the fiscal
                     ' start: 1 Jan to 31 Mar for a 1 Apr start.
@@ -185,8 +184,7 @@ Partial Public Class MultiPurposeAJAXFunctions
 
                 ld_FromDate = ld_TempDate
                 ' With a 1 Apr start and a count of 4, this quarter is 1 Jul to 30 Sep.
-                li_CurrentQuarter = DateDiff(DateInterval.Month, ld_TempDate, Today)
-                If Today.Day < ld_TempDate.Day Then li_CurrentQuarter = li_CurrentQuarter - 1
+                li_CurrentQuarter = gf_WholeMonthsSince(ld_TempDate)
                 If li_CurrentQuarter < 3 Then
                     ld_FromDate = ld_TempDate
                     ld_ToDate = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Month, 3, ld_TempDate))

@@ -157,8 +157,7 @@ Partial Class TC1_AJAX
                 ' taken off while today's day of the month is before the start day. With a year
                 ' starting 15 Jan and today on 2 Apr, the result is 2, which is the first
                 ' quarter. Values of 12 or more match no branch and keep the default end date.
-                iDifference = DateDiff(DateInterval.Month, CDate(ldActualFromDate), System.DateTime.Today)
-                If System.DateTime.Today.Day < CDate(ldActualFromDate).Day Then iDifference = iDifference - 1
+                iDifference = gf_WholeMonthsSince(CDate(ldActualFromDate))
 
                 If iDifference < 3 Then
                     ldFromDate = ldActualFromDate
@@ -185,8 +184,7 @@ Partial Class TC1_AJAX
             Case "LAST FISCAL QUARTER"
                 ldActualFromDate = System.Web.HttpContext.Current.Session("gs_CoFYBeginDate")
                 ldFromDate = ldActualFromDate
-                iDifference = DateDiff(DateInterval.Month, CDate(ldActualFromDate), System.DateTime.Today)
-                If System.DateTime.Today.Day < CDate(ldActualFromDate).Day Then iDifference = iDifference - 1
+                iDifference = gf_WholeMonthsSince(CDate(ldActualFromDate))
                 ' In the first quarter, the last quarter is the three months before the fiscal
                 ' year began.
                 If iDifference < 3 Then

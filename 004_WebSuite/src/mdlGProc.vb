@@ -19,6 +19,17 @@ Imports System.Data.OleDb
 
 Partial Public Module mdlGProc
 
+    ''' <summary>
+    ''' Whole months from pStart to today. DateDiff by month counts month boundaries crossed, so one
+    ''' is taken off while today's day of the month is before the start day: a start of 15 Jan
+    ''' gives 2 on 2 Apr, and a start after today a negative count.
+    ''' </summary>
+    Public Function gf_WholeMonthsSince(ByVal pStart As Date) As Integer
+        Dim li_Months As Integer = CInt(DateDiff(DateInterval.Month, pStart, Today))
+        If Today.Day < pStart.Day Then li_Months = li_Months - 1
+        Return li_Months
+    End Function
+
     Public Sub gp_selStaticDate(ByVal Ps_Freq As String, ByRef ld_StaticStartDate As Date, ByRef ld_StaticEndDate As Date)
         '-------------------------------------------------------------------
         'DESCRIPTION:   This procedure returns the start and End Date
@@ -233,8 +244,7 @@ Proc_1:
                 ' one is taken off while today's day of the month is before the start day. A
                 ' fiscal start of Apr 15 and a today of Jul 1 give 2. A today before the fiscal
                 ' start gives a negative value, which falls into the first case.
-                li_diffMonths = CInt(DateDiff(DateInterval.Month, ld_currentFY, Today))
-                If Today.Day < ld_currentFY.Day Then li_diffMonths = li_diffMonths - 1
+                li_diffMonths = gf_WholeMonthsSince(ld_currentFY)
                 ' When the difference is 12 or more, no case matches. The start stays at the
                 ' fiscal year begin, and the end keeps whatever value the caller passed in.
                 Select Case li_diffMonths
@@ -258,8 +268,7 @@ Proc_1:
                 Dim ld_currentFY As Date = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 Dim li_diffMonths As Integer
                 ld_StaticStartDate = ld_currentFY
-                li_diffMonths = CInt(DateDiff(DateInterval.Month, ld_currentFY, Today))
-                If Today.Day < ld_currentFY.Day Then li_diffMonths = li_diffMonths - 1
+                li_diffMonths = gf_WholeMonthsSince(ld_currentFY)
                 ' When the difference is 12 or more, no case matches. The start stays at the
                 ' fiscal year begin, and the end keeps whatever value the caller passed in, since
                 ' both outputs are ByRef.
