@@ -366,7 +366,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
                                 If gridProject.DataSource IsNot Nothing Then
                                     If CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items.Count, Integer) > 0 Then
-                                        If CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items.Count, Integer) < i Then
+                                        If CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items.Count, Integer) > i Then
                                             CType(CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items(i).FindControl("projGridChild2"), DataGrid), DataGrid).Visible = False
                                         End If
                                     End If
@@ -380,7 +380,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                                 If CType(grdObj.Items(i).FindControl("ImageP"), ImageButton).ImageUrl = "~/Theme/CustomImages/tplus.gif" Then
                                     If gridProject.DataSource IsNot Nothing Then
                                         If CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items.Count, Integer) > 0 Then
-                                            If CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items.Count, Integer) < i Then
+                                            If CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items.Count, Integer) > i Then
                                                 CType(CType(CType(gridProject.Items(i).FindControl("projGridChild1"), DataGrid).Items(i).FindControl("projGridChild2"), DataGrid), DataGrid).Visible = False
                                             End If
                                         End If
