@@ -106,6 +106,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             End If
             cht_EVGridProjects.DataBind()
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
     Private Sub fp_GetprojectCenterSecurity(ByVal UID As String)
