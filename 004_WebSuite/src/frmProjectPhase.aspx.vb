@@ -184,7 +184,7 @@ Partial Class Project_frmProjectPhase
 
     ''' <summary>
     ''' Checks run in order and the first failure shows one alert and stops. Any exception inside
-    ''' the Try ends the save with no message.
+    ''' the Try ends the save with one alert.
     ''' </summary>
     Private Sub fp_CreatePhase()
         'Check  Tb1_Project
@@ -385,7 +385,7 @@ Partial Class Project_frmProjectPhase
             End If
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_frmProjectPhase), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Page.Title & "','The " & Session("gs_Project_CusLabels_0") & " Phase could not be saved.'); </script>")
         End Try
 
     End Sub
@@ -542,7 +542,7 @@ Partial Class Project_frmProjectPhase
             End If
 
             ' The setting must be empty or a GUID. Any other text makes Guid.Parse throw, and the
-            ' enclosing Try in fp_CreatePhase ends the save with no message.
+            ' enclosing Try in fp_CreatePhase ends the save with an alert.
             strEmployeeId = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_PROJECT_CLASS", "", False, "")
 
             If strEmployeeId <> "" Then
