@@ -30,6 +30,12 @@ Partial Class Project_frmSkipEmployeeControlFor
 
             fp_GetSecurity(Session("gs_UserID").ToString)
 
+            If Session("AllowRead_Sec") = False Then
+                Me.MaintainScrollPositionOnPostBack = False
+                Response.Write(gs_SecurityPermissionMessage)
+                Response.End()
+            End If
+
             fp_ReadForSecurityTab()
 
             fp_AssignCustomLabels()
@@ -73,6 +79,7 @@ Partial Class Project_frmSkipEmployeeControlFor
             Next
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
 
     End Sub
@@ -192,7 +199,7 @@ Partial Class Project_frmSkipEmployeeControlFor
 
         Catch ex As Exception
             ' Any failure denies read and update and forces self-only. Unlike the flag path, this
-            ' does not end the response.
+            ' does not end the response; Page_Load does.
             Session("AllowRead_Sec") = False
             Session("AllowUpdate_Sec") = False
             Session("AllowForSelfOnly_Sec") = True
@@ -222,7 +229,7 @@ Partial Class Project_frmSkipEmployeeControlFor
         Dim saveError As Boolean = False
 
         If Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" And Session("AllowUpdate_Sec") = False Then
-            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>BQEShowModalAlert('" & Page.Title & "','You don't have permissions to Update setting.'); </script>")
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>BQEShowModalAlert('" & Page.Title & "','You don\'t have permissions to Update setting.'); </script>")
             Exit Sub
         End If
 
@@ -232,7 +239,7 @@ Partial Class Project_frmSkipEmployeeControlFor
 
             If Session("ProjIdSelecte") IsNot Nothing Then
                 If Session("gs_UserID").ToString.ToUpper <> Session("ProjIdSelecte").ToString.ToUpper Then
-                    Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>BQEShowModalAlert('" & Page.Title & "','You don't have permissions to Update setting for other Employees.'); </script>")
+                    Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>BQEShowModalAlert('" & Page.Title & "','You don\'t have permissions to Update setting for other Employees.'); </script>")
                     Exit Sub
                 End If
             Else
@@ -261,8 +268,11 @@ Partial Class Project_frmSkipEmployeeControlFor
                         If Session("ProjIdSelecte") <> "" Or Session("ProjIdSelecte") IsNot Nothing Then
 
                             ' A checked box is saved as 0 and an unchecked box as 1, so the stored
-                            ' value is the inverse of what the box shows.
-                            If Not obj.fp_SetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), CShort(If(DirectCast(subitem, WebControls.CheckBox).Checked, 0, 1)), Session("ProjIdSelecte").ToString) Then
+                            ' value is the inverse of what the box shows. A box that is not saved
+                            ' (no row for its module) is an error only where it does not read back
+                            ' as shown.
+                            If Not obj.fp_SetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), CShort(If(DirectCast(subitem, WebControls.CheckBox).Checked, 0, 1)), Session("ProjIdSelecte").ToString) _
+                            AndAlso obj.fp_GetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDbConnection), CShort(TempId(0)), CShort(TempId(1)), 1, Session("ProjIdSelecte").ToString) <> DirectCast(subitem, WebControls.CheckBox).Checked Then
                                 saveError = True
                             End If
 
@@ -271,7 +281,11 @@ Partial Class Project_frmSkipEmployeeControlFor
                 End If  'not type of 
             Next
 
-            Alert.Show("Data saved successfully.", "", False, "", Me.Page.Title)
+            If saveError Then
+                Alert.Show("Data could not be saved.", "", False, "", Me.Page.Title)
+            Else
+                Alert.Show("Data saved successfully.", "", False, "", Me.Page.Title)
+            End If
 
         Catch ex As Exception
             gp_ExceptionHandler(ex, False, "")
