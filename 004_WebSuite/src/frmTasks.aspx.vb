@@ -33,6 +33,7 @@ Partial Class ToDo_frmTasks
         'Security check end.
 
         gp_AddGlobalClientVar(Me.Page)
+        fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
         If Not Page.IsPostBack() Then
             'Remove the session variable of Employee/Project drop down data 
             'This is done so that on page load the data is rebind with current data
@@ -51,7 +52,6 @@ Partial Class ToDo_frmTasks
             fp_FillViewByDD()
             fp_PopulateCombos()
             fp_SetCustomLabels()
-            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
             fp_GetToDoSettings()
 
             fp_FillModuleData()
@@ -407,6 +407,11 @@ Partial Class ToDo_frmTasks
                 End If
                 Session("ToDoMode") = "Edit"
             Else
+                If Session("giToDo_AllowUpdate") = False _
+                OrElse (Session("giToDo_AllowRUDForAllEmpData") = False AndAlso Not fp_IsOwnTask(hdnIsExistingTaskGUID.Value)) Then
+                    Alert.Show("You do not have permission to update the entry.", "", False, "", Me.Page.Title)
+                    Exit Sub
+                End If
                 l_Status = obj.SaveRecord(hdnIsExistingTaskGUID.Value)
                 If l_Status = True Then l_RetVal = "Entry updated successfully."
             End If
@@ -417,10 +422,13 @@ Partial Class ToDo_frmTasks
                         "<script language=Javascript> gf_DisplayUpdateAddMessage('" & l_RetVal & "','MID'); </script>")
 
 
+            Else
+                Alert.Show("The entry could not be saved.", "", False, "", Me.Page.Title)
             End If
 
             HideControls("Hide Grid")
-        Catch
+        Catch ex As Exception
+            Alert.Show(ex.Message, "", False, "", Me.Page.Title)
         End Try
 
     End Sub
@@ -529,7 +537,7 @@ Partial Class ToDo_frmTasks
             If Session("TasksEmployeeTableAJAX") Is Nothing _
             Or Session("TasksProjectTableAJAX") Is Nothing _
             Or Session("TasksActivityTableAJAX") Is Nothing _
-            Or Session("TasksEmployeeTableAJAX_NOECPC") = Nothing Then
+            Or Session("TasksEmployeeTableAJAX_NOECPC") Is Nothing Then
 
                 If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
                     vo_DataTables = New GetDataTables(CType(Session("cnGlobal"), OleDbConnection), BQENUMS.BQWS_DataBaseType.MSAccess)
@@ -751,12 +759,7 @@ Partial Class ToDo_frmTasks
             End If
 
             Session("SelectQuery") = vs_SelectQ
-            If pParticularLinkedRecordID <> "" Then
-                l_ObjectValue = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE LinkedRecordID = '" & pParticularLinkedRecordID.Replace("'", "''") & "'", Session("cnGlobal"))
-            Else
-                l_ObjectValue = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable ", Session("cnGlobal"))
-
-            End If
+            l_ObjectValue = gf_ExecuteQueryScalar(vs_SelectQ.Replace("SELECT * FROM ToDoTable ", "SELECT COUNT(ToDoID) FROM ToDoTable "), Session("cnGlobal"))
             If l_ObjectValue <> "" Then
                 gridToDoLists.VirtualItemCount = CInt(l_ObjectValue)
             Else
@@ -775,6 +778,7 @@ Partial Class ToDo_frmTasks
             End If
 
         Catch ex As Exception
+            Alert.Show(ex.Message, "", False, "", Me.Page.Title)
         Finally
             If gridToDoLists.Items.Count > 0 Or Not pPageNumber = 0 Then
                 gridToDoLists.Visible = True
@@ -960,6 +964,12 @@ Partial Class ToDo_frmTasks
                 vs_SQLText = vs_SQLText & " WHERE EntryType=3"
         End Select
 
+        If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            Dim vs_UserID As String = HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''")
+            vs_SQLText = vs_SQLText & If(vs_SQLText.Contains(" WHERE "), " AND", " WHERE") _
+                         & " (OwnerID = '" & vs_UserID & "' OR AssignedTo = '" & vs_UserID & "')"
+        End If
+
         vs_SQLText = vs_SQLText & " Order by Priority;"
         j = 2
         i = 1
@@ -1006,6 +1016,12 @@ Partial Class ToDo_frmTasks
         Dim l_Boolean As Boolean
         Dim objToDo As BQWS_ToDoLists.ToDoLists = Nothing
 
+        If HttpContext.Current.Session("ID") <> HttpContext.Current.Session.SessionID _
+        OrElse HttpContext.Current.Session("giToDo_AllowDelete") = False _
+        OrElse (HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False AndAlso Not fp_IsOwnTask(args.Trim)) Then
+            Exit Sub
+        End If
+
         If objToDo Is Nothing Then
             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
                 objToDo = New BQWS_ToDoLists.ToDoLists(HttpContext.Current.Session("cnGlobal"), BQWS_ToDoLists.DataBaseType.SQL)
@@ -1016,6 +1032,15 @@ Partial Class ToDo_frmTasks
 
         l_Boolean = objToDo.DeleteEntry(args.Trim)
     End Sub
+
+    Friend Shared Function fp_IsOwnTask(ByVal pToDoID As String) As Boolean
+        Dim vs_UserID As String = HttpContext.Current.Session("gs_UserID").ToString
+        Try
+            Return CInt(fp_RunWithParameters(True, Nothing, "SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = ? AND (OwnerID = ? OR AssignedTo = ?)", New Guid(pToDoID), vs_UserID, vs_UserID)) > 0
+        Catch
+            Return False
+        End Try
+    End Function
 
     ' ____________________________________________________________________________
     '
