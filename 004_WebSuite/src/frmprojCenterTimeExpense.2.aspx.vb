@@ -121,7 +121,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
             ' The default "1" keeps A hours shown unless the setting turns them off.
             If (Not CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_A_HRS", "1", False, ""))) Then
                 HdnChkScrity_ShowAHours.Value = "False"
-                If IsNothing(Session("ProjectID_projcenter")) = False OrElse Session("ProjectID_projcenter") <> "" Then
+                If IsNothing(Session("ProjectID_projcenter")) = False AndAlso Session("ProjectID_projcenter") <> "" Then
                     txtFrom.Text = Session("ProjectID_projcenter")
                     txtTo.Text = Session("ProjectID_projcenter")
                     cmbViewBy.SelectedIndex = 5
