@@ -275,6 +275,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 gp_ExceptionHandler(Excep, False, "")
             End Try
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
 
@@ -380,8 +381,6 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
         sChooserColumns = sChooserColumns & grdReviewer.Columns(3).HeaderText & "|"
         sChooserColumns = sChooserColumns & grdReviewer.Columns(4).HeaderText & "|"
         sChooserColumns = sChooserColumns & grdReviewer.Columns(5).HeaderText & "|"
-        sChooserColumns = sChooserColumns & grdReviewer.Columns(7).HeaderText & "|"
-        sChooserColumns = sChooserColumns & grdReviewer.Columns(8).HeaderText & "|"
         sChooserColumns = sChooserColumns & grdReviewer.Columns(17).HeaderText & "|"
 
         If Session("gi_TEShowBill_CostRatesPC") = False Then
