@@ -36,6 +36,8 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
 
         gp_AddGlobalClientVar(Page)
 
+        fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
+
         If (Not Page.IsPostBack) Then
             fp_GetToDoSecurity()
             fp_ImplementToDoSecurities()
@@ -45,8 +47,6 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
             fp_PopulateCombos(1, "Active", False)
 
             fp_ControlAttributes()
-
-            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", Session("MaximumRecords"), False, "")
 
             fp_getDetailsInGrid()
             HideControls("Hide Edit Panel")
@@ -232,6 +232,15 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
             cmbStatus.Focus()
             Exit Sub
         End If
+        If (dtpStartDate.Text <> "" AndAlso Not IsDate(dtpStartDate.Text)) OrElse (dtpEndDate.Text <> "" AndAlso Not IsDate(dtpEndDate.Text)) OrElse (dtpRemindOn.Text <> "" AndAlso Not IsDate(dtpRemindOn.Text)) OrElse (dtpDateCompleted.Text <> "" AndAlso Not IsDate(dtpDateCompleted.Text)) Then
+            Alert.Show("Please enter a valid date", "", False, "", Page.Title)
+            Exit Sub
+        End If
+        If txtCompletePercent.Text.Trim <> "" AndAlso Not IsNumeric(txtCompletePercent.Text) Then
+            Alert.Show("Percent Complete must be a number", "", False, "", Page.Title)
+            txtCompletePercent.Focus()
+            Exit Sub
+        End If
 
         If obj Is Nothing Then
             If Session("gs_DataProvider").ToString().ToUpper() = "SQL" Then
@@ -296,6 +305,11 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
             End If
             Session("ToDoMode") = "Edit"
         Else
+            If Session("giToDo_AllowUpdate") = False _
+            OrElse (Session("giToDo_AllowRUDForAllEmpData") = False AndAlso Not ToDo_frmTasks.fp_IsOwnTask(hdnIsExistingTaskGUID.Value)) Then
+                Alert.Show("You do not have permission to update the entry.", "", False, "", Page.Title)
+                Exit Sub
+            End If
             lb_Success = obj.SaveRecord(hdnIsExistingTaskGUID.Value)
             If lb_Success = True Then
                 ls_msg = "Entry updated successfully."
@@ -399,7 +413,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
 
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
     Private Sub fp_getDetailsInGrid()
@@ -463,7 +477,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
             End If
             ls_SQL = ls_SQL + ";"
 
-            Dim obj As Object = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable ", CType(Session("cnGlobal"), OleDbConnection))
+            Dim obj As Object = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable " & ls_SQL.Substring("SELECT * FROM ToDoTable ".Length), CType(Session("cnGlobal"), OleDbConnection))
             If obj <> "" Then
                 gridToDoLists.VirtualItemCount = CInt(obj)
             Else
@@ -482,6 +496,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
                 txtMsg.Style.Add("display", "block")
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         Finally
             If gridToDoLists.Items.Count > 0 Then
                 gridToDoLists.Visible = True
@@ -603,6 +618,14 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
                 ls_SQL = ls_SQL + " WHERE EntryType=3"
 
         End Select
+        If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            If ls_SQL.Contains(" WHERE ") Then
+                ls_SQL = ls_SQL + " AND"
+            Else
+                ls_SQL = ls_SQL + " WHERE"
+            End If
+            ls_SQL = ls_SQL + " (OwnerID = '" + HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") + "' OR AssignedTo = '" + HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") + "')"
+        End If
         ls_SQL = ls_SQL + " Order by Priority;"
         li_RequestingObject = 2
         li_TextboxToReceiveValue = 1
@@ -629,6 +652,9 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
     Public Shared Sub fp_DeleteTask(ByVal args As String)
         Dim obj As ToDoLists = Nothing
         Dim lb_RetVal As Boolean
+        If HttpContext.Current.Session("ID") <> HttpContext.Current.Session.SessionID Then Exit Sub
+        If Not CBool(HttpContext.Current.Session("giToDo_AllowDelete")) Then Exit Sub
+        If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False AndAlso Not ToDo_frmTasks.fp_IsOwnTask(args.Trim()) Then Exit Sub
         If obj Is Nothing Then
             If HttpContext.Current.Session("gs_DataProvider").ToString().ToUpper() = "SQL" Then
                 obj = New ToDoLists(DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection), BQWS_ToDoLists.DataBaseType.SQL)
@@ -689,7 +715,11 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
     Protected Sub gridToDoLists_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridToDoLists.PageIndexChanged
         Try
             gridToDoLists.CurrentPageIndex = e.NewPageIndex
-            BindGrid(, , , , e.NewPageIndex)
+            If Request.QueryString("pParticularLinkedRecordID") <> "" Then
+                BindGrid(False, "", Request.QueryString("EntryType").ToString(), Request.QueryString("pParticularLinkedRecordID").ToString(), e.NewPageIndex)
+            Else
+                BindGrid(, , , , e.NewPageIndex)
+            End If
             HideControls("Hide Edit Panel")
             HideControls("First Load")
 
@@ -768,7 +798,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
     End Sub
 
     Protected Sub chkActiveOnly_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkActiveOnly.CheckedChanged
-        BindGrid()
+        fp_getDetailsInGrid()
         HideControls("Hide Edit Panel")
         HideControls("First Load")
     End Sub
@@ -824,7 +854,8 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
             gf_WriteSettings(CType(Session("cnGlobal"), _
                      OleDbConnection), "GRIDSORTFIELD_TODOTASKS", _
                      sortExpression, True, Session("gs_UserID").ToUpper)
-        Catch
+        Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
         End Try
         HideControls("Hide Edit Panel")
     End Sub
