@@ -551,6 +551,11 @@ Partial Public Class ToDo_TasksNew
 
         Else
             'Update
+            If Session("giToDo_AllowUpdate") = False _
+            OrElse (Session("giToDo_AllowRUDForAllEmpData") = False AndAlso Not ToDo_frmTasks.fp_IsOwnTask(hdnIsExistingGUID.Value)) Then
+                Alert.Show("You do not have permission to update the entry.", "", False, "", Me.Page.Title)
+                Exit Sub
+            End If
             lblnRecordInserted = objToDo.SaveRecord(hdnIsExistingGUID.Value)
             If lblnRecordInserted Then lstrMessage = "Entry updated successfully."
         End If
@@ -647,6 +652,11 @@ Partial Public Class ToDo_TasksNew
             Case "PROJECTS"
                 lstrOwnerIDSQLStatement += " WHERE EntryType=3"
         End Select
+
+        If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            Dim lstrUserID As String = HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''")
+            lstrOwnerIDSQLStatement += If(lstrOwnerIDSQLStatement.Contains(" WHERE "), " AND", " WHERE") & " (OwnerID = '" & lstrUserID & "' OR AssignedTo = '" & lstrUserID & "')"
+        End If
 
         lstrOwnerIDSQLStatement += " ORDER BY Priority;"
         fi_TotalCount = 2
