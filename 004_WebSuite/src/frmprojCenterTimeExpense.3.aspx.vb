@@ -70,6 +70,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
             SecString = mdlGProc.gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True, False)
             ' look for double || in string the replace after it has been edited by getsecuritysettings
             SecString = SecString.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+            If Left(SecString, 1) = "|" Then SecString = Mid(SecString, 2, SecString.Length - 2)
             ' Step 2 reads one character per field and skips each "|" separator, so this only
             ' holds for single-character values. iCountY counts fields, so SecVect(n) is the n-th
             ' field.
@@ -197,9 +198,9 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
                     SqlQuery = ff_getTEQuery() & " UNION ALL " & ff_getELQuery()
                 End If
             ElseIf Session("TEAllowReadPC") = False Then
-                ' If the user cannot read time but ticks time-only, the query stays empty and the
-                ' grid is not rebound.
-                If Me.Chck_ShowTEntryOnly.Checked = False Then
+                ' If the user cannot read time but ticks time-only, or cannot read expenses either,
+                ' the query stays empty and the grid is not rebound.
+                If Me.Chck_ShowTEntryOnly.Checked = False And Session("ELAllowReadPC") = True Then
                     'Get only Expense Qeury
                     SqlQuery = ff_getELQuery()
                 End If
