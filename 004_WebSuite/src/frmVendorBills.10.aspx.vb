@@ -313,11 +313,14 @@ Partial Public Class frmVendorBills
             Exit Sub
         End If
 
-        ' Only reloads when the text still equals the stored number; the bill itself comes from
-        ' the grid row, cell 1.
-        If txtBillNo.Text.Trim <> ViewState("txtBillNo") Then Exit Sub
+        ' The text still equals the stored number when the grid's selection calls this: the bill
+        ' then comes from the grid row, cell 1. A typed other number is looked up by number.
         If gridPreviousVBs.SelectedItem Is Nothing Then Exit Sub
         Dim strBillnumber As String = gridPreviousVBs.SelectedItem.Cells(1).Text
+        If txtBillNo.Text.Trim <> ViewState("txtBillNo") Then
+            strBillnumber = Convert.ToString(fp_RunWithParameters(True, Nothing, "SELECT VendorBillID FROM VendorBill WHERE BillNumber=?;", txtBillNo.Text.Trim))
+            If strBillnumber = "" Then Exit Sub
+        End If
 
         Call fp_GetVendorBillIDJetSql(strBillnumber)
         fp_VBDetails(ViewState("VendorBillGuidID"))
