@@ -160,7 +160,7 @@ Partial Public Class frmVendorBills
             lblAlertTextDesc.Text = "Are you sure you want to delete "
             lblAlertTextDesc.Text += "the existing " & Session("VNDRCustonLabel") & " Bill "
             Me.PanelAlert.Visible = True
-            If gridVendorBillsItems.Items.Count = 1 Then
+            If gridVendorBillsItems.Items.Count = 1 AndAlso gridVendorBillsItems.PageCount <= 1 Then
                 lblAlertTextDesc.Text += "?"
                 chk_DeleteTEndEXP_OnVendorBillDelelete.Visible = True
             Else
@@ -226,6 +226,7 @@ Partial Public Class frmVendorBills
     ''' </summary>
     Private Sub fp_DeleteWholeBill()
         fp_DeleteBill()
+        Dim ls_DeletedBillNo As String = txtBillNo.Text
         fp_ClearControls()
         txtBillNo.Text = ""
         Dim ls_err As String = ""
@@ -240,7 +241,7 @@ Partial Public Class frmVendorBills
             ldt_VendorBill = gf_GetDataTable(Session("cnGlobal"), ls_Sql, 1, 10, 1000, True)
             Session("VendorBillsID") = ldt_VendorBill
 
-            WriteToEventLogFile(Session("gs_UserID").ToString, "Vendor Bills", "Delete", txtBillNo.Text)
+            WriteToEventLogFile(Session("gs_UserID").ToString, "Vendor Bills", "Delete", ls_DeletedBillNo)
         Catch Ex As Exception
             gp_ExceptionHandler(Ex, False, "")
         End Try
@@ -468,7 +469,7 @@ Partial Public Class frmVendorBills
             ' Deleting the last remaining line deletes the whole bill through fp_DeleteBill. That
             ' path checks the bill date in Session("ls_VbDate"), not the line date, and needs
             ' giVB_AllowDelete rather than only giVB_AllowUpdate.
-            If gridVendorBillsItems.Items.Count = 1 Then
+            If gridVendorBillsItems.Items.Count = 1 AndAlso gridVendorBillsItems.PageCount <= 1 Then
                 'The Bill Number will be deleted.
                 If CType(Session("ls_VbDate"), Date) <= Session("gs_ClosingDate") Then
                     Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('Vendor Bill','Vendor Bill with date prior to the closing date cannot be deleted..'); </script>")
@@ -562,7 +563,7 @@ Partial Public Class frmVendorBills
                 gp_ChangeIDHistoryAddRecord(1, ls_LogTable, Session("ls_GridGuid").ToString, Session("ls_GridGuid").ToString, Session("gs_UserID").ToString)
 
                 Dim li_Vb As String = Session("ls_GridVBGuid")
-                fp_fillGridVendorBillItems(li_Vb, gridVendorBillsItems.CurrentPageIndex)
+                fp_fillGridVendorBillItems(li_Vb, If(gridVendorBillsItems.Items.Count = 1 AndAlso gridVendorBillsItems.CurrentPageIndex > 0, gridVendorBillsItems.CurrentPageIndex - 1, gridVendorBillsItems.CurrentPageIndex))
 
                 fp_ClearLineItem()
                 txtBillNo.Enabled = False
