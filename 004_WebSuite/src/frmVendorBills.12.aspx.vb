@@ -413,6 +413,7 @@ Partial Public Class frmVendorBills
         pnlVBItemDetails.Enabled = False
         pnlBottom.Enabled = False
         fp_displayReceivedItems(txtVendorID.Text)
+        hdnCancel.Value = 1
         txtVendorID_TextChanged(Nothing, Nothing)
     End Sub
 
