@@ -322,6 +322,7 @@ Partial Public Class frmVendorBills
             Return result
         Catch excpError As Exception
             gp_ExceptionHandler(excpError, False, "")
+            Return "0"
         End Try
     End Function
 
