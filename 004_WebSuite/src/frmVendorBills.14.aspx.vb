@@ -81,7 +81,7 @@ Partial Class frmVendorBills
 
         ' Amount is units × rate × (1 + markup / 100). Example: 3 units at 50 with a markup of 10
         ' gives 165. This runs even without a project, using whatever is already in the boxes.
-        txtAmount.Text = Val(txtUnits.Text) * Val(txtrate.Text) * (1 + txtMarkUp.Text / 100)
+        txtAmount.Text = Val(txtUnits.Text) * Val(txtrate.Text) * (1 + Val(txtMarkUp.Text) / 100)
 
         ' Without a project ls_ClassID stays empty, so the classification is looked up by project
         ' and vendor text.
@@ -215,8 +215,11 @@ Partial Class frmVendorBills
 
             lsPermString = gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True, False)
             lsPermString = lsPermString.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+            If Left(lsPermString, 1) = "|" Then
+                lsPermString = Mid(lsPermString, 2, lsPermString.Length - 2)
+            End If
             li_SecurityItem = 0
-            ' Values are read at even positions from the very start of the string.
+            ' Values are read at even positions once the leading separator is dropped.
             For li_Security = 0 To Len(Trim(lsPermString)) - 1 Step 2
                 Try
                     lbyPermToken(li_SecurityItem) = 1
