@@ -26,7 +26,7 @@ Partial Class frmVendorBills
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 ' Each part is wrapped in coalesce so one NULL name field does not make the whole
                 ' SQL Server string NULL.
-                lsSql = "SELECT EmployeeID + ' |. ' + coalesce(EmpLName,'') + ' |. '  + coalesce(EmpFName,'') + ' |. ' + coalesce(EmpMI,'') + ' |. ' +  coalesce(EmpTitle,'') + coalesce(EmpCompany,'')  as ID"
+                lsSql = "SELECT EmployeeID + ' |. ' + coalesce(EmpLName,'') + ' |. '  + coalesce(EmpFName,'') + ' |. ' + coalesce(EmpMI,'') + ' |. ' +  coalesce(EmpTitle,'') + ' |. ' + coalesce(EmpCompany,'')  as ID"
             Else
                 ' In Jet, & treats a Null as an empty string, so no coalesce is needed here.
                 lsSql = "SELECT EmployeeID & "" |. "" & EmpLName & "" |. ""  & EmpFName & "" |. "" & EmpMI & "" |. "" &  EmpTitle  & "" |. "" &  EmpCompany as ID"
