@@ -14,9 +14,9 @@ Partial Public Class frmVendorBills
 
     ''' <summary>
     ''' Save runs in a fixed order: checks, bill header, line-item checks, removal of the old line,
-    ''' insert, then posting to payables. pExitSave comes back True only when vendor or bill number
-    ''' is missing or a header was just added. The caller then skips clearing and refreshing. Other
-    ''' early exits leave it False.
+    ''' insert, then posting to payables. pExitSave comes back True when vendor or bill number
+    ''' is missing, a header was just added, or a check stops the save early. The caller then skips
+    ''' clearing and refreshing.
     ''' </summary>
     Private Sub fp_SaveChanges(Optional ByRef pExitSave As Boolean = False)
 
@@ -63,7 +63,10 @@ Partial Public Class frmVendorBills
         ' blnIsClosed is read right after this call, so a True value stops the save before any
         ' line item is touched.
         fp_AddinVendorBillTable(lb_AddedVB)
-        If blnIsClosed = True Then Exit Sub
+        If blnIsClosed = True Then
+            pExitSave = True
+            Exit Sub
+        End If
         If lb_AddedVB = True Then
             pExitSave = True
             Exit Sub
@@ -79,6 +82,7 @@ Partial Public Class frmVendorBills
 
             Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message",
                                                            "<script language=Javascript> BRINOMEXShowModalAlert('Vendor Bill','Please Enter " & ls_ProjectCusLabel & " and " & ls_ActivityCusLabel & " for New Line Item'); </script>")
+            pExitSave = True
             Exit Sub
         End If
 #End Region
@@ -89,6 +93,7 @@ Partial Public Class frmVendorBills
             If CDate(gridVendorBillsItems.SelectedItem.Cells(18).Text.Trim) <= Session("gs_ClosingDate") Then
                 Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), "Alert Message",
                                                                "<script language=Javascript> BRINOMEXShowModalAlert('Vendor Bill','Cannot Update! ,Line item date cannot be older than the closing date.'); </script>")
+                pExitSave = True
                 Exit Sub
             End If
         End If
@@ -140,6 +145,7 @@ Partial Public Class frmVendorBills
                             If Session("giVB_AllowUpdate") = False Then
                                 Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message",
                                                           "<script language=Javascript> BRINOMEXShowModalAlert('Vendor Bill','You don\'t have permission to Update Record, Please contact your System Administrator.'); </script>")
+                                pExitSave = True
                                 Exit Sub
                             End If
                             ' A failed delete only clears ls_GridVBGuid. The add still runs.
@@ -178,6 +184,7 @@ Partial Public Class frmVendorBills
                             If CBool(Session("giVB_AllowUpdate") = False AndAlso Not Session("NewMode") = True) = True Then
                                 Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message",
                                                             "<script language=Javascript> BRINOMEXShowModalAlert('Vendor Bill','You don\'t have permission to Update Record, Please contact your System Administrator.'); </script>")
+                                pExitSave = True
                                 Exit Sub
                             End If
                             ls_Error = gf_ExecuteQuery(Session("CnGlobal"), ls_QueryExec)
@@ -219,7 +226,7 @@ Partial Public Class frmVendorBills
         Dim lb_AddedVB As Boolean = False
 
 #Region "Invoke Save procedure"
-        ' True means the header was just inserted or input was missing. The line item stays and
+        ' True means the header was just inserted or the save stopped early. The line item stays and
         ' the grids are not refreshed.
         fp_SaveChanges(lb_AddedVB)
         If lb_AddedVB = True Then
