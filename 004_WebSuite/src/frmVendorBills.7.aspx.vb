@@ -124,10 +124,10 @@ Partial Public Class frmVendorBills
                     ls_Sql = ls_Sql & "EmployeeID = '" & gf_CleanString(txtVendorID.Text) & "', "
                     ls_Sql = ls_Sql & "TEDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                     ls_Sql = ls_Sql & "ActivityID = '" & gf_CleanString(txtActivity.Text) & "', "
-                    If Not CDbl(txtrate.Text) = 0 And (Not txtrate.Text = "Infinity") Then
-                        If (IsNumeric(CDec(txtrate.Text))) Then ls_Sql = ls_Sql & "TECostRate = " + gf_ConvertNumToUSDecimal(txtrate.Text) & ", "
-                    ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                    If txtrate.Text.Trim = "" OrElse CDbl(txtrate.Text) = 0 Then
                         ls_Sql = ls_Sql & "TECostRate = 0 , "
+                    ElseIf Not txtrate.Text = "Infinity" Then
+                        If (IsNumeric(CDec(txtrate.Text))) Then ls_Sql = ls_Sql & "TECostRate = " + gf_ConvertNumToUSDecimal(txtrate.Text) & ", "
                     End If
                     ls_actID = (gridVendorBillsItems.SelectedItem.Cells(4).Text.Trim.Substring(0, gridVendorBillsItems.SelectedItem.Cells(4).Text.Trim.IndexOf("|.")).Trim())
 
@@ -262,10 +262,10 @@ Partial Public Class frmVendorBills
                     ls_Sql = ls_Sql & "EmployeeID = '" & gf_CleanString(txtVendorID.Text) & "', "
                     ls_Sql = ls_Sql & "TEDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                     ls_Sql = ls_Sql & "ActivityID = '" & gf_CleanString(txtActivity.Text) & "', "
-                    If Not CDbl(txtrate.Text) = 0 And (Not txtrate.Text = "Infinity") Then
-                        If (IsNumeric(CDec(txtrate.Text))) Then ls_Sql = ls_Sql & "TECostRate = " + gf_ConvertNumToUSDecimal(txtrate.Text) & ", "
-                    ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                    If txtrate.Text.Trim = "" OrElse CDbl(txtrate.Text) = 0 Then
                         ls_Sql = ls_Sql & "TECostRate = 0 , "
+                    ElseIf Not txtrate.Text = "Infinity" Then
+                        If (IsNumeric(CDec(txtrate.Text))) Then ls_Sql = ls_Sql & "TECostRate = " + gf_ConvertNumToUSDecimal(txtrate.Text) & ", "
                     End If
                     ls_actID = (gridVendorBillsItems.SelectedItem.Cells(4).Text.Trim.Substring(0, gridVendorBillsItems.SelectedItem.Cells(4).Text.Trim.IndexOf("|.")).Trim())
                     ls_Sql += "TEBill = " & IIf(chkBillable.Checked = True, -1, 0) & ", "
@@ -288,6 +288,7 @@ Partial Public Class frmVendorBills
                         ls_Sql = ls_Sql & "TEMemo = '" & gf_CleanString(Me.txtNewMemo.Text) & "', "
                         ls_Sql = ls_Sql & "TEMemoExists ='-1',"
                     Else
+                        ls_Sql = ls_Sql & "TEMemo = '', "
                         ls_Sql = ls_Sql & "TEMemoExists ='0',"
                     End If
 
@@ -305,9 +306,15 @@ Partial Public Class frmVendorBills
                             ls_Sql += "TETax3 = 0, "
                         End If
                     Else
-                        ls_Sql = ls_Sql & "TETax1 = " & ldecTax1 & ", "
-                        ls_Sql = ls_Sql & "TETax2 = " & ldecTax2 & ", "
-                        ls_Sql = ls_Sql & "TETax3 = " & ldecTax3 & ", "
+                        If ldecTax1 <> -9999 OrElse ldecTax2 <> -9999 OrElse ldecTax3 <> -9999 Then
+                            ls_Sql = ls_Sql & "TETax1 = " & If(ldecTax1 = -9999, 0, ldecTax1) & ", "
+                            ls_Sql = ls_Sql & "TETax2 = " & If(ldecTax2 = -9999, 0, ldecTax2) & ", "
+                            ls_Sql = ls_Sql & "TETax3 = " & If(ldecTax3 = -9999, 0, ldecTax3) & ", "
+                        ElseIf ls_actID <> txtActivity.Text.Trim() Then
+                            ls_Sql = ls_Sql & "TETax1 = " & fp_getELMarkup("Tax1_Rate", "Activity", "ActivityID", txtActivity.Text) & ", "
+                            ls_Sql = ls_Sql & "TETax2 = " & fp_getELMarkup("Tax2_Rate", "Activity", "ActivityID", txtActivity.Text) & ", "
+                            ls_Sql = ls_Sql & "TETax3 = " & fp_getELMarkup("Tax3_Rate", "Activity", "ActivityID", txtActivity.Text) & ", "
+                        End If
                     End If
                     If ls_actID <> txtActivity.Text.Trim() Then
                         ls_Sql = ls_Sql & "Other1 = '" + fp_getELMarkup("Other1", "Activity", "ActivityID", txtActivity.Text) & "', "
@@ -443,7 +450,7 @@ Partial Public Class frmVendorBills
                 lr_row("TEBillStatus") = "N" 'N No Busted Bill
                 'Auto Approve Employees 
                 ls_EmpAutoApprove = mdlGDataAccess.gf_ExecuteQueryScalar("select AutoApproveTime from employee WHERE employeeID='" & gf_CleanString(txtVendorID.Text) & "' and Employee.IsSub=-1 AND Employee.Status='Active';", Session("cnGlobal"))
-                If ls_EmpAutoApprove <> "0" Then
+                If ls_EmpAutoApprove <> "0" AndAlso ls_EmpAutoApprove <> "" Then
                     lr_row("ApprovalStatus") = 2
                     lr_row("ApprovedBy") = Session("gs_UserID")
                     lr_row("TEPosted") = -1
