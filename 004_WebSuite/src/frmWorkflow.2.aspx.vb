@@ -141,7 +141,7 @@ Partial Class Workflow_frmWorkflow
                     ls_ToDate = MakeUSDATE(ls_ToDate, False)
                 End If
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    ls_TimeFrame = " Between '" & ls_FromDate & "' AND '" & ls_ToDate & "'"
+                    ls_TimeFrame = " Between '" & ls_FromDate & "' AND '" & ls_ToDate & " 23:59:59'"
                 Else
                     ls_TimeFrame = " Between #" & ls_FromDate & "# AND #" & ls_ToDate & " 23:59:59#"
                 End If
