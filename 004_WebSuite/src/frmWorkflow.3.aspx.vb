@@ -214,7 +214,7 @@ Partial Public Class Workflow_frmWorkflow
             ' CHECK IF WE HAVE DELETE RIGTHS FOR THE RECORD OF OTHERS USERS 
             If Session("AllowDeleteforAll") = False Then
                 ' IF NOT PREVENT DELETE
-                If e.Item.Cells(4).Text.ToUpper().Trim() <> Session("gs_UserID").ToString().ToUpper().Trim() Then
+                If e.Item.Cells(If(source.id = "WorkflowGridChild1", 3, 4)).Text.ToUpper().Trim() <> Session("gs_UserID").ToString().ToUpper().Trim() Then
                     ' A rejected delete leaves the grid and selection untouched.
                     Exit Sub
                 End If
@@ -467,7 +467,7 @@ Partial Public Class Workflow_frmWorkflow
 
                 ' The date is written with ToShortDateString and read back with CDate, so both
                 ' sides use the current culture's format.
-                If ls_CheckDate = "" Then ls_CheckDate = TimeZone.CurrentTimeZone.ToUniversalTime(Today).ToShortDateString()
+                If ls_CheckDate = "" Then ls_CheckDate = Today.ToShortDateString()
 
                 ' Change the day away from first day
                 If Weekday(CDate(ls_CheckDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CInt(fs_FirstDay) Then
@@ -489,7 +489,7 @@ Partial Public Class Workflow_frmWorkflow
                 dateTo.Visible = True
                 lblFrom.Text = "Period From:"
                 If dateFrom.Text.Trim() = "" Then
-                    dateFrom.Text = TimeZone.CurrentTimeZone.ToUniversalTime(Today).ToShortDateString()
+                    dateFrom.Text = Today.ToShortDateString()
                 End If
                 ' DateTime.Parse throws if dateFrom holds text the current culture cannot read as
                 ' a date.
