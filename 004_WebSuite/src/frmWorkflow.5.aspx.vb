@@ -310,7 +310,7 @@ Partial Public Class Workflow_frmWorkflow
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','You do not have permission to approve the budget'); </script>")
                     End If
 
-                    If Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
+                    If gf_GetSingleSecuritySetting(SecurityModuleID.Budget, 10) = True AndAlso Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                         ls_NotificationText = "APPROVE BUDGET"
                     Else
                         ls_NotificationText = ""
@@ -326,7 +326,7 @@ Partial Public Class Workflow_frmWorkflow
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Estimate_CustomLabel") & "','You do not have permission to approve the estimate'); </script>")
                     End If
 
-                    If Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
+                    If gf_GetSingleSecuritySetting(SecurityModuleID.Estimate, 10) = True AndAlso Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                         ls_NotificationText = "APPROVE ESTIMATE"
                     Else
                         ls_NotificationText = ""
