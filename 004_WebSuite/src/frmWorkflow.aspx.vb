@@ -121,7 +121,7 @@ Partial Public Class Workflow_frmWorkflow
 
     ''' <summary>
     ''' Fills the employee list for the action-by lookup, plus the module, action type and time
-    ''' frame combos. Any exception is swallowed, which can leave later combos unbound.
+    ''' frame combos. Any exception goes to gp_ExceptionHandler; later combos stay unbound.
     ''' </summary>
     Private Sub fp_FillCombos()
         Try
@@ -320,6 +320,7 @@ Partial Public Class Workflow_frmWorkflow
             cmbTimeFrame.DataBind()
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False, "")
 
         End Try
 
