@@ -577,8 +577,8 @@ Partial Public Class ServiceFeeSchedule
     End Sub
 
     Public Sub fp_GetTaxesfromSelectedActivity()
+        Dim dbrTax As IDataReader = Nothing
         Try
-            Dim dbrTax As IDataReader = Nothing
             Dim lstrActivityID As String
             Dim lstrSQL As String
 
@@ -611,6 +611,10 @@ Partial Public Class ServiceFeeSchedule
             ' Errors are passed to the shared handler instead of being raised, so the form keeps
             ' its earlier values.
             gp_ExceptionHandler(ex, False, "")
+        Finally
+            If dbrTax IsNot Nothing Then
+                dbrTax.Close()
+            End If
         End Try
 
     End Sub
