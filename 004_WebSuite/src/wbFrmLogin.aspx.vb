@@ -474,7 +474,7 @@ Public Partial Class wbFrmLogin
                 Dim hostedURL As String = gs_AppRoot + "/default.aspx"
                 Dim OuterQueryString As String = "ReturnURL=" & hostedURL & "&" & "ReturnPath=" & HttpContext.Current.Server.MapPath(".").Replace("\", "/")
                 Dim readyToBuyQueryString As String = gs_AppRoot + "/Admin/frmStartupOptions.aspx?" & OuterQueryString
-                Me.lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & readyToBuyQueryString & "','Options','status=1,top=20,left=70,toolbar=0,width=960,height=850,scrollbars=1,resizable=1')")
+                Me.lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & HttpUtility.JavaScriptStringEncode(readyToBuyQueryString).Replace("%", "%25") & "','Options','status=1,top=20,left=70,toolbar=0,width=960,height=850,scrollbars=1,resizable=1')")
                 Me.lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/login.htm',true)")
 
                 pnlDisclaimer.Visible = False
@@ -513,7 +513,7 @@ Public Partial Class wbFrmLogin
             lnkReadyToBuy.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('http://www.vendor.example/ReadyToBuy.asp','BillQuick','status=1,resizable=1'); Nwnd.focus();return false;")
             ''load the product version 
             lblVersion.Text = CType(Session("ls_Version"), String)
-            lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & HttpContext.Current.Session("strAdminPage") & "','Options','status=1,top=20,left=70,toolbar=0,width=960,height=850,scrollbars=1,resizable=1')")
+            lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & HttpUtility.JavaScriptStringEncode(HttpContext.Current.Session("strAdminPage") & "").Replace("%", "%25") & "','Options','status=1,top=20,left=70,toolbar=0,width=960,height=850,scrollbars=1,resizable=1')")
 
             Me.lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/login.htm',true)")
 
@@ -895,7 +895,7 @@ Public Partial Class wbFrmLogin
     End Sub
 
     Private Sub fp_DebugUserEnvironment()
-        If Not Request.QueryString("Show") Is Nothing AndAlso
+        If Request.IsLocal AndAlso Not Request.QueryString("Show") Is Nothing AndAlso
             Request.QueryString("Show").ToUpper = "TRUE" Then
             Try
                 Try
