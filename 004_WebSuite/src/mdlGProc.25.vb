@@ -221,18 +221,10 @@ Partial Public Module mdlGProc
                     End If
 
                 Else
-                    If PWD.Trim.ToUpper = UID.Trim.ToUpper Then
-                        iResp = True           ' True
-                    Else
-                        iResp = 0
-                    End If
-                End If
-            Else
-                If PWD.Trim.ToUpper = UID.Trim.ToUpper Then
-                    iResp = True           ' True
-                Else
                     iResp = 0
                 End If
+            Else
+                iResp = 0
             End If
             '**************************************************************************
 
