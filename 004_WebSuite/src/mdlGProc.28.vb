@@ -232,31 +232,35 @@ Partial Public Module mdlGProc
     ' When MISC_DECIMAL_PLACES is missing, the culture's currency digits are used.
     strTempDecimal = gf_ExecuteQueryScalar("SELECT ParamValue from BQSTable where ParamName = 'MISC_DECIMAL_PLACES'", HttpContext.Current.Session("cnGlobal"))
 
+    Dim iDecimalPlaces As Integer
     If strTempDecimal = "" Then
-      gs_DecimalPlaces = CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits
+      iDecimalPlaces = CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits
     Else
-      gs_DecimalPlaces = Convert.ToInt16(strTempDecimal)
+      iDecimalPlaces = Convert.ToInt16(strTempDecimal)
     End If
+    gs_DecimalPlaces = iDecimalPlaces
 
     Dim i As Short
 
     strDecSeperator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
     gs_DecimalSeperator = strDecSeperator
 
-    ' With separator "." and 2 places this builds "0.00". With 0 places it stays "0." and keeps
-    ' the separator.
-    gs_NumberFormat = "0" & strDecSeperator
+    ' With 2 places this builds "0.00"; the "." is shown as the culture's decimal separator.
+    ' With 0 places it stays "0." and keeps the separator.
+    Dim strNumberFormat As String = "0."
 
-    For i = 0 To gs_DecimalPlaces - 1
-      gs_NumberFormat = gs_NumberFormat & "0"
+    For i = 0 To iDecimalPlaces - 1
+      strNumberFormat = strNumberFormat & "0"
     Next
 
-    gs_CurrencyFormat = CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol & gs_NumberFormat
+    gs_NumberFormat = strNumberFormat
+    gs_CurrencyFormat = CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol & strNumberFormat
     ' The format is cloned so its digit counts can be changed without altering the thread culture,
     ' whose NumberFormat may be read-only.
-    gs_BQNumberFormatInfo = CType(CultureInfo.CurrentCulture.NumberFormat.Clone, NumberFormatInfo)
-    gs_BQNumberFormatInfo.NumberDecimalDigits = gs_DecimalPlaces
-    gs_BQNumberFormatInfo.CurrencyDecimalDigits = gs_DecimalPlaces
+    Dim bqFormatInfo As NumberFormatInfo = CType(CultureInfo.CurrentCulture.NumberFormat.Clone, NumberFormatInfo)
+    bqFormatInfo.NumberDecimalDigits = iDecimalPlaces
+    bqFormatInfo.CurrencyDecimalDigits = iDecimalPlaces
+    gs_BQNumberFormatInfo = bqFormatInfo
     Dim strTempValue As String
 
     ' These three default to "2" when unset. Amounts read MISC_DECIMAL_PLACES again, so
@@ -363,15 +367,15 @@ Partial Public Module mdlGProc
 
     'added to set the default for the CoFYBeginDate
     Try
-      ' Any error here is swallowed, and gs_CoFYBeginDate keeps whatever value it had before.
+      ' Any error here goes to gp_ExceptionHandler, and gs_CoFYBeginDate keeps whatever value it had before.
       strValue = gf_ExecuteQueryScalar("SELECT MAX(CoFYBeginDate) FROM Company;", HttpContext.Current.Session("cnGlobal"))
       If strValue.Trim <> "" Then
         HttpContext.Current.Session("gs_CoFYBeginDate") = gf_GetCurrentFiscalYearStartDate(strValue)
       Else
         HttpContext.Current.Session("gs_CoFYBeginDate") = gf_GetCurrentFiscalYearStartDate("")
       End If
-    Catch
-
+    Catch ex As Exception
+      gp_ExceptionHandler(ex, False)
     End Try
 
     Try
