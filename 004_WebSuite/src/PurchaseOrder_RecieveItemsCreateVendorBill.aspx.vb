@@ -1067,7 +1067,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             Dim intAutoTEProject As Integer = gf_ExecuteQueryScalar("SELECT AutoApproveTE FROM Project WHERE ProjectID='" & CType(gRow.FindControl("ProjectID"), Label).Text & "';", Session("cnGlobal"))
             Dim blnApproved As Boolean = False
             drCurRow("TEBillStatus") = "N"
-            If strAutoApprovedActivate <> "0" Then
+            If strAutoApprovedActivate <> "0" AndAlso strAutoApprovedActivate <> "" Then
                 blnApproved = True
             ElseIf intAutoTEProject <> "0" Then
                 blnApproved = True
@@ -1588,7 +1588,7 @@ Partial Public Class PurchaseOrder_RecieveItemsCreateVendorBill
             Return result
 
         Catch ex As Exception
-
+            Return "0"
         End Try
     End Function
     Protected Sub GridPODetail_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles GridPODetail.SortCommand
