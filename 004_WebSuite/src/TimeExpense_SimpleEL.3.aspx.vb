@@ -84,6 +84,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         'we need to replace 2 || -> |1|
         sSecurityBits = sSecurityBits.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+        If Left(sSecurityBits, 1) = "|" Then sSecurityBits = Mid(sSecurityBits, 2, sSecurityBits.Length - 2)
 
         ' Stepping by 2 assumes each value is one character followed by one separator. After the
         ' replacements, "0||1" becomes "0|1|1" and reads as 0, 1, 1. A single pass leaves "|||" as
