@@ -4,16 +4,10 @@ Imports System.Data.OleDb
 Imports System.Web.HttpContext
 Imports MeldaZa.BQAccounting.BQAccounting
 Public Module mdlAP
-    ''' <summary>
-    ''' Module field, so one instance is shared by every request in the application. Each
-    ''' fp_IntializeAccountingDll call replaces it with the caller's session connection.
-    ''' </summary>
-    Private _conn As New OleDbConnection
-
     Public Function fp_IntializeAccountingDll() As MeldaZa.BQAccounting.BQAccounting
         ' The session connection is opened here if closed, and nothing in this module closes it.
         ' The accounting object works on it directly.
-        _conn = Current.Session("cnGlobal")
+        Dim _conn As OleDbConnection = Current.Session("cnGlobal")
         If _conn.State = ConnectionState.Closed Then
             _conn.Open()
         End If
