@@ -44,6 +44,7 @@ Module mdlDatabaseChange
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Query)
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub
@@ -78,6 +79,7 @@ Module mdlDatabaseChange
                 End If
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
     Public Sub gp_DBUpdateLinkedFileTable()
@@ -118,6 +120,7 @@ Module mdlDatabaseChange
                 End If
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
