@@ -13,7 +13,7 @@ Public Module mdlEncryption
 
             Randomize()
             factor2 = (Rnd() * 10000) Mod 255 + 1
-            x = Hex(factor2)
+            x = Right("0" & Hex(factor2), 2)
 
             For i = 1 To Len(Src)
                 z = (Asc(Mid(Src, i, 1)) + factor2) Mod 255
@@ -26,7 +26,7 @@ Public Module mdlEncryption
 
                 z = z Xor Asc(Mid(Key, keyPos, 1))
 
-                x = x & Hex(z)
+                x = x & Right("0" & Hex(z), 2)
                 factor2 = z
             Next i
 
@@ -160,8 +160,8 @@ Public Module mdlEncryption
                 Return "Error. Data String too large. Keep within 90Kb."
             End If
 
-            Dim encoder As New ASCIIEncoding()
-            Dim byteSourceText As Byte() = New Byte(strData.Length - 1) {}
+            Dim encoder As New UTF8Encoding()
+            Dim byteSourceText As Byte() = New Byte(encoder.GetByteCount(strData) - 1) {}
             encoder.GetBytes(strData, 0, strData.Length, byteSourceText, 0)
 
             Dim des As New DESCryptoServiceProvider()
@@ -193,6 +193,9 @@ Public Module mdlEncryption
         Dim intLength As Integer
         Dim strDharma As String
         strDharma = DecryptWithoutDataLength(strData)
+        If String.IsNullOrEmpty(strDharma) Then
+            Return ""
+        End If
         '' Get the length of the original string from the 1st 5 bytes and strip
         intLength = Convert.ToInt32(strDharma.Substring(0, 5))
         strDharma = strDharma.Substring(5, intLength)
@@ -239,10 +242,11 @@ Public Module mdlEncryption
 
             While byteiptArry.Length > intReadPos
                 csDecrypt.Write(byteiptArry, CInt(intReadPos), CInt(byteiptArry.Length - intReadPos))
-                intReadPos = msTextInput.Length
+                intReadPos = byteiptArry.Length
             End While
+            csDecrypt.FlushFinalBlock()
 
-            Dim encode As New System.Text.ASCIIEncoding()
+            Dim encode As New System.Text.UTF8Encoding()
 
             strDecryptedString = encode.GetString(msTextInput.GetBuffer(), 0, CInt(msTextInput.Length))
         End If
