@@ -43,6 +43,7 @@ Partial Public Module mdlGProc
 
         Dim ls_Version As String = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location).FileVersion
         If ls_Version Is Nothing Or ls_Version = "" Or ls_Version = "0.0.0.0" Then
+            gp_InitializeSettingsFilePath()
             ls_Version = ff_GetSettings("APPSETTINGS", "AppVer", System.Web.HttpContext.Current.Session("gs_SettingPath"))
         End If
         ls_Version = "Version: " & ls_Version
@@ -349,8 +350,9 @@ Partial Public Module mdlGProc
                 Catch
                 End Try
 
-                ' In host mode the settings file path is initialised only here: after the company
-                ' queries and before the settings reads below.
+                ' In host mode the settings file path is initialised here, after the company
+                ' queries and before the settings reads below (the version fallback above may have
+                ' set it already).
                 gp_InitializeGlobilization()
                 gp_SetCultureSessions()
                 gp_InitializeSettingsFilePath()
@@ -415,12 +417,12 @@ Partial Public Module mdlGProc
                 End If
 
                 System.Web.HttpContext.Current.Session("ReportsPath") = ff_GetSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Session("gs_SettingPath"))
-                ' A missing folder falls back to a Reports subfolder of the current request's
-                ' folder, as given by MapPath("."). That fallback is also written to the settings
+                ' A missing folder falls back to a Reports subfolder of the application root,
+                ' as given by MapPath("~"). That fallback is also written to the settings
                 ' at gs_SettingPath. The fallback folder itself is not created here.
                 If Not (System.IO.Directory.Exists((System.Web.HttpContext.Current.Session("ReportsPath")))) Then
-                    System.Web.HttpContext.Current.Session("ReportsPath") = (System.Web.HttpContext.Current.Server.MapPath(".") & "\Reports")
-                    ff_WriteSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Server.MapPath(".") & "\Reports", System.Web.HttpContext.Current.Session("gs_SettingPath"))
+                    System.Web.HttpContext.Current.Session("ReportsPath") = (System.Web.HttpContext.Current.Server.MapPath("~") & "\Reports")
+                    ff_WriteSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Server.MapPath("~") & "\Reports", System.Web.HttpContext.Current.Session("gs_SettingPath"))
                 End If
 
 
@@ -485,8 +487,8 @@ Partial Public Module mdlGProc
 
             System.Web.HttpContext.Current.Session("ReportsPath") = ff_GetSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Session("gs_SettingPath"))
             If Not (System.IO.Directory.Exists((System.Web.HttpContext.Current.Session("ReportsPath")))) Then
-                System.Web.HttpContext.Current.Session("ReportsPath") = (System.Web.HttpContext.Current.Server.MapPath(".") & "\Reports")
-                ff_WriteSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Server.MapPath(".") & "\Reports", System.Web.HttpContext.Current.Session("gs_SettingPath"))
+                System.Web.HttpContext.Current.Session("ReportsPath") = (System.Web.HttpContext.Current.Server.MapPath("~") & "\Reports")
+                ff_WriteSettings("APPSETTINGS", "ReportsPath", System.Web.HttpContext.Current.Server.MapPath("~") & "\Reports", System.Web.HttpContext.Current.Session("gs_SettingPath"))
             End If
 
 
