@@ -248,11 +248,11 @@ Partial Public Module mdlGProc
         ElseIf lbProjMgr Then
             lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & Replace(psProjectID, "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         ElseIf lbEmpMgr Then
-            If HttpContext.Current.Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If (HttpContext.Current.Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
             ' A missing EmpManager, or the SUPERVISOR login, falls back to the project manager.
-            If lsID.Trim = "" Or HttpContext.Current.Session("gs_UserID") & "".ToUpper = "SUPERVISOR" Then
+            If lsID.Trim = "" Or (HttpContext.Current.Session("gs_UserID") & "").ToUpper = "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & Replace(psProjectID, "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
         End If
@@ -270,10 +270,10 @@ Partial Public Module mdlGProc
         Dim lsID As String = ""
 
         Try
-            If HttpContext.Current.Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If (HttpContext.Current.Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
-            If lsID.Trim = "" Or HttpContext.Current.Session("gs_UserID") & "".ToUpper = "SUPERVISOR" Then
+            If lsID.Trim = "" Or (HttpContext.Current.Session("gs_UserID") & "").ToUpper = "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
         Catch ex As Exception
@@ -307,10 +307,10 @@ Partial Public Module mdlGProc
         ElseIf rbEmpManager.Checked Then
             ' Unlike gp_GetSubmitToID, this never falls back to the project manager; the result is
             ' the user's EmpManager or "".
-            If HttpContext.Current.Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If (HttpContext.Current.Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
-            If lsID.Trim = "" Or HttpContext.Current.Session("gs_UserID") & "".ToUpper = "SUPERVISOR" Then
+            If lsID.Trim = "" Or (HttpContext.Current.Session("gs_UserID") & "").ToUpper = "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
         End If
@@ -342,10 +342,10 @@ Partial Public Module mdlGProc
             ' psVendorID.
             lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & Replace(Trim(psVendorID), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         ElseIf rbEmpManager.Checked Then
-            If HttpContext.Current.Session("gs_UserID") & "".ToUpper <> "SUPERVISOR" Then
+            If (HttpContext.Current.Session("gs_UserID") & "").ToUpper <> "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
-            If lsID.Trim = "" Or HttpContext.Current.Session("gs_UserID") & "".ToUpper = "SUPERVISOR" Then
+            If lsID.Trim = "" Or (HttpContext.Current.Session("gs_UserID") & "").ToUpper = "SUPERVISOR" Then
                 lsID = mdlGDataAccess.gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
             End If
         End If
