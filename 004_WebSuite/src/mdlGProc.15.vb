@@ -64,7 +64,7 @@ Partial Public Module mdlGProc
                 arSplit = ipAddress.Split(",")
                 ' Only the last comma-separated entry is kept, which is the one added by the proxy
                 ' nearest this server.
-                s = arSplit(arSplit.Length - 1)
+                s = arSplit(arSplit.Length - 1).Trim()
                 ipAddress = s
             Else
                 ipAddress = HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")
