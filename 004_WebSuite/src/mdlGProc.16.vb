@@ -242,7 +242,11 @@ Partial Public Module mdlGProc
 
                 Return dtData
             Else
-                sSQl = sSQl.Remove(sSQl.LastIndexOf("WHERE"), sSQl.Length - sSQl.LastIndexOf("WHERE")) & "  WHERE 1=2;"
+                If sSQl.Contains("WHERE") Then
+                    sSQl = sSQl.Remove(sSQl.LastIndexOf("WHERE"), sSQl.Length - sSQl.LastIndexOf("WHERE")) & "  WHERE 1=2;"
+                Else
+                    sSQl = sSQl & "  WHERE 1=2;"
+                End If
                 dtData = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), sSQl, True)
                 Return dtData
             End If
