@@ -140,7 +140,7 @@ Partial Module mdlGProc
         Dim ls_CleanString As String = ""
         If (Not String.IsNullOrEmpty(pReportFilePathName) Or Not String.IsNullOrWhiteSpace(pReportFilePathName)) Then
 
-            If pReportFilePathName.Contains("\") AndAlso pReportFilePathName.Contains(".") Then
+            If pReportFilePathName.Contains("\") AndAlso pReportFilePathName.LastIndexOf(".") > pReportFilePathName.LastIndexOf("\") Then
                 ls_CleanString = pReportFilePathName.Substring(pReportFilePathName.LastIndexOf("\") + 1, pReportFilePathName.LastIndexOf(".") - pReportFilePathName.LastIndexOf("\") - 1)
             Else
                 ls_CleanString = pReportFilePathName
@@ -385,6 +385,7 @@ Partial Module mdlGProc
         Dim sqlCnnNative As New SqlConnection
         Dim ls_Temp As String
 
+        Try
         sqlCnnNative.ConnectionString = Current.Session("gs_HostConnectString")
         If sqlCnnNative.State <> ConnectionState.Open Then
             sqlCnnNative.Open()
@@ -416,9 +417,10 @@ Partial Module mdlGProc
 
         Call gf_ExecuteQueryNativeCore(sqlCnnNative, "UPDATE Company SET CoName = '" & gf_SqlEscape(pCompanyName.Trim()) & "'", False)
 
-        If sqlCnnNative IsNot Nothing AndAlso sqlCnnNative.State = ConnectionState.Open Then sqlCnnNative.Close()
-
         Return 1
+        Finally
+            If sqlCnnNative IsNot Nothing AndAlso sqlCnnNative.State = ConnectionState.Open Then sqlCnnNative.Close()
+        End Try
 
     End Function
 
