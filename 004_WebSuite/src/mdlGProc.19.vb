@@ -196,8 +196,11 @@ Partial Public Module mdlGProc
         If CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection).Open()
         Dim lBQAcc As MeldaZa.BQAccounting.BQAccounting
         lBQAcc = fp_IntializeAccountingDll()
-        lBQAcc.CreateAccountInforForOrphanInvoicesPayments(pProjectID, pSetDefaults)
-        lBQAcc.Dispose()
+        Try
+            lBQAcc.CreateAccountInforForOrphanInvoicesPayments(pProjectID, pSetDefaults)
+        Finally
+            lBQAcc.Dispose()
+        End Try
     End Sub
 
     Sub gp_CreateAccountInforForOrphanVBs(Optional pProjectID As String = "")
@@ -205,8 +208,11 @@ Partial Public Module mdlGProc
         If CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection).Open()
         Dim lBQAcc As MeldaZa.BQAccounting.BQAccounting
         lBQAcc = fp_IntializeAccountingDll()
-        lBQAcc.CreateAccountInforForOrphanVBs(pProjectID)
-        lBQAcc.Dispose()
+        Try
+            lBQAcc.CreateAccountInforForOrphanVBs(pProjectID)
+        Finally
+            lBQAcc.Dispose()
+        End Try
     End Sub
 
     ''' <summary>
@@ -457,7 +463,7 @@ Partial Public Module mdlGProc
             Dim request As HttpRequest = HttpContext.Current.Request
             Dim appUrl As String = HttpRuntime.AppDomainAppVirtualPath
 
-            If String.IsNullOrWhiteSpace(appUrl) Then appUrl = appUrl & "/"
+            appUrl = If(appUrl, String.Empty).TrimEnd("/"c)
 
             ' Scheme, authority and virtual path are joined and /QBOnlineSyncApp/ is added, so a
             ' virtual path of /app ends in /app/QBOnlineSyncApp/.
