@@ -66,10 +66,10 @@ Partial Public Module mdlGProc
         Dim pMessageType As String = String.Empty
         'To get how user would like to receive notification of submit time and approve/reject time. Email,Message or Both
         mstrEmailFrom = gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "SMTP_EMAIL_FROM")
-        ' The key is the upper-cased session user plus a suffix, e.g. user "abc" reads
+        ' The key is the upper-cased sender id plus a suffix, e.g. user "abc" reads
         ' "ABC_SEND_BQMESSAGES_FOR_NOTIFICATIONS". 1 means e-mail, 2 means message, and 3, the
         ' default "0" or any other value mean both.
-        pMessageType = gf_GetSettings(HttpContext.Current.Session("cnGlobal"), HttpContext.Current.Session("gs_UserID").ToString.ToUpper & "_SEND_BQMESSAGES_FOR_NOTIFICATIONS", "0")
+        pMessageType = gf_GetSettings(HttpContext.Current.Session("cnGlobal"), (mstrFromID & "").ToUpper & "_SEND_BQMESSAGES_FOR_NOTIFICATIONS", "0")
 
         If pMessageType = "1" Then
             pMessageType = "Email"
@@ -299,7 +299,7 @@ Partial Public Module mdlGProc
                             ' With security on and permission 14 not granted, only projects linked
                             ' to the user through EmployeeControl rows of ControlType 1 are
                             ' listed. SUPERVISOR is exempt from this.
-                            If HttpContext.Current.Session("gs_UserID") & "".ToUpper() <> "SUPERVISOR" AndAlso (HttpContext.Current.Session("gb_SecurityOn") = True And gf_GetSingleSecuritySetting(SecurityModuleID.Project, 14) = False) Then
+                            If (HttpContext.Current.Session("gs_UserID") & "").ToUpper() <> "SUPERVISOR" AndAlso (HttpContext.Current.Session("gb_SecurityOn") = True And gf_GetSingleSecuritySetting(SecurityModuleID.Project, 14) = False) Then
                                 mstrSQLTimeSubmit &= " INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE ControlType = 1 AND EmployeeID = '" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "') EC "
                                 mstrSQLTimeSubmit &= " ON Project.ProjectID = EC.ControlID "
                             End If
@@ -343,30 +343,31 @@ Partial Public Module mdlGProc
                     ' E-mail goes only to recipients with a stored address. The in-app message
                     ' below is sent whether or not an address exists.
                     If mstrToEmail <> "" AndAlso (pMessageType.ToUpper = "BOTH" Or pMessageType.ToUpper = "EMAIL") Then
+                        mstrBody = mstrEmailBody
                         If ptxtMemo IsNot Nothing Then
                             ' The memo is separated with HTML breaks for e-mail and with plain
                             ' newlines for the in-app message.
-                            mstrEmailBody &= "<br/><br/>" & vbNewLine & "--------------------------------------<br/><br/>"
-                            mstrEmailBody &= ptxtMemo.Text.Trim
+                            mstrBody &= "<br/><br/>" & vbNewLine & "--------------------------------------<br/><br/>"
+                            mstrBody &= ptxtMemo.Text.Trim
                         End If
 
                         If mstrFromEmail <> "" Then
                             ' The send result is kept but does not change the return value.
-                            mstrResult = gf_SendEmail(mstrToEmail, "", "", mstrFromEmail, mstrEmailSubject, mstrEmailBody)
+                            mstrResult = gf_SendEmail(mstrToEmail, "", "", mstrFromEmail, mstrEmailSubject, mstrBody)
                         Else
-                            mstrResult = gf_SendEmail(mstrToEmail, "", "", mstrEmailFrom, mstrEmailSubject, mstrEmailBody)
+                            mstrResult = gf_SendEmail(mstrToEmail, "", "", mstrEmailFrom, mstrEmailSubject, mstrBody)
                         End If
                     End If
 
                     If pMessageType.ToUpper = "BOTH" Or pMessageType.ToUpper = "MESSAGE" Then
-                        mstrEmailBody = mstrEmailBody
+                        mstrBody = mstrEmailBody
                         If ptxtMemo IsNot Nothing Then
-                            mstrEmailBody &= vbNewLine & vbNewLine & "--------------------------------------" & vbNewLine & vbNewLine
-                            mstrEmailBody &= ptxtMemo.Text.Trim
+                            mstrBody &= vbNewLine & vbNewLine & "--------------------------------------" & vbNewLine & vbNewLine
+                            mstrBody &= ptxtMemo.Text.Trim
                         End If
                         ' The message is always sent from the session user, even when the subject
                         ' text used pFromID.
-                        gf_SendMessage(mstrEmailBody, pSubmitToList(mintCount), HttpContext.Current.Session("gs_UserID"))
+                        gf_SendMessage(mstrBody, pSubmitToList(mintCount), HttpContext.Current.Session("gs_UserID"))
                     End If
                 End If
 ' The label sits inside the loop, so GoTo CheckNext moves on to the next recipient instead of
