@@ -69,12 +69,12 @@ Partial Public Module mdlGProc
                 End If
                 ' A blank account on the source invoice falls back to the default AR or income
                 ' account.
-                If Not String.IsNullOrWhiteSpace(lRecordSet.Rows(0).Item("ARAccountID")) Then
+                If Not String.IsNullOrWhiteSpace(lRecordSet.Rows(0).Item("ARAccountID").ToString) Then
                     lARAccountID = lRecordSet.Rows(0).Item("ARAccountID")
                 Else
                     lARAccountID = ccARAccount
                 End If
-                If Not String.IsNullOrWhiteSpace(lRecordSet.Rows(0).Item("IncomeAccountID")) Then
+                If Not String.IsNullOrWhiteSpace(lRecordSet.Rows(0).Item("IncomeAccountID").ToString) Then
                     lIncomeAccountID = lRecordSet.Rows(0).Item("IncomeAccountID")
                 Else
                     lIncomeAccountID = ccDefaultIncomeAccount
@@ -143,11 +143,11 @@ Partial Public Module mdlGProc
 
         Dim i As Integer = 0
         ' Numbers are tried in order as "-LF", then "-LF1", "-LF2" and so on, until no row has
-        ' that number. Each try is cut to 95 characters.
+        ' that number. The original number is shortened so each try fits in 95 characters.
         lNewTransInvNum = lGlobalTransInvNum & "-LF"
         Do While True
             If lNewTransInvNum.Length > 95 Then
-                lNewTransInvNum = lNewTransInvNum.Substring(0, 95)
+                lNewTransInvNum = lGlobalTransInvNum.Substring(0, 95 - (lNewTransInvNum.Length - lGlobalTransInvNum.Length)) & lNewTransInvNum.Substring(lGlobalTransInvNum.Length)
             End If
 
             lSQLString = "SELECT TransactionInvNum FROM TransactionTable WHERE TransactionInvNum = '" & gf_CleanString(lNewTransInvNum) & "';"
@@ -242,6 +242,9 @@ Partial Public Module mdlGProc
         lSQLString = lSQLString & ");"
 
         ldRecResult = gf_ExecuteQueryScalar(lSQLString, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+        If ldRecResult = "-1" Then
+            Return ("Error: Problem creating Late Fee Invoice detail")
+        End If
 
         ' The invoice is posted to receivables only after both the header and its detail line are
         ' written.
