@@ -402,10 +402,13 @@ Partial Module mdlGProc
                 End If
             Next i
             pRFNumbers = pInvoiceNo & "271500" ' To this add the RF = 2715 + 00
-            NewValue = Double.Parse(pRFNumbers) Mod 97
+            NewValue = 0
+            For Each c As Char In pRFNumbers
+                NewValue = (NewValue * 10 + Integer.Parse(c.ToString)) Mod 97
+            Next
             ' WorkInvNo still holds the input as given, so the reference keeps the original
             ' letters rather than their numeric values.
-            pRFNumbers = "RF" & 98 - NewValue & WorkInvNo ' This is the modulo for 97. 
+            pRFNumbers = "RF" & (98 - NewValue).ToString("00") & WorkInvNo ' This is the modulo for 97. 
             gf_GetRFNumber = pRFNumbers
 
         Catch ex As Exception
