@@ -13,8 +13,8 @@ Imports System.Security.Cryptography.X509Certificates
 Imports System.Net.Security
 
 Partial Public Module mdlGProc
-    Public gs_SessionExpireMessage As String
-    Public gs_SessionExpireMessageRoot As String
+    <ThreadStatic> Public gs_SessionExpireMessage As String
+    <ThreadStatic> Public gs_SessionExpireMessageRoot As String
 
 #Region "Shared"
     Public Sub gp_BindSubmitImages(ByVal dt As DataTable, ByRef Grid As DataGrid, Optional ByVal BindBillStatusTooltip As Boolean = False)
@@ -234,7 +234,7 @@ NextRecord:
                 If gf_ValidateViewState(ViewState("UserID"), ViewState("UserPwd")) = False Then
                     If HttpContext.Current.Request("ID") <> "" Then
                         Dim ls_ReturnURL As String = HttpContext.Current.Request.RawUrl
-                        HttpContext.Current.Response.Redirect("../Default.aspx?returnurl=" & ls_ReturnURL)
+                        HttpContext.Current.Response.Redirect("../Default.aspx?returnurl=" & HttpUtility.UrlEncode(ls_ReturnURL))
                     Else
                         HttpContext.Current.Response.Redirect("../RedirectPage.aspx", True)
                     End If
@@ -352,7 +352,7 @@ NextRecord:
             Dim fileAccessRule As System.Security.AccessControl.FileSystemAccessRule
             fileSecurity = IO.File.GetAccessControl(pstrFilePathAndName)
             System.Environment.MachineName.ToString()
-            fileAccessRule = New System.Security.AccessControl.FileSystemAccessRule(System.Environment.MachineName.ToString() + "\IUSR", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
+            fileAccessRule = New System.Security.AccessControl.FileSystemAccessRule(System.Environment.MachineName.ToString() + "\IUSR", System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow)
             fileSecurity.AddAccessRule(fileAccessRule)
             IO.File.SetAccessControl(pstrFilePathAndName, fileSecurity)
         Catch ex As Exception
