@@ -540,10 +540,10 @@ Partial Public Module mdlGProc
                         Return String.Empty
                     End Try
 
-                    ' An update is offered only when the notice's major and minor are each at
-                    ' least the running ones and its build is higher. 5.2.10 against 5.2.9
-                    ' qualifies. 6.0.1 against 5.2.9 does not, because 0 is below 2.
-                    If (CInt(lsMajorLvl) >= CInt(ls_MajorVer)) And (CInt(lsMinorLvl) >= CInt(ls_MinVer)) And (CInt(lsBuildLvl) > CInt(ls_BuildVer)) Then
+                    ' An update is offered only when the notice's version is higher than the
+                    ' running one, comparing major, then minor, then build. 5.2.10 against 5.2.9
+                    ' qualifies, and so does 6.0.1 against 5.2.9.
+                    If (CInt(lsMajorLvl) > CInt(ls_MajorVer)) Or ((CInt(lsMajorLvl) = CInt(ls_MajorVer)) And ((CInt(lsMinorLvl) > CInt(ls_MinVer)) Or ((CInt(lsMinorLvl) = CInt(ls_MinVer)) And (CInt(lsBuildLvl) > CInt(ls_BuildVer))))) Then
                         ' A "1" in entry 9 holds back the offer.
                         If lsIsCurOnlyAvailable <> "1" Then
                             lsWebDoc = ""
