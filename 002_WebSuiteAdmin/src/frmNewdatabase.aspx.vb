@@ -1435,7 +1435,7 @@ Public Class frmNewdatabase
         If Action = "E" Then
             Randomize()
             Offset = CShort(Rnd() * 10000 Mod 255 + 1)
-            Dest = Hex(Offset)
+            Dest = Hex(Offset).PadLeft(2, "0"c)
 
             For i = 1 To Len(Src)
                 DestChr = (Asc(Mid(Src, i, 1)) + Offset) Mod 255
@@ -1447,7 +1447,7 @@ Public Class frmNewdatabase
                 End If
 
                 DestChr = DestChr Xor Asc(Mid(Key, KeyPos, 1))
-                Dest = Dest & Hex(DestChr)
+                Dest = Dest & Hex(DestChr).PadLeft(2, "0"c)
                 Offset = DestChr
             Next
         Else
