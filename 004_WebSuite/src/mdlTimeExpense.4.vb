@@ -174,7 +174,7 @@ Partial Public Module mdlTimeExpense
         If Not pObj.ProjectTable Is Nothing Then
             ' Appending "" turns a DBNull result into "", and Val then gives 0, meaning no memo is
             ' required.
-            iExp_Memo_Required = Val(pObj.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & pProjectID & "'") & "")
+            iExp_Memo_Required = Val(pObj.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & Replace(pProjectID, "'", "''") & "'") & "")
         End If
 
         If iExp_Memo_Required <> 0 Then
@@ -194,7 +194,7 @@ Partial Public Module mdlTimeExpense
         If Not (pObj.ProjectTable Is Nothing) AndAlso (pObj.ProjectTable.Rows.Count > 0) Then
 
             sProjBudgetID = pObj.ProjectTable.Rows(0)("BudgetID") & "" ''Get the budget of the project selected
-            iUseEmpfromBudgetOnly = CShort(pObj.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & "") ''Use employee from budget only?
+            iUseEmpfromBudgetOnly = If(IsDBNull(pObj.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly")), 0S, CShort(pObj.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & "")) ''Use employee from budget only?
         End If
 
         ' Comparing a Short with True converts True to -1, so this branch runs only when the
@@ -212,10 +212,10 @@ Partial Public Module mdlTimeExpense
                     gp_CloseReader(pdrResults)
                     sSql = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                     sSql = sSql & "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                    sSql = sSql & "((BudgetExpense.BudgetID = '" & Replace(sProjBudgetID, "'", "''") & "'));"
-                    ' This query does not filter by employee. Any group-member row on the budget
-                    ' lets the entry through, and the message below is returned only when the
-                    ' budget has no group members at all.
+                    sSql = sSql & "((BudgetExpense.BudgetID = '" & Replace(sProjBudgetID, "'", "''") & "') AND "
+                    sSql = sSql & "(EmployeeGroupDetail.EmployeeID = '" & Replace(pEmployeeID, "'", "''") & "'));"
+                    ' This query filters by employee. The entry passes only when the employee is a
+                    ' member of a group on the budget, and the message below is returned otherwise.
                     pdrResults = gf_ExecuteReader(sSql, HttpContext.Current.Session("cnGlobal"))
 
                     'If records exists in the BudgetExpense with EmployeeGroup and the employeegroupdetail tbl and if the
@@ -474,7 +474,7 @@ Partial Public Module mdlTimeExpense
                     If dblProjectContractAmt < dblProjectContractAmtSpent Then
 
                         Session("IsContractAmtOver") = True
-                        If pdrResults("StopatLimit") <> 0 Then
+                        If Not IsDBNull(pdrResults("StopatLimit")) AndAlso pdrResults("StopatLimit") <> 0 Then
                             Session("ELStopAtLimit") = True
                             OverContractAmt = True
                             If Session("ExpPartofContract") = True Then
