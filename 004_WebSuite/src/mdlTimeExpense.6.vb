@@ -326,12 +326,12 @@ Partial Public Module mdlTimeExpense
                         ElseIf (lvDRMulti <> "") Then 'Bill rate on FS = Pay rate ALWAYS.
                             pBillRate = CDbl(.Rows(0)("EmpPayRate")) * CDbl(.Rows(0)("FSDirectMulti"))
                         End If
-                        ' Here the schedule cost replaces the earlier cost only when zero rates
-                        ' are allowed. A cost still at 0 then takes the employee's regular or OT
-                        ' cost.
+                        ' Here the schedule cost replaces the earlier cost when it is nonzero, or
+                        ' when zero rates are allowed. A cost still at 0 then takes the employee's
+                        ' regular or OT cost.
                         If Not IsDBNull(.Rows(0)("FSCostRate")) _
                         AndAlso (pIsOT = False) Then
-                            If (lvAllowZeroRateinFS = True) Then
+                            If (CDec(.Rows(0)("FSCostRate")) <> 0 Or lvAllowZeroRateinFS = True) Then
                                 pCostRate = .Rows(0)("FSCostRate")
                             End If
                         End If
