@@ -149,6 +149,7 @@ Partial Public Module mdlTimeExpense
                     End Try
 
                 End If
+                gp_CloseReader(lrsCost)
 
             End If
             Dim lrs As IDataReader = Nothing
@@ -226,8 +227,9 @@ Partial Public Module mdlTimeExpense
             Return lReturnValue
 
         Catch ex As Exception
-            ' A failure in the fee schedule query returns False without logging. Outputs keep
+            ' A failure in the fee schedule query is logged and returns False. Outputs keep
             ' whatever was assigned before the failure.
+            gp_ExceptionHandler(ex, False, "")
             Return False
         End Try
 
