@@ -243,7 +243,8 @@ Partial Public Module mdlTimeExpense
         tmin4 = arrSplitStr(0) 'for the hour
         tmin = arrSplitStr(1) 'for the minutes
         tslot = 0
-        iCtr = 25        '25 top
+        iCtr = CInt(CDbl(mintimeincr) * 60)        'minutes per slot; the increment is in hours
+        If iCtr < 1 Then iCtr = 15        'the default increment, 0.25 hours
         tmin2 = "15"
         tmin3 = mintimeincr
         ' The outer pass is 0 for AM and 1 for PM. Each pass walks hour 12 before hours 1 to 11,
@@ -263,6 +264,8 @@ Partial Public Module mdlTimeExpense
                                     Exit Function
                                 End If
                             End If
+                        Else
+                            tslot = tslot + iCtr
                         End If
                     ElseIf ctr3 = testval Then
                         If tmin >= iCtr3 And tmin <= iCtr3 + iCtr Then
@@ -295,6 +298,8 @@ Partial Public Module mdlTimeExpense
                                     Exit Function
                                 End If
                             End If
+                        Else
+                            tslot = tslot + iCtr
                         End If
                     ElseIf ctr3 = testval Then
                         If tmin >= iCtr3 And tmin <= iCtr3 + iCtr Then
@@ -379,7 +384,7 @@ Partial Public Module mdlTimeExpense
                 wStr = "UPDATE TimeEntry SET " & _
                     " TEBillStatus = CASE WHEN TEBillStatus='P' THEN 'P' ELSE 'N' END, " & _
                     "BRID = NULL "
-                wStr += "WHERE (((BRID IS NOT NULL) "
+                wStr += "WHERE (((1=0) "
                 If Not HttpContext.Current.Session("BR_SessionGUID") Is Nothing Then
                     wStr += " OR BRID = '{" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}' "
                 End If
@@ -391,7 +396,7 @@ Partial Public Module mdlTimeExpense
                 wStr = "UPDATE TimeEntry SET " & _
                         "TEBillStatus = IIF(TEBillStatus='P','P','N'), " & _
                         "BRID = NULL "
-                wStr += "WHERE (((BRID IS NOT NULL) "
+                wStr += "WHERE (((1=0) "
                 If Not HttpContext.Current.Session("BR_SessionGUID") Is Nothing Then
                     wStr += " OR BRID = {guid {" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}} "
                 End If
@@ -406,7 +411,7 @@ Partial Public Module mdlTimeExpense
                 wStr = "UPDATE ExpenseLog SET " & _
                     " ELBilled = CASE WHEN ELBilled='P' THEN 'P' ELSE 'N' END, " & _
                     "BRID = NULL "
-                wStr += "WHERE (((BRID IS NOT NULL) "
+                wStr += "WHERE (((1=0) "
                 If Not HttpContext.Current.Session("BR_SessionGUID") Is Nothing Then
                     wStr += " OR BRID = '{" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}' "
                 End If
@@ -418,7 +423,7 @@ Partial Public Module mdlTimeExpense
                 wStr = "UPDATE ExpenseLog SET " & _
                     "ELBilled = IIF(ELBilled='P','P','N'), " & _
                     "BRID = NULL "
-                wStr += "WHERE ( ((BRID IS NOT NULL) "
+                wStr += "WHERE ( ((1=0) "
                 If Not HttpContext.Current.Session("BR_SessionGUID") Is Nothing Then
                     wStr += " OR BRID = {guid {" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}} "
                 End If
