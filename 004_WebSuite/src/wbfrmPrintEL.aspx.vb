@@ -45,10 +45,10 @@ Partial Public Class wbfrmPrintEL
                 lblAddress.Text = CStr(Session("gs_CoAddress"))
                 lblCity.Text = Session("gs_CoCity") & ", " & Session("gs_CoState") & " " & Session("gs_CoZip")
                 If Trim(Session("gs_CoPhone") & "") <> "" Then
-                    lblPhone.Text = "Tel: " & Format(CDbl(Session("gs_CoPhone")), "(###)-###-####")
+                    lblPhone.Text = "Tel: " & If(IsNumeric(Session("gs_CoPhone")), Format(CDbl(Session("gs_CoPhone")), "(###)-###-####"), Session("gs_CoPhone"))
                 End If
                 If Trim(Session("gs_CoFax") & "") <> "" Then
-                    lblFax.Text = "Fax " & Format(CDbl(Session("gs_CoFax")), "(###)-###-####")
+                    lblFax.Text = "Fax " & If(IsNumeric(Session("gs_CoFax")), Format(CDbl(Session("gs_CoFax")), "(###)-###-####"), Session("gs_CoFax"))
                 End If
 
                 lblPrintedOn.Text = "Printed on: " & Today
@@ -79,10 +79,13 @@ Partial Public Class wbfrmPrintEL
                 End If
                 Dim strTableFrom As String = ""
                 If Not Session("CalledFromInvoiceDetails") Is Nothing AndAlso Session("CalledFromInvoiceDetails") = True Then
-                    strTableFrom = "INNER JOIN TransactionTable ON ExpenseLog.TransactionID=TransactionTable.TransactionID " & Session("EL_Where") & Session("fs_OrderByEL")
-                    Session("EL_Where") = strTableFrom
+                    Dim strJoin As String = "INNER JOIN TransactionTable ON ExpenseLog.TransactionID=TransactionTable.TransactionID "
+                    If Not (CStr(Session("EL_Where")) & "").StartsWith(strJoin) Then
+                        Session("EL_Where") = strJoin & Session("EL_Where")
+                    End If
+                    strTableFrom = Session("EL_Where")
                 Else
-                    strTableFrom = Session("EL_Where") & Session("fs_OrderByEL")
+                    strTableFrom = Session("EL_Where")
                 End If
 
                 If strCurrentViewBy = sCustLabel1 Or strCurrentViewBy = sCustLabelV Then
@@ -112,12 +115,12 @@ Partial Public Class wbfrmPrintEL
                 End If
                 If Session("giELReadAllEmpData") = False Then
                     'show only the data of the current logged on employee
-                    Session("gs_EmpFilter") = "AND (EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
+                    Session("gs_EmpFilter") = "AND (ExpenseLog.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
                 Else
                     Session("gs_EmpFilter") = ""
                 End If
                 sEmp = Session("gs_EmpFilter")
-                strSQL += Session("gs_EmpFilter") & ";"
+                strSQL += Session("gs_EmpFilter") & Session("fs_OrderByEL") & ";"
                 lacSelect = New DataTable
                 lacSelect = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, Session("MaximumRecords"), True)
 
@@ -179,9 +182,9 @@ Partial Public Class wbfrmPrintEL
         End If
         If strSortExpr = "ID" Then
             If strCurrentViewBy = sCustLabel1 Or strCurrentViewBy = sCustLabelV Then
-                strSortExpr = "ProjectID"
+                strSortExpr = "ExpenseLog.ProjectID"
             Else
-                strSortExpr = "EmployeeID"
+                strSortExpr = "ExpenseLog.EmployeeID"
             End If
         End If
 
@@ -196,16 +199,17 @@ Partial Public Class wbfrmPrintEL
             End If
         Else
             strDirection = strSortExpr & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
         Session("fs_LastSortField") = strSortExpr
         If Session("giELReadAllEmpData") = False Then
-            Session("gs_EmpFilter") = "AND (EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
+            Session("gs_EmpFilter") = "AND (ExpenseLog.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
         Else
             Session("gs_EmpFilter") = ""
         End If
         If strCurrentViewBy = sCustLabel1 Or strCurrentViewBy = sCustLabelV Then
 
-            strSQL = "SELECT ELDate, ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, " 'changes here need to also be made in Rep_ExpenseLog_Personnel and in grid_Apprentice_PrintIT
+            strSQL = "SELECT ELDate, ExpenseLog.ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, " 'changes here need to also be made in Rep_ExpenseLog_Personnel and in grid_Apprentice_PrintIT
             If CStr(Session("gs_DataProvider")).ToUpper() = "SQL" Then
                 strSQL += " ROUND(CAST((-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid))) AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ELReimbAmt, ELMarkUp, "
                 strSQL += " ROUND(CAST(ExpenseLog.ELchgAmt AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ElchgAmt " & _
@@ -216,9 +220,9 @@ Partial Public Class wbfrmPrintEL
                              "FROM ExpenseLog "
             End If
             strSQL += Session("EL_Where") & " " & Session("gs_EmpFilter") & " ORDER BY " & strDirection & ";"
-            gridELPrint.Columns(1).SortExpression = "ProjectID"
+            gridELPrint.Columns(1).SortExpression = "ExpenseLog.ProjectID"
         Else
-            strSQL = "SELECT ELDate, EmployeeID as ID,  ExpID, ELDescription, ELUnits, ELCost, "  'changes here need to also be made in Rep_ExpenseLog_Personnel and in grid_Apprentice_PrintIT
+            strSQL = "SELECT ELDate, ExpenseLog.EmployeeID as ID,  ExpID, ELDescription, ELUnits, ELCost, "  'changes here need to also be made in Rep_ExpenseLog_Personnel and in grid_Apprentice_PrintIT
             If CStr(Session("gs_DataProvider")).ToUpper() = "SQL" Then
                 strSQL += " ROUND(CAST((-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid))) AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ELReimbAmt, ELMarkUp, "
                 strSQL += " ROUND(CAST(ExpenseLog.ELchgAmt AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ElchgAmt " & _
@@ -229,7 +233,7 @@ Partial Public Class wbfrmPrintEL
                           "FROM ExpenseLog "
             End If
             strSQL += Session("EL_Where") & " " & Session("gs_EmpFilter") & " ORDER BY " & strDirection & ";"
-            gridELPrint.Columns(1).SortExpression = "EmployeeID"
+            gridELPrint.Columns(1).SortExpression = "ExpenseLog.EmployeeID"
         End If
 
         lacELSelect = New DataTable
