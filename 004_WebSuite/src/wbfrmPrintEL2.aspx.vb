@@ -42,13 +42,22 @@ Public Class wbfrmPrintEL2
                 lblCoName.Text = Session("gs_CoName")
                 lblAddress.Text = Session("gs_CoAddress")
                 lblCity.Text = Session("gs_CoCity") & ", " & Session("gs_CoState") & " " & Session("gs_CoZip")
+                Dim dCoNumber As Double
                 If Trim((Session("gs_CoPhone") & "")) <> "" Then
-                    ' A number such as 5551234567 shows as (555)-123-4567; text that CDbl cannot
-                    ' read goes to the outer Catch and ends the whole report.
-                    lblPhone.Text = "Tel: " & Format(CDbl(Session("gs_CoPhone")), "(###)-###-####")
+                    ' A number such as 5551234567 shows as (555)-123-4567; text that cannot be
+                    ' read as a number is shown as stored.
+                    If Double.TryParse(CStr(Session("gs_CoPhone")), dCoNumber) Then
+                        lblPhone.Text = "Tel: " & Format(dCoNumber, "(###)-###-####")
+                    Else
+                        lblPhone.Text = "Tel: " & CStr(Session("gs_CoPhone"))
+                    End If
                 End If
                 If Trim((Session("gs_CoFax") & "")) <> "" Then
-                    lblFax.Text = "Fax " & Format(CDbl(Session("gs_CoFax")), "(###)-###-####")
+                    If Double.TryParse(CStr(Session("gs_CoFax")), dCoNumber) Then
+                        lblFax.Text = "Fax " & Format(dCoNumber, "(###)-###-####")
+                    Else
+                        lblFax.Text = "Fax " & CStr(Session("gs_CoFax"))
+                    End If
                 End If
                 lblPrintedOn.Text = "Printed on: " & CType(Today, String)
 
@@ -103,9 +112,9 @@ Public Class wbfrmPrintEL2
 
                 ' The employee filter starts with AND, so EL_Where must already hold the WHERE
                 ' clause.
-                Dim sCriteria As String = Session("EL_Where") & Session("fs_OrderByEL")
+                Dim sCriteria As String = Session("EL_Where")
                 If ViewBy = gs_Employee_CusLabels_0 Or ViewBy = VndrCstButtonCaption Then ' Source = EMPLOYEE
-                    sqlString = "SELECT ELDate, ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, "
+                    sqlString = "SELECT ELDate, ExpenseLog.ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, "
                     If CStr(Session("gs_DataProvider")).ToUpper = "SQL" Then 'SQL
                         ' Reimbursable amount is
                         ' -1*Reimbursable*ELUnits*ELCost*ABS(1-ABS(ELPaid)); with Reimbursable -1,
@@ -118,7 +127,7 @@ Public Class wbfrmPrintEL2
                         sqlString = sqlString & " FORMAT(ExpenseLog.ELchgAmt,'" & PNumFormat & "') as ElchgAmt , ELMemo FROM ExpenseLog " & sCriteria
                     End If
                 Else ' Source = PROJECT
-                    sqlString = "SELECT ELDate, EmployeeID as ID,  ExpID, ELDescription, ELUnits, ELCost, "
+                    sqlString = "SELECT ELDate, ExpenseLog.EmployeeID as ID,  ExpID, ELDescription, ELUnits, ELCost, "
                     If CStr(Session("gs_DataProvider")).ToUpper = "SQL" Then 'SQL
                         sqlString += " ROUND(CAST((-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid))) AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ELReimbAmt, ELMarkUp, "
                         sqlString += " ROUND(CAST(ExpenseLog.ELchgAmt AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ElchgAmt , ELMemo  FROM ExpenseLog " & sCriteria
@@ -133,12 +142,12 @@ Public Class wbfrmPrintEL2
                 If Session("giELReadAllEmpData") = False Then
                     ' Users without the read-all right see only rows with their own EmployeeID;
                     ' the filter is kept in Session so sorting applies it again.
-                    Session("gs_EmpFilter") = "AND (EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
+                    Session("gs_EmpFilter") = "AND (ExpenseLog.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
                 Else
                     Session("gs_EmpFilter") = ""
                 End If
                 sEmpFilter = Session("gs_EmpFilter")
-                sqlString = sqlString & Session("gs_EmpFilter") & ";"
+                sqlString = sqlString & " " & Session("gs_EmpFilter") & " " & Session("fs_OrderByEL") & ";"
 
                 Dim dtQE As New DataTable
 
@@ -235,9 +244,9 @@ Public Class wbfrmPrintEL2
         If sSortExp = "ID" Then
             ' ID is an alias, so it is mapped back to the column it stands for in this view.
             If ViewBy = gs_Employee_CusLabels_0 Or ViewBy = VndrCstButtonCaption Then
-                sSortExp = "ProjectID"
+                sSortExp = "ExpenseLog.ProjectID"
             Else
-                sSortExp = "EmployeeID"
+                sSortExp = "ExpenseLog.EmployeeID"
             End If
 
         End If
@@ -253,12 +262,13 @@ Public Class wbfrmPrintEL2
             End If
         Else
             sOrderQ = sSortExp & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
         Session("fs_LastSortField") = sSortExp
 
 
         If Session("giELReadAllEmpData") = False Then
-            Session("gs_EmpFilter") = "AND (EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
+            Session("gs_EmpFilter") = "AND (ExpenseLog.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
         Else
             Session("gs_EmpFilter") = ""
         End If
@@ -266,7 +276,7 @@ Public Class wbfrmPrintEL2
         'REMOVE PARENTHESES BETWEEN OR CLAUSES AND REPLACE WITH A FILTER
 
         If ViewBy = gs_Employee_CusLabels_0 Or ViewBy = VndrCstButtonCaption Then ' Source = EMPLOYEE (customer name if applicable)
-            sFieldQ = "SELECT ELDate, ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, "
+            sFieldQ = "SELECT ELDate, ExpenseLog.ProjectID as ID, ExpID, ELDescription, ELUnits, ELCost, "
             If CStr(Session("gs_DataProvider")).ToUpper = "SQL" Then 'SQL
                 sFieldQ += " ROUND(CAST((-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid))) AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ELReimbAmt, ELMarkUp, "
                 sFieldQ += " ROUND(CAST(ExpenseLog.ELchgAmt AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ElchgAmt , ELMemo FROM ExpenseLog "
@@ -277,11 +287,11 @@ Public Class wbfrmPrintEL2
 
             sFieldQ = sFieldQ & Session("EL_Where") & " " & Session("gs_EmpFilter") & " ORDER BY " & sOrderQ & ";"
 
-            ' Column 1 now carries the real column name, so later header clicks send ProjectID,
-            ' which still passes IsGridSortExpression and needs no ID mapping.
-            gridELPrint.Columns(1).SortExpression = "ProjectID"
+            ' Column 1 now carries the real column name, so later header clicks send
+            ' ExpenseLog.ProjectID, which still passes IsGridSortExpression and needs no ID mapping.
+            gridELPrint.Columns(1).SortExpression = "ExpenseLog.ProjectID"
         Else
-            sFieldQ = "SELECT ELDate, EmployeeID as ID,  ExpID, ELDescription, ELUnits, ELCost, "
+            sFieldQ = "SELECT ELDate, ExpenseLog.EmployeeID as ID,  ExpID, ELDescription, ELUnits, ELCost, "
             If CStr(Session("gs_DataProvider")).ToUpper = "SQL" Then 'SQL
                 sFieldQ += " ROUND(CAST((-1*Reimbursable*Elunits*ELcost*ABS(1-ABS(ELPaid))) AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ELReimbAmt, ELMarkUp, "
                 sFieldQ += " ROUND(CAST(ExpenseLog.ELchgAmt AS DECIMAL(14,4))," & Session("No_Decimals") & ") as ElchgAmt , ELMemo  FROM ExpenseLog "
@@ -292,7 +302,7 @@ Public Class wbfrmPrintEL2
 
             sFieldQ = sFieldQ & Session("EL_Where") & " " & Session("gs_EmpFilter") & " ORDER BY " & sOrderQ & ";"
 
-            gridELPrint.Columns(1).SortExpression = "EmployeeID"
+            gridELPrint.Columns(1).SortExpression = "ExpenseLog.EmployeeID"
         End If
 
 
