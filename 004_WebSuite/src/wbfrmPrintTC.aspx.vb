@@ -58,14 +58,13 @@ Public Class wbfrmPrintTC
                 lblCity.Text = Session("gs_CoCity") & ", " & Session("gs_CoState") & " " & Session("gs_CoZip")
 
                 If Trim(Session("gs_CoPhone") & "") <> "" Then
-                    ' The stored phone must be digits only. For example, 2125550100 formats as
-                    ' (212)-555-0100. Any other character makes CDbl throw, which skips the rest
-                    ' of the setup into the Catch below.
-                    lblPhone.Text = "Tel: " & Format(CDbl(Session("gs_CoPhone")), "(###)-###-####")
+                    ' A phone of digits only, such as 2125550100, formats as (212)-555-0100; any
+                    ' other text is shown as stored.
+                    lblPhone.Text = "Tel: " & If(IsNumeric(Session("gs_CoPhone")), Format(CDbl(Session("gs_CoPhone")), "(###)-###-####"), Session("gs_CoPhone"))
                 End If
 
                 If Trim(Session("gs_CoFax") & "") <> "" Then
-                    lblFax.Text = "Fax " & Format(CDbl(Session("gs_CoFax")), "(###)-###-####")
+                    lblFax.Text = "Fax " & If(IsNumeric(Session("gs_CoFax")), Format(CDbl(Session("gs_CoFax")), "(###)-###-####"), Session("gs_CoFax"))
                 End If
 
                 lblPrintedOn.Text = "Printed on: " & Today
@@ -288,6 +287,7 @@ Public Class wbfrmPrintTC
             End If
         Else
             sNewSort = sCurSort & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
         Session("fs_LastSortField") = sCurSort
 
