@@ -49,10 +49,10 @@ Public Class wbfrmPrintTC2
                 lblCity.Text = Session("gs_CoCity") & ", " & Session("gs_CoState") & " " & Session("gs_CoZip")
 
                 If Trim(Session("gs_CoPhone") & "") <> "" Then
-                    lblPhone.Text = "Tel: " & Format(CDbl(Session("gs_CoPhone")), "(###)-###-####")
+                    lblPhone.Text = "Tel: " & If(IsNumeric(Session("gs_CoPhone")), Format(CDbl(Session("gs_CoPhone")), "(###)-###-####"), Session("gs_CoPhone"))
                 End If
                 If Trim(Session("gs_CoFax") & "") <> "" Then
-                    lblFax.Text = "Fax " & Format(CDbl(Session("gs_CoFax")), "(###)-###-####")
+                    lblFax.Text = "Fax " & If(IsNumeric(Session("gs_CoFax")), Format(CDbl(Session("gs_CoFax")), "(###)-###-####"), Session("gs_CoFax"))
                 End If
                 lblPrintedOn.Text = "Printed on: " & Today
 
@@ -152,7 +152,7 @@ Public Class wbfrmPrintTC2
                     sSQL = "SELECT SUM(TimeEntry.TEHours) FROM TimeEntry " & Session("TC_Where") & sFilter & ";"
                     sBHours = gf_ExecuteQueryScalar(sSQL, Session("cnGlobal"))
 
-                    If dTotal <> "" Then
+                    If sBHours <> "" Then
                         dRow("TEHours") = sBHours
                     End If
                     dsPmtTot.Rows.Add(dRow)
@@ -241,6 +241,7 @@ Public Class wbfrmPrintTC2
         Dim sVendorName As String = Session("VNDRCustonLabel")
 
         sEmpFilter = ""
+        Dim sShow As String = Request.QueryString("Show")
         sSortExpression = String.Empty
         sSortExpression = e.SortExpression.ToString()
 
@@ -272,6 +273,7 @@ Public Class wbfrmPrintTC2
             End If
         Else
             sOrderBy = sSortExpression & " ASC"
+            Session("fs_LastSortOrder") = "ASC"
         End If
 
         Session("fs_LastSortField") = sSortExpression
@@ -282,12 +284,18 @@ Public Class wbfrmPrintTC2
             If Session("HasCustomField1") = "True" Then
                 sSQL = sSQL & ", TEOther1 "
             End If
+            If sShow = "Time" Then
+                sSQL = sSQL & ", StartTime as StartTime, StopTime as StopTime "
+            End If
             sSQL += "  FROM TimeEntry " & Session("TC_Where") & " ORDER BY " & sOrderBy & ";"
             gridTEPrint.Columns(2).SortExpression = "ProjectID"
         Else
             sSQL = "SELECT TEDate, EmployeeID as ID,  ProjectName, ActivityID, TEDescription, aHours, TEOT,TEHours, TEMemo"
             If Session("HasCustomField1") = "True" Then
                 sSQL = sSQL & ", TEOther1 "
+            End If
+            If sShow = "Time" Then
+                sSQL = sSQL & ", StartTime as StartTime, StopTime as StopTime "
             End If
             If Session("giTERUDNUrTEs") = False Then        'Only one record - the user
                 Session("gs_EmpFilter") = " AND (EmployeeID = '" & Replace(Session("gs_UserID") & "", "'", "''") & "') "
@@ -297,7 +305,7 @@ Public Class wbfrmPrintTC2
             sEmpFilter = Session("gs_EmpFilter")
             sSQL += "  FROM TimeEntry " & Session("TC_Where") & sEmpFilter & " ORDER BY " & sOrderBy & ";"
             gridTEPrint.Columns(2).SortExpression = "EmployeeID"
-            gridTEPrint.Columns(5).Visible = False
+            gridTEPrint.Columns(7).Visible = False
         End If
 
 
@@ -341,6 +349,21 @@ Public Class wbfrmPrintTC2
             bTemp.DataField = "TEOther1"
             bTemp.Visible = True
             gridTEPrint.Columns.Add(bTemp)
+        End If
+        If sShow = "Time" Then
+            Dim bStrtTime As New Web.UI.WebControls.BoundColumn
+            Dim bEndTime As New Web.UI.WebControls.BoundColumn
+            bStrtTime.HeaderText = "Start"
+            bStrtTime.DataField = "StartTime"
+            bStrtTime.ItemStyle.Width = Unit.Pixel(50)
+            bStrtTime.Visible = True
+            gridTEPrint.Columns.Add(bStrtTime)
+
+            bEndTime.HeaderText = "End"
+            bEndTime.DataField = "StopTime"
+            bEndTime.ItemStyle.Width = Unit.Pixel(50)
+            bEndTime.Visible = True
+            gridTEPrint.Columns.Add(bEndTime)
         End If
 
         gridTEPrint.DataSource = dsPmtTot
