@@ -33,7 +33,7 @@ Public Module mdlReports
 
 
             gs_FormulaName(Index) = "LABEL_ACTIVITY_ID"
-            gs_FormulaValue(Index) = CType(System.Web.HttpContext.Current.Session(" gs_ActivityCode_CusLabels_0") & " ID", String)
+            gs_FormulaValue(Index) = CType(System.Web.HttpContext.Current.Session("gs_ActivityCode_CusLabels_0") & " ID", String)
             Index = Index + 1
 
             gs_FormulaName(Index) = "LABEL_CLIENT"
@@ -61,7 +61,7 @@ Public Module mdlReports
             Index = Index + 1
 
             gs_FormulaName(Index) = "LABEL_PROJECT"
-            gs_FormulaValue(Index) = CType(System.Web.HttpContext.Current.Session(" gs_Project_CusLabels_0"), String)
+            gs_FormulaValue(Index) = CType(System.Web.HttpContext.Current.Session("gs_Project_CusLabels_0"), String)
             Index = Index + 1
 
             gs_FormulaName(Index) = "LABEL_PROJECT_BALANCE"
@@ -139,7 +139,7 @@ Public Module mdlReports
             Index = Index + 1
 
             gs_FormulaName(Index) = "LABEL_PROJECT_OTHER2"
-            gs_FormulaValue(Index) = CType(System.Web.HttpContext.Current.Session(" gs_Project_CusLabels_2"), String)
+            gs_FormulaValue(Index) = CType(System.Web.HttpContext.Current.Session("gs_Project_CusLabels_2"), String)
             Index = Index + 1
 
             gs_FormulaName(Index) = "LABEL_PROJECT_OTHER3"
@@ -200,7 +200,7 @@ Public Module mdlReports
     End Sub
     Private Function fp_RemoveSpecialCharactersFileName(ByVal fileName As String)
 
-        Dim invalidChars As Char() = {CType("\", Char), CType("/", Char), CType(":", Char), CType("*", Char), CType("?", Char), CType("<", Char), CType(">", Char), CType("|", Char)}
+        Dim invalidChars As Char() = {CType("\", Char), CType("/", Char), CType(":", Char), CType("*", Char), CType("?", Char), CType("<", Char), CType(">", Char), CType("|", Char), Chr(34)}
 
         For Each invalidChar As Char In invalidChars
 
