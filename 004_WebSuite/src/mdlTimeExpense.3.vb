@@ -378,7 +378,7 @@ Partial Public Module mdlTimeExpense
 
         If pObj.ProjectTable IsNot Nothing AndAlso pObj.ProjectTable.Rows.Count > 0 Then
             nProjBudgetID = pObj.ProjectTable.Rows(0)("BudgetID") & ""
-            nProjUseEmployeeBudgetOnly = pObj.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & ""
+            If Not IsDBNull(pObj.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly")) Then nProjUseEmployeeBudgetOnly = pObj.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & ""
         End If
 
         'if budget id exists then 
