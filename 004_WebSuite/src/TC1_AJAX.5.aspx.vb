@@ -195,7 +195,7 @@ Partial Public Class TC1_AJAX
             Dim dataReader As IDataReader = Nothing
 
             strBudgetID = myTEntry.ProjectTable.Rows(0).Item("BudgetID") & ""
-            intBudgetRestrictByEmp = (myTEntry.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & "")
+            If Not IsDBNull(myTEntry.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly")) Then intBudgetRestrictByEmp = (myTEntry.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & "")
             'The next line sets the var. for the employeeID passed into the function
             If intBudgetRestrictByEmp = True And Not (strBudgetID = "") Then
                 strSQLEmp = "SELECT EmployeeID FROM BudgetActivity WHERE "
