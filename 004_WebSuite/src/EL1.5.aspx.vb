@@ -401,7 +401,7 @@ Partial Public Class EL1
             ' Rows(0) has no guard, so pProjectID must exist in Project.
             ldr = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSQL, 1, 10, 10, True).Rows(0)
             ls_BudgetID = ldr("BudgetID") & ""
-            lb_UseEmpfromBudgetOnly = ldr("Use_EmpfromBudgetOnly") & ""
+            If Not IsDBNull(ldr("Use_EmpfromBudgetOnly")) Then lb_UseEmpfromBudgetOnly = ldr("Use_EmpfromBudgetOnly") & ""
             ldr = Nothing
             ' The check applies only when the project is flagged and has a budget. In every other
             ' case the employee is accepted.
