@@ -100,7 +100,7 @@ Partial Class TimeExpense_SimpleTE
 
                 If Not l_TE.ProjectTable Is Nothing And l_TE.ProjectTable.Rows.Count > 0 Then
                     ls_BudgetID = l_TE.ProjectTable.Rows(0)("BudgetID") & ""
-                    li_Use_EmpfromBudgetOnly = l_TE.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & ""
+                    If Not IsDBNull(l_TE.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly")) Then li_Use_EmpfromBudgetOnly = l_TE.ProjectTable.Rows(0)("Use_EmpfromBudgetOnly") & ""
                 End If
 
                 If (li_Use_EmpfromBudgetOnly = -1 And ls_BudgetID <> "") Then
