@@ -125,7 +125,7 @@ Partial Class TimeExpense_SimpleEL
             Dim lsSQLstring As String = ""
             If Not loELData.ProjectTable Is Nothing And loELData.ProjectTable.Rows.Count > 0 Then
                 lsBudgetID = loELData.ProjectTable.Rows(0).Item("BudgetID") & ""
-                lbUse_EmpfromBudgetOnly = loELData.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & ""
+                If Not IsDBNull(loELData.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly")) Then lbUse_EmpfromBudgetOnly = loELData.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & ""
             End If
             ' The budget restriction applies only when the project sets Use_EmpfromBudgetOnly
             ' and has a BudgetID. The employee passes if listed directly in BudgetExpense, or
