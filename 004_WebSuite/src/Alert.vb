@@ -46,7 +46,7 @@ Public Class Alert
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
         Dim lRegEx As Regex
 
-        lRegEx = New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        lRegEx = New Regex("(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')([^\']|$)")
 
         Dim lMatches As MatchCollection = lRegEx.Matches(pStringWithQuotes)
 
@@ -65,7 +65,7 @@ Public Class Alert
         pMessage = HttpUtility.JavaScriptStringEncode(pMessage)
 
         lAlertJS.Append("function ShowMessage(pMessage){ ")
-        lAlertJS.Append(" $(""<div> <br/>" & pMessage & "</div>"").dialog({" & vbCrLf)
+        lAlertJS.Append(" $(""<div> <br/></div>"").append(document.createTextNode(pMessage)).dialog({" & vbCrLf)
         lAlertJS.Append(" title: ""Alert""," & vbCrLf)
         lAlertJS.Append(" modal: true," & vbCrLf)
         lAlertJS.Append(" width: 350," & vbCrLf)
