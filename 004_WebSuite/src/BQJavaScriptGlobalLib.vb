@@ -81,10 +81,9 @@ Public Class BQJavaScriptGlobalLib
     ''' </remarks>
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
         ' This matches a quote that has a word character, whitespace, a listed symbol or
-        ' another quote before it and a non-quote after it. For example, "it's ok" matches
-        ' "t's", which becomes "t\'s". A quote at the very start or very end of the string is
-        ' never matched.
-        Dim theregExp As New System.Text.RegularExpressions.Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        ' another quote (or the start of the string) before it and a non-quote (or the end of
+        ' the string) after it. For example, "it's ok" matches "t's", which becomes "t\'s".
+        Dim theregExp As New System.Text.RegularExpressions.Regex("(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')([^\']|$)")
         Dim themacths As System.Text.RegularExpressions.MatchCollection = theregExp.Matches(pStringWithQuotes)
         For index As Integer = 0 To themacths.Count - 1
             ' Replace changes every occurrence of the matched text. Identical later matches
@@ -158,8 +157,8 @@ Public Class BQJavaScriptGlobalLib
         _Dial = ""
         _Dial = "dialogHeight:" & pHeight & "px;"
         _Dial += "dialogWidth:" & pWidth & "px;"
-        _Dial += "dialogTop:"" + calcTop + ""px;"
-        _Dial += "dialogLeft:"" + calcLeft + ""px;"
+        _Dial += "dialogTop:' + calcTop + 'px;"
+        _Dial += "dialogLeft:' + calcLeft + 'px;"
 
         '------------------code by checkPowerPoint1 for Browser Specification
         _DialString = ""
@@ -254,7 +253,7 @@ Public Class BQJavaScriptGlobalLib
         ' reaches the browser before later page output. Once flushed, headers are sent and can
         ' no longer be changed or redirected.
         HttpContext.Current.Response.Write(
-        "<div id='divProcessing'  style='z-index: 5; left: 30%; visibility: visible; position: absolute;top: 5%'  background-color: #666;>")
+        "<div id='divProcessing'  style='z-index: 5; left: 30%; visibility: visible; position: absolute;top: 5%; background-color: #666;'>")
         HttpContext.Current.Response.Write(
             "<table bordercolor='#999999' height='100' cellspacing='0' cellpadding='0' width='300' bgcolor='#FFFFFF' border='0'>")
         HttpContext.Current.Response.Write("<tr>")
