@@ -91,7 +91,7 @@ Public Class ServerEngines_empVen
 
         GenerateDataTable()
 
-        If Request.UrlReferrer.LocalPath.ToString.Contains("SimpleTE.aspx") Or Request.UrlReferrer.LocalPath.ToString.Contains("SimpleEL.aspx") Then
+        If Request.UrlReferrer IsNot Nothing AndAlso (Request.UrlReferrer.LocalPath.ToString.Contains("SimpleTE.aspx") Or Request.UrlReferrer.LocalPath.ToString.Contains("SimpleEL.aspx")) Then
 
         Else
             If Session(SnName) Is Nothing Then
@@ -144,9 +144,11 @@ Public Class ServerEngines_empVen
 
         Dim lsBudgetID As String = gf_ExecuteQueryScalar("SELECT BudgetID FROM Project WHERE ProjectID ='" & m_projectID.Replace("'", "''") & "';", m_Cn)
         Dim m_UseEmpsOnlyOnTheBudget As Boolean
+        m_budgetID = lsBudgetID
 
         If lsBudgetID.Length <> 0 Then
-            m_UseEmpsOnlyOnTheBudget = gf_ExecuteQueryScalar("SELECT Use_EmpfromBudgetOnly FROM Project WHERE ProjectID ='" & m_projectID.Replace("'", "''") & "';", m_Cn)
+            Dim lsUseEmpsOnly As String = gf_ExecuteQueryScalar("SELECT Use_EmpfromBudgetOnly FROM Project WHERE ProjectID ='" & m_projectID.Replace("'", "''") & "';", m_Cn)
+            If lsUseEmpsOnly <> "" Then m_UseEmpsOnlyOnTheBudget = lsUseEmpsOnly
         End If
 
         If m_TableName = "E" Then
@@ -180,13 +182,13 @@ Public Class ServerEngines_empVen
             If m_EmpManager Then
                 'Only my employees, i.e. EmpManager = my id
                 If m_TableName = "E" Then
-                    m_Sql += " AND Employee.EmployeeID='" & Session("gs_UserID") & "'" & " OR (((Employee.EmployeeID) IN (SELECT EmployeeID FROM Employee WHERE Employee.EmpManager='" & m_currentUserLoggedIn.Replace("'", "''") & "' AND (Status = 'Active' AND IsSub <> -1)))) "
+                    m_Sql += " AND (Employee.EmployeeID='" & Session("gs_UserID") & "'" & " OR (((Employee.EmployeeID) IN (SELECT EmployeeID FROM Employee WHERE Employee.EmpManager='" & m_currentUserLoggedIn.Replace("'", "''") & "' AND (Status = 'Active' AND IsSub <> -1))))) "
                 Else
                     If m_TableName = "V" Then
-                        m_Sql += " AND Employee.EmployeeID='" & Session("gs_UserID") & "'" & " OR (((Employee.EmployeeID) IN (SELECT EmployeeID FROM Employee WHERE Employee.EmpManager='" & m_currentUserLoggedIn.Replace("'", "''") & "' AND (Status = 'Active' AND IsSub = -1)))) "
+                        m_Sql += " AND (Employee.EmployeeID='" & Session("gs_UserID") & "'" & " OR (((Employee.EmployeeID) IN (SELECT EmployeeID FROM Employee WHERE Employee.EmpManager='" & m_currentUserLoggedIn.Replace("'", "''") & "' AND (Status = 'Active' AND IsSub = -1))))) "
                     Else
                         If m_TableName = "EV" Then
-                            m_Sql += " AND Employee.EmployeeID='" & Session("gs_UserID") & "'" & " OR (((Employee.EmployeeID) IN (SELECT EmployeeID FROM Employee WHERE Employee.EmpManager='" & m_currentUserLoggedIn.Replace("'", "''") & "' AND (Status = 'Active')))) "
+                            m_Sql += " AND (Employee.EmployeeID='" & Session("gs_UserID") & "'" & " OR (((Employee.EmployeeID) IN (SELECT EmployeeID FROM Employee WHERE Employee.EmpManager='" & m_currentUserLoggedIn.Replace("'", "''") & "' AND (Status = 'Active'))))) "
                         End If
                     End If
                 End If
@@ -210,8 +212,8 @@ Public Class ServerEngines_empVen
             Else
                 'Regardless of any filters Ok if we are looking at only one budget
                 If m_budgetID.Length <> 0 And m_UseEmpsOnlyOnTheBudget = True Then
-                    Dim lsTmp As String = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & m_budgetID & "')) " & _
-                                          "OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & m_budgetID & "')) "
+                    Dim lsTmp As String = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & m_budgetID.Replace("'", "''") & "')) " & _
+                                          "OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & m_budgetID.Replace("'", "''") & "'))) "
                     m_Sql = m_Sql & lsTmp
                 Else
                     If m_FiltersON Then
