@@ -247,7 +247,11 @@ Public Module mdlReports
             End Select
             Return ls_ReturnValue
         Catch ex As Exception
-            ' On any error, the caller gets the label itself back instead of a code.
+            ' A failed ID lookup is passed on to the caller. On any other error, the caller gets
+            ' the label itself back instead of a code.
+            If FieldName IsNot Nothing AndAlso (FieldName.Trim.ToUpper = "ACCOUNTTYPEID" OrElse FieldName.Trim.ToUpper = "JTYPE") Then
+                Throw
+            End If
             Return Value
         End Try
     End Function
