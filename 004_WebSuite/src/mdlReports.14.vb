@@ -199,8 +199,8 @@ Partial Public Module mdlReports
                                 crSubReportClientDocument.ReportDefController.ReportObjectController.Modify(crFieldObject_Sub, crFieldObject_Sub)
 
                             End If
-                        ElseIf crReportObject.Kind = CrReportObjectKindEnum.crReportObjectKindText Then
-                            crTextObject_Sub = CType(crReportObject, ReportDefModel.TextObject)
+                        ElseIf crReportObject_Sub.Kind = CrReportObjectKindEnum.crReportObjectKindText Then
+                            crTextObject_Sub = CType(crReportObject_Sub, ReportDefModel.TextObject)
                             crParagraphs_Sub = crTextObject_Sub.Paragraphs
                             For Each crParagraph_Sub In crParagraphs_Sub
                                 crParagraphElements_Sub = crParagraph_Sub.ParagraphElements
@@ -210,8 +210,8 @@ Partial Public Module mdlReports
                                         crParagraphFieldElement_Sub = CType(crParagraphElement_Sub, ParagraphFieldElement)
                                         If Not crParagraphFieldElement_Sub.FieldFormat.NumericFormat.CurrencySymbol = "" AndAlso crParagraphElement_Sub.FieldFormat.NumericFormat.CurrencySymbol <> "%" Then
                                             crParagraphFieldElement_Sub.FieldFormat.NumericFormat.ConditionFormulas(CrNumericFieldFormatConditionFormulaTypeEnum.crNumericFieldFormatConditionFormulaTypeCurrencySymbol).Syntax = CrFormulaSyntaxEnum.crFormulaSyntaxCrystal
-                                            crParagraphFieldElement_Sub.FieldFormat.NumericFormat.ConditionFormulas(CrNumericFieldFormatConditionFormulaTypeEnum.crNumericFieldFormatConditionFormulaTypeCurrencySymbol).Text = """" & ls_symbol & """"
-                                            crClientDoc.ReportDefController.ReportObjectController.Modify(crTextObject_Sub, crTextObject_Sub)
+                                            crParagraphFieldElement_Sub.FieldFormat.NumericFormat.ConditionFormulas(CrNumericFieldFormatConditionFormulaTypeEnum.crNumericFieldFormatConditionFormulaTypeCurrencySymbol).Text = ls_symbol
+                                            crSubReportClientDocument.ReportDefController.ReportObjectController.Modify(crTextObject_Sub, crTextObject_Sub)
                                         End If
                                     End If
                                 Next crParagraphElement_Sub
