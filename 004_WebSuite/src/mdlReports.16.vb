@@ -406,11 +406,12 @@ Partial Public Module mdlReports
 
                     If lsAttachmentName <> "" Then
                         lsAttachmentName = lsAttachmentName.Replace("{TODAY_DATE}", Today)
-                        lsAttachmentName = lsAttachmentName.Replace("{CURRENT_TIME}", Now.ToShortTimeString)
+                        lsAttachmentName = lsAttachmentName.Replace("{CURRENT_TIME}", Now.ToShortTimeString.Replace(":", " "))
                         lsAttachmentName = lsAttachmentName.Replace("{LOGGED_USER_NAME}", lsLoggedName)
-                        lsAttachmentName = lsAttachmentName.Replace("{COMPANY NAME}", lsClientCompany)
+                        lsAttachmentName = lsAttachmentName.Replace("{COMPANY NAME}", lsClientCompany).Replace("{COMPANY_NAME}", lsClientCompany)
 
                         If i <> 2 Then
+                            lsAttachmentName = gf_CleanFileName(lsAttachmentName)
                             lsMailArray(i) = lsAttachmentName
                         Else
                             lsMailArray(i) = CRTF2Text(lsAttachmentName)
