@@ -32,6 +32,10 @@ Partial Public Module mdlReports
 
             If lstrMailServer <> "" Then
                 If fp_SendSMTPMail(pRpt, pFormat, pMailArray, pUserAttachment, True, pAttachmentName) = True Then
+                    For Each lcSentReport As ReportDocument In pRpt
+                        lcSentReport.Close()
+                        lcSentReport.Dispose()
+                    Next
                     gf_SendReportMail_NO_UI = True
                     Exit Function
                 End If
@@ -119,14 +123,16 @@ Partial Public Module mdlReports
         lstrRptExpPath = gf_GetReportExportsPhysicalFolderPath(True)
         Dim lAttachment As System.Net.Mail.Attachment
         lAttachment = Nothing
+        Dim lstrExportedFiles As New List(Of String)
+        Dim lbExportFailed As Boolean = False
         Dim lSMTPClient As New System.Net.Mail.SmtpClient
         Dim lMailMessage As New System.Net.Mail.MailMessage
         Dim lstrMessageBody As String
         Dim lstrSMTPPort As String
         Dim lstrSMTPHost As String
 
-        ' Each report has its own Try, so a failed export or attach drops only that report and the
-        ' message is still sent with the rest.
+        ' Each report has its own Try; a failed export ends the call with False and nothing is
+        ' sent.
         For Each lcReportDocument As ReportDocument In pRpt
 
             Try
@@ -145,7 +151,7 @@ Partial Public Module mdlReports
                     ' This takes the report file name without folder or extension. For
                     ' "C:\Rpts\Sales.rpt" the last "\" is at 7 and the "." at 13, so Substring(8,
                     ' 13-1-7=5) gives "Sales". A name with no dot makes the length negative,
-                    ' throws, and skips that report.
+                    ' throws, and ends the call with False.
                     lstrAttchFileName = lcReportDocument.FileName.Substring(lcReportDocument.FileName.LastIndexOf("\") + 1, lcReportDocument.FileName.LastIndexOf(".") - 1 - lcReportDocument.FileName.LastIndexOf("\"))
                 Else
                     ' A caller-supplied name is used for every report in pRpt.
@@ -192,9 +198,22 @@ Partial Public Module mdlReports
 
                 End Select
 
+                ' A file name already used in this call gets a numbered file, so no two reports
+                ' write to the same file; the attachment keeps the original name.
+                Dim lstrAttachmentDisplayName As String = Path.GetFileName(lstrAttachmentFileName)
+                Dim lstrBaseFileName As String = lstrAttachmentFileName
+                Dim lintFileSuffix As Integer = 1
+                Do While lstrExportedFiles.Contains(lstrAttachmentFileName, StringComparer.OrdinalIgnoreCase)
+                    lstrAttachmentFileName = lstrRptExpPath & "\" & Path.GetFileNameWithoutExtension(lstrBaseFileName) & "_" & lintFileSuffix & Path.GetExtension(lstrBaseFileName)
+                    lintFileSuffix += 1
+                Loop
+                lCrDiskFileDestinationOptions.DiskFileName = lstrAttachmentFileName
+                lstrExportedFiles.Add(lstrAttachmentFileName)
+
                 lcReportDocument.Export(lCrExportOptions)
 
                 lAttachment = New System.Net.Mail.Attachment(lstrAttachmentFileName)
+                lAttachment.Name = lstrAttachmentDisplayName
                 Try
 
                     lMailMessage.Attachments.Add(lAttachment)
@@ -204,23 +223,25 @@ Partial Public Module mdlReports
                 End Try
 
 
-                ' Reports are closed and disposed here, so the caller's ReportDocument objects
-                ' cannot be exported again afterwards.
-                lcReportDocument.Close()
+                ' Reports are closed and disposed here only on the per-user attempt; the shared
+                ' attempt leaves them to the caller so they can be exported again.
+                If pIsGlobalSMTP = False Then
+                    lcReportDocument.Close()
 
-                lcReportDocument.Dispose()
+                    lcReportDocument.Dispose()
+                End If
 
 
             Catch ex As Exception
-                ' This only records False; the loop goes on and a later successful Send still
-                ' returns True.
-                fp_SendSMTPMail = False
+                ' A failed report ends the call with False and nothing is sent.
+                lbExportFailed = True
             End Try
         Next
 
         ''> Arrange TO Mailing Address
 
         Try
+            If lbExportFailed Then Return False
 
             ' MailAddressCollection.Add accepts a comma-separated list. An empty To throws, and
             ' the call returns False before anything is sent.
@@ -313,8 +334,8 @@ Partial Public Module mdlReports
             ' An address that MailAddress cannot parse throws, and the outer Catch returns False.
             lMailMessage.From = New System.Net.Mail.MailAddress(lstrResult)
 
-            ' The body text from CRTF2Text is sent as HTML.
-            lMailMessage.IsBodyHtml = True
+            ' The body text from CRTF2Text is sent as plain text.
+            lMailMessage.IsBodyHtml = False
 
             If pIsGlobalSMTP = False Then
                 lstrResult = mdlGProc.gf_GetSettings(CType(HttpContext.Current.Session("CnGlobal"), OleDbConnection), "SMTPOUTGOINGMAILSERVER", "", False, lstruserID)
@@ -508,9 +529,9 @@ Partial Public Module mdlReports
                 lstrResult = mdlGProc.gf_GetSettings(CType(HttpContext.Current.Session("CnGlobal"), OleDbConnection), "SMTPUSESSL", "", False, "")
 
             End If
-            ' CBool on an empty or non-boolean, non-numeric SMTPUSESSL throws, and the outer Catch
-            ' returns False, so the setting must hold "True", "False" or a number.
-            lSMTPClient.EnableSsl = CBool(lstrResult)
+            ' An empty SMTPUSESSL leaves SSL off. CBool on a non-boolean, non-numeric value throws,
+            ' and the outer Catch returns False.
+            If lstrResult <> "" Then lSMTPClient.EnableSsl = CBool(lstrResult)
             Try
                 ' All exported reports and user files go in one message, and this is the only
                 ' place that returns True.
@@ -533,15 +554,21 @@ Partial Public Module mdlReports
                 Return False
             End If
         Finally
-            ' Finally runs on every exit, including the early Exit Function paths. The attachment
-            ' is disposed before the file is deleted.
+            ' Finally runs on every exit, including the early Exit Function paths. The attachments
+            ' are disposed before the files are deleted.
             Try
                 If IsNothing(lAttachment) = False Then
                     lAttachment.Dispose()
                 End If
-                ' Only the last exported file path is deleted. Directory.Delete without recursion
+                lMailMessage.Dispose()
+                lSMTPClient.Dispose()
+                ' Every exported file is deleted. Directory.Delete without recursion
                 ' removes the folder only when it is empty, and any failure is ignored.
-                Kill(lstrAttachmentFileName)
+                For Each lstrExportedFile As String In lstrExportedFiles
+                    If File.Exists(lstrExportedFile) Then
+                        Kill(lstrExportedFile)
+                    End If
+                Next
                 Directory.Delete(lstrRptExpPath)
             Catch ex As Exception
 
