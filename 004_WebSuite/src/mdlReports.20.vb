@@ -183,8 +183,8 @@ Partial Public Module mdlReports
                                 pTableLinkInfo.IsDestionationTable, "BRINOMEX_EmployeeControl_" & pControlType.ToString, pArchiveString)
 
             ' The existing selection is wrapped so the appended AND applies to all of it. Wrapping
-            ' happens only when the selection neither starts with "(" nor ends with ")".
-            If pRpt.RecordSelectionFormula.Trim <> "" AndAlso pRpt.RecordSelectionFormula.Trim.StartsWith("(") = False AndAlso pRpt.RecordSelectionFormula.Trim.EndsWith(")") = False Then
+            ' happens whenever the selection is not empty.
+            If pRpt.RecordSelectionFormula.Trim <> "" Then
                 pRpt.RecordSelectionFormula = "(" + pRpt.RecordSelectionFormula.Trim + ")"
             End If
 
