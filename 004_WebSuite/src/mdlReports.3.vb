@@ -126,6 +126,7 @@ Partial Public Module mdlReports
                 gf_GetReportFieldEasyName = System.Web.HttpContext.Current.Session("ELCustomLabel") & " " & System.Web.HttpContext.Current.Session("ELCustomLabelFlag2")
 
             Case "{ExpenseLog.ELFlag3}"
+                pFieldType = "Boolean"
                 gf_GetReportFieldEasyName = System.Web.HttpContext.Current.Session("ELCustomLabel") & " " & System.Web.HttpContext.Current.Session("ELCustomLabelFlag3")
 
             Case "{ExpenseLog.ELPosted}"
@@ -351,11 +352,9 @@ Partial Public Module mdlReports
 
             Case "{TimeExpense.TEBillRate}"
                 gf_GetReportFieldEasyName = "Time Expense Bill Rate"
-                pFieldType = "Boolean"
 
             Case "{TimeExpense.TECostRate}"
                 gf_GetReportFieldEasyName = "Time Expense Cost Rate"
-                pFieldType = "Boolean"
 
             Case "{ExpenseLog.Reimbursable}"
                 gf_GetReportFieldEasyName = "Time Expense Reimbursable"
