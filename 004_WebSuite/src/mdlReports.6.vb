@@ -213,7 +213,7 @@ Partial Public Module mdlReports
                         fp_CreateSyncSelectionFormula(pRpt, strSyncSelFormula, strFieldName, bInclude)
                         ' The builder ends every clause with " AND ", so the last one is cut off
                         ' before substitution.
-                        strSyncSelFormula = strSyncSelFormula.Remove(strSyncSelFormula.LastIndexOf(" AND "))
+                        If strSyncSelFormula <> "" Then strSyncSelFormula = strSyncSelFormula.Remove(strSyncSelFormula.LastIndexOf(" AND ")) Else strSyncSelFormula = "1=1"
                         pRS = pRS.Replace(strSelFormula, "(" & strSyncSelFormula & ")")
                     End If
                     If pRS.Contains("({." & pstrSyncSofware.ToUpper & "_SYNCED} >= 'Yes' AND {." & pstrSyncSofware.ToUpper & "_SYNCED} <= 'No')") = True Then
@@ -230,7 +230,7 @@ Partial Public Module mdlReports
                         ' This is reset because the Yes..Yes branch may already have filled it.
                         strSyncSelFormula = ""
                         fp_CreateSyncSelectionFormula(pRpt, strSyncSelFormula, strFieldName, bInclude)
-                        strSyncSelFormula = strSyncSelFormula.Remove(strSyncSelFormula.LastIndexOf(" AND "))
+                        If strSyncSelFormula <> "" Then strSyncSelFormula = strSyncSelFormula.Remove(strSyncSelFormula.LastIndexOf(" AND ")) Else strSyncSelFormula = "1=1"
                         pRS = pRS.Replace(strSelFormula, "(" & strSyncSelFormula & ")")
                     End If
 
@@ -244,7 +244,7 @@ Partial Public Module mdlReports
     ''' Appends one clause for each table that has field pstrFieldName, each ending in " AND ".
     ''' Included records must be non-null and non-empty. Excluded records are null, empty, or 0,
     ''' except that QBLinkID skips the 0 test. For example, table Inv and PTLinkID give:
-    ''' ISNULL({Inv.PTLinkID}) OR (CSTR({Inv.PTLinkID}) = ''  OR ({Inv.PTLinkID}) = 0) AND
+    ''' (ISNULL({Inv.PTLinkID}) OR (CSTR({Inv.PTLinkID}) = ''  OR ({Inv.PTLinkID}) = 0)) AND
     ''' </summary>
     Private Sub fp_CreateSyncSelectionFormula(ByRef pRpt As ReportDocument, ByRef pStrSel As String, ByRef pstrFieldName As String, ByRef pbInclude As Boolean)
         Try
@@ -256,7 +256,7 @@ Partial Public Module mdlReports
                         If pbInclude = True Then
                             pStrSel = pStrSel & "NOT ISNULL({" & tblReport.Name & "." & pstrFieldName & "}) AND CSTR({" & tblReport.Name & "." & pstrFieldName & "}) <> '' AND "
                         Else
-                            pStrSel += " ISNULL({" & tblReport.Name & "." & pstrFieldName & "}) OR (CSTR({" & tblReport.Name & "." & pstrFieldName & "}) = '' " & IIf(pstrFieldName <> "QBLinkID", " OR ({" & tblReport.Name & "." & pstrFieldName & "}) = 0)", ")") & " AND "
+                            pStrSel += " (ISNULL({" & tblReport.Name & "." & pstrFieldName & "}) OR (CSTR({" & tblReport.Name & "." & pstrFieldName & "}) = '' " & IIf(pstrFieldName <> "QBLinkID", " OR ({" & tblReport.Name & "." & pstrFieldName & "}) = 0)", ")") & ") AND "
                         End If
                     End If
                 Catch ex As Exception
@@ -465,8 +465,8 @@ Partial Public Module mdlReports
             RootDir = strRootPath & "Invoices"
         End If
 
-        ' GetDirectories throws when this folder does not exist, and nothing here catches it.
-        For Each strFolderPath In Directory.GetDirectories(RootDir)
+        ' GetDirectories is only called when this folder exists.
+        For Each strFolderPath In If(Directory.Exists(RootDir), Directory.GetDirectories(RootDir), New String() {})
 
             strFinalFilePath = strFolderPath & FileName 'Build    the new File Path string
             blnFileExists = File.Exists(strFinalFilePath) 'Check if file exists in selected path
