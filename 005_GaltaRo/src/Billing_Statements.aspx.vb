@@ -114,7 +114,7 @@ Public Class Billing_Statements
             End Select
 
             Select Case pMailTo.ToUpper
-                Case "CLIENT" : ls_EmailSQL = "SELECT ClientEmail FROM Client WHERE ClientID='@PARAM';"
+                Case "CLIENT", "NO PREVIEW" : ls_EmailSQL = "SELECT ClientEmail FROM Client WHERE ClientID='@PARAM';"
                 Case "CLIENT MANAGER" : ls_EmailSQL = "SELECT EmpEmail FROM Employee INNER JOIN Client ON Employee.EmployeeID=Client.EmployeeID WHERE ClientID='@PARAM';"
             End Select
 
@@ -186,6 +186,7 @@ Public Class Billing_Statements
 
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False)
         End Try
     End Sub
 
@@ -337,8 +338,8 @@ Public Class Billing_Statements
                 End If
 
                 If UCase(Session("gs_DataProvider")) <> "JET" Then
-                    If ls_ReportSelString.ToUpper.Contains(" UCASE(") Then
-                        ls_ReportSelString = ls_ReportSelString.Replace(" ucase ", " upper ")
+                    If ls_ReportSelString.ToUpper.Contains("UCASE(") Then
+                        ls_ReportSelString = ls_ReportSelString.Replace("ucase(", "upper(")
                     End If
                     If ls_ReportSelString.Contains("TransactionTable.ClientID IN (") Then
                         ls_ReportSelString = ls_ReportSelString.Replace("TransactionTable.ClientID IN (", "TransactionTable.ClientID NOT IN (")
@@ -388,6 +389,7 @@ Public Class Billing_Statements
 
             ff_MakeSQLforClientList = ls_ReportSelString & ls_AddSQLCallFromButtons
         Catch ex As Exception
+            gp_ExceptionHandler(ex, False)
         End Try
     End Function
 
@@ -666,7 +668,7 @@ Public Class Billing_Statements
             If txtBalance.Text = gs_DecimalSeperator Or txtBalance.Text = "0.00" Or txtBalance.Text = "" Then
                 txtBalance.Text = "0" & gs_DecimalSeperator & "00"
             End If
-            If CInt(txtBalance.Text) <> 0 Then
+            If CDec(txtBalance.Text) <> 0 Then
                 If ls_BalColl <> "" Then
                     ls_BalColl = ls_BalColl & " AND (sum({@InvBillAmtMinusRetainage},{TransactionTable.TransactionInvNum}) - sum({TransactionTable.TransactionPayAmtApplied},{TransactionTable.TransactionInvNum}) > " & CDbl(txtBalance.Text) & ")"
                 Else
@@ -953,7 +955,7 @@ Public Class Billing_Statements
                 ldt_statements = New DataTable
                 ldt_statements = CType(ViewState("dtTemp_Statements"), DataTable)
                 For li_i = 0 To ldt_statements.Rows.Count - 1
-                    If ldt_statements.Rows(li_i)(1) = pReportFile Then
+                    If System.IO.Path.GetFileName(ldt_statements.Rows(li_i)(1).ToString) = System.IO.Path.GetFileName(pReportFile) Then
                         Alert.Show("This report file is already added to the Statements Screen\n.Please choose another template.", "alert", False, "MID", "Alert Panel")
                         Return False
                     End If
@@ -961,6 +963,11 @@ Public Class Billing_Statements
             End If
         Catch ex As Exception
             Return False
+        Finally
+            If rptDocument IsNot Nothing Then
+                rptDocument.Close()
+                rptDocument.Dispose()
+            End If
         End Try
     End Function
 
