@@ -246,6 +246,8 @@ Public Class ContextReportLanding
       If Not Page.IsPostBack Then
         Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalEmail), "RemoveLoadingDivC", "<script language=Javascript> document.getElementById('LoadingDivC').style.visibility = 'hidden'; </script>")
       End If
+    Catch abortEx As System.Threading.ThreadAbortException
+      ' Response.End is a normal stop; the exception is raised again when this block ends.
     Catch ex As Exception
       mdlGProc.gp_ExceptionHandler(ex, False)
     Finally
