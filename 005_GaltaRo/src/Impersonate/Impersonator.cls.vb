@@ -77,6 +77,9 @@ Public Class Impersonator
                 Throw New System.ComponentModel.Win32Exception(Marshal.GetLastWin32Error())
             End If
         Finally
+            If tempWindowsIdentity IsNot Nothing Then
+                tempWindowsIdentity.Dispose()
+            End If
             If token <> IntPtr.Zero Then
                 CloseHandle(token)
             End If
