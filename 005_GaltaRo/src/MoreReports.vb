@@ -58,6 +58,11 @@ Partial Public Class MoreReports
             Case "5" : TblString = "_SelectItem5"
             Case "6" : TblString = "_SelectItem6"
         End Select
+        ' The ticks of the page being left are copied to the table before the page changes.
+        Dim i As Integer
+        For i = 0 To gridSI.Items.Count - 1
+            CType(Session("ds_Filters"), System.Data.DataSet).Tables(TblString).Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
+        Next
         ' The new page index must be set before binding, or the grid renders the old page.
         gridSI.CurrentPageIndex = e.NewPageIndex
         fp_MakeGridColumns(CType(Session("ds_Filters"), System.Data.DataSet).Tables(TblString))
@@ -215,7 +220,7 @@ Partial Public Class MoreReports
             SQL = Parms(0)
             SQLFld = Parms(1)
             ' Parms(2) and Parms(3) are converted implicitly to Boolean. A value that cannot
-            ' convert throws, and the empty Catch below ends the method.
+            ' convert throws, and the Catch below passes the exception on.
             blnDateNoDay = Parms(2)
             blnNumeric = Parms(3)
             Select Case screenField.ToUpper
@@ -223,8 +228,10 @@ Partial Public Class MoreReports
                 Case "CMBFIELD4" : cmbFr = cmbFrom4 : cmbT = cmbTo4
                 Case "CMBFIELD5" : cmbFr = cmbFrom5 : cmbT = cmbTo5
                 Case "CMBFIELD6" : cmbFr = cmbFrom6 : cmbT = cmbTo6
-                Case "CMBFIELD7" : cmbFr = cmbFrom6 : cmbT = cmbTo6
-                Case "CMBFIELD8" : cmbFr = cmbFrom6 : cmbT = cmbTo6
+                ' Fields 7 and 8 have no range drop-downs on the page; lists of their own, never shown,
+                ' leave field 6's drop-downs enabled.
+                Case "CMBFIELD7" : cmbFr = New DropDownList : cmbT = New DropDownList
+                Case "CMBFIELD8" : cmbFr = New DropDownList : cmbT = New DropDownList
             End Select
             ' The range drop-downs are disabled while a discrete list is being chosen.
             cmbFr.Enabled = False : cmbT.Enabled = False
@@ -259,6 +266,7 @@ Partial Public Class MoreReports
             ' loop added its columns.
             If blnDateNoDay = True Then gridSI.Columns(2).Visible = False
         Catch
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -275,10 +283,10 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         ' Controls(1) is the check box inside the first cell.
                         chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        ' Grid item i is written to table row i, with no page offset. A missing
-                        ' table or row skips only that item.
+                        ' Grid item i is written to the table row at the current page offset. A
+                        ' missing table or row skips only that item.
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(i).Item("Sel") = chk
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
                         Catch ex As Exception
                         End Try
                     Next
@@ -303,7 +311,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(i).Item("Sel") = chk
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
                         Catch ex As Exception
                         End Try
                     Next
@@ -323,7 +331,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(i).Item("Sel") = chk
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
                         Catch ex As Exception
                         End Try
                     Next
@@ -343,7 +351,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(i).Item("Sel") = chk
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
                         Catch ex As Exception
                         End Try
                     Next
@@ -363,7 +371,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(i).Item("Sel") = chk
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
                         Catch ex As Exception
                         End Try
                     Next
@@ -383,7 +391,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(i).Item("Sel") = chk
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
                         Catch ex As Exception
                         End Try
                     Next
@@ -436,13 +444,13 @@ Partial Public Class MoreReports
 
     ''' <summary>
     ''' Choosing discrete disables the range text boxes and enables the item picker. OptRange1 is
-    ''' kept opposite. The list images are disabled whichever way the option is set.
+    ''' kept opposite. The list images follow the radio state.
     ''' </summary>
     Protected Sub OptDiscrete1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptDiscrete1.CheckedChanged
         TxtFrom1.Enabled = Not OptDiscrete1.Checked
         TxtTo1.Enabled = Not OptDiscrete1.Checked
-        ImgListFrom1.Enabled = False
-        ImgListTo1.Enabled = False
+        ImgListFrom1.Enabled = Not OptDiscrete1.Checked
+        ImgListTo1.Enabled = Not OptDiscrete1.Checked
         OptRange1.Checked = Not OptDiscrete1.Checked
         txtDiscrete1.Enabled = OptDiscrete1.Checked
         btnSelectItems1.Enabled = OptDiscrete1.Checked
@@ -451,8 +459,8 @@ Partial Public Class MoreReports
     Protected Sub OptDiscrete2_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptDiscrete2.CheckedChanged
         TxtFrom2.Enabled = Not OptDiscrete2.Checked
         TxtTo2.Enabled = Not OptDiscrete2.Checked
-        ImgListFrom2.Enabled = False
-        ImgListTo2.Enabled = False
+        ImgListFrom2.Enabled = Not OptDiscrete2.Checked
+        ImgListTo2.Enabled = Not OptDiscrete2.Checked
         OptRange2.Checked = Not OptDiscrete2.Checked
         txtDiscrete2.Enabled = OptDiscrete2.Checked
         btnSelectItems2.Enabled = OptDiscrete2.Checked
@@ -461,8 +469,8 @@ Partial Public Class MoreReports
     Protected Sub OptDiscrete3_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptDiscrete3.CheckedChanged
         TxtFrom3.Enabled = Not OptDiscrete3.Checked
         TxtTo3.Enabled = Not OptDiscrete3.Checked
-        ImgListFrom3.Enabled = False
-        ImgListTo3.Enabled = False
+        ImgListFrom3.Enabled = Not OptDiscrete3.Checked
+        ImgListTo3.Enabled = Not OptDiscrete3.Checked
         OptRange3.Checked = Not OptDiscrete3.Checked
         txtDiscrete3.Enabled = OptDiscrete3.Checked
         btnSelectItems3.Enabled = OptDiscrete3.Checked
@@ -471,8 +479,8 @@ Partial Public Class MoreReports
     Protected Sub OptDiscrete4_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptDiscrete4.CheckedChanged
         TxtFrom4.Enabled = Not OptDiscrete4.Checked
         TxtTo4.Enabled = Not OptDiscrete4.Checked
-        ImgListFrom4.Enabled = False
-        ImgListTo4.Enabled = False
+        ImgListFrom4.Enabled = Not OptDiscrete4.Checked
+        ImgListTo4.Enabled = Not OptDiscrete4.Checked
         OptRange4.Checked = Not OptDiscrete4.Checked
         txtDiscrete4.Enabled = OptDiscrete4.Checked
         btnSelectItems4.Enabled = OptDiscrete4.Checked
@@ -485,8 +493,8 @@ Partial Public Class MoreReports
     Protected Sub OptRange1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptRange1.CheckedChanged
         TxtFrom1.Enabled = OptRange1.Checked
         TxtTo1.Enabled = OptRange1.Checked
-        ImgListFrom1.Enabled = True
-        ImgListTo1.Enabled = True
+        ImgListFrom1.Enabled = OptRange1.Checked
+        ImgListTo1.Enabled = OptRange1.Checked
         OptDiscrete1.Checked = Not OptRange1.Checked
         txtDiscrete1.Enabled = OptDiscrete1.Checked
         btnSelectItems1.Enabled = OptDiscrete1.Checked
