@@ -225,6 +225,7 @@ Partial Class MoreReports
                 lnkDeleteCustomReports.Visible = False
             End If
             chkLegacyView.Style.Add("display", "none")
+            chkPrivateMEMReport.Style.Add("display", "none")
         End If
 
         ' "return false" keeps the tab switch on the client. The server learns the tab from txtpnl
