@@ -198,16 +198,20 @@ Partial Public Class MoreReports
             ' A custom folder is added only in HOST mode. Comparing the two paths keeps the same
             ' folder from being listed twice when both settings point at one place.
             If Session("Mode") = "HOST" AndAlso Session("gs_CustomReportsPath") <> Session("ReportsPath") Then
-                Dim strCustomReportsDir As String = Session("gs_CustomReportsPath")
-                Dim strCustomReportsSubDirs() As String = System.IO.Directory.GetDirectories(strCustomReportsDir)
-                For Each strFolder In strCustomReportsSubDirs
-                    If strFolder.EndsWith("Custom Reports") Then
-                        ' The array grows by one slot, keeping its existing entries, so the
-                        ' matching folder can be appended at the end.
-                        ReDim Preserve dirList(dirList.Count)
-                        dirList(dirList.Count - 1) = strFolder
-                    End If
-                Next
+                Try
+                    Dim strCustomReportsDir As String = Session("gs_CustomReportsPath")
+                    Dim strCustomReportsSubDirs() As String = System.IO.Directory.GetDirectories(strCustomReportsDir)
+                    For Each strFolder In strCustomReportsSubDirs
+                        If strFolder.EndsWith("Custom Reports") Then
+                            ' The array grows by one slot, keeping its existing entries, so the
+                            ' matching folder can be appended at the end.
+                            ReDim Preserve dirList(dirList.Count)
+                            dirList(dirList.Count - 1) = strFolder
+                        End If
+                    Next
+                Catch
+                    ' A custom reports folder that cannot be read is skipped; the standard groups are still listed.
+                End Try
             End If
 
             For Each strDirectory In dirList
