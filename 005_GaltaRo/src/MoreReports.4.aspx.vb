@@ -102,8 +102,14 @@ Partial Public Class MoreReports
                                              "WHERE  ReportList.ReportFileName ='" & ls_CurrentFile.Split("\")(3).Replace("'", "''") & "' " & _
                                              "AND ReportControl.ReportID=ReportList.ReportID " & _
                                              "AND ReportControl.EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "';"
-                        ' Custom reports in host mode jump straight to showing the report without
+                        ' Custom reports in host mode are checked against ReportControl only, without
                         ' consulting the template security table.
+                        If CInt(gf_ExecuteQueryScalar(ls_SQLQuery, Session("cnGlobal"))) > 0 Then
+                            Alert.Show("You do not have permission to access this Report.", "alert", False, "MID", "Alert Panel")
+                            tv.SelectedNode.Selected = False
+                            lblReportName.Text = ""
+                            Exit Sub
+                        End If
                         GoTo CheckPermissions
                     End If
                 End If
@@ -254,7 +260,7 @@ l_GetFilter:
                         ' Template.rpt is never listed, whatever its casing.
                         If newchild.Value.ToUpper = "TEMPLATE.RPT" Then Continue For
 
-                        newchild.PopulateOnDemand = True
+                        newchild.PopulateOnDemand = False
                         nd.ChildNodes.Add(newchild)
                     Next
                 End If
