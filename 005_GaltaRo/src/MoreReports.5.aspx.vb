@@ -379,11 +379,11 @@ Partial Public Class MoreReports
         ' j + 38 is 140. Preserve keeps entries 1 to 102 and makes room for entries 103 to 140.
         ReDim Preserve arrMapping(j + 38)
         ReDim Preserve arrColumns(j + 38)
-        ReDim arrDate(121)
+        ReDim arrDate(j + 38)
 
-        ' The loop below runs from 1 to this value and reads arrDate(li_i). arrDate was sized to
-        ' 121, so raising this bound without resizing arrDate throws IndexOutOfRange.
-        li_NumTables = 121
+        ' The loop below runs from 1 to this value and reads arrDate(li_i). arrDate is sized to
+        ' the same bound, so raising this bound without resizing arrDate throws IndexOutOfRange.
+        li_NumTables = j + 38
         arrMapping(103) = Session("Client_CustomLabel") & " Manager"
         arrColumns(103) = "{Client.EmployeeID}"
 
@@ -519,6 +519,7 @@ Partial Public Class MoreReports
 
         For li_CounterA = 0 To ar_RptReportDocument.Database.Tables.Count - 1
 
+            li_TableExists = 0
             For li_CounterB = 0 To ldt_TablesList.Rows.Count - 1 'Added 11-21-2011
 
                 ' Column 2 of the OLE DB "Tables" schema is TABLE_NAME. The report's table name
@@ -629,8 +630,8 @@ Partial Public Class MoreReports
         cmbField6.SelectedValue = "None"
         '*****************************************************
 
-        ar_RptReportDocument.Dispose()
         ar_RptReportDocument.Close()
+        ar_RptReportDocument.Dispose()
         ar_RptReportDocument = Nothing
 
         ' ===== GROUPING MENU SELECTIONS (not 'None' entries) ------------
@@ -758,6 +759,12 @@ Partial Public Class MoreReports
 
 
 myErrorHandler:
+
+        If ar_RptReportDocument IsNot Nothing Then
+            ar_RptReportDocument.Close()
+            ar_RptReportDocument.Dispose()
+            ar_RptReportDocument = Nothing
+        End If
 
         ' 504 means the report file could not be loaded. Any other value reaches the generic
         ' message below with its number: 99 for a missing table, 0 for other errors.
