@@ -293,7 +293,7 @@ Partial Public Class MoreReports
                 strFieldValuesFilterStmt = "Select DISTINCT ParentProjectID + ' |. ' + Q.ProjectName AS ID "
                 ' Q is a second copy of Project, used only to look up the parent's name. DISTINCT
                 ' lists each parent once however many projects point to it.
-                strFieldValuesFilterStmt += " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NOT NULL OR ProjectIsPhase = 0 ;"
+                strFieldValuesFilterStmt += " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NULL OR ProjectIsPhase = 0 ;"
                 strFieldValues = "ParentProjectID" : strFieldValuesDesc = "ProjectName" : dbfield = "ID" : sReportField = "Name" : b_AddBlank = True
             Case "Fee Schedule ID", Session("gs_Project_CusLabels_0") & " Fee Schedule"
                 If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -804,7 +804,7 @@ Partial Public Class MoreReports
                         strOther = "Other5"
                         strTable = "TimeEntry"
                     Case Session("TECustomLabel") & " " & Session("gs_TimeEntry_CusLabels_6")
-                        strOther = "Other3"
+                        strOther = "Other6"
                         strTable = "TimeEntry"
                     Case "Time Expense Custom 1"
                         strOther = "TimeExpense.Other1"
@@ -838,7 +838,7 @@ Partial Public Class MoreReports
                     Case Session("ELCustomLabel") & " " & Session("gs_ExpenseLog_CusLabels_3") : strOther = "Other3"
                     Case Session("ELCustomLabel") & " " & Session("gs_ExpenseLog_CusLabels_4") : strOther = "Other4"
                     Case Session("ELCustomLabel") & " " & Session("gs_ExpenseLog_CusLabels_5") : strOther = "Other5"
-                    Case Session("ELCustomLabel") & " " & Session("gs_ExpenseLog_CusLabels_6") : strOther = "Other3"
+                    Case Session("ELCustomLabel") & " " & Session("gs_ExpenseLog_CusLabels_6") : strOther = "Other6"
                 End Select
                 strFieldValuesFilterStmt = "SELECT DISTINCT " & strOther & " AS ID FROM ExpenseLog "
                 strFieldValuesFilterStmt &= "WHERE (" & strOther & " IS NOT NULL) "
@@ -930,7 +930,9 @@ Partial Public Class MoreReports
                 ImageBttn = ImgListFrom4
                 ImageBttn2 = ImgListTo4
             Case "CMBFIELD7"
-                cmbFrom = cmbFrom6 : cmbTo = cmbTo6 : optList = OptRange5
+                ' Rows 5 and 6 have no range drop-downs on the page: their group fields are typed in
+                ' the text boxes. Lists of their own, never shown, keep row 4's drop-downs untouched.
+                cmbFrom = New DropDownList : cmbTo = New DropDownList : optList = OptRange5
                 optDisc = OptDiscrete5 : txtDisc = txtDiscrete5 : bttnListFrom = btnSelectItems5 : chk = chk7
                 fp_RemoveDataTbl("5")
                 txtfrom = TxtFrom5
@@ -938,7 +940,7 @@ Partial Public Class MoreReports
                 ImageBttn = ImgListFrom5
                 ImageBttn2 = ImgListTo5
             Case "CMBFIELD8"
-                cmbFrom = cmbFrom6 : cmbTo = cmbTo6 : optList = OptRange6
+                cmbFrom = New DropDownList : cmbTo = New DropDownList : optList = OptRange6
                 optDisc = OptDiscrete6 : txtDisc = txtDiscrete6 : bttnListFrom = btnSelectItems6 : chk = chk8
                 fp_RemoveDataTbl("6")
                 txtfrom = TxtFrom6
