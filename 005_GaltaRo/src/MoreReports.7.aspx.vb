@@ -66,6 +66,7 @@ Partial Public Class MoreReports
                 Case Else
                     Exit Function
             End Select
+            If vandor = "None" Then Exit Function
 
             Select Case FilterNum
                 Case 7
@@ -108,6 +109,7 @@ Partial Public Class MoreReports
             ff_CheckFilterStringParam_GROUP = v8
 
         Catch
+            Throw
 
         End Try
 
