@@ -8,8 +8,8 @@ Partial Public Class MoreReports
 
     Private Function ff_CheckFilterStringParam(ByRef FilterNum As Short,
 ByRef firstfilled As Short, ByRef ReportFile As String) As String
-        ' Any exception ends in the empty Catch. The function then returns "", because the result
-        ' is assigned only on the last line of the Try.
+        ' Any exception is passed on to the caller by the Catch. The result is assigned only on
+        ' the last line of the Try.
         Try
             Dim csFilterString As String = ""
             Dim csTables As String = ""
@@ -40,8 +40,7 @@ ByRef firstfilled As Short, ByRef ReportFile As String) As String
             Dim aFieldsArray2 As String()
             Dim aSearchField As String = ""
 
-            ' Every early exit returns "", whether from Case Else, an unfilled slot or an
-            ' exception.
+            ' Every early exit returns "", whether from Case Else or an unfilled slot.
             ff_CheckFilterStringParam = ""
 
             Dim aListSort() As String = New String() {
@@ -181,6 +180,7 @@ ByRef firstfilled As Short, ByRef ReportFile As String) As String
 
             ff_CheckFilterStringParam = qq
         Catch
+            Throw
         End Try
 
     End Function
