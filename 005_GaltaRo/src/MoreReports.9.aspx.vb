@@ -322,8 +322,8 @@ Partial Public Class MoreReports
                 l_string_Crystal_Field_Name = gf_GetReportFieldName(l_string_Report_Field_Name, l_string_Report_Field_DataType)
 
                 ' This compares as text, not as numbers, so "9" sorts after "10" and a 9-to-10
-                ' range is swapped here. The Boolean branch below orders its values numerically
-                ' again for that reason.
+                ' range is swapped here. The Boolean and Integer branches below order their values
+                ' numerically again for that reason.
                 If String.Compare(l_String_From, l_String_To) > 0 Then
                     l_string_hold_to = l_String_To
                     l_string_hold_from = l_String_From
@@ -372,6 +372,11 @@ Partial Public Class MoreReports
                     Else
                         If l_string_formatted_filter_string = "" Then
                             l_string_formatted_filter_string = l_string_formatted_filter_string & "("
+                        End If
+                        If CLng(l_String_From) > CLng(l_String_To) Then
+                            l_string_hold_to = l_String_To
+                            l_String_To = l_String_From
+                            l_String_From = l_string_hold_to
                         End If
                         ' Integer fields go into the formula unquoted, and CLng throws on
                         ' non-numeric text.
@@ -445,6 +450,7 @@ Partial Public Class MoreReports
             Dim cry_Tables As CrystalDecisions.ReportAppServer.DataDefModel.Tables
 
             Dim crReportDocument As ReportDocument = New CrystalDecisions.CrystalReports.Engine.ReportDocument()
+            Try
             crReportDocument.Load(ReportFile)
             Dim crISCDReportClientDocument As CrystalDecisions.ReportAppServer.ClientDoc.ISCDReportClientDocument
             crISCDReportClientDocument = crReportDocument.ReportClientDocument
@@ -470,8 +476,12 @@ SearchForField:
             ' Tables are matched by alias, so the report's table alias must equal the table part
             ' of the name.
             cry_Table_Number = cry_Tables.FindByAlias(l_string_table_name)
-            cry_Table = cry_Tables.Item(cry_Table_Number)
-            cry_Field_Number = cry_Table.DataFields.Find(l_string_field_name, CrystalDecisions.ReportAppServer.DataDefModel.CrFieldDisplayNameTypeEnum.crFieldDisplayNameName, CrystalDecisions.ReportAppServer.DataDefModel.CeLocale.ceLocaleEnglish)
+            If cry_Table_Number = -1 Then
+                cry_Field_Number = -1
+            Else
+                cry_Table = cry_Tables.Item(cry_Table_Number)
+                cry_Field_Number = cry_Table.DataFields.Find(l_string_field_name, CrystalDecisions.ReportAppServer.DataDefModel.CrFieldDisplayNameTypeEnum.crFieldDisplayNameName, CrystalDecisions.ReportAppServer.DataDefModel.CeLocale.ceLocaleEnglish)
+            End If
 
             ' On a miss, fp_VerifyCrystalDB is called on the document and the search repeats once,
             ' with the tables read again at the label. l_bool_reloaded stops a second retry, and a
@@ -488,6 +498,7 @@ SearchForField:
                 ff_CheckFilterCrystalNET = True
             End If
 
+            Finally
             ' This runs on both the found and not-found paths, so the loaded document is closed
             ' and disposed before returning.
             If crReportDocument IsNot Nothing Then
@@ -495,6 +506,7 @@ SearchForField:
                 crReportDocument.Dispose()
                 crReportDocument = Nothing
             End If
+            End Try
         End If
 
         Exit Function
