@@ -476,7 +476,7 @@ Partial Class Report_View
 
             End With
 
-            With oConnInfos.Item(0).Attributes
+            With oConnInfos.Item(iConnCount).Attributes
 
                 If fs_ArchiveConnectString = "" Then
                     .Item("QE_DatabaseName") = Session("gs_InitialCatalog")
@@ -671,7 +671,7 @@ Partial Class Report_View
                     lp_ErrorText = lp_ErrorText & TheFile & ControlChars.Lf & ControlChars.Lf
                     lp_ErrorText = lp_ErrorText + " Please make sure the Project or Global settings are pointing" + ControlChars.Lf
                     lp_ErrorText = lp_ErrorText + " to the correct file." + ControlChars.Lf + ControlChars.Lf
-                    Return lp_ErrorText
+                    Return ""
 
                 End If
             End If
@@ -1179,7 +1179,7 @@ Partial Class Report_View
                     Return "Expense Log Flag 2"
                 Case "ELFlag3".ToUpper
                     Return "Expense Log Flag 3"
-                Case "ELPosted}".ToUpper
+                Case "ELPosted".ToUpper
                     Return "Expense Approved"
                 Case "ProjectID".ToUpper
                     Return "Project ID"
@@ -1437,6 +1437,10 @@ Partial Class Report_View
             Dim ReportObjects1 As New ArrayList
             index1 = Me.lblReportIndex.Text
             ReportObjects1 = CType(Session("ReportObjects"), ArrayList)
+            If ReportObjects1 Is Nothing Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Report_View), "Alert Message", "<script language=Javascript> alert('Your session was expired. Please reopen your Report/Invoice.' ); </script>")
+                Exit Sub
+            End If
             objReport1 = CType(ReportObjects1(CInt(index1)), ReportDocument)
             CrystalReportViewer1.ReportSource = objReport1
             If CrystalReportViewer1.ReportSource Is Nothing Then
