@@ -160,11 +160,11 @@ Partial Public Class MoreReports
                 Case "Time Expense Type"
                     li_CustomValues = -1
                     If lb_IsJet = True Then
-                        ls_MStrSQL = "SELECT DISTINCT IIF(DataTbl='TE','" & Session("TECustomLabel") & "','" & Session("ELCustomLabel") & "') AS [Time Expense Type],Datatbl"
+                        ls_MStrSQL = "SELECT DISTINCT IIF(DataTbl='TE','" & (Session("TECustomLabel") & "").Replace("'", "''") & "','" & (Session("ELCustomLabel") & "").Replace("'", "''") & "') AS [Time Expense Type],Datatbl"
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
                         ls_MStrSQL += " FROM TimeExpense;"
                     Else
-                        ls_MStrSQL = "SELECT DISTINCT CASE  WHEN DataTbl='TE' THEN '" & Session("TECustomLabel") & "' ELSE '" & Session("ELCustomLabel") & "' END AS [Time Expense Type],Datatbl"
+                        ls_MStrSQL = "SELECT DISTINCT CASE  WHEN DataTbl='TE' THEN '" & (Session("TECustomLabel") & "").Replace("'", "''") & "' ELSE '" & (Session("ELCustomLabel") & "").Replace("'", "''") & "' END AS [Time Expense Type],Datatbl"
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
                         ls_MStrSQL += " FROM TimeExpense;"
                     End If
@@ -207,8 +207,7 @@ Partial Public Class MoreReports
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
                         ls_MStrSQL += "FROM Expense ORDER BY ExpID;"
                     End If
-                Case "Exp Log Flag 1"
-                Case (Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag1"))
+                Case "Exp Log Flag 1", (Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag1"))
                     li_CustomValues = -1
                     li_IsNumericValue = -1
                     If lb_IsJet = True Then
@@ -272,7 +271,7 @@ Partial Public Class MoreReports
                 Case "Parent " & Session("gs_Project_CusLabels_0") & " ID"
                     ls_MStrSQL = "Select DISTINCT ParentProjectID AS [Parent Project ID],Q.ProjectName AS Name"
                     ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
-                    ls_MStrSQL += " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NOT NULL OR ProjectIsPhase = 0 ;"
+                    ls_MStrSQL += " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NULL OR ProjectIsPhase = 0 ;"
                 Case "Fee Schedule ID", Session("gs_Project_CusLabels_0") & " Fee Schedule"
                     ls_MStrSQL = "SELECT FSID AS [Fee Schedule ID], FSName AS Name"
                     ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
@@ -963,6 +962,7 @@ Partial Public Class MoreReports
                         ls_MStrSQL += " WHEN  10 THEN 'CCCREDIT' "
                         ls_MStrSQL += "WHEN 11 THEN 'Discount' "
                         ls_MStrSQL += "WHEN 12 THEN   'Invoice' "
+                        ls_MStrSQL += "WHEN 13 THEN 'ITEMRCPT' "
                         ls_MStrSQL += "WHEN 14 THEN 'LIABCHK' "
                         ls_MStrSQL += "WHEN 15 THEN   'PAYCHK' "
                         ls_MStrSQL += "WHEN 16 THEN  'Payment'  "
@@ -999,6 +999,7 @@ Partial Public Class MoreReports
                     Else
                         ls_MStrSQL = "Select DISTINCT CASE PrintStatus "
                         ls_MStrSQL += "WHEN  -1 THEN 'Yes' "
+                        ls_MStrSQL += "WHEN 1 THEN 'Yes' "
                         ls_MStrSQL += "WHEN 0 THEN 'No' "
                         ls_MStrSQL += "END "
                         ls_MStrSQL += " AS [To Print],PrintStatus"
@@ -1014,14 +1015,14 @@ Partial Public Class MoreReports
                     li_CustomValues = -1
                     li_IsNumericValue = -1
                     If lb_IsJet = True Then
-                        ls_MStrSQL = "Select DISTINCT SWITCH(PayeeType=0,'" & Session("VNDRCustonLabel") & "',PayeeType=1,'" & Session("gs_Employee_CusLabels_0") & "',PayeeType=2,'" & Session("Client_CustomLabel") & "') AS [Payee Type],PayeeType"
+                        ls_MStrSQL = "Select DISTINCT SWITCH(PayeeType=0,'" & (Session("VNDRCustonLabel") & "").Replace("'", "''") & "',PayeeType=1,'" & (Session("gs_Employee_CusLabels_0") & "").Replace("'", "''") & "',PayeeType=2,'" & (Session("Client_CustomLabel") & "").Replace("'", "''") & "') AS [Payee Type],PayeeType"
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
                         ls_MStrSQL += "FROM APTransactionTable WHERE PayeeType IS NOT NULL  "
                     Else
                         ls_MStrSQL = "Select DISTINCT CASE PayeeType "
-                        ls_MStrSQL += "WHEN  0 THEN '" & Session("VNDRCustonLabel") & "' "
-                        ls_MStrSQL += "WHEN 1 THEN '" & Session("gs_Employee_CusLabels_0") & "' "
-                        ls_MStrSQL += "WHEN 2 THEN '" & Session("Client_CustomLabel") & "' "
+                        ls_MStrSQL += "WHEN  0 THEN '" & (Session("VNDRCustonLabel") & "").Replace("'", "''") & "' "
+                        ls_MStrSQL += "WHEN 1 THEN '" & (Session("gs_Employee_CusLabels_0") & "").Replace("'", "''") & "' "
+                        ls_MStrSQL += "WHEN 2 THEN '" & (Session("Client_CustomLabel") & "").Replace("'", "''") & "' "
                         ls_MStrSQL += "END "
                         ls_MStrSQL += " AS [Payee Type],PayeeType"
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
@@ -1031,14 +1032,14 @@ Partial Public Class MoreReports
                     li_CustomValues = -1
                     li_IsNumericValue = -1
                     If lb_IsJet = True Then
-                        ls_MStrSQL = "Select DISTINCT SWITCH(DepositorType=0,'" & Session("VNDRCustonLabel") & "',DepositorType=1,'" & Session("gs_Employee_CusLabels_0") & "',DepositorType=2,'" & Session("Client_CustomLabel") & "') AS [Depositor Type],DepositorType"
+                        ls_MStrSQL = "Select DISTINCT SWITCH(DepositorType=0,'" & (Session("VNDRCustonLabel") & "").Replace("'", "''") & "',DepositorType=1,'" & (Session("gs_Employee_CusLabels_0") & "").Replace("'", "''") & "',DepositorType=2,'" & (Session("Client_CustomLabel") & "").Replace("'", "''") & "') AS [Depositor Type],DepositorType"
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
                         ls_MStrSQL += "FROM DepositDetails WHERE DepositorType IS NOT NULL "
                     Else
                         ls_MStrSQL = "Select DISTINCT CASE DepositorType "
-                        ls_MStrSQL += "WHEN  0 THEN '" & Session("VNDRCustonLabel") & "' "
-                        ls_MStrSQL += "WHEN 1 THEN '" & Session("gs_Employee_CusLabels_0") & "' "
-                        ls_MStrSQL += "WHEN 2 THEN '" & Session("Client_CustomLabel") & "' "
+                        ls_MStrSQL += "WHEN  0 THEN '" & (Session("VNDRCustonLabel") & "").Replace("'", "''") & "' "
+                        ls_MStrSQL += "WHEN 1 THEN '" & (Session("gs_Employee_CusLabels_0") & "").Replace("'", "''") & "' "
+                        ls_MStrSQL += "WHEN 2 THEN '" & (Session("Client_CustomLabel") & "").Replace("'", "''") & "' "
                         ls_MStrSQL += "END "
                         ls_MStrSQL += " AS [Depositor Type],DepositorType"
                         ls_MStrSQL += ",0 As Sel, " & pComboOrder & " as ComboOrder, " & li_CustomValues & " as CustomValues, " & li_IsNumericValue & " as IsNumericValue "
