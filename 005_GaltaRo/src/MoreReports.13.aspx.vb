@@ -402,13 +402,13 @@ Partial Public Class MoreReports
 
     ''' <summary>
     ''' Switching set 5 to a range enables the From/To boxes and disables the discrete list box and
-    ''' its picker. The list images are enabled without regard to the radio state.
+    ''' its picker. The list images follow the radio state.
     ''' </summary>
     Protected Sub OptRange5_CheckedChanged(sender As Object, e As EventArgs) Handles OptRange5.CheckedChanged
         TxtFrom5.Enabled = OptRange5.Checked
         TxtTo5.Enabled = OptRange5.Checked
-        ImgListFrom5.Enabled = True
-        ImgListTo5.Enabled = True
+        ImgListFrom5.Enabled = OptRange5.Checked
+        ImgListTo5.Enabled = OptRange5.Checked
         ' Sets the partner radio explicitly, so exactly one of range and discrete stays checked
         ' after this postback.
         OptDiscrete5.Checked = Not OptRange5.Checked
@@ -427,8 +427,8 @@ Partial Public Class MoreReports
     Protected Sub OptRange6_CheckedChanged(sender As Object, e As EventArgs) Handles OptRange6.CheckedChanged
         TxtFrom6.Enabled = OptRange6.Checked
         TxtTo6.Enabled = OptRange6.Checked
-        ImgListFrom6.Enabled = True
-        ImgListTo6.Enabled = True
+        ImgListFrom6.Enabled = OptRange6.Checked
+        ImgListTo6.Enabled = OptRange6.Checked
         OptDiscrete6.Checked = Not OptRange6.Checked
         txtDiscrete6.Enabled = OptDiscrete6.Checked
         btnSelectItems6.Enabled = OptDiscrete6.Checked
@@ -445,8 +445,8 @@ Partial Public Class MoreReports
     Protected Sub OptDiscrete5_CheckedChanged(sender As Object, e As EventArgs) Handles OptDiscrete5.CheckedChanged
         TxtFrom5.Enabled = Not OptDiscrete5.Checked
         TxtTo5.Enabled = Not OptDiscrete5.Checked
-        ImgListFrom5.Enabled = False
-        ImgListTo5.Enabled = False
+        ImgListFrom5.Enabled = Not OptDiscrete5.Checked
+        ImgListTo5.Enabled = Not OptDiscrete5.Checked
         ' Keeps the pair exclusive from this side as well. The two handlers must leave the
         ' controls in opposite states, because either one can run when the user flips the option.
         OptRange5.Checked = Not OptDiscrete5.Checked
@@ -460,8 +460,8 @@ Partial Public Class MoreReports
     Protected Sub OptDiscrete6_CheckedChanged(sender As Object, e As EventArgs) Handles OptDiscrete6.CheckedChanged
         TxtFrom6.Enabled = Not OptDiscrete6.Checked
         TxtTo6.Enabled = Not OptDiscrete6.Checked
-        ImgListFrom6.Enabled = False
-        ImgListTo6.Enabled = False
+        ImgListFrom6.Enabled = Not OptDiscrete6.Checked
+        ImgListTo6.Enabled = Not OptDiscrete6.Checked
         OptRange6.Checked = Not OptDiscrete6.Checked
         txtDiscrete6.Enabled = OptDiscrete6.Checked
         btnSelectItems6.Enabled = OptDiscrete6.Checked
