@@ -1065,8 +1065,9 @@ Partial Public Class MoreReports
             End If
 
         Catch ex As Exception
+            Alert.Show("The report filters could not be loaded: " & ex.Message, "alert", False, "MID", "Alert Panel")
         Finally
-            ' This runs on every path, including the early Exit Sub and a swallowed exception. The
+            ' This runs on every path, including the early Exit Sub and an exception. The
             ' report document is closed and disposed, and the wait panel is hidden, however the
             ' method ends.
             xReportDoc.Close()
