@@ -72,6 +72,7 @@ Partial Public Class MoreReports
             'MM_368(End)
 
         Catch
+            Throw
         End Try
 
     End Sub
