@@ -212,7 +212,7 @@ Partial Public Class MoreReports
                 ls_FieldName = cmbField7.SelectedItem.Text
                 ls_FieldID = cmbField7.ID
                 ls_SelectItemOrder = "_SelectItem5"
-                OptRange4.Checked = False
+                OptRange5.Checked = False
                 TxtFrom5.Enabled = False
                 TxtTo5.Enabled = False
                 ImgListFrom5.Enabled = False
