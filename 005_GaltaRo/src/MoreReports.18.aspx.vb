@@ -55,16 +55,15 @@ Partial Public Class MoreReports
             dtrSC(0)("Q1On") = CInt(chk1.Checked)
             dtrSC(0)("Q1And") = CInt(opt1a.Checked)
             dtrSC(0)("Q1Field") = IIf(cmbField1.SelectedValue = "None", "", cmbField1.SelectedValue)
-            ' CDate throws on text that is not a date. That happens before any column is written,
-            ' so the row stays unchanged.
-            dtrSC(0)("Q1From") = gf_ConvertDateToString(CDate(txtDateFrom1.Text).Day, CDate(txtDateFrom1.Text).Month, CDate(txtDateFrom1.Text).Year)
-            dtrSC(0)("Q1To") = gf_ConvertDateToString(CDate(txtDateTo1.Text).Day, CDate(txtDateTo1.Text).Month, CDate(txtDateTo1.Text).Year)
+            ' A date box whose text is empty or not a valid date is stored as an empty string.
+            If IsDate(txtDateFrom1.Text) Then dtrSC(0)("Q1From") = gf_ConvertDateToString(CDate(txtDateFrom1.Text).Day, CDate(txtDateFrom1.Text).Month, CDate(txtDateFrom1.Text).Year) Else dtrSC(0)("Q1From") = ""
+            If IsDate(txtDateTo1.Text) Then dtrSC(0)("Q1To") = gf_ConvertDateToString(CDate(txtDateTo1.Text).Day, CDate(txtDateTo1.Text).Month, CDate(txtDateTo1.Text).Year) Else dtrSC(0)("Q1To") = ""
             dtrSC(0)("Q2On") = CInt(chk2.Checked)
             dtrSC(0)("Q2And") = CInt(opt2a.Checked)
 
             dtrSC(0)("Q2Field") = IIf(cmbField2.SelectedValue = "None", "", cmbField2.SelectedValue)
-            dtrSC(0)("Q2From") = gf_ConvertDateToString(CDate(txtDateFrom2.Text).Day, CDate(txtDateFrom2.Text).Month, CDate(txtDateFrom2.Text).Year)
-            dtrSC(0)("Q2To") = gf_ConvertDateToString(CDate(txtDateTo2.Text).Day, CDate(txtDateTo2.Text).Month, CDate(txtDateTo2.Text).Year)
+            If IsDate(txtDateFrom2.Text) Then dtrSC(0)("Q2From") = gf_ConvertDateToString(CDate(txtDateFrom2.Text).Day, CDate(txtDateFrom2.Text).Month, CDate(txtDateFrom2.Text).Year) Else dtrSC(0)("Q2From") = ""
+            If IsDate(txtDateTo2.Text) Then dtrSC(0)("Q2To") = gf_ConvertDateToString(CDate(txtDateTo2.Text).Day, CDate(txtDateTo2.Text).Month, CDate(txtDateTo2.Text).Year) Else dtrSC(0)("Q2To") = ""
 
             dtrSC(0)("Q3On") = CInt(chk3.Checked)
             dtrSC(0)("Q4On") = CInt(chk4.Checked)
@@ -98,18 +97,20 @@ Partial Public Class MoreReports
             Dim _filterFieldName As String = ""
             Dim _elements As String()
             ' Only values containing "^" are stored. Element 1 is swapped for
-            ' gf_GetReportFieldName's result, e.g. "A^B^C" becomes "A^" & name & "^C". Replace
-            ' changes every occurrence of that text in the value.
+            ' gf_GetReportFieldName's result, e.g. "A^B^C" becomes "A^" & name & "^C". The other
+            ' elements are kept as they are.
             If cmbField7.SelectedValue <> "None" AndAlso cmbField7.SelectedValue.Contains("^") Then
                 _elements = cmbField7.SelectedValue.Split("^")
-                _filterFieldName = cmbField7.SelectedValue.ToString.Replace(_elements(1), gf_GetReportFieldName(_elements(1), ""))
+                _elements(1) = gf_GetReportFieldName(_elements(1), "")
+                _filterFieldName = String.Join("^", _elements)
                 dtrSC(0)("Q7Field") = _filterFieldName
             Else
                 dtrSC(0)("Q7Field") = ""
             End If
             If cmbField8.SelectedValue <> "None" AndAlso cmbField8.SelectedValue.Contains("^") Then
                 _elements = cmbField8.SelectedValue.Split("^")
-                _filterFieldName = cmbField8.SelectedValue.ToString.Replace(_elements(1), gf_GetReportFieldName(_elements(1), ""))
+                _elements(1) = gf_GetReportFieldName(_elements(1), "")
+                _filterFieldName = String.Join("^", _elements)
                 dtrSC(0)("Q8Field") = _filterFieldName
             Else
                 dtrSC(0)("Q8Field") = ""
@@ -239,6 +240,7 @@ Partial Public Class MoreReports
                     dadSC.Update(dstSC.Tables("Qry"))
                 End If
             Catch ex As Exception
+                Alert.Show("The report could not be saved: " & ex.Message, "alert", False, "MID", "Alert Panel")
             End Try
         End If
     End Sub
@@ -301,7 +303,7 @@ Partial Public Class MoreReports
                     ' "Sales\x.rpt".
                     rptFileName = tvMemorized.SelectedNode.Value.Substring(tvMemorized.SelectedNode.Value.IndexOf("\") + 1, tvMemorized.SelectedNode.Value.Length - (tvMemorized.SelectedNode.Value.IndexOf("\") + 1))
                     dr = gf_GetDataRows("SELECT ReportID, Description FROM ReportList WHERE ReportFileName='" & rptFileName.Replace("'", "''") & "';")
-                    If dr.Count > 0 Then
+                    If dr IsNot Nothing AndAlso dr.Count > 0 Then
                         pReportID = dr(0)(0).ToString & ""
                         txtReportDescription.Text = dr(0)(1) & ""
                     End If
@@ -336,7 +338,11 @@ Partial Public Class MoreReports
 
             End If
         Catch ex As Exception
-
+            ViewState("pReportID") = ""
+            ViewState("IsSelectedFavorite") = False
+            lnkFavorite.ToolTip = "Add report to Favorite list"
+            lnkFavorite.Style.Remove("font-weight")
+            Alert.Show("The report details could not be loaded: " & ex.Message, "alert", False, "MID", "Alert Panel")
         End Try
     End Sub
 
