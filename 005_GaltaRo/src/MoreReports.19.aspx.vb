@@ -24,7 +24,7 @@ Partial Public Class MoreReports
             lCond = ""
 
             If lsNodeValue.Contains(".rpt") Then
-                lCond = "QueryName=" + "'" + gf_CleanString(tvMemorized.SelectedNode.Text) + "';"
+                lCond = "QueryID=" + "'" + gf_CleanString(lsNodeValue.Split("\")(0)) + "';"
             Else
                 lCond = "MemorizedGroup=" + "'" + gf_CleanString(tvMemorized.SelectedNode.Text) + "';"
             End If
