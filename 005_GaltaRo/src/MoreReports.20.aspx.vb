@@ -88,15 +88,14 @@ Partial Public Class MoreReports
             lrRow("Q1And") = CInt(opt1a.Checked)
             ' The "None" choice is stored as an empty string.
             lrRow("Q1Field") = IIf(cmbField1.SelectedValue = "None", "", cmbField1.SelectedValue)
-            ' CDate throws on empty or non-date text and nothing here catches it, so all four date
-            ' boxes must hold valid dates even when their filter is switched off.
-            lrRow("Q1From") = gf_ConvertDateToString(CDate(txtDateFrom1.Text).Day, CDate(txtDateFrom1.Text).Month, CDate(txtDateFrom1.Text).Year)
-            lrRow("Q1To") = gf_ConvertDateToString(CDate(txtDateTo1.Text).Day, CDate(txtDateTo1.Text).Month, CDate(txtDateTo1.Text).Year)
+            ' A date box whose text is empty or not a valid date is stored as an empty string.
+            If IsDate(txtDateFrom1.Text) Then lrRow("Q1From") = gf_ConvertDateToString(CDate(txtDateFrom1.Text).Day, CDate(txtDateFrom1.Text).Month, CDate(txtDateFrom1.Text).Year) Else lrRow("Q1From") = ""
+            If IsDate(txtDateTo1.Text) Then lrRow("Q1To") = gf_ConvertDateToString(CDate(txtDateTo1.Text).Day, CDate(txtDateTo1.Text).Month, CDate(txtDateTo1.Text).Year) Else lrRow("Q1To") = ""
             lrRow("Q2On") = CInt(chk2.Checked)
             lrRow("Q2And") = CInt(opt2a.Checked)
             lrRow("Q2Field") = IIf(cmbField2.SelectedValue = "None", "", cmbField2.SelectedValue)
-            lrRow("Q2From") = gf_ConvertDateToString(CDate(txtDateFrom2.Text).Day, CDate(txtDateFrom2.Text).Month, CDate(txtDateFrom2.Text).Year)
-            lrRow("Q2To") = gf_ConvertDateToString(CDate(txtDateTo2.Text).Day, CDate(txtDateTo2.Text).Month, CDate(txtDateTo2.Text).Year)
+            If IsDate(txtDateFrom2.Text) Then lrRow("Q2From") = gf_ConvertDateToString(CDate(txtDateFrom2.Text).Day, CDate(txtDateFrom2.Text).Month, CDate(txtDateFrom2.Text).Year) Else lrRow("Q2From") = ""
+            If IsDate(txtDateTo2.Text) Then lrRow("Q2To") = gf_ConvertDateToString(CDate(txtDateTo2.Text).Day, CDate(txtDateTo2.Text).Month, CDate(txtDateTo2.Text).Year) Else lrRow("Q2To") = ""
             lrRow("Q3On") = CInt(chk3.Checked)
             lrRow("Q4On") = CInt(chk4.Checked)
             lrRow("Q5On") = CInt(chk5.Checked)
@@ -125,11 +124,11 @@ Partial Public Class MoreReports
             Dim lsReportName() As String
             If cmbField7.SelectedValue <> "None" Then
                 ' Values without a caret are stored as empty. For "A^B" the second segment is
-                ' swapped for gf_GetReportFieldName("B"). Replace acts on the whole value, so
-                ' matching text in the first segment changes too.
+                ' swapped for gf_GetReportFieldName("B"); the other segments are kept as they are.
                 If cmbField7.SelectedValue.Contains("^") Then
                     lsReportName = cmbField7.SelectedValue.Split("^")
-                    lsFieldName = cmbField7.SelectedValue.ToString.Replace(lsReportName(1), gf_GetReportFieldName(lsReportName(1), ""))
+                    lsReportName(1) = gf_GetReportFieldName(lsReportName(1), "")
+                    lsFieldName = String.Join("^", lsReportName)
                     lrRow("Q7Field") = lsFieldName
                 Else
                     lrRow("Q7Field") = ""
@@ -140,7 +139,8 @@ Partial Public Class MoreReports
             If cmbField8.SelectedValue <> "None" Then
                 If cmbField8.SelectedValue.Contains("^") Then
                     lsReportName = cmbField8.SelectedValue.Split("^")
-                    lsFieldName = cmbField8.SelectedValue.ToString.Replace(lsReportName(1), gf_GetReportFieldName(lsReportName(1), ""))
+                    lsReportName(1) = gf_GetReportFieldName(lsReportName(1), "")
+                    lsFieldName = String.Join("^", lsReportName)
                     lrRow("Q8Field") = lsFieldName
                 Else
                     lrRow("Q8Field") = ""
@@ -290,10 +290,9 @@ Partial Public Class MoreReports
             ' Clear out reports filter table for standard reports, if the employee has more than 100 rows in Query table
             ' Currently, this table is mainly used to store last filter settings
             If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Query WHERE IsSystemFilter=" & lnIsSystemFilter & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "';", Session("cnGlobal"), "") > 100 Then
-                ' One pass runs per save, using the ReportID of this user's oldest row by
-                ' CreatedOn. That oldest row always matches its own ID, so each pass removes at
-                ' least one row.
-                lsQuery = "DELETE T FROM Query T WHERE ReportID IN ( SELECT TOP 1 ReportID FROM Query WHERE IsSystemFilter=" & lnIsSystemFilter & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' ORDER BY CreatedOn );"
+                ' One pass runs per save and removes this user's oldest row of this filter kind by
+                ' CreatedOn.
+                lsQuery = "DELETE T FROM Query T WHERE QueryID IN ( SELECT TOP 1 QueryID FROM Query WHERE IsSystemFilter=" & lnIsSystemFilter & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' ORDER BY CreatedOn );"
                 gf_ExecuteQuery(Session("cnGlobal"), lsQuery)
             End If
 
