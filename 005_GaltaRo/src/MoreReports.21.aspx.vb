@@ -12,6 +12,12 @@ Imports System.Web.Script.Serialization
 Partial Public Class MoreReports
     Inherits System.Web.UI.Page
 
+    Private Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+        ' gp_HandleSessionTimeout keeps the session's connection strings and passwords in the view
+        ' state, so it is always sent encrypted.
+        ViewStateEncryptionMode = ViewStateEncryptionMode.Always
+    End Sub
+
 #Region "Saved filters Code in Report Center "
 
 
@@ -80,7 +86,7 @@ Partial Public Class MoreReports
             End If
             Session("ReportCenterMemDT") = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), lvs_SQL, True)
         Catch ex As Exception
-
+            Alert.Show("The report lists could not be loaded: " & ex.Message, "alert", False, "MID", "Alert Panel")
         End Try
     End Sub
 
@@ -280,7 +286,7 @@ Partial Public Class MoreReports
             fp_SelectTreeNode(pReportFileName)
 
         Catch ex As Exception
-
+            Alert.Show("The report could not be selected: " & ex.Message, "alert", False, "MID", "Alert Panel")
         End Try
     End Sub
 
