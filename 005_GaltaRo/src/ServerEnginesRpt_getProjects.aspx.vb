@@ -64,7 +64,7 @@ Public Class ServerEnginesRpt_getProjects
 		
 		' Doubling single quotes keeps the typed text inside the quoted literal. The trailing %
 		' makes this a prefix match.
-		m_DV.RowFilter = "ProjectID Like '" & m_InputDataString.Replace("'", "''") & "%'"
+		m_DV.RowFilter = "ProjectID Like '" & EscapeLikeValue(m_InputDataString).Replace("'", "''") & "%'"
 
 		m_DV1 = m_DV
 		
@@ -110,5 +110,19 @@ Public Class ServerEnginesRpt_getProjects
 		jsnwriter.WriteEndArray()
 
     End Sub
+
+	' Wraps bracket and wildcard characters in brackets so they match literally in a Like filter.
+	Private Function EscapeLikeValue(ByVal value As String) As String
+		Dim sb As New System.Text.StringBuilder()
+		For Each c As Char In value
+			Select Case c
+				Case "["c, "]"c, "*"c, "%"c
+					sb.Append("[").Append(c).Append("]")
+				Case Else
+					sb.Append(c)
+			End Select
+		Next
+		Return sb.ToString()
+	End Function
 
 End Class
