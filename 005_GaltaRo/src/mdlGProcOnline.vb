@@ -135,8 +135,10 @@ Module mdlGProcOnline
     Public Function gf_CleanReportFilePathName(ByVal pReportFilePathName As String) As String
         Dim ls_ReportFileName As String = ""
         If Not String.IsNullOrEmpty(pReportFilePathName) Or Not String.IsNullOrWhiteSpace(pReportFilePathName) Then
-            If pReportFilePathName.Contains("\") AndAlso pReportFilePathName.Contains(".") Then
+            If pReportFilePathName.Contains("\") AndAlso pReportFilePathName.LastIndexOf(".") > pReportFilePathName.LastIndexOf("\") Then
                 ls_ReportFileName = pReportFilePathName.Substring(pReportFilePathName.LastIndexOf("\") + 1, pReportFilePathName.LastIndexOf(".") - pReportFilePathName.LastIndexOf("\") - 1)
+            ElseIf pReportFilePathName.Contains("\") AndAlso pReportFilePathName.Contains(".") Then
+                ls_ReportFileName = pReportFilePathName.Substring(pReportFilePathName.LastIndexOf("\") + 1)
             Else
                 ls_ReportFileName = pReportFilePathName
             End If
@@ -222,7 +224,7 @@ Module mdlGProcOnline
             If ViewState("saUID") = "" Then _
                 ViewState.Add("saUID", HttpContext.Current.Session("gs_saUID"))
             If ViewState("saPWD") = "" Then _
-                ViewState.Add("saPWD", HttpContext.Current.Session("gs_saUID"))
+                ViewState.Add("saPWD", HttpContext.Current.Session("gs_saPWD"))
 
             ViewState.Add("UseWinAuth", HttpContext.Current.Session("UseWinAuth"))
 
@@ -290,6 +292,7 @@ Module mdlGProcOnline
             Catch ex As Exception
 
             End Try
+            lsWebIISAppURL = lsHostAppURL
         Else
             lsHostAppURL = pCustomRedirectLocation
             lsWebIISAppURL = pCustomRedirectLocation
