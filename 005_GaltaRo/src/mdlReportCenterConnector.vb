@@ -163,7 +163,7 @@ Friend Module mdlReportCenterConnector
                 System.Web.HttpContext.Current.Session("gs_saPWD") = li_SBConn.Password
                 System.Web.HttpContext.Current.Session("UseWinAuth") = li_SBConn.IntegratedSecurity
                 System.Web.HttpContext.Current.Session("gs_ConnectString") = "Provider=SQLOLEDB;Data Source=" & System.Web.HttpContext.Current.Session("gs_ServerName") & ";Initial Catalog=" & System.Web.HttpContext.Current.Session("gs_InitialCatalog") _
-                   & ";User ID=" & System.Web.HttpContext.Current.Session("gs_saUID") & ";Password=" & System.Web.HttpContext.Current.Session("gs_saPWD")
+                   & If(li_SBConn.IntegratedSecurity, ";Integrated Security=SSPI", ";User ID=" & System.Web.HttpContext.Current.Session("gs_saUID") & ";Password=" & System.Web.HttpContext.Current.Session("gs_saPWD"))
             Else
                 Dim li_OleDBConn As New OleDbConnectionStringBuilder(System.Web.HttpContext.Current.Session("gs_ConnectString"))
                 System.Web.HttpContext.Current.Session("gs_ServerName") = ""
