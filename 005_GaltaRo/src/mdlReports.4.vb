@@ -131,6 +131,8 @@ Partial Public Module mdlReports
             If myReportDocument.Database.Tables.Count = 0 Then
                 ls_RetMsg = "This Report cannot be previewed as it has no tables."
                 gp_PrintReportNET = ls_RetMsg
+                myReportDocument.Close()
+                myReportDocument.Dispose()
                 Exit Function
             End If
 
@@ -631,8 +633,8 @@ Partial Public Module mdlReports
             If DsFilters IsNot Nothing Then       ' Filters from Filter Form
                 If (gp_SetParameters_RASAPI(myReportDocument, DsFilters) = False) Then        'FilterDs Processing
                     DsFilters.Dispose()
-                    myReportDocument.Dispose()
                     myReportDocument.Close()
+                    myReportDocument.Dispose()
                     Dim message As String = ""
                     message = HttpContext.Current.Session("gs_MyProductName") + " enforces a limit of 250 discrete items for Reports filtering on a MS Access database. \n"
                     message += "To view this report, either decrease the number of filters selected or upsize to a MS SQL Server database.\n \n"
@@ -695,7 +697,7 @@ Partial Public Module mdlReports
                         ToList = emailList(0)
                     End If
 
-                    If emailList.Length > 1 Then
+                    If emailList.Length > 2 Then
                         CcList = emailList(2)
                     End If
 
@@ -781,6 +783,11 @@ Partial Public Module mdlReports
         Catch ex As Exception
             gp_ExceptionHandler(ex, False)
             gp_PrintReportNET = ex.Message.ToString
+            If Not (myReportDocument Is Nothing) Then
+                myReportDocument.Close()
+                myReportDocument.Dispose()
+                myReportDocument = Nothing
+            End If
             Exit Function
         Finally
 
