@@ -35,6 +35,7 @@ Partial Public Class GlobalEmail
 
         'Set the Report Names list
         Dim lstrReportArray() As String = {"Statement(by project).rpt", "Statement(by project) Complete.rpt", "Statement(by client).rpt", "Statement(by client) Complete.rpt", "Statement(detail).rpt"}
+        Array.Sort(lstrReportArray)
         If Request.Form.Item("hid_f") <> Nothing Then
             If Request.Form.Item("hid_f") = "1" Then
                 Call fp_Build_Automatic_Attachments(Request.Params("pInvNumber"), txtAttachment)
@@ -55,7 +56,7 @@ Partial Public Class GlobalEmail
             If Not Request.QueryString("FullFileName") = Nothing Then
                 If Request.QueryString("FullFileName").Substring(Request.QueryString("FullFileName").LastIndexOf("\") + 1).ToUpper.EndsWith(".RPC") Then
                     txtMessage.Text = gf_GetSettings(Session("cnGlobal"), UCase(Session("gs_UserID")) & "_EMAIL_MESSAGE", "", True, "")
-                ElseIf Array.BinarySearch(lstrReportArray, Request.QueryString("FullFileName").Substring(Request.QueryString("FullFileName").LastIndexOf("\") + 1)) > 0 Then
+                ElseIf Array.BinarySearch(lstrReportArray, Request.QueryString("FullFileName").Substring(Request.QueryString("FullFileName").LastIndexOf("\") + 1)) > -1 Then
                     txtMessage.Text = gf_GetSettings(Session("cnGlobal"), UCase(Session("gs_UserID")) & "_EMAIL_MESSAGESTATEMENTS", "", True, "")
                 Else
                     txtMessage.Text = gf_GetSettings(Session("cnGlobal"), UCase(Session("gs_UserID")) & "_EMAIL_MESSAGEREPORTS", "", True, "")
@@ -373,10 +374,10 @@ Partial Public Class GlobalEmail
                     lrptReport.Close()
                     lrptReport.Dispose()
                     g_ReportObject.Remove(lrptReport)
-                    Dim pFullFileURL As String = gf_CurrentAppURL() & "/ReportCenter/frmGlobalEmail.aspx?ExportFile=" & fstrDestinationType & "&ExportType=" & fstrDestinationFormat & "&FileName=" & lstrFileName
+                    Dim pFullFileURL As String = gf_CurrentAppURL() & "/ReportCenter/frmGlobalEmail.aspx?ExportFile=" & HttpUtility.UrlEncode(fstrDestinationType) & "&ExportType=" & HttpUtility.UrlEncode(fstrDestinationFormat) & "&FileName=" & HttpUtility.UrlEncode(lstrFileName)
                     Dim l As Label
                     l = lblAttachmentHyperLinked
-                    l.Text &= "<a download href='" & pFullFileURL & "'  target='_self'>&nbsp; " & lstrFileName & "&nbsp; </a>"
+                    l.Text &= "<a download href='" & HttpUtility.HtmlAttributeEncode(pFullFileURL) & "'  target='_self'>&nbsp; " & HttpUtility.HtmlEncode(lstrFileName) & "&nbsp; </a>"
                 Catch msg As Exception
                     Response.Write(mdlWebUI.gf_BuildHTMLErrMsg(msg.Message, "", ""))
                     Response.End()
@@ -480,9 +481,12 @@ Partial Public Class GlobalEmail
                         End If
                     Next
                 Catch ex As Exception
-
+                    Call Alert.Show("The report attachment is no longer available. Please open the report and email it again.", "Info", False, "MID", "Alert Panel")
+                    Exit Sub
                 End Try
-                DB_MailMessage.To.Add(lstrMailParameters(cADDR_EMAILFROM))
+                If lstrMailParameters(cADDR_EMAILFROM) <> "" Then
+                    DB_MailMessage.To.Add(lstrMailParameters(cADDR_EMAILFROM))
+                End If
                 If lstrMailParameters(1) <> "" Then
                     DB_MailMessage.CC.Add(lstrMailParameters(1))
                 End If
@@ -587,6 +591,9 @@ AnotherEmail:
                             If lstrSQL <> "" Then
                                 DBsmtpUserInfo.Password = DoDecrypt(lstrSQL)
                             End If
+                            If DBsmtpUserInfo.UserName <> "" Then
+                                DB_Smtp.Credentials = DBsmtpUserInfo
+                            End If
                         Case Else 'Plain Text Authentication
                             DB_Smtp.UseDefaultCredentials = False
                             lstrSQL = gf_GetSettings(Session("cnGlobal"), "smtpLoginID", "", False, "")
@@ -602,7 +609,9 @@ AnotherEmail:
                     End Select
                 End If
                 lstrSQL = gf_GetSettings(Session("cnGlobal"), "SMTPUSESSL", "", False, "")
-                DB_Smtp.EnableSsl = CBool(lstrSQL)
+                If lstrSQL <> "" Then
+                    DB_Smtp.EnableSsl = CBool(lstrSQL)
+                End If
                 Try
                     DB_Smtp.Send(DB_MailMessage)
                     Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalEmail), "Info!", "<script language=Javascript> CheckAfterSend(window);</script>")
