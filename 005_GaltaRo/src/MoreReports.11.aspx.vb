@@ -22,8 +22,8 @@ Partial Public Class MoreReports
     Protected Sub OptRange2_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptRange2.CheckedChanged
         TxtFrom2.Enabled = OptRange2.Checked
         TxtTo2.Enabled = OptRange2.Checked
-        ImgListFrom2.Enabled = True
-        ImgListTo2.Enabled = True
+        ImgListFrom2.Enabled = OptRange2.Checked
+        ImgListTo2.Enabled = OptRange2.Checked
         ' The discrete option is set from the server so that it and the range option are never
         ' both checked after this postback.
         OptDiscrete2.Checked = Not (OptRange2.Checked)
@@ -48,8 +48,8 @@ Partial Public Class MoreReports
 
         TxtFrom3.Enabled = OptRange3.Checked
         TxtTo3.Enabled = OptRange3.Checked
-        ImgListFrom3.Enabled = True
-        ImgListTo3.Enabled = True
+        ImgListFrom3.Enabled = OptRange3.Checked
+        ImgListTo3.Enabled = OptRange3.Checked
         OptDiscrete3.Checked = Not (OptRange3.Checked)
         txtDiscrete3.Enabled = OptDiscrete3.Checked
         btnSelectItems3.Enabled = OptDiscrete3.Checked
@@ -69,8 +69,8 @@ Partial Public Class MoreReports
 
         TxtFrom4.Enabled = OptRange4.Checked
         TxtTo4.Enabled = OptRange4.Checked
-        ImgListFrom4.Enabled = True
-        ImgListTo4.Enabled = True
+        ImgListFrom4.Enabled = OptRange4.Checked
+        ImgListTo4.Enabled = OptRange4.Checked
         OptDiscrete4.Checked = Not (OptRange4.Checked)
         txtDiscrete4.Enabled = OptDiscrete4.Checked
         btnSelectItems4.Enabled = OptDiscrete4.Checked
