@@ -1,0 +1,111 @@
+' Issue 58 (helper G) through the running site, behind the login: the Report Center's memorized
+' reports, its page state and its mail form. The rows this file makes have IDs and names that start with M58G;
+' they are removed after each test.
+<Collection("Site")>
+Public Class Mends58GSiteTests
+    Implements IDisposable
+
+    Private Const Reports As String = "ReportCenter/ReportCenter/MoreReports.aspx"
+    Private ReadOnly LoginSite As LoginSite
+
+    Public Sub New(ByVal pSite As LoginSite)
+        LoginSite = pSite
+        LoginSite.GetPage("Default.aspx", New CookieContainer())
+    End Sub
+
+    ' WebSuite's link to the Report Center hands the company over in the URL it redirects to; the
+    ' Report Center's session starts there, in a browser of its own (as ReportCenterSiteTests does).
+    Private Function ReportCenter(ByRef psPage As String, Optional ByVal psLoadApp As String = "ReportCenter") As CookieContainer
+        Dim lrRequest As HttpWebRequest = WebRequest.Create(LoginSite.BaseUrl & "Default.aspx?LoadApp=" & psLoadApp)
+        lrRequest.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        lrRequest.AllowAutoRedirect = False
+        Dim lsLocation As String
+        Using lrResponse As WebResponse = lrRequest.GetResponse()
+            lsLocation = lrResponse.Headers("Location")
+        End Using
+        Dim lcReportCenter As New CookieContainer()
+        psPage = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcReportCenter)
+        Return lcReportCenter
+    End Function
+
+    ''' <summary>Deleting a memorized report removes that one query: another user's query of the
+    ''' same name stays (the delete matched on the name).</summary>
+    <Fact>
+    Public Sub DeletingAMemorizedReportKeepsAnotherOfTheSameName()
+        LoginSite.Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportGroup, ReportFileName, isSystemReport, Description) " &
+                          "VALUES ('{5C580000-0000-4000-8000-0000000000A1}', 'M58G Projects', 'M58GGroup', 'M58G Projects.rpt', 1, 'Projects')")
+        ' The page reads each of the filter flags, as a memorized query holds them.
+        Dim lsFlags As String = String.Join(", ", From n In Enumerable.Range(1, 8) From k In {"On", "And", "Not"} Select "Q" & n & k)
+        For Each lsID As String In {"{5C580000-0000-4000-8000-000000000001}", "{5C580000-0000-4000-8000-000000000002}"}
+            LoginSite.Execute("INSERT INTO Query (QueryID, QueryName, QueryReport, QueryString, EmployeeID, ReportID, IsPrivate, IsSystemFilter, MemorizedGroup, IsLegacy, QueryAppend, QSand, QSOn, " & lsFlags & ") " &
+                              "VALUES (@p0, 'M58G twin', 'M58G Projects.rpt', '', @p1, '{5C580000-0000-4000-8000-0000000000A1}', 0, 0, '', 0, 0, 0, 0" & String.Concat(Enumerable.Repeat(", 0", 24)) & ")",
+                              lsID, If(lsID.EndsWith("1}"), "SUPERVISOR", "M58GOTHER"))
+        Next
+        Dim lsPage As String = ""
+        Dim lcSession As CookieContainer = ReportCenter(lsPage)
+        Dim lsNode As String = Regex.Match(lsPage, "__doPostBack\(&#39;tvMemorized&#39;,&#39;(sel\|[0-9_]+)&#39;\)"">M58G twin<").Groups(1).Value
+        lsPage = LoginSite.PostBack(Reports, lsPage, "tvMemorized", lcSession, "__EVENTARGUMENT=" & lsNode, "txtpnl=2")
+        LoginSite.PostBack(Reports, lsPage, "lnkDelete", lcSession, "txtpnl=2")
+        Assert.Equal("1", LoginSite.Scalar("SELECT COUNT(*) FROM Query WHERE QueryName = 'M58G twin'"))
+    End Sub
+
+    ''' <summary>The Report Center's page state, which keeps the session's connection strings and
+    ''' passwords, goes to the browser encrypted: the company file's name can't be read in it. So
+    ''' does WebSuite's, which keeps the user's password.</summary>
+    <Fact>
+    Public Sub TheReportCentersPageStateHidesTheConnectionString()
+        Dim lsPage As String = ""
+        ReportCenter(lsPage)
+        Assert.DoesNotContain(".mdb", PageState(lsPage))
+        Assert.DoesNotContain("supervisor", PageState(LoginSite.GetPage("Project/ProjectEdit.aspx?ProjectID=&ProjectLevel=1", LoginSite.LoggedIn("supervisor", "supervisor"))))
+    End Sub
+
+    Private Shared Function PageState(ByVal psPage As String) As String
+        Dim lsState As String = WebUtility.HtmlDecode(Regex.Match(psPage, "name=""__VIEWSTATE""[^>]*value=""([^""]*)""").Groups(1).Value)
+        Assert.NotEqual("", lsState)
+        Return Text.Encoding.UTF8.GetString(Convert.FromBase64String(lsState))
+    End Function
+
+    ''' <summary>A client's statement is mailed when the mail settings hold no SSL choice (the
+    ''' empty setting's conversion failed every send).</summary>
+    <Fact>
+    Public Sub AStatementIsMailedWithNoSslSetting()
+        Const lsStatements As String = "ReportCenter/ReportCenter/Statements.aspx"
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, ClientLName, Status, ClientEmail) VALUES ('M58GC', 'M58G Co', 'Fifty', 'Active', 'm58g@example.com')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, ClientID, EmployeeID, PreventTEEL) VALUES ('M58GP', 'M58G Office', 'Active', 'M58GC', 'SUPERVISOR', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO TransactionTable (TransactionID, ClientID, ProjectID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, TransactionPayAmtApplied, TransactionJointInv, TransactionManInv) " &
+                          "VALUES ('{5C580000-0000-4000-8000-0000000000B1}', 'M58GC', 'M58GP', 'M58G1', '2026-11-01', 500, 0, 0, 0)")
+        Dim lsLayout As String = IO.Path.Combine(LoginSite.Site, "Reports", "Billing", "Statement(by client).rpt")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsLayout))
+        If Not IO.File.Exists(lsLayout) Then IO.File.WriteAllText(lsLayout, "")
+        Dim lsPage As String = ""
+        Dim lcSession As CookieContainer = ReportCenter(lsPage, "Statements")
+        Using lsSink As New SmtpSink()
+            For Each lsSetting As String() In {({"SMTPOUTGOINGMAILSERVER", "127.0.0.1"}), ({"SMTPPORTNO", lsSink.Port.ToString()}), ({"SMTPDELIVERYMETHOD", "1"}), ({"SMTP_EMAIL_FROM", "m58g@example.com"})}
+                LoginSite.Execute("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES (@p0, @p1)", lsSetting)
+            Next
+            LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'SMTPUSESSL'")
+            Try
+                lsPage = LoginSite.PostBack(lsStatements, lsPage, "Basic_AllClients", lcSession, "Basic_AllClients=Selected Clients")
+                lsPage = LoginSite.PostBack(lsStatements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2")
+                Dim lsCheck As String = Regex.Match(lsPage, "name=""(gridStatements_PC\$ctl\d+\$chkSel)""[^<]*</td><td>M58GC</td>").Groups(1).Value
+                lsPage = LoginSite.PostBack(lsStatements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2", lsCheck & "=on")
+                lsPage = LoginSite.PostBack(lsStatements, lsPage, "lnkClient", lcSession)
+                Dim lsForm As String = "ReportCenter/ReportCenter/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "window.open\('(frmGlobalEmail.aspx[^']*EmailTo=m58g%40example.com[^']*)'").Groups(1).Value)
+                LoginSite.PostBack(lsForm, LoginSite.GetPage(lsForm, lcSession), "lnkSend", lcSession, "txtMessage=Your statement")
+                Assert.Contains("RCPT TO:<m58g@example.com>", lsSink.Mail())
+            Finally
+                LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName LIKE 'SMTP%'")
+            End Try
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionID = '{5C580000-0000-4000-8000-0000000000B1}'")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'M58GP'")
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'M58GC'")
+        LoginSite.Execute("DELETE FROM Query WHERE QueryName = 'M58G twin'")
+        LoginSite.Execute("DELETE FROM ReportList WHERE ReportID = '{5C580000-0000-4000-8000-0000000000A1}'")
+    End Sub
+
+End Class
