@@ -172,7 +172,7 @@ Partial Public Module mdlGProc
 
         sSQL = "SELECT ProjectControlOff FROM Project WHERE ProjectID='" & Replace(pProjectID, "'", "''") & "';"
         objVal = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
-        If objVal = "" Or IsDBNull(objVal) Then
+        If IsDBNull(objVal) OrElse objVal = "" Then
             objVal = 0
         End If
         Try
@@ -349,7 +349,7 @@ Partial Public Module mdlGProc
                                 If sValue <> "" Then
                                     SMTPCredential.Password = DoDecrypt(sValue)
                                 End If
-                                smtpEmail.Credentials.GetCredential(sHost, CInt(sPort), "NTLM")
+                                smtpEmail.Credentials.GetCredential(smtpEmail.Host, smtpEmail.Port, "NTLM")
                             Case Else
                                 smtpEmail.UseDefaultCredentials = False
                                 sValue = gf_GetSettings(cnGlobal, "smtpLoginID", "", False, "")
