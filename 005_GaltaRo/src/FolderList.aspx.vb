@@ -138,7 +138,7 @@ Public Class FolderList
 
             If Session("pSelMode") = "File" Then
                 If Session("pIsAbsolutePath") = False Then
-                    str = Session("pRootFolder") & "\" & e.Node.Value
+                    str = Session("pRootFolder") & "\" & e.Node.ValuePath.Substring(e.Node.ValuePath.IndexOf("/") + 1).Replace("/", "\")
                 Else
                     str = e.Node.ValuePath
                     str = str.Replace("/", "\")
@@ -181,6 +181,7 @@ Public Class FolderList
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
