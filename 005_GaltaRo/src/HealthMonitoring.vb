@@ -74,7 +74,10 @@ Public Class HealthMonitoring
         If Me.UseBuffering Then
             MyBase.ProcessEvent(eventRaised)
         Else
+            sb.Clear()
+            sb.Append(HttpUtility.HtmlEncode(eventRaised.ToString()))
             SendMail()
+            sb.Clear()
         End If
     End Sub
 
@@ -137,12 +140,13 @@ Public Class HealthMonitoring
             sb.AppendLine("*******************************************")
         Next
         SendMail()
+        sb.Clear()
     End Sub
 
 
     Protected Sub SendMail()
         Try
-            Dim mail As New MailMessage()
+            Using mail As New MailMessage()
             ' MailAddressCollection.Add also accepts several addresses separated by commas.
             mail.[To].Add(Me.emailTo)
             ' The body is HTML so the bold headings render. Text taken from the request and
@@ -153,13 +157,15 @@ Public Class HealthMonitoring
             mail.Subject = Me.emailSubject
             mail.Body = Me.sb.ToString()
 
-            Dim client As New SmtpClient(Me.emailHost, Me.emailPort)
+            Using client As New SmtpClient(Me.emailHost, Me.emailPort)
             Dim smtpcredential As New NetworkCredential(Me.emailUserName, Me.emailPassword)
             client.Credentials = CType(smtpcredential, ICredentialsByHost)
 
             ' Any exception from building or sending the message is caught and discarded, so
             ' the caller never sees a send failure.
             client.Send(mail)
+            End Using
+            End Using
         Catch ex As Exception
         End Try
     End Sub
