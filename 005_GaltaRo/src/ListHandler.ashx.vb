@@ -10,7 +10,7 @@ Partial Public Class ListHandler
     ''' <summary>
     ''' Reads the picker's options from the query string into class fields, checks the session,
     ''' then builds the lookup list named by txtBx and ReqObj. Returns an empty DataTable when
-    ''' no case applies or when building the list throws.
+    ''' no case applies; an error while building the list is logged and rethrown.
     ''' </summary>
     Private Function ff_ParseRequest(ByVal context As HttpContext) As DataTable
         ' If the stored session ID differs from the current SessionID, or was never set, the
@@ -104,7 +104,7 @@ Partial Public Class ListHandler
         End If
 
         ' Starting from an empty table means the method never returns Nothing. Callers get
-        ' zero rows when nothing matches or when the build throws inside the Try.
+        ' zero rows when nothing matches.
         Dim dt As New DataTable()
         Dim viewBy As String = String.Empty
         Dim txt As String = String.Empty
@@ -133,8 +133,7 @@ Partial Public Class ListHandler
                         Case "0"
                             ' Every branch passes the same arguments and differs only in the
                             ' list name. MaximumRecords goes through CInt, so a stored value
-                            ' that cannot convert throws, is caught below, and the empty table
-                            ' is returned.
+                            ' that cannot convert throws, is logged below, and is rethrown.
                             dt = ff_Build_ddTables("Employee", filtersON, CStr(UCase(context.Session.Item("gs_UserID"))), CInt(context.Session.Item("MaximumRecords")), CStr(UCase(context.Session.Item("gs_DataProvider"))), context.Session.Item("cnGlobal"), curr_ProjID, curr_EmpID)
                             strVal = "Employee"
 
@@ -286,7 +285,7 @@ Partial Public Class ListHandler
                         ' unlike the string cases above, so Visual Basic converts it to a
                         ' number first. "0" and " 0" both match case 0. An empty or
                         ' non-numeric ReqObj throws InvalidCastException, which the Catch
-                        ' below absorbs, so the empty table is returned.
+                        ' below logs and rethrows.
                         Case 0
                             dt = ff_Build_ddTables("Employee and Groups", filtersON, CStr(UCase(context.Session.Item("gs_UserID"))), CInt(context.Session.Item("MaximumRecords")), CStr(UCase(context.Session.Item("gs_DataProvider"))), context.Session.Item("cnGlobal"), curr_ProjID, curr_EmpID)
                             strVal = "EmployeeAndGroups"
@@ -361,7 +360,8 @@ Partial Public Class ListHandler
             End Select
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            Throw
         End Try
 
 
