@@ -115,8 +115,8 @@ Public Class MultiPurposeAJAXFunctions
             sRemoveProjIDs = System.Uri.UnescapeDataString(Me.Request.QueryString("UncheckedProjectIds"))
         End If
 
-        sAddProjIDs = sAddProjIDs.Replace(Chr(254), ",")
-        sRemoveProjIDs = sRemoveProjIDs.Replace(Chr(254), ",")
+        sAddProjIDs = fp_QuoteIDList(sAddProjIDs)
+        sRemoveProjIDs = fp_QuoteIDList(sRemoveProjIDs)
         Select Case action
             Case "ADD"
                 sqlAddSQL = "UPDATE Project SET SelectionFlag=-1 WHERE ProjectID IN('" & sAddProjIDs & "')"
@@ -132,6 +132,13 @@ Public Class MultiPurposeAJAXFunctions
             Response.Write("failed")
         End Try
     End Sub
+    Private Function fp_QuoteIDList(ByVal pIDs As String) As String
+        Dim parts() As String = pIDs.Replace(Chr(254), ",").Split(","c)
+        For i As Integer = 0 To parts.Length - 1
+            parts(i) = parts(i).Trim(" "c, "'"c).Replace("'", "''")
+        Next
+        Return String.Join("','", parts)
+    End Function
     Private Sub GetProjectListBR()
         Dim strSQL As String = ""
         Dim prjDT As DataTable = Nothing
@@ -277,8 +284,8 @@ Public Class MultiPurposeAJAXFunctions
 
             Case "AS OF LAST MONTH"
                 BasDat = CDate(Session("gd_FromDate"))
-                BasDate = DateAdd(DateInterval.Month, -1, Date.Today)
-                BasDate = DateAdd(DateInterval.Day, -Date.Today.Day + 1, BasDate)
+                BasDate = DateAdd(DateInterval.Day, -Date.Today.Day + 1, Date.Today)
+                BasDate = DateAdd(DateInterval.Month, -1, BasDate)
                 BasDate = DateAdd(DateInterval.Month, 1, BasDate)
                 BasDate = DateAdd(DateInterval.Day, -1, BasDate)
 
@@ -500,7 +507,11 @@ Public Class MultiPurposeAJAXFunctions
                 '------------------------------------------------
             Case "CUSTOM"
                 If Not Request.QueryString("dateFrom") Is Nothing AndAlso Request.QueryString("dateFrom") <> "" Then
-                    BasDat = CDate(Request.QueryString("dateFrom"))
+                    Try
+                        BasDat = CDate(Request.QueryString("dateFrom"))
+                    Catch ex As Exception
+                        BasDat = CDate(System.DateTime.Now.ToShortDateString())
+                    End Try
                 Else
                     BasDat = Date.Today
                 End If
