@@ -113,7 +113,7 @@ Public Module ExtensionModule
         Return str.Substring(0, pos) + replaceTxt + str.Substring(pos + searchTxt.Length)
     End Function
 
-    Private ReadOnly UnixEpoch As DateTime
+    Private ReadOnly UnixEpoch As DateTime = New DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)
 
     <Runtime.CompilerServices.Extension()>
     Public Function ToUnixTime(dateTime As DateTime) As Long
