@@ -93,6 +93,7 @@ Partial Public Class FileAttach_UploadFile
                             msg += "\nEither the folder does not exist or you do not have proper permissions\n"
                             msg += "to access this folder.\n"
                             Alert.Show(msg, "alert", False, "MID", "Alert Panel")
+                            Exit Sub
                         End Try
                     End If
 
@@ -159,7 +160,9 @@ Partial Public Class FileAttach_UploadFile
                         msg = "Unable to save the selected file\n"
                         msg += "\nEither the folder does not exist or you do not have proper permissions\n"
                         msg += "to access this folder.\n"
+                        lblWaitStatus.Style("display") = "none"
                         Alert.Show(msg, "alert", False, "MID", "Alert Panel")
+                        Exit Sub
                     End Try
                     lblWaitStatus.Style("display") = "none"
                     Dim strFullFileName As String = System.IO.Path.GetFileName(strFileNameFullPath)
@@ -375,7 +378,9 @@ Partial Public Class FileAttach_UploadFile
 
     Protected Sub btnSaveLink_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveLink.Click
         fp_SaveURLLink()
-        btnCloseLink_Click(Nothing, Nothing)
+        If txtAddLink.Text.Trim <> "" AndAlso Len(txtAddLink.Text.Trim) <= 255 Then
+            btnCloseLink_Click(Nothing, Nothing)
+        End If
     End Sub
     Protected Sub fp_SaveURLLink()
         Dim sFileURL As String = txtAddLink.Text.Trim
