@@ -105,6 +105,7 @@ Public Module mdlGDataAccess
                         End If
 
                         'WA02289 - if already have cnGlobal object then dun create again.
+                        DirectCast(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Close()
                         HttpContext.Current.Session("cnGlobal") = cn
                         If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                             gp_cnGlobalSQLNative(Flag)
@@ -895,10 +896,9 @@ Public Module mdlGDataAccess
 
         Try
             pTable = Nothing
-            ' Both operands are Short, so the product is computed as Short. A start row above
-            ' 32767 (for example page 1311 at 25 rows) throws OverflowException into the handler
-            ' below.
-            pRowStart = pCurrentPage * pPageSize
+            ' The page index is widened to Integer before multiplying, so a start row above
+            ' 32767 (for example page 1311 at 25 rows) does not overflow.
+            pRowStart = CInt(pCurrentPage) * pPageSize
 
             'load the dataset
             pDS.EnforceConstraints = False
@@ -1058,9 +1058,9 @@ Public Module mdlGDataAccess
         'create a datatable
         pTable = New DataTable()
 
-        ' This Short multiplication runs before the Try. An overflowing start row throws
-        ' OverflowException to the caller instead of returning Nothing.
-        pRowStart = pCurrentPage * pPageSize
+        ' This multiplication runs before the Try. The page index is widened to Integer so
+        ' start rows above 32767 do not overflow.
+        pRowStart = CInt(pCurrentPage) * pPageSize
 
         Try
             'load the dataset
@@ -1181,7 +1181,12 @@ Public Module mdlGDataAccess
             cmd1.CommandTimeout = CInt(HttpContext.Current.Session("BQCommandTimeOut"))
         End If
         'execute the ExecuteReader function and store it to the drxTemp object
-        drxTemp = cmd1.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            drxTemp = cmd1.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            pConnection.Close()
+            Throw
+        End Try
 
         Return drxTemp
 
@@ -1211,7 +1216,12 @@ Public Module mdlGDataAccess
             cmd1.CommandTimeout = CInt(HttpContext.Current.Session("BQCommandTimeOut"))
         End If
         'execute the ExecuteReader function and store it to the drxTemp object
-        drxTemp = cmd1.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            drxTemp = cmd1.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            pConnection.Close()
+            Throw
+        End Try
 
         Return drxTemp
 
@@ -1238,7 +1248,7 @@ Public Module mdlGDataAccess
         ls_SQL = "DELETE FROM " & ls_TableName & " "
 
         ' Only the exact, case-sensitive strings "GUID" and "Integer" add a WHERE clause. Any
-        ' other type value issues the DELETE with no filter.
+        ' other type value returns 1 without issuing the DELETE.
         Select Case ls_FieldType
             Case "GUID"
                 Dim lg_Value As Guid
@@ -1263,6 +1273,8 @@ Public Module mdlGDataAccess
                     Return (1)
                 End If
                 ls_SQL = ls_SQL & "WHERE " & ls_FieldName & " = " & ls_FieldValue & ";"
+            Case Else
+                Return (1)
         End Select
 
         Call gf_ExecuteQuery(pCN, ls_SQL)
@@ -1369,9 +1381,10 @@ Public Module mdlGDataAccess
         'return if there is no command
         If pString.Trim <> "" Then
             'Check if connection was passed
+            Dim lb_OwnConnection As Boolean = (pcnGlobal Is Nothing)
             If pcnGlobal Is Nothing Then
                 ' With no connection passed, a new one is built from gs_HostConnectString. It is
-                ' opened below and not closed in this function.
+                ' opened below and closed again after the command runs.
                 Dim tmpConnection As New SqlClient.SqlConnection
                 tmpConnection.ConnectionString = HttpContext.Current.Session("gs_HostConnectString")
                 pcnGlobal = tmpConnection
@@ -1391,6 +1404,7 @@ Public Module mdlGDataAccess
                 Finally
                     'destroy object
                     pComm = Nothing
+                    If lb_OwnConnection Then pcnGlobal.Close()
 
                 End Try
             End If
@@ -1455,9 +1469,9 @@ Public Module mdlGDataAccess
         pDS = New DataSet()
         pTable = New DataTable()
 
-        ' This Short product is computed before the Try. A start row above 32767 throws
-        ' OverflowException to the caller.
-        pRowStart = pCurrentPage * pPageSize
+        ' This product is computed before the Try. The page index is widened to Integer so
+        ' start rows above 32767 do not overflow.
+        pRowStart = CInt(pCurrentPage) * pPageSize
 
         pDA = New SqlClient.SqlDataAdapter(SQL, pcnGlobal)
 
