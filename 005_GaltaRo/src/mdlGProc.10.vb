@@ -201,11 +201,11 @@ Partial Public Module mdlGProc
             End If
             HttpContext.Current.Session("ReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Session("gs_SettingPath"))
             If Not System.IO.Directory.Exists(HttpContext.Current.Session("ReportsPath")) Then
-                ' MapPath(".") resolves against the folder of the current request, not always the
-                ' application root. The fallback is written back to the settings file, so later
+                ' MapPath("~") resolves against the application root, whatever the folder of the
+                ' current request. The fallback is written back to the settings file, so later
                 ' sessions read it directly. The folder itself is not created.
-                HttpContext.Current.Session("ReportsPath") = HttpContext.Current.Server.MapPath(".") & "\Reports"
-                TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Server.MapPath(".") & "\Reports", HttpContext.Current.Session("gs_SettingPath"))
+                HttpContext.Current.Session("ReportsPath") = HttpContext.Current.Server.MapPath("~") & "\Reports"
+                TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Server.MapPath("~") & "\Reports", HttpContext.Current.Session("gs_SettingPath"))
             End If
             HttpContext.Current.Session("InvoicesPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "InvoicesPath", HttpContext.Current.Session("gs_SettingPath"))
             If Not System.IO.Directory.Exists(HttpContext.Current.Session("InvoicesPath")) Then
@@ -263,8 +263,8 @@ Partial Public Module mdlGProc
 
             HttpContext.Current.Session("ReportsPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Session("gs_SettingPath"))
             If Not System.IO.Directory.Exists(HttpContext.Current.Session("ReportsPath")) Then
-                HttpContext.Current.Session("ReportsPath") = HttpContext.Current.Server.MapPath(".") & "\Reports"
-                TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Server.MapPath(".") & "\Reports", HttpContext.Current.Session("gs_SettingPath"))
+                HttpContext.Current.Session("ReportsPath") = HttpContext.Current.Server.MapPath("~") & "\Reports"
+                TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Server.MapPath("~") & "\Reports", HttpContext.Current.Session("gs_SettingPath"))
             End If
             HttpContext.Current.Session("InvoicesPath") = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "InvoicesPath", HttpContext.Current.Session("gs_SettingPath"))
             If Not System.IO.Directory.Exists(HttpContext.Current.Session("InvoicesPath")) Then
