@@ -88,8 +88,11 @@ Partial Public Module mdlGProc
             'If File path exists then Write the File to the Response Object.
             If System.IO.File.Exists(strFullFilePath) Then
                 HttpContext.Current.Response.WriteFile(Uri.UnescapeDataString(strFullFilePath))
+            Else
+                HttpContext.Current.Response.ClearHeaders()
+                Throw New System.IO.FileNotFoundException("Export file not found.", strFullFilePath)
             End If
-            ' This is set even when the file was not found and nothing was written.
+            ' This is set only when the file was found and written.
             System.Web.HttpContext.Current.Session("FileExportComplete") = "True"
             HttpContext.Current.Response.Flush()
             ' Response.End stops the request with a ThreadAbortException, which reaches the Catch
@@ -525,8 +528,12 @@ Partial Public Module mdlGProc
             Else
                 ' This returns an empty table with the query's columns. Everything from the last
                 ' "WHERE" on is cut and replaced by "WHERE 1=2". If sSQl has no "WHERE",
-                ' LastIndexOf gives -1, Remove throws and the Catch returns Nothing.
-                sSQl = sSQl.Remove(sSQl.LastIndexOf("WHERE"), sSQl.Length - sSQl.LastIndexOf("WHERE")) & "  WHERE 1=2;"
+                ' "WHERE 1=2" is appended to the whole query.
+                If sSQl.LastIndexOf("WHERE") < 0 Then
+                    sSQl = sSQl & "  WHERE 1=2;"
+                Else
+                    sSQl = sSQl.Remove(sSQl.LastIndexOf("WHERE"), sSQl.Length - sSQl.LastIndexOf("WHERE")) & "  WHERE 1=2;"
+                End If
                 DT = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQl, True)
                 Return DT
             End If
