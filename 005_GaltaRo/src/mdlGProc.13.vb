@@ -375,7 +375,7 @@ Partial Public Module mdlGProc
             name = name.ToUpper()
             Dim cultures() As CultureInfo = CultureInfo.GetCultures(CultureTypes.SpecificCultures)
             For Each cultureInfo As CultureInfo In cultures
-                Dim regionInfo As New RegionInfo(cultureInfo.LCID)
+                Dim regionInfo As New RegionInfo(cultureInfo.Name)
                 If regionInfo.TwoLetterISORegionName.ToUpper() = name Then
                     Return regionInfo.ThreeLetterISORegionName
                 End If
@@ -424,9 +424,7 @@ Partial Public Module mdlGProc
             End If
 
 
-            Dim InputData(strData.Length - 1) As Byte
-            Dim aEncoding As New ASCIIEncoding
-            aEncoding.GetBytes(strData, 0, strData.Length, InputData, 0)
+            Dim InputData() As Byte = System.Text.Encoding.UTF8.GetBytes(strData)
             Dim desEncrypt As New Security.Cryptography.DESCryptoServiceProvider
             Dim encryptKey() As Byte
             encryptKey = System.Text.Encoding.ASCII.GetBytes("CHANGEME")
@@ -464,6 +462,9 @@ Partial Public Module mdlGProc
 
 
         decryptedmsg = DecryptWithoutDataLength(strData)    'Decrypt the encrypted message
+        If decryptedmsg.Length < 5 Then
+            Return ""
+        End If
         strDataLength = decryptedmsg.Substring(0, 5)
         DataLength = Convert.ToInt32(strDataLength)
         strData = decryptedmsg.Substring(5, DataLength)    'Obtain the original message from the string
@@ -515,7 +516,7 @@ Partial Public Module mdlGProc
             decryptCryptoStream.Write(decryptedbytes, CInt(index), CInt(decryptedbytes.Length - index))
             index = decryptMemorystream.Length
         End While
-        strReturnValue = New ASCIIEncoding().GetString(decryptMemorystream.GetBuffer(), 0, CInt(decryptMemorystream.Length))
+        strReturnValue = System.Text.Encoding.UTF8.GetString(decryptMemorystream.GetBuffer(), 0, CInt(decryptMemorystream.Length))
         Return strReturnValue
     End Function
 
@@ -567,7 +568,8 @@ Partial Public Module mdlGProc
         If strNumber = "" Then
             strNumber = "0"
         End If
-        strNumber = CStr(Short.Parse(StrReverse(strNumber)) + 1)
+        strNumber = StrReverse(strNumber)
+        strNumber = (Decimal.Parse(strNumber, CultureInfo.InvariantCulture) + 1).ToString(CultureInfo.InvariantCulture).PadLeft(strNumber.Length, "0"c)
         Return StrReverse(strReturnString) & strNumber
     End Function
 
