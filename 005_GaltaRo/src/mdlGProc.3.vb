@@ -121,10 +121,10 @@ LoopThruText:
             Catch Exc As Exception
                 Return String.Empty
             End Try
-            ' An update is offered only when the file's major and minor are each at least the
-            ' running ones and its build is strictly greater. For example, a file with 15.2.40
+            ' An update is offered only when the file's version is higher than the running one,
+            ' comparing major, then minor, then build. For example, a file with 15.2.40
             ' against a running 15.2.33 gives True; 15.2.33 against 15.2.33 gives False.
-            If (CInt(ls_Major) >= CInt(ls_AppMajorVersion) And CInt(ls_Minor) >= CInt(ls_AppMinorVersion) And CInt(ls_BuildNumber) > CInt(ls_AppBuildNumber)) Then
+            If (CInt(ls_Major) > CInt(ls_AppMajorVersion) OrElse (CInt(ls_Major) = CInt(ls_AppMajorVersion) AndAlso (CInt(ls_Minor) > CInt(ls_AppMinorVersion) OrElse (CInt(ls_Minor) = CInt(ls_AppMinorVersion) AndAlso CInt(ls_BuildNumber) > CInt(ls_AppBuildNumber))))) Then
                 ' When the file marks the update as required ("1"), no notice is returned.
                 If ls_UpdateRequired <> "1" Then ' Not Forced Patching
                     ls_Texts = ""
@@ -181,12 +181,12 @@ PatchFound:
 
         If URL = "" Then Return ""
         Dim objWebReq As System.Net.WebRequest
+        Dim objWebresponse As System.Net.WebResponse = Nothing    'Stores the Resonse of the Server
         Try
 
             'Store results in this variable
             Dim sResults As String = String.Empty
 
-            Dim objWebresponse As System.Net.WebResponse    'Stores the Resonse of the Server
             Dim buf(999) As Byte                    'Size of the Buffer is 1k
 
             objWebReq = System.Net.WebRequest.Create(URL)
@@ -223,10 +223,11 @@ PatchFound:
             Else  'If ShowProgress=true end
                 'No BRINOMEX Progress Window
 
-                Dim objstream As New System.IO.StreamReader(objWebresponse.GetResponseStream(), System.Text.Encoding.UTF8)
+                Using objstream As New System.IO.StreamReader(objWebresponse.GetResponseStream(), System.Text.Encoding.UTF8)
 
-                sResults = objstream.ReadToEnd()
-                objstream.Close()
+                    sResults = objstream.ReadToEnd()
+                    objstream.Close()
+                End Using
 
             End If
 
@@ -238,6 +239,7 @@ PatchFound:
 
         Finally
 
+            If objWebresponse IsNot Nothing Then objWebresponse.Close()
             objWebReq = Nothing
 
         End Try
