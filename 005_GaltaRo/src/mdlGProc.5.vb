@@ -229,6 +229,9 @@ Partial Public Module mdlGProc
             strHours = strHours & "00"
         End If
         Try
+            If Not strHours.Contains(":") Then
+                Return CType(strHours, Decimal)
+            End If
             If Not strHours.Length - strHours.IndexOf(":") <= 1 Then
                 lDec = CLng((CDbl(strHours.Substring(strHours.IndexOf(":") + 1, 2)) / 60) * (10 ^ pDecimalPlaces))
                 var = CType(lDec, String)
@@ -270,6 +273,9 @@ Partial Public Module mdlGProc
             strDecimal = strDecimal & "00"
         End If
         Try
+            If strDecimal <> "" AndAlso Not strDecimal.Contains(gs_DecimalSeperator) Then
+                Return strDecimal & ":00"
+            End If
             If Not strDecimal.Length - strDecimal.IndexOf(gs_DecimalSeperator) <= 1 Then
                 lDec = CDbl(strDecimal.Substring(strDecimal.IndexOf(gs_DecimalSeperator) + 1, 2)) / 100 * 60
                 var = CType(lDec, String)
@@ -502,7 +508,7 @@ Partial Public Module mdlGProc
                 If SNewData = "" Then
                     SNewData = "NULL"
                 Else
-                    SNewData = FormatNumber(CDec(SNewData), 2, False, False, False)
+                    SNewData = gf_ConvertNumToUSDecimal(FormatNumber(CDec(gf_ConvertUSNumToGlobalDecimal(SNewData)), 2, False, False, False))
                 End If
 
             Case "date" ' Date dattype supports LongDate
@@ -585,7 +591,7 @@ Exit_Function:
                 If sNewData = "" Then
                     sNewData = "NULL"
                 Else
-                    sNewData = FormatNumber(CDec(sNewData), 2, False, False, False)
+                    sNewData = gf_ConvertNumToUSDecimal(FormatNumber(CDec(gf_ConvertUSNumToGlobalDecimal(sNewData)), 2, False, False, False))
                 End If
 
 
@@ -595,7 +601,7 @@ Exit_Function:
                 Else
                     If pDataType.ToLower = "date2" Then
 
-                        sNewData = System.TimeZone.CurrentTimeZone.ToUniversalTime(CDate(sNewData))
+                        sNewData = System.TimeZone.CurrentTimeZone.ToUniversalTime(CDate(sNewData)).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture)
 
                     End If
                     If pDataProvider = "JET" Then
