@@ -111,6 +111,7 @@ Partial Public Module mdlReports
             HttpContext.Current.Session.Item("FilenameWithoutExtension") = fileName
             'FOR GLOBAL EMAIL
             pRpt.Export(rptExportOptions)
+            gf_ConvertToExportFormat = True
         Catch ex As Exception
 
         End Try
@@ -118,7 +119,7 @@ Partial Public Module mdlReports
 
     Private Function fp_RemoveSpecialCharactersFileName(fileName As String)
         'In Windows Sytem Special Characters Like /\:*?<>| are not allowed
-        Dim arr() As Char = {"\", "/", ":", "*", "?", "<", ">", "|"}
+        Dim arr() As Char = {"\", "/", ":", "*", "?", "<", ">", "|", Chr(34)}
         For Each item As Char In arr
             If (fileName.Contains(item)) Then
                 fileName = fileName.Replace(item, "")
