@@ -106,7 +106,10 @@ Public Module mdlGDataAccess
                     End If
 
                     If HttpContext.Current.Session("Password") <> "" Then
-                        sAddInfo1 = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
+                        If sAddInfo1 = "" Then
+                            sAddInfo1 = HttpContext.Current.Session("gs_ConnectString").ToString
+                        End If
+                        sAddInfo1 = sAddInfo1.Replace(HttpContext.Current.Session("Password").ToString, "*****")
                     End If
 
                 Else
@@ -412,7 +415,10 @@ Public Module mdlGDataAccess
                     End If
 
                     If HttpContext.Current.Session("Password") <> "" Then
-                        sAddInfo1 = HttpContext.Current.Session("gs_ConnectStringSQLNative").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
+                        If sAddInfo1 = "" Then
+                            sAddInfo1 = HttpContext.Current.Session("gs_ConnectStringSQLNative").ToString
+                        End If
+                        sAddInfo1 = sAddInfo1.Replace(HttpContext.Current.Session("Password").ToString, "*****")
                     End If
                 Else
                     sAddInfo1 = ""
@@ -896,10 +902,9 @@ Public Module mdlGDataAccess
             Try
                 dataTable = Nothing
                 ' pCurrentPage counts from zero. Page 2 with a page size of 20 starts at row 40,
-                ' and Fill reads and discards the first 40 rows. The Short product throws
-                ' OverflowException above 32767, for example page 400 of 100. Here that happens
-                ' inside the Try, so the result is Nothing.
-                fromRecord = CShort(pCurrentPage * pPageSize)
+                ' and Fill reads and discards the first 40 rows. The product is computed as
+                ' Integer, so a start row above 32767, for example page 400 of 100, is allowed.
+                fromRecord = CInt(pCurrentPage) * CInt(pPageSize)
                 ' Constraint checks are off, so duplicate or null key values in the result do not
                 ' stop the fill.
                 dataSet.EnforceConstraints = False
@@ -1023,9 +1028,9 @@ Public Module mdlGDataAccess
         dataSet = New DataSet
         dataTable = New DataTable
 
-        ' The Short product is computed before the Try, so an OverflowException, such as page 400
-        ' of 100, reaches the caller instead of the handler.
-        fromRecord = CShort(pCurrentPage * pPageSize)
+        ' The product is computed as Integer, so a start row above 32767, such as page 400 of
+        ' 100, is allowed.
+        fromRecord = CInt(pCurrentPage) * CInt(pPageSize)
         Try
             ' This overwrites the ConnectionString of the caller's connection object, which here
             ' is the session's cnGlobalSQLNative. The string can only be set while that object is
@@ -1370,6 +1375,9 @@ Public Module mdlGDataAccess
                     Return pResult.ToString
                 Catch ex As Exception
                     gp_ExceptionHandler(ex, , pString & vbNewLine & pCN.ConnectionString)
+                    If pCloseCon = True Then
+                        pCN.Close()
+                    End If
                     Return String.Empty
                 End Try
             Else
@@ -1474,9 +1482,9 @@ Public Module mdlGDataAccess
         dataSet = New DataSet
         dataTable = New DataTable
 
-        ' This is outside the Try, so a Short overflow above 32767, for example page 400 of 100,
-        ' reaches the caller.
-        fromRecord = CShort(pCurrentPage * pPageSize)
+        ' The product is computed as Integer, so a start row above 32767, for example page 400
+        ' of 100, is allowed.
+        fromRecord = CInt(pCurrentPage) * CInt(pPageSize)
         dataAdapter = New SqlClient.SqlDataAdapter(SQL, pcnGlobal)
         Try
             dataSet.EnforceConstraints = False
@@ -1506,7 +1514,7 @@ Public Module mdlGDataAccess
     End Function
     ''' <summary>
     ''' The host SqlConnection is returned unopened, and the caller opens it. Persist Security
-    ''' Info=True keeps the Password in its ConnectionString after it is opened. A missing
+    ''' Info=False drops the Password from its ConnectionString after it is opened. A missing
     ''' web.config key makes ToString throw. That is logged with the password masked, and Nothing is
     ''' returned.
     ''' </summary>
@@ -1522,7 +1530,7 @@ Public Module mdlGDataAccess
                 HttpContext.Current.Session("gs_HostsaUID") = System.Web.Configuration.WebConfigurationManager.AppSettings.Item("HostsaUID").ToString()
                 HttpContext.Current.Session("gs_HostsaPWD") = System.Web.Configuration.WebConfigurationManager.AppSettings.Item("HostsaPWD").ToString()
             End If
-            HttpContext.Current.Session("gs_HostConnectString") = "Persist Security Info=True;Data Source=" & HttpContext.Current.Session("gs_HostServerName") & ";Initial Catalog=" & HttpContext.Current.Session("gs_HostInitialCatalog") & ";User ID=" & HttpContext.Current.Session("gs_HostsaUID") & ";Password=" & HttpContext.Current.Session("gs_HostsaPWD")
+            HttpContext.Current.Session("gs_HostConnectString") = "Persist Security Info=False;Data Source=" & HttpContext.Current.Session("gs_HostServerName") & ";Initial Catalog=" & HttpContext.Current.Session("gs_HostInitialCatalog") & ";User ID=" & HttpContext.Current.Session("gs_HostsaUID") & ";Password=" & HttpContext.Current.Session("gs_HostsaPWD")
 
             pcnGlobal = New SqlClient.SqlConnection(HttpContext.Current.Session("gs_HostConnectString"))
         Catch ex As Exception
