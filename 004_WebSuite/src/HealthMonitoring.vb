@@ -49,7 +49,10 @@ Public Class HealthMonitoring
         If UseBuffering Then
             MyBase.ProcessEvent(eventRaised)
         Else
+            sb.Clear()
+            sb.Append(HttpUtility.HtmlEncode(eventRaised.ToString()))
             SendMail()
+            sb.Clear()
         End If
     End Sub
 
@@ -105,11 +108,12 @@ Public Class HealthMonitoring
         Next
 
         SendMail()
+        sb.Clear()
     End Sub
 
     Protected Sub SendMail()
         Try
-            Dim mm = New MailMessage()
+            Using mm As New MailMessage()
             mm.[To].Add(emailTo)
             mm.IsBodyHtml = True
             Dim ma = New MailAddress(emailFrom)
@@ -117,10 +121,12 @@ Public Class HealthMonitoring
             mm.Subject = emailSubject
             mm.Body = sb.ToString()
 
-            Dim sc = New SmtpClient(emailHost, emailPort)
+            Using sc As New SmtpClient(emailHost, emailPort)
             Dim nc = New NetworkCredential(emailUserName, emailPassword)
             sc.Credentials = nc
             sc.Send(mm)
+            End Using
+            End Using
 
         Catch
         End Try
