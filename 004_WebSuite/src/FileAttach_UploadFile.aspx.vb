@@ -127,6 +127,7 @@ Partial Public Class FileAttach_UploadFile
                         lsCreateDirMessage += "\nEither the folder does not exist or you do not have proper permissions\n"
                         lsCreateDirMessage += "to access this folder.\n"
                         Alert.Show(lsCreateDirMessage, "", False, "", Me.Page.Title)
+                        If Not System.IO.Directory.Exists(lsUserCustomPath) Then Exit Sub
                     End Try
                 End If
 
