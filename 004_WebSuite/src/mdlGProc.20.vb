@@ -53,8 +53,11 @@ Partial Public Module mdlGProc
             'If File path exists then Write the File to the Response Object.
             If System.IO.File.Exists(strFullFilePath) Then
                 HttpContext.Current.Response.WriteFile(Uri.UnescapeDataString(strFullFilePath))
+            Else
+                HttpContext.Current.Response.ClearHeaders()
+                Throw New System.IO.FileNotFoundException("Export file not found.", strFullFilePath)
             End If
-            ' This is set even when the file was not found and nothing was written.
+            ' This is set only when the file was found and written.
             System.Web.HttpContext.Current.Session("FileExportComplete") = "True"
             HttpContext.Current.Response.Flush()
             ' Response.End stops the request with a ThreadAbortException, which reaches the Catch
