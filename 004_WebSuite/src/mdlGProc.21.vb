@@ -92,7 +92,8 @@ Partial Public Module mdlGProc
         If strNumber = "" Then
             strNumber = "0"
         End If
-        strNumber = CStr(Short.Parse(StrReverse(strNumber)) + 1)
+        strNumber = StrReverse(strNumber)
+        strNumber = (Decimal.Parse(strNumber, CultureInfo.InvariantCulture) + 1).ToString(CultureInfo.InvariantCulture).PadLeft(strNumber.Length, "0"c)
         Return StrReverse(strReturnString) & strNumber
     End Function
 
