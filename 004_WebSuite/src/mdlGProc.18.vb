@@ -66,7 +66,7 @@ Partial Public Module mdlGProc
             Dim cultures As CultureInfo() = CultureInfo.GetCultures(CultureTypes.SpecificCultures)
             For Each culture As CultureInfo In cultures
                 ' The first specific culture whose region matches decides the result.
-                Dim regionInfo = New RegionInfo(culture.LCID)
+                Dim regionInfo = New RegionInfo(culture.Name)
                 If (regionInfo.TwoLetterISORegionName.ToUpper() = name) Then
                     Return regionInfo.ThreeLetterISORegionName
                 End If
