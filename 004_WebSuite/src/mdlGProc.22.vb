@@ -150,7 +150,7 @@ Partial Public Module mdlGProc
 
         ' The ISO format is used only for the long form, with the Greek culture setting and a SQL
         ' provider together.
-        If HttpContext.Current.Session("cultureSetting") & "".ToUpper = "GREECE" And
+        If (HttpContext.Current.Session("cultureSetting") & "").ToUpper = "GREECE" And
             HttpContext.Current.Session("gs_DataProvider").ToUpper = "SQL" And IsLongDate Then
 
             ls_Date = gf_ConvertDateToISOFormat(inDate)
