@@ -421,8 +421,8 @@ Partial Public Module mdlGProc
     End Function
 
     ''' <summary>
-    ''' Converts "h:mm" to decimal hours. Empty input returns 0 without parsing. Input with no colon
-    ''' fails a Substring call and returns 0. Nothing throws before the Try is reached.
+    ''' Converts "h:mm" to decimal hours. Input with no colon, such as "7.5", is read as decimal
+    ''' hours; empty input returns 0. Nothing throws before the Try is reached.
     ''' </summary>
     Public Function gf_ConvertTimeInToDecimal(strHours As String, Optional ByVal pDecimalPlaces As Short = 2) As Decimal
 
@@ -434,6 +434,9 @@ Partial Public Module mdlGProc
             strHours = strHours & "00"
         End If
         Try
+            If Not strHours.Contains(":") Then
+                Return CType(strHours, Decimal)
+            End If
 
             If strHours.Length - strHours.IndexOf(":") > 1 Then
 
@@ -497,12 +500,15 @@ Partial Public Module mdlGProc
 
         ' Converts decimal hours to "h:mm". Appending "00" lets "7.5" read as 50 hundredths, which
         ' is 30 minutes. Only two digits after the separator are used, so "7.999" becomes 7:59.
-        ' Input with no separator, such as "8", returns Nothing, and so does empty input.
+        ' Input with no separator, such as "8", gives "8:00". Empty input returns Nothing.
         If strDecimal.Contains(gs_DecimalSeperator) Then
             strDecimal = strDecimal & "00"
         End If
 
         Try
+            If strDecimal <> "" AndAlso Not strDecimal.Contains(gs_DecimalSeperator) Then
+                Return strDecimal & ":00"
+            End If
 
             If strDecimal.Length - strDecimal.IndexOf(gs_DecimalSeperator) > 1 Then
 
