@@ -111,7 +111,7 @@ Partial Public Module mdlGProc
                 If SNewData = "" Then
                     SNewData = "NULL"
                 Else
-                    SNewData = FormatNumber(CDec(SNewData), 2, False, False, False)
+                    SNewData = gf_ConvertNumToUSDecimal(FormatNumber(CDec(gf_ConvertUSNumToGlobalDecimal(SNewData)), 2, False, False, False))
                 End If
 
             Case "date" ' Date dattype supports LongDate
@@ -194,7 +194,7 @@ Exit_Function:
                 If sNewData = "" Then
                     sNewData = "NULL"
                 Else
-                    sNewData = FormatNumber(CDec(sNewData), 2, False, False, False)
+                    sNewData = gf_ConvertNumToUSDecimal(FormatNumber(CDec(gf_ConvertUSNumToGlobalDecimal(sNewData)), 2, False, False, False))
                 End If
 
 
@@ -204,7 +204,7 @@ Exit_Function:
                 Else
                     If pDataType.ToLower = "date2" Then
 
-                        sNewData = System.TimeZone.CurrentTimeZone.ToUniversalTime(CDate(sNewData))
+                        sNewData = System.TimeZone.CurrentTimeZone.ToUniversalTime(CDate(sNewData)).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture)
 
                     End If
                     If pDataProvider = "JET" Then
