@@ -36,7 +36,7 @@ Partial Public Module mdlGProc
                     CType(Page1.FindControl("lblmsgCount"), Label).Text = " [ " & lngMessageCount & " ]"
                 End If
 
-                lngLastMessageID = gf_ExecuteQueryScalar("SELECT TOP 1 MessageID FROM MessageTable WHERE MessageTo='" & CStr(HttpContext.Current.Session("gs_UserID") & "").Replace("'", "''") & "' AND MessageReaded=0 AND DeleteStatus <> 2 ORDER BY MessageDate DESC", HttpContext.Current.Session("cnGlobal"))
+                lngLastMessageID = gf_ExecuteQueryScalar("SELECT TOP 1 MessageID FROM MessageTable WHERE MessageTo='" & CStr(HttpContext.Current.Session("gs_UserID") & "").Replace("'", "''") & "' AND MessageAction=" & pMessageAction & " AND MessageReaded=0 AND DeleteStatus <> 2 ORDER BY MessageDate DESC", HttpContext.Current.Session("cnGlobal"))
                 ' The same type and key register only one block per page, so a second call in the
                 ' same request adds no second alert. pOutSideFolder reaches the script as the text
                 ' "True" or "False".
@@ -170,7 +170,7 @@ Partial Public Module mdlGProc
                 ipAddress = computerHostAddress.Split(New Char() {","c})
                 ' With several proxies, the last entry is the one added by the proxy nearest the
                 ' server.
-                ipAddress1 = ipAddress(ipAddress.Length - 1)
+                ipAddress1 = ipAddress(ipAddress.Length - 1).Trim()
                 computerHostAddress = ipAddress1
             Else
                 computerHostAddress = HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")
