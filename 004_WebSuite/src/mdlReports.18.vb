@@ -111,6 +111,7 @@ Partial Public Module mdlReports
             HttpContext.Current.Session.Item("FilenameWithoutExtension") = fileName
             'FOR GLOBAL EMAIL
             pRpt.Export(rptExportOptions)
+            gf_ConvertToExportFormat = True
         Catch ex As Exception
 
         End Try
