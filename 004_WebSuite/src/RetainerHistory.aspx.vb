@@ -1162,6 +1162,7 @@ Public Class RetainerHistory
                 End If
             Else
                 ls_sort = "Client." & e.SortExpression.ToString & " ASC"
+                Session("fs_ClieLastSortOrderRH") = "ASC"
             End If
 
             Session("ClieSortFieldRH") = "Client." & e.SortExpression.ToString
