@@ -311,6 +311,7 @@ Public Class AutoComplete
             Else
                 strSortString = e.SortExpression.ToString() + " ASC"
             End If
+            If ViewState("LastSortedField") <> e.SortExpression.ToString() Then ViewState("LastSortOrder") = "ASC"
             ViewState("LastSortString") = strSortString
             ViewState("LastSortedField") = e.SortExpression.ToString()
             ViewState("SQLOrderBy") = strSortString
