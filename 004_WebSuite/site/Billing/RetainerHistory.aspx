@@ -47,11 +47,11 @@
       <Columns>
         <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" AlternateText="+" /></ItemTemplate></asp:TemplateColumn>
         <asp:ButtonColumn CommandName="Select" Text="Select" />
-        <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" SortExpression="Client.ClientID" />
-        <asp:BoundColumn DataField="ClientCompany" HeaderText="Company" SortExpression="Client.ClientCompany" />
-        <asp:BoundColumn DataField="ClientFName" HeaderText="First Name" SortExpression="Client.ClientFName" />
-        <asp:BoundColumn DataField="ClientLName" HeaderText="Last Name" SortExpression="Client.ClientLName" />
-        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Client.Status" />
+        <asp:BoundColumn DataField="ClientID" HeaderText="Client ID" SortExpression="ClientID" />
+        <asp:BoundColumn DataField="ClientCompany" HeaderText="Company" SortExpression="ClientCompany" />
+        <asp:BoundColumn DataField="ClientFName" HeaderText="First Name" SortExpression="ClientFName" />
+        <asp:BoundColumn DataField="ClientLName" HeaderText="Last Name" SortExpression="ClientLName" />
+        <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Status" />
         <asp:TemplateColumn><ItemTemplate>
           <asp:DataGrid ID="GridProjAsChild" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" style="display:none" OnSelectedIndexChanged="GridProjAsChild_SelectedIndexChanged" OnPageIndexChanged="GridProjAsChild_PageIndexChanged" OnSortCommand="GridProjAsChild_SortCommand">
             <Columns>
