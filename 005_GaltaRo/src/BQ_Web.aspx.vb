@@ -38,16 +38,15 @@ Partial Public Class MoreReports
             drow("Q1And") = CInt(opt1a.Checked)
             ' The "None" choice is stored as an empty string.
             drow("Q1Field") = IIf(cmbField1.SelectedValue = "None", "", cmbField1.SelectedValue)
-            ' CDate throws on text that is not a date; this happens before the Try, so nothing is
-            ' saved and the error reaches the caller.
-            drow("Q1From") = gf_ConvertDateToString(CDate(txtDateFrom1.Text).Day, CDate(txtDateFrom1.Text).Month, CDate(txtDateFrom1.Text).Year)
-            drow("Q1To") = gf_ConvertDateToString(CDate(txtDateTo1.Text).Day, CDate(txtDateTo1.Text).Month, CDate(txtDateTo1.Text).Year)
+            ' A date box whose text is empty or not a valid date is stored as an empty string.
+            If IsDate(txtDateFrom1.Text) Then drow("Q1From") = gf_ConvertDateToString(CDate(txtDateFrom1.Text).Day, CDate(txtDateFrom1.Text).Month, CDate(txtDateFrom1.Text).Year) Else drow("Q1From") = ""
+            If IsDate(txtDateTo1.Text) Then drow("Q1To") = gf_ConvertDateToString(CDate(txtDateTo1.Text).Day, CDate(txtDateTo1.Text).Month, CDate(txtDateTo1.Text).Year) Else drow("Q1To") = ""
 
             drow("Q2On") = CInt(chk2.Checked)
             drow("Q2And") = CInt(opt2a.Checked)
             drow("Q2Field") = IIf(cmbField2.SelectedValue = "None", "", cmbField2.SelectedValue)
-            drow("Q2From") = gf_ConvertDateToString(CDate(txtDateFrom2.Text).Day, CDate(txtDateFrom2.Text).Month, CDate(txtDateFrom2.Text).Year)
-            drow("Q2To") = gf_ConvertDateToString(CDate(txtDateTo2.Text).Day, CDate(txtDateTo2.Text).Month, CDate(txtDateTo2.Text).Year)
+            If IsDate(txtDateFrom2.Text) Then drow("Q2From") = gf_ConvertDateToString(CDate(txtDateFrom2.Text).Day, CDate(txtDateFrom2.Text).Month, CDate(txtDateFrom2.Text).Year) Else drow("Q2From") = ""
+            If IsDate(txtDateTo2.Text) Then drow("Q2To") = gf_ConvertDateToString(CDate(txtDateTo2.Text).Day, CDate(txtDateTo2.Text).Month, CDate(txtDateTo2.Text).Year) Else drow("Q2To") = ""
 
             drow("Q3On") = CInt(chk3.Checked)
             drow("Q4On") = CInt(chk4.Checked)
@@ -79,18 +78,19 @@ Partial Public Class MoreReports
             Dim myStrArray() As String
             Dim strFieldName As String = ""
             ' Values look like "a^b^..."; the second segment is swapped for
-            ' gf_GetReportFieldName's result. Replace swaps every occurrence of that text in the
-            ' value, not only the second segment.
+            ' gf_GetReportFieldName's result. The other segments are kept as they are.
             If cmbField7.SelectedValue <> "None" AndAlso cmbField7.SelectedValue.Contains("^") Then
                 myStrArray = cmbField7.SelectedValue.Split("^")
-                strFieldName = cmbField7.SelectedValue.ToString.Replace(myStrArray(1), gf_GetReportFieldName(myStrArray(1), ""))
+                myStrArray(1) = gf_GetReportFieldName(myStrArray(1), "")
+                strFieldName = String.Join("^", myStrArray)
                 drow("Q7Field") = strFieldName
             Else
                 drow("Q7Field") = ""
             End If
             If cmbField8.SelectedValue <> "None" AndAlso cmbField8.SelectedValue.Contains("^") Then
                 myStrArray = cmbField8.SelectedValue.Split("^")
-                strFieldName = cmbField8.SelectedValue.ToString.Replace(myStrArray(1), gf_GetReportFieldName(myStrArray(1), ""))
+                myStrArray(1) = gf_GetReportFieldName(myStrArray(1), "")
+                strFieldName = String.Join("^", myStrArray)
                 drow("Q8Field") = strFieldName
             Else
                 drow("Q8Field") = ""
