@@ -200,21 +200,7 @@ Public Class wbfrmPrintTC2
                     bTemp.Visible = True
                     gridTEPrint.Columns.Add(bTemp)
                 End If
-                If sShow = "Time" Then
-                    Dim bStrtTime As New Web.UI.WebControls.BoundColumn
-                    Dim bEndTime As New Web.UI.WebControls.BoundColumn
-                    bStrtTime.HeaderText = "Start"
-                    bStrtTime.DataField = "StartTime"
-                    bStrtTime.ItemStyle.Width = Unit.Pixel(50)
-                    bStrtTime.Visible = True
-                    gridTEPrint.Columns.Add(bStrtTime)
-
-                    bEndTime.HeaderText = "End"
-                    bEndTime.DataField = "StopTime"
-                    bEndTime.ItemStyle.Width = Unit.Pixel(50)
-                    bEndTime.Visible = True
-                    gridTEPrint.Columns.Add(bEndTime)
-                End If
+                If sShow = "Time" Then fp_AddStartEndColumns()
                 gridTEPrint.DataSource = dsPmtTot
                 gridTEPrint.DataBind()
 
@@ -350,26 +336,30 @@ Public Class wbfrmPrintTC2
             bTemp.Visible = True
             gridTEPrint.Columns.Add(bTemp)
         End If
-        If sShow = "Time" Then
-            Dim bStrtTime As New Web.UI.WebControls.BoundColumn
-            Dim bEndTime As New Web.UI.WebControls.BoundColumn
-            bStrtTime.HeaderText = "Start"
-            bStrtTime.DataField = "StartTime"
-            bStrtTime.ItemStyle.Width = Unit.Pixel(50)
-            bStrtTime.Visible = True
-            gridTEPrint.Columns.Add(bStrtTime)
-
-            bEndTime.HeaderText = "End"
-            bEndTime.DataField = "StopTime"
-            bEndTime.ItemStyle.Width = Unit.Pixel(50)
-            bEndTime.Visible = True
-            gridTEPrint.Columns.Add(bEndTime)
-        End If
+        If sShow = "Time" Then fp_AddStartEndColumns()
 
         gridTEPrint.DataSource = dsPmtTot
         gridTEPrint.DataBind()
 
 
+    End Sub
+
+    ''' <summary>The Start and End columns of a card printed with its times (Show=Time), added
+    ''' after the grid's own columns on every bind.</summary>
+    Private Sub fp_AddStartEndColumns()
+        Dim bStrtTime As New Web.UI.WebControls.BoundColumn
+        Dim bEndTime As New Web.UI.WebControls.BoundColumn
+        bStrtTime.HeaderText = "Start"
+        bStrtTime.DataField = "StartTime"
+        bStrtTime.ItemStyle.Width = Unit.Pixel(50)
+        bStrtTime.Visible = True
+        gridTEPrint.Columns.Add(bStrtTime)
+
+        bEndTime.HeaderText = "End"
+        bEndTime.DataField = "StopTime"
+        bEndTime.ItemStyle.Width = Unit.Pixel(50)
+        bEndTime.Visible = True
+        gridTEPrint.Columns.Add(bEndTime)
     End Sub
 
     Private Sub gridTEPrint_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridTEPrint.ItemDataBound
