@@ -72,6 +72,23 @@ Public Class LoginSite
         End Get
     End Property
 
+    ' WebSuite's link to the Report Center (Default.aspx?LoadApp=...) in a session behind the login
+    ' hands the company over in the URL it redirects to; the Report Center's own session starts
+    ' there, in a browser of its own (the two applications' session cookies share a name, and
+    ' HttpWebRequest sends WebSuite's first, where a browser sends the Report Center's).
+    Public Function HandOver(ByVal psLoadApp As String, ByRef psPage As String) As System.Net.CookieContainer
+        Dim lrRequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(BaseUrl & "Default.aspx?LoadApp=" & psLoadApp)
+        lrRequest.CookieContainer = LoggedIn("supervisor", "supervisor")
+        lrRequest.AllowAutoRedirect = False
+        Dim lsLocation As String
+        Using lrResponse As System.Net.WebResponse = lrRequest.GetResponse()
+            lsLocation = lrResponse.Headers("Location")
+        End Using
+        Dim lcReportCenter As New System.Net.CookieContainer()
+        psPage = GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcReportCenter)
+        Return lcReportCenter
+    End Function
+
     ' The WebSuite folder that the site serves (its company file, Setting, Reports, Invoices), once
     ' the site is started: starting it makes the folder anew.
     Public ReadOnly Property Site As String

@@ -17,27 +17,12 @@ Public Class Markup39cSiteTests
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('M39C1','M39c One','Active')")
     End Sub
 
-    ' WebSuite's Default.aspx?LoadApp=... redirects into the Report Center with the company; the
-    ' Report Center's session starts there.
-    Private Function HandOver(ByVal psLoadApp As String, ByRef psPage As String) As CookieContainer
-        Dim lrRequest As HttpWebRequest = WebRequest.Create(LoginSite.BaseUrl & "Default.aspx?LoadApp=" & psLoadApp)
-        lrRequest.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
-        lrRequest.AllowAutoRedirect = False
-        Dim lsLocation As String
-        Using lrResponse As WebResponse = lrRequest.GetResponse()
-            lsLocation = lrResponse.Headers("Location")
-        End Using
-        Dim lcReportCenter As New CookieContainer()
-        psPage = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcReportCenter)
-        Return lcReportCenter
-    End Function
-
     ' The memorize dialog is not on the page until Memorize opens it; a name left empty keeps it
     ' open with the page's message, Cancel closes it. The tabs read Standard, Memorized, Favorites.
     <Fact>
     Public Sub TheMemorizeDialogShowsOnlyWhenMemorizeOpensIt()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("ReportCenter", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("ReportCenter", lsPage)
         Assert.Matches("id=""pnlMemorizedTab""[^>]*>\s*Memorized\s*</div>", lsPage)
         Assert.DoesNotContain("txtMemorizeReportName", lsPage)
         lsPage = LoginSite.PostBack(Reports, lsPage, "", lcSession, "txtFind=Client List.rpt", "HiddenFind=Client List")
@@ -55,7 +40,7 @@ Public Class Markup39cSiteTests
     <Fact>
     Public Sub StatementsListsShowAsTheirButtonsSay()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("Statements", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         Assert.DoesNotContain("gridStatementTypes", lsPage)
         Assert.DoesNotContain("gridStatements_PC", lsPage)
         lsPage = LoginSite.PostBack(Statements, lsPage, "StatementType", lcSession, "StatementType=optCustomStat")

@@ -20,26 +20,12 @@ Public Class Mends58FSiteTests
         If Not IO.File.Exists(lsPath) Then IO.File.WriteAllText(lsPath, "")
     End Sub
 
-    ' The Report Center's own session, handed over by WebSuite's link, on the Statements page.
-    Private Function HandOver(ByRef psPage As String) As CookieContainer
-        Dim lrRequest As HttpWebRequest = WebRequest.Create(LoginSite.BaseUrl & "Default.aspx?LoadApp=Statements")
-        lrRequest.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
-        lrRequest.AllowAutoRedirect = False
-        Dim lsLocation As String
-        Using lrResponse As WebResponse = lrRequest.GetResponse()
-            lsLocation = lrResponse.Headers("Location")
-        End Using
-        Dim lcSession As New CookieContainer()
-        psPage = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcSession)
-        Return lcSession
-    End Function
-
     ''' <summary>Send without preview mails each selected client's statement to the client's own
     ''' address (no address was looked up, so nothing was sent).</summary>
     <Fact>
     Public Sub StatementsSentWithoutPreviewReachTheClient()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver(lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         lsPage = LoginSite.PostBack(Statements, lsPage, "Basic_AllClients", lcSession, "Basic_AllClients=Selected Clients")
         lsPage = LoginSite.PostBack(Statements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2")
         Dim lsCheck As String = Regex.Match(lsPage, "name=""(gridStatements_PC\$ctl\d+\$chkSel)""[^<]*</td><td>M58FC1</td>").Groups(1).Value
@@ -58,7 +44,7 @@ Public Class Mends58FSiteTests
     <Fact>
     Public Sub TheViewerOfAnExpiredSessionSaysSo()
         Const lsViewer As String = "ReportCenter/ReportCenter/Report_View.aspx"
-        Dim lcSession As CookieContainer = HandOver("")
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", "")
         Assert.Contains("Your session was expired", LoginSite.PostBack(lsViewer, LoginSite.GetPage(lsViewer, lcSession), "lnknext", lcSession))
     End Sub
 

@@ -13,21 +13,6 @@ Public Class Mends58GSiteTests
         LoginSite.GetPage("Default.aspx", New CookieContainer())
     End Sub
 
-    ' WebSuite's link to the Report Center hands the company over in the URL it redirects to; the
-    ' Report Center's session starts there, in a browser of its own (as ReportCenterSiteTests does).
-    Private Function ReportCenter(ByRef psPage As String, Optional ByVal psLoadApp As String = "ReportCenter") As CookieContainer
-        Dim lrRequest As HttpWebRequest = WebRequest.Create(LoginSite.BaseUrl & "Default.aspx?LoadApp=" & psLoadApp)
-        lrRequest.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
-        lrRequest.AllowAutoRedirect = False
-        Dim lsLocation As String
-        Using lrResponse As WebResponse = lrRequest.GetResponse()
-            lsLocation = lrResponse.Headers("Location")
-        End Using
-        Dim lcReportCenter As New CookieContainer()
-        psPage = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcReportCenter)
-        Return lcReportCenter
-    End Function
-
     ''' <summary>Deleting a memorized report removes that one query: another user's query of the
     ''' same name stays (the delete matched on the name).</summary>
     <Fact>
@@ -42,7 +27,7 @@ Public Class Mends58GSiteTests
                               lsID, If(lsID.EndsWith("1}"), "SUPERVISOR", "M58GOTHER"))
         Next
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = ReportCenter(lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("ReportCenter", lsPage)
         Dim lsNode As String = Regex.Match(lsPage, "__doPostBack\(&#39;tvMemorized&#39;,&#39;(sel\|[0-9_]+)&#39;\)"">M58G twin<").Groups(1).Value
         lsPage = LoginSite.PostBack(Reports, lsPage, "tvMemorized", lcSession, "__EVENTARGUMENT=" & lsNode, "txtpnl=2")
         LoginSite.PostBack(Reports, lsPage, "lnkDelete", lcSession, "txtpnl=2")
@@ -55,7 +40,7 @@ Public Class Mends58GSiteTests
     <Fact>
     Public Sub TheReportCentersPageStateHidesTheConnectionString()
         Dim lsPage As String = ""
-        ReportCenter(lsPage)
+        LoginSite.HandOver("ReportCenter", lsPage)
         Assert.DoesNotContain(".mdb", PageState(lsPage))
         Assert.DoesNotContain("supervisor", PageState(LoginSite.GetPage("Project/ProjectEdit.aspx?ProjectID=&ProjectLevel=1", LoginSite.LoggedIn("supervisor", "supervisor"))))
     End Sub
@@ -79,7 +64,7 @@ Public Class Mends58GSiteTests
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsLayout))
         If Not IO.File.Exists(lsLayout) Then IO.File.WriteAllText(lsLayout, "")
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = ReportCenter(lsPage, "Statements")
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         Using lsSink As New SmtpSink()
             For Each lsSetting As String() In {({"SMTPOUTGOINGMAILSERVER", "127.0.0.1"}), ({"SMTPPORTNO", lsSink.Port.ToString()}), ({"SMTPDELIVERYMETHOD", "1"}), ({"SMTP_EMAIL_FROM", "m58g@example.com"})}
                 LoginSite.Execute("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES (@p0, @p1)", lsSetting)

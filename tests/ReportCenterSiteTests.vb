@@ -34,23 +34,6 @@ Public Class ReportCenterSiteTests
         Return Regex.Replace(LoginSite.GetPage("ReportCenter/ReportCenter/Report_ViewPDF.aspx", pcSession), "\\(.)", "$1")
     End Function
 
-    ' WebSuite's link to the Report Center (Default.aspx?LoadApp=...) in a session behind the login
-    ' hands the company over in the URL it redirects to; the Report Center's own session starts
-    ' there, in a browser of its own (the two applications' session cookies share a name, and
-    ' HttpWebRequest sends WebSuite's first, where a browser sends the Report Center's).
-    Private Function HandOver(ByVal psLoadApp As String, ByRef psPage As String) As CookieContainer
-        Dim lrRequest As HttpWebRequest = WebRequest.Create(SiteUrl() & "Default.aspx?LoadApp=" & psLoadApp)
-        lrRequest.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
-        lrRequest.AllowAutoRedirect = False
-        Dim lsLocation As String
-        Using lrResponse As WebResponse = lrRequest.GetResponse()
-            lsLocation = lrResponse.Headers("Location")
-        End Using
-        Dim lcReportCenter As New CookieContainer()
-        psPage = LoginSite.GetPage(lsLocation.Substring(lsLocation.IndexOf("ReportCenter/")), lcReportCenter)
-        Return lcReportCenter
-    End Function
-
     ' The Selected Clients filter: the list opens, the client is checked, the list closes.
     Private Function SelectClient(ByVal psPage As String, ByVal pcSession As CookieContainer, ByVal psClientID As String) As String
         psPage = LoginSite.PostBack(Statements, psPage, "Basic_AllClients", pcSession, "Basic_AllClients=Selected Clients")
@@ -85,7 +68,7 @@ Public Class ReportCenterSiteTests
     ' reads, the session-table engines from the table the calling page keeps (none kept: []).
     <Fact>
     Public Sub EnginesAnswerTheTypedIDsWithJsonOnly()
-        Dim lcSession As CookieContainer = HandOver("ReportCenter", "")
+        Dim lcSession As CookieContainer = LoginSite.HandOver("ReportCenter", "")
         Dim lsBase As String = SiteUrl() & "ReportCenter/ServerEngines/"
         Dim lsReferer As String = SiteUrl() & Reports
         Assert.Equal("[{""ID"":""RCSANN |. Ann Lee""}]", Send(lsBase & "empVen.aspx?ids=RCS&tn=E&SnName=RcsEmp&culi=SUPERVISOR", lcSession, lsReferer))
@@ -98,7 +81,7 @@ Public Class ReportCenterSiteTests
     <Fact>
     Public Sub StatementsPrintByProjectForADateRange()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("Statements", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         lsPage = LoginSite.PostBack(Statements, lsPage, "StatementType", lcSession, "StatementType=Statement by Project")
         lsPage = LoginSite.PostBack(Statements, lsPage, "InvoiceDateFilters", lcSession, "InvoiceDateFilters=Date Range")
         Assert.Contains("window.open('Report_ViewPDF.aspx'", LoginSite.PostBack(Statements, lsPage, "lnkPrint", lcSession, "dateFrom1=11/01/2026", "dateTo1=11/30/2026"))
@@ -111,7 +94,7 @@ Public Class ReportCenterSiteTests
     <Fact>
     Public Sub StatementsPrintForTheSelectedClient()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("Statements", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         lsPage = SelectClient(lsPage, lcSession, "RCSC2")
         Assert.Contains("value=""1 Items Selected""", lsPage)
         LoginSite.PostBack(Statements, lsPage, "lnkPrint", lcSession)
@@ -125,7 +108,7 @@ Public Class ReportCenterSiteTests
     <Fact>
     Public Sub StatementsPrintAPickedTemplateAndRefuseMissingInput()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("Statements", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         lsPage = LoginSite.PostBack(Statements, lsPage, "StatementType", lcSession, "StatementType=optCustomStat")
         Assert.Contains("Please select a report and then click Print", LoginSite.PostBack(Statements, lsPage, "lnkPrint", lcSession))
         lsPage = LoginSite.PostBack(Statements, lsPage, "", lcSession, "imgbtnStatementTypes.x=2", "imgbtnStatementTypes.y=2")
@@ -144,7 +127,7 @@ Public Class ReportCenterSiteTests
     ' reports on expanding it, and hands the picked one back relative to Reports.
     <Fact>
     Public Sub TheTemplateBrowserListsAndHandsBackAReport()
-        Dim lcSession As CookieContainer = HandOver("Statements", "")
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", "")
         Dim lsPath As String = "ReportCenter/FolderList.aspx?frm=Statements&txtBox=cmbTemplates&RootFolder=Reports&FileType=rpt&SelMode=File&IsAbsolutePath=False"
         Dim lsPage As String = LoginSite.GetPage(lsPath, lcSession)
         Dim lmBilling As Match = Regex.Match(lsPage, "__doPostBack\(&#39;tv&#39;,&#39;sel\|([0-9_]+)&#39;\)"">Billing</a>")
@@ -161,7 +144,7 @@ Public Class ReportCenterSiteTests
     <Fact>
     Public Sub StatementsAreMailedToTheClientWithAnAttachment()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("Statements", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
         Using lsSink As New SmtpSink()
             For Each lsSetting As String() In {({"SMTPOUTGOINGMAILSERVER", "127.0.0.1"}), ({"SMTPPORTNO", lsSink.Port.ToString()}), ({"SMTPDELIVERYMETHOD", "1"}), ({"SMTPUSESSL", "0"}), ({"SMTP_EMAIL_FROM", "rcs@example.com"})}
                 LoginSite.Execute("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES (@p0, @p1)", lsSetting)
@@ -206,7 +189,7 @@ Public Class ReportCenterSiteTests
     Public Sub AReportIsMemorizedReopenedAndDeleted()
         LoginSite.Execute("DELETE FROM Query WHERE QueryName = 'RCS memorized'")
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("ReportCenter", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("ReportCenter", lsPage)
         lsPage = LoginSite.PostBack(Reports, lsPage, "", lcSession, "txtFind=Rcs Projects.rpt", "HiddenFind=Rcs Projects")
         lsPage = LoginSite.PostBack(Reports, lsPage, "lnkMemorize", lcSession)
         lsPage = LoginSite.PostBack(Reports, lsPage, "lnkMemorizeOk", lcSession, "txtMemorizeReportName=RCS memorized", "txtQuery={Project.ProjectID} = 'RCSP1'")
@@ -228,7 +211,7 @@ Public Class ReportCenterSiteTests
     Public Sub AReportIsAddedToAndTakenFromTheFavorites()
         LoginSite.Execute("DELETE FROM MyReports WHERE ReportID = @p0", ReportID)
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("ReportCenter", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("ReportCenter", lsPage)
         lsPage = LoginSite.PostBack(Reports, lsPage, "", lcSession, "txtFind=Rcs Projects.rpt", "HiddenFind=Rcs Projects")
         LoginSite.PostBack(Reports, lsPage, "lnkFavorite", lcSession)
         Assert.Equal("1", LoginSite.Scalar("SELECT COUNT(*) FROM MyReports WHERE ReportID = @p0 AND EmployeeID = 'SUPERVISOR'", ReportID))
@@ -249,7 +232,7 @@ Public Class ReportCenterSiteTests
     <Fact>
     Public Sub TheDefaultViewListsTheSystemReportsAndViewsOne()
         Dim lsPage As String = ""
-        Dim lcSession As CookieContainer = HandOver("ReportCenter", lsPage)
+        Dim lcSession As CookieContainer = LoginSite.HandOver("ReportCenter", lsPage)
         Dim lmGroup As Match = Regex.Match(lsPage, "TreeView_ToggleExpand \(&#39;tv&#39;,&#39;([0-9_]+)&#39;,&#39;Client&#39;")
         Assert.True(lmGroup.Success, lsPage)
         Dim lsGroup As String = lmGroup.Groups(1).Value
