@@ -9,8 +9,6 @@ Partial Public Module mdlReports
     ''' even though both are passed ByRef.
     ''' </summary>
     Public Function gp_MakeEasyFieldName(ByRef FilterName As String, ByRef TableName As String) As String
-        ' This stays empty if a matched branch assigns nothing, and that empty string is what gets
-        ' returned.
         Dim strFNRetValue As String = ""
 
         Try
@@ -212,6 +210,8 @@ Partial Public Module mdlReports
                             strFNRetValue = HttpContext.Current.Session("Client_CustomLabel") & " " & HttpContext.Current.Session("Client_CustomLabel_3")
                         Case "ClientOther4".ToUpper
                             strFNRetValue = HttpContext.Current.Session("Client_CustomLabel") & " " & HttpContext.Current.Session("Client_CustomLabel_4")
+                        Case "ClientOther5".ToUpper
+                            strFNRetValue = HttpContext.Current.Session("Client_CustomLabel") & " " & HttpContext.Current.Session("Client_CustomLabel_5")
                     End Select
 
                 ' The project custom fields run from 1 to 7, and each pairs gs_Project_CusLabels_0
@@ -289,6 +289,8 @@ Partial Public Module mdlReports
                         strFNRetValue = "Allocation Start Date"
                     ElseIf TableName.ToUpper = "Project".ToUpper Then
                         strFNRetValue = HttpContext.Current.Session("gs_Project_CusLabels_0") & " Start Date"
+                    Else
+                        strFNRetValue = "Start Date"
                     End If
                 Case "EndDate".ToUpper
                     If TableName.ToUpper = "EmployeeProjectData".ToUpper Then
