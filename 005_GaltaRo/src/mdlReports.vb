@@ -191,7 +191,7 @@ Partial Public Module mdlReports
                 ' whether month or day comes first.
                 ld_StaticStartDate = ("1/1/" & ls_Year)
                 ld_StaticStartDate = FormatDateTime(ld_StaticStartDate, DateFormat.ShortDate)
-                ld_StaticEndDate = ("December 31 " & ls_Year)
+                ld_StaticEndDate = New Date(CInt(ls_Year), 12, 31)
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
             ' Both names give a single-day range of today.
             Case "TODAY'S DATE", "TODAY"
@@ -207,7 +207,7 @@ Partial Public Module mdlReports
             Case "AS OF LAST MONTH"
                 ld_StaticStartDate = HttpContext.Current.Session("gd_FromDate")
                 ld_StaticEndDate = DateAdd(DateInterval.Month, -1, Today)
-                ld_StaticEndDate = DateAdd(DateInterval.Day, -Today.Day + 1, ld_StaticEndDate)
+                ld_StaticEndDate = DateAdd(DateInterval.Day, -ld_StaticEndDate.Day + 1, ld_StaticEndDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Month, 1, ld_StaticEndDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Day, -1, ld_StaticEndDate)
             Case "AS OF LAST YEAR"
@@ -216,7 +216,7 @@ Partial Public Module mdlReports
                 ld_StaticStartDate = HttpContext.Current.Session("gd_FromDate")
                 ld_StaticEndDate = DateAdd(DateInterval.Year, -1, Today)
                 yearStr = ld_StaticEndDate.Year
-                ld_StaticEndDate = ("December 31 " & yearStr)
+                ld_StaticEndDate = New Date(CInt(yearStr), 12, 31)
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
             Case "LAST FISCAL YEAR"
                 Dim ld_CoFYBeginDate As Date = HttpContext.Current.Session("gs_CoFYBeginDate")
