@@ -24,8 +24,10 @@ Partial Public Class wbFrmLogin
         Dim ls_ConnectString As String
         Dim lnCollection As Specialized.NameValueCollection
         mdlReportCenterConnector.gp_ConnectToReportCenter()
-        HttpContext.Current.Response.Write("Report Center Application needs be called by another application - ReportCenterParams value is missing")
-        HttpContext.Current.Response.End()
+        If Not IsPostBack AndAlso Request.QueryString("ReportCenterParams") Is Nothing Then
+            HttpContext.Current.Response.Write("Report Center Application needs be called by another application - ReportCenterParams value is missing")
+            HttpContext.Current.Response.End()
+        End If
 
 
         If (Not System.Configuration.ConfigurationManager.AppSettings("HostMode") Is Nothing) Then
