@@ -287,7 +287,7 @@ Partial Public Class Estimate
                     End If
                 Else
                     ' An upper bound alone shows 1/1/1900 as the From for dates, or " --- "
-                    ' otherwise. The +3 skips "<= ".
+                    ' otherwise. The bound is the text after "<" or "<=".
                     If G(Start).Contains("<") Then
                         If G(Start).Contains(" DATE ") Then
                             If G(Start).Length - G(Start).IndexOf(" DATE ") - 6 > 0 Then
@@ -297,9 +297,9 @@ Partial Public Class Estimate
                             X1(V) = CStr(Date_From)
                             X2(V) = CStr(Date_To)
                         Else
-                            If G(Start).Length - G(Start).IndexOf("<") - 3 > 0 Then
+                            If G(Start).Length - G(Start).IndexOf("<") - 1 > 0 Then
                                 X1(V) = " --- "
-                                X2(V) = G(Start).Substring(G(Start).IndexOf("<") + 3, G(Start).Length - G(Start).IndexOf("<") - 3)
+                                X2(V) = G(Start).Substring(G(Start).IndexOf("<") + 1).TrimStart("="c, " "c)
                             End If
                         End If
                     Else

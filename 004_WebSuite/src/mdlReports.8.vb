@@ -350,11 +350,11 @@ Partial Module mdlReports
                                 lvFieldTo_String(lvn) = lvDateTo
                             Else
 
-                                If lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf("<") - 3 > 0 Then
+                                If lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf("<") - 1 > 0 Then
                                     ' With only an upper bound, " --- " is shown as the lower
                                     ' bound.
                                     lvFieldFrom_String(lvn) = " --- "
-                                    lvFieldTo_String(lvn) = lvTempFilters(lvi).Substring(lvTempFilters(lvi).IndexOf("<") + 3, lvTempFilters(lvi).Length - lvTempFilters(lvi).IndexOf("<") - 3)
+                                    lvFieldTo_String(lvn) = lvTempFilters(lvi).Substring(lvTempFilters(lvi).IndexOf("<") + 1).TrimStart("="c, " "c)
                                 End If
                             End If
                         ElseIf lvTempFilters(lvi).Contains("=") Then

@@ -1024,10 +1024,9 @@ Partial Class Report_View
                         sArrFrom(ii) = dDateF
                         sArrTo(ii) = dDateT
                     Else
-                        If sArr(iPosto).Length - sArr(iPosto).IndexOf("<") - 3 > 0 Then
+                        If sArr(iPosto).Length - sArr(iPosto).IndexOf("<") - 1 > 0 Then
                             sArrFrom(ii) = " --- "
-                            sArrTo(ii) = sArr(iPosto).Substring(sArr(iPosto).IndexOf("<") + 3 _
-                                                               , sArr(iPosto).Length - sArr(iPosto).IndexOf("<") - 3)
+                            sArrTo(ii) = sArr(iPosto).Substring(sArr(iPosto).IndexOf("<") + 1).TrimStart("="c, " "c)
 
                         End If
 
