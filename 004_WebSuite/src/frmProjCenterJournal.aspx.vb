@@ -496,6 +496,8 @@ Partial Public Class ProjectCenter_frmProjCenterJournal
                     ls_tempdateto = DateAdd(DateInterval.Month, -1, Now).ToString
                     li_LessDay = Val(DatePart(DateInterval.Day, CDate(ls_tempdateto))) - 1
                     ls_tempdateto = DateAdd(DateInterval.Day, -1 * li_LessDay, CDate(ls_tempdateto))
+                    ls_tempdateto = DateAdd(DateInterval.Month, 1, CDate(ls_tempdateto))
+                    ls_tempdateto = DateAdd(DateInterval.Day, -1, CDate(ls_tempdateto))
 
                 Else
                     If ls_interim = "All" Then
