@@ -58,6 +58,15 @@ Public Class DataAccessWebSuiteTests
         Assert.Equal({"E", "D", "C"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ClientID"))))
     End Sub
 
+    ''' <summary>Page 400 of 100 rows (a start row above 32767) is read, not lost.</summary>
+    <Fact>
+    Public Sub APageStartingAboveRow32767IsRead()
+        Dim cn = OpenCompany("CREATE TABLE Client (ClientID INTEGER); " &
+            "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 40005) INSERT INTO Client SELECT i FROM n;")
+        Dim dt = WebSuite.mdlGDataAccess.gf_GetDataTable(cn, "SELECT ClientID FROM Client ORDER BY ClientID", 400, 100, 0)
+        Assert.Equal({40001, 40002, 40003, 40004, 40005}, dt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("ClientID"))))
+    End Sub
+
     <Fact>
     Public Sub ScalarOfNoRowsIsEmptyOrZero()
         Dim cn = OpenCompany("CREATE TABLE Client (ClientID TEXT, Rate DOUBLE);")

@@ -89,6 +89,16 @@ Public Class LoginSite
         Return lcReportCenter
     End Function
 
+    ' The Report Center statements' Selected Clients filter: the list opens, the client is
+    ' checked, the list closes.
+    Public Function SelectClient(ByVal psPage As String, ByVal pcSession As System.Net.CookieContainer, ByVal psClientID As String) As String
+        Const lsStatements As String = "ReportCenter/ReportCenter/Statements.aspx"
+        psPage = PostBack(lsStatements, psPage, "Basic_AllClients", pcSession, "Basic_AllClients=Selected Clients")
+        psPage = PostBack(lsStatements, psPage, "", pcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2")
+        Dim lsCheck As String = Regex.Match(psPage, "name=""(gridStatements_PC\$ctl\d+\$chkSel)""[^<]*</td><td>" & psClientID & "</td>").Groups(1).Value
+        Return PostBack(lsStatements, psPage, "", pcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2", lsCheck & "=on")
+    End Function
+
     ' The WebSuite folder that the site serves (its company file, Setting, Reports, Invoices), once
     ' the site is started: starting it makes the folder anew.
     Public ReadOnly Property Site As String
@@ -318,6 +328,13 @@ Friend Module PageMarkup
             If liDepth = 0 Then Return psPage.Substring(liStart, lmTag.Index - liStart)
         Next
         Return psPage.Substring(liStart)
+    End Function
+
+    ' The page state (__VIEWSTATE) as the browser gets it, decoded from base 64.
+    Friend Function PageState(ByVal psPage As String) As String
+        Dim lsState As String = Net.WebUtility.HtmlDecode(Regex.Match(psPage, "name=""__VIEWSTATE""[^>]*value=""([^""]*)""").Groups(1).Value)
+        Assert.NotEqual("", lsState)
+        Return Text.Encoding.UTF8.GetString(Convert.FromBase64String(lsState))
     End Function
 
 End Module

@@ -19,8 +19,7 @@ Public Class Mends56GSiteTests
     <Fact>
     Public Sub TheTimersPageStateIsNotReadable()
         Dim lsPage As String = LoginSite.GetPage("TimeExpense/WbfrmTimer.aspx", mcSession)
-        Dim lsState As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Match(lsPage, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value))
-        Assert.DoesNotContain("UserPwd", lsState)
+        Assert.DoesNotContain("UserPwd", PageState(lsPage))
         Assert.Contains("All Fields are Required.", LoginSite.PostBack("TimeExpense/WbfrmTimer.aspx", lsPage, "lnkLog", mcSession, "txtempProj=M56GP", "txtempproj2=M56GE", "txtTime=1"))
     End Sub
 

@@ -26,10 +26,7 @@ Public Class Mends58FSiteTests
     Public Sub StatementsSentWithoutPreviewReachTheClient()
         Dim lsPage As String = ""
         Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
-        lsPage = LoginSite.PostBack(Statements, lsPage, "Basic_AllClients", lcSession, "Basic_AllClients=Selected Clients")
-        lsPage = LoginSite.PostBack(Statements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2")
-        Dim lsCheck As String = Regex.Match(lsPage, "name=""(gridStatements_PC\$ctl\d+\$chkSel)""[^<]*</td><td>M58FC1</td>").Groups(1).Value
-        lsPage = LoginSite.PostBack(Statements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2", lsCheck & "=on")
+        lsPage = LoginSite.SelectClient(lsPage, lcSession, "M58FC1")
         Using lsSink As New SmtpSink()
             For Each lsSetting As String() In {({"SMTPOUTGOINGMAILSERVER", "127.0.0.1"}), ({"SMTPPORTNO", lsSink.Port.ToString()}), ({"SMTPDELIVERYMETHOD", "1"}), ({"SMTPUSESSL", "0"}), ({"SMTP_EMAIL_FROM", "m58f@example.com"})}
                 LoginSite.Execute("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES (@p0, @p1)", lsSetting)

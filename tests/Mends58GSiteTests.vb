@@ -45,12 +45,6 @@ Public Class Mends58GSiteTests
         Assert.DoesNotContain("supervisor", PageState(LoginSite.GetPage("Project/ProjectEdit.aspx?ProjectID=&ProjectLevel=1", LoginSite.LoggedIn("supervisor", "supervisor"))))
     End Sub
 
-    Private Shared Function PageState(ByVal psPage As String) As String
-        Dim lsState As String = WebUtility.HtmlDecode(Regex.Match(psPage, "name=""__VIEWSTATE""[^>]*value=""([^""]*)""").Groups(1).Value)
-        Assert.NotEqual("", lsState)
-        Return Text.Encoding.UTF8.GetString(Convert.FromBase64String(lsState))
-    End Function
-
     ''' <summary>A client's statement is mailed when the mail settings hold no SSL choice (the
     ''' empty setting's conversion failed every send).</summary>
     <Fact>
@@ -71,11 +65,7 @@ Public Class Mends58GSiteTests
             Next
             LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'SMTPUSESSL'")
             Try
-                lsPage = LoginSite.PostBack(lsStatements, lsPage, "Basic_AllClients", lcSession, "Basic_AllClients=Selected Clients")
-                lsPage = LoginSite.PostBack(lsStatements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2")
-                Dim lsCheck As String = Regex.Match(lsPage, "name=""(gridStatements_PC\$ctl\d+\$chkSel)""[^<]*</td><td>M58GC</td>").Groups(1).Value
-                lsPage = LoginSite.PostBack(lsStatements, lsPage, "", lcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2", lsCheck & "=on")
-                lsPage = LoginSite.PostBack(lsStatements, lsPage, "lnkClient", lcSession)
+                lsPage = LoginSite.PostBack(lsStatements, LoginSite.SelectClient(lsPage, lcSession, "M58GC"), "lnkClient", lcSession)
                 Dim lsForm As String = "ReportCenter/ReportCenter/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "window.open\('(frmGlobalEmail.aspx[^']*EmailTo=m58g%40example.com[^']*)'").Groups(1).Value)
                 LoginSite.PostBack(lsForm, LoginSite.GetPage(lsForm, lcSession), "lnkSend", lcSession, "txtMessage=Your statement")
                 Assert.Contains("RCPT TO:<m58g@example.com>", lsSink.Mail())

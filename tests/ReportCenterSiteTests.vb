@@ -34,14 +34,6 @@ Public Class ReportCenterSiteTests
         Return Regex.Replace(LoginSite.GetPage("ReportCenter/ReportCenter/Report_ViewPDF.aspx", pcSession), "\\(.)", "$1")
     End Function
 
-    ' The Selected Clients filter: the list opens, the client is checked, the list closes.
-    Private Function SelectClient(ByVal psPage As String, ByVal pcSession As CookieContainer, ByVal psClientID As String) As String
-        psPage = LoginSite.PostBack(Statements, psPage, "Basic_AllClients", pcSession, "Basic_AllClients=Selected Clients")
-        psPage = LoginSite.PostBack(Statements, psPage, "", pcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2")
-        Dim lsCheck As String = Regex.Match(psPage, "name=""(gridStatements_PC\$ctl\d+\$chkSel)""[^<]*</td><td>" & psClientID & "</td>").Groups(1).Value
-        Return LoginSite.PostBack(Statements, psPage, "", pcSession, "imgtxtDiscrete1.x=2", "imgtxtDiscrete1.y=2", lsCheck & "=on")
-    End Function
-
     ' A request as the page's scripts send it (an engine's XMLHttpRequest, the upload form): the
     ' Referer of the page that sends it, and a multipart body when a file goes with it.
     Private Shared Function Send(ByVal psUrl As String, ByVal pcSession As CookieContainer, ByVal psReferer As String, Optional ByVal pbBody As Byte() = Nothing, Optional ByVal psType As String = Nothing) As String
@@ -95,7 +87,7 @@ Public Class ReportCenterSiteTests
     Public Sub StatementsPrintForTheSelectedClient()
         Dim lsPage As String = ""
         Dim lcSession As CookieContainer = LoginSite.HandOver("Statements", lsPage)
-        lsPage = SelectClient(lsPage, lcSession, "RCSC2")
+        lsPage = LoginSite.SelectClient(lsPage, lcSession, "RCSC2")
         Assert.Contains("value=""1 Items Selected""", lsPage)
         LoginSite.PostBack(Statements, lsPage, "lnkPrint", lcSession)
         Dim lsPdf As String = Pdf(lcSession)
@@ -150,7 +142,7 @@ Public Class ReportCenterSiteTests
                 LoginSite.Execute("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES (@p0, @p1)", lsSetting)
             Next
             Try
-                lsPage = LoginSite.PostBack(Statements, SelectClient(lsPage, lcSession, "RCSC1"), "lnkClient", lcSession)
+                lsPage = LoginSite.PostBack(Statements, LoginSite.SelectClient(lsPage, lcSession, "RCSC1"), "lnkClient", lcSession)
                 Dim lsForm As String = "ReportCenter/ReportCenter/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "window.open\('(frmGlobalEmail.aspx[^']*EmailTo=one%40rcs.example[^']*)'").Groups(1).Value)
                 lsPage = LoginSite.GetPage(lsForm, lcSession)
                 Assert.Contains("value=""one@rcs.example""", lsPage)
