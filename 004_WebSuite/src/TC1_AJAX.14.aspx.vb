@@ -149,10 +149,6 @@ Partial Public Class TC1_AJAX
                                 If CType(gridTE.Items(n).FindControl("chkSelected"), CheckBox).Checked = False OrElse strStatus.ToLower <> "active" Then
                                     Continue For
                                 End If
-                                'Check only the Selected Rows
-                                If (CType(gridTE.Items(n).FindControl("chkSelected"), CheckBox).Checked = False) Then
-                                    Continue For
-                                End If
                                 ' When negatives are not allowed, a row is skipped if either cell
                                 ' 9 or cell 10 is below zero. Both cells must hold numeric text,
                                 ' or CDbl throws.

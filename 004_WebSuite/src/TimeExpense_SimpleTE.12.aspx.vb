@@ -140,17 +140,12 @@ Partial Public Class TimeExpense_SimpleTE
     Private Sub fp_ClearBlankRows()
         Dim ldr As DataRow = Nothing
         Dim li_loopctr As Integer
-        Dim li_blankctr As Integer
-        Dim li_threshold As Integer
         ' Built with the session's decimal separator so the zero literal matches the RowTotal text
         ' under the current culture.
         Dim strZero As String = "'0" + gs_DecimalSeperator + "00'" '"'0.00'"
 
         'Delete blank rows from datatable
-        li_blankctr = CInt(f_dtNew.Compute("COUNT(RowTotal)", "RowTotal > " & strZero))
         Dim ldr_Blank As DataRow() = f_dtNew.Select("NOT (ISNULL(RowTotal, " & strZero & ") > " & strZero & ")")
-
-        li_threshold = f_dtNew.Rows.Count - li_blankctr
 
         For li_loopctr = 0 To ldr_Blank.Length - 1
             ' Each pass removes one row whose total is not above zero, wherever it sits, and adds

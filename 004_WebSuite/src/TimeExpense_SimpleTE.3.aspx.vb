@@ -27,7 +27,6 @@ Partial Public Class TimeExpense_SimpleTE
         Dim ldtDate As DateTime
         Dim ex As Exception
         Dim lintRowCount As Integer
-        Dim lintInputRowCount As Short
 
         Dim ldblGrandTotal As Double
 
@@ -39,8 +38,6 @@ Partial Public Class TimeExpense_SimpleTE
         Dim lstrHtmlProjectId As String
         Dim lstrCurrentDate As String
         Dim lclsColorHours As System.Drawing.Color
-
-        lintInputRowCount = Session("AUTOFILL_SIMPLE_ROWCOUNT")
 
         If txtPeriodDate.Text.Trim = "" OrElse IsDate(txtPeriodDate.Text.Trim) = False Then
             txtPeriodDate.Text = Today()
@@ -293,7 +290,6 @@ Partial Public Class TimeExpense_SimpleTE
                                             rows = f_dtNew.Select("ProjectID = '" & Replace(lrow("ProjectID").ToString, "'", "''") & "' AND ActivityID = '" & Replace(lrow("ActivityID").ToString, "'", "''") & "' AND TEDescription = '" & gf_CleanString(lrow("TEDescription")) & "'")
                                             If rows.Length = 0 Then
                                                 f_dtNew.Rows.Add(lrow)
-                                                lintInputRowCount = lintInputRowCount - ltbRecentActivities.Rows.Count - 1
                                             End If
 
                                         End If
@@ -302,7 +298,6 @@ Partial Public Class TimeExpense_SimpleTE
                                     For lintIndex = lintRowCount + 1 To CInt(Session("AUTOFILL_SIMPLE_ROWCOUNT"))
                                         lrow = f_dtNew.NewRow
                                         f_dtNew.Rows.Add(lrow)
-                                        lintInputRowCount -= 1
                                     Next lintIndex
                                 End If
                             End If

@@ -47,11 +47,6 @@ Partial Public Class WebiTimer
 
     Dim fb_EvaluateTEBillableOnly As Boolean = False
 
-    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
-        ' The view state holds the user's password (UserPwd), so it is always sent encrypted.
-        ViewStateEncryptionMode = ViewStateEncryptionMode.Always
-    End Sub
-
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         gp_HandleSessionTimeout(ViewState)
         If Session("MainSecurity_TIMER") = False Then

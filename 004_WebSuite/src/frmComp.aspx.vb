@@ -135,8 +135,6 @@ Partial Class frmComp
                         Dim logoDatas() As Byte = dt.Rows(0)("CompanyLogo")
                         Dim LogoMemoryStream As New System.IO.MemoryStream(logoDatas)
                         Dim LogoImage As System.Drawing.Image = System.Drawing.Image.FromStream(LogoMemoryStream)
-                        Dim ShrunkLogoImage As System.Drawing.Image = ff_ShrinkLogoImage(LogoImage, 96, 96)
-                        ShrunkLogoImage.Dispose()
                         LogoImage.Dispose()
 
                         LogoPic.ImageAlign = ImageAlign.Middle

@@ -667,10 +667,6 @@ Partial Class Report_View
                 If strRes1 <> "" Then
                     TheFile = strRes1
                 Else
-                    Dim lp_ErrorText As String = Session("gs_MyProductName") + " could not locate the following file" & ControlChars.Lf & ControlChars.Lf
-                    lp_ErrorText = lp_ErrorText & TheFile & ControlChars.Lf & ControlChars.Lf
-                    lp_ErrorText = lp_ErrorText + " Please make sure the Project or Global settings are pointing" + ControlChars.Lf
-                    lp_ErrorText = lp_ErrorText + " to the correct file." + ControlChars.Lf + ControlChars.Lf
                     Return ""
 
                 End If
