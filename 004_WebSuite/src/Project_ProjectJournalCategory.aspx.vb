@@ -83,11 +83,7 @@ Partial Class Project_ProjectJournalCategory
             If Not Guid.TryParse(ls_guid, lg_JTypeID) Then
                 Return
             End If
-            If UCase(Session("gs_DataProvider")) = "JET" Then
-                gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM ProjectJournaltype WHERE JTypeID IN({guid {" & lg_JTypeID.ToString("D") & "}})")
-            Else
-                gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM ProjectJournaltype WHERE JTypeID IN('" & ls_guid & "')")
-            End If
+            gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM ProjectJournaltype WHERE JTypeID IN(" & gf_GetBackendCompatibleGuidString(lg_JTypeID.ToString("D")) & ")")
             Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Conformation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry deleted successfully.'); </script>")
             gridJournalCategory.EditItemIndex = -1
             gridJournalCategory.ShowFooter = Session("giPJG_AllowAdd")

@@ -259,12 +259,11 @@ Partial Class PurchaseOrder_PurchaseOrder
                 If UCase(Session("gs_DataProvider")) = "JET" Then   ' converting DataProvider name to Uppercase for comparing
                     'for MS Access
                     lc_Querry = lc_Querry & "WHERE POID={guid {" & lcPOID & "}};"
-                    fp_DeletePODetail(lcPOID, CBool(ViewState("DeleteWholePO")))
                 Else
                     'for Sql Server
                     lc_Querry = lc_Querry & "WHERE POID='{" & lcPOID & "}';"
-                    fp_DeletePODetail(lcPOID, CBool(ViewState("DeleteWholePO")))
                 End If
+                fp_DeletePODetail(lcPOID, CBool(ViewState("DeleteWholePO")))
                 gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection), lc_Querry)
                 ViewState("PONumberDeletd") = lcPOID
                 gf_GetLinkFilesCount(8, lcPOID, lintLinkedItems) '8=Purchase order is hard coded for link table.

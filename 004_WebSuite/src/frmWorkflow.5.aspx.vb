@@ -303,14 +303,15 @@ Partial Public Class Workflow_frmWorkflow
                 ElseIf Me.ViewState("EntryType") = enWorkFlowScreens.Budget _
             AndAlso Session("fbBudgetAllowApprove") = True Then
 
-                    If gf_GetSingleSecuritySetting(SecurityModuleID.Budget, 10) = True Then
+                    Dim lb_CanApprove As Boolean = gf_GetSingleSecuritySetting(SecurityModuleID.Budget, 10)
+                    If lb_CanApprove = True Then
                         fpApproveBudget()
                         gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Budget, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
                     Else
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Budget_CustomLabel") & "','You do not have permission to approve the budget'); </script>")
                     End If
 
-                    If gf_GetSingleSecuritySetting(SecurityModuleID.Budget, 10) = True AndAlso Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
+                    If lb_CanApprove = True AndAlso Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                         ls_NotificationText = "APPROVE BUDGET"
                     Else
                         ls_NotificationText = ""
@@ -319,14 +320,15 @@ Partial Public Class Workflow_frmWorkflow
                 ElseIf Me.ViewState("EntryType") = enWorkFlowScreens.Estimates _
                 AndAlso Session("fbEstimateAllowApprove") = True Then
 
-                    If gf_GetSingleSecuritySetting(SecurityModuleID.Estimate, 10) = True Then
+                    Dim lb_CanApprove As Boolean = gf_GetSingleSecuritySetting(SecurityModuleID.Estimate, 10)
+                    If lb_CanApprove = True Then
                         fpApproveBudget()
                         gf_WriteToWorkFlow(Me.ViewState("LinkedRecordID"), enWorkFlowScreens.Estimates, enWorkFlowAction.Approve, Session("gs_UserID"), Me.ViewState("EmpID"), "", v_WorkFlowType(lintRecordsVB), Nothing, Nothing, "", -1)
                     Else
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('" & Session("Estimate_CustomLabel") & "','You do not have permission to approve the estimate'); </script>")
                     End If
 
-                    If gf_GetSingleSecuritySetting(SecurityModuleID.Estimate, 10) = True AndAlso Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
+                    If lb_CanApprove = True AndAlso Me.ViewState("EmpID") <> "" AndAlso gf_BuildListOfUsersForEmailAndNotification(lasr_ListOfUsers, Me.ViewState("EmpID")) Then
                         ls_NotificationText = "APPROVE ESTIMATE"
                     Else
                         ls_NotificationText = ""

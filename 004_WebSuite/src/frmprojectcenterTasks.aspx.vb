@@ -416,7 +416,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
             gp_ExceptionHandler(ex, False, "")
         End Try
     End Sub
-    Private Sub fp_getDetailsInGrid()
+    Private Sub fp_getDetailsInGrid(Optional ByVal pPageNumber As Integer = 0)
         Try
             'If info comes from Project Center screen
             If Not (Request.QueryString("pParticularLinkedRecordID") = "") Then
@@ -424,9 +424,9 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
                 Dim lsEntrytype As String = Request.QueryString("EntryType").ToString()
                 Session("EntryType") = lsEntrytype
                 fp_SetFormTitleCustomlabels(lsEntrytype)
-                BindGrid(False, "", lsEntrytype, lsParticularLinkedRecordID)
+                BindGrid(False, "", lsEntrytype, lsParticularLinkedRecordID, pPageNumber)
             Else
-                BindGrid()
+                BindGrid(, , , , pPageNumber)
             End If
 
         Catch ex As Exception
@@ -715,11 +715,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks : Inherits Page
     Protected Sub gridToDoLists_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridToDoLists.PageIndexChanged
         Try
             gridToDoLists.CurrentPageIndex = e.NewPageIndex
-            If Request.QueryString("pParticularLinkedRecordID") <> "" Then
-                BindGrid(False, "", Request.QueryString("EntryType").ToString(), Request.QueryString("pParticularLinkedRecordID").ToString(), e.NewPageIndex)
-            Else
-                BindGrid(, , , , e.NewPageIndex)
-            End If
+            fp_getDetailsInGrid(e.NewPageIndex)
             HideControls("Hide Edit Panel")
             HideControls("First Load")
 

@@ -604,17 +604,14 @@ Partial Public Class ServiceFeeSchedule
                     Me.txtTax3.Text = dbrTax("Tax3_Rate")
                 End If
             End If
-            ' The reader holds its own connection (gf_ExecuteReader) until it is closed.
-            gp_CloseReader(dbrTax)
 
         Catch ex As Exception
             ' Errors are passed to the shared handler instead of being raised, so the form keeps
             ' its earlier values.
             gp_ExceptionHandler(ex, False, "")
         Finally
-            If dbrTax IsNot Nothing Then
-                dbrTax.Close()
-            End If
+            ' The reader holds its own connection (gf_ExecuteReader) until it is closed.
+            gp_CloseReader(dbrTax)
         End Try
 
     End Sub

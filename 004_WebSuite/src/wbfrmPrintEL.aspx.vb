@@ -83,10 +83,8 @@ Partial Public Class wbfrmPrintEL
                     If Not (CStr(Session("EL_Where")) & "").StartsWith(strJoin) Then
                         Session("EL_Where") = strJoin & Session("EL_Where")
                     End If
-                    strTableFrom = Session("EL_Where")
-                Else
-                    strTableFrom = Session("EL_Where")
                 End If
+                strTableFrom = Session("EL_Where")
 
                 If strCurrentViewBy = sCustLabel1 Or strCurrentViewBy = sCustLabelV Then
                     strSQL = "SELECT ELDate, ExpenseLog.ProjectID as ID, ExpenseLog.ExpID, ELDescription, ELUnits, ELCost, "
