@@ -59,10 +59,7 @@ Partial Public Class MoreReports
             Case "6" : TblString = "_SelectItem6"
         End Select
         ' The ticks of the page being left are copied to the table before the page changes.
-        Dim i As Integer
-        For i = 0 To gridSI.Items.Count - 1
-            CType(Session("ds_Filters"), System.Data.DataSet).Tables(TblString).Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-        Next
+        fp_StoreGridTicks(TblString)
         ' The new page index must be set before binding, or the grid renders the old page.
         gridSI.CurrentPageIndex = e.NewPageIndex
         fp_MakeGridColumns(CType(Session("ds_Filters"), System.Data.DataSet).Tables(TblString))
@@ -270,26 +267,31 @@ Partial Public Class MoreReports
         End Try
     End Sub
     ''' <summary>
+    ''' Copies the ticks of the grid's page into the Sel column of the session table, grid item i
+    ''' to the table row at the current page offset. A missing table or row skips only that item.
+    ''' </summary>
+    Private Sub fp_StoreGridTicks(ByVal pTable As String)
+        Dim i As Integer
+        Dim chk As Boolean
+        For i = 0 To gridSI.Items.Count - 1
+            ' Controls(1) is the check box inside the first cell.
+            chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
+            Try
+                CType(Session("ds_Filters"), DataSet).Tables(pTable).Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
+            Catch ex As Exception
+            End Try
+        Next
+    End Sub
+    ''' <summary>
     ''' Copies the check box states from the grid into the Sel column of the slot's session table.
     ''' The count is shown in that slot's text box. If no items are ticked, the cached table is
     ''' dropped.
     ''' </summary>
     Sub fp_FinalizeSelection(ByVal Sender As String)
-        Dim i As Integer
-        Dim chk As Boolean
         Select Case Sender
             Case "btnSelectItems1"
                 If Session("ds_Filters") IsNot Nothing Then
-                    For i = 0 To gridSI.Items.Count - 1
-                        ' Controls(1) is the check box inside the first cell.
-                        chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        ' Grid item i is written to the table row at the current page offset. A
-                        ' missing table or row skips only that item.
-                        Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
-                        Catch ex As Exception
-                        End Try
-                    Next
+                    fp_StoreGridTicks("_SelectItem1")
                     If CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem1") IsNot Nothing Then
                         ' Only the ticked rows pass "Sel <> 0".
                         Dim Rows() As Data.DataRow = CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem1").Select("Sel <> 0")
@@ -308,13 +310,7 @@ Partial Public Class MoreReports
                 End If
             Case "btnSelectItems2"
                 If Session("ds_Filters") IsNot Nothing Then
-                    For i = 0 To gridSI.Items.Count - 1
-                        chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
-                        Catch ex As Exception
-                        End Try
-                    Next
+                    fp_StoreGridTicks("_SelectItem2")
                     If CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem2") IsNot Nothing Then
                         Dim Rows() As Data.DataRow = CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem2").Select("Sel <> 0")
                         If Rows.Length > 0 Then
@@ -328,13 +324,7 @@ Partial Public Class MoreReports
                 End If
             Case "btnSelectItems3"
                 If Session("ds_Filters") IsNot Nothing Then
-                    For i = 0 To gridSI.Items.Count - 1
-                        chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
-                        Catch ex As Exception
-                        End Try
-                    Next
+                    fp_StoreGridTicks("_SelectItem3")
                     If CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem3") IsNot Nothing Then
                         Dim Rows() As Data.DataRow = CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem3").Select("Sel <> 0")
                         If Rows.Length > 0 Then
@@ -348,13 +338,7 @@ Partial Public Class MoreReports
                 End If
             Case "btnSelectItems4"
                 If Session("ds_Filters") IsNot Nothing Then
-                    For i = 0 To gridSI.Items.Count - 1
-                        chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
-                        Catch ex As Exception
-                        End Try
-                    Next
+                    fp_StoreGridTicks("_SelectItem4")
                     If CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem4") IsNot Nothing Then
                         Dim Rows() As Data.DataRow = CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem4").Select("Sel <> 0")
                         If Rows.Length > 0 Then
@@ -368,13 +352,7 @@ Partial Public Class MoreReports
                 End If
             Case "btnSelectItems5"
                 If Session("ds_Filters") IsNot Nothing Then
-                    For i = 0 To gridSI.Items.Count - 1
-                        chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
-                        Catch ex As Exception
-                        End Try
-                    Next
+                    fp_StoreGridTicks("_SelectItem5")
                     If CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem5") IsNot Nothing Then
                         Dim Rows() As Data.DataRow = CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem5").Select("Sel <> 0")
                         If Rows.Length > 0 Then
@@ -388,13 +366,7 @@ Partial Public Class MoreReports
                 End If
             Case "btnSelectItems6"
                 If Session("ds_Filters") IsNot Nothing Then
-                    For i = 0 To gridSI.Items.Count - 1
-                        chk = CType(gridSI.Items(i).Cells(0).Controls(1), Web.UI.WebControls.CheckBox).Checked
-                        Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i).Item("Sel") = chk
-                        Catch ex As Exception
-                        End Try
-                    Next
+                    fp_StoreGridTicks("_SelectItem6")
                     If CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem6") IsNot Nothing Then
                         Dim Rows() As Data.DataRow = CType(Session("ds_Filters"), System.Data.DataSet).Tables("_SelectItem6").Select("Sel <> 0")
                         If Rows.Length > 0 Then
