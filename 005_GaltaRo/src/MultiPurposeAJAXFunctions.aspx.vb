@@ -284,8 +284,8 @@ Public Class MultiPurposeAJAXFunctions
 
             Case "AS OF LAST MONTH"
                 BasDat = CDate(Session("gd_FromDate"))
-                BasDate = DateAdd(DateInterval.Day, -Date.Today.Day + 1, Date.Today)
-                BasDate = DateAdd(DateInterval.Month, -1, BasDate)
+                BasDate = DateAdd(DateInterval.Month, -1, Date.Today)
+                BasDate = DateAdd(DateInterval.Day, -BasDate.Day + 1, BasDate)
                 BasDate = DateAdd(DateInterval.Month, 1, BasDate)
                 BasDate = DateAdd(DateInterval.Day, -1, BasDate)
 
