@@ -7,7 +7,7 @@ Imports System.Web.UI.WebControls
 
 ' Members that the pages of the S..W group call and that no copy of mdlGProc holds, written from
 ' their callers (gf_GetLinkFilesCount, gf_GetTodoListsCount, gf_GetDataRows and gf_ValidateID stand
-' in mdlGProc.41.vb).
+' in mdlGProc.CountsAndQueries.vb).
 Partial Public Module mdlGProc
 
     ' Bits of a module's security string that the Find page reads, numbered as the Security page
