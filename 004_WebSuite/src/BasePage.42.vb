@@ -1,5 +1,5 @@
 ' Members that the pages call on their base page, copied from the Report Center's MoreReports page
-' (005_GaltaRo/src/MoreReports.3.aspx.vb), where the same lock-screen members stand.
+' (005_GaltaRo/src/MoreReports.ReportTrees.aspx.vb), where the same lock-screen members stand.
 Partial Public Class BasePage
 
 #Region "  Lock screen After click "
