@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Starts the program (DESIGN.md, "Running"): nginx in front of fastcgi-mono-server4, both on
+# Starts the program: nginx in front of fastcgi-mono-server4, both on
 # 127.0.0.1, serving WebSuite at /, the Report Center at /ReportCenter/ and the administration
 # site at /Admin/ (the paths the code links to).
 #

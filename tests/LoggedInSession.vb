@@ -1,4 +1,4 @@
-' Test code only (DESIGN.md, "Licence"): LoginSite puts this handler into the running site for the
+' Test code only: LoginSite puts this handler into the running site for the
 ' tests of what lies behind the login, and takes it out again. A request with UserID and Password
 ' gives the session what a successful gf_LoginValidateCode gives it after its licence check, in
 ' its order, through the program's own routines. The licence check (gf_IsRegistered), the web-user

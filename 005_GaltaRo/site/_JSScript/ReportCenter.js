@@ -1,4 +1,4 @@
-// The Report Center's client-side script (DESIGN.md, "Client script"): the functions that its own
+// The Report Center's client-side script: the functions that its own
 // pages' server code calls, of the classes that the pages need (navigation, the page's own
 // messages, data that the server reads back). Each page that calls one includes it.
 
