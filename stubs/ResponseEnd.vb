@@ -1,4 +1,4 @@
-' Host-level mend for Mono 6.8's Response.End (Response.Redirect, Server.Transfer), registered as a
+' Host-level workaround for Mono 6.8's Response.End (Response.Redirect, Server.Transfer), registered as a
 ' module in each site's web.config. Mono ends a request by aborting its thread, and a Catch that
 ' takes the ThreadAbortException hands it on at its end only while the Catch's frame lies no deeper
 ' in the stack than a mark that every caught exception and every Finally run by an exception

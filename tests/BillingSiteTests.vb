@@ -1,5 +1,5 @@
-' Billing, retainers, memorized invoices, time and expense details, purchase orders and the
-' other pages of issue 16, through the running site behind the login (LoginSite). The rows these
+' Billing, retainers, memorized invoices, time and expense details, purchase orders and other
+' pages, through the running site behind the login (LoginSite). The rows these
 ' tests put into the site's company database carry IDs that start with BST.
 <Collection("Site")>
 Public Class BillingSiteTests

@@ -1,4 +1,4 @@
-' The server side of the browser jobs of issue 26 and issue 24 item 14 that were mended when they
+' The server side of the browser jobs that were fixed when they
 ' were tried together in a browser, through the running site behind the login. The test data uses
 ' IDs that begin with V9.
 <Collection("Site")>

@@ -1,4 +1,4 @@
-' Clients, vendors, employees, activity codes and the lists (issue 13) through the running site,
+' Clients, vendors, employees, activity codes and the lists through the running site,
 ' behind the login: each page opened where the program links to it and posted back as a browser
 ' does. The test data uses IDs that begin with C13.
 <Collection("Site")>

@@ -1,4 +1,4 @@
-' Rows that the pages make and read back from the company file (issue 29): vendor bills with and
+' Rows that the pages make and read back from the company file: vendor bills with and
 ' without a purchase order, and a budget's activity line. Test rows carry IDs that start with CF.
 <Collection("Site")>
 Public Class CompanyFileSiteTests

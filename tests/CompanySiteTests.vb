@@ -1,4 +1,4 @@
-' Company settings, security, users, log, attachments, charts and list engines (issue 18) through
+' Company settings, security, users, log, attachments, charts and list engines through
 ' the running site, behind the login: each page opened where the program links to it and posted
 ' back as a browser does. The test data uses IDs that begin with T18.
 <Collection("Site")>

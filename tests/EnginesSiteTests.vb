@@ -1,5 +1,5 @@
 ' The AJAX engines as the pages' scripts call them, the find page, the linked documents, the report
-' list and its security, and the auto-complete list (issue 18), through the running site behind the
+' list and its security, and the auto-complete list, through the running site behind the
 ' login. The test data uses IDs that begin with E18.
 <Collection("Site")>
 Public Class EnginesSiteTests

@@ -1,4 +1,4 @@
-' Faults seen on good input (issue 24, items 13 to 19, 22 and 23) through the running site, behind
+' Faults seen on good input through the running site, behind
 ' the login: each page opened where the program links to it and posted back as a browser does. The
 ' test data uses IDs that begin with K2.
 <Collection("Site")>

@@ -1,4 +1,4 @@
-' Faults seen in a browser (issue 29: the main window's Report Center, Collections' periods) through
+' Faults seen in a browser (the main window's Report Center, Collections' periods) through
 ' the running site, behind the login: each page opened where the program links to it and posted
 ' back as a browser does.
 <Collection("Site")>

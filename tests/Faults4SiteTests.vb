@@ -1,4 +1,4 @@
-' Faults seen in a browser (issue 34: Find for a vendor bill, Global Settings' optimize links) through
+' Faults seen in a browser (Find for a vendor bill, Global Settings' optimize links) through
 ' the running site, behind the login. The rows this file makes have IDs that start with F4.
 <Collection("Site")>
 Public Class Faults4SiteTests

@@ -1,4 +1,4 @@
-' Issue 34 items 4 and 5 through the running site, behind the login: the simple expense log's lists
+' Through the running site, behind the login: the simple expense log's lists
 ' and its entries without a description, the to-do pages' list of existing tasks. The rows this
 ' file makes have IDs that start with F5; its projects are removed after each test (the project
 ' lists' first page holds 30).

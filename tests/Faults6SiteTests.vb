@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 40 items 3 and 4 through the running site, behind the login: Payments' Client view and its
+' Through the running site, behind the login: Payments' Client view and its
 ' details window. The rows this file makes have IDs that start with F6; its project is removed
 ' after each test (the project lists' first page holds 30).
 <Collection("Site")>
@@ -24,7 +24,7 @@ Public Class Faults6SiteTests
         LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PAYMENT_DISPLAYSETTINGS'")
     End Sub
 
-    ''' <summary>Item 3: in the Client view an amount applied to no invoice is saved as the client's
+    ''' <summary>In the Client view an amount applied to no invoice is saved as the client's
     ''' retainer payment (the unused amount that the page keeps in txtrem).</summary>
     <Fact>
     Public Sub TheClientViewSavesTheClientsPayment()
@@ -33,7 +33,7 @@ Public Class Faults6SiteTests
         Assert.Equal("F6C|30.0", LoginSite.Scalar("SELECT ClientID || '|' || PayAmt FROM Payment WHERE PayRef = 'F6-CHK1' AND PayAmt <> 0"))
     End Sub
 
-    ''' <summary>Item 4: a saved payment's Details opens the window on the invoice's time and expense
+    ''' <summary>A saved payment's Details opens the window on the invoice's time and expense
     ''' lines with what the payment disbursed to them.</summary>
     <Fact>
     Public Sub ASavedPaymentsDetailsOpen()

@@ -1,4 +1,4 @@
-' Issue 40 items 1, 5 and 7 through the running site, behind the login: text compared without
+' Through the running site, behind the login: text compared without
 ' regard to case, a manual invoice's payment details, the company's first employee. The rows this
 ' file makes have IDs that start with F7. Its project is removed after each test (the project
 ' lists' first page holds 30).

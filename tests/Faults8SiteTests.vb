@@ -1,4 +1,4 @@
-' Issue 43 items 3 and 4, issue 46 item 5 and issue 49 items 1 and 2 through the running site, behind
+' Through the running site, behind
 ' the login: a new employee's state withholding, a security profile's rights, a new profile's right,
 ' an employee's password change, a profile saved over. The rows this file
 ' makes have IDs and names that start with F8; they are removed after each test.

@@ -1,4 +1,4 @@
-' Pages that the code opens and no file held (issue 23, items 1-6), through the running site behind
+' Pages that the code opens and no file held, through the running site behind
 ' the login: each opened from the URL its link writes and posted back as a browser does. The test
 ' data uses IDs that begin with G1.
 <Collection("Site")>

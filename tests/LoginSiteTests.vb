@@ -1,4 +1,4 @@
-' The login through the running site (issue 3): ./start.sh serves WebSuite, and these tests use its
+' The login through the running site: ./start.sh serves WebSuite, and these tests use its
 ' login page as a browser does: GET the page, post the form back with its hidden fields and cmdOK.
 <Collection("Site")>
 Public Class LoginSiteTests

@@ -1,4 +1,4 @@
-' Issue 37 through the running site, behind the login: Global Settings' and Preferences' tab
+' Through the running site, behind the login: Global Settings' and Preferences' tab
 ' panels hold their tabs' fields and their tab buttons show captions, Global Settings' dialogs
 ' are rendered only once opened, and its save stores two settings and refuses an empty purchase
 ' order number.

@@ -1,4 +1,4 @@
-' The record pages' markup (issue 37: activity, client, employee, expense code and vendor pages)
+' The record pages' markup (activity, client, employee, expense code and vendor pages)
 ' through the running site, behind the login: each tab panel holds its own fields, each field
 ' stands after its name, and a panel that the code shows renders only once the code opens it.
 <Collection("Site")>

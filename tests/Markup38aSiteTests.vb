@@ -1,8 +1,8 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 38 (projects, budgets, estimates, fee schedules, Project Center, allocation) and issue 40
-' item 2 through the running site, behind the login: the panels that the code shows or hides hold
+' The projects, budgets, estimates, fee schedules, Project Center and allocation pages
+' through the running site, behind the login: the panels that the code shows or hides hold
 ' their controls, and the pages whose code hides columns with hiddenColumn give it its rule.
 <Collection("Site")>
 Public Class Markup38aSiteTests

@@ -1,4 +1,4 @@
-' Issue 39 for the billing and collection pages, through the running site behind the login: the
+' The billing and collection pages, through the running site behind the login: the
 ' panels that the code shows or hides hold their controls, and the pages' jobs still run through
 ' them. The test data uses IDs that begin with M39; the project's, W39MI:01, sorts after the projects
 ' that the time card's list test looks for on the list's first page.

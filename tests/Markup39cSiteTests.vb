@@ -1,4 +1,4 @@
-' Issue 39 for the Report Center's pages through the running site: the dialogs and lists that
+' The Report Center's pages through the running site: the dialogs and lists that
 ' the code opens stand in their panels and show only when their buttons open them, and the
 ' fields show their names. The Report Center is reached as WebSuite's link reaches it.
 Imports System.Net

@@ -1,4 +1,4 @@
-' Issue 52 (helper F) through the running site, behind the login: the employee chart's monthly hours.
+' Through the running site, behind the login: the employee chart's monthly hours.
 ' The rows this file makes have IDs that start with M52F; they are removed after each test.
 <Collection("Site")>
 Public Class Mends52FSiteTests

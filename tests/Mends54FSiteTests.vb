@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 54 (helper F) through the running site, behind the login: Payments' details window. The
+' Through the running site, behind the login: Payments' details window. The
 ' rows this file makes have IDs that start with M54F; its projects are removed
 ' after each test (the project lists' first page holds 30).
 <Collection("Site")>

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 56 (helper A) through the running site, behind the login: the project screen and the
+' Through the running site, behind the login: the project screen and the
 ' project notes. The rows this file makes have IDs that start with M56A; its projects are removed
 ' after each test (the project lists' first page holds 30).
 <Collection("Site")>

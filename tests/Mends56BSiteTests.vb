@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 56 (helper B) through the running site, behind the login. The rows this file makes have
+' Through the running site, behind the login. The rows this file makes have
 ' IDs that start with M56B; its project is removed after each test (the project lists' first page
 ' holds 30).
 <Collection("Site")>

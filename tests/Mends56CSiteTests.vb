@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 56 (helper C) through the running site, behind the login: the purchase order page. The rows
+' Through the running site, behind the login: the purchase order page. The rows
 ' this file makes have IDs that start with M56C; its project is removed after the test (the
 ' project lists' first page holds 30).
 <Collection("Site")>

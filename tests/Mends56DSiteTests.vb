@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 56 (helper D) through the running site, behind the login: vendors, passwords. The
+' Through the running site, behind the login: vendors, passwords. The
 ' rows this file makes have IDs that start with M56D.
 <Collection("Site")>
 Public Class Mends56DSiteTests

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 56 (helper E) through the running site, behind the login: report security and the
+' Through the running site, behind the login: report security and the
 ' security page. The rows this file makes have IDs that start with M56E (reports 056E...).
 <Collection("Site")>
 Public Class Mends56ESiteTests

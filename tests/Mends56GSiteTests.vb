@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 56 (helper G) through the running site, behind the login: the timer and Find. The tests
+' Through the running site, behind the login: the timer and Find. The tests
 ' make no rows.
 <Collection("Site")>
 Public Class Mends56GSiteTests

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 56 (helper H) through the running site, behind the login: the simple time card. The rows
+' Through the running site, behind the login: the simple time card. The rows
 ' this file makes have IDs that start with M56H; its project is removed after each test (the time
 ' card's project list pages at 30).
 <Collection("Site")>

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 58 (helper A) through the running site, behind the login: the Project Center's tasks tab
+' Through the running site, behind the login: the Project Center's tasks tab
 ' and the screens that skip an employee's control. The rows this file makes have IDs that start
 ' with M58A.
 <Collection("Site")>

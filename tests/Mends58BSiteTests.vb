@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Issue 58 (helper B) through the running site, behind the login: vendor bills and the login's
+' Through the running site, behind the login: vendor bills and the login's
 ' password check. The rows this file makes have IDs that start with M58B; they are removed after
 ' each test (the lists' first page holds 30).
 <Collection("Site")>

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 58 (helper C) through the running site, behind the login: the notices that the expense
+' Through the running site, behind the login: the notices that the expense
 ' log's approval sends (mdlGProc). The rows this file makes have IDs that start with M58C.
 <Collection("Site")>
 Public Class Mends58CSiteTests

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 58 (helper D) through the running site, behind the login: the reset of the current
+' Through the running site, behind the login: the reset of the current
 ' session's billing run, the printed time card and the printed expense log. The rows this file makes have IDs that start with M58D (their keys
 ' with 0A58D); they are removed after each test.
 <Collection("Site")>

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 58 (helper E) through the running site, behind the login: the employee type-ahead engine.
+' Through the running site, behind the login: the employee type-ahead engine.
 ' The rows this file makes have IDs that start with M58E; they are removed after each test.
 <Collection("Site")>
 Public Class Mends58ESiteTests

@@ -1,4 +1,4 @@
-' Issue 58 (helper F) through the running site, behind the login: the Report Center's statements
+' Through the running site, behind the login: the Report Center's statements
 ' and report viewer.
 ' The rows this file makes have IDs that start with M58F; they are removed after each test.
 <Collection("Site")>

@@ -1,4 +1,4 @@
-' Issue 58 (helper G) through the running site, behind the login: the Report Center's memorized
+' Through the running site, behind the login: the Report Center's memorized
 ' reports, its page state and its mail form. The rows this file makes have IDs and names that start with M58G;
 ' they are removed after each test.
 <Collection("Site")>

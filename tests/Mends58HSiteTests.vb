@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 58 (helper H) through the running site, behind the login: the message alert of a list
+' Through the running site, behind the login: the message alert of a list
 ' screen and the global settings' time increment. The messages this file makes have IDs that start
 ' with M58H; they and the time increment setting are removed after each test.
 <Collection("Site")>

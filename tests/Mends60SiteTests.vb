@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Issue 60 through the running site, behind the login: the project notes' periods. The rows this
+' Through the running site, behind the login: the project notes' periods. The rows this
 ' file makes have IDs that start with M60.
 <Collection("Site")>
 Public Class Mends60SiteTests

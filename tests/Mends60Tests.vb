@@ -1,4 +1,4 @@
-' Issue 60: the filter summary that a printed report shows (gp_MakeFilterString, mdlReports,
+' The filter summary that a printed report shows (gp_MakeFilterString, mdlReports,
 ' WebSuite; mdlReports.4 gives it the report's selection formula), run in process. Each filter
 ' becomes a "label: from  to  to" row, and "^" parts the rows.
 Public Class Mends60Tests

@@ -1,4 +1,4 @@
-' Project Center, to-dos, workflow, messages and the main menu through the running site (issue 15):
+' Project Center, to-dos, workflow, messages and the main menu through the running site:
 ' each test opens a page where the program links to it, behind the login, and posts it back as a
 ' browser does. Rows of this file use IDs that start with PC15.
 <Collection("Site")>
@@ -156,7 +156,7 @@ Public Class ProjectCenterSiteTests
         Assert.Matches("PC15 review drawings.*?PC15TP2.*?Medium", LoginSite.GetPage("ProjectCenter/frmProjectCenterListView.aspx", lcSession))
     End Sub
 
-    ' Each menu entry of the main frame whose page this issue owns opens (the calendar, hidden from
+    ' Each menu entry of the main frame whose page this file covers opens (the calendar, hidden from
     ' the supervisor, answers the supervisor with its own message).
     <Fact>
     Public Sub TheMainMenusOwnEntriesOpen()

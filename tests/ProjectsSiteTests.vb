@@ -1,4 +1,4 @@
-' Projects, budgets, estimates and fee schedules (issue 14) through the running site: each page is
+' Projects, budgets, estimates and fee schedules through the running site: each page is
 ' opened where the program links to it, behind the login, and its jobs are posted back as a browser
 ' does. The rows this file makes have IDs that start with PST.
 <Collection("Site")>

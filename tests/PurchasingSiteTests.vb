@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Purchase orders, receiving, vendor bills, payments, disbursements and credit memos (issue 16),
+' Purchase orders, receiving, vendor bills, payments, disbursements and credit memos,
 ' through the running site behind the login (LoginSite). The rows these tests put into the site's
 ' company database carry IDs that start with PST.
 <Collection("Site")>

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Records opened from their views (issue 33 items 4 and 5) through the running site, behind the
+' Records opened from their views through the running site, behind the
 ' login: the allocation calendar and a purchase order's typed number. The rows this file makes
 ' have IDs that start with R2S.
 <Collection("Site")>

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' Records opened from their lists (issue 33) through the running site, behind the login. The rows
+' Records opened from their lists through the running site, behind the login. The rows
 ' this file makes have IDs that start with RST.
 <Collection("Site")>
 Public Class RecordsSiteTests

@@ -1,4 +1,4 @@
-' The Report Center's pages through the running site (issue 19), reached as WebSuite's links reach
+' The Report Center's pages through the running site, reached as WebSuite's links reach
 ' them: the session behind the login (LoggedInSession) opens WebSuite's Default.aspx?LoadApp=...,
 ' which hands the company over to /ReportCenter/. Test rows use IDs starting with RCS.
 <Collection("Site")>

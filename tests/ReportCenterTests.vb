@@ -1,4 +1,4 @@
-' The Report Center through the running site (issue 9). WebSuite hands the company over in the
+' The Report Center through the running site. WebSuite hands the company over in the
 ' ReportCenterConfigInfo of the landing URL, built here as gf_BuildReportCenterLandingPageURL
 ' builds it, with the program's own mdlEncryption.
 Public Class ReportCenterTests

@@ -1,4 +1,4 @@
-' The server sides of the jobs that the pages' client script carries (issue 26, class C), through
+' The server sides of the jobs that the pages' client script carries, through
 ' the running site behind the login: what the script asks for (the rate lookup, the expense code's
 ' cost, the lists and engines it reads) and what the page then keeps of what the script wrote.
 ' Test rows use IDs that start with J2T.

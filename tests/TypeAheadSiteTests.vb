@@ -1,4 +1,4 @@
-' The server sides of the type-ahead boxes' jobs (issue 29: the lists that the boxes read, the
+' The server sides of the type-ahead boxes' jobs (the lists that the boxes read, the
 ' vendor full list, a purchase order number typed on Receive Items), through the running site
 ' behind the login. Test rows use IDs that start with A29.
 <Collection("Site")>
