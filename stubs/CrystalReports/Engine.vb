@@ -201,10 +201,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
             End Property
 
             Public Function OpenSubreport(ByVal subreportName As String) As ReportDocument
-                Dim sub1 As New ReportDocument()
-                sub1.mFileName = If(Parent Is Nothing, "", Parent.FileName)
-                sub1.mName = subreportName
-                Return sub1
+                Dim subreport As New ReportDocument()
+                subreport.mFileName = If(Parent Is Nothing, "", Parent.FileName)
+                subreport.mName = subreportName
+                Return subreport
             End Function
         End Class
 
