@@ -1,4 +1,4 @@
-' The Security page's Load (events.md), written from what its pieces leave to it: fp_GetSecurity,
+' The Security page's Load, written from what its pieces leave to it: fp_GetSecurity,
 ' AddControlAttributes and ApplyToolTips are called nowhere else, FromEmployeeSecurityLink is read
 ' but set nowhere (the employee form opens the page with FromEmployee=True&EmployeeID=...), and
 ' ddShowList_SelectedIndexChanged loads the module grid for the name it puts in txtEmployee. The

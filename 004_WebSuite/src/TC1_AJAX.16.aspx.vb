@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 
-' Members and handlers that TC1_AJAX's pieces call or that events.md lists for it, and that none of
+' Members and handlers that TC1_AJAX's pieces call or that handle its events, and that none of
 ' its pieces holds, written from their callers and from the expense log twin (EL1), whose handlers
 ' for the same controls these follow.
 Partial Public Class TC1_AJAX

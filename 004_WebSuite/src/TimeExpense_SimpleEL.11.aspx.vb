@@ -1,7 +1,7 @@
 Imports System.Data.OleDb
 Imports System.Web.UI.WebControls
 
-' Members that TimeExpense_SimpleEL's pieces call or that events.md lists for it (Me.Load), and
+' Members that TimeExpense_SimpleEL's pieces call or that handle its events (Me.Load), and
 ' that none of its pieces holds, written from their callers and from its twin, the simple time
 ' card (TimeExpense_SimpleTE), whose Load, grid binding, week filter and save these follow for the
 ' expense log's own grid (H units, A amounts, ELMemo, hdnELMoreOptions per day; ELID in the table).

@@ -5,7 +5,7 @@ Imports System.Data
 Imports System.Web
 Imports System.Web.UI.WebControls
 
-' Members that the pages of the S..W group call and that no copy of mdlGProc holds, written from
+' Members that the pages call and that no copy of mdlGProc holds, written from
 ' their callers (gf_GetLinkFilesCount, gf_GetTodoListsCount, gf_GetDataRows and gf_ValidateID stand
 ' in mdlGProc.41.vb).
 Partial Public Module mdlGProc
