@@ -43,9 +43,9 @@ Partial Public Class EL1
             fp_GetLastUserInfo()
             ' An invoice's expense details (InvoiceDetails' link) list the invoice's project.
             Session("CalledFromInvoiceDetails") = Request.QueryString("ShowExpenseEntryDetails") IsNot Nothing AndAlso Request.QueryString("ShowExpenseEntryDetails") <> ""
-            If Session("CalledFromInvoiceDetails") = True Then cmbViewBy.SelectedIndex = 1
+            If Session("CalledFromInvoiceDetails") = True Then cmbViewBy.SelectedIndex = es_TimeExpVendor.PROJECT
             ' The view the printed expense logs title and list by, as the view-by change sets it.
-            If cmbViewBy.SelectedIndex = 1 Then
+            If cmbViewBy.SelectedIndex = es_TimeExpVendor.PROJECT Then
                 Session("ViewBy") = Session("gs_Project_CusLabels_0")
             Else
                 Session("ViewBy") = Session("gs_Employee_CusLabels_0")

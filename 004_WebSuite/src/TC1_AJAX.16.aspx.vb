@@ -51,7 +51,7 @@ Partial Public Class TC1_AJAX
             fp_GetLastUserInfo()
             ' An invoice's time details (InvoiceDetails' link) list the invoice's project, as EL1 does.
             Session("CalledFromInvoiceDetails") = Request.QueryString("ShowTimeEntryDetails") IsNot Nothing AndAlso Request.QueryString("ShowTimeEntryDetails") <> ""
-            If Session("CalledFromInvoiceDetails") = True Then cmbViewBy.SelectedIndex = 1
+            If Session("CalledFromInvoiceDetails") = True Then cmbViewBy.SelectedIndex = es_TimeExpVendor.PROJECT
             fp_ControlStylesforMAC()
             fp_PopulateClassification()
             fp_SetStartTimeCombo(False)
@@ -71,11 +71,11 @@ Partial Public Class TC1_AJAX
     Private Sub cmbViewBy_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbViewBy.SelectedIndexChanged
         txtEmpProj.Text = String.Empty
         txtEmpProj2.Text = String.Empty
-        If cmbViewBy.SelectedIndex = 1 Then
+        If cmbViewBy.SelectedIndex = es_TimeExpVendor.PROJECT Then
             lblEmpProj.Text = Session("gs_Project_CusLabels_0") & ":"
             lblEmpProj2.Text = Session("gs_Employee_CusLabels_0") & "/" & Session("VNDRCustonLabel") & ":"
             Session("ViewBy") = Session("gs_Project_CusLabels_0")
-        ElseIf cmbViewBy.SelectedIndex = 2 Then
+        ElseIf cmbViewBy.SelectedIndex = es_TimeExpVendor.VENDOR Then
             lblEmpProj.Text = Session("VNDRCustonLabel") & ":"
             lblEmpProj2.Text = Session("gs_Project_CusLabels_0") & ":"
             Session("ViewBy") = Session("gs_Employee_CusLabels_0")
@@ -118,7 +118,7 @@ Partial Public Class TC1_AJAX
     Private Sub LnkEmpProjFilters_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LnkEmpProjFilters.Click
         Session("ReturnURL") = "TimeExpense/TC1_AJAX.aspx"
         fp_SaveDisplaySettings()
-        If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
+        If cmbViewBy.SelectedIndex = es_TimeExpVendor.EMPLOYEE Or cmbViewBy.SelectedIndex = es_TimeExpVendor.VENDOR Then
             Response.Redirect("../Filters/FilterPageEmployee.aspx")
         Else
             Response.Redirect("../Filters/FilterPageProjectBI.aspx")
@@ -128,7 +128,7 @@ Partial Public Class TC1_AJAX
     Private Sub lnkEmpProj2Filters_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkEmpProj2Filters.Click
         Session("ReturnURL") = "TimeExpense/TC1_AJAX.aspx"
         fp_SaveDisplaySettings()
-        If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
+        If cmbViewBy.SelectedIndex = es_TimeExpVendor.EMPLOYEE Or cmbViewBy.SelectedIndex = es_TimeExpVendor.VENDOR Then
             Response.Redirect("../Filters/FilterPageProjectBI.aspx")
         Else
             Response.Redirect("../Filters/FilterPageEmployee.aspx")
@@ -152,7 +152,7 @@ Partial Public Class TC1_AJAX
 
     ' The entry's second ID (the project, or the employee in project view) names its project.
     Private Sub txtEmpProj2_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtEmpProj2.TextChanged
-        If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
+        If cmbViewBy.SelectedIndex = es_TimeExpVendor.EMPLOYEE Or cmbViewBy.SelectedIndex = es_TimeExpVendor.VENDOR Then
             txtProjectName.Text = gf_ExecuteQueryScalar("SELECT ProjectName FROM Project WHERE ProjectID = '" & txtEmpProj2.Text.Trim.Replace("'", "''") & "';", Session("cnGlobal"))
         End If
     End Sub

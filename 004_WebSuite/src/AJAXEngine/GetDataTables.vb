@@ -95,7 +95,7 @@ Namespace AJAXEngine
                 Case BQWS_TableName.Vendors
                     ls_SQL = ff_EmployeeSQL(pStatus, "VEN", lo_Values)
                 Case BQWS_TableName.EmpVen
-                    ls_SQL = ff_EmployeeSQL(pStatus, If(pViewBy = 0, "EMP", If(pViewBy = 2, "VEN", "")), lo_Values)
+                    ls_SQL = ff_EmployeeSQL(pStatus, If(pViewBy = es_TimeExpVendor.EMPLOYEE, "EMP", If(pViewBy = es_TimeExpVendor.VENDOR, "VEN", "")), lo_Values)
                 Case BQWS_TableName.EmpGroup
                     ls_SQL = ff_EmployeeSQL(pStatus, "EMP", lo_Values) & " UNION " & ff_EmployeeGroupSQL(pStatus, False)
                 Case BQWS_TableName.EmpVenGroup
@@ -109,11 +109,11 @@ Namespace AJAXEngine
                     End If
                     Return ff_Fill(ls_SQL, lo_Values)
                 Case BQWS_TableName.Activities, BQWS_TableName.ControlActivity
-                    ls_SQL = ff_ItemSQL(2, pStatus, pTableName = BQWS_TableName.ControlActivity, False, lo_Values)
+                    ls_SQL = ff_ItemSQL(BQWS_EmployeeControlType.Activity, pStatus, pTableName = BQWS_TableName.ControlActivity, False, lo_Values)
                 Case BQWS_TableName.Expenses, BQWS_TableName.ControlExpenses
-                    ls_SQL = ff_ItemSQL(3, pStatus, pTableName = BQWS_TableName.ControlExpenses, False, lo_Values)
+                    ls_SQL = ff_ItemSQL(BQWS_EmployeeControlType.Expense, pStatus, pTableName = BQWS_TableName.ControlExpenses, False, lo_Values)
                 Case BQWS_TableName.Items
-                    ls_SQL = ff_ItemSQL(2, pStatus, False, True, lo_Values) & " UNION " & ff_ItemSQL(3, pStatus, False, True, lo_Values)
+                    ls_SQL = ff_ItemSQL(BQWS_EmployeeControlType.Activity, pStatus, False, True, lo_Values) & " UNION " & ff_ItemSQL(BQWS_EmployeeControlType.Expense, pStatus, False, True, lo_Values)
                 Case Else
                     Return New DataTable
             End Select
@@ -157,7 +157,7 @@ Namespace AJAXEngine
                 End If
                 pValues.Add(CurrentUserLoggedIn)
             End If
-            If ProjectControl AndAlso CurrentProjectID <> "" AndAlso mdlTimeExpense.gf_GetProjectCtrlItems(1, CurrentProjectID, _Connection) <> "" Then
+            If ProjectControl AndAlso CurrentProjectID <> "" AndAlso mdlTimeExpense.gf_GetProjectCtrlItems(BQWS_ProjectControlType.Employee, CurrentProjectID, _Connection) <> "" Then
                 ls_Where.Add("Employee.EmployeeID IN (SELECT ControlID FROM ProjectControl WHERE ProjectID = ? AND ControlType = 1)")
                 pValues.Add(CurrentProjectID)
             End If
@@ -205,7 +205,7 @@ Namespace AJAXEngine
                 ls_Where.Add("Project.ProjectID IN (SELECT ControlID FROM EmployeeControl WHERE ControlType = 1 AND EmployeeID = ?)")
                 pValues.Add(CurrentUserLoggedIn)
             End If
-            If Not _AllowViewAllProjects OrElse (ProjectManagerSecurity AndAlso pViewBy <> 1 AndAlso CurrentEmployeeID <> "" _
+            If Not _AllowViewAllProjects OrElse (ProjectManagerSecurity AndAlso pViewBy <> es_TimeExpVendor.PROJECT AndAlso CurrentEmployeeID <> "" _
                                                 AndAlso CurrentEmployeeID.ToUpper <> CurrentUserLoggedIn.ToUpper) Then
                 ls_Where.Add("Project.EmployeeID = ?")
                 pValues.Add(CurrentUserLoggedIn)
@@ -222,16 +222,16 @@ Namespace AJAXEngine
         ''' lists always take both.
         ''' </summary>
         Private Function ff_ItemSQL(ByVal pType As Short, ByVal pStatus As BQWS_Status, ByVal pControlled As Boolean, ByVal pTagged As Boolean, ByVal pValues As List(Of Object)) As String
-            Dim ls_Table As String = If(pType = 2, "Activity", "Expense")
-            Dim ls_Key As String = If(pType = 2, "Activity.ActivityID", "Expense.ExpID")
+            Dim ls_Table As String = If(pType = BQWS_EmployeeControlType.Activity, "Activity", "Expense")
+            Dim ls_Key As String = If(pType = BQWS_EmployeeControlType.Activity, "Activity.ActivityID", "Expense.ExpID")
             Dim ls_SQL As String
             Dim ls_Where As New List(Of String)
             Dim ls_Filter As String
             Dim lb_ProjectItems As Boolean = False
 
             If pTagged Then
-                ls_SQL = ff_Join(ls_Key, ls_Table & If(pType = 2, ".ActivityDescription", ".ExpDescription"), "'" & ls_Table & "'")
-            ElseIf pType = 2 Then
+                ls_SQL = ff_Join(ls_Key, ls_Table & If(pType = BQWS_EmployeeControlType.Activity, ".ActivityDescription", ".ExpDescription"), "'" & ls_Table & "'")
+            ElseIf pType = BQWS_EmployeeControlType.Activity Then
                 ls_SQL = ff_Join(ls_Key, "Activity.ActivityDescription", ff_IIf("Activity.ActivityBillable=0", "'NB'", "'B'"))
             Else
                 ls_SQL = ff_Join(ls_Key, "Expense.ExpDescription", ff_IIf("Expense.ExpBillable=0", "'NB'", "'B'"), _
@@ -256,7 +256,7 @@ Namespace AJAXEngine
                 ls_Where.Add(ls_Key & " IN (SELECT ControlID FROM ProjectControl WHERE ControlType = " & pType & " AND ProjectID = ?)")
                 pValues.Add(CurrentProjectID)
             End If
-            ls_Filter = ff_UserFilter(If(pType = 2, "ACTIVITY_FILTERS", "EXPENSE_FILTERS"))
+            ls_Filter = ff_UserFilter(If(pType = BQWS_EmployeeControlType.Activity, "ACTIVITY_FILTERS", "EXPENSE_FILTERS"))
             If ls_Filter <> "" Then ls_Where.Add(ls_Key & " IN (" & ls_Filter & ")")
 
             Return ls_SQL & ff_Where(ls_Where)
