@@ -1,7 +1,7 @@
 ' Posting payments to the receivables (MeldaZa's BQAccounting, through WebSuite's mdlAP wrapper that
 ' the payment pages call), run in process on a company database made from the schema that WebSuite
 ' ships.
-Public Class Mends52BSiteTests
+Public Class PaymentPostingTests
     Inherits CompanySession
 
     Private Const Payment As String = "52B00000-0000-0000-0000-000000000002"

@@ -1,7 +1,7 @@
 ' Through the running site, behind the login: the employee chart's monthly hours.
 ' The rows this file makes have IDs that start with M52F; they are removed after each test.
 <Collection("Site")>
-Public Class Mends52FSiteTests
+Public Class EmployeeChartSiteTests
     Implements IDisposable
 
     Private ReadOnly LoginSite As LoginSite
