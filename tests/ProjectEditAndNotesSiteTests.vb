@@ -4,7 +4,7 @@ Imports Xunit
 ' project notes. The rows this file makes have IDs that start with M56A; its projects are removed
 ' after each test (the project lists' first page holds 30).
 <Collection("Site")>
-Public Class Mends56ASiteTests
+Public Class ProjectEditAndNotesSiteTests
     Implements IDisposable
 
     Private Const Edit As String = "Project/ProjectEdit.aspx?ProjectID=M56AP%3a01&ProjectLevel=1"

@@ -4,7 +4,7 @@ Imports Xunit
 ' Through the running site, behind the login: vendors, passwords. The
 ' rows this file makes have IDs that start with M56D.
 <Collection("Site")>
-Public Class Mends56DSiteTests
+Public Class VendorAndPasswordSiteTests
 
     Private ReadOnly LoginSite As LoginSite
 

@@ -5,7 +5,7 @@ Imports Xunit
 ' IDs that start with M56B; its project is removed after each test (the project lists' first page
 ' holds 30).
 <Collection("Site")>
-Public Class Mends56BSiteTests
+Public Class ClientFilterAndAllocationSiteTests
     Implements IDisposable
 
     Private ReadOnly LoginSite As LoginSite

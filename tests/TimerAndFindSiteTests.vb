@@ -4,7 +4,7 @@ Imports Xunit
 ' Through the running site, behind the login: the timer and Find. The tests
 ' make no rows.
 <Collection("Site")>
-Public Class Mends56GSiteTests
+Public Class TimerAndFindSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As System.Net.CookieContainer

@@ -3,7 +3,7 @@ Imports Xunit
 ' Through the running site, behind the login: report security and the
 ' security page. The rows this file makes have IDs that start with M56E (reports 056E...).
 <Collection("Site")>
-Public Class Mends56ESiteTests
+Public Class SecurityPagesSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As System.Net.CookieContainer

@@ -5,7 +5,7 @@ Imports Xunit
 ' this file makes have IDs that start with M56H; its project is removed after each test (the time
 ' card's project list pages at 30).
 <Collection("Site")>
-Public Class Mends56HSiteTests
+Public Class SimpleTimeCardSiteTests
     Implements IDisposable
 
     Private Const SimpleCard As String = "TimeExpense/SimpleTE.aspx"

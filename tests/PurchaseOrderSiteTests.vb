@@ -4,7 +4,7 @@ Imports Xunit
 ' this file makes have IDs that start with M56C; its project is removed after the test (the
 ' project lists' first page holds 30).
 <Collection("Site")>
-Public Class Mends56CSiteTests
+Public Class PurchaseOrderSiteTests
     Implements IDisposable
 
     Private Const Url As String = "PurchaseOrder/PurchaseOrder.aspx"
