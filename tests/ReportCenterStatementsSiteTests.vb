@@ -2,7 +2,7 @@
 ' and report viewer.
 ' The rows this file makes have IDs that start with M58F; they are removed after each test.
 <Collection("Site")>
-Public Class Mends58FSiteTests
+Public Class ReportCenterStatementsSiteTests
     Implements IDisposable
 
     Private Const Statements As String = "ReportCenter/ReportCenter/Statements.aspx"

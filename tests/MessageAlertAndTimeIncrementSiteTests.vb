@@ -4,7 +4,7 @@ Imports Xunit
 ' screen and the global settings' time increment. The messages this file makes have IDs that start
 ' with M58H; they and the time increment setting are removed after each test.
 <Collection("Site")>
-Public Class Mends58HSiteTests
+Public Class MessageAlertAndTimeIncrementSiteTests
     Implements IDisposable
 
     Private ReadOnly LoginSite As LoginSite

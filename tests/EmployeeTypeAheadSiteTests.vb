@@ -3,7 +3,7 @@ Imports Xunit
 ' Through the running site, behind the login: the employee type-ahead engine.
 ' The rows this file makes have IDs that start with M58E; they are removed after each test.
 <Collection("Site")>
-Public Class Mends58ESiteTests
+Public Class EmployeeTypeAheadSiteTests
     Implements IDisposable
 
     Private Const Engine As String = "TimeExpense/Script/EmpVen_Engine.aspx?ids=M58E&tn=E&SnName="

@@ -2,7 +2,7 @@
 ' reports, its page state and its mail form. The rows this file makes have IDs and names that start with M58G;
 ' they are removed after each test.
 <Collection("Site")>
-Public Class Mends58GSiteTests
+Public Class ReportCenterReportsAndMailSiteTests
     Implements IDisposable
 
     Private Const Reports As String = "ReportCenter/ReportCenter/MoreReports.aspx"

@@ -3,7 +3,7 @@ Imports Xunit
 ' Through the running site, behind the login: the notices that the expense
 ' log's approval sends (mdlGProc). The rows this file makes have IDs that start with M58C.
 <Collection("Site")>
-Public Class Mends58CSiteTests
+Public Class ExpenseApprovalNoticeSiteTests
     Implements IDisposable
 
     Private Const ExpenseLog As String = "TimeExpense/EL1.aspx"
@@ -50,7 +50,7 @@ End Class
 ' The same shared modules called as the pages call them: an invoice's RF creditor reference
 ' (mdlGProc, stored with the invoice), and the text that WebSuite hands to the Report Center
 ' encrypted (mdlEncryption: selection formulas, formula values, invoice numbers).
-Public Class Mends58CModuleTests
+Public Class CreditorReferenceAndEncryptionTests
 
     ''' <summary>An invoice number with letters gives the reference's true check digits, and a check
     ''' value below 10 keeps its two digits.</summary>

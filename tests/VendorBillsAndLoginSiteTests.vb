@@ -5,7 +5,7 @@ Imports Xunit
 ' password check. The rows this file makes have IDs that start with M58B; they are removed after
 ' each test (the lists' first page holds 30).
 <Collection("Site")>
-Public Class Mends58BSiteTests
+Public Class VendorBillsAndLoginSiteTests
     Implements IDisposable
 
     Private Const Url As String = "VendorBills/frmVendorBills.aspx"

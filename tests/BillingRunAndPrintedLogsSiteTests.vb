@@ -4,7 +4,7 @@ Imports Xunit
 ' session's billing run, the printed time card and the printed expense log. The rows this file makes have IDs that start with M58D (their keys
 ' with 0A58D); they are removed after each test.
 <Collection("Site")>
-Public Class Mends58DSiteTests
+Public Class BillingRunAndPrintedLogsSiteTests
     Implements IDisposable
 
     Private Const OtherRun As String = "{0A58D000-0000-4000-8000-0000000000B1}"

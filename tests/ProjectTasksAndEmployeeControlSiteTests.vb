@@ -5,7 +5,7 @@ Imports Xunit
 ' and the screens that skip an employee's control. The rows this file makes have IDs that start
 ' with M58A.
 <Collection("Site")>
-Public Class Mends58ASiteTests
+Public Class ProjectTasksAndEmployeeControlSiteTests
     Implements IDisposable
 
     Private ReadOnly LoginSite As LoginSite
