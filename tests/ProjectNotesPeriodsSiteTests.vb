@@ -3,7 +3,7 @@ Imports Xunit
 ' Through the running site, behind the login: the project notes' periods. The rows this
 ' file makes have IDs that start with M60.
 <Collection("Site")>
-Public Class Mends60SiteTests
+Public Class ProjectNotesPeriodsSiteTests
     Implements IDisposable
 
     Private ReadOnly LoginSite As LoginSite

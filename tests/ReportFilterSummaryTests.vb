@@ -1,7 +1,7 @@
 ' The filter summary that a printed report shows (gp_MakeFilterString, mdlReports,
 ' WebSuite; mdlReports.PrintReportNet gives it the report's selection formula), run in process. Each filter
 ' becomes a "label: from  to  to" row, and "^" parts the rows.
-Public Class Mends60Tests
+Public Class ReportFilterSummaryTests
     Inherits CompanySession
 
     <Fact>
