@@ -5,7 +5,7 @@ Imports Xunit
 ' through the running site, behind the login: the panels that the code shows or hides hold
 ' their controls, and the pages whose code hides columns with hiddenColumn give it its rule.
 <Collection("Site")>
-Public Class Markup38aSiteTests
+Public Class ProjectPagesMarkupSiteTests
 
     Private ReadOnly LoginSite As LoginSite
 

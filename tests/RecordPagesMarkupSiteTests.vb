@@ -2,7 +2,7 @@
 ' through the running site, behind the login: each tab panel holds its own fields, each field
 ' stands after its name, and a panel that the code shows renders only once the code opens it.
 <Collection("Site")>
-Public Class Markup37bSiteTests
+Public Class RecordPagesMarkupSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As System.Net.CookieContainer

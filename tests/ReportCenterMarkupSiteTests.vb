@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 <Collection("Site")>
-Public Class Markup39cSiteTests
+Public Class ReportCenterMarkupSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private Const Statements As String = "ReportCenter/ReportCenter/Statements.aspx"

@@ -2,7 +2,7 @@
 ' running site, behind the login: the panels that the pages' code shows or hides hold their
 ' controls, and the columns that the code hides by CSS class are hidden. IDs begin with M38.
 <Collection("Site")>
-Public Class Markup38bSiteTests
+Public Class TimeExpensePagesMarkupSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As System.Net.CookieContainer

@@ -3,7 +3,7 @@
 ' are rendered only once opened, and its save stores two settings and refuses an empty purchase
 ' order number.
 <Collection("Site")>
-Public Class Markup37aSiteTests
+Public Class SettingsPagesMarkupSiteTests
 
     Private Const Settings As String = "ApplicationSettings/GlobalSettings.aspx"
     Private ReadOnly LoginSite As LoginSite
