@@ -2,7 +2,7 @@
 ' the running site, behind the login: each page opened where the program links to it and posted
 ' back as a browser does.
 <Collection("Site")>
-Public Class Faults3SiteTests
+Public Class MainWindowAndCollectionsSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As CookieContainer

@@ -5,7 +5,7 @@ Imports Xunit
 ' details window. The rows this file makes have IDs that start with F6; its project is removed
 ' after each test (the project lists' first page holds 30).
 <Collection("Site")>
-Public Class Faults6SiteTests
+Public Class PaymentsClientViewSiteTests
     Implements IDisposable
 
     Private Const Url As String = "Payments/Payment.aspx"

@@ -3,7 +3,7 @@
 ' file makes have IDs that start with F7. Its project is removed after each test (the project
 ' lists' first page holds 30).
 <Collection("Site")>
-Public Class Faults7SiteTests
+Public Class EmployeeLoginsAndManualInvoiceSiteTests
     Implements IDisposable
 
     Private Const Payments As String = "Payments/Payment.aspx"

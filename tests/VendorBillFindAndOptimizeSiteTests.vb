@@ -1,7 +1,7 @@
 ' Faults seen in a browser (Find for a vendor bill, Global Settings' optimize links) through
 ' the running site, behind the login. The rows this file makes have IDs that start with F4.
 <Collection("Site")>
-Public Class Faults4SiteTests
+Public Class VendorBillFindAndOptimizeSiteTests
 
     Private ReadOnly LoginSite As LoginSite
 

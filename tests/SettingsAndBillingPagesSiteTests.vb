@@ -2,7 +2,7 @@
 ' the login: each page opened where the program links to it and posted back as a browser does. The
 ' test data uses IDs that begin with K2.
 <Collection("Site")>
-Public Class Faults2SiteTests
+Public Class SettingsAndBillingPagesSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As CookieContainer

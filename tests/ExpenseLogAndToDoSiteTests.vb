@@ -3,7 +3,7 @@
 ' file makes have IDs that start with F5; its projects are removed after each test (the project
 ' lists' first page holds 30).
 <Collection("Site")>
-Public Class Faults5SiteTests
+Public Class ExpenseLogAndToDoSiteTests
     Implements IDisposable
 
     Private Const SimpleLog As String = "TimeExpense/SimpleEL.aspx"

@@ -3,7 +3,7 @@
 ' an employee's password change, a profile saved over. The rows this file
 ' makes have IDs and names that start with F8; they are removed after each test.
 <Collection("Site")>
-Public Class Faults8SiteTests
+Public Class EmployeeAndSecurityProfileSiteTests
     Implements IDisposable
 
     Private Const EmployeeView As String = "Employee/EmployeeView.aspx"
