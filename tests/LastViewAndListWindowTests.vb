@@ -1,6 +1,6 @@
 ' Jobs of WebSuite's F and M pieces, run in process on a company database made from the schema that
 ' ships with WebSuite, through the session connection the program opens.
-Public Class Pages3Tests
+Public Class LastViewAndListWindowTests
     Inherits CompanySession
 
     Public Sub New()

@@ -1,7 +1,7 @@
 ' Jobs of WebSuite's S..W pages, run in process on a company database made from the schema that
 ' ships with WebSuite: the page's controls stand as they would after a postback, and its own save
 ' handler runs against the session's connection.
-Public Class Pages5Tests
+Public Class VendorCloneTests
     Inherits CompanySession
 
     Public Sub New()
