@@ -5,7 +5,7 @@ Imports Xunit
 ' login: the allocation calendar and a purchase order's typed number. The rows this file makes
 ' have IDs that start with R2S.
 <Collection("Site")>
-Public Class Records2SiteTests
+Public Class AllocationCalendarAndOrderLookupSiteTests
 
     Private ReadOnly LoginSite As LoginSite
 
