@@ -215,7 +215,8 @@ Public Class BillingSiteTests
             Assert.Contains("__VIEWSTATE", lsOpened)
         Next
         ' Collections are for the Enterprise edition: without a licence key the invoices page says
-        ' so and the journal ends its answer empty.
+        ' so and the journal ends its answer empty. A refused key makes the site's edition Enterprise, so
+        ' this class runs before the ones that post a key to the licence page (classes run in file order).
         Assert.Contains("This feature is not available in", LoginSite.GetPage("Collection/CollectionInvoices.aspx", lcSession))
         Assert.Equal("", LoginSite.GetPage("Collection/Collection_Journal.aspx", lcSession).Trim())
         Assert.Contains("Paid amount must be less than invoice amount", LoginSite.GetPage("Billing/frmPaymentDetail.aspx?pPaidToday=500&pTotal=440", lcSession))

@@ -3,7 +3,7 @@
 ' them. The test data uses IDs that begin with M39; the project's, W39MI:01, sorts after the projects
 ' that the time card's list test looks for on the list's first page.
 <Collection("Site")>
-Public Class BillingPagesMarkupSiteTests
+Public Class CollectionAndBillingMarkupSiteTests
 
     Private ReadOnly LoginSite As LoginSite
     Private ReadOnly mcSession As CookieContainer
