@@ -112,9 +112,9 @@ Public Module mdlGEncryption
             Throw New ArgumentException("Data String too large. Keep within 90Kb.")
         End If
 
-        Dim objASCII As New UTF8Encoding()
-        Dim byteArray(objASCII.GetByteCount(strData) - 1) As Byte
-        objASCII.GetBytes((strData), 0, strData.Length, byteArray, 0)
+        Dim encoder As New UTF8Encoding()
+        Dim byteArray(encoder.GetByteCount(strData) - 1) As Byte
+        encoder.GetBytes((strData), 0, strData.Length, byteArray, 0)
 
         Dim objDESProvider As New DESCryptoServiceProvider()
         Dim bytKey() As Byte
