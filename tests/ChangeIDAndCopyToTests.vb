@@ -1,6 +1,6 @@
-' Jobs of WebSuite's A-C pages, run in process on a company database made from the schema that
-' ships with WebSuite: the page's controls stand as they would after a postback, and its own save
-' handler runs against the session's connection.
+' Jobs of WebSuite's Change ID and Copy To pages, run in process on a company database made from the
+' schema that ships with WebSuite: the page's controls stand as they would after a postback, and its
+' own save handler runs against the session's connection.
 Public Class ChangeIDAndCopyToTests
     Inherits CompanySession
 

@@ -1,5 +1,5 @@
-' Jobs of WebSuite's E..N pages, run in process on a company database made from the schema that
-' ships with WebSuite: the page's controls stand as they would after a postback, and its own
+' Jobs of WebSuite's employee clone page, run in process on a company database made from the schema
+' that ships with WebSuite: the page's controls stand as they would after a postback, and its own
 ' handler runs against the session's connection.
 Public Class EmployeeCloneTests
     Inherits CompanySession

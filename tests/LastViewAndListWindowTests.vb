@@ -1,5 +1,6 @@
-' Jobs of WebSuite's F and M pieces, run in process on a company database made from the schema that
-' ships with WebSuite, through the session connection the program opens.
+' Jobs of WebSuite's time and expense module and list window, run in process on a company
+' database made from the schema that ships with WebSuite, through the session connection the
+' program opens.
 Public Class LastViewAndListWindowTests
     Inherits CompanySession
 

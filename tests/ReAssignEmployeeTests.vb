@@ -1,6 +1,6 @@
-' Jobs of WebSuite's P-R pages, run in process on a company database made from the schema that
-' ships with WebSuite: the page's controls stand as they would after a postback, and its own save
-' handler runs against the session's connection.
+' Jobs of WebSuite's employee re-assign page, run in process on a company database made from the
+' schema that ships with WebSuite: the page's controls stand as they would after a postback, and its
+' own save handler runs against the session's connection.
 Public Class ReAssignEmployeeTests
     Inherits CompanySession
 

@@ -1,4 +1,4 @@
-' The time and expense, time-off, to-do and workflow pages through the
+' The time and expense, time-off and to-do pages through the
 ' running site, behind the login: the panels that the pages' code shows or hides hold their
 ' controls, and the columns that the code hides by CSS class are hidden. IDs begin with M38.
 <Collection("Site")>

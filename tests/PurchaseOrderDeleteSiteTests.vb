@@ -4,7 +4,7 @@ Imports Xunit
 ' this file makes have IDs that start with M56C; its project is removed after the test (the
 ' project lists' first page holds 30).
 <Collection("Site")>
-Public Class PurchaseOrderSiteTests
+Public Class PurchaseOrderDeleteSiteTests
     Implements IDisposable
 
     Private Const Url As String = "PurchaseOrder/PurchaseOrder.aspx"

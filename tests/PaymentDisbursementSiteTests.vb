@@ -5,7 +5,7 @@ Imports Xunit
 ' rows this file makes have IDs that start with M54F; its projects are removed
 ' after each test (the project lists' first page holds 30).
 <Collection("Site")>
-Public Class PaymentDetailsSiteTests
+Public Class PaymentDisbursementSiteTests
     Implements IDisposable
 
     Private Const Payments As String = "Payments/Payment.aspx"
