@@ -238,7 +238,8 @@ Public Class SettingsAndBillingPagesSiteTests
     End Sub
 
     ''' <summary>After the licence page has refused a key, Collections lists a client's invoices,
-    ''' and a row's notes page stores a note for the invoice.</summary>
+    ''' and a row's notes page stores a note for the invoice; a row selected with an apostrophe typed
+    ''' into its invoice number opens the notes page with that number as a URL value.</summary>
     <Fact>
     Public Sub CollectionsListInvoicesAndStoreTheirNotes()
         Post("Company/frmlicense.aspx", Open("Company/frmlicense.aspx"), "lnkValidate", "txtCompName=K2 Works", "txtLicKey=K2-KEY", "txtRegKey=K2-REG")
@@ -258,6 +259,8 @@ Public Class SettingsAndBillingPagesSiteTests
         Post(lsNew, Open(lsNew), "lnkNewJournalSave", "txtNewJournalNote=K2 called about the invoice")
         Assert.Equal("K2INV1|K2 called about the invoice", Value("SELECT LinkID || '|' || Notes FROM ProjectJournal WHERE ProjectID = 'K2CP'"))
         Assert.Contains(">K2 called about the invoice<", Open("Collection/Collection_Journal.aspx?pInvNum=K2INV1&jProjectID=K2CP"))
+        lsPage = Post(Url, lsPage, "-", lsSelect & ".x=1", lsSelect & ".y=1", lsSelect.Replace("chkSelect", "txtInvoiceNo") & "=K2INV1'A")
+        Assert.Contains("Collection_Journal.aspx?pInvNum=K2INV1%27A&jProjectID=K2CP';", lsPage)
     End Sub
 
 End Class

@@ -32,7 +32,7 @@ Partial Class CollectionInvoices
             If CType(gridIRCC.SelectedItem.FindControl("txtInvoiceTemplate"), System.Web.UI.WebControls.TextBox) IsNot Nothing Then
                 Session.Item("IR_ProjectInvoiceFile") = CType(gridIRCC.SelectedItem.FindControl("txtInvoiceTemplate"), System.Web.UI.WebControls.TextBox).Text & ""
             End If
-            Page.ClientScript.RegisterClientScriptBlock(GetType(CollectionInvoices), "Alert Message", "<script language=Javascript>parent.document.getElementById('f2').src='Collection_Journal.aspx?pInvNum=" & Session.Item("IR_InvNum") & "&jProjectID=" & gridIRCC.SelectedItem.Cells(4).Text & "';</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(CollectionInvoices), "Alert Message", "<script language=Javascript>parent.document.getElementById('f2').src='Collection_Journal.aspx?pInvNum=" & Uri.EscapeDataString(Session.Item("IR_InvNum")) & "&jProjectID=" & Uri.EscapeDataString(gridIRCC.SelectedItem.Cells(4).Text) & "';</script>")
 
             If Session.Item("IsLateFeeInvoice") = True Then
                 Session.Item("IR_ProjectInvoiceType") = "Standard"

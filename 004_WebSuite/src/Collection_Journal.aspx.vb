@@ -680,7 +680,7 @@ Public Class Collection_Journal
         Dim ls_LinkID As String = String.Empty
 
         ls_LinkID = Session("IR_InvNum")
-        Page.ClientScript.RegisterClientScriptBlock(GetType(CollectionInvoices), "Alert Message", "<script language=Javascript> var Nwnd= window.open('Collection_Journal.aspx?jProjectID=" & Session("IR_ProjectIDPassedToJournal") & "&jLinkID=" & ls_LinkID & "&JType=2&pOperation=New','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=930,height=260,scrollbars=0,resizable=0');Nwnd.focus();</script>")
+        Page.ClientScript.RegisterClientScriptBlock(GetType(CollectionInvoices), "Alert Message", "<script language=Javascript> var Nwnd= window.open('Collection_Journal.aspx?jProjectID=" & Server.UrlEncode(Session("IR_ProjectIDPassedToJournal") & "") & "&jLinkID=" & Server.UrlEncode(ls_LinkID) & "&JType=2&pOperation=New','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=930,height=260,scrollbars=0,resizable=0');Nwnd.focus();</script>")
         txtNewJournalNote.Text = ""
 
     End Sub
@@ -841,7 +841,7 @@ Public Class Collection_Journal
                 lnkNewJournalClose.Attributes.Add("onclick", "javascript:return parent.showHideoverlay('','false');")
             End If
         End If
-        lnkNew.Attributes.Add("onclick", "javascript:return parent.parent.showHideoverlay('Collection/Collection_Journal.aspx?jProjectID=" & Session("IR_ProjectIDPassedToJournal") & "&jLinkID=" & Session("IR_InvNum") & "&JType=2&pOperation=New','true');")
+        lnkNew.Attributes.Add("onclick", "javascript:return parent.parent.showHideoverlay('Collection/Collection_Journal.aspx?jProjectID=" & Server.UrlEncode(Session("IR_ProjectIDPassedToJournal") & "") & "&jLinkID=" & Server.UrlEncode(Session("IR_InvNum") & "") & "&JType=2&pOperation=New','true');")
 
         If CBool(ViewState.Item("AllowDelete_ProjectJournal")) Then
             lnkDelete.Attributes.Add("onclick", "Javascript:return confirm('Are you sure you want to delete this record?');")
