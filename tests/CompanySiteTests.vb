@@ -284,6 +284,13 @@ Public Class CompanySiteTests
         Assert.Equal("1", LoginSite.Scalar("SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = 'T18C3'"))
     End Sub
 
+    ' The attachments page's attach link hands the attachment type on to the upload window as a URL
+    ' value, an apostrophe in it included.
+    <Fact>
+    Public Sub TheAttachLinkCarriesTheTypeAsAURLValue()
+        Assert.Contains("&amp;Type=4%27&#39;,&#39;FileUpload&#39;", LoginSite.GetPage("FileAttach/FileAttach.aspx?ID=T18C3&Type=4'", mcSession))
+    End Sub
+
     ' A dashboard chart shows, through the chart stand-in, the billable hours entered per month.
     <Fact>
     Public Sub TheTimeChartShowsTheHoursEntered()

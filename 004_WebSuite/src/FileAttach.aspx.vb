@@ -366,14 +366,14 @@ Partial Public Class FileAttach_FileAttach
   Private Sub fp_SetControlAttributes()
     Dim strURL As String
 
-    strURL = "JavaScript:var Nwnd= window.open('UploadFile.aspx?ID=" & Server.UrlEncode(ViewState("LinkedRecordID")) & "&Type=" & ViewState("EntryType") & "'"
+    strURL = "JavaScript:var Nwnd= window.open('UploadFile.aspx?ID=" & Server.UrlEncode(ViewState("LinkedRecordID")) & "&Type=" & Server.UrlEncode(ViewState("EntryType")) & "'"
     strURL = strURL & ",'FileUpload',"
     strURL = strURL & "'status=0,top=200,left=300,toolbar=0,scrollbars=0,resizable=0,width=465, "
     strURL = strURL & "height = 225 '); Nwnd.focus();return false;"
     lnkNew.Attributes.Add("onclick", strURL)
     lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/Attachments.htm',false)")
 
-    strURL = "JavaScript:var Nwnd= window.open('UploadFile.aspx?AddLink=True&ID=" & Server.UrlEncode(ViewState("LinkedRecordID")) & "&Type=" & ViewState("EntryType") & "'"
+    strURL = "JavaScript:var Nwnd= window.open('UploadFile.aspx?AddLink=True&ID=" & Server.UrlEncode(ViewState("LinkedRecordID")) & "&Type=" & Server.UrlEncode(ViewState("EntryType")) & "'"
     strURL = strURL & ",'Link File',"
     strURL = strURL & "'status=0,top=200,left=300,toolbar=0,scrollbars=0,resizable=0,width=465, "
     strURL = strURL & "height = 225 '); Nwnd.focus();return false;"
