@@ -328,7 +328,7 @@ Partial Public Class frmList : Inherits System.Web.UI.Page
 					DT = ff_Build_ddTables(ViewBy, filtersON, _
 												   CStr(UCase(Session("gs_UserID"))), CInt(Session("MaximumRecords")), _
 												   (UCase(Session("gs_DataProvider"))), CType(Session("cnGlobal"), OleDbConnection), curr_ProjID, curr_EmpID)
-					Me.lblTitle.Text = " List of [ " & ViewBy & " ]"
+					Me.lblTitle.Text = " List of [ " & HttpUtility.HtmlEncode(ViewBy) & " ]"
 					strVal = ViewBy
 				End If
 
