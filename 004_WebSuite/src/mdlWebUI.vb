@@ -968,7 +968,7 @@ Public Module mdlWebUI
         Arr.Append("</tr>")
         Arr.Append("<tr>")
         Arr.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Query String</td>")
-        Arr.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & Web.HttpContext.Current.Request.ServerVariables("QUERY_STRING") & "</td>")
+        Arr.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & Web.HttpUtility.HtmlEncode(Web.HttpContext.Current.Request.ServerVariables("QUERY_STRING")) & "</td>")
         Arr.Append("</tr>")
         Arr.Append("<tr>")
         Arr.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Time</td>")
