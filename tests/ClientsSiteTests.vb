@@ -375,6 +375,39 @@ Public Class ClientsSiteTests
         LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13GO''BRIEN'")
     End Sub
 
+    ' With the company's security on, ppJob runs in a session of the user C13U (password: its ID),
+    ' whose rights are psRights ("module=flags"); the company's security is off again after.
+    Private Sub AsUserWithRights(ByVal ppJob As Action(Of System.Net.CookieContainer), ParamArray psRights As String())
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpLName, Status, IsSub) VALUES ('C13U', 'C13U', 'User', 'Active', 0)")
+        LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'C13U'")
+        For Each lsRight As String In psRights
+            LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (@p0, 'C13U', @p1)", lsRight.Split("="c))
+        Next
+        Dim lsOff As String = Value("SELECT Settings FROM SecurityTable WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'")
+        LoginSite.Execute("UPDATE SecurityTable SET Settings = @p0 WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'", Regex.Replace(lsOff, "^([^|]*\|)0", "${1}1"))
+        Try
+            ppJob(LoginSite.LoggedIn("C13U", "c13u"))
+        Finally
+            LoginSite.Execute("UPDATE SecurityTable SET Settings = @p0 WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'", lsOff)
+        End Try
+    End Sub
+
+    ''' <summary>With security on, a client row of the list expands, for a user without access to
+    ''' all projects, to the projects the user manages only.</summary>
+    <Fact>
+    Public Sub AClientRowExpandsToTheUsersOwnProjects()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13RC', 'Rowco', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, EmployeeID, ProjectStatus) VALUES ('C13RP1:', 'Own job', 'C13RC', 'C13U', 'Active'), ('C13RP2:', 'Other job', 'C13RC', 'SUPERVISOR', 'Active')")
+        AsUserWithRights(Sub(pcUser)
+                             Dim lsPage As String = LoginSite.PostBack("Client/Client.aspx", LoginSite.GetPage("Client/Client.aspx", pcUser), "-", pcUser, "txtFind=C13RC", "cmdFind.x=1", "cmdFind.y=1")
+                             Dim lsRow As String = Regex.Match(lsPage, "gridClient\$ctl\d+\$ImageP").Value
+                             lsPage = LoginSite.PostBack("Client/Client.aspx", lsPage, "-", pcUser, lsRow & ".x=2", lsRow & ".y=2")
+                             Assert.Contains("Own job", lsPage)
+                             Assert.DoesNotContain("Other job", lsPage)
+                         End Sub, "6=" & String.Concat(Enumerable.Repeat("1|", 20)), "16=1|1|1|1|0|1|1|1|")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'C13RP%'")
+    End Sub
+
     ''' <summary>The class list and the currency list: the footer adds two rows, Edit/Update
     ''' changes one, Delete removes the other; an empty name ends in the page's message.</summary>
     <Fact>

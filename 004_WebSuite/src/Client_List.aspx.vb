@@ -229,6 +229,7 @@ Partial Public Class Client
 
         Try
             Session("AllowAddNew_ProjthroClient") = True
+            Session("AllowReadUpdateDeleteAll_Proj") = True
 
             For fi_j = 0 To fs_pstSecArry.Length - 1
                 fs_pstSecArry(fi_j) = "1"
@@ -266,11 +267,14 @@ Partial Public Class Client
                     fi_ct = fi_ct + 1
                 Next
 
-                ' Slot 3 is the only flag read here. A 0 there blocks adding projects from the
-                ' client screen. Security off or SUPERVISOR keeps the True set above.
+                ' Slots 3 and 4 are the flags read here. A 0 in slot 3 blocks adding projects from
+                ' the client screen, a 0 in slot 4 (access to all projects) limits the projects a
+                ' client row expands to the user's own. Security off or SUPERVISOR keeps the True
+                ' set above.
                 If fs_pstSecArry(3) = 0 Then
                     Session("AllowAddNew_ProjthroClient") = False
                 End If
+                If fs_pstSecArry(4) = 0 Then Session("AllowReadUpdateDeleteAll_Proj") = False
             End If
 
         Catch ex As Exception
@@ -680,9 +684,7 @@ Partial Public Class Client
 
         Dim ChildSQL As String
 
-        Session("AllowReadUpdateDeleteAll_ProjRH") = True
-
-        If (Session("AllowReadUpdateDeleteAll_ProjRH") = True) Then
+        If (Session("AllowReadUpdateDeleteAll_Proj") = True) Then
 
             ChildSQL = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus,Project.ParentProjectID,Project.ProjectIsPhase FROM Project"
             If Session("giClient_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And Session("gs_UserID").ToUpper <> "SUPERVISOR" Then  ''Or Else Condition Result In Error
