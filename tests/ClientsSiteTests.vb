@@ -408,6 +408,19 @@ Public Class ClientsSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'C13RP%'")
     End Sub
 
+    ''' <summary>With security on, the vendor list's new group window adds no vendor group for a user
+    ''' whose vendor rights leave out groups.</summary>
+    <Fact>
+    Public Sub VendorGroupsNeedTheUsersVendorGroupRights()
+        LoginSite.Execute("DELETE FROM EmployeeGroup WHERE EGID = 'C13VG'")
+        AsUserWithRights(Sub(pcUser)
+                             LoginSite.GetPage("Vendor/Vendor.aspx", pcUser)
+                             Const NewGroup As String = "Groups/Groups.aspx?VWBY=Vendor"
+                             LoginSite.PostBack(NewGroup, LoginSite.GetPage(NewGroup, pcUser), "lnkOk", pcUser, "txtGrpID=C13VG", "txtGrpName=Vendors")
+                         End Sub, "29=1|1|1|1|1|0|0|0|0|1|1|1|1|")
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM EmployeeGroup WHERE EGID = 'C13VG'"))
+    End Sub
+
     ''' <summary>The class list and the currency list: the footer adds two rows, Edit/Update
     ''' changes one, Delete removes the other; an empty name ends in the page's message.</summary>
     <Fact>

@@ -218,7 +218,7 @@ Partial Public Class Groups
             Case "Employee"
                 fp_GetSecurity(9, 5, 6, 7, 8)
             Case "Vendor"
-
+                fp_GetSecurity(29, 5, 6, 7, 8)
             Case "Project"
                 fp_GetSecurity(16, 5, 6, 7, 8)
 
