@@ -1,5 +1,6 @@
-' The login looks the user up with SQL built around gf_CleanString (mdlGProc, WebSuite): a quote in
-' the login ID must reach the query doubled, so it stays inside the SQL literal.
+' WebSuite's modules. The login looks the user up with SQL built around gf_CleanString (mdlGProc): a
+' quote in the login ID must reach the query doubled, so it stays inside the SQL literal. The
+' dashboard's chart rights (mdlDashboard) stay with the request whose user they were loaded for.
 Public Class WebSuiteModuleTests
 
     <Fact>
@@ -7,6 +8,40 @@ Public Class WebSuiteModuleTests
         Assert.Equal("O''Brien", WebSuite.gf_CleanString("O'Brien"))
         Assert.Equal("x'' OR ''1''=''1", WebSuite.gf_CleanString("x' OR '1'='1"))
         Assert.Equal("", WebSuite.gf_CleanString("   "))
+    End Sub
+
+    ' A user without the dashboard is allowed no chart, though another user's request loads its
+    ' chart rights in between.
+    <Fact>
+    Public Sub ChartRightsStayWithTheirUsersRequest()
+        Dim ltDashboard As Type = GetType(WebSuite.mdlEncryption).Assembly.GetType("WebSuite.mdlDashboard")
+        Dim lpLoad = Sub(pbDashboard As Boolean)
+                         Dim ctx As New Web.HttpContext(New Web.HttpRequest("", "http://localhost/Dashboard.aspx", ""), New Web.HttpResponse(New IO.StringWriter))
+                         Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(ctx, New Web.SessionState.HttpSessionStateContainer("d" & pbDashboard,
+                             New Web.SessionState.SessionStateItemCollection, New Web.HttpStaticObjectsCollection, 20, True,
+                             Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
+                         ctx.Session("MainSecurity_Dashboard") = pbDashboard
+                         ctx.Session("gb_SecurityOn") = False
+                         Web.HttpContext.Current = ctx
+                         ltDashboard.GetMethod("fp_GetDashBoardSecurity").Invoke(Nothing, {Nothing, True})
+                     End Sub
+        Try
+            lpLoad(False)
+            Dim lxOther As Exception = Nothing
+            Dim ltOther As New Threading.Thread(Sub()
+                                                    Try
+                                                        lpLoad(True)
+                                                    Catch ex As Exception
+                                                        lxOther = ex
+                                                    End Try
+                                                End Sub)
+            ltOther.Start()
+            ltOther.Join()
+            Assert.Null(lxOther)
+            Assert.Equal("", ltDashboard.GetMethod("fp_GetAllowedChartReportName").Invoke(Nothing, {"Monthly Aging"}))
+        Finally
+            Web.HttpContext.Current = Nothing
+        End Try
     End Sub
 
 End Class

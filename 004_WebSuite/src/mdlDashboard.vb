@@ -15,12 +15,12 @@ Module mdlDashboard
 #Region "Chart/Grid Related"
 
     ''' <summary>
-    ''' Indices 0 to 17 make 18 report flags. This is a module field, so one array serves every
-    ''' session in the application, and each call to fp_GetDashBoardSecurity overwrites it for
-    ''' whoever reads it next.
+    ''' Indices 0 to 17 make 18 report flags. Each thread has its own, so a request reads the flags
+    ''' that its own call to fp_GetDashBoardSecurity made, and not another user's; each call makes
+    ''' the array anew.
     ''' </summary>
-    Private fb_AllowReport(17) As Boolean
-    Private fb_ShowCharts As Boolean = True
+    <ThreadStatic> Private fb_AllowReport() As Boolean
+    <ThreadStatic> Private fb_ShowCharts As Boolean
     ''' <summary>
     ''' Builds the SQL text for one dashboard chart. ls_Year may be blank (treated as Last 12
     ''' Months), a named range ("Last 12 Months", "Last 12 Months to Date", "WEEK", "All") or a year
@@ -898,7 +898,7 @@ Module mdlDashboard
     End Function
 
     ''' <summary>
-    ''' Fills the shared flags from session security. Every flag starts on, all turn off when
+    ''' Fills this thread's flags from session security. Every flag starts on, all turn off when
     ''' dashboard security is off, and for users other than SUPERVISOR the stored string then
     ''' decides each one.
     ''' </summary>
@@ -911,6 +911,7 @@ Module mdlDashboard
         Dim li_LoopCount As Short     ' Loop index
 
         ' Default security flags to true
+        ReDim fb_AllowReport(17)
         For li_LoopCount = 0 To 18 - 1
             fb_AllowReport(li_LoopCount) = CByte("1")
         Next li_LoopCount
@@ -964,16 +965,16 @@ Module mdlDashboard
             Next li_LoopCount
         End If
 
-        ' Arrays are reference types, so the caller receives the module's own array rather than a
-        ' copy. Changes made through it change the shared flags.
+        ' Arrays are reference types, so the caller receives the array of this call rather than a
+        ' copy. Changes made through it change the flags this thread reads next.
         pAllowReport = fb_AllowReport
         pShowCharts = fb_ShowCharts
     End Sub
 
     ''' <summary>
-    ''' Reads the flags left by the most recent fp_GetDashBoardSecurity call. Names not listed here,
-    ''' such as Staff Workload or Monthly Aging (With Draft Invoices), always return an empty
-    ''' string.
+    ''' Reads the flags left by this thread's most recent fp_GetDashBoardSecurity call. Names not
+    ''' listed here, such as Staff Workload or Monthly Aging (With Draft Invoices), always return an
+    ''' empty string.
     ''' </summary>
     Public Function fp_GetAllowedChartReportName(ByVal pReportName As String) As String
         ' Returns an empty string if the user is not 
