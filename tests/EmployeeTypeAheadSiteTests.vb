@@ -33,6 +33,14 @@ Public Class EmployeeTypeAheadSiteTests
         Assert.Equal("[{""ID"":""M58EA |. Ann Budget""}]", LoginSite.GetPage(Engine & "M58EBudget&cpid=M58EP:01", mcSession))
     End Sub
 
+    ''' <summary>The list of the user's own row (AED=False) holds the logged-in user, whichever user
+    ''' the request names.</summary>
+    <Fact>
+    Public Sub TheOwnRowListHoldsTheLoggedInUser()
+        LoginSite.Execute("UPDATE Employee SET LoginID = EmployeeID WHERE EmployeeID = 'M58EA'")
+        Assert.Equal("[{""ID"":""M58EA |. Ann Budget""}]", LoginSite.GetPage(Engine & "M58EOwn&AED=False&culi=M58EZ", LoginSite.LoggedIn("M58EA", "m58ea")))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM BudgetActivity WHERE BudgetID = 'M58EB'")
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'M58EP:01'")

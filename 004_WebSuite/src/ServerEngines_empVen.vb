@@ -62,9 +62,7 @@ Public Class ServerEngines_empVen
             m_TableName = Request.QueryString("tn").Trim
         End If
 
-        If Request.QueryString("culi") IsNot Nothing Then
-            m_currentUserLoggedIn = Request.QueryString("culi")
-        End If
+        m_currentUserLoggedIn = Session("gs_UserID")
 
         SnName = Request.QueryString("SnName")
 
