@@ -309,6 +309,19 @@ Public Class ProjectsSiteTests
         Assert.Equal("0|1", Row("SELECT SUM(BudgetID='PSTB2')||'|'||SUM(BudgetID='PSTB1') FROM BudgetActivity WHERE BudgetID LIKE 'PSTB%'"))
     End Sub
 
+    ''' <summary>A budget approved while its page stood open stays approved when that page's Submit
+    ''' goes on to the submit window: the window takes where the budget stands from the budget.</summary>
+    <Fact>
+    Public Sub ABudgetApprovedMeanwhileStaysApprovedOnSubmit()
+        LoginSite.Execute("INSERT INTO Budget (BudgetID, BudgetGroupDesc, EmployeeID, Status, IsEstimate) VALUES ('PSTB4', 'Approved meanwhile', 'SUPERVISOR', 'Active', 0)")
+        Dim lsPage As String = LoginSite.PostBack("Budget/Budget.aspx", LoginSite.GetPage("Budget/Budget.aspx", mcSession), "ddBudgetId", mcSession, "ddBudgetId=PSTB4")
+        LoginSite.Execute("UPDATE Budget SET ApprovalStatus = 2, SubmittedBy = 'SUPERVISOR', ApprovedBy = 'PSTE1' WHERE BudgetID = 'PSTB4'")
+        lsPage = LoginSite.PostBack("Budget/Budget.aspx", lsPage, "lnkSubmit", mcSession)
+        Dim lsSubmit As String = "TimeExpense/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "action=""([^""]*)""").Groups(1).Value)
+        LoginSite.PostBack(lsSubmit, lsPage, "lnkOK", mcSession, "grpSubmit=rbEmpManager")
+        Assert.Equal("2|PSTE1", Row("SELECT ApprovalStatus||'|'||ApprovedBy FROM Budget WHERE BudgetID='PSTB4'"))
+    End Sub
+
     <Fact>
     Public Sub AnEstimateBecomesABudget()
         LoginSite.GetPage("Estimate/Estimate.aspx", mcSession)

@@ -54,17 +54,10 @@ Partial Public Class SubmitForm
                 pcEmployeeID = Request.Params("employeeID")
             End If
 
-            If Not Request.Params("ApprovalStatus") Is Nothing Then
-                pcApprovalStatus = Request.Params("ApprovalStatus")
-            End If
-
-            If Not Request.Params("SubmittedBy") Is Nothing Then
-                pcSubmittedBy = Request.Params("SubmittedBy")
-            End If
-
-            If Not Request.Params("ApprovedBy") Is Nothing Then
-                pcApprovedBy = Request.Params("ApprovedBy")
-            End If
+            ' The stored record, not the request, holds where the budget or estimate stands.
+            pcApprovalStatus = Convert.ToString(fp_RunWithParameters(True, conn, "SELECT ApprovalStatus FROM Budget WHERE BudgetID = ?", pcTempVar))
+            pcSubmittedBy = Convert.ToString(fp_RunWithParameters(True, conn, "SELECT SubmittedBy FROM Budget WHERE BudgetID = ?", pcTempVar))
+            pcApprovedBy = Convert.ToString(fp_RunWithParameters(True, conn, "SELECT ApprovedBy FROM Budget WHERE BudgetID = ?", pcTempVar))
 
             Dim session_userid As String
 
