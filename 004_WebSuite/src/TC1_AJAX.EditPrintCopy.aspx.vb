@@ -349,13 +349,13 @@ Partial Public Class TC1_AJAX
             End If
 
             If (cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2) Then
-                dateFilter = dateFilter & " AND ({" & "TimeEntry.EmployeeID" & "} >= '" & (txtEmpProj.Text.Trim & "' AND {" & "TimeEntry.EmployeeID" & "} <= '" & (txtEmpProj.Text.Trim & "'))"))
+                dateFilter = dateFilter & " AND ({" & "TimeEntry.EmployeeID" & "} >= '" & (txtEmpProj.Text.Trim.Replace("'", "''") & "' AND {" & "TimeEntry.EmployeeID" & "} <= '" & (txtEmpProj.Text.Trim.Replace("'", "''") & "'))"))
             Else
                 'Check for DCAA settings
                 If Session("giTERUDNUrTEs") = True Then
-                    dateFilter = dateFilter & " AND ({" & "TimeEntry.ProjectID" & "} >= '" & (txtEmpProj.Text.Trim & "' AND {" & "TimeEntry.ProjectID" & "} <= '" & (txtEmpProj.Text.Trim & "'))"))
+                    dateFilter = dateFilter & " AND ({" & "TimeEntry.ProjectID" & "} >= '" & (txtEmpProj.Text.Trim.Replace("'", "''") & "' AND {" & "TimeEntry.ProjectID" & "} <= '" & (txtEmpProj.Text.Trim.Replace("'", "''") & "'))"))
                 Else
-                    dateFilter = dateFilter + (" AND (({" & "TimeEntry.ProjectID" & "} >= " & "'" & txtEmpProj.Text.Trim & "' AND {" & "TimeEntry.ProjectID" & "} <= '" & txtEmpProj.Text.Trim & "' ) AND ({" & "TimeEntry.EmployeeID" & "} >= '" & Session("gs_UserID") & "' AND {" & "TimeEntry.EmployeeID" & "} <= '" & Session("gs_UserID") & "')))")
+                    dateFilter = dateFilter + (" AND (({" & "TimeEntry.ProjectID" & "} >= " & "'" & txtEmpProj.Text.Trim.Replace("'", "''") & "' AND {" & "TimeEntry.ProjectID" & "} <= '" & txtEmpProj.Text.Trim.Replace("'", "''") & "' ) AND ({" & "TimeEntry.EmployeeID" & "} >= '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND {" & "TimeEntry.EmployeeID" & "} <= '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "')))")
                 End If
             End If
 
