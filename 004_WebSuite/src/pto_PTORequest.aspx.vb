@@ -611,14 +611,14 @@ Partial Public Class PTO_PTORequest
         Dim lstr_RecordOnlyIf As String = "{?PARAM"
         If ls_report <> "" Then
             If Me.txtEmpFrom.Text.Trim <> "" Then
-                ls_selFormula = "({Employee.EmployeeID} ='" & Me.txtEmpFrom.Text.Trim & "')"
-            Else
-                If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
-                    If Me.ViewState("giPTO_AllowReadUpdateEmployeeIManage") = False Then
-                        ls_selFormula = "({Employee.EmployeeID} ='" & Session("gs_UserID") & "')"
-                    Else
-                        ls_selFormula = "({Employee.EmployeeID} ='" & Session("gs_UserID") & "' OR {Employee.EmpManager} ='" & Session("gs_UserID") & "')"
-                    End If
+                ls_selFormula = "({Employee.EmployeeID} ='" & Me.txtEmpFrom.Text.Trim.Replace("'", "''") & "')"
+            End If
+            If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
+                If ls_selFormula <> "" Then ls_selFormula &= " AND "
+                If Me.ViewState("giPTO_AllowReadUpdateEmployeeIManage") = False Then
+                    ls_selFormula &= "({Employee.EmployeeID} ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "')"
+                Else
+                    ls_selFormula &= "({Employee.EmployeeID} ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' OR {Employee.EmpManager} ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "')"
                 End If
             End If
             If ls_selFormula <> "" Then
