@@ -70,7 +70,8 @@ Public Class LinkedPagesSiteTests
     End Sub
 
     ''' <summary>The statement template picker of the project page (FolderList at the root) lists the
-    ''' reports folder's folders, a folder's reports on expanding it, and hands the picked one back.</summary>
+    ''' reports folder's folders, a folder's reports on expanding it, and hands the picked one back;
+    ''' a node whose path leads up out of the reports folder (..) lists nothing.</summary>
     <Fact>
     Public Sub TheTemplatePickerListsAndHandsBackAReport()
         Dim lsIni As String = IO.File.ReadAllText(IO.Path.Combine(LoginSite.Site, "Setting", "BQWEBIS2015.ini"))
@@ -90,6 +91,7 @@ Public Class LinkedPagesSiteTests
             Dim lsValidation As String = lsFiles.Substring(lmValidation.Length, CInt(lmValidation.Groups(1).Value))
             Dim lsPicked As String = Post(Picker, lsPage, "tv", "__EVENTARGUMENT=sel|" & lsFile, "tv_PopulatedStates=|" & lsNode & "|", "__EVENTVALIDATION=" & lsValidation)
             Assert.Contains("updateWin('G1Layouts\\G1 Statement.rpt','txtStatFile')", lsPicked)
+            Assert.DoesNotContain(">App_Data<", Post(Picker, lsPage, "", "__CALLBACKID=tv", "__CALLBACKPARAM=" & lsNode & "|..||||"))
         Finally
             IO.Directory.Delete(lsFolder, True)
         End Try

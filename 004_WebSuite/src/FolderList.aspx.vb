@@ -30,6 +30,10 @@ Public Class FolderList
             Dim strPath As String = Server.MapPath(".")
             strPath = strPath.Substring(0, strPath.IndexOf("\"))
             Session("pRootFolder") = strPath & "\" & Session("pRootFolder")
+            'Global Settings browses from the folder of its log or file attachment path, or from the site's folder while that path is not set; no other root is listed
+            If Not (ff_IsInFolder(Session("pRootFolder"), Server.MapPath(".")) OrElse ff_IsInFolder(Session("pRootFolder"), ff_SettingFolder("LogPath")) OrElse ff_IsInFolder(Session("pRootFolder"), ff_SettingFolder("FileAttachmentPath"))) Then
+                Session("pRootFolder") = ""
+            End If
         Else
             If Session("pRootFolder").ToString.ToUpper = "REPORTS" Then
                 Session("pRootFolder") = Session("ReportsPath")
@@ -153,7 +157,7 @@ Public Class FolderList
                     strpath = strpath.Replace("/", "\")
                     strpath = strpath.Replace("\\", "\")
                 End If
-                If Directory.Exists(strpath) Then
+                If Directory.Exists(strpath) AndAlso ff_IsInFolder(strpath, Session("pRootFolder")) Then
                     For Each resFile In Directory.GetFiles(strpath & "\", "*." & Session("pFileType"))
                         localFolder = resFile
                         subNode = New TreeNode
@@ -176,7 +180,7 @@ Public Class FolderList
                 strpath = e.Node.ValuePath
                 strpath = strpath.Replace("/", "\")
                 strpath = strpath.Replace("\\", "\")
-                If Directory.Exists(strpath) Then
+                If Directory.Exists(strpath) AndAlso ff_IsInFolder(strpath, Session("pRootFolder")) Then
                     For Each resDir In Directory.GetDirectories(strpath)
                         localFolder = resDir
                         subNode1 = New TreeNode
@@ -194,6 +198,19 @@ Public Class FolderList
             AddErrorNode(Node)
         End Try
     End Sub
+
+    'True when pPath is the folder pFolder or lies in it, both taken as full paths
+    Private Function ff_IsInFolder(ByVal pPath As String, ByVal pFolder As String) As Boolean
+        If pFolder = "" Then Return False
+        Return Path.GetFullPath(pPath & "\").StartsWith(Path.GetFullPath(pFolder & "\"), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    'The folder Global Settings opens this list on for one of its path settings: the setting up to its last "\"
+    Private Function ff_SettingFolder(ByVal pKeyName As String) As String
+        Dim strSetting As String = TimeLockRegLic.ff_GetSettings("APPSETTINGS", pKeyName, Session("gs_SettingPath"))
+        If strSetting = "" Then Return ""
+        Return Path.GetDirectoryName(strSetting) & ""
+    End Function
 
     Private Sub AddErrorNode(ByVal parent As TreeNode)
         Dim errNode As New TreeNode("Folder could not be read.")

@@ -33,6 +33,10 @@ Public Class FolderList
         If Session("pIsAbsolutePath") = True Then
             Dim strCurrFolder As String = Server.MapPath(".") : strCurrFolder = strCurrFolder.Substring(0, strCurrFolder.IndexOf("\"))
             Session("pRootFolder") = strCurrFolder & "\" & Session("pRootFolder")
+            'Global Settings browses from the folder of its log or file attachment path, or from the site's folder while that path is not set; no other root is listed
+            If Not (ff_IsInFolder(Session("pRootFolder"), Server.MapPath(".")) OrElse ff_IsInFolder(Session("pRootFolder"), ff_SettingFolder("LogPath")) OrElse ff_IsInFolder(Session("pRootFolder"), ff_SettingFolder("FileAttachmentPath"))) Then
+                Session("pRootFolder") = ""
+            End If
         Else
             If Session("pRootFolder").ToString.ToUpper = "REPORTS" Then
                 Session("pRootFolder") = Session("ReportsPath")
@@ -144,7 +148,7 @@ Public Class FolderList
                     str = str.Replace("/", "\")
                     str = str.Replace("\\", "\")
                 End If
-                If Directory.Exists(str) Then
+                If Directory.Exists(str) AndAlso ff_IsInFolder(str, Session("pRootFolder")) Then
                     Dim strfile As String
                     For Each strfile In Directory.GetFiles(str & "\", "*." & Session("pFileType"))
                         Dim tn1 As New TreeNode
@@ -168,7 +172,7 @@ Public Class FolderList
                 str = str.Replace("/", "\")
                 str = str.Replace("\\", "\")
 
-                If Directory.Exists(str) Then
+                If Directory.Exists(str) AndAlso ff_IsInFolder(str, Session("pRootFolder")) Then
                     Dim strDir As String
                     For Each strDir In Directory.GetDirectories(str)
                         Dim tn1 As New TreeNode
@@ -184,6 +188,17 @@ Public Class FolderList
             Throw
         End Try
     End Sub
+    'True when pPath is the folder pFolder or lies in it, both taken as full paths
+    Private Function ff_IsInFolder(ByVal pPath As String, ByVal pFolder As String) As Boolean
+        If pFolder = "" Then Return False
+        Return Path.GetFullPath(pPath & "\").StartsWith(Path.GetFullPath(pFolder & "\"), StringComparison.OrdinalIgnoreCase)
+    End Function
+    'The folder Global Settings opens this list on for one of its path settings: the setting up to its last "\"
+    Private Function ff_SettingFolder(ByVal pKeyName As String) As String
+        Dim strSetting As String = TimeLockRegLic.ff_GetSettings("APPSETTINGS", pKeyName, Session("gs_SettingPath"))
+        If strSetting = "" Then Return ""
+        Return Path.GetDirectoryName(strSetting) & ""
+    End Function
 
 
 End Class
