@@ -264,7 +264,7 @@ Public Class CompanySiteTests
     End Sub
 
     ' Attachments of a client: a file uploaded where the attach link opens is listed, opened by its
-    ' link, renamed and removed.
+    ' link, renamed and removed; a program file (.exe) is refused.
     <Fact>
     Public Sub AnAttachmentIsUploadedListedOpenedAndRemoved()
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('T18C3', 'C three', 'Active')")
@@ -272,6 +272,7 @@ Public Class CompanySiteTests
         Const lsUpload As String = "FileAttach/UploadFile.aspx?ID=T18C3&Type=4"
         PostFile(lsUpload, LoginSite.GetPage(lsUpload, mcSession), "cmdAttach", "myFile", "t18first.txt", Text.Encoding.UTF8.GetBytes("first T18 file"))
         PostFile(lsUpload, LoginSite.GetPage(lsUpload, mcSession), "cmdAttach", "myFile", "t18second.txt", Text.Encoding.UTF8.GetBytes("second T18 file"))
+        Assert.Contains("This type of file cannot be attached.", PostFile(lsUpload, LoginSite.GetPage(lsUpload, mcSession), "cmdAttach", "myFile", "t18setup.exe", Text.Encoding.UTF8.GetBytes("third T18 file")))
         Assert.Equal("True", LoginSite.Scalar("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T18C3'"))
         Const lsList As String = "FileAttach/FileAttach.aspx?ID=T18C3&Type=4"
         Dim lsPage As String = LoginSite.GetPage(lsList, mcSession)

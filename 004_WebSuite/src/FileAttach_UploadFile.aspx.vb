@@ -242,6 +242,10 @@ Partial Public Class FileAttach_UploadFile
                 lblWaitStatus.Style.Item("display") = "none"
                 Alert.Show("This file does not have a program associated with it and therefore cannot be attached.", "", False, "", Me.Page.Title)
                 Exit Sub
+            ElseIf fp_checkExtType(lsFileExtension.TrimStart("."c)) Then
+                lblWaitStatus.Style.Item("display") = "none"
+                Alert.Show("This type of file cannot be attached.", "", False, "", Me.Page.Title)
+                Exit Sub
             End If
             Dim lsShowFileName As String
 
