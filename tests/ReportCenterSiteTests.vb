@@ -132,7 +132,8 @@ Public Class ReportCenterSiteTests
     End Sub
 
     ' Each client's statement opens an e-mail form addressed to the client; the form sends it with
-    ' the PDF and a file attached through the upload page, to the mail server the settings name.
+    ' the PDF and a file attached through the upload page, to the mail server the settings name;
+    ' a file named from outside the folder the upload page saves into (a report layout) is not attached.
     <Fact>
     Public Sub StatementsAreMailedToTheClientWithAnAttachment()
         Dim lsPage As String = ""
@@ -160,6 +161,7 @@ Public Class ReportCenterSiteTests
                 Dim lsTemp As String = Regex.Match(lsUploaded, "getElementById\('AttachmentTempName'\)\.value='([^']*)'").Groups(1).Value.Replace("\/", "/")
                 Dim lsName As String = lsTemp.Substring(lsTemp.LastIndexOf("%2F") + 3)
                 Assert.StartsWith("rcsterms", lsName)
+                lsPage = LoginSite.PostBack(lsForm, lsPage, "", lcSession, "AttachmentTempName=" & IO.Path.Combine(LoginSite.Site, "Reports", "Billing", "Statement(detail).rpt").Replace("/", "%2F"))
                 lsPage = LoginSite.PostBack(lsForm, lsPage, "", lcSession, "AttachmentTempName=" & lsTemp)
                 LoginSite.PostBack(lsForm, lsPage, "lnkSend", lcSession, "txtMessage=Your statement")
 
@@ -168,6 +170,7 @@ Public Class ReportCenterSiteTests
                 Assert.Contains("Subject: Statement for RCSC1", lsMail)
                 Assert.Contains("Statement(by client).pdf", lsMail)
                 Assert.Contains(lsName, lsMail)
+                Assert.DoesNotContain("Statement(detail).rpt", lsMail)
                 IO.File.Delete(lsTemp.Replace("%2F", "/"))
             Finally
                 LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName LIKE 'SMTP%'")

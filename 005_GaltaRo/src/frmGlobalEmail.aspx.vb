@@ -89,7 +89,7 @@ Partial Public Class GlobalEmail
                 txtBCC.Text = lstrDefaultBCCMail
             End If
         Else
-            If Not (AttachmentTempName.Value = "") Then
+            If Not (AttachmentTempName.Value = "") AndAlso ff_IsInLinkedFilesFolder(AttachmentTempName.Value.Replace("%2F", "\")) Then
                 Call fp_AddAttachments(AttachmentTempName.Value)
             End If
         End If
@@ -441,6 +441,12 @@ Partial Public Class GlobalEmail
         If Not lstrBase.EndsWith("\") Then lstrBase &= "\"
         Dim lstrFull As String = System.IO.Path.GetFullPath(pFilePath)
         Return lstrFull.StartsWith(lstrBase, StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    'The upload page saves the file the user attaches into the linked files folder
+    Private Function ff_IsInLinkedFilesFolder(ByVal pFilePath As String) As Boolean
+        If CStr(Session("LinkedFilePath")) = "" Then Return False
+        Return System.IO.Path.GetFullPath(pFilePath).StartsWith(System.IO.Path.GetFullPath(Session("LinkedFilePath") & "\"), StringComparison.OrdinalIgnoreCase)
     End Function
 
     Public Sub fp_SendMail()
