@@ -239,7 +239,8 @@ Public Class SettingsAndBillingPagesSiteTests
 
     ''' <summary>After the licence page has refused a key, Collections lists a client's invoices,
     ''' and a row's notes page stores a note for the invoice; a row selected with an apostrophe typed
-    ''' into its invoice number opens the notes page with that number as a URL value.</summary>
+    ''' into its invoice number opens the notes page with that number as a URL value, and prints with
+    ''' that number whole in the selection.</summary>
     <Fact>
     Public Sub CollectionsListInvoicesAndStoreTheirNotes()
         Post("Company/frmlicense.aspx", Open("Company/frmlicense.aspx"), "lnkValidate", "txtCompName=K2 Works", "txtLicKey=K2-KEY", "txtRegKey=K2-REG")
@@ -259,8 +260,11 @@ Public Class SettingsAndBillingPagesSiteTests
         Post(lsNew, Open(lsNew), "lnkNewJournalSave", "txtNewJournalNote=K2 called about the invoice")
         Assert.Equal("K2INV1|K2 called about the invoice", Value("SELECT LinkID || '|' || Notes FROM ProjectJournal WHERE ProjectID = 'K2CP'"))
         Assert.Contains(">K2 called about the invoice<", Open("Collection/Collection_Journal.aspx?pInvNum=K2INV1&jProjectID=K2CP"))
-        lsPage = Post(Url, lsPage, "-", lsSelect & ".x=1", lsSelect & ".y=1", lsSelect.Replace("chkSelect", "txtInvoiceNo") & "=K2INV1'A")
+        lsPage = Post(Url, lsPage, "-", lsSelect & ".x=1", lsSelect & ".y=1", lsSelect.Replace("chkSelect", "txtInvoiceNo") & "=K2INV1'A", lsSelect.Replace("chkSelect", "txtInvoiceTemplate") & "=Hourly Invoices\Hourly Invoice.rpc")
         Assert.Contains("Collection_Journal.aspx?pInvNum=K2INV1%27A&jProjectID=K2CP';", lsPage)
+        Dim lcReportCenter As New CookieContainer()
+        LoginSite.GetPage(Regex.Match(Post(Url, lsPage, "lnkPrint"), "RptWnd=window.open\('[^']*?(ReportCenter/Default\.aspx[^']*)'").Groups(1).Value, lcReportCenter)
+        Assert.Contains("{TransactionTable.TransactionInvNum} = 'K2INV1''A'", WebUtility.HtmlDecode(LoginSite.GetPage("ReportCenter/ReportCenter/Report_View.aspx", lcReportCenter)))
     End Sub
 
 End Class

@@ -251,7 +251,7 @@ Partial Class CollectionInvoices
         Dim lsReportFileNameNoExt As String = ""
 
         If (Session.Item("IR_InvNum") <> "") Then
-            lsRecFilter = "{TransactionTable.TransactionInvNum} = '" & Session.Item("IR_InvNum") & "' AND  ISNULL({TransactionTable.payID})"
+            lsRecFilter = "{TransactionTable.TransactionInvNum} = '" & Replace(CStr(Session.Item("IR_InvNum")), "'", "''") & "' AND  ISNULL({TransactionTable.payID})"
         End If
         Try
             'JOINT INVOICING- Multi invoice for a project is enabled in WELLEZA.
@@ -292,7 +292,7 @@ Partial Class CollectionInvoices
 
     Private Shared Function ff_IsUnderFolder(ByVal asBasePath As String, ByVal asFilePath As String) As Boolean
         Dim lsBase As String = Path.GetFullPath(asBasePath & "\")
-        If Not lsBase.EndsWith("\") Then
+        If Not lsBase.EndsWith(Path.DirectorySeparatorChar) Then
             lsBase = lsBase & "\"
         End If
         Dim lsFull As String = Path.GetFullPath(asFilePath)
