@@ -979,7 +979,7 @@ Public Class PTO_PTOReview
             If ddViewBy.SelectedIndex = 3 OrElse _
                 ddViewBy.SelectedIndex = 4 OrElse _
                 Not (txtFrom.Text.Trim = "") And Not (txtTo.Text.Trim = "") Then
-                ls_SelectionFormula = "({Employee.EmployeeID} >='" & txtFrom.Text.Trim & "' AND {Employee.EmployeeID} <='" & txtTo.Text.Trim & "')"
+                ls_SelectionFormula = "({Employee.EmployeeID} >='" & txtFrom.Text.Trim.Replace("'", "''") & "' AND {Employee.EmployeeID} <='" & txtTo.Text.Trim.Replace("'", "''") & "')"
             End If
 
             If ls_SelectionFormula <> "" Then
