@@ -46,7 +46,8 @@ Public Class ReportCenterReportsAndMailSiteTests
     End Sub
 
     ''' <summary>A client's statement is mailed when the mail settings hold no SSL choice (the
-    ''' empty setting's conversion failed every send).</summary>
+    ''' empty setting's conversion failed every send); before the send, the form's link to the
+    ''' exported statement downloads it.</summary>
     <Fact>
     Public Sub AStatementIsMailedWithNoSslSetting()
         Const lsStatements As String = "ReportCenter/ReportCenter/Statements.aspx"
@@ -67,7 +68,10 @@ Public Class ReportCenterReportsAndMailSiteTests
             Try
                 lsPage = LoginSite.PostBack(lsStatements, LoginSite.SelectClient(lsPage, lcSession, "M58GC"), "lnkClient", lcSession)
                 Dim lsForm As String = "ReportCenter/ReportCenter/" & WebUtility.HtmlDecode(Regex.Match(lsPage, "window.open\('(frmGlobalEmail.aspx[^']*EmailTo=m58g%40example.com[^']*)'").Groups(1).Value)
-                LoginSite.PostBack(lsForm, LoginSite.GetPage(lsForm, lcSession), "lnkSend", lcSession, "txtMessage=Your statement")
+                Dim lsFormPage As String = LoginSite.GetPage(lsForm, lcSession)
+                Dim lsDownload As String = Regex.Match(WebUtility.HtmlDecode(lsFormPage), "<a download href='https?://[^/']*/([^']*frmGlobalEmail\.aspx\?ExportFile=[^']*)'").Groups(1).Value
+                Assert.StartsWith("%PDF", LoginSite.GetPage(lsDownload, lcSession))
+                LoginSite.PostBack(lsForm, lsFormPage, "lnkSend", lcSession, "txtMessage=Your statement")
                 Assert.Contains("RCPT TO:<m58g@example.com>", lsSink.Mail())
             Finally
                 LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName LIKE 'SMTP%'")

@@ -438,7 +438,7 @@ Partial Public Class GlobalEmail
 
     Private Function ff_IsInReportExportsFolder(ByVal pFilePath As String) As Boolean
         Dim lstrBase As String = System.IO.Path.GetFullPath(gf_GetReportExportsPhysicalFolderPath(True) & "\")
-        If Not lstrBase.EndsWith("\") Then lstrBase &= "\"
+        If Not lstrBase.EndsWith(System.IO.Path.DirectorySeparatorChar) Then lstrBase &= "\"
         Dim lstrFull As String = System.IO.Path.GetFullPath(pFilePath)
         Return lstrFull.StartsWith(lstrBase, StringComparison.OrdinalIgnoreCase)
     End Function
