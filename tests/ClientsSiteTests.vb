@@ -375,21 +375,15 @@ Public Class ClientsSiteTests
         LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13GO''BRIEN'")
     End Sub
 
-    ' With the company's security on, ppJob runs in a session of the user C13U (password: its ID),
-    ' whose rights are psRights ("module=flags"); the company's security is off again after.
+    ' ppJob runs in a session of the user C13U (password: its ID), logged in with the company's
+    ' security on, whose rights are psRights ("module=flags").
     Private Sub AsUserWithRights(ByVal ppJob As Action(Of System.Net.CookieContainer), ParamArray psRights As String())
         LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, LoginID, EmpLName, Status, IsSub) VALUES ('C13U', 'C13U', 'User', 'Active', 0)")
         LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID = 'C13U'")
         For Each lsRight As String In psRights
             LoginSite.Execute("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (@p0, 'C13U', @p1)", lsRight.Split("="c))
         Next
-        Dim lsOff As String = Value("SELECT Settings FROM SecurityTable WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'")
-        LoginSite.Execute("UPDATE SecurityTable SET Settings = @p0 WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'", Regex.Replace(lsOff, "^([^|]*\|)0", "${1}1"))
-        Try
-            ppJob(LoginSite.LoggedIn("C13U", "c13u"))
-        Finally
-            LoginSite.Execute("UPDATE SecurityTable SET Settings = @p0 WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'", lsOff)
-        End Try
+        ppJob(LoginSite.LoggedInWithSecurityOn("C13U", "c13u"))
     End Sub
 
     ''' <summary>With security on, a client row of the list expands, for a user without access to

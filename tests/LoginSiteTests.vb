@@ -65,6 +65,18 @@ Public Class LoginSite
         Return lcCookies
     End Function
 
+    ' LoggedIn while the company's security is on (the first flag of SUPERVISOR's main row): the
+    ' session keeps what the login found; the company's security is off again after.
+    Public Function LoggedInWithSecurityOn(ByVal psUserID As String, ByVal psPassword As String) As System.Net.CookieContainer
+        Dim lsOff As String = Scalar("SELECT Settings FROM SecurityTable WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'")
+        Execute("UPDATE SecurityTable SET Settings = @p0 WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'", Regex.Replace(lsOff, "^([^|]*\|)0", "${1}1"))
+        Try
+            Return LoggedIn(psUserID, psPassword)
+        Finally
+            Execute("UPDATE SecurityTable SET Settings = @p0 WHERE ModuleID = 0 AND EmployeeID = 'SUPERVISOR'", lsOff)
+        End Try
+    End Function
+
     ' The site's address, for a request that GetPage and PostBack do not make (a file upload).
     Public ReadOnly Property BaseUrl As String
         Get
