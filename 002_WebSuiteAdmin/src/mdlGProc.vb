@@ -11,7 +11,7 @@ Public Module mdlGProc
     Public gi_AutoProjectID As Short = 0
     Public gs_LastProjectID As String = ""
     Public AutoProjectID As Boolean = False
-    Public Const gc_PatchUpdateURL As String = "http://updates.example/UserService/WS2015Updates.txt"
+    Public Const gc_PatchUpdateURL As String = "https://updates.example/UserService/WS2015Updates.txt"
     Public gs_lastDraftInvNum As String
     Public gs_LastInvNum As String
 

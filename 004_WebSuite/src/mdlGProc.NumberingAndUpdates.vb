@@ -23,9 +23,9 @@ Partial Public Module mdlGProc
     ''' last value written by any user. The per-user copy is Session("LastInvNum").
     ''' </summary>
     Public gs_LastInvNum As String
-    Public Const gc_PatchUpdateURL As String = "http://updates.example/UserService/WS2015Updates.txt"
+    Public Const gc_PatchUpdateURL As String = "https://updates.example/UserService/WS2015Updates.txt"
 
-    Public Const gc_OptimizedRptViewUpdateURL As String = "http://updates.example/UserService/WS2015OptRptViewUpdates_1.txt"
+    Public Const gc_OptimizedRptViewUpdateURL As String = "https://updates.example/UserService/WS2015OptRptViewUpdates_1.txt"
 
     ''' <summary>
     ''' Set by gp_GetUpdates from entry 24 of the notice, whichever notice is read.
