@@ -1304,7 +1304,7 @@ Public Module mdlGDataAccess
         ' Each statement goes through gp_ExecuteOnConnection, which catches its own errors, so an
         ' existing login or user does not stop the later steps. Logins are server-wide and users
         ' belong to one database, so on a repeat pass against the same server the CREATE LOGIN
-        ' fails and only the user and role steps can add anything.
+        ' fails and only the user, role and grant steps can add anything.
         ls_SQL = "CREATE LOGIN [BillQuickSQL] WITH PASSWORD=N'<SQL_LOGIN_PASSWORD>', "
         ls_SQL &= "DEFAULT_DATABASE=[master], CHECK_EXPIRATION=OFF, CHECK_POLICY=OFF "
         ' An open connection passed in is used directly. A closed one goes through
@@ -1321,7 +1321,7 @@ Public Module mdlGDataAccess
         gp_ExecuteOnConnection(cn, ls_SQL)
         ls_SQL = "CREATE USER [BillQuickGuest] FOR LOGIN [BillQuickGuest] "
         gp_ExecuteOnConnection(cn, ls_SQL)
-        ls_SQL = "EXEC sp_addrolemember N'db_owner', N'BillQuickGuest'"
+        ls_SQL = "GRANT SELECT ON [dbo].[BQSTable] TO [BillQuickGuest]"
         gp_ExecuteOnConnection(cn, ls_SQL)
 
     End Sub
