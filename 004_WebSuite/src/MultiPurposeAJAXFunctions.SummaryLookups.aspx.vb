@@ -303,6 +303,8 @@ Partial Public Class MultiPurposeAJAXFunctions
                 Case Else
                     If (Request.QueryString("ProjectGroupID").Trim() = "") Then
                         lSQLString = "SELECT PGID as PG FROM ProjectGroup where PGID <> 'ALL' AND isInactive<>-1 ORDER BY PGID;"
+                    Else
+                        lSQLString = "SELECT PGID as PG FROM ProjectGroup where PGID <> 'ALL' AND isInactive<>-1 AND (PGID  Like '%" & Replace(Request.QueryString("ProjectGroupID").Trim(), "'", "''") & "%') ORDER BY PGID;"
                     End If
             End Select
             rsData = gf_ExecuteReader(lSQLString, Session("cnGlobal"))
