@@ -493,18 +493,22 @@ Public Class ClientsSiteTests
     End Sub
 
     ''' <summary>The project filter page, at the path the time card's and the lists' filter links
-    ''' open, stores the checked projects as the user's project filter.</summary>
+    ''' open, stores the checked projects as the user's project filter, and ticks only those when it
+    ''' opens again (C13PF, part of their IDs, stays unticked).</summary>
     <Fact>
     Public Sub ProjectFilterFromTheTimeCard()
-        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('C13PF1', 'Filtered one', 'Active'), ('C13PF2', 'Filtered two', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('C13PF1', 'Filtered one', 'Active'), ('C13PF2', 'Filtered two', 'Active'), ('C13PF', 'Not filtered', 'Active')")
         Dim lsPage As String = Post("TimeExpense/TC1_AJAX.aspx", Post("TimeExpense/TC1_AJAX.aspx", Open("TimeExpense/TC1_AJAX.aspx"), "cmbViewBy", "cmbViewBy=Employee"), "lnkEmpProj2Filters")
         Assert.Contains(">C13PF2<", lsPage)
         lsPage = Post("Filters/FilterPageProjectBI.aspx", lsPage, "lnkSaveProjFilters", RowControl(lsPage, "C13PF1", "chkProj") & "=on", RowControl(lsPage, "C13PF2", "chkProj") & "=on")
         Assert.Contains("Changes Applied Successfully", lsPage)
         Assert.Contains("'C13PF1','C13PF2'", Value("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PROJ_FILTERS'"))
+        lsPage = Open("Filters/FilterPageProjectBI.aspx")
+        Assert.Matches("name=""" & Regex.Escape(RowControl(lsPage, "C13PF1", "chkProj")) & """[^>]*checked", lsPage)
+        Assert.DoesNotMatch("name=""" & Regex.Escape(RowControl(lsPage, "C13PF", "chkProj")) & """[^>]*checked", lsPage)
         ' The filter holds for every later list of the user's: the other tests' lists go on without it.
         LoginSite.Execute("DELETE FROM BQSTable WHERE ParamName = 'BQWS2015_SUPERVISOR_PROJ_FILTERS'")
-        LoginSite.Execute("DELETE FROM Project WHERE ProjectID IN ('C13PF1', 'C13PF2')")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID IN ('C13PF1', 'C13PF2', 'C13PF')")
     End Sub
 
     ''' <summary>The expense filter page, opened from the expense log's filter link, stores the

@@ -204,7 +204,7 @@ Public Class FilterPaeProjectBI
                 ' Column 1 holds the ProjectID. The saved list has the form 'P1','P2'.
                 ls_row_Text = Me.gridProject.Items(li_i).Cells(1).Text & ""
                 If ls_row_Text <> "" Then
-                    If ls_All_Projects.IndexOf(ls_row_Text) >= 0 Then
+                    If ls_All_Projects.IndexOf("'" & ls_row_Text & "'") >= 0 Then
                         ' Row i's checkbox is looked up as gridProject$ctl(i+2)$chkProj,
                         ' zero-padded to two digits: row 0 is ctl02, row 7 is ctl09, row 8 is
                         ' ctl10. This depends on the grid's generated naming.
