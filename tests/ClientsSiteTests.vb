@@ -258,7 +258,8 @@ Public Class ClientsSiteTests
 
     ''' <summary>Employees: New and Save store two employees (the filing status as text), missing
     ''' rates end in the page's message; the list's row link opens one, Next moves on and Save
-    ''' updates it; Clone copies it; the batch change sets two employees' city and role.</summary>
+    ''' updates it (its deferred percent and amount each in its column); Clone copies it; the batch
+    ''' change sets two employees' city and role.</summary>
     <Fact>
     Public Sub EmployeeJobs()
         LoginSite.Execute("DELETE FROM Employee WHERE EmployeeID LIKE 'C13E%'")
@@ -273,8 +274,8 @@ Public Class ClientsSiteTests
         lsList = Post("Employee/Employee.aspx", lsList, Regex.Match(lsList, "__doPostBack\(&#39;(gridEmp\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">[^<]*ID:<").Groups(1).Value)
         Dim lsLink As String = WebUtility.HtmlDecode(Regex.Match(lsList, "EmployeeView\.aspx\?EmployeeID=C13E1.*?(?=&#39;)").Value)
         lsPage = Open("Employee/" & lsLink)
-        lsPage = Post("Employee/" & lsLink, lsPage, "lnkSave", "txtEmpCity=Riga")
-        Assert.Equal("Riga", Value("SELECT EmpCity FROM Employee WHERE EmployeeID = 'C13E1'"))
+        lsPage = Post("Employee/" & lsLink, lsPage, "lnkSave", "txtEmpCity=Riga", "txtEmpDeferPerc=5", "txtEmpDeferAmt=100")
+        Assert.Equal("Riga|5.0|100", Value("SELECT EmpCity || '|' || EmpDefPymtPerc || '|' || EmpDefPymt FROM Employee WHERE EmployeeID = 'C13E1'"))
         lsPage = Post("Employee/" & lsLink, lsPage, "lnkNext")
         Dim lsNext As String = WebUtility.HtmlDecode(Regex.Match(lsPage, "value=""([^""]*)""[^>]*name=""txtEmpID""").Groups(1).Value)
         Assert.Equal("C13E2", lsNext)

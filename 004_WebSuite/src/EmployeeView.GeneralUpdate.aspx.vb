@@ -227,7 +227,7 @@ Partial Public Class Employee_EmployeeView
             lsql = lsql & gf_AppendSQLUpdateString("EmpDentPerc", txtEmpDentalPerc.Text, "Number", "JET") & ","
             lsql = lsql & gf_AppendSQLUpdateString("EmpVisPerc", txtEmpVisionPerc.Text, "Number", "JET") & ","
             lsql = lsql & gf_AppendSQLUpdateString("EmpVisAmt", txtEmpVisionAmt.Text, "Number", "JET") & ","
-            lsql = lsql & gf_AppendSQLUpdateString("EmpDefPymtPerc", txtEmpDeferAmt.Text, "Number", "JET") & ","
+            lsql = lsql & gf_AppendSQLUpdateString("EmpDefPymtPerc", txtEmpDeferPerc.Text, "Number", "JET") & ","
             lsql = lsql & gf_AppendSQLUpdateString("EmpDefPymt", txtEmpDeferAmt.Text, "Number", "JET") & ","
 
             lsql = lsql & gf_AppendSQLUpdateString("EmpCafeteriaPerc", txtEmpCafPerc.Text, "Number", "JET") & ","
