@@ -8,8 +8,9 @@ Public Class ChangeIDAndCopyToTests
         MyBase.New()
     End Sub
 
-    ''' <summary>ChangeID: with the client option chosen, Save renames the client everywhere its ID stands.</summary>
-    Private Function ChangeClientID(ByVal oldID As String, ByVal newID As String) As WebSuite.ChangeID
+    ''' <summary>ChangeID: with the client option chosen (or the option at piOption), Save renames the client
+    ''' everywhere its ID stands; with pbMerge, Merge is ticked and newID typed as the ID merged into.</summary>
+    Private Function ChangeClientID(ByVal oldID As String, ByVal newID As String, Optional ByVal piOption As Integer = 0, Optional ByVal pbMerge As Boolean = False) As WebSuite.ChangeID
         ' The page reads the web configuration when it is made; outside a request it reads the
         ' host's, so it is made before the request context is put back.
         Dim page As WebSuite.ChangeID = NewPage(Of WebSuite.ChangeID)()
@@ -17,12 +18,12 @@ Public Class ChangeIDAndCopyToTests
         For Each item In {"Client", "Activity", "Employee", "SFS", "Budget", "Project", "Expense", "Vendor", "EFS", "Estimate", "COA"}
             options.Items.Add(item)
         Next
-        options.SelectedIndex = 0
+        options.SelectedIndex = piOption
         SetControl(page, "SelectIDtoChange", options)
         SetControl(page, "txtOldID", New Web.UI.WebControls.TextBox With {.Text = oldID})
         SetControl(page, "txtNewID", New Web.UI.WebControls.TextBox With {.Text = newID})
-        SetControl(page, "CmbMergeID", New Web.UI.WebControls.TextBox)
-        SetControl(page, "chkMerge", New Web.UI.WebControls.CheckBox)
+        SetControl(page, "CmbMergeID", New Web.UI.WebControls.TextBox With {.Text = If(pbMerge, newID, "")})
+        SetControl(page, "chkMerge", New Web.UI.WebControls.CheckBox With {.Checked = pbMerge})
         page.GetType().GetMethod("lnkSave_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, {Nothing, EventArgs.Empty})
         Return page
     End Function
@@ -54,6 +55,16 @@ Public Class ChangeIDAndCopyToTests
         WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Client (ClientID, Status) VALUES ('OLDCO', 'Active')")
         ChangeClientID("OLDCO", " ")
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Client WHERE ClientID = 'OLDCO'"))
+    End Sub
+
+    ''' <summary>ChangeID: a project merged into another is deleted, and its sub-project gets the other
+    ''' as its parent.</summary>
+    <Fact>
+    Public Sub ChangeIDMergesAProjectsSubProjectsIntoTheOther()
+        WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO Project (ProjectID, ParentProjectID) VALUES ('P1', NULL), ('P1:A', 'P1'), ('P2', NULL)")
+        ChangeClientID("P1", "P2", 5, True)
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM Project WHERE ProjectID = 'P1'"))
+        Assert.Equal("P2", Scalar("SELECT ParentProjectID FROM Project WHERE ProjectID = 'P1:A'"))
     End Sub
 
     <Fact>

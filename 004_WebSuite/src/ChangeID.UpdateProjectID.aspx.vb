@@ -114,23 +114,23 @@ Partial Class ChangeID
                     s_sql = s_sql & " WHERE ProjectID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
                     mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql)
 
-                    '--------------------------------------------------------------------------------
-                    'Update ParentProjectID in the project table
-
-                    sBQTableName = "Project"
-
-                    s_sql = "UPDATE Project "
-                    s_sql = s_sql & "SET ParentProjectID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' ,"
-                    If UCase(Session("gs_DataProvider")) = "JET" Then
-                        s_sql = s_sql & " LastUpdated = #" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "# "
-                    Else
-                        s_sql = s_sql & " LastUpdated = '" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "'"
-                    End If
-
-                    s_sql = s_sql & " WHERE ParentProjectID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql)
-
                 End If
+
+                '--------------------------------------------------------------------------------
+                'Update ParentProjectID in the project table
+
+                sBQTableName = "Project"
+
+                s_sql = "UPDATE Project "
+                s_sql = s_sql & "SET ParentProjectID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' ,"
+                If UCase(Session("gs_DataProvider")) = "JET" Then
+                    s_sql = s_sql & " LastUpdated = #" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "# "
+                Else
+                    s_sql = s_sql & " LastUpdated = '" & mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "'"
+                End If
+
+                s_sql = s_sql & " WHERE ParentProjectID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
+                mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql)
 
 
                 '--------------------------------------------------------------------------------
