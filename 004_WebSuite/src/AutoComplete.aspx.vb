@@ -657,9 +657,9 @@ Public Class AutoComplete
             End If
 
             If UCase(Session("gs_DataProvider")) = "JET" Then
-                s_SQLstmt = s_SQLstmt & " WHERE STRCOMP(ACompID,'" & fp_SqlText(gridAutoComp.SelectedItem.Cells(1).Text.Trim()) & "',0)= 0;"
+                s_SQLstmt = s_SQLstmt & " WHERE STRCOMP(ACompID,'" & fp_SqlText(gridAutoComp.SelectedItem.Cells(1).Text.Trim()) & "',0)= 0 AND EmployeeID = '" & fp_SqlText(gridAutoComp.SelectedItem.Cells(7).Text.Trim()) & "';"
             Else
-                s_SQLstmt = s_SQLstmt & " WHERE ACompID COLLATE SQL_Latin1_General_CP1_CS_AS = '" & fp_SqlText(gridAutoComp.SelectedItem.Cells(1).Text.Trim()) & "';"
+                s_SQLstmt = s_SQLstmt & " WHERE ACompID COLLATE SQL_Latin1_General_CP1_CS_AS = '" & fp_SqlText(gridAutoComp.SelectedItem.Cells(1).Text.Trim()) & "' AND EmployeeID = '" & fp_SqlText(gridAutoComp.SelectedItem.Cells(7).Text.Trim()) & "';"
             End If
 
             s_Msg = "Data Updated Successfully."
