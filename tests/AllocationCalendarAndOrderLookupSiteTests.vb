@@ -16,7 +16,8 @@ Public Class AllocationCalendarAndOrderLookupSiteTests
     ''' <summary>The allocation's calendar view spreads an allocation over the weeks it spans
     ''' (Tuesday to the Monday after next, 40 hours: 16, 20 and 4), under its project and under its
     ''' employee, also after Global Settings' Save has written the allocation views again. Its
-    ''' project is removed after (the project lists' first page holds 30).</summary>
+    ''' project is removed after (the project lists' first page holds 30). Project R2SP1:010's rows
+    ''' show only under R2SP1:010.</summary>
     <Fact>
     Public Sub TheCalendarViewShowsAllocationsByWeek()
         Const Url As String = "Project/AllocateHrsUnits.aspx"
@@ -25,19 +26,24 @@ Public Class AllocationCalendarAndOrderLookupSiteTests
         LoginSite.PostBack("ApplicationSettings/GlobalSettings.aspx", LoginSite.GetPage("ApplicationSettings/GlobalSettings.aspx", lcSession), "lnkSave", lcSession)
         Try
             LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('R2SP1:01', 'R2S Hall', 'Active', 'SUPERVISOR')")
-            LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'R2SP1:01'")
+            LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('R2SP1:010', 'R2S Annex', 'Active', 'SUPERVISOR')")
+            LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID IN ('R2SP1:01', 'R2SP1:010')")
             LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsExpense, IsItemGroup, IsEmployeeGroup, Units, StartDate, EndDate) " &
                               "VALUES ('{52000000-0000-0000-0000-000000000001}', 'R2SE1', 'R2SP1:01', 'R2SA:', 0, 0, 0, 40, '2030-03-05 00:00:00', '2030-03-18 00:00:00')")
+            LoginSite.Execute("INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, IsExpense, IsItemGroup, IsEmployeeGroup, Units, StartDate, EndDate) " &
+                              "VALUES ('{52000000-0000-0000-0000-000000000005}', 'R2SE3', 'R2SP1:010', 'R2SA:', 0, 0, 0, 30, '2030-03-05 00:00:00', '2030-03-05 00:00:00')")
 
             ' The calendar's boxes show once Calendar View is pressed; Refresh then reads them.
             Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "lnkCalView", lcSession)
             lsPage = LoginSite.PostBack(Url, lsPage, "lnkRefresh", lcSession,
                                         "ddViewByCalView=Project, Hours", "ddInterval=Week", "ddMode=Distributive View", "txtPeriodIncluding=3/5/2030")
             Assert.Matches("R2SP1:01</td><td[^>]*>&nbsp;</td><td[^>]*>R2S Hall</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
+            Assert.Equal(2, Regex.Matches(lsPage, ">R2SP1:010<").Count)
             lsPage = LoginSite.PostBack(Url, lsPage, "ddViewByCalView", lcSession, "ddViewByCalView=Employee, Hours")
             Assert.Matches("R2SE1</td><td[^>]*>Rae Stone</td><td>R2SE1</td><td>40</td><td>0</td><td>40</td><td>16</td><td>20</td><td>4</td><td>0</td>", lsPage)
         Finally
-            LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'R2SP1:01'")
+            LoginSite.Execute("DELETE FROM Project WHERE ProjectID IN ('R2SP1:01', 'R2SP1:010')")
+            LoginSite.Execute("DELETE FROM EmployeeProjectData WHERE ProjectID = 'R2SP1:010'")
         End Try
     End Sub
 

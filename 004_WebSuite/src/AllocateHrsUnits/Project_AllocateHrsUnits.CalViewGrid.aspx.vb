@@ -21,10 +21,10 @@ Partial Public Class Project_AllocateHrsUnits
             ' child grid must be bound before the next row changes it.
             lds_GetChildrecordsforCalView = fds_Allocation.Tables("Table2").DefaultView
             If ddViewByCalView.SelectedItem.Text = Session("gs_Employee_CusLabels_0") Then
-                ' Child rows are those whose EID matches the value in cell 1 of the parent row.
-                ls_aRowFilter = mdlGProc.gf_GetDataViewRowFilterString(fds_Allocation.Tables("Table2"), e.Row.Cells(1).Text.Trim, False, "EID")
+                ' Child rows are those whose EID equals the value in cell 1 of the parent row.
+                ls_aRowFilter = "EID = '" & e.Row.Cells(1).Text.Trim.Replace("'", "''") & "'"
             Else
-                ls_aRowFilter = mdlGProc.gf_GetDataViewRowFilterString(fds_Allocation.Tables("Table2"), e.Row.Cells(1).Text.Trim, False, "EID")
+                ls_aRowFilter = "EID = '" & e.Row.Cells(1).Text.Trim.Replace("'", "''") & "'"
             End If
             lds_GetChildrecordsforCalView.RowFilter = ls_aRowFilter
             gridChildCalViewGrid.DataSource = lds_GetChildrecordsforCalView
