@@ -226,13 +226,13 @@ Public Class PTO_PTOReview
         If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
             If Me.ViewState("giPTO_AllowReadUpdateEmployeeIManage") = True Then
                 ' only certain employees
-                Me.ViewState("gs_EmpFilter") += "AND ((EmployeeID = '" & Session("gs_UserID") & "') OR EmployeeID in (" _
+                Me.ViewState("gs_EmpFilter") = "AND ((EmployeeID = '" & Session("gs_UserID") & "') OR EmployeeID in (" _
                     & " SELECT EmployeeID FROM Employee WHERE EmpManager='" & Session("gs_UserID") & "')) "
             Else
-                Me.ViewState("gs_EmpFilter") += "AND (EmployeeID = '" & Session("gs_UserID") & "') "
+                Me.ViewState("gs_EmpFilter") = "AND (EmployeeID = '" & Session("gs_UserID") & "') "
             End If
         Else
-            Me.ViewState("gs_EmpFilter") += "AND (EmployeeID IN (" & ff_GetEmpQuery() & ") OR EmployeeID='SUPERVISOR') "
+            Me.ViewState("gs_EmpFilter") = "AND (EmployeeID IN (" & ff_GetEmpQuery() & ") OR EmployeeID='SUPERVISOR') "
         End If
 
         Try
