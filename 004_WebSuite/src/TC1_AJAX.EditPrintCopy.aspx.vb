@@ -254,6 +254,8 @@ Partial Public Class TC1_AJAX
                 End If
             End If
         End If
+        ' Nothing was saved: no refresh and no success message.
+        If blnRetStatus = False Then Exit Sub
 
         fp_Refresh(gridTE.CurrentPageIndex)
         If gridTE.DataSource IsNot Nothing Then
