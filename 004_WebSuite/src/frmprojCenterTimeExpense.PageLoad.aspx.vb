@@ -124,7 +124,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
                 If IsNothing(Session("ProjectID_projcenter")) = False AndAlso Session("ProjectID_projcenter") <> "" Then
                     txtFrom.Text = Session("ProjectID_projcenter")
                     txtTo.Text = Session("ProjectID_projcenter")
-                    cmbViewBy.SelectedIndex = 5
+                    cmbViewBy.SelectedIndex = 0
                     cmbViewBy_SelectedIndexChanged(Nothing, Nothing)
                 End If
             End If
