@@ -263,6 +263,34 @@ Public Class PurchasingSiteTests
         Assert.Equal("PST-CM1|100.0;PST-CM2|50.0", LoginSite.Scalar("SELECT group_concat(TransactionInvNum || '|' || TransactionPayAmtApplied, ';') FROM (SELECT * FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%' AND PayID IS NOT NULL ORDER BY TransactionInvNum)"))
     End Sub
 
+    ' The amount disbursed to a time entry in the credit memo's details window is saved with the memo
+    ' though another user cancels a credit memo meanwhile (the details table was one for all users).
+    <Fact>
+    Public Sub ACreditMemoSavesItsDetailsWhileAnotherUserCancels()
+        Const Url As String = "Payments/CreditMemo.aspx"
+        Const Details As String = "Payments/PaymentDisbursement.aspx?pInvNum=PST-CM3&pProjectId=PST-P1"
+        Const Entry As String = "{00000000-0000-4000-8000-0000000035D1}"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lcOther As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = 'PST-P1' AND TransactionInvNum LIKE 'PST-CM%'")
+        LoginSite.Execute("DELETE FROM PaymentDisbursement WHERE TEELID = @p0", Entry)
+        LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                          "VALUES ('{00000000-0000-4000-8000-000000003501}', 'PST-CM3', 'PST-P1', 'PST-C1', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 100, 100, 0, 0, 0, 0, 0, 0, 1, '$|,|.')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, TEDate, EmployeeID, ProjectID, ActivityID, TEDescription, TEHours, TEBillRate, WUD, TETax1, TETax2, TETax3, TEBill, TransactionID) " &
+                          "VALUES (@p0, '2026-05-01 00:00:00', 'SUPERVISOR', 'PST-P1', 'PST-A1', 'Pst survey', 2, 50, 1, 0, 0, 0, -1, '{00000000-0000-4000-8000-000000003501}')", Entry)
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "txtClientID", lcSession, "txtClientID=PST-C1")
+        lsPage = LoginSite.PostBack(Url, lsPage, "txtProjectID", lcSession, "txtProjectID=PST-P1")
+        Dim lsRow As String = Regex.Match(lsPage, ">PST-CM3<.*?name=""(gridP\$ctl\d+)\$txtAmntApp""", RegexOptions.Singleline).Groups(1).Value
+        Dim lsFields As String() = {"txtAmount=40", lsRow & "$chkSel=on", lsRow & "$txtAmntApp=40"}
+        Dim lsDetails As String = LoginSite.PostBackTo(Details, Url, lsPage, "!" & lsRow & "$imgDetails.x", lcSession, lsFields.Concat({lsRow & "$imgDetails.x=3", lsRow & "$imgDetails.y=3"}).ToArray())
+        Dim lsLine As String = Regex.Match(lsDetails, "name=""(gridDetails\$ctl\d+)\$AmountApplied""").Groups(1).Value
+        Assert.NotEqual("", lsLine)
+        LoginSite.PostBack(Details, lsDetails, "lnkSave", lcSession, lsLine & "$AmountApplied=40", lsLine & "$chkApply=on")
+        LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcOther), "lnkCancel", lcOther)
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, {"hdnSave=True"}.Concat(lsFields).ToArray())
+        Assert.Equal("40.0", LoginSite.Scalar("SELECT group_concat(Amount) FROM PaymentDisbursement WHERE TEELID = @p0", Entry))
+    End Sub
+
     ' The manual invoice's payment detail window, opened as its Paid Today link opens it, offers the
     ' references of earlier payments and closes itself on Save.
     <Fact>

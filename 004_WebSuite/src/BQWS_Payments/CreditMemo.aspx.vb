@@ -9,7 +9,17 @@ Imports WebSuite.BQENUMS
 Namespace BQWS_Payments
 Partial Public Class CreditMemo
     Inherits BasePage
-    Friend Shared fdt_PayDetails As New DataTable
+    ' The details of the memo being entered, kept in the user's session: the details window
+    ' (PaymentDisbursement.aspx) reads and edits the same table.
+    Friend Shared Property fdt_PayDetails As DataTable
+        Get
+            If HttpContext.Current.Session("CreditMemo_PayDetails") Is Nothing Then HttpContext.Current.Session("CreditMemo_PayDetails") = New DataTable
+            Return HttpContext.Current.Session("CreditMemo_PayDetails")
+        End Get
+        Set(ByVal value As DataTable)
+            HttpContext.Current.Session("CreditMemo_PayDetails") = value
+        End Set
+    End Property
     Dim fdt_PaymentTable As DataTable
     Dim fbAllowAddNew As Boolean = True
     Dim fbInNewMode As Boolean = False
