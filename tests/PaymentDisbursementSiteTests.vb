@@ -52,6 +52,29 @@ Public Class PaymentDisbursementSiteTests
         Assert.Contains("value=""$30.00"" name=""txtApplyToExpenses""", lsDetails)
     End Sub
 
+    ''' <summary>The details of an invoice whose entry an earlier payment paid and disbursed in full
+    ''' open with the entry; the spread of what is left divided by zero.</summary>
+    <Fact>
+    Public Sub TheDetailsOfAnInvoicePaidInFullOpen()
+        Const Entry As String = "{0A54F000-0000-4000-8000-0000000000D3}"
+        LoginSite.Execute("DELETE FROM PaymentDisbursement WHERE TEELID = @p0", Entry)
+        LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                          "VALUES ('{0A54F000-0000-4000-8000-000000000003}', 'M54F-INV3', 'M54FP', 'M54FC', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 100, 100, 0, 0, 0, 0, 0, 0, 1, '$|,|.')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, TEDate, EmployeeID, ProjectID, ActivityID, TEDescription, TEHours, TEBillRate, WUD, TETax1, TETax2, TETax3, TEBill, TransactionID) " &
+                          "VALUES (@p0, '2026-05-01 00:00:00', 'SUPERVISOR', 'M54FP', 'M54FA', 'M54F audit', 2, 50, 1, 0, 0, 0, -1, '{0A54F000-0000-4000-8000-000000000003}')", Entry)
+        LoginSite.Execute("INSERT INTO Payment (PayID, ClientID, PayAmt, PayDate, PayMethod, PayRef) VALUES ('{0A54F000-0000-4000-8000-0000000000F3}', 'M54FC', 100, '2026-05-05 00:00:00', 'Check', 'M54F-CHK0')")
+        LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, TransactionDate, PayID, TransactionPayAmtApplied, TransactionInvBillAmt, IsDraft, CurrentMultiplier, CurrencyDataFormat) " &
+                          "VALUES ('{0A54F000-0000-4000-8000-000000000004}', 'M54F-INV3', 'M54FP', 'M54FC', '2026-05-05 00:00:00', '{0A54F000-0000-4000-8000-0000000000F3}', 100, 0, 0, 1, '$|,|.')")
+        LoginSite.Execute("INSERT INTO PaymentDisbursement (PaymentDisbursementID, Amount, EntryType, PayID, TEELID) VALUES ('{0A54F000-0000-4000-8000-0000000000E3}', 100, 1, '{0A54F000-0000-4000-8000-0000000000F3}', @p0)", Entry)
+        Dim lsPage As String = LoginSite.PostBack(Payments, LoginSite.GetPage(Payments, mcSession), "txtInv_ClientID", mcSession, "ddViewBy=Client", "txtInv_ClientID=M54FC")
+        Dim lsRow As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*M54F-INV3").Groups(1).Value
+        Assert.NotEqual("", lsRow)
+        Dim lsDetails As String = LoginSite.PostBackTo("Payments/PaymentDisbursement.aspx?pInvNum=M54F-INV3&pProjectId=M54FP", Payments, lsPage, "!" & lsRow & "$imgDetails.x", mcSession,
+                                                       "txtAmount=40", "ddPayMethod=Check", lsRow & "$chkSelInv=on", lsRow & "$txtAmntApp=40", lsRow & "$imgDetails.x=3", lsRow & "$imgDetails.y=3")
+        Assert.Contains("M54F audit", lsDetails)
+        Assert.DoesNotContain("divide by zero", lsDetails)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'M54FP'")
     End Sub

@@ -828,7 +828,13 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
             netAmountDue = netAmountDue + pDiscount
             netAmountDue = netAmountDue + pInvRetainerAmtApplied
 
-            Dim ldcmConst As Double = (invoiceAmount - balanceUsed) / (netAmountDue - balanceUsed)
+            Dim ldcmConst As Double
+
+            If (netAmountDue - balanceUsed) = 0 Then
+                ldcmConst = 1
+            Else
+                ldcmConst = (invoiceAmount - balanceUsed) / (netAmountDue - balanceUsed)
+            End If
 
             For lintRecno = 0 To fdt_Paydetails.Rows.Count - 1
 
