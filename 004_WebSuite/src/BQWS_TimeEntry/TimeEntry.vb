@@ -1854,7 +1854,7 @@ Namespace BQWS_TimeEntry
                     _InsertedGUIDArray = _InsertedGUIDArray & "," & pGUID
                 End If
 
-                Call SaveRecord(pGUID)
+                If Not SaveRecord(pGUID) Then Return False
                 ' Contract split: the first save holds the hours that fit, and this second,
                 ' non-billable save takes the rest. Example: 10 h entered with 6 h fitting gives a
                 ' 6 h billable entry and a 4 h non-billable entry. The second save skips the
@@ -1869,7 +1869,7 @@ Namespace BQWS_TimeEntry
                     Else
                         _InsertedGUIDArray = _InsertedGUIDArray & "," & pGUID
                     End If
-                    Call SaveRecord(pGUID, True)
+                    If Not SaveRecord(pGUID, True) Then Return False
                     _ReturnMessage = "You have exceeded the contract amount. " + HttpContext.Current.Session("gs_MyProductName") + " will adjust the hours to fit within the contract and if applicable a Non-Billable time entry will be added for the remaining time. " & _ReturnMessage
                 End If
                 Return True
