@@ -420,10 +420,14 @@ Public Class ProjectsSiteTests
         NewProject("PSTQ", "Budgeted")
         LoginSite.Execute("INSERT INTO Budget (BudgetID, IsEstimate) VALUES ('PSTB9', 0)")
         LoginSite.Execute("INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, ActivityID, BAHours) VALUES ('{00000000-0000-0000-0000-0000000014B9}', 'PSTB9', 'PSTE1', 'PSTDES', 5)")
+        ' An expense line of the budget names an inactive employee, who is not taken.
+        LoginSite.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpSalt) VALUES ('PSTE3', 'Cid', 'Gone', 'Inactive', 0, '')")
+        LoginSite.Execute("INSERT OR REPLACE INTO BudgetExpense (BEID, BudgetID, EmployeeID, ExpID, BEUnits) VALUES ('{00000000-0000-0000-0000-0000000014E9}', 'PSTB9', 'PSTE3', 'PSTMIL', 1)")
         LoginSite.Execute("UPDATE Project SET BudgetID='PSTB9' WHERE ProjectID='PSTQ:01'")
         Dim lsPage As String = ProjectControl("PSTQ:01")
         lsPage = LoginSite.PostBack(PCUrl, lsPage, "lnkFromBudget", mcSession)
         Assert.Equal("PSTE1|1|0", Row("SELECT ControlID||'|'||ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTQ:01'"))
+        Assert.Equal("PSTE1", Row("SELECT group_concat(ControlID) FROM ProjectControl WHERE ProjectID='PSTQ:01' AND ControlType=1"))
         ' The activity's billable flag (a Yes/No field, read as "True") ended in a conversion error.
         lsPage = LoginSite.PostBack(PCUrl, lsPage, "rbActivity", mcSession, "ShowWhat=rbActivity")
         LoginSite.PostBack(PCUrl, lsPage, "lnkFromBudget", mcSession)

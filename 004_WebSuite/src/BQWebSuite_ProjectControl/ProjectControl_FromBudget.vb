@@ -101,7 +101,7 @@ Namespace BQWebSuite_ProjectControl
             Dim i As Integer = 0
             ' This WHERE clause must stay identical to the one in the select below. The count
             ' sizes the array that the reader fills.
-            m_Query = "SELECT Count(EmployeeID) FROM Employee WHERE Status = 'Active' AND " & _
+            m_Query = "SELECT Count(EmployeeID) FROM Employee WHERE Status = 'Active' AND (" & _
                         "(EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "')) OR " & _
                         "(EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN " & _
@@ -111,7 +111,7 @@ Namespace BQWebSuite_ProjectControl
                         Replace(m_BudgetID, "'", "''") & "')) OR " & _
                         "(EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN " & _
                         "EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID ='" & _
-                        Replace(m_BudgetID, "'", "''") & "'))"
+                        Replace(m_BudgetID, "'", "''") & "')))"
             m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)), Integer)
             If m_RecordCount <= 0 Then
                 m_Query = String.Empty
@@ -121,7 +121,7 @@ Namespace BQWebSuite_ProjectControl
                 ' For example, a count of 4 gives Result(3, 1), which is 4 rows of 2 columns.
                 ReDim Result(m_RecordCount - 1, 1)
             End If
-            m_Query = "SELECT EmployeeID,EmpTitle FROM Employee WHERE Status = 'Active' AND " & _
+            m_Query = "SELECT EmployeeID,EmpTitle FROM Employee WHERE Status = 'Active' AND (" & _
                         "(EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "')) OR " & _
                         "(EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN " & _
@@ -131,7 +131,7 @@ Namespace BQWebSuite_ProjectControl
                         Replace(m_BudgetID, "'", "''") & "')) OR " & _
                         "(EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN " & _
                         "EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID ='" & _
-                        Replace(m_BudgetID, "'", "''") & "'))"
+                        Replace(m_BudgetID, "'", "''") & "')))"
             Try
                 rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rd.Read = True
