@@ -423,6 +423,10 @@ Public Class ProjectsSiteTests
         ' An expense line of the budget names an inactive employee, who is not taken.
         LoginSite.Execute("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpSalt) VALUES ('PSTE3', 'Cid', 'Gone', 'Inactive', 0, '')")
         LoginSite.Execute("INSERT OR REPLACE INTO BudgetExpense (BEID, BudgetID, EmployeeID, ExpID, BEUnits) VALUES ('{00000000-0000-0000-0000-0000000014E9}', 'PSTB9', 'PSTE3', 'PSTMIL', 1)")
+        ' A line of an activity group holding an inactive activity: that activity is not taken either.
+        LoginSite.Execute("INSERT INTO Activity (ActivityID, ActivityDescription, ActivityBillable, IsInActive) VALUES ('PSTOLD', 'Old', -1, -1)")
+        LoginSite.Execute("INSERT OR REPLACE INTO ActivityGroupDetail (AGDetailID, AGID, ActivityID) VALUES ('PSTAGD1', 'PSTAG', 'PSTOLD')")
+        LoginSite.Execute("INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, AGID, BAHours) VALUES ('{00000000-0000-0000-0000-0000000014BA}', 'PSTB9', 'PSTE1', 'PSTAG', 2)")
         LoginSite.Execute("UPDATE Project SET BudgetID='PSTB9' WHERE ProjectID='PSTQ:01'")
         Dim lsPage As String = ProjectControl("PSTQ:01")
         lsPage = LoginSite.PostBack(PCUrl, lsPage, "lnkFromBudget", mcSession)
@@ -432,6 +436,7 @@ Public Class ProjectsSiteTests
         lsPage = LoginSite.PostBack(PCUrl, lsPage, "rbActivity", mcSession, "ShowWhat=rbActivity")
         LoginSite.PostBack(PCUrl, lsPage, "lnkFromBudget", mcSession)
         Assert.Equal("PSTDES|2|-1", Row("SELECT ControlID||'|'||ControlType||'|'||Billable FROM ProjectControl WHERE ProjectID='PSTQ:01' AND ControlType=2"))
+        Assert.Equal("PSTDES", Row("SELECT group_concat(ControlID) FROM ProjectControl WHERE ProjectID='PSTQ:01' AND ControlType=2"))
     End Sub
 
     <Fact>

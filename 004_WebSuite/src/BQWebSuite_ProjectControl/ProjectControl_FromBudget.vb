@@ -163,12 +163,12 @@ Namespace BQWebSuite_ProjectControl
             Dim i As Integer = 0
             ' This WHERE clause must match the select below, because the count sizes the array.
             m_Query = "SELECT Count(ActivityID) FROM Activity " & _
-                        " WHERE (isInActive = 0 or isInActive Is NULL) AND  " & _
+                        " WHERE (isInActive = 0 or isInActive Is NULL) AND ( " & _
                         " (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "')) OR " & _
                         "(ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN " & _
                         "ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID ='" & _
-                        Replace(m_BudgetID, "'", "''") & "'))"
+                        Replace(m_BudgetID, "'", "''") & "')))"
             m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)), Integer)
             If m_RecordCount <= 0 Then
                 m_Query = String.Empty
@@ -178,12 +178,12 @@ Namespace BQWebSuite_ProjectControl
                 ReDim Result(m_RecordCount - 1, 1)
             End If
             m_Query = "SELECT ActivityID,ActivityBillable FROM Activity " & _
-                        " WHERE (isInActive = 0 or isInActive Is NULL) AND " & _
+                        " WHERE (isInActive = 0 or isInActive Is NULL) AND (" & _
                         " (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "')) OR " & _
                         "(ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN " & _
                         "ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID ='" & _
-                        Replace(m_BudgetID, "'", "''") & "'))"
+                        Replace(m_BudgetID, "'", "''") & "')))"
             Try
                 rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rd.Read = True
@@ -215,12 +215,12 @@ Namespace BQWebSuite_ProjectControl
             Dim i As Integer = 0
             ' This WHERE clause must match the select below, because the count sizes the array.
             m_Query = " SELECT Count(ExpID) FROM Expense " & _
-                        " WHERE (isInActive = 0 or isInActive Is NULL) AND" & _
+                        " WHERE (isInActive = 0 or isInActive Is NULL) AND (" & _
                         " (ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))" & _
                         "OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN " & _
                         "ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID ='" & _
-                        Replace(m_BudgetID, "'", "''") & "'))"
+                        Replace(m_BudgetID, "'", "''") & "')))"
             m_RecordCount = CType(gf_ExecuteQueryScalar(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection)), Integer)
             If m_RecordCount <= 0 Then
                 m_Query = String.Empty
@@ -230,12 +230,12 @@ Namespace BQWebSuite_ProjectControl
                 ReDim Result(m_RecordCount - 1, 1)
             End If
             m_Query = " SELECT ExpID, ExpDescription, ExpBillable FROM Expense " & _
-                        " WHERE (isInActive = 0 or isInActive Is NULL) AND" & _
+                        " WHERE (isInActive = 0 or isInActive Is NULL) AND (" & _
                         " (ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID ='" & _
                         Replace(m_BudgetID, "'", "''") & "'))" & _
                         "OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN " & _
                         "ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID ='" & _
-                        Replace(m_BudgetID, "'", "''") & "'))"
+                        Replace(m_BudgetID, "'", "''") & "')))"
             Try
                 rd = gf_ExecuteReader(m_Query, CType(System.Web.HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection))
                 While rd.Read = True
