@@ -176,6 +176,28 @@ Public Class BillingSiteTests
         Assert.Equal("P", LoginSite.Scalar("SELECT ELBilled FROM ExpenseLog WHERE ELID = '{B5E00000-0000-0000-0000-000000000002}'"))
     End Sub
 
+    ' Two users pick their own project on the manual invoice, then each opens the Time details:
+    ' the second user's entries are held for that user's invoice too (the first user's click had
+    ' marked them handled for everyone, and the second got 'no associated Time Entry entries').
+    <Fact>
+    Public Sub TwoUsersOpenTheTimeDetailsOfTheirOwnInvoices()
+        LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectConAmt, ProjectStatus) VALUES ('BST-P6', 'Bst Second', 'BST-C1', 'Hourly', 0, 'Active')")
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE ProjectID IN ('BST-P1', 'BST-P6')")
+        Dim lcSessions As New List(Of System.Net.CookieContainer)
+        Dim lsPages As New List(Of String)
+        For Each lsProject As String In {"BST-P1", "BST-P6"}
+            LoginSite.Execute("INSERT INTO TimeEntry (TEID, ProjectID, EmployeeID, ActivityID, TEDate, TEHours, TEBillRate, WUD, TETax1, TETax2, TETax3, TEBill, TEPosted, TEBillStatus, CreatedOn) " &
+                              "VALUES (@p0, @p1, 'SUPERVISOR', 'A1', '2026-04-02 00:00:00', 2, 100, 1, 0, 0, 0, -1, -1, 'N', '2026-04-02 00:00:00')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", lsProject)
+            lcSessions.Add(LoginSite.LoggedIn("supervisor", "supervisor"))
+            lsPages.Add(LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSessions.Last), "txtProjectID", lcSessions.Last, "txtProjectID=" & lsProject))
+        Next
+        For i As Integer = 0 To 1
+            Assert.Contains("OpenTEELDetailsScreen('../Billing/TEDetails.aspx')", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPages(i), "lnkTD", lcSessions(i), "txtBuildDateFrom=4/1/2026", "txtBuildDateTo=4/30/2026"))
+        Next
+        LoginSite.Execute("DELETE FROM TimeEntry WHERE ProjectID IN ('BST-P1', 'BST-P6')")
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'BST-P6'")
+    End Sub
+
     ' A memo typed for one expense entry stays with it when the user sorts the grid (twice on
     ' Date, latest first) and picks another row; the save writes each entry's foreign cost.
     <Fact>

@@ -22,18 +22,53 @@ Partial Public Class ManualInvoice
     Inherits BasePage
 
     ''' <summary>
-    ''' Shared fields hold one value for every user and request in the application, not one per
-    ''' session, and they keep their value between postbacks.
+    ''' Kept in the page's view state, so each user's open invoice has its own values, and they
+    ''' keep their value between postbacks.
     ''' </summary>
-    Private Shared fi_CurrTEProcessed As Integer
-    Private Shared fi_CurrExpProcessed As Integer
+    Private Property fi_CurrTEProcessed As Integer
+        Get
+            Return CInt(ViewState("fi_CurrTEProcessed"))
+        End Get
+        Set(ByVal value As Integer)
+            ViewState("fi_CurrTEProcessed") = value
+        End Set
+    End Property
+    Private Property fi_CurrExpProcessed As Integer
+        Get
+            Return CInt(ViewState("fi_CurrExpProcessed"))
+        End Get
+        Set(ByVal value As Integer)
+            ViewState("fi_CurrExpProcessed") = value
+        End Set
+    End Property
 
-    Private Shared fb_TEDetailsClicked As Boolean
-    Private Shared fb_ELDetailsClicked As Boolean
-    Private Shared fb_DeleteJournalEntries As Boolean
+    Private Property fb_TEDetailsClicked As Boolean
+        Get
+            Return CBool(ViewState("fb_TEDetailsClicked"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_TEDetailsClicked") = value
+        End Set
+    End Property
+    Private Property fb_ELDetailsClicked As Boolean
+        Get
+            Return CBool(ViewState("fb_ELDetailsClicked"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_ELDetailsClicked") = value
+        End Set
+    End Property
+    Private Property fb_DeleteJournalEntries As Boolean
+        Get
+            Return CBool(ViewState("fb_DeleteJournalEntries"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_DeleteJournalEntries") = value
+        End Set
+    End Property
 
-    '****Changed the Session Variables to Global variables, This way we can Add/Delete/Update
-    '****TEELDivisions when we are working in Multiuser mode.
+    '****These are kept per page (view state), not as Global variables, so users working in
+    '****Multiuser mode do not Add/Delete/Update each other's TEELDivisions.
 
 #Region "Time/Expense Details Modal Forms"
 

@@ -32,7 +32,17 @@ Partial Public Class ManualInvoice
     Private Shared fb_Memo As New ArrayList()
     Private Shared fi_CurrentPRA As Double = 0
     Private Shared fi_CurrentCRA As Double = 0
-    Private Shared fb_IsTEELEdited As Boolean = False
+    ''' <summary>
+    ''' Kept in the page's view state, so each user's open invoice has its own flag.
+    ''' </summary>
+    Private Property fb_IsTEELEdited As Boolean
+        Get
+            Return CBool(ViewState("fb_IsTEELEdited"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_IsTEELEdited") = value
+        End Set
+    End Property
 
 #End Region
 

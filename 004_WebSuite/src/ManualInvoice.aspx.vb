@@ -36,8 +36,8 @@ Partial Public Class ManualInvoice
     Shared fg_TermID, fg_CurID As Guid    'Added for multiple bind wrp
     Shared fg_CurrTransID As Guid   'Added to use it in the focus
     ''' <summary>
-    ''' This counter is an instance field, unlike the Shared time-entry and expense counters, so it
-    ''' starts at zero on every request and keeps no value between postbacks.
+    ''' This counter is an instance field, unlike the time-entry and expense counters kept in the view
+    ''' state, so it starts at zero on every request and keeps no value between postbacks.
     ''' </summary>
     Dim fi_CurrBSProcessed As Integer
     Shared fs_CurrClientID As String
