@@ -9,7 +9,14 @@ Imports WELLEZA.TimeLock
 Partial Public Class ManualInvoice
     Inherits BasePage
 
-    Private Shared bToggle As Boolean
+    Private Property bToggle As Boolean
+        Get
+            Return CBool(ViewState("bToggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("bToggle") = value
+        End Set
+    End Property
 
 #Region "grid functions"
     Protected Sub grdManualInv_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles grdManualInv.ItemDataBound
