@@ -198,6 +198,29 @@ Public Class BillingSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'BST-P6'")
     End Sub
 
+    ' Two users pick their own project and type their own lines; the first user's invoice is
+    ' processed with that user's client and total (it took the second user's client and lines).
+    <Fact>
+    Public Sub TwoUsersProcessManualInvoicesWithTheirOwnClientsAndLines()
+        Dim lcA As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lcB As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProjectA As String = NewProjectThroughThePages("BSTM7", lcA)
+        Dim lsProjectB As String = NewProjectThroughThePages("BSTM8", lcB)
+        LoginSite.Execute("UPDATE Project SET ClientID = 'BST-C1' WHERE ProjectID = @p0", lsProjectB)
+        Dim lsPageA As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcA), "txtProjectID", lcA, "txtProjectID=" & lsProjectA)
+        Dim lsPageB As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcB), "txtProjectID", lcB, "txtProjectID=" & lsProjectB)
+        lsPageA = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPageA, "lnkAddItem", lcA, "grdManualInv$ctl02$txtNewDescription=Bst survey", "grdManualInv$ctl02$txtNewAmount=100")
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPageB, "lnkAddItem", lcB, "grdManualInv$ctl02$txtNewDescription=Bst frame", "grdManualInv$ctl02$txtNewAmount=200",
+            "grdManualInv$ctl03$txtNewDescription=Bst trim", "grdManualInv$ctl03$txtNewAmount=300")
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPageA, "lnkProcess", lcA, "txtDateFrom=4/1/2026", "txtDateTo=4/30/2026"), "!btnNo", lcA)
+        Assert.Equal("BSTMC|100.0", LoginSite.Scalar("SELECT ClientID || '|' || TransactionInvBillAmt FROM TransactionTable WHERE ProjectID = @p0", lsProjectA))
+        For Each lsProject As String In {lsProjectA, lsProjectB}
+            LoginSite.Execute("DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0)", lsProject)
+            LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = @p0", lsProject)
+            LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
+        Next
+    End Sub
+
     ' A memo typed for one expense entry stays with it when the user sorts the grid (twice on
     ' Date, latest first) and picks another row; the save writes each entry's foreign cost.
     <Fact>

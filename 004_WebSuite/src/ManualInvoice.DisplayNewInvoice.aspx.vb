@@ -115,8 +115,8 @@ Partial Public Class ManualInvoice
 #Region " Global Variable Checking "
 
     ''' <summary>
-    ''' Clear() empties the lists in place and throws if a list was never created. With TEEditFlag
-    ''' True, the time entry and expense state and the details flags are kept.
+    ''' Clear() empties the lists in place. With TEEditFlag True, the time entry and expense state
+    ''' and the details flags are kept.
     ''' </summary>
     Private Sub fp_ResetGlobalVariables(Optional ByVal TEEditFlag As Boolean = False)
         fg_TermID = Guid.Empty

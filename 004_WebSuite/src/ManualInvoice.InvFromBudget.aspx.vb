@@ -19,12 +19,12 @@ Partial Public Class ManualInvoice
 
 
     'Tax Variables
-    Private Shared fi_RowNum As Integer
+    Private fi_RowNum As Integer
     ''' <summary>
     ''' After each row, both counters equal one past the last filled index, which is the count of
     ''' entries.
     ''' </summary>
-    Private Shared fi_LastRowNum As Integer
+    Private fi_LastRowNum As Integer
 
 
 #Region " Page Setup "
@@ -58,7 +58,7 @@ Partial Public Class ManualInvoice
         'Exit sub if BudgetID = ''
         'returns when clicking the budget button on the screen
         If pstrBudgetID = "" Then
-            ' An empty budget ID returns before the grid, session table or shared lists are
+            ' An empty budget ID returns before the grid, session table or line lists are
             ' touched.
             Exit Sub
         End If

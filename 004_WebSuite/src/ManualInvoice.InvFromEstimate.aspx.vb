@@ -61,7 +61,7 @@ Partial Public Class ManualInvoice
         f_dtManInv.Clear()   'wipe the items out that were previously there
 
         ' mIndex runs on through the labour loop, the expense loop and the billed row. This keeps
-        ' each row's ArrayNum equal to its index in the shared lists.
+        ' each row's ArrayNum equal to its index in the line lists.
         mIndex = 0
         While rstOldInv IsNot Nothing AndAlso rstOldInv.Read
 

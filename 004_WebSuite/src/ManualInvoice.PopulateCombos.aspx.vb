@@ -10,28 +10,115 @@ Partial Public Class ManualInvoice
 #Region " Variable Declaration "
 
     ''' <summary>
-    ''' Shared fields belong to the class, so one set is seen by every request and user of this page
-    ''' in the application domain.
+    ''' Kept in the page's view state, so each user's open invoice has its own lines and retainer
+    ''' split, and they keep their value between postbacks. A list is created empty on first use and
+    ''' the changes made to it in place are saved with the page.
     ''' </summary>
-    Private Shared fs_MIDescription As New ArrayList()
-    Private Shared fs_MIAmt As New ArrayList()
-    Private Shared fs_MITotalAmt As New ArrayList()
-    Private Shared fd_MITax As New ArrayList()
-    Private Shared fs_PercentComplete As New ArrayList()
-    Private Shared fd_MITaxAmt As New ArrayList()
-    Private Shared fd_MITot As New ArrayList()
-    Private Shared fd_MIPercentCompleteToTal As New ArrayList()
-    Private Shared fs_ItemID As New ArrayList()
-    Private Shared fs_ItemType As New ArrayList()
-    Private Shared fd_Units As New ArrayList()
-    Private Shared fd_Rate As New ArrayList()
-    Private Shared f_AL_IncomeAccountID As New ArrayList()
-    Private Shared f_AL_ExpenseAccountID As New ArrayList()
-    Private Shared f_AL_ClassID As New ArrayList()
-    Private Shared fb_ExpFlag As New ArrayList()
-    Private Shared fb_Memo As New ArrayList()
-    Private Shared fi_CurrentPRA As Double = 0
-    Private Shared fi_CurrentCRA As Double = 0
+    Private Function ff_ViewStateList(ByVal psKey As String) As ArrayList
+        If ViewState(psKey) Is Nothing Then ViewState(psKey) = New ArrayList()
+        Return CType(ViewState(psKey), ArrayList)
+    End Function
+    Private ReadOnly Property fs_MIDescription As ArrayList
+        Get
+            Return ff_ViewStateList("fs_MIDescription")
+        End Get
+    End Property
+    Private ReadOnly Property fs_MIAmt As ArrayList
+        Get
+            Return ff_ViewStateList("fs_MIAmt")
+        End Get
+    End Property
+    Private ReadOnly Property fs_MITotalAmt As ArrayList
+        Get
+            Return ff_ViewStateList("fs_MITotalAmt")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MITax As ArrayList
+        Get
+            Return ff_ViewStateList("fd_MITax")
+        End Get
+    End Property
+    Private ReadOnly Property fs_PercentComplete As ArrayList
+        Get
+            Return ff_ViewStateList("fs_PercentComplete")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MITaxAmt As ArrayList
+        Get
+            Return ff_ViewStateList("fd_MITaxAmt")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MITot As ArrayList
+        Get
+            Return ff_ViewStateList("fd_MITot")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MIPercentCompleteToTal As ArrayList
+        Get
+            Return ff_ViewStateList("fd_MIPercentCompleteToTal")
+        End Get
+    End Property
+    Private ReadOnly Property fs_ItemID As ArrayList
+        Get
+            Return ff_ViewStateList("fs_ItemID")
+        End Get
+    End Property
+    Private ReadOnly Property fs_ItemType As ArrayList
+        Get
+            Return ff_ViewStateList("fs_ItemType")
+        End Get
+    End Property
+    Private ReadOnly Property fd_Units As ArrayList
+        Get
+            Return ff_ViewStateList("fd_Units")
+        End Get
+    End Property
+    Private ReadOnly Property fd_Rate As ArrayList
+        Get
+            Return ff_ViewStateList("fd_Rate")
+        End Get
+    End Property
+    Private ReadOnly Property f_AL_IncomeAccountID As ArrayList
+        Get
+            Return ff_ViewStateList("f_AL_IncomeAccountID")
+        End Get
+    End Property
+    Private ReadOnly Property f_AL_ExpenseAccountID As ArrayList
+        Get
+            Return ff_ViewStateList("f_AL_ExpenseAccountID")
+        End Get
+    End Property
+    Private ReadOnly Property f_AL_ClassID As ArrayList
+        Get
+            Return ff_ViewStateList("f_AL_ClassID")
+        End Get
+    End Property
+    Private ReadOnly Property fb_ExpFlag As ArrayList
+        Get
+            Return ff_ViewStateList("fb_ExpFlag")
+        End Get
+    End Property
+    Private ReadOnly Property fb_Memo As ArrayList
+        Get
+            Return ff_ViewStateList("fb_Memo")
+        End Get
+    End Property
+    Private Property fi_CurrentPRA As Double
+        Get
+            Return CDbl(ViewState("fi_CurrentPRA"))
+        End Get
+        Set(ByVal value As Double)
+            ViewState("fi_CurrentPRA") = value
+        End Set
+    End Property
+    Private Property fi_CurrentCRA As Double
+        Get
+            Return CDbl(ViewState("fi_CurrentCRA"))
+        End Get
+        Set(ByVal value As Double)
+            ViewState("fi_CurrentCRA") = value
+        End Set
+    End Property
     ''' <summary>
     ''' Kept in the page's view state, so each user's open invoice has its own flag.
     ''' </summary>

@@ -33,15 +33,33 @@ Partial Public Class ManualInvoice
     ''' <summary>
     ''' Guid fields that are never assigned read as Guid.Empty.
     ''' </summary>
-    Shared fg_TermID, fg_CurID As Guid    'Added for multiple bind wrp
-    Shared fg_CurrTransID As Guid   'Added to use it in the focus
+    Dim fg_TermID, fg_CurID As Guid    'Added for multiple bind wrp
+    Dim fg_CurrTransID As Guid   'Added to use it in the focus
     ''' <summary>
     ''' This counter is an instance field, unlike the time-entry and expense counters kept in the view
     ''' state, so it starts at zero on every request and keeps no value between postbacks.
     ''' </summary>
     Dim fi_CurrBSProcessed As Integer
-    Shared fs_CurrClientID As String
-    Shared fs_CurrCliConID As String
+    ''' <summary>
+    ''' The client and contact of the picked project or loaded invoice are kept in the page's view
+    ''' state, so each user's invoice is saved with its own client.
+    ''' </summary>
+    Private Property fs_CurrClientID As String
+        Get
+            Return CStr(ViewState("fs_CurrClientID"))
+        End Get
+        Set(ByVal value As String)
+            ViewState("fs_CurrClientID") = value
+        End Set
+    End Property
+    Private Property fs_CurrCliConID As String
+        Get
+            Return CStr(ViewState("fs_CurrCliConID"))
+        End Get
+        Set(ByVal value As String)
+            ViewState("fs_CurrCliConID") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' These flags are Shared, so a value set while one invoice loads stays set for the next
@@ -54,7 +72,14 @@ Partial Public Class ManualInvoice
     ''' </summary>
     Shared li_RetAvail As Double    'variable to retrieve the retainage available while loading the invoice by estimate'
     Shared fs_GotFocusText As String
-    Shared fs_GotFocusAmt As String
+    Private Property fs_GotFocusAmt As String
+        Get
+            Return CStr(ViewState("fs_GotFocusAmt"))
+        End Get
+        Set(ByVal value As String)
+            ViewState("fs_GotFocusAmt") = value
+        End Set
+    End Property
     Dim fb_flag As Boolean
     Dim sortField As String = String.Empty
     ''' <summary>
