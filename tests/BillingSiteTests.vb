@@ -221,6 +221,22 @@ Public Class BillingSiteTests
         Next
     End Sub
 
+    ' A line typed and then processed without Add: the invoice is saved with the total of the
+    ' lines it is saved with, 150 (it kept the 100 of the lines before the typed one).
+    <Fact>
+    Public Sub ManualInvoiceProcessedAfterATypedLineKeepsTheTotalOfItsLines()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTM9", lcSession)
+        Dim lsPage As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession, "grdManualInv$ctl02$txtNewDescription=Bst survey", "grdManualInv$ctl02$txtNewAmount=100")
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession, "grdManualInv$ctl03$txtNewDescription=Bst stakes",
+            "grdManualInv$ctl03$txtNewAmount=50", "txtDateFrom=4/1/2026", "txtDateTo=4/30/2026"), "!btnNo", lcSession)
+        Assert.Equal("150.0|150.0", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || (SELECT SUM(ManInvDetailAmt) FROM ManInvDetail d WHERE d.TransactionID = t.TransactionID) FROM TransactionTable t WHERE ProjectID = @p0", lsProject))
+        LoginSite.Execute("DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0)", lsProject)
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = @p0", lsProject)
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
+    End Sub
+
     ' A memo typed for one expense entry stays with it when the user sorts the grid (twice on
     ' Date, latest first) and picks another row; the save writes each entry's foreign cost.
     <Fact>

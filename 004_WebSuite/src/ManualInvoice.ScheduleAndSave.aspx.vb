@@ -199,8 +199,9 @@ Partial Public Class ManualInvoice
             Exit Sub
         End If
 
-        ' Totals are skipped here, leaving the calculation to processing.
-        fp_GeneralSave(True)
+        ' The totals are worked out again from the lines just read, so the invoice is saved with
+        ' the total of the lines it is saved with.
+        fp_GeneralSave()
 
         If ff_process(True) = True Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','" & Session("Invoice_CustomLabel") & " was Successfully Processed.'); </script>")
@@ -226,7 +227,7 @@ Partial Public Class ManualInvoice
         ElseIf Not Me.ViewState("ProcessAndPreview") Is Nothing AndAlso Me.ViewState("ProcessAndPreview") = True Then
             fp_PrintManualInv("Print", False)
         Else
-            fp_GeneralSave(True)
+            fp_GeneralSave()
             ' This matches btnYes except that False is passed to processing and printing.
             If ff_process(False) = True Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language = Javascript> BRINOMEXShowModalAlert('Manual Invoice','" & Session("Invoice_CustomLabel") & " was Successfully Processed.'); </script>")
