@@ -75,6 +75,30 @@ Public Class PaymentDisbursementSiteTests
         Assert.DoesNotContain("divide by zero", lsDetails)
     End Sub
 
+    ''' <summary>The amount disbursed to an entry in the details window is saved with the payment
+    ''' though another user cancels a payment meanwhile (the details table was one for all users).</summary>
+    <Fact>
+    Public Sub APaymentSavesItsDetailsWhileAnotherUserCancels()
+        Const Entry As String = "{0A54F000-0000-4000-8000-0000000000D5}"
+        Dim lcOther As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM PaymentDisbursement WHERE TEELID = @p0", Entry)
+        LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                          "VALUES ('{0A54F000-0000-4000-8000-000000000005}', 'M54F-INV5', 'M54FP', 'M54FC', '2026-05-04 00:00:00', '2026-05-04 00:00:00', 100, 100, 0, 0, 0, 0, 0, 0, 1, '$|,|.')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TimeEntry (TEID, TEDate, EmployeeID, ProjectID, ActivityID, TEDescription, TEHours, TEBillRate, WUD, TETax1, TETax2, TETax3, TEBill, TransactionID) " &
+                          "VALUES (@p0, '2026-05-01 00:00:00', 'SUPERVISOR', 'M54FP', 'M54FA', 'M54F levelling', 2, 50, 1, 0, 0, 0, -1, '{0A54F000-0000-4000-8000-000000000005}')", Entry)
+        Dim lsPage As String = LoginSite.PostBack(Payments, LoginSite.GetPage(Payments, mcSession), "txtInv_ClientID", mcSession, "ddViewBy=Client", "txtInv_ClientID=M54FC")
+        Dim lsRow As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*M54F-INV5").Groups(1).Value
+        Dim lsFields As String() = {"txtAmount=40", "ddPayMethod=Check", "txtReference=M54F-CHK5", lsRow & "$chkSelInv=on", lsRow & "$txtAmntApp=40"}
+        Const Details As String = "Payments/PaymentDisbursement.aspx?pInvNum=M54F-INV5&pProjectId=M54FP"
+        Dim lsDetails As String = LoginSite.PostBackTo(Details, Payments, lsPage, "!" & lsRow & "$imgDetails.x", mcSession, lsFields.Concat({lsRow & "$imgDetails.x=3", lsRow & "$imgDetails.y=3"}).ToArray())
+        Dim lsLine As String = Regex.Match(lsDetails, "name=""(gridDetails\$ctl\d+)\$AmountApplied""").Groups(1).Value
+        Assert.NotEqual("", lsLine)
+        LoginSite.PostBack(Details, lsDetails, "lnkSave", mcSession, lsLine & "$AmountApplied=40", lsLine & "$chkApply=on")
+        LoginSite.PostBack(Payments, LoginSite.GetPage(Payments, lcOther), "lnkCancel", lcOther)
+        LoginSite.PostBack(Payments, lsPage, "lnkSave", mcSession, {"hdnSave=True"}.Concat(lsFields).ToArray())
+        Assert.Equal("40.0", LoginSite.Scalar("SELECT group_concat(Amount) FROM PaymentDisbursement WHERE TEELID = @p0", Entry))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'M54FP'")
     End Sub

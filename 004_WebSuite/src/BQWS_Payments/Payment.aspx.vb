@@ -57,7 +57,17 @@ Partial Public Class Payment
     End Sub
 
 #End Region
-    Friend Shared fdt_PayDetails As New DataTable
+    ' The details of the payment being entered, kept in the user's session: the details window
+    ' (PaymentDisbursement.aspx) reads and edits the same table.
+    Friend Shared Property fdt_PayDetails As DataTable
+        Get
+            If HttpContext.Current.Session("Payment_PayDetails") Is Nothing Then HttpContext.Current.Session("Payment_PayDetails") = New DataTable
+            Return HttpContext.Current.Session("Payment_PayDetails")
+        End Get
+        Set(ByVal value As DataTable)
+            HttpContext.Current.Session("Payment_PayDetails") = value
+        End Set
+    End Property
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
