@@ -237,6 +237,25 @@ Public Class BillingSiteTests
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
     End Sub
 
+    ' The invoice period is optional: a period that is no date keeps the invoice on the page (it
+    ' went back to a new invoice, saved as if processed), and processing it again with the period
+    ' blank stores it at 150 (before: only its lines were stored).
+    <Fact>
+    Public Sub ManualInvoiceProcessedWithoutAPeriodIsStored()
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        Dim lsProject As String = NewProjectThroughThePages("BSTMP", lcSession)
+        Dim lsPage As String = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.GetPage("Billing/ManualInvoice.aspx", lcSession), "txtProjectID", lcSession, "txtProjectID=" & lsProject)
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkAddItem", lcSession, "grdManualInv$ctl02$txtNewDescription=Bst survey", "grdManualInv$ctl02$txtNewAmount=100")
+        lsPage = LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession, "grdManualInv$ctl03$txtNewDescription=Bst stakes",
+            "grdManualInv$ctl03$txtNewAmount=50", "txtDateFrom=4/31/2026"), "!btnNo", lcSession)
+        Assert.Contains("value=""" & lsProject & """", lsPage)
+        LoginSite.PostBack("Billing/ManualInvoice.aspx", LoginSite.PostBack("Billing/ManualInvoice.aspx", lsPage, "lnkProcess", lcSession, "txtDateFrom=", "txtDateTo="), "!btnNo", lcSession)
+        Assert.Equal("150.0|150.0", LoginSite.Scalar("SELECT TransactionInvBillAmt || '|' || (SELECT SUM(ManInvDetailAmt) FROM ManInvDetail d WHERE d.TransactionID = t.TransactionID) FROM TransactionTable t WHERE ProjectID = @p0", lsProject))
+        LoginSite.Execute("DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = @p0)", lsProject)
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE ProjectID = @p0", lsProject)
+        LoginSite.Execute("DELETE FROM Project WHERE ProjectID = @p0", lsProject)
+    End Sub
+
     ' A memo typed for one expense entry stays with it when the user sorts the grid (twice on
     ' Date, latest first) and picks another row; the save writes each entry's foreign cost.
     <Fact>

@@ -176,8 +176,8 @@ Partial Public Class ManualInvoice
 #End Region
 
     Private Function ff_process(ByVal ConfirmStatus As Boolean)
-        ' The function returns False on a duplicate number or a missing project, and returns True
-        ' once the invoice is added and the journal entries are linked.
+        ' The function returns False on a duplicate number, a missing project or an invoice that was
+        ' not saved, and returns True once the invoice is added and the journal entries are linked.
         ff_process = False
         Dim fb_Result As Boolean
         Dim fs_DupMsg As String = ""
@@ -225,6 +225,9 @@ Partial Public Class ManualInvoice
         End If
 
         fp_AddNewInv() 'This function will add New Invoice number to the db,if any
+        ' fp_AddNewInv reports its own errors and sets fg_CurrTransID only once the header row is
+        ' saved, so an invoice that was not saved is not processed.
+        If fg_CurrTransID = Guid.Empty Then Exit Function
 
         Dim fs_SQLQueryForTIJournal As String
 

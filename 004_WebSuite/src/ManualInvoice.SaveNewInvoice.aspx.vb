@@ -246,8 +246,9 @@ Partial Public Class ManualInvoice
             lrow.Item("TransactionManInvPaidToday") = FormatNumber(CDec(mskPaidToday.Text), gs_DecimalPlacesForAmounts)
             lrow.Item("TransactionInvDiscount") = FormatNumber(CDec(mskDisc.Text), gs_DecimalPlacesForAmounts)
             lrow.Item("InvRetainerAmtApplied") = FormatNumber(CDec(mskRetainer.Text), gs_DecimalPlacesForAmounts)
-            lrow.Item("TransactionInvDateFrom") = txtDateFrom.Text
-            lrow.Item("TransactionInvDateTo") = txtDateTo.Text
+            ' The period is optional: a blank box is stored as null.
+            lrow.Item("TransactionInvDateFrom") = IIf(txtDateFrom.Text.Trim = "", DBNull.Value, txtDateFrom.Text)
+            lrow.Item("TransactionInvDateTo") = IIf(txtDateTo.Text.Trim = "", DBNull.Value, txtDateTo.Text)
             lrow.Item("MainServiceTaxAmt") = FormatNumber(CDec(txtMST.Text), gs_DecimalPlacesForAmounts)
             lrow.Item("MainExpenseTaxAmt") = FormatNumber(CDec(txtMET.Text), gs_DecimalPlacesForAmounts)
             lrow.Item("Fixedfee") = FormatNumber(CDec(txtFixedFee.Text.Trim()), gs_DecimalPlacesForAmounts)
