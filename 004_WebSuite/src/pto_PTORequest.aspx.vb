@@ -225,18 +225,14 @@ Partial Public Class PTO_PTORequest
             End If
             ' Without the all-employees right the requester is the user, or one the user manages, as in the page's list.
             If ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
-                Dim lo_Cn As OleDbConnection = CType(Session("cnGlobal"), OleDbConnection)
-                If lo_Cn.State = ConnectionState.Closed Then lo_Cn.Open()
-                Using lo_Cmd As New OleDbCommand("SELECT COUNT(*) FROM Employee WHERE EmployeeID = ? AND (EmployeeID = ?" & IIf(ViewState("giPTO_AllowReadUpdateEmployeeIManage") = True, " OR EmpManager = ?)", ")"), lo_Cn)
-                    lo_Cmd.Parameters.AddWithValue("?", txtEmpFrom.Text.Trim)
-                    lo_Cmd.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
-                    If ViewState("giPTO_AllowReadUpdateEmployeeIManage") = True Then lo_Cmd.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
-                    If CInt(lo_Cmd.ExecuteScalar()) = 0 Then
-                        Alert.Show("Your security settings do not allow you to request time off for this " & Session("gs_Employee_CusLabels_0") & ".", "", False, "", Page.Title)
-                        txtEmpFrom.Focus()
-                        Exit Sub
-                    End If
-                End Using
+                Dim ls_UserID As String = CStr(Session("gs_UserID"))
+                Dim lb_Manage As Boolean = (ViewState("giPTO_AllowReadUpdateEmployeeIManage") = True)
+                If CInt(fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Employee WHERE EmployeeID = ? AND (EmployeeID = ?" & If(lb_Manage, " OR EmpManager = ?)", ")"),
+                                             If(lb_Manage, New Object() {txtEmpFrom.Text.Trim, ls_UserID, ls_UserID}, New Object() {txtEmpFrom.Text.Trim, ls_UserID}))) = 0 Then
+                    Alert.Show("Your security settings do not allow you to request time off for this " & Session("gs_Employee_CusLabels_0") & ".", "", False, "", Page.Title)
+                    txtEmpFrom.Focus()
+                    Exit Sub
+                End If
             End If
 
             If txtEmpTo.Text.Trim = String.Empty Then
