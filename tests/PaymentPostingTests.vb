@@ -13,11 +13,22 @@ Public Class PaymentPostingTests
             "INSERT INTO ARTransactionDetails (TransactionDetailID, LinkedRecordID, TransactionType, CreditAccountID, CreditAmount, ThisAccountID) VALUES ('{52B00000-0000-0000-0000-0000000000D2}', '{" & Payment & "}', 16, '11000', 60, '11000')")
     End Sub
 
-    ' Posting a payment again, when its rows can't be worked out, leaves the rows it had.
+    ' Posting a payment again leaves it its two rows, neither more nor none.
     <Fact>
     Public Sub PostingAPaymentAgainKeepsItsStoredRows()
         WebSuite.mdlAP.gp_InsertPaymentsIntoAR(Payment, False, False, Nothing)
         Assert.Equal("2", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & Payment & "}'"))
+    End Sub
+
+    ' A payment posted the first time gets its debit to undeposited funds and its credit to the
+    ' receivables account.
+    <Fact>
+    Public Sub PostingAPaymentWritesItsDebitAndCreditRows()
+        Const lsPayment As String = "52B00000-0000-0000-0000-000000000003"
+        Run("INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, PayID, TransactionPayAmtApplied, TransactionManInv) VALUES ('{" & lsPayment & "}', 'P52', 'I-52', '{52B00000-0000-0000-0000-0000000000AB}', 25, 0)")
+        WebSuite.mdlAP.gp_InsertPaymentsIntoAR(lsPayment, False, False, Nothing)
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsPayment & "}' AND DebitAccountID = '12000' AND DebitAmount = 25"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsPayment & "}' AND CreditAccountID = '11000' AND CreditAmount = 25"))
     End Sub
 
 End Class

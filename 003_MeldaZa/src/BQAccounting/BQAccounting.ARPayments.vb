@@ -255,12 +255,12 @@ Partial Public Class BQAccounting
                 sbAR.Append("  MAX(EntryType) AS [TransactionType] , ")
                 sbAR.Append("  MAX(AA.IsParent) AS IsParent, ")
                 sbAR.Append(" AA.ClassID AS ClassID, MAX([Date]) As TransactionDate,  ")
-                sbAR.Append("  IIF(MAX(AA.DebitAmount) <>0, AccountID) AS DebitAccountID, ")
-                sbAR.Append("  IIF(MAX(AA.CreditAmount) <>0, AccountID) AS CreditAccountID, ")
+                sbAR.Append("  IIF(MAX(AA.DebitAmount) <>0, AccountID, NULL) AS DebitAccountID, ")
+                sbAR.Append("  IIF(MAX(AA.CreditAmount) <>0, AccountID, NULL) AS CreditAccountID, ")
                 sbAR.Append("  SUM(AA.DebitAmount) AS DebitAmount, ")
                 sbAR.Append("  SUM(AA.CreditAmount) AS CreditAmount,  ")
-                sbAR.Append("  IIF(ISNULL(IIF(MAX(AA.DebitAmount) <>0, AccountID)),'',IIF(MAX(AA.DebitAmount) <>0, AccountID))  + ")
-                sbAR.Append("  IIF(ISNULL(IIF(MAX(AA.CreditAmount) <>0, AccountID)),'',IIF(MAX(AA.CreditAmount) <>0, AccountID))  AS ThisAccountID, ")
+                sbAR.Append("  IIF(ISNULL(IIF(MAX(AA.DebitAmount) <>0, AccountID, NULL)),'',IIF(MAX(AA.DebitAmount) <>0, AccountID, NULL))  + ")
+                sbAR.Append("  IIF(ISNULL(IIF(MAX(AA.CreditAmount) <>0, AccountID, NULL)),'',IIF(MAX(AA.CreditAmount) <>0, AccountID, NULL))  AS ThisAccountID, ")
                 sbAR.Append("  Now() AS LastUpdated  ")
                 sbAR.Append("  FROM  ")
                 sbAR.Append("  ( ")
@@ -486,7 +486,7 @@ Partial Public Class BQAccounting
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
