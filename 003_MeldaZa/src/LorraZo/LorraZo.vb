@@ -34,17 +34,17 @@ Partial Public Class BQAccounting
             Dim lAPTransactionID As Object
             ' Only the provider "SQL" gets a quoted string here. Any other provider gets a Jet
             ' GUID literal.
-            lAPTransactionID = gf_ExecuteQueryScalar("SELECT Distinct APTransactionID FROM APTransactionDetails WHERE  TransactionType=" & 6 & " AND  VendorBillID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(pVBID) & "'", "{guid {" & SqlGuid(pVBID) & "}}"), Nothing, False)
+            lAPTransactionID = ExecuteScalarOrRaise("SELECT Distinct APTransactionID FROM APTransactionDetails WHERE  TransactionType=" & 6 & " AND  VendorBillID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(pVBID) & "'", "{guid {" & SqlGuid(pVBID) & "}}"))
             ' A DBNull or empty result means the bill has no payable entries, so the routine stops
             ' here.
             If lAPTransactionID Is DBNull.Value OrElse lAPTransactionID = "" Then Return
-            gf_ExecuteQuery("UPDATE TimeEntry SET APTransactionID=NULL WHERE VendorBillID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(pVBID) & "'", "{guid {" & SqlGuid(pVBID) & "}}"), Nothing, 90)
-            gf_ExecuteQuery("UPDATE ExpenseLog SET APTransactionID=NULL WHERE VendorBillID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(pVBID) & "'", "{guid {" & SqlGuid(pVBID) & "}}"), Nothing, 90)
+            APCommand("UPDATE TimeEntry SET APTransactionID=NULL WHERE VendorBillID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(pVBID) & "'", "{guid {" & SqlGuid(pVBID) & "}}")).ExecuteNonQuery()
+            APCommand("UPDATE ExpenseLog SET APTransactionID=NULL WHERE VendorBillID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(pVBID) & "'", "{guid {" & SqlGuid(pVBID) & "}}")).ExecuteNonQuery()
             ' Detail rows are deleted before the header row with the same APTransactionID.
-            gf_ExecuteQuery("DELETE FROM APTransactionDetails WHERE APTransactionID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(lAPTransactionID) & "';", "{guid {" & SqlGuid(lAPTransactionID) & "}};"), Nothing, 90)
-            gf_ExecuteQuery("Delete FROM APTransactionTable WHERE APTransactionID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(lAPTransactionID) & "';", "{guid {" & SqlGuid(lAPTransactionID) & "}};"), Nothing, 90)
+            APCommand("DELETE FROM APTransactionDetails WHERE APTransactionID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(lAPTransactionID) & "';", "{guid {" & SqlGuid(lAPTransactionID) & "}};")).ExecuteNonQuery()
+            APCommand("Delete FROM APTransactionTable WHERE APTransactionID=" & If(gs_DataProvider.ToUpper = "SQL", "'" & SqlText(lAPTransactionID) & "';", "{guid {" & SqlGuid(lAPTransactionID) & "}};")).ExecuteNonQuery()
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -137,7 +137,7 @@ Partial Public Class BQAccounting
             APCommand("UPDATE TimeEntry SET APTransactionID=? WHERE VendorBillID=?", lAPID, lVBID).ExecuteNonQuery()
             APCommand("UPDATE ExpenseLog SET APTransactionID=? WHERE VendorBillID=?", lAPID, lVBID).ExecuteNonQuery()
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
