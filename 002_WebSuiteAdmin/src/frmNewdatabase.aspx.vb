@@ -1246,7 +1246,7 @@ Public Class frmNewdatabase
                     txtSQLServerName.Text = ff_GetSettings("APPSETTINGS", "ServerName", Session("gs_SettingPath"))
                     txtDatabaseName.Text = ff_GetSettings("APPSETTINGS", "InitialCatalog", Session("gs_SettingPath"))
                     txtSQLUserID.Text = ff_GetSettings("APPSETTINGS", "UID", Session("gs_SettingPath"))
-                    txtSQLPassword.Text = DoEncrypt(ff_GetSettings("APPSETTINGS", "PWD", Session("gs_SettingPath")))
+                    txtSQLPassword.Text = DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", Session("gs_SettingPath")))
                     chkUseWinAuth.Checked = CBool(ff_GetSettings("APPSETTINGS", "UseWinAuth", Session("gs_SettingPath")))
                 End If
 
