@@ -698,7 +698,7 @@ Public Module mdlGDataAccess
         Dim lcn As OleDbConnection
         Dim ls_Version As String
 
-        HttpContext.Current.Session("Mode") = ""
+        If HttpContext.Current.Session("Mode") Is Nothing Then HttpContext.Current.Session("Mode") = ""
 
         If HttpContext.Current.Session("Mode") = "HOST" Then
             ' Hosted mode keeps the settings already in the session.
