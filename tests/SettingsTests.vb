@@ -1,6 +1,7 @@
 ' The company settings in BQSTable: what gf_WriteSettings stores, gf_GetSettings reads back under
 ' the same name (the last PO number that the next purchase order counts on), for the company and
-' for one user.
+' for one user. A recurring + expense project takes the recurring type's default reports
+' (gf_GetDefaultInvoices).
 Public Class SettingsTests
     Inherits CompanySession
 
@@ -11,6 +12,14 @@ Public Class SettingsTests
         Assert.Equal("PO-0042", WebSuite.gf_GetSettings(_cn, "LASTPONUM", " ", False, ""))
         Assert.Equal("0", WebSuite.gf_GetSettings(_cn, "SHOW_ACTIVE_PROJECT", "1", True, "SUPERVISOR"))
         Assert.Equal("1", WebSuite.gf_GetSettings(_cn, "SHOW_ACTIVE_PROJECT", "1", True, "OTHER"))
+    End Sub
+
+    <Fact>
+    Public Sub ARecurringPlusExpenseProjectTakesTheRecurringReports()
+        WebSuite.gf_WriteSettings(_cn, "REPORTS_RECURRINGINV", "Fixed Invoices\Recurring.rpc")
+        WebSuite.gf_WriteSettings(_cn, "REPORTS_RECURRINGST", "Billing\Recurring.rpt")
+        Assert.Equal("Fixed Invoices\Recurring.rpc", WebSuite.gf_GetDefaultInvoices("Recurring + Expense", False))
+        Assert.Equal("Billing\Recurring.rpt", WebSuite.gf_GetDefaultInvoices("Recurring + Expense", True))
     End Sub
 
 End Class

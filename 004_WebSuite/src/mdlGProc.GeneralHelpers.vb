@@ -136,7 +136,8 @@ Partial Public Module mdlGProc
     Public Function gf_GetDefaultInvoices(ByVal ProjectType As String, ByVal IsStatement As Boolean) As String
         Dim lsCriteria As String = ""
         ' Case numbers below are positions in this array, so order must be kept when types are
-        ' added. COST + PERCENTAGE and COST + FIXED FEE share one report.
+        ' added. COST + PERCENTAGE and COST + FIXED FEE share one report, as RECURRING and
+        ' RECURRING + EXPENSE do.
         Dim arrProjectTypes As String() = New String() {"FIXED", "HOURLY", "HOURLY NOT TO EXCEED", "MARKETING", "OVERHEAD", "PERCENTAGE", "RECURRING", "RECURRING WITH CAP", "RECURRING + EXPENSE", "COST + PERCENTAGE", "COST + FIXED FEE", "MANUAL", "JOINT", "RECURRING + HOURLY"}
 
         Select Case Array.IndexOf(arrProjectTypes, ProjectType.ToUpper)
@@ -152,7 +153,7 @@ Partial Public Module mdlGProc
                 lsCriteria = "OVERHEAD"
             Case 5
                 lsCriteria = "PERCENTAGE"
-            Case 6
+            Case 6, 8
                 lsCriteria = "RECURRING"
             Case 7
                 lsCriteria = "RNTE"
