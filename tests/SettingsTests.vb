@@ -1,7 +1,7 @@
 ' The company settings in BQSTable: what gf_WriteSettings stores, gf_GetSettings reads back under
 ' the same name (the last PO number that the next purchase order counts on), for the company and
 ' for one user. A recurring + expense project takes the recurring type's default reports
-' (gf_GetDefaultInvoices).
+' (gf_GetDefaultInvoices), and the last invoice number (gp_GetLastInvNum) keeps its stored template.
 Public Class SettingsTests
     Inherits CompanySession
 
@@ -20,6 +20,15 @@ Public Class SettingsTests
         WebSuite.gf_WriteSettings(_cn, "REPORTS_RECURRINGST", "Billing\Recurring.rpt")
         Assert.Equal("Fixed Invoices\Recurring.rpc", WebSuite.gf_GetDefaultInvoices("Recurring + Expense", False))
         Assert.Equal("Billing\Recurring.rpt", WebSuite.gf_GetDefaultInvoices("Recurring + Expense", True))
+    End Sub
+
+    <Fact>
+    Public Sub TheLastInvoiceNumberKeepsItsTemplateWhenTheTableIsNotRead()
+        Run("UPDATE Miscellaneous SET LastInvNum = 'INV-{1234}'")
+        Session("LastInvNum") = "INV-{1234}"
+        WebSuite.gp_GetLastInvNum(Session, 0)
+        Assert.Equal("INV-{1234}", Scalar("SELECT LastInvNum FROM Miscellaneous"))
+        Assert.Equal("INV-{1234}", Session("LastInvNum"))
     End Sub
 
 End Class

@@ -377,10 +377,12 @@ Partial Public Module mdlGProc
         Try
             ReadCompany = gf_ExecuteReader(sCompanySQL, session("cnGlobal"))
             If ReadCompany.Read Then
-                ' Only -1 (True in VB) copies the stored value. Any other value falls back to
-                ' "1000".
+                ' Only -1 (True in VB) copies the stored value. Any other value keeps the
+                ' session's own copy, and falls back to "1000" only when it has none.
                 If ReadMiscTable = -1 Then
                     sAdoSQL = ReadCompany.Item("LastInvNum") & ""
+                Else
+                    sAdoSQL = session("LastInvNum") & ""
                 End If
             Else
                 gs_LastInvNum = "1000"
