@@ -179,7 +179,7 @@ Partial Public Module mdlReports
                                                 If Done Then Exit For
                                                 If lParagraphElement.Kind = CrParagraphElementKindEnum.crParagraphElementKindField Then
                                                     Dim lParagraphFieldElement As ParagraphFieldElement = lParagraphElement
-                                                    For Each subject As Object In larrFieldNames
+                                                    For Each subject As Object In larrFieldNames_Sub_Real
                                                         If lParagraphFieldElement.DataSource.Contains(subject.ToString) Then
                                                             TextObject.Format.ConditionFormulas(CrObjectFormatConditionFormulaTypeEnum.crObjectFormatConditionFormulaTypeEnableSuppress).Text = ""
                                                             TextObject.Format.EnableSuppress = True
