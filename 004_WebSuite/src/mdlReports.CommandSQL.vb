@@ -185,7 +185,7 @@ Partial Public Module mdlReports
                 End If
             Next lo_Table
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, False)
         End Try
 
 
