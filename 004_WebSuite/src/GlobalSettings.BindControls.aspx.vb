@@ -145,13 +145,14 @@ Partial Public Class GlobalSettings
         End If
 
 
-        ' The braced "{1000}" matches the fallbacks of VB_LASTVBNUM and PO_LASTPONUM below. The
-        ' retainer invoice number is stored without braces, with its prefix and suffix kept as
-        ' separate settings.
+        ' The stored number is read with the braced "{1000}" fallback, as VB_LASTVBNUM and
+        ' PO_LASTPONUM below. The retainer invoice number is stored without braces, with its prefix
+        ' and suffix kept as separate settings.
         If Session("LastInvNum") IsNot Nothing Then
             itxtLastPrintInvoice.Text = Session("LastInvNum").ToString
         Else
-            Session("LastInvNum") = "{1000}"
+            gp_GetLastInvNum(Session, -1)
+            itxtLastPrintInvoice.Text = Session("LastInvNum").ToString
         End If
 
 
