@@ -366,6 +366,24 @@ Public Class ProjectCenterSiteTests
         Assert.Equal("PC15 site plan rev B", LoginSite.Scalar("SELECT GROUP_CONCAT(Description) FROM LinkedFiles WHERE Description LIKE 'PC15%'"))
     End Sub
 
+    ' A click on the documents tab's Date header sorts the files by date, a second click the other
+    ' way.
+    <Fact>
+    Public Sub TheDocumentsTabSortsByTheClickedColumn()
+        Dim lcSession As System.Net.CookieContainer = fc_DetailsOf("PC15TP2")
+        LoginSite.Execute("DELETE FROM LinkedFiles WHERE LinkedRecordID = 'PC15TP2'")
+        LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES " &
+                          "('{15AD0000-0000-4000-8000-000000000011}', 'PC15TP2', 3, 'Files/later.pdf', 'PC15 later', 'SUPERVISOR', '2026-03-02 00:00:00'), " &
+                          "('{15AD0000-0000-4000-8000-000000000012}', 'PC15TP2', 3, 'Files/earlier.pdf', 'PC15 earlier', 'SUPERVISOR', '2026-03-01 00:00:00')")
+        Const lsTab As String = "ProjectCenter/frmprojcenterdocs_files.aspx?projID=PC15TP2"
+        Dim lsPage As String = LoginSite.PostBack(lsTab, LoginSite.GetPage(lsTab, lcSession), "ddPeriod", lcSession, "ddPeriod=All")
+        Dim lfFiles = Function(psPage As String) String.Join(",", Regex.Matches(psPage, ">(\w+)\.pdf<").Cast(Of Match)().Select(Function(pm) pm.Groups(1).Value))
+        Assert.Equal("later,earlier", lfFiles(lsPage))
+        lsPage = LoginSite.PostBack(lsTab, lsPage, "gridLinkedDocuments$ctl01$ctl00", lcSession)
+        Assert.Equal("earlier,later", lfFiles(lsPage))
+        Assert.Equal("later,earlier", lfFiles(LoginSite.PostBack(lsTab, lsPage, "gridLinkedDocuments$ctl01$ctl00", lcSession)))
+    End Sub
+
     ' The history tab lists the project's invoices with their payments, and the balance.
     <Fact>
     Public Sub TheHistoryTabListsTheProjectsInvoicesAndPayments()

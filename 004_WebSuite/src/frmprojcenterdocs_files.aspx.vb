@@ -572,10 +572,10 @@ Public Class ProjectCenter_frmprojcenterdocs_files
 
             'section for employees security
             If ViewState("giLinkedDocuments_AllowReadOthers") = False Then
-                qft += " AND LinkedFiles.EmployeeID = '" & Session("gs_UserID") & "' ;"
+                qft += " AND LinkedFiles.EmployeeID = '" & Session("gs_UserID") & "' "
 
             End If
-            filter += qft
+            filter += qft & pSortField
             filter2 += qft
 
             'write SQL for records count

@@ -37,10 +37,10 @@
         <asp:BoundColumn DataField="LinkedFileID" Visible="False" />
         <asp:BoundColumn DataField="LRID" Visible="False" />
         <asp:BoundColumn DataField="EntryType" Visible="False" />
-        <asp:BoundColumn DataField="LastUpdated" HeaderText="Date" SortExpression="LastUpdated" DataFormatString="{0:d}" />
+        <asp:BoundColumn DataField="LastUpdated" HeaderText="Date" SortExpression="LinkedFiles.LastUpdated" DataFormatString="{0:d}" />
         <asp:BoundColumn DataField="LRID" HeaderText="Item ID" SortExpression="LRID" />
         <asp:BoundColumn HeaderText="Type" />
-        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="EmployeeID" />
+        <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="LinkedFiles.EmployeeID" />
         <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("Description") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:TemplateColumn HeaderText="File"><ItemTemplate><asp:HyperLink ID="FileLink" runat="server" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="FileURLName" Visible="False" />
