@@ -190,4 +190,16 @@ Public Class LinkedPagesSiteTests
         Assert.Equal("G1TC1|Cy|0", Value("SELECT ClientID || '|' || CliConFName || '|' || CliConMain FROM ClientContact WHERE CliConID = 'G1TK2'"))
     End Sub
 
+    ''' <summary>Linked documents open again with the period saved by Refresh, and list the files of
+    ''' that period (All: an old file too), not of this month's dates.</summary>
+    <Fact>
+    Public Sub LinkedDocumentsOpenWithTheSavedPeriodsFiles()
+        LoginSite.Execute("DELETE FROM LinkedFiles WHERE LinkedRecordID = 'G1TPTO'")
+        LoginSite.Execute("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, EmployeeID, LastUpdated) VALUES ('{61000000-0000-4000-8000-0000000000D1}', 'G1TPTO', 18, 'webdocs/g1old.txt', 'G1 old', 'SUPERVISOR', '2020-05-01 00:00:00')")
+        Const lsUrl As String = "FileAttach/LinkedDocuments.aspx"
+        Dim lsPage As String = Post(lsUrl, Open(lsUrl), "ddPeriod", "ddViewBy=Personal Time Off", "ddPeriod=All")
+        Assert.Contains(">g1old.txt<", Post(lsUrl, lsPage, "lnkRefresh"))
+        Assert.Contains(">g1old.txt<", Open(lsUrl))
+    End Sub
+
 End Class

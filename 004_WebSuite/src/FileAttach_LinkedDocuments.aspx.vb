@@ -467,6 +467,7 @@ Public Class FileAttach_LinkedDocuments
         If UBound(laUserSettings) > 0 Then
             ddViewBy.SelectedIndex = laUserSettings(0)
             ddPeriod.SelectedIndex = laUserSettings(1)
+            fp_FillDatedd()
             If CStr(laUserSettings(8)) <> "" Then
                 fp_BindGrid(0, 15, laUserSettings(4))
             Else
