@@ -17,9 +17,16 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
     Inherits BasePage
 
     ''' <summary>
-    ''' Shared, so one value is held for the whole application, not per user or per page instance.
+    ''' Kept in the page's view state, so each user's page holds its own sort direction.
     ''' </summary>
-    Private Shared fb_Toggle As Boolean
+    Private Property fb_Toggle As Boolean
+        Get
+            Return CBool(ViewState("fb_Toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_Toggle") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Loads this user's expense-function rights into Session and ViewState from security area 10.
