@@ -208,6 +208,20 @@ Public Class ClientsSiteTests
         LoginSite.Execute("DELETE FROM Client WHERE ClientID LIKE 'C13MG%'")
     End Sub
 
+    ''' <summary>A history that can't be filled (an invoice without an amount) ends in the alert
+    ''' that tells why.</summary>
+    <Fact>
+    Public Sub ClientHistoryThatFailsSaysWhy()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13HN1', 'History', 'Active')")
+        LoginSite.Execute("INSERT OR REPLACE INTO TransactionTable (TransactionID, ClientID, ProjectID, InvoiceDate, TransactionInvNum, TransactionInvBillAmt) VALUES " &
+                          "('{00000000-0000-0000-0000-000000001311}', 'C13HN1', 'C13P1', '2026-01-05 00:00:00', 'C13HNV1', NULL)")
+        Open("Client/Client.aspx")
+        Open("Client/Client_Edit.aspx?ClientID=C13HN1&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1")
+        Assert.Contains("BRINOMEXShowModalAlert('Alert Panel','Operator", Open("Client/ClientHistory.aspx"))
+        LoginSite.Execute("DELETE FROM TransactionTable WHERE TransactionInvNum = 'C13HNV1'")
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13HN1'")
+    End Sub
+
     ''' <summary>Vendors: New opens the edit page without an error, Save stores two vendors and
     ''' refuses an ID in use; the list's row link opens a vendor whose Save updates it; Clone
     ''' copies it; the batch change sets two vendors'

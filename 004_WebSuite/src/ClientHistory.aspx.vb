@@ -168,7 +168,7 @@ Public Class ClientHistory
             grdClientHistory.DataBind()
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, True, "")
         End Try
     End Sub
     Protected Sub cmdClose_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdClose.Click
