@@ -194,18 +194,31 @@ Public Class ClientsSiteTests
         Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientID = 'C13CL4'"))
     End Sub
 
-    ''' <summary>The merge page refuses a merge into one of the checked clients: both clients and
-    ''' their projects stay.</summary>
+    ''' <summary>The merge page refuses a merge into one of the checked clients, and into an ID
+    ''' that is no client: both clients and their projects stay.</summary>
     <Fact>
     Public Sub ClientMergeIntoACheckedClientIsRefused()
         LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13MG1', 'Merge one', 'Active'), ('C13MG2', 'Merge two', 'Active')")
         LoginSite.Execute("INSERT OR REPLACE INTO Project (ProjectID, ClientID) VALUES ('C13MP1', 'C13MG1'), ('C13MP2', 'C13MG2')")
         Dim lsPage As String = Open("Client/ClientMerge.aspx")
         Post("Client/ClientMerge.aspx", lsPage, "lnkOK", RowControl(lsPage, "C13MG1", "chkselectRow") & "=on", RowControl(lsPage, "C13MG2", "chkselectRow") & "=on", "txtMergeWith=C13MG2")
+        lsPage = Open("Client/ClientMerge.aspx")
+        Post("Client/ClientMerge.aspx", lsPage, "lnkOK", RowControl(lsPage, "C13MG1", "chkselectRow") & "=on", "txtMergeWith=C13MG9")
         Assert.Equal("C13MG1|C13MG2", Value("SELECT group_concat(ClientID, '|') FROM (SELECT ClientID FROM Client WHERE ClientID LIKE 'C13MG%' ORDER BY ClientID)"))
         Assert.Equal("C13MG1|C13MG2", Value("SELECT group_concat(ClientID, '|') FROM (SELECT ClientID FROM Project WHERE ProjectID LIKE 'C13MP%' ORDER BY ProjectID)"))
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID LIKE 'C13MP%'")
         LoginSite.Execute("DELETE FROM Client WHERE ClientID LIKE 'C13MG%'")
+    End Sub
+
+    ''' <summary>OK with no client checked ends in the merge page's message, and both clients
+    ''' stay.</summary>
+    <Fact>
+    Public Sub ClientMergeWithNoClientCheckedSaysSo()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13MN1', 'Merge one', 'Active'), ('C13MN2', 'Merge two', 'Active')")
+        Dim lsPage As String = Post("Client/ClientMerge.aspx", Open("Client/ClientMerge.aspx"), "lnkOK", "txtMergeWith=C13MN2")
+        Assert.Contains("alert('Unable to merge the selected clients.')", lsPage)
+        Assert.Equal("C13MN1|C13MN2", Value("SELECT group_concat(ClientID, '|') FROM (SELECT ClientID FROM Client WHERE ClientID LIKE 'C13MN%' ORDER BY ClientID)"))
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID LIKE 'C13MN%'")
     End Sub
 
     ''' <summary>A history that can't be filled (an invoice without an amount) ends in the alert

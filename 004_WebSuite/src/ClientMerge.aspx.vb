@@ -150,7 +150,7 @@ Public Class ClientMerge
             For Each selId As String In selectedIDS
                 If String.Equals(selId.Trim(), strWith, StringComparison.OrdinalIgnoreCase) Then blnTargetSelected = True
             Next
-            If strWith = "" OrElse blnTargetSelected Then
+            If strWith = "" OrElse blnTargetSelected OrElse CInt(fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Client WHERE ClientID = ?;", strWith)) = 0 Then
                 Page.ClientScript.RegisterStartupScript(GetType(ClientMerge), "MergeTargetInvalid", "alert('Select a client to merge into that is not among the selected clients.');", True)
                 Exit Sub
             End If
@@ -173,10 +173,10 @@ Public Class ClientMerge
                 Else
                     strSQL = "UPDATE " & tb & " SET ClientID='" & strWithSql & "' WHERE ClientID IN (" & strIds & ");"
                 End If
-                gf_ExecuteQuery(Session("cnGlobal"), strSQL)
+                If gf_ExecuteQuery(Session("cnGlobal"), strSQL) = -1 Then Throw New ApplicationException(strSQL)
             Next
             strSQL = "DELETE FROM Client  WHERE ClientID IN (" & strIds & ");"
-            gf_ExecuteQuery(Session("cnGlobal"), strSQL)
+            If gf_ExecuteQuery(Session("cnGlobal"), strSQL) = -1 Then Throw New ApplicationException(strSQL)
             Dim arr As String() = strIds.Split(Chr(44))
             Dim str As String
             For Each str In arr
@@ -190,14 +190,14 @@ Public Class ClientMerge
             strSQL = "UPDATE ToDoTable "
             strSQL = strSQL & "SET LinkedRecordID = '" & strWithSql & "' ,TaskNumber = TaskNumber + " & TaskNumber & " "
             strSQL = strSQL + "WHERE LinkedRecordID IN (" + strIds + ") AND EntryType=2;"
-            gf_ExecuteQuery(Session("cnGlobal"), strSQL)
+            If gf_ExecuteQuery(Session("cnGlobal"), strSQL) = -1 Then Throw New ApplicationException(strSQL)
 
             'DocLinks
             strSQL = "UPDATE LinkedFiles SET LinkedRecordID = '" & strWithSql & "' WHERE LinkedRecordID  IN (" + strIds + ") AND EntryType=4;"
-            gf_ExecuteQuery(Session("cnGlobal"), strSQL)
+            If gf_ExecuteQuery(Session("cnGlobal"), strSQL) = -1 Then Throw New ApplicationException(strSQL)
             Page.ClientScript.RegisterClientScriptBlock(GetType(ClientMerge), "MyClientMerge", "<script language=Javascript> window.close(); try{ parent.window.opener.document.location.reload(); }catch(e){window.close();};</script>")
         Catch ex As Exception
-
+            Page.ClientScript.RegisterStartupScript(GetType(ClientMerge), "ClientMergeError", "alert('Unable to merge the selected clients.');", True)
         End Try
     End Sub
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
