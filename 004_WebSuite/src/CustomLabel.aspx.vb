@@ -768,16 +768,16 @@ Public Class CustomLabel
                     sDeleteQry = "DELETE FROM CustomLabel WHERE cTableName='" & Replace(sTableName, "'", "''") & "'"
                     sFieldName = "ALL"
             End Select
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sDeleteQry)
+            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sDeleteQry) = -1 Then Exit Function
             fp_updateCustomSession(sTableName.Trim, sFieldName.Trim, "")
+            fp_deleteCustomLabel = True
             WriteToEventLogFile(Session("gs_UserID").ToString, "Settings", "Delete", "Custom Label")
         Catch
         End Try
     End Function
 
     Protected Sub lnkDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkDelete.Click
-        fp_deleteCustomLabel()
-        lblMsg.Text = "Data Deleted Successfully"
+        If fp_deleteCustomLabel() Then lblMsg.Text = "Data Deleted Successfully" Else lblMsg.Text = "Error Deleting Data"
         getCustomLabelStatus()
         fillPreDefinedMasks()
     End Sub
