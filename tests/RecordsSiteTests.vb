@@ -70,4 +70,23 @@ Public Class RecordsSiteTests
         Assert.Contains(">$80.00<", lsPage)
     End Sub
 
+    ''' <summary>An account saved without an opening balance, picked in the tree and updated with
+    ''' one, posts that balance once, as a save with the balance does.</summary>
+    <Fact>
+    Public Sub AnOpeningBalanceTypedOnUpdateIsPosted()
+        Const Url As String = "ChartofAccounts/ChartofAccounts.aspx"
+        Dim lcSession As System.Net.CookieContainer = LoginSite.LoggedIn("supervisor", "supervisor")
+        LoginSite.Execute("DELETE FROM APTransactionDetails WHERE CreditAccountID = 'RST-OB1' OR DebitAccountID = 'RST-OB1'")
+        LoginSite.Execute("DELETE FROM AccountList WHERE AccountID = 'RST-OB1'")
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, lcSession), "DDAcctype", lcSession, "DDAcctype=11")
+        LoginSite.PostBack(Url, lsPage, "lnkSave", lcSession, "DDAcctype=11", "txtaccno=RST-OB1", "txtaccname=Rst deposits", "txtaccBlnc=0")
+        For Each lsName As String In {"Rst deposits", "Rst deposits again"}
+            lsPage = LoginSite.GetPage(Url, lcSession)
+            Dim lsNode As String = Regex.Match(lsPage, "__doPostBack\(&#39;TreeView1&#39;,&#39;([^&]*)&#39;\)"">RST-OB1 ").Groups(1).Value
+            lsPage = LoginSite.PostBack(Url, lsPage, "TreeView1", lcSession, "__EVENTARGUMENT=" & lsNode)
+            LoginSite.PostBack(Url, lsPage, "lnkUpdate", lcSession, "txtaccname=" & lsName, "txtaccBlnc=500")
+        Next
+        Assert.Equal("500.0|1|500.0", LoginSite.Scalar("SELECT (SELECT OpenBalance FROM AccountList WHERE AccountID = 'RST-OB1') || '|' || COUNT(*) || '|' || SUM(DebitAmount) FROM APTransactionDetails WHERE DebitAccountID = 'RST-OB1'"))
+    End Sub
+
 End Class

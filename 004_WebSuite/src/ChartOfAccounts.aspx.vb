@@ -524,7 +524,7 @@ Partial Class ChartOfAccounts_ChartOfAccounts
 
         Dim CheckExists As Boolean = False
 
-        If OpeningBalance = 0 Then
+        If OpeningBalance <> 0 Then
             If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM APTransactionDetails WHERE CreditAccountID='" & txtaccno.Text.Trim().Replace("'", "''") & "' OR DebitAccountID='" & txtaccno.Text.Trim().Replace("'", "''") & "';", Session("cnGlobal")) = "0" Then
                 CheckExists = False
             Else
