@@ -174,7 +174,7 @@ Public Class FilterPaeProjectBI
         'Find page here
         If IsSession = True Then
             If CStr(Session("FilterPageList")) <> "" Then   'If page is visited and then changed then add page 
-                If CStr(Session("FilterPageList")).IndexOf(PageNumber) >= 0 Then
+                If (";" & CStr(Session("FilterPageList")) & ";").IndexOf(";" & PageNumber & ";") >= 0 Then
                     blnPageFound = False
                 Else
                     blnPageFound = True
@@ -281,7 +281,7 @@ Public Class FilterPaeProjectBI
             'For check pageNumber is already exists or not. 
             If CStr(Session("FilterPageList")) <> "" Then
 
-                If CStr(Session("FilterPageList")).IndexOf(PageNumber) >= 0 Then
+                If (";" & CStr(Session("FilterPageList")) & ";").IndexOf(";" & PageNumber & ";") >= 0 Then
                 Else
                     ' The page list takes the form "0;2;5".
                     Session("FilterPageList") += ";" & PageNumber
