@@ -349,7 +349,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
 
             UpdateProjectTableForRetainer()
 
-            UpdatePaymentTableforRet(lNewRow("PayID"), True)
+            UpdatePaymentTableforRet(lNewRow("PayID"), isPureRet)
 
             mdlAP.gp_InsertPaymentsIntoAR(lNewRow("TransactionID").ToString, False, False, Nothing)
 
