@@ -232,10 +232,10 @@ Partial Public Class ManualInvoice
         Dim fs_SQLQueryForTIJournal As String
 
         If fb_DeleteJournalEntries = True Then
-            ' Journal rows staged under the placeholder LinkID 'ManInv{}' are moved to the real
-            ' invoice number, with single quotes doubled. The log entry is written only if at
+            ' Journal rows this user staged under the placeholder LinkID 'ManInv{}' are moved to the
+            ' real invoice number, with single quotes doubled. The log entry is written only if at
             ' least one row changed.
-            fs_SQLQueryForTIJournal = "UPDATE ProjectJournal SET LinkID='" & Replace(txtInv.Text, "'", "''") & "' WHERE LinkID='ManInv{}'"
+            fs_SQLQueryForTIJournal = "UPDATE ProjectJournal SET LinkID='" & Replace(txtInv.Text, "'", "''") & "' WHERE LinkID='ManInv{}' AND EmployeeID='" & Replace(Session("gs_UserID").ToString, "'", "''") & "'"
             If gf_ExecuteQuery(Session("cnGlobal"), fs_SQLQueryForTIJournal) > 0 Then
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Manual Invoice", "Bill", txtProjectID.Text)
             End If

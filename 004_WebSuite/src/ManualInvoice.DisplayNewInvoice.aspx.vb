@@ -362,7 +362,7 @@ Partial Public Class ManualInvoice
       If fb_DeleteJournalEntries = True Then
         'Clean all the Projectjournal entries made for this invoice
         Dim lst_sqlString As String = "DELETE FROM ProjectJournal " &
-                      " WHERE JType = 5 AND LinkID Like 'ManInv{}'"
+                      " WHERE JType = 5 AND LinkID Like 'ManInv{}' AND EmployeeID='" & Replace(Session("gs_UserID").ToString, "'", "''") & "'"
         gf_ExecuteQuery(Session("cnGlobal"), lst_sqlString)
 
         ' Cleared so the delete runs only once per pending request.

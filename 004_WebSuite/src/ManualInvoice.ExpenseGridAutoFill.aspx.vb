@@ -401,7 +401,7 @@ Partial Public Class ManualInvoice
 
             'Need to Delete existing Journal Entries (mrwJournal) IF they exist.
             If fb_DeleteJournalEntries = True Then
-                Dim lsql_Delete As String = "DELETE FROM ProjectJournal WHERE JType = 5 AND LinkID Like 'ManInv{}'"
+                Dim lsql_Delete As String = "DELETE FROM ProjectJournal WHERE JType = 5 AND LinkID Like 'ManInv{}' AND EmployeeID='" & Replace(Session("gs_UserID").ToString, "'", "''") & "'"
                 gf_ExecuteQuery(CType(Me.Session("cnGlobal"), OleDbConnection), lsql_Delete)
                 ' The flag is cleared so the delete runs once per request to delete.
                 fb_DeleteJournalEntries = False

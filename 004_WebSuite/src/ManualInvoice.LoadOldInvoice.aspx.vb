@@ -258,7 +258,7 @@ Partial Public Class ManualInvoice
         txtMemo.ReadOnly = Not EnableDisable
 
         If fb_DeleteJournalEntries = True Then
-            Dim sSQL As String = "DELETE FROM ProjectJournal WHERE JType = 5 AND LinkID Like 'ManInv{}'"
+            Dim sSQL As String = "DELETE FROM ProjectJournal WHERE JType = 5 AND LinkID Like 'ManInv{}' AND EmployeeID='" & Replace(Session("gs_UserID").ToString, "'", "''") & "'"
             gf_ExecuteQuery(Session("cnGlobal"), sSQL)
             fb_DeleteJournalEntries = False
 
