@@ -29,7 +29,15 @@ Partial Public Module mdlGProc
   Public gs_dateFormat As String
 
   Public gs_DateSeparator, gs_TimeSeparator As String
-  Public gbAttachInvtoSingleEmail As Boolean = False
+  ' The single-email option of the invoice being sent is the user's own, so it is kept in Session.
+  Public Property gbAttachInvtoSingleEmail As Boolean
+    Get
+      Return CBool(If(HttpContext.Current.Session("gbAttachInvtoSingleEmail"), False))
+    End Get
+    Set(ByVal value As Boolean)
+      HttpContext.Current.Session("gbAttachInvtoSingleEmail") = value
+    End Set
+  End Property
   Public gs_EmailstrOption As String = ""
 
   Public gi_AutoProjectID As Short = 0
