@@ -68,11 +68,16 @@ Partial Public Class Reviewer
     Private f_DT As New DataTable
     Private fs_sortField As String = String.Empty
     ''' <summary>
-    ''' Being Shared, this one value serves every request and every user of the application, not
-    ''' just this page instance. A change made during one request is seen by all later requests
-    ''' until the application restarts.
+    ''' Kept in the page's view state, so each user's page holds its own sort direction.
     ''' </summary>
-    Private Shared fb_Toggle As Boolean
+    Private Property fb_Toggle As Boolean
+        Get
+            Return CBool(ViewState("fb_Toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_Toggle") = value
+        End Set
+    End Property
     ''' <summary>
     ''' Unlike the strings beside them, these two start as Nothing, not String.Empty. Code that
     ''' reads them before they are set must allow for Nothing.

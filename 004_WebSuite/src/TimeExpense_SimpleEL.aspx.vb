@@ -140,10 +140,16 @@ Partial Public Class TimeExpense_SimpleEL
   Dim fs_SortField As String = String.Empty
 
   ''' <summary>
-  ''' Shared gives one value for the whole application domain rather than one per page. Every user
-  ''' and concurrent request reads and writes the same flag.
+  ''' Kept in the page's view state, so each user's page holds its own sort direction.
   ''' </summary>
-  Private Shared fb_Toggle As Boolean
+  Private Property fb_Toggle As Boolean
+    Get
+      Return CBool(ViewState("fb_Toggle"))
+    End Get
+    Set(ByVal value As Boolean)
+      ViewState("fb_Toggle") = value
+    End Set
+  End Property
 
   ''' <summary>
   ''' ASP.NET builds a new page instance for each request. The control tree is created after this

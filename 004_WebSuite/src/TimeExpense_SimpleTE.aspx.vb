@@ -94,11 +94,16 @@ Partial Public Class TimeExpense_SimpleTE
 
 #Region "Global Variable"
     ''' <summary>
-    ''' Shared makes this one value for the whole application domain, not one per page. Every
-    ''' request and every user reads and writes the same flag, and it keeps its value between
-    ''' requests until the application restarts.
+    ''' Kept in the page's view state, so each user's page holds its own sort direction.
     ''' </summary>
-    Private Shared fb_Toggle As Boolean
+    Private Property fb_Toggle As Boolean
+        Get
+            Return CBool(ViewState("fb_Toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_Toggle") = value
+        End Set
+    End Property
 #End Region
 
     ''' <summary>
