@@ -57,6 +57,30 @@ Public Class PaymentsClientViewSiteTests
         Assert.Contains("$90.00", lsDetails)
     End Sub
 
+    ''' <summary>Deleting a payment applied to two invoices removes the receivable rows of both
+    ''' its applications, not of the first only.</summary>
+    <Fact>
+    Public Sub DeletingAPaymentOfTwoInvoicesRemovesTheirReceivableRows()
+        For Each lsInv As String() In {New String() {"1", "F6-INV2", "100"}, New String() {"2", "F6-INV3", "50"}}
+            LoginSite.Execute("INSERT INTO TransactionTable (TransactionID, TransactionInvNum, ProjectID, ClientID, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt, TransactionPayAmtApplied, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, CurrentMultiplier, CurrencyDataFormat) " &
+                              "VALUES (@p0, @p1, 'F6P', 'F6C', '2026-05-04 00:00:00', '2026-05-04 00:00:00', @p2, @p2, 0, 0, 0, 0, 0, 0, 1, '$|,|.')",
+                              "{F6000000-0000-0000-0000-0000000000E" & lsInv(0) & "}", lsInv(1), lsInv(2))
+        Next
+        Dim lsPage As String = LoginSite.PostBack(Url, LoginSite.GetPage(Url, mcSession), "txtInv_ClientID", mcSession, "ddViewBy=Client", "txtInv_ClientID=F6C")
+        Dim lsRow1 As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*F6-INV2").Groups(1).Value
+        Dim lsRow2 As String = Regex.Match(lsPage, "name=""(grdApplyPayments\$ctl\d+)\$chkSelInv""[^>]*F6-INV3").Groups(1).Value
+        LoginSite.PostBack(Url, lsPage, "lnkSave", mcSession, "hdnSave=True", "txtAmount=150", "ddPayMethod=Check", "txtReference=F6-CHK3",
+                           lsRow1 & "$chkSelInv=on", lsRow1 & "$txtAmntApp=100", lsRow2 & "$chkSelInv=on", lsRow2 & "$txtAmntApp=50")
+        Const Rows As String = "SELECT COUNT(*) FROM ARTransactionDetails WHERE instr(@p0, LinkedRecordID) > 0"
+        Dim lsTransactions As String = LoginSite.Scalar("SELECT group_concat(TransactionID) FROM TransactionTable WHERE PayID IN (SELECT PayID FROM Payment WHERE PayRef = 'F6-CHK3')")
+        Assert.Equal("4", LoginSite.Scalar(Rows, lsTransactions))
+        lsPage = LoginSite.GetPage(Url, mcSession)
+        lsPage = LoginSite.PostBack(Url, lsPage, Regex.Match(lsPage, "__doPostBack\(&#39;(gridPreviousPayments\$ctl\d+\$ctl00)&#39;").Groups(1).Value, mcSession)
+        LoginSite.PostBack(Url, lsPage, "lnkDelete", mcSession)
+        Assert.Equal("0", LoginSite.Scalar("SELECT COUNT(*) FROM Payment WHERE PayRef = 'F6-CHK3'"))
+        Assert.Equal("0", LoginSite.Scalar(Rows, lsTransactions))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM Project WHERE ProjectID = 'F6P'")
     End Sub

@@ -92,7 +92,6 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
     End Function
 
     Public Sub DeleteP(Optional ByVal OperationDone As String = "Deleted", Optional ByVal IsVoid As String = "0", Optional ByVal isEditmode As Boolean = False)
-        Dim lnTransactionID As Object
         Try
             If IsVoid = "0" Then
                 m_Query = "DELETE FROM Payment WHERE Payment.PayID =" & m_PrevPayID
@@ -101,9 +100,12 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                 Dim sqlStr As String = "SELECT TransactionID FROM TransactionTable WHERE " & _
                                         " PayID=" & Me.m_PrevPayID.ToString
 
-                lnTransactionID = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
-
-                Call gp_DeleteARTransactionDetail(lnTransactionID)
+                Dim dtTrans As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sqlStr, True)
+                If dtTrans IsNot Nothing Then
+                    For Each drTrans As DataRow In dtTrans.Rows
+                        Call gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
+                    Next
+                End If
 
                 m_Query = "DELETE FROM TransactionTable WHERE TransactionTable.PayID =" & m_PrevPayID
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
@@ -119,9 +121,12 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                 Dim sqlStr As String = "SELECT TransactionID FROM TransactionArchive WHERE " & _
                                         "PayID=" & Me.m_PrevPayID.ToString
 
-                lnTransactionID = gf_ExecuteQueryScalar(sqlStr, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
-
-                Call gp_DeleteARTransactionDetail(lnTransactionID)
+                Dim dtTrans As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sqlStr, True)
+                If dtTrans IsNot Nothing Then
+                    For Each drTrans As DataRow In dtTrans.Rows
+                        Call gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
+                    Next
+                End If
 
                 m_Query = "DELETE FROM TransactionArchive WHERE TransactionArchive.PayID =" & m_PrevPayID
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
