@@ -784,6 +784,15 @@ Public Module mdlAP
         accountingClass.DeleteARTransactionDetail(pTransactionID, Nothing)
         accountingClass.Dispose()
     End Sub
+    ''' <summary>Deletes the AR transaction details of each transaction that the query lists.</summary>
+    Public Sub gp_DeleteARTransactionDetails(ByVal psSQL As String)
+        Dim dtTrans As DataTable = gf_GetDataTable2(Current.Session("cnGlobal"), psSQL, True)
+        If dtTrans IsNot Nothing Then
+            For Each drTrans As DataRow In dtTrans.Rows
+                gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
+            Next
+        End If
+    End Sub
     Public Sub gp_InsertReimbursableVB(ByVal pELID As ArrayList, Optional IsDeletedEntry As Boolean = False)
         Dim accountingClass As MeldaZa.BQAccounting.BQAccounting = fp_IntializeAccountingDll()
         accountingClass.InsertReimbursableVB(pELID, IsDeletedEntry)

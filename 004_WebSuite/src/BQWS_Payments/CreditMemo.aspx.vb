@@ -1361,7 +1361,7 @@ Partial Public Class CreditMemo
         Else
             tempSQL = tempSQL & " PayID={guid {" & paymentID.ToString & "}}" 'GUID CHANGE
         End If
-        fp_DeleteARTransactionDetails(tempSQL)
+        mdlAP.gp_DeleteARTransactionDetails(tempSQL)
         'INS END 17669
 
         tempSQL = "DELETE FROM TransactionTable "
@@ -1372,16 +1372,6 @@ Partial Public Class CreditMemo
         End If
         gf_ExecuteQuery(Session("cnGlobal"), tempSQL)
 
-    End Sub
-
-    ''' <summary>Deletes the AR transaction details of each transaction that the query lists.</summary>
-    Private Sub fp_DeleteARTransactionDetails(ByVal psSQL As String)
-        Dim dtTrans As DataTable = gf_GetDataTable2(Session("cnGlobal"), psSQL, True)
-        If dtTrans IsNot Nothing Then
-            For Each drTrans As DataRow In dtTrans.Rows
-                mdlAP.gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
-            Next
-        End If
     End Sub
 
     Private Function ff_CopyPayment() As Boolean
@@ -1478,7 +1468,7 @@ Partial Public Class CreditMemo
             Else
                 tempSQL = tempSQL & " PayID={guid {" & PaymentID.ToString & "}}" 'GUID CHANGE
             End If
-            fp_DeleteARTransactionDetails(tempSQL)
+            mdlAP.gp_DeleteARTransactionDetails(tempSQL)
 
             tempSQL = "DELETE FROM TransactionTable "
             If UCase(Session("gs_DataProvider")) = "SQL" Then tempSQL = tempSQL + "WHERE TransactionTable.PayID ='{" & PaymentID.ToString & "}';" Else tempSQL = tempSQL + "WHERE TransactionTable.PayID ={guid {" & PaymentID.ToString & "}};" 'GUID CHANGE

@@ -100,12 +100,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                 Dim sqlStr As String = "SELECT TransactionID FROM TransactionTable WHERE " & _
                                         " PayID=" & Me.m_PrevPayID.ToString
 
-                Dim dtTrans As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sqlStr, True)
-                If dtTrans IsNot Nothing Then
-                    For Each drTrans As DataRow In dtTrans.Rows
-                        Call gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
-                    Next
-                End If
+                Call gp_DeleteARTransactionDetails(sqlStr)
 
                 m_Query = "DELETE FROM TransactionTable WHERE TransactionTable.PayID =" & m_PrevPayID
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
@@ -121,12 +116,7 @@ Public Class DL_Payments : Inherits DL_Payment_Variables
                 Dim sqlStr As String = "SELECT TransactionID FROM TransactionArchive WHERE " & _
                                         "PayID=" & Me.m_PrevPayID.ToString
 
-                Dim dtTrans As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sqlStr, True)
-                If dtTrans IsNot Nothing Then
-                    For Each drTrans As DataRow In dtTrans.Rows
-                        Call gp_DeleteARTransactionDetail(drTrans("TransactionID").ToString)
-                    Next
-                End If
+                Call gp_DeleteARTransactionDetails(sqlStr)
 
                 m_Query = "DELETE FROM TransactionArchive WHERE TransactionArchive.PayID =" & m_PrevPayID
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), m_Query)
