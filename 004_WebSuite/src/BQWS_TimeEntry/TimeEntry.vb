@@ -1907,7 +1907,9 @@ Namespace BQWS_TimeEntry
                         gp_ExceptionHandler(ex, False)
                     End Try
 
-                    Call SaveRecord(pGUID)
+                    ' Split pieces skip UpdateProjectTable above, so each saved piece is posted as
+                    ' it is (no contract fit), the amounts DeleteTimeEntry takes off again.
+                    If SaveRecord(pGUID) Then UpdateProjectTable(_TEHours, True)
                     _StartTime = _StopTime
                     _StopTime = OldStopTime
                 End If
@@ -1953,7 +1955,9 @@ Namespace BQWS_TimeEntry
                 Else
                     _InsertedGUIDArray = _InsertedGUIDArray & "," & pGUID
                 End If
-                Return SaveRecord(pGUID)
+                If Not SaveRecord(pGUID) Then Return False
+                UpdateProjectTable(_TEHours, True)
+                Return True
             Else
                 ' if the aHours of employee hours already is OT then save all the time
                 If _TEOT = 0 Then
@@ -1997,7 +2001,11 @@ Namespace BQWS_TimeEntry
                 End If
 
                 'SaveTime
-                Return SaveRecord(pGUID)
+                If Not SaveRecord(pGUID) Then Return False
+                ' Extra work (and a split entry) skipped UpdateProjectTable above: it is posted
+                ' once saved, as it is.
+                If _TEXtraWork <> 0 OrElse _IsSplited Then UpdateProjectTable(_TEHours, True)
+                Return True
             End If
         End Function
 
@@ -2303,6 +2311,8 @@ Namespace BQWS_TimeEntry
         ''' Applies an entry's hours to the project's stored cost and billing totals. When needed,
         ''' it first fits billable hours into the contract amount that is left. lv_Time is negative
         ''' to reverse an entry on delete, and pBillRate and pCostRate then carry the stored rates.
+        ''' InsertTimeEntry also passes isDelete to post an extra-work entry or a split piece as it
+        ''' is, with no contract fit and no over-budget refusal.
         ''' </summary>
         Private Function UpdateProjectTable(ByVal lv_Time As Double, Optional ByVal isDelete As Boolean = False, Optional ByVal pBillRate As Double = 0.0, Optional ByVal pCostRate As Double = 0.0) As Boolean
             Dim ActExp As String = "0.0"
