@@ -274,7 +274,7 @@ Partial Public Module mdlReports
             Case Else
                 ' Any unrecognised name takes its start from the session's gd_FromDate.
                 ld_StaticStartDate = HttpContext.Current.Session("gd_FromDate")
-                ld_StaticEndDate = gf_ConvertDateToString("31", "12", "2020")
+                ld_StaticEndDate = gf_ConvertDateToString("31", "12", "2099")
         End Select
 
     End Sub
