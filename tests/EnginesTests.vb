@@ -1,6 +1,7 @@
 ' The list tables that the time and expense pages keep in Session (AJAXEngine.GetDataTables), the
-' expense entry (BQExpenseLog.ExpenseEntry) and mdlGProc's linked-file count and ID check, on a
-' company database made from WebSuite's schema and opened through the settings file.
+' expense entry (BQExpenseLog.ExpenseEntry), mdlGProc's linked-file count and ID check and
+' mdlGDataAccess's delete, on a company database made from WebSuite's schema and opened through
+' the settings file.
 Public Class EnginesTests
     Inherits CompanySession
 
@@ -115,6 +116,15 @@ Public Class EnginesTests
         Assert.Equal("BOB1", WebSuite.mdlGProc.gf_ValidateID("Employee", "LoginID", 50, "BOB", _cn, True, "ANN"))
         Assert.Equal("BOB", WebSuite.mdlGProc.gf_ValidateID("Employee", "LoginID", 50, "BOB", _cn, True, "BOB"))
         Assert.Equal("AN1", WebSuite.mdlGProc.gf_ValidateID("Employee", "LoginID", 3, "ANNE", _cn, False, ""))
+    End Sub
+
+    ' A delete that the database refuses (a constraint, here a trigger) is a failure (1), not done (0).
+    <Fact>
+    Public Sub ARefusedDeleteIsReportedAsFailed()
+        Call New OleDbCommand("CREATE TRIGGER KeepAnn BEFORE DELETE ON Employee WHEN old.EmployeeID = 'ANN' BEGIN SELECT RAISE(ABORT, 'in use'); END", _cn).ExecuteNonQuery()
+        Assert.Equal(1S, WebSuite.mdlGDataAccess.gf_DeleteRecord("ANN", "EmployeeID", "Employee", "JET", _cn))
+        Assert.Equal(0S, WebSuite.mdlGDataAccess.gf_DeleteRecord("OLD", "EmployeeID", "Employee", "JET", _cn))
+        Assert.Equal("ANN", Scalar("SELECT group_concat(EmployeeID) FROM Employee WHERE EmployeeID IN ('ANN', 'OLD')"))
     End Sub
 
 End Class

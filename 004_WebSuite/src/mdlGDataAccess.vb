@@ -1168,10 +1168,9 @@ Public Module mdlGDataAccess
     End Function
 
     ''' <summary>
-    ''' Returns 1 when any argument is blank or the field type is neither "GUID" nor "Integer", and
-    ''' 0 otherwise, even when the delete fails or matches no row, because the delete's result is
-    ''' not read. ls_DataProvider is only checked for blankness. The provider actually used comes
-    ''' from the session.
+    ''' Returns 1 when any argument is blank, the field type is neither "GUID" nor "Integer" or the
+    ''' delete fails, and 0 otherwise, even when the delete matches no row. ls_DataProvider is only
+    ''' checked for blankness. The provider actually used comes from the session.
     ''' </summary>
     Public Function gf_DeleteRecord(ByVal ls_FieldValue As String, ByVal ls_FieldType As String, _
                ByVal ls_FieldName As String, ByVal ls_TableName As String, _
@@ -1206,7 +1205,10 @@ Public Module mdlGDataAccess
         ' case-sensitive. Any other type deletes nothing.
         Select Case ls_FieldType
             Case "GUID", "Integer"
-                gf_ExecuteDeleteByKey(pCN, ls_TableName, ls_FieldName, ls_FieldValue, ls_FieldType)
+                If gf_ExecuteDeleteByKey(pCN, ls_TableName, ls_FieldName, ls_FieldValue, ls_FieldType) < 0 Then
+                    gf_DeleteRecord = 1
+                    Exit Function
+                End If
             Case Else
                 gf_DeleteRecord = 1
                 Exit Function
@@ -1246,7 +1248,10 @@ Public Module mdlGDataAccess
 
         'Delete from multi tables in one function
 
-        gf_ExecuteDeleteByKey(pCN, ls_TableName, ls_FieldName, ls_FieldValue, "Text")
+        If gf_ExecuteDeleteByKey(pCN, ls_TableName, ls_FieldName, ls_FieldValue, "Text") < 0 Then
+            gf_DeleteRecord = 1
+            Exit Function
+        End If
         gf_DeleteRecord = 0
 
     End Function

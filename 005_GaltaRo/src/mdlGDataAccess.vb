@@ -1228,9 +1228,9 @@ Public Module mdlGDataAccess
     End Function
 
     ''' <summary>
-    ''' Returns 1 when any argument is empty or the value fails to parse for its type. Returns 0
-    ''' once the DELETE has been issued. The affected-row count is discarded, so 0 does not mean a
-    ''' row was removed.
+    ''' Returns 1 when any argument is empty, the value fails to parse for its type or the DELETE
+    ''' fails. Returns 0 once the DELETE has run. The affected-row count is not returned, so 0 does
+    ''' not mean a row was removed.
     ''' </summary>
     Function gf_DeleteRecord(ByVal ls_FieldValue As String, ByVal ls_FieldType As String, ByVal ls_FieldName As String, ByVal ls_TableName As String, ByVal ls_DataProvider As String, ByRef pCN As OleDbConnection) As Short
         'PURPOSE:
@@ -1277,7 +1277,7 @@ Public Module mdlGDataAccess
                 Return (1)
         End Select
 
-        Call gf_ExecuteQuery(pCN, ls_SQL)
+        If gf_ExecuteQuery(pCN, ls_SQL) < 0 Then Return (1)
 
         Return (0)
 
@@ -1303,7 +1303,7 @@ Public Module mdlGDataAccess
 
         ls_SQL = ls_SQL & "WHERE " & ls_FieldName & " = " & "'" & ls_FieldValue.Replace("'", "''") & "';"
 
-        Call gf_ExecuteQuery(pCN, ls_SQL)
+        If gf_ExecuteQuery(pCN, ls_SQL) < 0 Then Return (1)
 
         Return (0)
 
