@@ -773,12 +773,14 @@ myErrorHandler:
             ls_StatusMessage = ls_StatusMessage & ls_File_Name & vbLf & vbLf
             ls_StatusMessage = ls_StatusMessage + " Please make sure the Project or Global settings are pointing" & vbLf
             ls_StatusMessage = ls_StatusMessage & " to the correct file." & vbLf & vbLf
+            Alert.Show(ls_StatusMessage, "alert", False, "MID", "Alert Panel")
             Exit Sub
         End If
 
         ls_StatusMessage = "Error #:" & CStr(li_NumItems) & " - "
         ls_Message_01 = New [String]("Not a system compatible Report file".ToCharArray())
         ls_StatusMessage = ls_StatusMessage & ls_Message_01 & ".Please ask your system administrator to contact technical support immediately."
+        Alert.Show(ls_StatusMessage, "alert", False, "MID", "Alert Panel")
 
     End Sub
 
