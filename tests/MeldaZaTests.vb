@@ -37,4 +37,12 @@ Public Class MeldaZaTests
         Assert.Equal("", lAcc.gf_ExecuteQueryScalar(" ", Nothing, True))
     End Sub
 
+    ' A rebuild of a project's receivables whose transactions cannot be read (here no connection)
+    ' reports the failure; it returned as if done.
+    <Fact>
+    Public Sub AnOrphanRebuildThatFailsRaises()
+        Dim lAcc As New BQAccounting With {.DataProvider = "JET"}
+        Assert.ThrowsAny(Of Exception)(Sub() lAcc.CreateAccountInforForOrphanInvoicesPayments("P1"))
+    End Sub
+
 End Class

@@ -270,6 +270,7 @@ Partial Public Class BQAccounting
             lTempTransactionList = Nothing
 
         Catch ex As Exception
+            Throw
         Finally
             If table IsNot Nothing Then table.Dispose()
         End Try
