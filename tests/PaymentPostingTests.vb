@@ -31,4 +31,11 @@ Public Class PaymentPostingTests
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsPayment & "}' AND CreditAccountID = '11000' AND CreditAmount = 25"))
     End Sub
 
+    ' A scalar query of a posting's transaction that fails raises, so the caller rolls back; it
+    ' came back as "" as if the query had found nothing.
+    <Fact>
+    Public Sub AFailedScalarInATransactionRaises()
+        Assert.ThrowsAny(Of Exception)(Function() WebSuite.mdlAP.gf_ExecuteQueryScalarTransaction("SELECT NoSuchColumn FROM AccountList", _cn, Nothing))
+    End Sub
+
 End Class

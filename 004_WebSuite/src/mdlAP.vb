@@ -722,9 +722,8 @@ Public Module mdlAP
             Return ReturnValue
         End If
 
-        ' Any error from here on, including a failed or timed-out query, is swallowed. The
-        ' function then returns "" (or "0" with returnNumber) instead of throwing.
-        On Error Resume Next
+        ' A failed or timed-out query raises to the caller, which rolls its transaction back.
+        On Error GoTo 0
 
         'use for batch execution (pCN will be used instead of cnGlobal)
         If pCN Is Nothing Then gp_cnGlobal(True)
@@ -757,7 +756,7 @@ Public Module mdlAP
         Else
             ReturnValue = Value.ToString()
         End If
-        ' With returnNumber, no row, NULL and a swallowed error all come back as "0".
+        ' With returnNumber, no row and NULL come back as "0".
         If returnNumber And ReturnValue = "" Then ReturnValue = "0"
         cmd = Nothing
         Return ReturnValue
