@@ -211,7 +211,7 @@ Public Class MultiPurposeAJAXFunctions
                 BasDate = CDate(Today.ToShortDateString())
             End Try
         Else
-            BasDate = gf_ConvertDateToString("1", "1", "2020")
+            BasDate = gf_ConvertDateToString("1", "1", "2099")
         End If
         If Not Request.QueryString("value") Is Nothing Then
             RetVal = Request.QueryString("value").ToUpper.Trim
@@ -237,7 +237,7 @@ Public Class MultiPurposeAJAXFunctions
 
             Case "ALL"
                 BasDat = CDate(Session("gd_FromDate"))
-                BasDate = gf_ConvertDateToString("1", "1", "2020")
+                BasDate = gf_ConvertDateToString("1", "1", "2099")
 
 
                 '------------------------------------------------
@@ -527,7 +527,7 @@ Public Class MultiPurposeAJAXFunctions
 
             Case Else
                 BasDat = CDate(Session("gd_FromDate"))
-                BasDate = gf_ConvertDateToString("31", "12", "2020")
+                BasDate = gf_ConvertDateToString("31", "12", "2099")
         End Select
 
         If Not Request.QueryString("value") Is Nothing Then
