@@ -27,6 +27,28 @@ Public Class SecurityPagesSiteTests
         Assert.Equal("M56E Profile", LoginSite.Scalar("SELECT group_concat(SettingName) FROM ReportControl WHERE ReportID = '{056E0000-0000-4000-8000-0000000000A1}'"))
     End Sub
 
+    ''' <summary>A report security save that fails partway (a trigger of the company refuses a row)
+    ''' keeps the rows that were there and does not say that the data was saved.</summary>
+    <Fact>
+    Public Sub AFailedReportSecuritySaveKeepsTheDeniedReport()
+        Const lsReport As String = "{056E0000-0000-4000-8000-0000000000A2}"
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('M56ERS', 'M56ERS', 'Active', 0)")
+        LoginSite.Execute("INSERT OR REPLACE INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES (@p0, 'AAA M56E Locked', 'm56e2.rpt', 'M56EG', 0)", lsReport)
+        LoginSite.Execute("DELETE FROM ReportControl WHERE EmployeeID = 'M56ERS'")
+        LoginSite.Execute("INSERT INTO ReportControl (ReportControlID, ReportID, EmployeeID) VALUES ('{056E0000-0000-4000-8000-0000000000C2}', @p0, 'M56ERS')", lsReport)
+        LoginSite.Execute("CREATE TRIGGER M56ELock BEFORE INSERT ON ReportControl WHEN NEW.ReportID = '" & lsReport & "' BEGIN SELECT RAISE(ABORT, 'BRINOMEX Custom Trigger: M56E locked'); END")
+        Try
+            Const lsSecurity As String = "Security/FrmSecurity.aspx"
+            LoginSite.PostBack(lsSecurity, LoginSite.PostBack(lsSecurity, LoginSite.GetPage(lsSecurity, mcSession), "ddShowList", mcSession, "ddShowList=Employee"), "txtEmployee", mcSession, "txtEmployee=M56ERS")
+            Const lsUrl As String = "ReportList/ReportSecurity.aspx?VWBY=M56ERS&Label=Employee"
+            Dim lsPage As String = LoginSite.PostBack(lsUrl, LoginSite.GetPage(lsUrl, mcSession), "lnkSave", mcSession)
+            Assert.DoesNotContain("Data saved successfully", lsPage)
+            Assert.Equal("M56ERS", LoginSite.Scalar("SELECT group_concat(EmployeeID) FROM ReportControl WHERE ReportID = @p0", lsReport))
+        Finally
+            LoginSite.Execute("DROP TRIGGER M56ELock")
+        End Try
+    End Sub
+
     ''' <summary>A password change writes the employee's stored rights back whole, those after an
     ''' empty field too.</summary>
     <Fact>

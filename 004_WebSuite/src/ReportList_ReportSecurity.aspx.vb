@@ -204,6 +204,7 @@ Partial Class ReportList_ReportSecurity
         Dim ChkBox As CheckBox
         Dim fs_sSQL As String
         Dim fs_FormID As String
+        Dim lo_Trans As OleDbTransaction = Nothing
 
         Try
             If txtEmpID.Text.ToUpper = "SUPERVISOR" Then
@@ -212,11 +213,15 @@ Partial Class ReportList_ReportSecurity
 
             txtEmpID.Focus()
 
+            ' The deletes and inserts below stand or fall together: a failing one undoes the others.
+            If CType(Session("cnGlobal"), OleDbConnection).State = ConnectionState.Closed Then CType(Session("cnGlobal"), OleDbConnection).Open()
+            lo_Trans = CType(Session("cnGlobal"), OleDbConnection).BeginTransaction()
+
             fs_sSQL = String.Empty
 
             If hdnUpdateSecurityTemplate.Value Then
                 fs_sSQL = "UPDATE Employee SET EmpNSS = 'Custom' WHERE EmployeeID='" & txtEmpID.Text.Trim.Replace("'", "''") & "';"
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), fs_sSQL)
+                ff_ExecuteQueryTransaction(fs_sSQL, lo_Trans, Session("cnGlobal"))
             End If
 
             li_NumOfGrdItms = gridReportSecurity.Items.Count()
@@ -244,7 +249,7 @@ Partial Class ReportList_ReportSecurity
                 End If
                 fs_sSQL += txtEmpID.Text.Trim.Replace("'", "''") & "' AND ReportID IN(" & fs_ReportID & ");"
             End If
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), fs_sSQL)
+            ff_ExecuteQueryTransaction(fs_sSQL, lo_Trans, Session("cnGlobal"))
 
             li_NumOfGrdItms = gridReportSecurity.Items.Count()
 
@@ -258,19 +263,22 @@ Partial Class ReportList_ReportSecurity
                             fs_sSQL += " ( '{" & Guid.NewGuid.ToString & "}','{" & gridReportSecurity.Items(li_Loop).Cells(0).Text.ToString & "}',"
                             fs_sSQL += "'" & If(Not CBool(Session("IsViewByProfile")), txtEmpID.Text.Trim.Replace("'", "''"), DBNull.Value) & "', '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "','"
                             fs_sSQL += If(Session("IsViewByProfile") = False, DBNull.Value, txtEmpID.Text.Trim.Replace("'", "''")) & "');"
-                            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), fs_sSQL)
+                            ff_ExecuteQueryTransaction(fs_sSQL, lo_Trans, Session("cnGlobal"))
                         Else
                             fs_sSQL = "INSERT INTO ReportControl (ReportControlID,ReportID,EmployeeID, LastUpdated,SettingName)  VALUES  "
                             fs_sSQL += " ('{" & Guid.NewGuid.ToString & "}','{" & gridReportSecurity.Items(li_Loop).Cells(0).Text.ToString & "}',"
                             fs_sSQL += "'" & If(Not CBool(Session("IsViewByProfile")), txtEmpID.Text.Trim.Replace("'", "''"), DBNull.Value) & "', #" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#,'"
                             fs_sSQL += If(Session("IsViewByProfile") = False, DBNull.Value, txtEmpID.Text.Trim.Replace("'", "''")) & "');"
-                            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), fs_sSQL)
+                            ff_ExecuteQueryTransaction(fs_sSQL, lo_Trans, Session("cnGlobal"))
                         End If
                     End If
                 End If
             Next
+            lo_Trans.Commit()
             Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data saved successfully','MID'); </script>")
         Catch ex As Exception
+            If lo_Trans IsNot Nothing Then lo_Trans.Rollback()
+            gp_ExceptionHandler(ex, True, "")
         End Try
     End Sub
 
