@@ -346,7 +346,7 @@ Public Class PTO_PTOReview
                 ls_ApprovalStatusString = ls_ApprovalStatusString & If(ls_ApprovalStatusString.Trim = "", "ApprovalStatus <> 2", " OR ApprovalStatus <> 2")
             End If
             If chkSubmittedOnly.Checked = True Then
-                ls_ApprovalStatusString = ls_ApprovalStatusString & If(ls_ApprovalStatusString.Trim = "", "((ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0))", " OR ((ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0))")
+                ls_ApprovalStatusString = ls_ApprovalStatusString & If(ls_ApprovalStatusString.Trim = "", "(ApprovalStatus = 1 OR ApprovalStatus = 3)", " OR (ApprovalStatus = 1 OR ApprovalStatus = 3)")
             End If
             If chkRejectedOnly.Checked = True Then
                 ls_ApprovalStatusString = ls_ApprovalStatusString & If(ls_ApprovalStatusString.Trim = "", "ApprovalStatus = 4", " OR ApprovalStatus = 4")
