@@ -115,6 +115,18 @@ Public Class EmployeeAndSecurityProfileSiteTests
         Assert.StartsWith("1|1|0|1|", LoginSite.Scalar("SELECT Settings FROM EmpSecurityTemplate WHERE SettingName = 'F8P2' AND ModuleID = 4"))
     End Sub
 
+    ''' <summary>Refreshing the performance totals with a start date that is not a date says so.</summary>
+    <Fact>
+    Public Sub TotalsRefreshedWithAnUnreadableDateSaySo()
+        LoginSite.Execute("INSERT OR REPLACE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('F8TOT', 'Tot', 'Als', 'Active', 0, 100, 50)")
+        Const View As String = EmployeeView & "?EmployeeID=F8TOT"
+        Dim lsPage As String = LoginSite.GetPage(View, mcSession)
+        Dim lsFailed As String = LoginSite.PostBack(View, lsPage, "lnkRefresh", mcSession, "cmbDateShortCuts=Custom", "txtStartDate=F8nodate", "txtEndDate=12/31/2030")
+        ' Refresh keeps the range for the user's next visit: the usual one is put back.
+        LoginSite.PostBack(View, lsPage, "lnkRefresh", mcSession, "cmbDateShortCuts=This Year")
+        Assert.Matches("BRINOMEXShowModalAlert\('Alert Panel','[^']*F8nodate", lsFailed)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         LoginSite.Execute("DELETE FROM SecurityTable WHERE EmployeeID LIKE 'F8%'")
         LoginSite.Execute("DELETE FROM Employee WHERE EmployeeID LIKE 'F8%'")

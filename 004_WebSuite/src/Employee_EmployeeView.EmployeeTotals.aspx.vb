@@ -318,7 +318,7 @@ Partial Public Class Employee_EmployeeView
             Label54.Text = "Amount " & gs_decCurrSym
             Label58.Text = "Margin " & gs_decCurrSym
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex, True, "")
         End Try
     End Sub
 
