@@ -31,6 +31,16 @@ Public Class PaymentPostingTests
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsPayment & "}' AND CreditAccountID = '11000' AND CreditAmount = 25"))
     End Sub
 
+    ' An invoice posted gets its debit to the receivables account and its credit to income.
+    <Fact>
+    Public Sub PostingAnInvoiceWritesItsDebitAndCreditRows()
+        Const lsInvoice As String = "52B00000-0000-0000-0000-000000000004"
+        Run("INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, TransactionManInv, ServiceAmt, TransactionInvBillAmt, InvoiceDate) VALUES ('{" & lsInvoice & "}', 'P52', 'I-53', 0, 100, 100, #2026-12-01#)")
+        WebSuite.mdlAP.gp_InsertInvoicesIntoAR(lsInvoice, False, Nothing)
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsInvoice & "}' AND DebitAccountID = '11000' AND DebitAmount = 100"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsInvoice & "}' AND CreditAccountID = '40000' AND CreditAmount = 100"))
+    End Sub
+
     ' A scalar query of a posting's transaction that fails raises, so the caller rolls back; it
     ' came back as "" as if the query had found nothing.
     <Fact>

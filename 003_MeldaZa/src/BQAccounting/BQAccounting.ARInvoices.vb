@@ -490,8 +490,8 @@ Partial Public Class BQAccounting
                 ' This rebuilds the SQL ThisAccount. Each half is wrapped in
                 ' IIF(ISNULL(...),'',...) because a Null operand to + gives Null in JET.
                 lQuery.Append("  IIF(ISNULL(SWITCH(EntryType = " & CInt(Types.AR_ACTIVITY_DISCOUNT) & ", '40199' ,True,  ")
-                lQuery.Append("  	IIF(  ISNULL(AccountID), '" & cARAccount & "'))),'',SWITCH(EntryType = " & CInt(Types.AR_ACTIVITY_DISCOUNT) & ", '40199' ,True,  ")
-                lQuery.Append("  	IIF( ISNULL(AccountID), '" & cARAccount & "')))+IIF(ISNULL(SWITCH(EntryType = " & CInt(Types.AR_ACTIVITY_DISCOUNT) & ", null ,True,  ")
+                lQuery.Append("  	IIF(  ISNULL(AccountID), '" & cARAccount & "', NULL))),'',SWITCH(EntryType = " & CInt(Types.AR_ACTIVITY_DISCOUNT) & ", '40199' ,True,  ")
+                lQuery.Append("  	IIF( ISNULL(AccountID), '" & cARAccount & "', NULL)))+IIF(ISNULL(SWITCH(EntryType = " & CInt(Types.AR_ACTIVITY_DISCOUNT) & ", null ,True,  ")
                 lQuery.Append("  AccountID)),'',SWITCH(EntryType = " & CInt(Types.AR_ACTIVITY_DISCOUNT) & ", null ,True,  ")
                 lQuery.Append("  AccountID)) AS ThisAccount, ")
 
@@ -1114,7 +1114,7 @@ Partial Public Class BQAccounting
                 gf_ExecuteQuery("DELETE FROM ARTransactionDetails WHERE DebitAmount IS NULL AND CreditAmount IS NULL" & lTransactionIDCondition.Replace("TransactionTable.TransactionID", "LinkedRecordID"), Nothing, 90)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 #End Region
