@@ -148,9 +148,10 @@ Public Class ClientsSiteTests
     End Sub
 
     ''' <summary>The client pages the edit page and the list open: Clone copies the open client,
-    ''' the batch change sets status and city of the clients the list hands it, ChangeClientAddress
-    ''' stores the address, the history lists the client's invoices with their total, Merge moves a
-    ''' client's projects to another and removes it, and the list's Delete removes a client.</summary>
+    ''' the batch change sets status and city of the clients the list hands it (their invoice and
+    ''' tax flags stay), ChangeClientAddress stores the address, the history lists the client's
+    ''' invoices with their total, Merge moves a client's projects to another and removes it, and
+    ''' the list's Delete removes a client.</summary>
     <Fact>
     Public Sub ClientCloneBatchChangeAddressHistoryMergeAndDelete()
         NewClient("C13CL4", "Fourco")
@@ -162,8 +163,9 @@ Public Class ClientsSiteTests
         Assert.Contains("Clone to cannot be empty!", Post("Client/ClientClone.aspx", lsPage, "lnkSaveClone", "txtCloneID="))
 
         Dim lsBatch As String = "Client/ClientBatchChange.aspx?CIDs=" & Uri.EscapeDataString(ChrW(254) & "C13CL4" & ChrW(254) & "C13CL5")
+        LoginSite.Execute("UPDATE Client SET Email_Invoice = -1, Joint_Invoice = -1, NoTax = -1 WHERE ClientID IN ('C13CL4', 'C13CL5')")
         lsPage = Post(lsBatch, Open(lsBatch), "lnkSave", "chkStatus=on", "ddCliStatus=InActive", "chkCity=on", "txtClientCity=Rome")
-        Assert.Equal("InActive|Rome,InActive|Rome", Value("SELECT group_concat(Status || '|' || ClientCity) FROM Client WHERE ClientID IN ('C13CL4', 'C13CL5')"))
+        Assert.Equal("InActive|Rome|-1|-1|-1,InActive|Rome|-1|-1|-1", Value("SELECT group_concat(Status || '|' || ClientCity || '|' || Email_Invoice || '|' || Joint_Invoice || '|' || NoTax) FROM Client WHERE ClientID IN ('C13CL4', 'C13CL5')"))
         lsPage = Post(lsBatch, Post(lsBatch, Open(lsBatch), "optClientGroup", "ApplyTo=optClientGroup"), "lnkSave")
         Assert.Contains("Please select Client Group to be changed", lsPage)
 

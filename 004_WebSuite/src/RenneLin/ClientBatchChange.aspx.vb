@@ -419,15 +419,11 @@ Partial Public Class ClientBatchChange
                 ''        ''Email Invoice Change
                 If (chkEmailInvoice.Checked) Then
                     loClientTable.Rows(li_RowCount)("Email_Invoice") = -1
-                Else
-                    loClientTable.Rows(li_RowCount)("Email_Invoice") = 0
                 End If
 
                 ''        ''Joint Invoice Change
                 If (chkJointInvoice.Checked) Then
                     loClientTable.Rows(li_RowCount)("Joint_Invoice") = -1
-                Else
-                    loClientTable.Rows(li_RowCount)("Joint_Invoice") = 0
                 End If
 
                 ''        'Main Service Tax Change
@@ -443,8 +439,6 @@ Partial Public Class ClientBatchChange
                 '             'Exempt Taxes Change
                 If (chkExemptTaxes.Checked) Then
                     loClientTable.Rows(li_RowCount)("NoTax") = -1
-                Else
-                    loClientTable.Rows(li_RowCount)("NoTax") = 0
                 End If
 
                 ''        'Memo Change
