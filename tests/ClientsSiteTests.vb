@@ -196,6 +196,19 @@ Public Class ClientsSiteTests
         Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientID = 'C13CL4'"))
     End Sub
 
+    ''' <summary>A client without a term, opened after one with a term, shows no term rather than the
+    ''' other client's.</summary>
+    <Fact>
+    Public Sub AClientWithoutATermShowsNoneOfTheLastOne()
+        LoginSite.Execute("INSERT OR REPLACE INTO TermsTable (TermID, Name, GraceDays) VALUES ('{00000000-0000-0000-0000-0000000013A1}', 'C13 Net 12', 12)")
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status, TermID) VALUES ('C13TM1', 'Termed', 'Active', '{00000000-0000-0000-0000-0000000013A1}'), ('C13TM2', 'Unset', 'Active', NULL)")
+        Open("Client/Client.aspx")
+        Assert.Matches("selected=""selected""[^>]*>C13 Net 12<", Open("Client/Client_Edit.aspx?ClientID=C13TM1&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1"))
+        Assert.DoesNotMatch("selected=""selected""[^>]*>C13 Net 12<", Open("Client/Client_Edit.aspx?ClientID=C13TM2&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1"))
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID IN ('C13TM1', 'C13TM2')")
+        LoginSite.Execute("DELETE FROM TermsTable WHERE Name = 'C13 Net 12'")
+    End Sub
+
     ''' <summary>The merge page refuses a merge into one of the checked clients, and into an ID
     ''' that is no client: both clients and their projects stay.</summary>
     <Fact>

@@ -241,10 +241,12 @@ Partial Public Class Client_Edit
                         End If
 
                         ' Term and currency are only kept in session here. They are applied to the
-                        ' lists after the reader is closed.
+                        ' lists after the reader is closed. A client without a term clears the one
+                        ' an earlier client left in session.
                         If Not IsDBNull(lDataReader("TermID")) Then
                             Session("Clie_TermID") = lDataReader("TermID")
-
+                        Else
+                            Session("Clie_TermID") = DBNull.Value
                         End If
                         If Not IsDBNull(lDataReader("CurrencyID")) Then
                             Session("Clie_CurrencyID") = lDataReader("CurrencyID")
