@@ -196,6 +196,21 @@ Public Class ClientsSiteTests
         Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientID = 'C13CL4'"))
     End Sub
 
+    ''' <summary>A clone that the company file refuses (a trigger stands here for a field too small
+    ''' for the ID) ends in the alert that gives the reason, not in "not available".</summary>
+    <Fact>
+    Public Sub ClientCloneThatFailsSaysWhy()
+        LoginSite.Execute("INSERT OR REPLACE INTO Client (ClientID, ClientCompany, Status) VALUES ('C13CF1', 'Cloned', 'Active')")
+        LoginSite.Execute("CREATE TRIGGER IF NOT EXISTS C13CloneRefused BEFORE INSERT ON Client WHEN NEW.ClientID = 'C13CF2' BEGIN SELECT RAISE(ABORT, 'The field is too small'); END")
+        Open("Client/Client.aspx")
+        Open("Client/Client_Edit.aspx?ClientID=C13CF1&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1")
+        Dim lsPage As String = Post("Client/ClientClone.aspx", Open("Client/ClientClone.aspx"), "lnkSaveClone", "txtCloneID=C13CF2")
+        LoginSite.Execute("DROP TRIGGER C13CloneRefused")
+        LoginSite.Execute("DELETE FROM Client WHERE ClientID = 'C13CF1'")
+        Assert.Contains("Cloning the record failed.\nReason:\n", lsPage)
+        Assert.Contains("The field is too small", lsPage)
+    End Sub
+
     ''' <summary>A client without a term, opened after one with a term, shows no term rather than the
     ''' other client's.</summary>
     <Fact>

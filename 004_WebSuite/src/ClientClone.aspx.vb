@@ -129,8 +129,13 @@ Public Class ClientClone
 
             End Try
         Catch ex As Exception
-
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','Status: Record used for Cloning is not available in the BillQuick Database. It may be deleted by another user.') </script>")
+            ' The source row is missing only when the table was filled and holds no row; any other
+            ' failure, such as an insert the database refuses, is shown with its reason.
+            If MytblClone IsNot Nothing AndAlso MytblClone.Rows.Count = 0 Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','Status: Record used for Cloning is not available in the BillQuick Database. It may be deleted by another user.') </script>")
+            Else
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> BRINOMEXShowModalAlert('" & Session("Client_CustomLabel") & "','" & "Cloning the record failed." & "\n" & "Reason:" & "\n" & HttpUtility.JavaScriptStringEncode(ex.Message) & "'); </script>")
+            End If
         Finally
             ' Runs on every path, including the Exit Sub branches for an empty or duplicate ID, so
             ' the clone ID box is always cleared.
