@@ -67,6 +67,19 @@ Public Class ChangeIDAndCopyToTests
         Assert.Equal("P2", Scalar("SELECT ParentProjectID FROM Project WHERE ProjectID = 'P1:A'"))
     End Sub
 
+    ''' <summary>ChangeID: a client, activity or employee renamed onto an ID that another one holds
+    ''' changes nothing: its project, code, time entry and budget keep the old ID.</summary>
+    <Fact>
+    Public Sub ChangeIDOntoAnIDInUseChangesNothing()
+        Run("INSERT INTO Client (ClientID, Status) VALUES ('C1', 'Active'), ('C2', 'Active')", "INSERT INTO Project (ProjectID, ClientID) VALUES ('P1', 'C1')",
+            "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub) VALUES ('A:1', 'A', '1'), ('B:1', 'B', '1')", "INSERT INTO TimeEntry (TEID, ActivityID) VALUES ('{00000000-0000-0000-0000-000000000001}', 'A:1')",
+            "INSERT INTO Employee (EmployeeID, Status) VALUES ('E1', 'Active'), ('E2', 'Active')", "INSERT INTO Budget (BudgetID, EmployeeID) VALUES ('BU1', 'E1')")
+        ChangeClientID("C1", "C2")
+        ChangeClientID("A:1", "B:1", 1)
+        ChangeClientID("E1", "E2", 2)
+        Assert.Equal("C1|A|A:1|E1", Scalar("SELECT (SELECT ClientID FROM Project) || '|' || (SELECT ActivityCode FROM Activity WHERE ActivityID = 'A:1') || '|' || (SELECT ActivityID FROM TimeEntry) || '|' || (SELECT EmployeeID FROM Budget)"))
+    End Sub
+
     <Fact>
     Public Sub CopyToGivesTheTargetTheSourcesModuleAndReportRights()
         WebSuite.mdlGDataAccess.gf_ExecuteQuery(_cn, "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('FROMEMP', 6, '|1|0|1|0|'), ('TOEMP', 6, '|1|1|1|1|')")

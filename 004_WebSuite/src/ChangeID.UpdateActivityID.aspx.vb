@@ -22,6 +22,12 @@ Partial Public Class ChangeID
         Try
             If Not fb_IsGroup Then
                 If Not chkMerge.Checked Then
+                    ' The code and sub are written before the ID, so an ID that another activity
+                    ' holds is refused before them: renaming onto it would fail at the ID.
+                    If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Activity WHERE ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' AND ActivityID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
+                        Exit Sub
+                    End If
                     l_NewID = txtNewID.Text.Trim
                     l_intLength = l_NewID.Length
                     l_intPos = InStr(1, l_NewID, ":")
@@ -87,7 +93,10 @@ Partial Public Class ChangeID
                     End If
 
                     l_SQLString = l_SQLString & " WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
+                    If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString) < 0 Then
+                        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                        Exit Sub
+                    End If
                     sBQTableName = "Activity"
 
                 End If
@@ -230,7 +239,10 @@ Partial Public Class ChangeID
                 End If
 
                 l_SQLString = l_SQLString & " WHERE AGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString)
+                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString) < 0 Then
+                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                    Exit Sub
+                End If
                 End If
 
                 l_SQLString = "UPDATE BudgetActivity "

@@ -43,7 +43,7 @@ Partial Public Class ChangeID
                     vSQLStmt &= " LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 vSQLStmt &= " WHERE AccountID = '" & gf_CleanString(txtOldID.Text.Trim) & "';"
-                gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), vSQLStmt)
+                If gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), vSQLStmt) < 0 Then Return False
             End If
 
             If pNewID <> "" And chkMerge.Checked Then

@@ -9,6 +9,12 @@ Partial Public Class ChangeID
         Dim s_Sql As String = ""
         Try
             If Not fb_IsGroup Then
+                ' The budgets are renamed before the employee, so an ID that another employee or
+                ' vendor holds is refused before them: renaming onto it would fail at the employee.
+                If Not chkMerge.Checked AndAlso gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Employee WHERE EmployeeID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' AND EmployeeID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                    Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
+                    Exit Sub
+                End If
                 s_Sql = "UPDATE Budget "
                 s_Sql &= "SET EmployeeID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "',"
                 If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -48,7 +54,10 @@ Partial Public Class ChangeID
                         s_Sql &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     End If
                     s_Sql &= " WHERE EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql)
+                    If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql) < 0 Then
+                        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                        Exit Sub
+                    End If
                 End If
 
                     sBQTableName = "Employee"
@@ -627,7 +636,10 @@ Partial Public Class ChangeID
                     s_Sql &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 s_Sql &= " WHERE EGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql)
+                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql) < 0 Then
+                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                    Exit Sub
+                End If
 
                 s_Sql = "UPDATE BudgetActivity "
                 s_Sql &= "SET EGID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' ,"

@@ -16,6 +16,12 @@ Partial Public Class ChangeID
 
             If fb_IsGroup = False Then
                 If chkMerge.Checked = False Then
+                    ' The code and sub are written before the ID, so an ID that another expense
+                    ' holds is refused before them: renaming onto it would fail at the ID.
+                    If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Expense WHERE ExpID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' AND ExpID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Page.Title)
+                        Exit Sub
+                    End If
                     ls_NewValue = txtNewID.Text.Trim
                     lintLength = ls_NewValue.Length
                     lintLocation = InStr(1, ls_NewValue, ":")
@@ -81,7 +87,10 @@ Partial Public Class ChangeID
                         ls_SQLStatement = ls_SQLStatement & " LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     End If
                     ls_SQLStatement = ls_SQLStatement & " WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQLStatement)
+                    If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQLStatement) < 0 Then
+                        Alert.Show("The ID could not be changed.", "", False, "", Page.Title)
+                        Exit Sub
+                    End If
 
                     sBQTableName = "Expense"
                 End If
@@ -221,7 +230,10 @@ Partial Public Class ChangeID
                     ls_SQLStatement = ls_SQLStatement & " LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 ls_SQLStatement = ls_SQLStatement & " WHERE XGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQLStatement)
+                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQLStatement) < 0 Then
+                    Alert.Show("The ID could not be changed.", "", False, "", Page.Title)
+                    Exit Sub
+                End If
 
                 ls_SQLStatement = "UPDATE ExpenseGroupDetail "
                 ls_SQLStatement = ls_SQLStatement & "SET XGID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' ,"

@@ -32,6 +32,12 @@ Partial Class ChangeID
 
             If Not fb_IsGroup Then
                 If Not chkMerge.Checked Then
+                    ' The code and phase are written before the ID, so an ID that another project
+                    ' holds is refused before them: renaming onto it would fail at the ID.
+                    If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Project WHERE ProjectID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' AND ProjectID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
+                        Exit Try
+                    End If
                     Dim sNewID As String = txtNewID.Text.Trim()
 
                     i = sNewID.Length
@@ -112,7 +118,10 @@ Partial Class ChangeID
                     End If
 
                     s_sql = s_sql & " WHERE ProjectID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql)
+                    If mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql) < 0 Then
+                        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                        Exit Try
+                    End If
 
                 End If
 
@@ -374,7 +383,10 @@ Partial Class ChangeID
                 End If
 
                 s_sql = s_sql & " WHERE PGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql)
+                If mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql) < 0 Then
+                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                    Exit Try
+                End If
 
                 '--------------------------------------------------------------------------------
                 'Updated pGroup

@@ -34,7 +34,10 @@ Partial Public Class ChangeID
                 sSQL = sSQL & " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             End If
             sSQL = sSQL & " WHERE FSID = '" & gf_CleanString(Me.txtOldID.Text.Trim()) & "';"
-            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
+            If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL) < 0 Then
+                Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                Exit Sub
+            End If
 
             'assign bqTableName
             sBQTableName = "FeeSchedule"
@@ -108,7 +111,10 @@ Partial Public Class ChangeID
                 sSQL = sSQL & " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             End If
             sSQL = sSQL & " WHERE FSExpID = '" & gf_CleanString(Me.txtOldID.Text.Trim()) & "';"
-            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
+            If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL) < 0 Then
+                Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                Exit Sub
+            End If
 
             'assign bqTableName
             sBQTableName = "FeeScheduleExp"
@@ -171,7 +177,10 @@ Partial Public Class ChangeID
                     sSQL = sSQL & " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 sSQL = sSQL & " WHERE BudgetID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
+                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL) < 0 Then
+                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+                    Exit Sub
+                End If
 
                 'assign bqTableName
                 sBQTableName = "Budget"
