@@ -24,7 +24,7 @@ Partial Public Class ChangeID
                 If Not chkMerge.Checked Then
                     ' The code and sub are written before the ID, so an ID that another activity
                     ' holds is refused before them: renaming onto it would fail at the ID.
-                    If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Activity WHERE ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' AND ActivityID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                    If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Activity WHERE ActivityID = ? AND ActivityID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
                         Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
                         Exit Sub
                     End If

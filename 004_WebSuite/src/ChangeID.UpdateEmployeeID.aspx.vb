@@ -11,7 +11,7 @@ Partial Public Class ChangeID
             If Not fb_IsGroup Then
                 ' The budgets are renamed before the employee, so an ID that another employee or
                 ' vendor holds is refused before them: renaming onto it would fail at the employee.
-                If Not chkMerge.Checked AndAlso gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Employee WHERE EmployeeID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' AND EmployeeID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                If Not chkMerge.Checked AndAlso fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Employee WHERE EmployeeID = ? AND EmployeeID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
                     Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
                     Exit Sub
                 End If

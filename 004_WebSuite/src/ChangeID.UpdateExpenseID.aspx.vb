@@ -18,7 +18,7 @@ Partial Public Class ChangeID
                 If chkMerge.Checked = False Then
                     ' The code and sub are written before the ID, so an ID that another expense
                     ' holds is refused before them: renaming onto it would fail at the ID.
-                    If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Expense WHERE ExpID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' AND ExpID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                    If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Expense WHERE ExpID = ? AND ExpID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
                         Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Page.Title)
                         Exit Sub
                     End If

@@ -34,7 +34,7 @@ Partial Class ChangeID
                 If Not chkMerge.Checked Then
                     ' The code and phase are written before the ID, so an ID that another project
                     ' holds is refused before them: renaming onto it would fail at the ID.
-                    If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Project WHERE ProjectID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' AND ProjectID <> '" & gf_CleanString(Trim(txtOldID.Text)) & "';", HttpContext.Current.Session("cnGlobal"), "Double") > 0 Then
+                    If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Project WHERE ProjectID = ? AND ProjectID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
                         Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
                         Exit Try
                     End If
