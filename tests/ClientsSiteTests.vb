@@ -124,7 +124,7 @@ Public Class ClientsSiteTests
 
     ''' <summary>Terms: the grid's footer adds two terms, Edit/Update renames one, Delete removes
     ''' the other; a name in use and days out of range end in the page's messages. The client's
-    ''' Update then stores the chosen term.</summary>
+    ''' Update then stores the chosen term, not the new client's default (Net 30).</summary>
     <Fact>
     Public Sub TermsAndTheClientsTerm()
         LoginSite.Execute("DELETE FROM TermsTable WHERE Name LIKE 'C13%'")
@@ -139,11 +139,13 @@ Public Class ClientsSiteTests
         lsPage = Post("Terms.aspx", lsPage, RowControl(lsPage, "C13 Net 20", "imgDeleteButton"))
         Assert.Equal("C13 Net 15|15", Value("SELECT group_concat(Name || '|' || GraceDays) FROM TermsTable WHERE Name LIKE 'C13%'"))
 
+        LoginSite.Execute("INSERT OR REPLACE INTO TermsTable (TermID, Name, GraceDays) VALUES ('{00000000-0000-0000-0000-0000000013A0}', 'Net 30', 30)")
         NewClient("C13CL3", "Termco")
         Dim lsTerm As String = Value("SELECT lower(substr(TermID, 2, 36)) FROM TermsTable WHERE Name = 'C13 Net 15'")
         lsPage = Open("Client/Client_Edit.aspx?ClientID=C13CL3&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1")
         lsPage = Post("Client/Client_Edit.aspx?ClientID=C13CL3&CurrentPageNo=0&pRowindex=0&RowIndexForSelection=1", lsPage, "lnkUpdate", "ddClientTerm=" & lsTerm)
         Assert.DoesNotContain("SQLite error", lsPage)
+        LoginSite.Execute("DELETE FROM TermsTable WHERE TermID = '{00000000-0000-0000-0000-0000000013A0}'")
         Assert.Equal(Value("SELECT TermID FROM TermsTable WHERE Name = 'C13 Net 15'"), Value("SELECT TermID FROM Client WHERE ClientID = 'C13CL3'"))
     End Sub
 

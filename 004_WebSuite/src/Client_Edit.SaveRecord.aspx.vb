@@ -145,9 +145,9 @@ Partial Public Class Client_Edit
             'Currency Dropdown Selected
             Session("Clie_CurrencyCountry") = Me.ddClientCurrency.SelectedValue.ToString
 
-            ' A term name in Session takes precedence. Its TermID is looked up and replaces the ID
-            ' taken from the dropdown.
-            If Session("Clie_TermName") <> "" Then
+            ' With no term picked, the term name in Session (the new client's default) is looked up
+            ' and its TermID used.
+            If Session("Clie_TermID") = "" AndAlso Session("Clie_TermName") <> "" Then
                 l_strSQLStatement = "SELECT TermID FROM TermsTable WHERE Name = '" & Replace(CStr(Session("Clie_TermName")), "'", "''") & "'"
                 l_TermID = gf_ExecuteQueryScalar(l_strSQLStatement, Session("cnGlobal"))
                 Session("Clie_TermID") = l_TermID.ToString

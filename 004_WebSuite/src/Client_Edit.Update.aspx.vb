@@ -161,7 +161,8 @@ Partial Public Class Client_Edit
             Session("Clie_TermID") = ddClientTerm.SelectedValue.ToString
             Session("Clie_CurrencyCountry") = ddClientCurrency.SelectedValue.ToString
 
-            If Not Session("Clie_TermName") = "" Then
+            ' The term name the session holds (the new client's default) stands only when no term is picked.
+            If Session("Clie_TermID") = "" AndAlso Not Session("Clie_TermName") = "" Then
 
                 Sql = "SELECT TermID FROM TermsTable WHERE Name = '" & Replace(Session("Clie_TermName") & "", "'", "''") & "'"
                 term = mdlGDataAccess.gf_ExecuteQueryScalar(Sql, Session("cnGlobal"))
