@@ -258,10 +258,15 @@ Module mdlDashboard
                 If ls_Year = "Last 12 Months" Then
                     ' Last 12 Months starts one month back and steps backwards. Run in May, the
                     ' points are April, March, February, January, then December to May of the
-                    ' previous year, 12 in all.
+                    ' previous year, 12 in all. Run in January, the first point is December of the
+                    ' previous year.
                     ls_Year = Year(Now())
                     ls_DateString2 = Month(Now())
                     ls_DateString2 = CInt(ls_DateString2) - 1
+                    If ls_DateString2 = "0" Then
+                        ls_DateString2 = "12"
+                        ls_Year = CInt(ls_Year) - 1
+                    End If
                 Else
                     ls_DateString2 = "1"
                 End If
