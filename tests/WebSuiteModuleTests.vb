@@ -1,7 +1,8 @@
 ' WebSuite's modules. The login looks the user up with SQL built around gf_CleanString (mdlGProc): a
 ' quote in the login ID must reach the query doubled, so it stays inside the SQL literal. The
 ' dashboard's chart rights (mdlDashboard) stay with the request whose user they were loaded for. The
-' page error that mdlWebUI builds shows the request's query string as text.
+' page error that mdlWebUI builds shows the request's query string as text. The billing review's
+' Custom period leaves a date box that holds no date as typed.
 Public Class WebSuiteModuleTests
 
     <Fact>
@@ -53,6 +54,22 @@ Public Class WebSuiteModuleTests
         Finally
             Web.HttpContext.Current = Nothing
         End Try
+    End Sub
+
+    ' The billing review's Custom period with the From box left empty: the boxes stay as typed,
+    ' with no cast error.
+    <Fact>
+    Public Sub BillingReviewCustomPeriodKeepsAnEmptyDateBox()
+        Dim lf As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim page As New WebSuite.br
+        Dim period As New Web.UI.WebControls.DropDownList
+        period.Items.Add("Custom")
+        page.GetType().GetProperty("cmbPeriod", lf).SetValue(page, period)
+        page.GetType().GetProperty("txtDateFrom", lf).SetValue(page, New Web.UI.WebControls.TextBox With {.Text = ""})
+        page.GetType().GetProperty("txtDateTo", lf).SetValue(page, New Web.UI.WebControls.TextBox With {.Text = "3/31/2026"})
+        page.GetType().GetMethod("fp_FillDateTextBox", lf).Invoke(page, Nothing)
+        Assert.Equal("", CType(page.GetType().GetProperty("txtDateFrom", lf).GetValue(page), Web.UI.WebControls.TextBox).Text)
+        Assert.Equal("3/31/2026", CType(page.GetType().GetProperty("txtDateTo", lf).GetValue(page), Web.UI.WebControls.TextBox).Text)
     End Sub
 
 End Class

@@ -18,8 +18,8 @@ Partial Public Class br
                 txtDateTo.Text = gf_ConvertDateToString("1", "1", "2099")
             Case "AS OF"
                 ls_Date1 = Session("gd_FromDate")
-                ' An empty To box defaults to today.
-                If txtDateTo.Text = "" Then
+                ' An empty To box, or one that holds no date, defaults to today.
+                If Not IsDate(txtDateTo.Text) Then
                     ls_Date2 = Now.ToShortDateString
                 Else
                     ls_Date2 = txtDateTo.Text
@@ -96,8 +96,9 @@ Partial Public Class br
                 ' end of February.
                 ls_Date1 = DateAdd(DateInterval.Month, -2, ls_Date1).ToString
             Case "CUSTOM"
-                ' The typed text is converted to Date with the current culture, so an empty
-                ' box throws.
+                ' The typed text is converted to Date with the current culture. A box that holds
+                ' no date (an empty one too) leaves both boxes as typed.
+                If Not IsDate(txtDateFrom.Text) OrElse Not IsDate(txtDateTo.Text) Then Exit Sub
                 ls_Date1 = txtDateFrom.Text
                 ls_Date2 = txtDateTo.Text
         End Select
