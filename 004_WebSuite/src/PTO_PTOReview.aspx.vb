@@ -325,6 +325,11 @@ Public Class PTO_PTOReview
         Dim ls_To As String
         Dim ls_WhereString As String = ""
 
+        ' A date box that holds no date (a custom period typed by hand) is refused before CDate.
+        If Not IsDate(txtDateFrom.Text) OrElse Not IsDate(txtDateTo.Text) Then
+            Alert.Show("Please enter a valid date", "", False, "", Page.Title)
+            Exit Sub
+        End If
         ls_From = gf_ConvertDateToString(CDate(txtDateFrom.Text).Day, CDate(txtDateFrom.Text).Month, CDate(txtDateFrom.Text).Year)
         ls_To = gf_ConvertDateToString(CDate(txtDateTo.Text).Day, CDate(txtDateTo.Text).Month, CDate(txtDateTo.Text).Year)
 
