@@ -1,9 +1,10 @@
 ' Stand-in for the Access (JET/ACE) SQL dialect, used by the OleDb stand-in (OleDb.vb) over SQLite.
 ' Translate rewrites what the code's JET branches send, rule by rule, not through a parser:
 ' [names], "text" and 'text', #date# literals, {guid {...}} and {...} GUID literals, & and + joins (text or numbers), + and - with dates, TOP n,
-' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER, LEFT or RIGHT JOIN,
+' DISTINCTROW, True/False (Access stores Yes as -1), Mod, Sum (a Double), DELETE * FROM (or a field list), DELETE T WHERE, UPDATE ... INNER, LEFT or RIGHT JOIN
+' (tables with aliases, joins in brackets),
 ' DSum in an UPDATE,
-' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...), SELECT ... INTO T FROM,
+' UPDATE T SET T.x = ... (and UPDATE T AS A SET A.x = ...), SELECT ... INTO T FROM, ALTER COLUMN ... DEFAULT,
 ' @@IDENTITY, @name and ? parameters, and calls of Access functions, which run as the SQLite
 ' function acc('NAME', args...).
 ' Values keep one text form in the file, so text compares match: dates 'yyyy-MM-dd HH:mm:ss', GUIDs
@@ -27,7 +28,7 @@ Friend Module AccessSql
         "IIF", "ISNULL", "NZ", "FORMAT", "DATEADD", "DATEDIFF", "DATEPART", "DATEVALUE", "DATESERIAL",
         "YEAR", "MONTH", "DAY", "WEEKDAY", "HOUR", "MINUTE", "SECOND", "NOW", "DATE", "LEFT", "RIGHT",
         "MID", "LEN", "UCASE", "LCASE", "INSTR", "STRCOMP", "CHR", "ASC", "SPACE", "VAL", "STR", "CSTR",
-        "CINT", "CLNG", "CDBL", "CCUR", "CSNG", "CDATE", "CBOOL", "INT", "FIX", "SGN", "SWITCH"}
+        "CINT", "CLNG", "CDBL", "CCUR", "CSNG", "CDATE", "CBOOL", "INT", "FIX", "SGN", "SWITCH", "GENGUID"}
 
     ''' <summary>One text form for a value bound to SQLite (parameters and function results).</summary>
     Friend Function ToStored(ByVal v As Object) As Object
@@ -164,7 +165,7 @@ Friend Module AccessSql
             i += 1
         End While
         If limits.ContainsKey(0) Then sb.Append(limits(0))
-        Return BracedGuid.Replace(SelectInto(UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString()))))), "('{' || trim($1, '{}') || '}')")
+        Return BracedGuid.Replace(ColumnDefault(SelectInto(UnionMembers(UpdateFrom(JoinText(PlusText(sb.ToString())))))), "('{' || trim($1, '{}') || '}')")
     End Function
 
     ' Access's SELECT ... INTO T FROM ... makes the table T of the rows; SQLite's CREATE TABLE T AS SELECT.
@@ -172,6 +173,15 @@ Friend Module AccessSql
 
     Private Function SelectInto(ByVal sql As String) As String
         Return IntoTable.Replace(sql, "CREATE TABLE $2 AS SELECT $1 ")
+    End Function
+
+    ' Access's ALTER TABLE T ALTER COLUMN c type ... DEFAULT x gives c the default x; SQLite cannot
+    ' change a column's default, so a trigger gives x to c of each row that an INSERT leaves without
+    ' it (GenGUID() runs as acc('GENGUID')). DROP TABLE T drops the trigger with T.
+    Private ReadOnly AlterDefault As New Regex("^\s*ALTER\s+TABLE\s+(\w+)\s+ALTER\s+COLUMN\s+(\w+)\s.*?\bDEFAULT\s+(.+?)\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+
+    Private Function ColumnDefault(ByVal sql As String) As String
+        Return AlterDefault.Replace(sql, "CREATE TRIGGER $1_$2_Default AFTER INSERT ON $1 WHEN NEW.$2 IS NULL BEGIN UPDATE $1 SET $2 = $3 WHERE rowid = NEW.rowid; END")
     End Function
 
     ' '{' + LinkedRecordID + '}' compares a text column that holds a GUID with a GUID column: Access
@@ -188,27 +198,46 @@ Friend Module AccessSql
     End Function
 
     Private Const Name As String = "(\w+|""[^""]+"")"
-    Private ReadOnly UpdateJoin As New Regex("^\s*UPDATE\s+" & Name & "\s+(INNER|LEFT|RIGHT)\s+JOIN\s+" & Name & "\s+ON\s+(.*?)\s+SET\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly UpdateJoin As New Regex("^\s*UPDATE\s+(.*?)\s+SET\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly JoinWord As New Regex("\s+(INNER|LEFT|RIGHT)\s+JOIN\s+", RegexOptions.IgnoreCase)
+    ' A joined table: its name, its alias ([AS] a) and, after the first, its ON c; Jet brackets the
+    ' first joins of three or more tables: ((A a INNER JOIN B b ON c) INNER JOIN C ON d).
+    Private ReadOnly JoinTable As New Regex("^\(*\s*" & Name & "(?:\s+(?:AS\s+)?(?!ON\b)(\w+))?(?:\s+ON\s+(.*))?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
     ''' <summary>
     ''' Access's UPDATE A INNER JOIN B ON c SET T.x = ... WHERE w becomes SQLite's
-    ''' UPDATE T SET x = ... FROM (the other table) WHERE (c) AND (w); T is the table the SET names.
+    ''' UPDATE T SET x = ... FROM (the other tables) WHERE (c) AND (w); T is the table the SET names
+    ''' (by its name or its alias, which it keeps: UPDATE T AS t). With more joins each other table
+    ''' goes in the FROM and each ON in the WHERE.
     ''' With a LEFT or RIGHT JOIN, T's rows that have no match take part too: UPDATE T SET x = ...
     ''' WHERE rowid IN (the rows of T that A LEFT/RIGHT JOIN B ON c WHERE w gives).
     ''' </summary>
     Private Function UpdateFrom(ByVal sql As String) As String
         Dim m = UpdateJoin.Match(sql)
-        If Not m.Success Then Return UpdateSets(sql)
-        Dim a = m.Groups(1).Value, b = m.Groups(3).Value, sets = m.Groups(5).Value
-        Dim target = If(sets.TrimStart().StartsWith(b & ".", StringComparison.OrdinalIgnoreCase), b, a)
-        Dim other = If(target = a, b, a)
-        sets = Regex.Replace(sets, "(^|,)\s*" & Regex.Escape(target) & "\.", "$1 ", RegexOptions.IgnoreCase)
-        If Not m.Groups(2).Value.Equals("INNER", StringComparison.OrdinalIgnoreCase) Then
-            Return "UPDATE " & target & " SET " & sets & " WHERE rowid IN (SELECT " & target & ".rowid FROM " & a & " " & m.Groups(2).Value & " JOIN " & b &
-                " ON " & m.Groups(4).Value & If(m.Groups(6).Success, " WHERE " & m.Groups(6).Value, "") & ")"
+        If Not m.Success OrElse Not JoinWord.IsMatch(m.Groups(1).Value) Then Return UpdateSets(sql)
+        Dim parts = JoinWord.Split(m.Groups(1).Value), sets = m.Groups(2).Value
+        Dim tables As New List(Of Match), ons As New List(Of String)
+        For k = 0 To parts.Length - 1 Step 2
+            Dim t = JoinTable.Match(parts(k).Trim())
+            If Not t.Success Then Return UpdateSets(sql)
+            tables.Add(t)
+            ' The bracket that closes a join ends its ON.
+            Dim c = t.Groups(3).Value.Trim()
+            While c.EndsWith(")") AndAlso c.Count(Function(x) x = ")"c) > c.Count(Function(x) x = "("c) : c = c.Remove(c.Length - 1).TrimEnd() : End While
+            If k > 0 Then ons.Add("(" & c & ")")
+        Next
+        Dim ref = Function(t As Match) If(t.Groups(2).Success, t.Groups(2).Value, t.Groups(1).Value)
+        Dim target = tables.FindIndex(Function(t) sets.TrimStart().StartsWith(ref(t) & ".", StringComparison.OrdinalIgnoreCase))
+        If target < 0 Then target = 0
+        Dim tt = tables(target)
+        sets = Regex.Replace(sets, "(^|,)\s*" & Regex.Escape(ref(tt)) & "\.", "$1 ", RegexOptions.IgnoreCase)
+        Dim update = "UPDATE " & tt.Groups(1).Value & If(tt.Groups(2).Success, " AS " & tt.Groups(2).Value, "") & " SET " & sets
+        If parts.Where(Function(p, k) k Mod 2 = 1).Any(Function(p) Not p.Equals("INNER", StringComparison.OrdinalIgnoreCase)) Then
+            Return update & " WHERE rowid IN (SELECT " & ref(tt) & ".rowid FROM " & m.Groups(1).Value & If(m.Groups(3).Success, " WHERE " & m.Groups(3).Value, "") & ")"
         End If
-        Dim where = "(" & m.Groups(4).Value & ")" & If(m.Groups(6).Success, " AND (" & m.Groups(6).Value & ")", "")
-        Return "UPDATE " & target & " SET " & sets & " FROM " & other & " WHERE " & where
+        tables.RemoveAt(target)
+        Dim where = String.Join(" AND ", ons) & If(m.Groups(3).Success, " AND (" & m.Groups(3).Value & ")", "")
+        Return update & " FROM " & String.Join(", ", tables.Select(Function(t) t.Groups(1).Value & If(t.Groups(2).Success, " " & t.Groups(2).Value, ""))) & " WHERE " & where
     End Function
 
     Private ReadOnly DSumCall As New Regex("\bDSum\(\s*'([^']*)'\s*,\s*'(\w+)'\s*,\s*('(?:[^']|'')*'(?:\s*&\s*\[\w+\]\s*&\s*'(?:[^']|'')*')*)\s*\)", RegexOptions.IgnoreCase)
@@ -489,6 +518,7 @@ Friend Module AccessSql
             Case "NZ" : Return If(IsNullValue(a(0)), If(a.Length > 1, a(1), ""), a(0))
             Case "NOW" : Return ToStored(Date.Now)
             Case "DATE" : Return ToStored(Date.Today)
+            Case "GENGUID" : Return ToStored(Guid.NewGuid())
         End Select
         If a.Length = 0 OrElse IsNullValue(a(0)) Then Return DBNull.Value
         Select Case name

@@ -38,7 +38,20 @@ Public Class PaymentPostingTests
         Run("INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, TransactionManInv, ServiceAmt, TransactionInvBillAmt, InvoiceDate) VALUES ('{" & lsInvoice & "}', 'P52', 'I-53', 0, 100, 100, #2026-12-01#)")
         WebSuite.mdlAP.gp_InsertInvoicesIntoAR(lsInvoice, False, Nothing)
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsInvoice & "}' AND DebitAccountID = '11000' AND DebitAmount = 100"))
-        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsInvoice & "}' AND CreditAccountID = '40000' AND CreditAmount = 100"))
+        ' The credit, which balances the invoice, has its ID and is the invoice's top row.
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsInvoice & "}' AND CreditAccountID = '40000' AND CreditAmount = 100 AND TransactionDetailID IS NOT NULL AND IsTopRow = -1"))
+    End Sub
+
+    ' A line of an invoice takes its project's income account and its share of the invoice.
+    <Fact>
+    Public Sub PostingAnInvoiceGivesALineItsProjectsAccountAndItsShare()
+        Const lsInvoice As String = "52B00000-0000-0000-0000-000000000005"
+        Run("INSERT INTO Project (ProjectID, IncomeAccountID) VALUES ('P53', '41000')",
+            "INSERT INTO TransactionTable (TransactionID, ProjectID, TransactionInvNum, TransactionManInv, ServiceAmt, TransactionInvBillAmt, InvoiceDate) VALUES ('{" & lsInvoice & "}', 'P53', 'I-54', 0, 100, 100, #2026-12-01#)",
+            "INSERT INTO TimeEntry (TEID, ProjectID, TransactionID, TEBill, TEBillRate, TEHours, WUD) VALUES ('{52B00000-0000-0000-0000-0000000000E1}', 'P53', '{" & lsInvoice & "}', -1, 60, 1, 1)")
+        WebSuite.mdlAP.fp_IntializeAccountingDll().SetDefaultProjectandItemAccounts(New ArrayList From {lsInvoice})
+        WebSuite.mdlAP.gp_InsertInvoicesIntoAR(lsInvoice, False, Nothing)
+        Assert.Equal("0.6", Scalar("SELECT CashRatio FROM ARTransactionDetails WHERE LinkedRecordID = '{" & lsInvoice & "}' AND CreditAccountID = '41000'"))
     End Sub
 
     ' A scalar query of a posting's transaction that fails raises, so the caller rolls back; it
