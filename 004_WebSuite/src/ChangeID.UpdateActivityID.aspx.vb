@@ -24,10 +24,7 @@ Partial Public Class ChangeID
                 If Not chkMerge.Checked Then
                     ' The code and sub are written before the ID, so an ID that another activity
                     ' holds is refused before them: renaming onto it would fail at the ID.
-                    If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Activity WHERE ActivityID = ? AND ActivityID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
-                        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
-                        Exit Sub
-                    End If
+                    If ff_NewIDInUse("Activity", "ActivityID") Then Exit Sub
                     l_NewID = txtNewID.Text.Trim
                     l_intLength = l_NewID.Length
                     l_intPos = InStr(1, l_NewID, ":")
@@ -93,10 +90,7 @@ Partial Public Class ChangeID
                     End If
 
                     l_SQLString = l_SQLString & " WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString) < 0 Then
-                        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                        Exit Sub
-                    End If
+                    If ff_RenameFails(l_SQLString) Then Exit Sub
                     sBQTableName = "Activity"
 
                 End If
@@ -239,10 +233,7 @@ Partial Public Class ChangeID
                 End If
 
                 l_SQLString = l_SQLString & " WHERE AGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_SQLString) < 0 Then
-                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                    Exit Sub
-                End If
+                If ff_RenameFails(l_SQLString) Then Exit Sub
                 End If
 
                 l_SQLString = "UPDATE BudgetActivity "

@@ -23,10 +23,7 @@ Partial Public Class ChangeID
 						  MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
 					End If
 					lsSQL = lsSQL & " WHERE ClientID = '" & (gf_CleanString(txtOldID.Text.Trim())) & "';"
-					If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSQL) < 0 Then
-						Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-						Exit Sub
-					End If
+					If ff_RenameFails(lsSQL) Then Exit Sub
 					sBQTableName = "Client"
 				End If
 				lsSQL = "UPDATE ClientContact "
@@ -194,10 +191,7 @@ Partial Public Class ChangeID
 				End If
 				lsSQL = lsSQL & " WHERE CGID = '" & (gf_CleanString(txtOldID.Text.Trim())) & "';"
 
-				If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSQL) < 0 Then
-					Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-					Exit Sub
-				End If
+				If ff_RenameFails(lsSQL) Then Exit Sub
 
 				lsSQL = "UPDATE Client "
 				lsSQL = lsSQL & "SET DefaultGroupID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' ,"

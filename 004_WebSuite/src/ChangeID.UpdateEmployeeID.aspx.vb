@@ -11,10 +11,7 @@ Partial Public Class ChangeID
             If Not fb_IsGroup Then
                 ' The budgets are renamed before the employee, so an ID that another employee or
                 ' vendor holds is refused before them: renaming onto it would fail at the employee.
-                If Not chkMerge.Checked AndAlso fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Employee WHERE EmployeeID = ? AND EmployeeID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
-                    Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
-                    Exit Sub
-                End If
+                If Not chkMerge.Checked AndAlso ff_NewIDInUse("Employee", "EmployeeID") Then Exit Sub
                 s_Sql = "UPDATE Budget "
                 s_Sql &= "SET EmployeeID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "',"
                 If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -54,10 +51,7 @@ Partial Public Class ChangeID
                         s_Sql &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     End If
                     s_Sql &= " WHERE EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql) < 0 Then
-                        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                        Exit Sub
-                    End If
+                    If ff_RenameFails(s_Sql) Then Exit Sub
                 End If
 
                     sBQTableName = "Employee"
@@ -636,10 +630,7 @@ Partial Public Class ChangeID
                     s_Sql &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 s_Sql &= " WHERE EGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), s_Sql) < 0 Then
-                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                    Exit Sub
-                End If
+                If ff_RenameFails(s_Sql) Then Exit Sub
 
                 s_Sql = "UPDATE BudgetActivity "
                 s_Sql &= "SET EGID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' ,"

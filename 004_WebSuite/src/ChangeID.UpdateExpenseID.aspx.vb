@@ -18,10 +18,7 @@ Partial Public Class ChangeID
                 If chkMerge.Checked = False Then
                     ' The code and sub are written before the ID, so an ID that another expense
                     ' holds is refused before them: renaming onto it would fail at the ID.
-                    If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Expense WHERE ExpID = ? AND ExpID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
-                        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Page.Title)
-                        Exit Sub
-                    End If
+                    If ff_NewIDInUse("Expense", "ExpID") Then Exit Sub
                     ls_NewValue = txtNewID.Text.Trim
                     lintLength = ls_NewValue.Length
                     lintLocation = InStr(1, ls_NewValue, ":")
@@ -87,10 +84,7 @@ Partial Public Class ChangeID
                         ls_SQLStatement = ls_SQLStatement & " LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     End If
                     ls_SQLStatement = ls_SQLStatement & " WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQLStatement) < 0 Then
-                        Alert.Show("The ID could not be changed.", "", False, "", Page.Title)
-                        Exit Sub
-                    End If
+                    If ff_RenameFails(ls_SQLStatement) Then Exit Sub
 
                     sBQTableName = "Expense"
                 End If
@@ -230,10 +224,7 @@ Partial Public Class ChangeID
                     ls_SQLStatement = ls_SQLStatement & " LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 ls_SQLStatement = ls_SQLStatement & " WHERE XGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQLStatement) < 0 Then
-                    Alert.Show("The ID could not be changed.", "", False, "", Page.Title)
-                    Exit Sub
-                End If
+                If ff_RenameFails(ls_SQLStatement) Then Exit Sub
 
                 ls_SQLStatement = "UPDATE ExpenseGroupDetail "
                 ls_SQLStatement = ls_SQLStatement & "SET XGID = '" & Replace(Trim(txtNewID.Text), "'", "''") & "' ,"

@@ -34,10 +34,7 @@ Partial Class ChangeID
                 If Not chkMerge.Checked Then
                     ' The code and phase are written before the ID, so an ID that another project
                     ' holds is refused before them: renaming onto it would fail at the ID.
-                    If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM Project WHERE ProjectID = ? AND ProjectID <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) > 0 Then
-                        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
-                        Exit Try
-                    End If
+                    If ff_NewIDInUse("Project", "ProjectID") Then Exit Try
                     Dim sNewID As String = txtNewID.Text.Trim()
 
                     i = sNewID.Length
@@ -118,10 +115,7 @@ Partial Class ChangeID
                     End If
 
                     s_sql = s_sql & " WHERE ProjectID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                    If mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql) < 0 Then
-                        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                        Exit Try
-                    End If
+                    If ff_RenameFails(s_sql) Then Exit Try
 
                 End If
 
@@ -383,10 +377,7 @@ Partial Class ChangeID
                 End If
 
                 s_sql = s_sql & " WHERE PGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                If mdlGDataAccess.gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), s_sql) < 0 Then
-                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                    Exit Try
-                End If
+                If ff_RenameFails(s_sql) Then Exit Try
 
                 '--------------------------------------------------------------------------------
                 'Updated pGroup

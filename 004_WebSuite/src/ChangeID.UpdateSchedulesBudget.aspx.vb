@@ -34,10 +34,7 @@ Partial Public Class ChangeID
                 sSQL = sSQL & " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             End If
             sSQL = sSQL & " WHERE FSID = '" & gf_CleanString(Me.txtOldID.Text.Trim()) & "';"
-            If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL) < 0 Then
-                Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                Exit Sub
-            End If
+            If ff_RenameFails(sSQL) Then Exit Sub
 
             'assign bqTableName
             sBQTableName = "FeeSchedule"
@@ -111,10 +108,7 @@ Partial Public Class ChangeID
                 sSQL = sSQL & " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             End If
             sSQL = sSQL & " WHERE FSExpID = '" & gf_CleanString(Me.txtOldID.Text.Trim()) & "';"
-            If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL) < 0 Then
-                Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                Exit Sub
-            End If
+            If ff_RenameFails(sSQL) Then Exit Sub
 
             'assign bqTableName
             sBQTableName = "FeeScheduleExp"
@@ -177,10 +171,7 @@ Partial Public Class ChangeID
                     sSQL = sSQL & " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                 End If
                 sSQL = sSQL & " WHERE BudgetID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL) < 0 Then
-                    Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
-                    Exit Sub
-                End If
+                If ff_RenameFails(sSQL) Then Exit Sub
 
                 'assign bqTableName
                 sBQTableName = "Budget"

@@ -261,5 +261,25 @@ Partial Public Class ChangeID
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' True, with the page's alert, when another row of pTable already holds the new ID in
+    ''' pIDColumn; the renames that write other tables before their own ID ask this first.
+    ''' </summary>
+    Private Function ff_NewIDInUse(ByVal pTable As String, ByVal pIDColumn As String) As Boolean
+        If fp_RunWithParameters(True, Nothing, "SELECT COUNT(*) FROM " & pTable & " WHERE " & pIDColumn & " = ? AND " & pIDColumn & " <> ?;", Trim(txtNewID.Text), Trim(txtOldID.Text)) = 0 Then Return False
+        Alert.Show("The ID could not be changed: the new ID is already in use.", "", False, "", Me.Page.Title)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Runs the statement that renames the record itself. When the database refuses it, shows the
+    ''' page's alert and returns True, so the rename stops there.
+    ''' </summary>
+    Private Function ff_RenameFails(ByVal pSQL As String) As Boolean
+        If gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), pSQL) >= 0 Then Return False
+        Alert.Show("The ID could not be changed.", "", False, "", Me.Page.Title)
+        Return True
+    End Function
  
 End Class
